@@ -1,0 +1,11 @@
+namespace Renmenex.Contact.UI.Address
+{
+    public partial class Address
+    {
+        protected global::System.Web.UI.HtmlControls.HtmlHead Head1;
+        protected global::System.Web.UI.HtmlControls.HtmlForm FormCategories;
+        protected global::System.Web.UI.HtmlControls.HtmlGenericControl TitleLabel;
+        protected global::Renmenex.Contact.UI.Address.controls.TabBar TabBar1;
+        protected global::Renmenex.Contact.UI.Address.controls.AddressControl AddressControl1;
+    }
+}

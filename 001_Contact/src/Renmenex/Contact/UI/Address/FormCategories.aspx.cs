@@ -1,0 +1,80 @@
+using System;
+using System.Web;
+using System.Web.Security;
+using System.Web.UI;
+using System.Web.UI.HtmlControls;
+using System.Web.UI.WebControls;
+using System.Web.UI.WebControls.WebParts;
+
+namespace Renmenex.Contact.UI.Address
+{
+    public partial class FormCategories : System.Web.UI.Page
+    {
+        protected Renmenex.Labelling.Labelling CULabelling;
+        protected String MaskLanguage;
+
+        protected void Page_Load(object sender, EventArgs e)
+        {
+            MaskLanguage = "0";
+            try
+            {
+                MaskLanguage = Renmenex.ContentUpdate.Identity.UILanguageId.ToString();
+            }
+            catch { }
+            CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(MaskLanguage));
+
+          
+            string[] tablink = new string[7];
+            string[] tabcaption = new string[7];
+            tabcaption[0] = "Formular Settings";
+            tablink[0] = "../FormSettings.aspx?obj_id=" + Request.QueryString["obj_id"] + "&form=" + Request.QueryString["form"];
+            tabcaption[1] = CULabelling.getString("FormularCategoriesNewsletterLabel");
+            tablink[1] = "../FormCategories.aspx?obj_id=" + Request.QueryString["obj_id"] + "&form=" + Request.QueryString["form"] + "&type=1";
+            tabcaption[2] = CULabelling.getString("FormularCategoriesCampaignLabel");
+            tablink[2] = "../FormCategories.aspx?obj_id=" + Request.QueryString["obj_id"] + "&form=" + Request.QueryString["form"] + "&type=2";
+            tabcaption[3] = CULabelling.getString("FormularFieldsLabel");
+            tablink[3] = "../FormFields.aspx?obj_id=" + Request.QueryString["obj_id"] + "&form=" + Request.QueryString["form"];
+            tabcaption[4] = CULabelling.getString("ChangePositionLabel");
+            tablink[4] = "../ChangePosition.aspx?form=" + Request.QueryString["form"] + "&obj_id=" + Request.QueryString["obj_id"];
+            tabcaption[5] = CULabelling.getString("FormularCategoriesMandatoryLabel");
+            tablink[5] = "../FormCategoriesMandatory.aspx?form=" + Request.QueryString["form"] + "&obj_id=" + Request.QueryString["obj_id"];
+            tabcaption[6] = CULabelling.getString("FormularIPRestrictionLabel");
+            tablink[6] = "../FormIPRestriction.aspx?form=" + Request.QueryString["form"] + "&obj_id=" + Request.QueryString["obj_id"];
+
+            TabBar1.TabCaption = tabcaption;
+            TabBar1.TabLinks = tablink;
+            if (Request.QueryString["type"] == "1")
+            {
+                TabBar1.SelectedTab = 1;
+                TitleLabel.InnerText = CULabelling.getString("FormularCategoriesNewsletterLabel");
+            }
+            else
+            {
+                TabBar1.SelectedTab = 2;
+                TitleLabel.InnerText = CULabelling.getString("FormularCategoriesCampaignLabel");
+            }
+            setNamings();
+        }
+
+        private void setNamings()
+        {
+            butSave.Text = CULabelling.getString("SaveButton");
+            lblFormCategoriesTitle.InnerText = CULabelling.getString("FormCategoriesTitleLabel");
+        }
+
+        protected override void OnInit(EventArgs e)
+        {
+
+            //
+            // CODEGEN: Dieser Aufruf ist für den ASP.NET-Webformular-Designer erforderlich.
+            //
+            InitializeComponent();            
+            base.OnInit(e);
+
+        }
+
+        private void InitializeComponent()
+        {
+        }
+    }
+}

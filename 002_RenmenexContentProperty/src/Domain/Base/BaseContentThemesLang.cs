@@ -1,0 +1,62 @@
+using System;
+using System.ComponentModel.DataAnnotations;
+using System.ComponentModel.DataAnnotations.Schema;
+using Renmenex.ContentProperty.Domain.Attribute;
+
+namespace Renmenex.ContentProperty.Domain.Base
+{ 
+	/// <summary>
+	/// Base ContentThemes Lang
+	/// </summary>
+	[Table("UNDA_Base_ContentThemes_Lang")]
+	public class BaseContentThemesLang
+	{
+		/// <summary>
+		/// LangID
+		/// </summary>
+		[Key]
+		[AutoIncrement]
+		[Column("UNDA_Base_ContentThemes_Lang_id")]
+		public int UNDA_Base_ContentThemes_Lang_id { get; set; }
+		/// <summary>
+		/// Theme this text belongs to; one row per theme and language.
+		/// </summary>
+		[Column("fk_UNDA_Base_ContentThemes_id")]
+		public int fk_UNDA_Base_ContentThemes_id { get; set; }
+		/// <summary>
+		/// Language of the Theme text below.
+		/// </summary>
+		[Column("fk_CORE_Code_Language_id")]
+		public int fk_CORE_Code_Language_id { get; set; }
+		/// <summary>
+		/// Theme text
+		/// </summary>
+		[Column("Theme")]
+		public string Theme { get; set; }
+		/// <summary>
+		/// Hide record?
+		/// </summary>
+		[Column("Hide")]
+		public bool? Hide { get; set; }
+		/// <summary>
+		/// Creation Date
+		/// </summary>
+		[Column("Date_Created")]
+		public DateTime? Date_Created { get; set; }
+		/// <summary>
+		/// Creation UserID
+		/// </summary>
+		[Column("UserID_Created")]
+		public int? UserID_Created { get; set; }
+		/// <summary>
+		/// Modification Date
+		/// </summary>
+		[Column("Date_Modified")]
+		public DateTime? Date_Modified { get; set; }
+		/// <summary>
+		/// Modification UserID
+		/// </summary>
+		[Column("UserID_Modified")]
+		public int? UserID_Modified { get; set; }
+	}
+}

@@ -1,0 +1,78 @@
+using System;
+using System.ComponentModel.DataAnnotations;
+using System.ComponentModel.DataAnnotations.Schema;
+using Renmenex.ContentProperty.Domain.Attribute;
+
+namespace Renmenex.ContentProperty.Domain.Base
+{ 
+	/// <summary>
+	/// Base Editor Content Status
+	/// </summary>
+	[Table("UNDA_Base_EditorContentStatus")]
+	public class BaseEditorContentStatus
+	{
+		/// <summary>
+		/// EditorContentStatusID
+		/// </summary>
+		[Key]
+		[AutoIncrement]
+		[Column("UNDA_Base_EditorContentStatus_id")]
+		public int UNDA_Base_EditorContentStatus_id { get; set; }
+		/// <summary>
+		/// ClientID
+		/// </summary>
+		[Column("fk_CORE_Base_Client_id")]
+		public int fk_CORE_Base_Client_id { get; set; }
+		/// <summary>
+		/// Web object the status belongs to, alongside the client.
+		/// </summary>
+		[Column("fk_UNDA_Data_Obj_id_Web")]
+		public int fk_UNDA_Data_Obj_id_Web { get; set; }
+		/// <summary>
+		/// Code status this client and web object configure, with their own position and default
+		/// flag.
+		/// </summary>
+		[Column("fk_UNDA_Code_EditorContentStatus_id")]
+		public int fk_UNDA_Code_EditorContentStatus_id { get; set; }
+		/// <summary>
+		/// Is active?
+		/// </summary>
+		[Column("Active")]
+		public bool? Active { get; set; }
+		/// <summary>
+		/// Position number
+		/// </summary>
+		[Column("Position")]
+		public int? Position { get; set; }
+		/// <summary>
+		/// Is default?
+		/// </summary>
+		[Column("isDefault")]
+		public bool? isDefault { get; set; }
+		/// <summary>
+		/// Hide record?
+		/// </summary>
+		[Column("Hide")]
+		public bool? Hide { get; set; }
+		/// <summary>
+		/// Creation Date
+		/// </summary>
+		[Column("Date_Created")]
+		public DateTime? Date_Created { get; set; }
+		/// <summary>
+		/// Creation UserID
+		/// </summary>
+		[Column("UserID_Created")]
+		public int? UserID_Created { get; set; }
+		/// <summary>
+		/// Modification Date
+		/// </summary>
+		[Column("Date_Modified")]
+		public DateTime? Date_Modified { get; set; }
+		/// <summary>
+		/// Modification UserID
+		/// </summary>
+		[Column("UserID_Modified")]
+		public int? UserID_Modified { get; set; }
+	}
+}

@@ -1,0 +1,76 @@
+using System;
+using System.ComponentModel.DataAnnotations;
+using System.ComponentModel.DataAnnotations.Schema;
+using Renmenex.ContentProperty.Domain.Attribute;
+
+namespace Renmenex.ContentProperty.Domain.Code
+{
+    /// <summary>
+    /// Per-language name and description of a content classification.
+    /// </summary>
+    [Table("UNDA_Code_ContentClassification_Lang")]
+    public class CodeContentClassificationLang
+    {
+        /// <summary>
+        /// AutoIncrement marks this id as assigned by the database.
+        /// </summary>
+        [Key]
+        [AutoIncrement]
+        [Column("UNDA_Code_ContentClassification_Lang_Id")]
+        public int UNDA_Code_ContentClassification_Lang_Id { get; set; }
+
+        /// <summary>
+        /// Refers to the classification this text belongs to.
+        /// </summary>
+        [Column("fk_UNDA_Code_ContentClassification_Id")]
+        public int fk_UNDA_Code_ContentClassification_Id { get; set; }
+
+        /// <summary>
+        /// Language of this text.
+        /// </summary>
+        [Column("fk_CORE_Code_Language_id")]
+        public int fk_CORE_Code_Language_id { get; set; }
+
+        /// <summary>  
+        /// 內容分類的名稱
+        /// </summary>
+        [Column("Classification")]
+        public string Classification { get; set; }
+
+        /// <summary>  
+        /// 說明
+        /// </summary>
+        [Column("Description")]
+        public string Description { get; set; }
+
+        /// <summary>  
+        /// 當設定為 TRUE 表示此項目 Hide 隱藏、反之設定為 FALSE 則顯示出來
+        /// </summary>
+        [Column("Hide")]
+        public bool Hide { get; set; }
+
+        /// <summary>  
+        /// Date_Created
+        /// </summary>
+        [Column("Date_Created")]
+        public DateTime Date_Created { get; set; }
+
+        /// <summary>  
+        /// 建立時的 UserId
+        /// </summary>
+        [Column("UserId_Created")]
+        public int? UserId_Created { get; set; }
+
+        /// <summary>  
+        /// 修改時間
+        /// </summary>
+        [Column("Date_Modified")]
+        public DateTime? Date_Modified { get; set; }
+
+        /// <summary>  
+        /// 修改時的UserId
+        /// </summary>
+        [Column("UserId_Modified")]
+        public int? UserId_Modified { get; set; }
+    }
+}

@@ -1,0 +1,62 @@
+using System;
+using System.ComponentModel.DataAnnotations;
+using System.ComponentModel.DataAnnotations.Schema;
+using System.Xml.Serialization;
+
+namespace Renmenex.ContentProperty.Domain.Data
+{
+    /// <summary>
+    /// Authors are linked per property set in the same group-or-contact shape as the guest tables.
+    /// The property set's own author key holds only a single login.
+    /// </summary>
+    [Table("UNDA_Data_ObjContent_Author")]
+    public class DataObjContentAuthor
+    {
+        /// <summary>
+        /// The XmlElement matches the column name, so exported XML carries database names.
+        /// </summary>
+        [Column("UNDA_Data_ObjContent_Author_id")]
+        [XmlElement("UNDA_Data_ObjContent_Author_id")]
+        public int UNDA_Data_ObjContent_Author_id { get; set; }
+
+        [Column("fk_CORE_Base_Client_id")]
+        [XmlElement("fk_CORE_Base_Client_id")]
+        public int fk_CORE_Base_Client_id { get; set; }
+
+        [Column("fk_UNDA_Data_ObjContent_Properties_id")]
+        [XmlElement("fk_UNDA_Data_ObjContent_Properties_id")]
+        public int fk_UNDA_Data_ObjContent_Properties_id { get; set; }
+
+        /// <summary>
+        /// This may stay null when the author is a single contact.
+        /// </summary>
+        [Column("fk_CONT_Base_ContactLogin_Group_id")]
+        [XmlElement("fk_CONT_Base_ContactLogin_Group_id")]
+        public int? fk_CONT_Base_ContactLogin_Group_id { get; set; }
+
+        [Column("fk_CONT_Data_Contact_id")]
+        [XmlElement("fk_CONT_Data_Contact_id")]
+        public int? fk_CONT_Data_Contact_id { get; set; }
+
+        [Column("Hide")]
+        [XmlElement("Hide")]
+        public bool? Hide { get; set; }
+
+        [Column("Date_Created")]
+        [XmlElement("Date_Created")]
+        public DateTime? Date_Created { get; set; }
+
+        [Column("UserID_Created")]
+        [XmlElement("UserID_Created")]
+        public int? UserID_Created { get; set; }
+
+        [Column("Date_Modified")]
+        [XmlElement("Date_Modified")]
+        public DateTime? Date_Modified { get; set; }
+
+        [Column("UserID_Modified")]
+        [XmlElement("UserID_Modified")]
+        public int? UserID_Modified { get; set; }
+
+    }
+}

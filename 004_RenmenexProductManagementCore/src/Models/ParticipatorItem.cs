@@ -1,0 +1,6 @@
+namespace Renmenex.ProductManagement.Core.Models
+{
+    public class ParticipatorItem
+    {
+    }
+}

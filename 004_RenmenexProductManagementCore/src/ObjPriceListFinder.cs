@@ -1,0 +1,10 @@
+namespace Renmenex.ProductManagement.Core
+{
+    public class ObjPriceListFinder
+    {
+        public int PriceListId;
+        public string CompanyName;
+        public string CustomerName;
+        public bool IsHashLogin = false;
+    }
+}

@@ -1,0 +1,10 @@
+namespace Renmenex.ProductManagement.Core
+{
+    public class PriceDiscount
+    {
+        public int Id;
+        public decimal Disc;
+        public int F;
+        public int T;
+    }
+}

@@ -1,0 +1,2 @@
+Imports Newtonsoft.Json
+Imports Renmenex.Utility

@@ -1,0 +1,26 @@
+Imports System.Data.SqlClient
+
+Public Enum DeliveryType
+    Calculation = -1
+    Test = 0
+    Newsletter = 1
+    LessonLetter = 2
+End Enum
+
+Public Enum DeliveryStatus
+    TestOnly = -1
+    DontSend = 0
+    Wait = 1
+    ReadyToSend = 2
+    Sent = 3
+    ''' <summary>
+    ''' Clicked is 5, not 4, so statuses are not consecutive and 4 is no member.
+    ''' </summary>
+    Clicked = 5 'mind. 1x geklickt
+End Enum
+
+Public Enum Status
+    None = -1
+    Enable = 0
+    Disable = 1
+End Enum

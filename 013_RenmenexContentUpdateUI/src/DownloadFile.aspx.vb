@@ -1,0 +1,39 @@
+Imports System.IO
+Imports System.Web
+Imports Microsoft.Win32
+
+Public Class DownloadFile
+    Inherits System.Web.UI.Page
+
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        Dim file As String = IIf(Request.QueryString("filename") <> Nothing, Request.QueryString("filename"), "")
+        If file = "" Then
+            Exit Sub
+        End If
+        If Request.QueryString("encode") = "1" Then file = Utility.Base64Decode2(file)
+        Dim fi As FileInfo = New FileInfo(file)
+        If fi.Exists Then
+            Dim length As Long = fi.Length
+            Response.ClearContent()
+            Response.ContentType = MimeType(Path.GetExtension(file))
+            Response.AddHeader("Content-Disposition", String.Format("attachment; filename = {0}", System.IO.Path.GetFileName(file)))
+            Response.AddHeader("Content-Length", length.ToString("F0"))
+            Response.TransmitFile(file)
+            Response.End()
+        Else
+            Response.End()
+        End If
+    End Sub
+
+    Public Shared Function MimeType(ByVal Extension As String) As String
+        Dim mime As String = "application/octetstream"
+        If String.IsNullOrEmpty(Extension) Then Return mime
+        Dim ext As String = Extension.ToLower()
+        Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(ext)
+        If rk IsNot Nothing AndAlso rk.GetValue("Content Type") IsNot Nothing Then
+            mime = rk.GetValue("Content Type").ToString()
+        End If
+        Return mime
+    End Function
+
+End Class

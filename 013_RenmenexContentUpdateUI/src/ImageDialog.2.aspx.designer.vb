@@ -1,0 +1,4 @@
+Partial Public Class ImageDialog
+    Inherits System.Web.UI.Page
+
+End Class

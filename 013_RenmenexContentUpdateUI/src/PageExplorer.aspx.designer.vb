@@ -1,0 +1,33 @@
+Option Strict Off
+Option Explicit On
+
+
+Partial Public Class PageExplorer
+
+    '''<summary>
+    '''Script1Literal control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Script1Literal As Global.System.Web.UI.WebControls.Literal
+
+    '''<summary>
+    '''Script2Literal control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Script2Literal As Global.System.Web.UI.WebControls.Literal
+
+    '''<summary>
+    '''ObjListLiteral control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ObjListLiteral As Global.System.Web.UI.WebControls.Literal
+End Class

@@ -1,0 +1,7 @@
+namespace Renmenex.PublicForms.UI
+{
+    public partial class NLDisclaimer
+    {
+        protected global::System.Web.UI.HtmlControls.HtmlGenericControl TextLabel;
+    }
+}

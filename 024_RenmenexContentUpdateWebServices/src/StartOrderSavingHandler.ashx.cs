@@ -1,0 +1,71 @@
+using System;
+using System.Collections.Generic;
+using System.Web;
+using System.Web.SessionState;
+using System.Web.Script.Serialization;
+using System.Text.RegularExpressions;
+using Renmenex.Shop;
+using Renmenex.ContentUpdate;
+
+namespace Renmenex.ContentUpdate.WebServices.Public.Shop
+{
+    public class StartOrderSavingHandler : IHttpHandler, IRequiresSessionState
+    {
+        private static bool IsValidCallbackName(string callback)
+        {
+            return Regex.IsMatch(callback, @"^[A-Za-z_$][A-Za-z0-9_$]*(\.[A-Za-z_$][A-Za-z0-9_$]*)*$");
+        }
+        public bool IsReusable
+        {
+            get
+            {
+                return false;
+            }
+        }
+
+        public void ProcessRequest(HttpContext context)
+        {
+            string returnValue = "0";
+            try
+            {
+                if (context.Request["SaveOrderDTO"] != null)
+                {
+                    JavaScriptSerializer serializer = new JavaScriptSerializer();
+                    string saveOrderDTO = context.Request["SaveOrderDTO"];
+                    Renmenex.Shop.SaveOrderDTO saveOrder = serializer.Deserialize<Renmenex.Shop.SaveOrderDTO>(saveOrderDTO);
+                    try
+                    {
+                        if (saveOrder.Products == null)
+                        {
+                            saveOrder.Products = new List<SimpleOrderProduct>();
+                        }
+                    }
+                    catch (Exception)
+                    {
+                        saveOrder.Products = new List<SimpleOrderProduct>();
+                    }
+
+                    Helper.TemporarySaveOrderDtoInSession = saveOrder;
+                }
+            }
+            catch (Exception ex)
+            {
+                DevLog.Write("Renmenex.ContentUpdate.WebServices.Public.Shop.StartOrderSavingHandler", "StartOrderSavingHandler.cs", "web service call", ex.Message);
+                returnValue = "-1";
+            }
+            JavaScriptSerializer serializer2 = new JavaScriptSerializer();
+            returnValue = serializer2.Serialize(returnValue);
+
+            string callback = context.Request["callback"];
+            if (!String.IsNullOrEmpty(callback) && IsValidCallbackName(callback))
+            {
+                returnValue = callback + '(' + returnValue + ')';
+            }
+
+            context.Response.ContentType = "application/json";
+            context.Response.ContentEncoding = System.Text.Encoding.UTF8;
+            context.Response.AppendHeader("Access-Control-Allow-Origin", "*");
+            context.Response.Write(returnValue);
+        }
+    }
+}

@@ -1,0 +1,14 @@
+namespace Renmenex.Product.Helper
+{
+    public class IdValue
+    {
+        public int Id;
+        public string Value;
+
+        public IdValue(int id, string value)
+        {
+            Id = id;
+            Value = value;
+        }
+    }
+}

@@ -1,0 +1,21 @@
+namespace Renmenex.Reporting.UI.tool.Reporting.controls
+{
+    public partial class ProjectSearch
+    {
+        protected global::System.Web.UI.HtmlControls.HtmlGenericControl SearchDiv;
+        protected global::System.Web.UI.WebControls.LinkButton CloseButton;
+        protected global::System.Web.UI.WebControls.LinkButton erweiterteSucheButton;
+        protected global::System.Web.UI.HtmlControls.HtmlGenericControl title;
+        protected global::System.Web.UI.WebControls.Label NoResultMessage;
+        protected global::System.Web.UI.WebControls.Label SearchLabel;
+        protected global::System.Web.UI.WebControls.TextBox SearchBox;
+        protected global::System.Web.UI.WebControls.ImageButton SearchImage;
+        protected global::System.Web.UI.WebControls.CheckBox ProjektBox;
+        protected global::System.Web.UI.WebControls.Label ProjektLabel;
+        protected global::System.Web.UI.WebControls.CheckBox KundeBox;
+        protected global::System.Web.UI.WebControls.Label KundeLabel;
+        protected global::System.Web.UI.WebControls.CheckBox OrtBox;
+        protected global::System.Web.UI.WebControls.Label OrtLabel;
+        protected global::System.Web.UI.WebControls.GridView ResultGrid;
+    }
+}

@@ -1,0 +1,1 @@
+namespace Renmenex.ContentProperty.Render.Domain{public class ContentPropertyLabelDto{public FieldKey FieldKey { get; set; }public string Label { get; set; }public string Label2 { get; set; }public string Label3 { get; set; }}}

@@ -1,0 +1,1 @@
+namespace Renmenex.ContentProperty.Render.Domain{using System;public class EventContentDto{public int fk_UNDA_Data_Obj_id { get; set; }public DateTime? Date_AppointmentFrom { get; set; }public DateTime? Date_AppointmentTo { get; set; }public DateTime? Date_Content { get; set; }public string Content { get; set; }}}

@@ -1,0 +1,1 @@
+namespace Renmenex.ContentProperty.Render.Domain{public class GetContentCommand{public GetContentCommand(){IsSelectionDefinition = false;ClientId = 0;}public int ClientId { get; set; }public int PropertiesId { get; set; }public int LanguageId { get; set; }public int ContactId { get; set; }public bool IsSelectionDefinition { get; set; }}}

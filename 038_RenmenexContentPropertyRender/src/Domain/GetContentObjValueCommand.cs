@@ -1,0 +1,1 @@
+namespace Renmenex.ContentProperty.Render.Domain{public class GetContentObjValueCommand{public GetContentObjValueCommand(){IsSelectionDefinition = false;}public int ClientId { get; set; }public int ContactId { get; set; }public int ObjId { get; set; }public int ObjParentId { get; set; }public int LanguageId { get; set; }public bool IsSelectionDefinition { get; set; }}}

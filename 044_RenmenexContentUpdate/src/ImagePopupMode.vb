@@ -1,0 +1,4 @@
+Public Enum ImagePopupMode As Integer
+    Classic = 1
+    ScriptCompatibility = 2
+End Enum

@@ -1,0 +1,73 @@
+using System;
+using System.Configuration;
+using System.IO;
+using System.Net;
+using System.Web;
+using Renmenex.ContentUpdate.CUBusinessLogic;
+
+namespace Renmenex.DocumentManagement.Public
+{
+    public class ReverseProxy : IHttpHandler
+    {
+        private const string ConfigKey_WebServiceForDocumentManagerRootPath = "WebServiceDocumentManagerRoot";
+
+        public bool IsReusable
+        {
+            get
+            {
+                return true;
+            }
+        }
+
+        public void ProcessRequest(HttpContext context)
+        {
+            try
+            {
+                string docManagementRootPath = ConfigurationManager.AppSettings[ConfigKey_WebServiceForDocumentManagerRootPath];
+                string webServiceRequestUrl = docManagementRootPath + "/" + context.Request["parameter"];
+
+                HttpWebRequest webRequest = System.Net.WebRequest.Create(webServiceRequestUrl) as HttpWebRequest;
+                webRequest.Method = context.Request.HttpMethod;
+                webRequest.ContentType = context.Request.ContentType;
+
+                if (webRequest.Method == "POST")
+                {
+                    using (Stream streamWriter = webRequest.GetRequestStream())
+                    {
+                        byte[] bytes = Helper.ReadToEnd(context.Request.InputStream);
+                        // Write the bytes into request stream
+                        streamWriter.Write(bytes, 0, bytes.Length);
+                    }
+                }
+
+                using (HttpWebResponse webResponse = webRequest.GetResponse() as HttpWebResponse)
+                {
+                    using (StreamReader sr = new StreamReader(webResponse.GetResponseStream()))
+                    {
+                        string xmlResult = sr.ReadToEnd();
+                        context.Response.Write(xmlResult);
+                        context.Response.StatusCode = Convert.ToInt32(webResponse.StatusCode);
+                    }
+                }
+                context.Response.End();
+            }
+            catch (Exception ex)
+            {
+                string appDir = AppDomain.CurrentDomain.BaseDirectory;
+                string ErrorLogDir = Path.Combine(appDir, "ErrorLogs");
+                if (!Directory.Exists(ErrorLogDir))
+                {
+                    Directory.CreateDirectory(ErrorLogDir);
+                }
+                string logPath = Path.Combine(ErrorLogDir, "ErrorLog_" + DateTime.Now.Date.ToString("dd-MM-yyyy") + ".txt");
+                using (StreamWriter sw = new StreamWriter(logPath, true))
+                {
+                    sw.WriteLine(DateTime.Now.ToString());
+                    sw.WriteLine("Error message:" + ex.Message);
+                    sw.WriteLine("StackTrace:" + ex.StackTrace);
+                    sw.WriteLine("-----------------------------");
+                }
+            }
+        }
+    }
+}
