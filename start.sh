@@ -1,0 +1,59 @@
+#!/usr/bin/env bash
+# Starts the applications: builds if needed, lays out /, /ContentUpdate, /ContentProperty and /Survey
+# under run/sites (web/, the parts' markup, artifacts/bin), makes a fresh database, starts the SQL Server
+# stand-in, fastcgi-mono-server4 and nginx. Ctrl-C stops all three.
+#   ./start.sh            build, start, wait for Ctrl-C
+#   ./start.sh --detach   start and return (./start.sh stop ends it); used by test.sh
+# Ports: HTTP_PORT (8080), SQL_PORT (1433), FCGI_PORT (9000).
+set -u
+cd "$(dirname "$0")"; ROOT=$PWD
+RUN=${RUN:-$ROOT/run}; HTTP_PORT=${HTTP_PORT:-8080}; SQL_PORT=${SQL_PORT:-1433}; FCGI_PORT=${FCGI_PORT:-9000}
+export MONO_IOMAP=all
+
+stop() {
+  [ -f $RUN/nginx.pid ] && kill $(cat $RUN/nginx.pid) 2>/dev/null
+  for p in fastcgi sqlserver; do [ -f $RUN/$p.pid ] && kill $(cat $RUN/$p.pid) 2>/dev/null; rm -f $RUN/$p.pid; done
+  sleep 1
+}
+if [ "${1:-}" = stop ]; then stop; exit 0; fi
+detach=0; [ "${1:-}" = --detach ] && detach=1
+stop
+[ "${NO_BUILD:-}" = 1 ] || ./build.sh || exit 1
+
+# the applications
+rm -rf $RUN/sites; mkdir -p $RUN/sites $RUN/logs $RUN/data
+for app in root ContentUpdate ContentProperty Survey; do
+  d=$RUN/sites/$app; mkdir -p $d/bin; cp -r web/$app/. $d/
+  cp artifacts/bin/*.dll $d/bin/ 2>/dev/null
+  sed -i "s/127\.0\.0\.1,1433/127.0.0.1,$SQL_PORT/g; s|@RUN@|$RUN|g" $d/web.config
+done
+grep -v '^#' web/apps.txt | while read -r src app dest; do
+  [ -n "$src" ] || continue
+  (cd $src && find . -type f \( -name '*.aspx' -o -name '*.ascx' -o -name '*.asmx' -o -name '*.ashx' -o -name '*.master' -o -name '*.asax' -o -name '*.js' -o -name '*.css' -o -name '*.config' \) \
+     -exec install -D -m 644 {} "$RUN/sites/$app/$dest/{}" \;)
+done
+
+# the database: fresh from db/, and the SQL Server stand-in
+if [ -f artifacts/bin/sqlserver.exe ]; then
+  mono artifacts/bin/sqlserver.exe --init $ROOT/db --database $RUN/data/cu.db > $RUN/logs/dbinit.log 2>&1 || { cat $RUN/logs/dbinit.log; exit 1; }
+  mono artifacts/bin/sqlserver.exe --port $SQL_PORT --database $RUN/data/cu.db --procedures $ROOT/db/procedures > $RUN/logs/sqlserver.log 2>&1 &
+  echo $! > $RUN/sqlserver.pid
+fi
+
+# fastcgi-mono-server4 and nginx
+apps="/:$RUN/sites/root,/ContentUpdate:$RUN/sites/ContentUpdate,/ContentProperty:$RUN/sites/ContentProperty,/Survey:$RUN/sites/Survey"
+fastcgi-mono-server4 --applications=$apps --socket=tcp:127.0.0.1:$FCGI_PORT --loglevels=Standard --logfile=$RUN/logs/fastcgi.log > $RUN/logs/fastcgi.out 2>&1 &
+echo $! > $RUN/fastcgi.pid
+sed "s|@RUN@|$RUN|g; s|@HTTP_PORT@|$HTTP_PORT|g; s|@FCGI_PORT@|$FCGI_PORT|g" web/nginx.conf > $RUN/nginx.conf
+nginx -c $RUN/nginx.conf -p $RUN || { stop; exit 1; }
+
+for i in $(seq 1 60); do curl -s -o /dev/null http://127.0.0.1:$HTTP_PORT/ && break; sleep 1; done
+echo "public site:      http://127.0.0.1:$HTTP_PORT/"
+echo "CU back end:      http://127.0.0.1:$HTTP_PORT/ContentUpdate/"
+echo "ContentProperty:  http://127.0.0.1:$HTTP_PORT/ContentProperty/"
+echo "Survey:           http://127.0.0.1:$HTTP_PORT/Survey/"
+echo "SQL Server stand-in: 127.0.0.1,$SQL_PORT   logs: $RUN/logs"
+[ $detach = 1 ] && exit 0
+trap 'stop; exit 0' INT TERM
+echo "Ctrl-C stops them."
+while sleep 3600; do :; done

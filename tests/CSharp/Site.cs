@@ -1,0 +1,19 @@
+using System;
+using System.Net;
+using System.Net.Http;
+
+namespace Tests
+{
+    /// <summary>The started applications (test.sh sets CU_BASE_URL and CU_DSN).</summary>
+    public static class Site
+    {
+        public static readonly string BaseUrl = (Environment.GetEnvironmentVariable("CU_BASE_URL") ?? "http://127.0.0.1:8080").TrimEnd('/');
+        public static readonly string Dsn = Environment.GetEnvironmentVariable("CU_DSN") ?? "Data Source=127.0.0.1,1433;Initial Catalog=cu;User ID=cu;Password=cu";
+
+        public static HttpClient Client(bool followRedirects = false, CookieContainer cookies = null)
+        {
+            var handler = new HttpClientHandler { AllowAutoRedirect = followRedirects, CookieContainer = cookies ?? new CookieContainer() };
+            return new HttpClient(handler) { BaseAddress = new Uri(BaseUrl + "/"), Timeout = TimeSpan.FromSeconds(120) };
+        }
+    }
+}
