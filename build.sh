@@ -8,6 +8,7 @@ cd "$(dirname "$0")"
 A=artifacts; L=$A/logs; mkdir -p $A/ref $A/bin $L
 MSB="dotnet msbuild build.proj -nologo -nodeReuse:false -m -v:m"
 $MSB -t:ListProjects -p:ResultFile=$PWD/$L/projects.txt -p:SeedFile=$PWD/$L/seeds.txt >/dev/null || exit 1
+$MSB -t:Tools > $L/tools.log 2>&1 || { grep -E "error" $L/tools.log | sort -u | head -40; exit 1; }
 $MSB -t:Restore > $L/restore.log 2>&1 || { grep -E "error" $L/restore.log | sort -u | head -40; exit 1; }
 
 # seeds: an assembly of the C# part's name with the empty types the VB part's declarations name

@@ -21,7 +21,7 @@ stop
 [ "${NO_BUILD:-}" = 1 ] || ./build.sh || exit 1
 
 # the applications
-rm -rf $RUN/sites; mkdir -p $RUN/sites $RUN/logs $RUN/data
+rm -rf $RUN/sites; mkdir -p $RUN/sites $RUN/logs $RUN/data $RUN/mail
 for app in root ContentUpdate ContentProperty Survey; do
   d=$RUN/sites/$app; mkdir -p $d/bin; cp -r web/$app/. $d/
   cp artifacts/bin/*.dll $d/bin/ 2>/dev/null
@@ -34,11 +34,10 @@ grep -v '^#' web/apps.txt | while read -r src app dest; do
 done
 
 # the database: fresh from db/, and the SQL Server stand-in
-if [ -f artifacts/bin/sqlserver.exe ]; then
-  mono artifacts/bin/sqlserver.exe --init $ROOT/db --database $RUN/data/cu.db > $RUN/logs/dbinit.log 2>&1 || { cat $RUN/logs/dbinit.log; exit 1; }
-  mono artifacts/bin/sqlserver.exe --port $SQL_PORT --database $RUN/data/cu.db --procedures $ROOT/db/procedures > $RUN/logs/sqlserver.log 2>&1 &
-  echo $! > $RUN/sqlserver.pid
-fi
+SQLS="mono artifacts/sqlserver/SqlServerStandIn.exe --db $ROOT/db --database $RUN/data/cu.sqlite"
+$SQLS --init > $RUN/logs/dbinit.log 2>&1 || { cat $RUN/logs/dbinit.log; exit 1; }
+$SQLS --port $SQL_PORT > $RUN/logs/sqlserver.log 2>&1 &
+echo $! > $RUN/sqlserver.pid
 
 # fastcgi-mono-server4 and nginx
 apps="/:$RUN/sites/root,/ContentUpdate:$RUN/sites/ContentUpdate,/ContentProperty:$RUN/sites/ContentProperty,/Survey:$RUN/sites/Survey"

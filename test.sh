@@ -12,7 +12,9 @@ export CU_DSN="Data Source=127.0.0.1,$SQL_PORT;Initial Catalog=cu;User ID=cu;Pas
 export CU_RUN=$RUN
 passed=0; failed=0; rc=0
 for t in tests/CSharp/CSharpTests.csproj tests/VB/VBTests.vbproj; do
-  out=$(dotnet test $t -nologo -v:q 2>&1); r=$?; echo "$out" | tail -40
+  dotnet build $t -nologo -v:q > $RUN/logs/$(basename $t).build.log 2>&1 || { grep -E "error" $RUN/logs/$(basename $t).build.log | sort -u | head -30; rc=1; continue; }
+  n=$(basename ${t%.*}); sed "s/127\.0\.0\.1,1433/127.0.0.1,$SQL_PORT/g; s|@RUN@|$RUN|g" tests/test.config > $(dirname $t)/bin/$n.dll.config
+  out=$(dotnet test $t --no-build -nologo -v:q 2>&1); r=$?; echo "$out" | tail -40
   [ $r = 0 ] || rc=1
   p=$(echo "$out" | grep -oE 'Passed: +[0-9]+' | grep -oE '[0-9]+' | tail -1); f=$(echo "$out" | grep -oE 'Failed: +[0-9]+' | grep -oE '[0-9]+' | tail -1)
   passed=$((passed+${p:-0})); failed=$((failed+${f:-0}))

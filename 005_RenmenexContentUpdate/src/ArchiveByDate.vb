@@ -29,7 +29,7 @@ Public Class ArchiveByDate
                     If DateTime.TryParseExact(BaseObj.DateFields(valueA).Value.Replace("00Z", "00"),
                         "yyyy-MM-dd HH:mm:ss",
                         Nothing,
-                        Globalization.DateTimeStyles.None,
+                        System.Globalization.DateTimeStyles.None,
                         value) Then
                         ' The zone is ignored, and the parsed value is compared to local time. A
                         ' date now or in the past triggers archiving.

@@ -255,8 +255,8 @@ Public Class ArchiveNewsletterPdf
         If _setting.DeleteAfterTransfer = True Then
             ' Local PDFs are removed only after every zip has been made.
             For Each publishFile In filesToZip
-                If File.Exists(publishFile.Source) Then
-                    File.Delete(publishFile.Source)
+                If IO.File.Exists(publishFile.Source) Then
+                    IO.File.Delete(publishFile.Source)
                 End If
             Next
         End If
@@ -376,7 +376,7 @@ Public Class ArchiveNewsletterPdf
     ''' A missing file yields an empty string instead of an exception.
     ''' </summary>
     Private Function ReadFile(filepath As String) As String
-        If File.Exists(filepath) Then
+        If IO.File.Exists(filepath) Then
             Dim sr As New StreamReader(filepath)
             Dim _html As String = sr.ReadToEnd()
             sr.Close()

@@ -234,7 +234,7 @@ Public Class CUCollection
     ''' An Integer argument is a one-based position and a String argument is a key, following
     ''' the Visual Basic Collection indexer.
     ''' </summary>
-    Default Public ReadOnly Property getItem(ByVal indexKey As Object) As Object
+    Default Public ReadOnly Property Item(ByVal indexKey As Object) As Object
         Get
             Return mcol(indexKey)
         End Get

@@ -17,10 +17,16 @@ Public Enum DeliveryStatus
     ''' Clicked is 5, not 4, so statuses are not consecutive and 4 is no member.
     ''' </summary>
     Clicked = 5 'mind. 1x geklickt
+    IsReadyToDeliver = ReadyToSend
+    vergabe = ReadyToSend
+    bearbeitung = Wait
 End Enum
 
 Public Enum Status
     None = -1
     Enable = 0
     Disable = 1
+    ' Another version's names: a file in use on a live page, and in use only in a workflow.
+    Live = Disable
+    Workflowlive = Enable
 End Enum

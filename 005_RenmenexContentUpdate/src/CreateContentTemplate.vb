@@ -24,7 +24,7 @@ Public Class CreateContentTemplate
                     container.Caption = Me.Task.Item("Caption").Value
                 End If
                 ' The relation to the set is marked published right away.
-                container.GetRelationTo(objectSet.Id).Status = Renmenex.CMS.RelationStatus.Published
+                container.GetRelationTo(objectSet.Id).Status = RelationStatus.Published
                 ' After one creation, a checkbox task creates nothing more until it is ticked
                 ' again.
                 Me.Task.Checked = False

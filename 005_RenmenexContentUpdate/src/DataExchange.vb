@@ -105,7 +105,7 @@ Public Class DataExchange
         Dim jsonFileName As String = String.Format("{0}.json", obj.Id.ToString)
         Dim filePathName As String = Path.Combine(storedFolderPath, jsonFileName)
         ' Existence is checked before the folder is created, so a missing folder means a new file.
-        Dim isFileExist As Boolean = File.Exists(filePathName)
+        Dim isFileExist As Boolean = IO.File.Exists(filePathName)
         Dim isContentModified As Boolean = True
         If Not Directory.Exists(storedFolderPath) Then Directory.CreateDirectory(storedFolderPath)
 
@@ -116,7 +116,7 @@ Public Class DataExchange
         ' Without a file, a delete has nothing to do and any other action keeps status New.
         If isFileExist Then
             'set action status and get json content
-            If exchangeActionType = Renmenex.Utility.ExchangeActionType.Delete Then
+            If exchangeActionType = ExchangeActionType.Delete Then
 
                 ' A delete that is already logged is not repeated, and its file is left as it is.
                 If DataExchange.CheckDataExchangeIsDeleted(Utility.GetClientIdFromCuSetting, web.Id, obj.Id) Then Return True
@@ -132,12 +132,12 @@ Public Class DataExchange
             JsonContent = GenerateJsonContent(web.Id, obj.Id, templateUrl, actionStatus)
 
             'check modify
-            Dim fileContent As String = File.ReadAllText(filePathName)
+            Dim fileContent As String = IO.File.ReadAllText(filePathName)
             ' This is an exact string comparison, so any difference, even whitespace, causes a
             ' write and a log row.
             isContentModified = Not fileContent.Equals(JsonContent)
         Else
-            If exchangeActionType = Renmenex.Utility.ExchangeActionType.Delete Then Return True
+            If exchangeActionType = ExchangeActionType.Delete Then Return True
             JsonContent = GenerateJsonContent(web.Id, obj.Id, templateUrl, actionStatus)
         End If
 
@@ -147,7 +147,7 @@ Public Class DataExchange
 
             'write to file and log
             Dim utf8Encoding As New System.Text.UTF8Encoding(False)
-            File.WriteAllText(filePathName, JsonContent, utf8Encoding)
+            IO.File.WriteAllText(filePathName, JsonContent, utf8Encoding)
 
             ' With setting "/exchange/json" and LiveServer S, liveUrl is "S/exchange/json".
             ' livePath is LivePath with "exchange/json" appended directly, so it relies on

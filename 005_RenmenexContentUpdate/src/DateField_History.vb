@@ -455,7 +455,7 @@ Public Class DateFields
         reader.Close()
     End Sub
 
-    Public Function Add(ByVal objName As String, ByVal id As Int32) As DateField
+    Public Overloads Function Add(ByVal objName As String, ByVal id As Int32) As DateField
         Dim field As New DateField
         field.Load(id, objName, classid, False, DateTime.MinValue, DateTime.MinValue)
         Try

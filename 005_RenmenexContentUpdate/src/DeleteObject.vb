@@ -80,11 +80,11 @@ Public Class DeleteObject
             End If
         Next
 
-        For Each cr As Renmenex.Contact.Relation In curobj.ChildRelations
+        For Each cr As Relation In curobj.ChildRelations
             cr.Delete()
         Next
 
-        For Each r As Renmenex.Contact.Relation In curobj.Relations
+        For Each r As Relation In curobj.Relations
 
             If r.RelationType = RelationType.Hierarchical Then
 

@@ -448,7 +448,7 @@ Public Class Delivery
             dbConnection = New SqlClient.SqlConnection(ConnString)
             dbConnection.Open()
             Dim cmd As SqlClient.SqlCommand
-            If Renmenex.Utility.GetSettingValue("individualTopicLanguage") = "1" Then
+            If Utility.GetSettingValue("individualTopicLanguage") = "1" Then
                 If deliverytype = DeliveryType.Calculation Then
                     cmd = CreateCommand(dbConnection, "NL_InsertMatchingContactsPreview_Extended", 900)
                 Else

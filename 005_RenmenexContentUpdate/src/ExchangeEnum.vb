@@ -125,6 +125,7 @@ Public Enum RelationStatus
     Limbo = 2
     Published = 3
     Deleted = 9
+    Modified = Changed
 End Enum
 
 Public Enum RelationType
@@ -132,6 +133,11 @@ Public Enum RelationType
     Hierarchical = 1
     Master = 2
     Inheriting = 3
+    ' Another version's names of the two relations a part's children hang on.
+    PARENT_CHILD = Hierarchical
+    RELATION = Master
+    StructuredData = Hierarchical
+    UnStructuredData = Master
 End Enum
 
 ''' <summary>

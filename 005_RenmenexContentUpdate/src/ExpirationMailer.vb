@@ -110,7 +110,7 @@ Public Class ExpirationMailer
     ''' text goes through the same placeholder substitution.
     ''' </summary>
     Private Sub sendEmail(ByVal vo As ExpirationMailer.ContactVO)
-        Dim message As New SendMessage
+        Dim message As New Renmenex.MessageHandler.SendMessage
 
         message.SenderAlias = vo.SenderAlias
         message.Sender = vo.SenderEmailAddress

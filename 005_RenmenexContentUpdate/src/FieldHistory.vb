@@ -8,6 +8,10 @@ Imports System.Text.RegularExpressions
 Public Class FieldHistory
 	Inherits Field
 
+	Public Enum EnumPropertyType
+		Html = CUClass.Field
+	End Enum
+
 	Private mValue As String
 	Private mCaption As String
 	Private Prop As New CUPropertyHistory

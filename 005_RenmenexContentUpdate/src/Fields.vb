@@ -24,10 +24,10 @@ Public Class Fields
     ''' </summary>
     Private Sub loadChildren()
         Dim lReader As SqlDataReader
-        lReader = getChildObjectReader(mParentObj.Id, classid)
+        lReader = ObjAdmin.getChildObjectReader(mParentObj.Id, classid)
 
         While lReader.Read()
-            fillChildObject(mParentObj, Add(lReader("objName").ToString(), lReader("obj_id")), lReader, Count)
+            ObjAdmin.fillChildObject(mParentObj, Add(lReader("objName").ToString(), lReader("obj_id")), lReader, Count)
         End While
         lReader.Close()
     End Sub

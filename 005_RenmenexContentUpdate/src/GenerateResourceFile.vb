@@ -53,7 +53,7 @@ Public Class GenerateResourceFile
                 SaveJsonFile(currentWeb, baseObj, templateUrl, storedFolderPath, actionType)
             End If
         Catch ex As Exception
-            Renmenex.Utility.DevLog.Write("GenerateResourceFile", ex.Message)
+            DevLog.Write("GenerateResourceFile", ex.Message)
         End Try
     End Sub
 
@@ -81,7 +81,7 @@ Public Class GenerateResourceFile
         ' One file per object, such as "42.json". Each run overwrites it.
         Dim fileName As String = String.Format("{0}.json", obj.Id.ToString())
         Dim filePath As String = Path.Combine(storedFolderPath, fileName)
-        Dim fileExists As Boolean = File.Exists(filePath)
+        Dim fileExists As Boolean = IO.File.Exists(filePath)
         Dim needUpdate As Boolean = True
 
         If (Not Directory.Exists(storedFolderPath)) Then
@@ -105,7 +105,7 @@ Public Class GenerateResourceFile
             End If
 
             jsonContent = GenerateJsonContent(web.Id, obj.Id, templateUrl, actionStatus)
-            Dim oldContent As String = File.ReadAllText(filePath)
+            Dim oldContent As String = IO.File.ReadAllText(filePath)
             ' An exact comparison: identical content is not rewritten, and the function returns
             ' False.
             needUpdate = Not oldContent.Equals(jsonContent)
@@ -118,7 +118,7 @@ Public Class GenerateResourceFile
         If (needUpdate And Not jsonContent.Contains("##INACTIVE##")) Then
             ' The encoding is UTF-8 without a byte order mark.
             Dim fileEncoding As New UTF8Encoding(False)
-            File.WriteAllText(filePath, jsonContent, fileEncoding)
+            IO.File.WriteAllText(filePath, jsonContent, fileEncoding)
 
             If exchangeActionType = ExchangeActionType.Delete Then
                 'Get child of obj(with active)
@@ -130,18 +130,18 @@ Public Class GenerateResourceFile
                 For Each childId As Integer In lstIdsChild
                     Dim fileChildName As String = String.Format("{0}.json", childId)
                     Dim filePathChild As String = Path.Combine(storedFolderPath, fileChildName)
-                    Dim fileExistsChild As Boolean = File.Exists(filePathChild)
+                    Dim fileExistsChild As Boolean = IO.File.Exists(filePathChild)
 
                     'Process if file exists only
                     If fileExistsChild Then
-                        Dim jsonContentChild As String = File.ReadAllText(filePathChild)
+                        Dim jsonContentChild As String = IO.File.ReadAllText(filePathChild)
 
                         If Not String.IsNullOrEmpty(jsonContentChild) Then
                             'Change status of json to deleted, just a simple way because other info is not changed
                             jsonContentChild = jsonContentChild.Replace("""action"":""Modified""", String.Format("""action"":""{0}""", ExchangeActionStatus.Deleted))
                             jsonContentChild = jsonContentChild.Replace("""action"":""New""", String.Format("""action"":""{0}""", ExchangeActionStatus.Deleted))
 
-                            File.WriteAllText(filePathChild, jsonContentChild, fileEncoding)
+                            IO.File.WriteAllText(filePathChild, jsonContentChild, fileEncoding)
                             ' This builds a comma list like "42,57,61". It holds the object plus
                             ' only those children whose files were rewritten.
                             lstIdsExchange = String.Format("{0},{1}", lstIdsExchange, childId)

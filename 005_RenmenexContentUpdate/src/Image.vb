@@ -308,7 +308,7 @@ Public Class Image
       Try
         Dim watermarkPath As String = AlternativeWatermarkedPath
         If String.IsNullOrEmpty(watermarkPath) Then Return False
-        Return File.Exists(watermarkPath)
+        Return IO.File.Exists(watermarkPath)
       Catch ex As Exception
         DevLog.Write("Image.vb", ex.Message)
         Return False
@@ -392,7 +392,7 @@ Public Class Image
 
       Dim targetImagePath As String = p & generatedImagePath & "/" & name
       Dim sourceImagePath As String = p & processFilename
-      If File.Exists(sourceImagePath) Then
+      If IO.File.Exists(sourceImagePath) Then
         If Not Directory.Exists(p & generatedImagePath) Then
           Directory.CreateDirectory(p & generatedImagePath)
         End If
@@ -447,7 +447,7 @@ Public Class Image
     End If
 
     If AlternativeVersion Then
-      If forceProcess OrElse Not File.Exists(AlternativeWatermarkedPath) Then
+      If forceProcess OrElse Not IO.File.Exists(AlternativeWatermarkedPath) Then
         Dim lh As Integer, lw As Integer
         If Properties("L-height").Value <> "" Then lh = CInt(Properties("L-height").Value)
         If Properties("L-width").Value <> "" Then lw = CInt(Properties("L-width").Value)
@@ -467,7 +467,7 @@ Public Class Image
 
     ' Sizes are part of the generated file names, so a size change makes a new file. forceProcess
     ' is needed only when the source changes under the same name.
-    If forceProcess OrElse Not File.Exists(ProcessedPath) Then
+    If forceProcess OrElse Not IO.File.Exists(ProcessedPath) Then
 
       ' The generated folder is created only here. The alternative versions below write into the
       ' same folder and rely on it existing.
@@ -481,7 +481,7 @@ Public Class Image
     ' below.
     If WatermarkVersion Then
       Try
-        If forceProcess OrElse Not File.Exists(AlternativeWatermarkedPath) Then
+        If forceProcess OrElse Not IO.File.Exists(AlternativeWatermarkedPath) Then
           Dim s As Integer, m As Integer
           If Properties("watermark-height").Value <> "" Then s = CInt(Properties("watermark-height").Value)
           If Properties("watermark-width").Value <> "" Then m = CInt(Properties("watermark-width").Value)
@@ -489,8 +489,8 @@ Public Class Image
           ' The old watermarked file is removed first because CreateImage can return without
           ' writing, for a narrow or unreadable source; otherwise an outdated copy would stay in
           ' place.
-          If File.Exists(AlternativeWatermarkedPath) Then
-            File.Delete(AlternativeWatermarkedPath)
+          If IO.File.Exists(AlternativeWatermarkedPath) Then
+            IO.File.Delete(AlternativeWatermarkedPath)
           End If
 
           CreateImage(PathInfo.LocalPath, AlternativeWatermarkedPath, imgFormat, m, s, True, True)
@@ -509,7 +509,7 @@ Public Class Image
 
 
     If AlternativeVersion Then
-      If forceProcess OrElse Not File.Exists(AlternativeProcessedPath) Then
+      If forceProcess OrElse Not IO.File.Exists(AlternativeProcessedPath) Then
         Dim lh As Integer, lw As Integer
         If Properties("L-height").Value <> "" Then lh = CInt(Properties("L-height").Value)
         If Properties("L-width").Value <> "" Then lw = CInt(Properties("L-width").Value)
@@ -517,7 +517,7 @@ Public Class Image
       End If
     End If
     If AlternativeVersion3 Then
-      If forceProcess OrElse Not File.Exists(AlternativeProcessedPath3) Then
+      If forceProcess OrElse Not IO.File.Exists(AlternativeProcessedPath3) Then
         Dim lh As Integer, lw As Integer
         If Properties("image3-height").Value <> "" Then lh = CInt(Properties("image3-height").Value)
         If Properties("image3-width").Value <> "" Then lw = CInt(Properties("image3-width").Value)
@@ -525,7 +525,7 @@ Public Class Image
       End If
     End If
     If AlternativeVersion4 Then
-      If forceProcess OrElse Not File.Exists(AlternativeProcessedPath4) Then
+      If forceProcess OrElse Not IO.File.Exists(AlternativeProcessedPath4) Then
         Dim lh As Integer, lw As Integer
         If Properties("image4-height").Value <> "" Then lh = CInt(Properties("image4-height").Value)
         If Properties("image4-width").Value <> "" Then lw = CInt(Properties("image4-width").Value)
@@ -568,7 +568,7 @@ Public Class Image
   End Sub
   Public Sub CreateImage(ByVal sourceImage As String, ByVal targetImage As String, ByVal format As System.Drawing.Imaging.ImageFormat, ByVal width As Integer, ByVal height As Integer, ByVal keepRatio As Boolean, ByVal withWatermark As Boolean)
 
-    If File.Exists(sourceImage) Then
+    If IO.File.Exists(sourceImage) Then
       Dim oldImage As System.Drawing.Image = Nothing
       Dim oldHeight As Integer, oldWidth As Integer
       Dim newImage As System.Drawing.Image
@@ -696,7 +696,7 @@ Public Class Image
 
           Dim imgWatermark As System.Drawing.Image = Nothing
 
-          If File.Exists(mWatermarkConfig.ImageSource) Then
+          If IO.File.Exists(mWatermarkConfig.ImageSource) Then
             imgWatermark = System.Drawing.Image.FromFile(mWatermarkConfig.ImageSource)
             ' The logo is scaled to ImageWidth and keeps its aspect. Example: a 400x200 logo with
             ' ImageWidth 100 gives rate 4 and is drawn at 100x50.

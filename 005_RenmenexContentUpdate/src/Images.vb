@@ -31,7 +31,7 @@ Public Class Images
     ''' A name already in the collection is not added again, but the loaded image is still
     ''' returned. The key is the trimmed name.
     ''' </summary>
-    Public Function Add(ByVal objName As String, ByVal id As Integer) As Image
+    Public Overloads Function Add(ByVal objName As String, ByVal id As Integer) As Image
         Dim myimage As New Image
         myimage.Load(id, objName, classid, False, DateTime.MinValue, DateTime.MinValue)
         Try

@@ -6,7 +6,7 @@ Public Class Languages
 
     Private mActiveLanguage As Language
 
-    Public Function Add(ByVal name As String, ByVal id As Integer) As Language
+    Public Overloads Function Add(ByVal name As String, ByVal id As Integer) As Language
         Dim mylanguage As New Language
         mylanguage.Name = name
         mylanguage.Id = id

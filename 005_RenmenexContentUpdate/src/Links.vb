@@ -41,7 +41,7 @@ Public Class Links
     End Function
     Default Overloads ReadOnly Property Item(ByVal index As Integer) As Link
         Get
-            Return DirectCast(Me.List(index), Link)
+            Return DirectCast(MyBase.Item(index), Link)
         End Get
     End Property
 

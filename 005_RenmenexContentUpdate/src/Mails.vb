@@ -34,7 +34,7 @@ Public Class Mails
     End Function
     Default Overloads ReadOnly Property Item(ByVal index As Integer) As Mail
         Get
-            Return DirectCast(Me.List(index), Mail)
+            Return DirectCast(MyBase.Item(index), Mail)
         End Get
     End Property
 

@@ -10,6 +10,12 @@ Imports Renmenex.Utility.Globalization
 
 Public Class ObjAdmin
 
+    ''' <summary>The status column of an object row.</summary>
+    Public Enum ObjectStatus
+        Offline = ContentUpdate.ObjectStatus.InActive
+        Online = ContentUpdate.ObjectStatus.Active
+    End Enum
+
     Public Shared Function CreateCUObject(ByVal classId As Integer, ByVal objName As String, ByVal parentId As Integer) As Integer
         Return CreateCUObject(classId, objName, parentId, 0)
     End Function

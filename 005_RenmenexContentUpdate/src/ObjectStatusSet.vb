@@ -8,7 +8,7 @@ Public Class ObjectStatusSet
     ''' </summary>
     Public Overrides Sub OnStart()
         Try
-            Dim currentObj As Contact.Obj = Task.Workflow.Obj
+            Dim currentObj As Obj = Task.Workflow.Obj
             Dim status_obj_data As String = Task.Value1
 
             ' check or change check box value 

@@ -285,11 +285,11 @@ Public Class PageDelete
                 Directory.CreateDirectory(targetPath)
             End If
             Try
-                If File.Exists(sourcePath & fileName) Then
+                If IO.File.Exists(sourcePath & fileName) Then
                     ' The copy runs before the delete, so a failed copy throws before the
                     ' original is removed. An existing archive copy is overwritten.
-                    File.Copy(sourcePath & fileName, targetPath & fileName, True)
-                    File.Delete(sourcePath & fileName)
+                    IO.File.Copy(sourcePath & fileName, targetPath & fileName, True)
+                    IO.File.Delete(sourcePath & fileName)
                     Return True
                 Else
                     WriteMessage(" Page [" & sourcePath & fileName & "] not found on the server.")
@@ -309,9 +309,9 @@ Public Class PageDelete
             If Not (FTPCon.IsConnected) Then
                 FTPCon.Connect()
             End If
-            If File.Exists(targetPath & fileName) Then
+            If IO.File.Exists(targetPath & fileName) Then
                 ' Any earlier archive copy is removed so the download writes a fresh file.
-                File.Delete(targetPath & fileName)
+                IO.File.Delete(targetPath & fileName)
             Else
                 If Not Directory.Exists(targetPath) Then
                     Directory.CreateDirectory(targetPath)

@@ -47,7 +47,7 @@ Public Class PersistentIntegers
         ' returning Int32.MinValue.
         Dim resSetScalar As Int32 = Microsoft.ApplicationBlocks.Data.SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, "Update PersistentIntegers Set Value = @Value WHERE Id = @Id", cmd)
         If resSetScalar <> 1 Then
-            Renmenex.Utility.DevLog.Write("ContentUpdate.PersistentIntegers.SetValue()", _
+            DevLog.Write("ContentUpdate.PersistentIntegers.SetValue()", _
                                         "PersistentIntegers.vb", _
                                         "the affected records were not 1! too many, or no records were updated.", _
                                         resSetScalar.ToString(System.Globalization.CultureInfo.InvariantCulture))

@@ -602,7 +602,7 @@ Public Class Publish
                             End If
                         End If
                     Catch ex1 As Exception
-                        Trace.WriteLine("load page error" & ex1.Message)
+                        Diagnostics.Trace.WriteLine("load page error" & ex1.Message)
                     End Try
 
                 Next
@@ -1077,7 +1077,7 @@ Public Class Publish
                             pagetoPublishObj.Web = _web
                             BlogUtil.SaveEntryUrl(pagetoPublishObj, existingBlogUrl)
 
-                            Renmenex.Utility.UrlRewriteUtils.PublishUrlRewrite(_web, pagetoPublishObj, l.Id)
+                            UrlRewriteUtils.PublishUrlRewrite(_web, pagetoPublishObj, l.Id)
                         Next
                         ' focus published language
                         For Each l As Language In pagetoPublishObj.Languages
@@ -1570,7 +1570,7 @@ Public Class Publish
                 Directory.CreateDirectory(targetPath)
             End If
             Try
-                File.Copy(sourcePath, targetPath & fileName, True)
+                IO.File.Copy(sourcePath, targetPath & fileName, True)
                 SaveLog(sourcePath, targetPath, fileName, _obj, ftpWebId)
                 Result = True
             Catch ex As Exception
@@ -1612,7 +1612,7 @@ Public Class Publish
 
                 ' UploadFile writes fileName relative to the working directory set above, with
                 ' append False. A missing source file returns False without raising an error.
-                If File.Exists(sourcePath) Then
+                If IO.File.Exists(sourcePath) Then
                     FTPCon.UploadFile(sourcePath, fileName, False)
                     SaveLog(sourcePath, targetPath, fileName, _obj, ftpWebId)
                     Result = True
@@ -2800,7 +2800,7 @@ Public Class Publish
                                     virtualSourcePath = String.Format("{0}/PROD/{1}{2}", appPath, resDetail.Value.Path, img).Replace("//", "/")
                                     virtualSourcePath = virtualSourcePath.Replace("/PROD/PROD/", "/PROD/")
                                     sourcePath = HttpContext.Current.Server.MapPath(virtualSourcePath)
-                                    If File.Exists(sourcePath) Then
+                                    If IO.File.Exists(sourcePath) Then
                                         WriteMessage("Transfer file Images: " & img)
                                         TransferFile(sourcePath, targetPath, img, protocol)
                                     Else
@@ -2809,7 +2809,7 @@ Public Class Publish
                                 Next
                             Case "doc"
                                 targetPath = String.Format("/{0}/{1}", pathLiveFolderDocs, ProductData.GetLangFolder(resDetail.Value.Path)).Replace("//", "/")
-                                If File.Exists(sourcePath) Then
+                                If IO.File.Exists(sourcePath) Then
                                     WriteMessage("Transfer file Documents: " & resDetail.Value.Filename)
                                     TransferFile(sourcePath, targetPath, resDetail.Value.Filename, protocol)
                                 Else
@@ -2817,7 +2817,7 @@ Public Class Publish
                                 End If
                             Case "cert"
                                 targetPath = pathCertificateImgs
-                                If File.Exists(sourcePath) Then
+                                If IO.File.Exists(sourcePath) Then
                                     WriteMessage("Transfer file Certifications: " & resDetail.Value.Filename)
                                     TransferFile(sourcePath, targetPath, resDetail.Value.Filename, protocol)
                                 End If
@@ -2826,7 +2826,7 @@ Public Class Publish
                                     Continue For
                                 End If
                                 targetPath = String.Format("/{0}/{1}", pathLiveFolderConfigImg, ProductData.GetLangFolder(resDetail.Value.Path)).Replace("//", "/")
-                                If File.Exists(sourcePath) Then
+                                If IO.File.Exists(sourcePath) Then
                                     WriteMessage("Transfer file config image: " & resDetail.Value.Filename)
                                     TransferFile(sourcePath, targetPath, resDetail.Value.Filename, protocol)
                                 End If
@@ -3242,7 +3242,7 @@ Public Class Publish
                 Dim sourcePath As String = Path.Combine(sourceFolder, fileName)
                 Try
                     WriteMessage(String.Format("Transfer file: {0}", sourcePath))
-                    If File.Exists(sourcePath) Then
+                    If IO.File.Exists(sourcePath) Then
                         Dim transferResult As Boolean = TransferFile(sourcePath, destPath, fileName, protocol, False)
                         If transferResult Then
                             publishIds.Add(fileId)
@@ -3317,7 +3317,7 @@ Public Class Publish
                 Dim sourcePath As String = Path.Combine(sourceFolder, fileName)
                 Try
                     WriteMessage(String.Format("Transfer file: {0}", sourcePath))
-                    If File.Exists(sourcePath) Then
+                    If IO.File.Exists(sourcePath) Then
                         Dim transferResult As Boolean = TransferFile(sourcePath, destPath, fileName, protocol, False)
                         If transferResult Then
                             deletedIds.Add(fileId)
@@ -3403,7 +3403,7 @@ Public Class Publish
                     Dim sourcePath As String = Path.Combine(sourceFolder, fileName)
                     Try
                         WriteMessage(String.Format("Transfer file: {0}", sourcePath))
-                        If File.Exists(sourcePath) Then
+                        If IO.File.Exists(sourcePath) Then
                             Dim transferResult As Boolean = TransferFile(sourcePath, destPath, fileName, protocol, False)
                             If transferResult Then
                                 publishIds.Add(fileId)

@@ -280,9 +280,9 @@ Public Class RetrieveFileExtended
 
             If Directory.Exists(directoryFullPath) Then
 
-                CorrectFileTemplatePath(pageObject)
+                UtilDirectory.CorrectFileTemplatePath(pageObject)
 
-                RepairDirectoryPage(pageObject, defaultPartObject)
+                UtilDirectory.RepairDirectoryPage(pageObject, defaultPartObject)
 
                 ' Reload by Id so the file and folder steps work on the page after the two calls
                 ' above.
@@ -300,7 +300,7 @@ Public Class RetrieveFileExtended
                         '/// Create Directory Page
                         Dim errCode As PublicFileOperationCODE
 
-                        Dim subPageId As Integer = CreateDirPage(pageObject, subDirectory.Name, DefaultPageId, DefaultPartId, True, errCode)
+                        Dim subPageId As Integer = UtilDirectory.CreateDirPage(pageObject, subDirectory.Name, DefaultPageId, DefaultPartId, True, errCode)
 
                         ' This is filled only when the caller passes 0 or less, and it takes the
                         ' first sub-page created. Nested calls go through the three-argument
@@ -345,7 +345,7 @@ Public Class RetrieveFileExtended
         Dim mFileNameList As New List(Of String)
 
         '/// Get current PageAsFileObj files (in database)
-        Dim partFileContainer As Obj = getPartFileContainer(targetPage)
+        Dim partFileContainer As Obj = UtilDirectory.getPartFileContainer(targetPage)
         Dim os As ObjectSet
         If Not partFileContainer Is Nothing AndAlso partFileContainer.Objects.Count > 0 Then
 
@@ -403,7 +403,7 @@ Public Class RetrieveFileExtended
                     directoryFullPath = Path.Combine(directoryFullPath, fileInfo.Name)
 
                     If objFile.FileStore = FileStoreStatus.Database Then
-                        InsertDocumentStore(fileInfo, targetPage, MimeType(fileInfo.Extension))
+                        UtilDirectory.InsertDocumentStore(fileInfo, targetPage, UtilCommon.MimeType(fileInfo.Extension))
                     Else
                         Try
 
@@ -412,7 +412,7 @@ Public Class RetrieveFileExtended
                             ' target are the same file, and File.Copy onto itself would throw, so
                             ' the copy is skipped.
                             If Not fileInfo.FullName.Equals(directoryFullPath, StringComparison.OrdinalIgnoreCase) Then
-                                File.Copy(fileInfo.FullName, directoryFullPath, True)
+                                IO.File.Copy(fileInfo.FullName, directoryFullPath, True)
                             End If
 
 
@@ -423,7 +423,7 @@ Public Class RetrieveFileExtended
                         End Try
                     End If
 
-                    InsertCUBFile(objFile, -1)
+                    UtilDirectory.InsertCUBFile(objFile, -1)
                 Else
 
 
@@ -431,7 +431,7 @@ Public Class RetrieveFileExtended
                     ' through the overloads that pass False.
                     If isReplaceIfExist = True Then
                         '/// replace the existing file
-                        Dim curFile As File = getExistingFile(filename.ToLower(), targetPage)
+                        Dim curFile As File = UtilDirectory.getExistingFile(filename.ToLower(), targetPage)
                         If curFile IsNot Nothing Then
                             '/// replace file 
                             curFile.Properties("Size").Value = (CDbl(fileInfo.Length) / 1000.0).ToString("f2")
@@ -439,13 +439,13 @@ Public Class RetrieveFileExtended
                             curFile.Properties("Author").Value = Identity.IdentityName
 
                             If curFile.FileStore = FileStoreStatus.Database Then
-                                InsertDocumentStore(fileInfo, targetPage, MimeType(fileInfo.Extension))
+                                UtilDirectory.InsertDocumentStore(fileInfo, targetPage, UtilCommon.MimeType(fileInfo.Extension))
                             Else
                                 Try
                                     Dim directoryFullPath As String = curFile.Properties("TemplatePath").Value.Replace("/", "\").Trim("\".ToCharArray())
                                     directoryFullPath = Path.Combine(WebPath, directoryFullPath)
                                     directoryFullPath = Path.Combine(directoryFullPath, fileInfo.Name)
-                                    File.Copy(fileInfo.FullName, directoryFullPath, True)
+                                    IO.File.Copy(fileInfo.FullName, directoryFullPath, True)
                                 Catch ex As Exception
 
                                 End Try

@@ -30,7 +30,7 @@ Public Class Roles
     ''' <summary>
     ''' Goes through AddFirst, unlike Load, which calls the base Add.
     ''' </summary>
-    Public Sub Add(ByVal role As Role)
+    Public Overloads Sub Add(ByVal role As Role)
         MyBase.AddFirst(role, role.Name)
     End Sub
 

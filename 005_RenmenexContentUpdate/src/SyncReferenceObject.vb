@@ -23,7 +23,7 @@ Public Class SyncReferenceObject
                     ' the error is logged. An empty value means All.
                     actionType = CType([Enum].Parse(GetType(ExchangeActionType), Me.Task.Value2), ExchangeActionType)
                 End If
-                Dim siteWeb As Renmenex.Web = currentObj.Web
+                Dim siteWeb As Web = currentObj.Web
                 Dim siteId As Integer = 0
                 ' A non-numeric or empty Value1 falls back to the object's own site. The site is
                 ' reloaded only if it differs.
@@ -37,7 +37,7 @@ Public Class SyncReferenceObject
             End If
         Catch ex As Exception
             ' Errors are logged under "DataExchange" and not rethrown.
-            Renmenex.Utility.DevLog.Write("DataExchange", ex.Message)
+            DevLog.Write("DataExchange", ex.Message)
         End Try
 
     End Sub

@@ -41,9 +41,9 @@ Public Class SynchronizeFile
             Utility.GetWebs(TargetWebs)
         End If
 
-        WriteMessage(Constants.LanguageKey("Message.ContentUpdate.StartSyncronizeFiles"))
+        WriteMessage(New Renmenex.Labelling.Labelling(Identity.UILanguageId).getString("Message.ContentUpdate.StartSyncronizeFiles"))
         ProcessFiles()
-        WriteMessage(Constants.LanguageKey("Message.ContentUpdate.EndSyncronizeFiles"))
+        WriteMessage(New Renmenex.Labelling.Labelling(Identity.UILanguageId).getString("Message.ContentUpdate.EndSyncronizeFiles"))
     End Sub
 
     Private Sub ProcessFiles()
@@ -300,7 +300,7 @@ Public Class SynchronizeFile
             Try
                 ' Paths are joined by plain concatenation, so targetPath must end with a
                 ' separator.
-                File.Copy(sourcePath & fileName, targetPath & fileName, True)
+                IO.File.Copy(sourcePath & fileName, targetPath & fileName, True)
             Catch ex As System.Exception
                 WriteMessage("Error4: " & ex.Message)
             End Try
@@ -318,8 +318,8 @@ Public Class SynchronizeFile
 
             ' An existing archived copy is deleted before download; otherwise the target folder is
             ' created.
-            If File.Exists(targetPath & fileName) Then
-                File.Delete(targetPath & fileName)
+            If IO.File.Exists(targetPath & fileName) Then
+                IO.File.Delete(targetPath & fileName)
             Else
                 If Not Directory.Exists(targetPath) Then
                     Directory.CreateDirectory(targetPath)

@@ -462,7 +462,7 @@ Public Class Task
         End Set
     End Property
 
-    Public ReadOnly Property XmlData(ByVal elementName As String) As TaskXmlData
+    Default Public ReadOnly Property Item(ByVal elementName As String) As TaskXmlData
         Get
             ' One TaskXmlData instance is shared by all element names, and GetElement is called on
             ' it on every read.
@@ -829,7 +829,7 @@ Public Class Task
         Else
             Dim val As String = DBValue.ToString
             If IsNumeric(val) Then
-                Dim field As New Labelling.Field
+                Dim field As New Field
                 field.Load(CInt(val))
                 field.LanguageCode = Identity.UILanguageId
                 Variable = field.Value
@@ -1208,11 +1208,9 @@ Public Class Task
             If mProcessName.IndexOf(";") > 0 Then
                 Dim assemblyFile As String = mProcessName.Split(";"c)(0)
                 If Not assemblyFile.Contains("\") Then
-                    ' CodeBase is a URI, so the "file:\" prefix left by GetDirectoryName is
-                    ' removed to get a plain folder path. A file name without a folder is looked
-                    ' up next to the running assembly.
-                    Dim appPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
-                    appPath = appPath.Replace("file:\", "")
+                    ' CodeBase is a URI; its local path gives the folder on any system. A file
+                    ' name without a folder is looked up next to the running assembly.
+                    Dim appPath As String = System.IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase).LocalPath)
                     assemblyFile = System.IO.Path.Combine(appPath, assemblyFile)
                 End If
                 Dim asm As System.Reflection.Assembly = System.Reflection.Assembly.LoadFrom(assemblyFile)

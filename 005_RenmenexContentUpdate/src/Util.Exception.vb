@@ -90,7 +90,7 @@ Public NotInheritable Class UtilExceptionHandler
                 ' A missing or non-numeric value leaves the count at 0.
                 Integer.TryParse(HttpContext.Current.Request.QueryString("reloadOnError"), reloadOnErrorTimes)
                 If reloadOnErrorTimes > 2 Then
-                    Dim currLogonPage As Page = (TryCast(HttpContext.Current.Handler, Page))
+                    Dim currLogonPage As System.Web.UI.Page = (TryCast(HttpContext.Current.Handler, System.Web.UI.Page))
 
                     If currLogonPage IsNot Nothing Then
 
@@ -166,7 +166,7 @@ Public NotInheritable Class UtilExceptionHandler
     ''' </summary>
     Public Shared Sub TransferToErrorPage()
         If HttpContext.Current IsNot Nothing Then
-            Dim currLogonPage As Page = (TryCast(HttpContext.Current.Handler, Page))
+            Dim currLogonPage As System.Web.UI.Page = (TryCast(HttpContext.Current.Handler, System.Web.UI.Page))
 
             If currLogonPage IsNot Nothing Then
                 Dim c As Control = New Control
@@ -269,7 +269,7 @@ Public NotInheritable Class UtilExceptionHandler
         Try
 
             Dim recipient As String = Utility.GetSettingValue("ReceiverErrorMessageEmail")
-            Dim sender As String = Configuration.ConfigurationManager.AppSettings.Get("SmtpUsername")
+            Dim sender As String = System.Configuration.ConfigurationManager.AppSettings.Get("SmtpUsername")
 
             If Not IsNullOrWhiteSpace(recipient) AndAlso Not IsNullOrWhiteSpace(sender) Then
                 Dim sendMessage As New MessageHandler.SendMessage()
@@ -281,11 +281,11 @@ Public NotInheritable Class UtilExceptionHandler
 
                 sendMessage.Send()
             Else
-                Renmenex.MessageHandler.DevLog.Write("[UtilExceptionHandler.vb].SendErrorMessage", "UtilExceptionHandler.vb", "", "[email from] or [email to] is empty" & vbNewLine & _
+                DevLog.Write("[UtilExceptionHandler.vb].SendErrorMessage", "UtilExceptionHandler.vb", "", "[email from] or [email to] is empty" & vbNewLine & _
                                                    "Cannot send mail with body: " & vbNewLine & GetEmailBody(exc))
             End If
         Catch ex As Exception
-            Renmenex.MessageHandler.DevLog.Write("[UtilExceptionHandler.vb].SendErrorMessage", "UtilExceptionHandler.vb", "", "Cannot send mail with body: " & vbNewLine & GetEmailBody(exc) & vbNewLine & _
+            DevLog.Write("[UtilExceptionHandler.vb].SendErrorMessage", "UtilExceptionHandler.vb", "", "Cannot send mail with body: " & vbNewLine & GetEmailBody(exc) & vbNewLine & _
                                                    "More info sending email error" & vbNewLine & _
                                                    ex.Message)
         End Try

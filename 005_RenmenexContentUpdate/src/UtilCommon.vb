@@ -23,6 +23,21 @@ Public NotInheritable Class UtilCommon
 
     Public Const phoneNumberEncryptionSeed = 17
 
+    ' Directory pages (UtilDirectory): property names and the classes of their children.
+    Public Const DIRECTORY_PAGE_FILE_PATH As String = "FilePath"
+    Public Const DIRECTORY_PAGE_FILE_TEMPLATE_PATH As String = "FileTemplatePath"
+    Public Const DIRECTORY_PAGE_FILE_PATH_FLEXIBLE_PROPERTY As String = "FilePathFlexible"
+    Public Const DIRECTORY_PAGE_FILE_TEMPLATE_PATH_FLEXIBLE_PROPERTY As String = "FileTemplatePathFlexible"
+    Public Const DIRECTORY_PAGE_DIRECTORY_NAME_PROPERTY As String = "DirectoryName"
+    Public Const DIRECTORY_PAGE_DIRECTORY_AS_FILE_PROPERTY As String = "PageAsFileDirectory"
+    Public Const DIRECTORY_PAGE_DELETE_TYPE_PROPERTY As String = "PageDeleteType"
+    Public Const CONTAINER_TYPE_PROPERTY As String = "ContainerType"
+    Public Const _CONTAINER_TYPE_PART_FILE_CONTAINER As String = "1"
+    Public Const _PAGE_OBJECT_CLASS_ID As Integer = CUClass.Page
+    Public Const _CONTAINER_OBJECT_CLASS_ID As Integer = CUClass.Container
+    Public Const _PART_OBJECT_CLASS_ID As Integer = CUClass.ObjectSet
+    Public Const _FILE_OBJECT_CLASS_ID As Integer = CUClass.File
+
 #End Region
 
 #Region "Constant Setting"

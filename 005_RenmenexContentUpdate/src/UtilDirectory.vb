@@ -171,8 +171,8 @@ Public NotInheritable Class UtilDirectory
 
         'need to check newValue is a parent page value
         If (newValue.IndexOf("/") > 1) Then
-            oldValue = UtilCommon.AddLastSlash(UtilCommon.AddFirstSlash(oldValue))
-            newValue = UtilCommon.AddLastSlash(UtilCommon.AddFirstSlash(newValue))
+            oldValue = Utility.AddLastSlash(Utility.AddFirstSlash(oldValue))
+            newValue = Utility.AddLastSlash(Utility.AddFirstSlash(newValue))
 
             Dim propertyValue As String = pageObject.Properties(propertyName).Value
             result = propertyValue.Replace(oldValue, newValue)
@@ -238,7 +238,7 @@ Public NotInheritable Class UtilDirectory
         strSQL.AppendLine("       AND [value] LIKE @oldValue + '%' ")
         strSQL.AppendLine("       AND OBJ.obj_class_id = 3 ") 'page
         SqlHelper.ExecuteNonQuery(
-            UtilCommon.ConnString, _
+            Utility.ConnString, _
             CommandType.Text, _
             strSQL.ToString(), _
             arrParam)
@@ -260,7 +260,7 @@ Public NotInheritable Class UtilDirectory
         strSQL.AppendLine("       AND [value] LIKE @oldValue + '%' ")
         strSQL.AppendLine("       AND OBJ.obj_class_id = 9 ") 'file
         SqlHelper.ExecuteNonQuery(
-            UtilCommon.ConnString, _
+            Utility.ConnString, _
             CommandType.Text, _
             strSQL.ToString(), _
             arrParam)
@@ -274,7 +274,7 @@ Public NotInheritable Class UtilDirectory
         strSQL.AppendLine("SET    path = @newValue + SUBSTRING(path, LEN(@oldValue)+1, LEN([path])-LEN(@oldValue)) ")
         strSQL.AppendLine("WHERE  path LIKE @oldValue + '%' ")
         SqlHelper.ExecuteNonQuery(
-            UtilCommon.ConnString, _
+            Utility.ConnString, _
             CommandType.Text, _
             strSQL.ToString(), _
             arrParam)
@@ -307,7 +307,7 @@ Public NotInheritable Class UtilDirectory
         strSQL.AppendLine("WHERE  path LIKE @oldValue + '%' ")
 
         SqlHelper.ExecuteNonQuery(
-            UtilCommon.ConnString, _
+            Utility.ConnString, _
             CommandType.Text, _
             strSQL.ToString(), _
             arrParam)
@@ -531,7 +531,7 @@ Public NotInheritable Class UtilDirectory
             sql.AppendLine(" group by parents.obj_id ")
 
             Dim result As Integer = 0
-            Int32.TryParse(SqlHelper.ExecuteScalar(UtilCommon.ConnString, CommandType.Text, sql.ToString(), parameters).ToString(), result)
+            Int32.TryParse(SqlHelper.ExecuteScalar(Utility.ConnString, CommandType.Text, sql.ToString(), parameters).ToString(), result)
 
             Return result
         Catch ex As Exception
@@ -597,20 +597,20 @@ Public NotInheritable Class UtilDirectory
             If newFilePathOfCurrentPage.Trim = String.Empty Then
                 newFilePathOfCurrentPage = currentPage.Properties(UtilCommon.DIRECTORY_PAGE_FILE_PATH).Value.Replace(oldParentPage.Properties(UtilCommon.DIRECTORY_PAGE_FILE_PATH).Value.Trim("/".ToCharArray()), String.Empty)
             Else
-                newFilePathOfCurrentPage = newFilePathOfCurrentPage & UtilCommon.AddLastSlash(currentPage.Properties(UtilCommon.DIRECTORY_PAGE_DIRECTORY_NAME_PROPERTY).Value)
+                newFilePathOfCurrentPage = newFilePathOfCurrentPage & Utility.AddLastSlash(currentPage.Properties(UtilCommon.DIRECTORY_PAGE_DIRECTORY_NAME_PROPERTY).Value)
             End If
 
 
-            newFilePathOfCurrentPage = UtilCommon.AddLastSlash(UtilCommon.AddFirstSlash(newFilePathOfCurrentPage)).Replace("//", "/")
+            newFilePathOfCurrentPage = Utility.AddLastSlash(Utility.AddFirstSlash(newFilePathOfCurrentPage)).Replace("//", "/")
 
             Dim newFileTemplatepathOfCurrentPage As String = newParentPage.Properties(UtilCommon.DIRECTORY_PAGE_FILE_TEMPLATE_PATH).Value
             'getnewfiletemplatepath of current page
             If newFileTemplatepathOfCurrentPage.Trim = String.Empty Then
                 newFileTemplatepathOfCurrentPage = currentPage.Properties(UtilCommon.DIRECTORY_PAGE_FILE_TEMPLATE_PATH).Value.Replace(oldParentPage.Properties(UtilCommon.DIRECTORY_PAGE_FILE_PATH).Value.Trim("/".ToCharArray()), String.Empty)
             Else
-                newFileTemplatepathOfCurrentPage = newFileTemplatepathOfCurrentPage & UtilCommon.AddLastSlash(currentPage.Properties(UtilCommon.DIRECTORY_PAGE_DIRECTORY_NAME_PROPERTY).Value)
+                newFileTemplatepathOfCurrentPage = newFileTemplatepathOfCurrentPage & Utility.AddLastSlash(currentPage.Properties(UtilCommon.DIRECTORY_PAGE_DIRECTORY_NAME_PROPERTY).Value)
             End If
-            newFileTemplatepathOfCurrentPage = UtilCommon.AddLastSlash(UtilCommon.AddFirstSlash(newFileTemplatepathOfCurrentPage)).Replace("//", "/")
+            newFileTemplatepathOfCurrentPage = Utility.AddLastSlash(Utility.AddFirstSlash(newFileTemplatepathOfCurrentPage)).Replace("//", "/")
 
             If String.IsNullOrEmpty(oldFileTemplatepathOfCurrentPage) Then
                 oldFileTemplatepathOfCurrentPage = currentPage.Web.Properties("TemplatePath").Value
@@ -783,7 +783,7 @@ Public NotInheritable Class UtilDirectory
         End If
 
         Dim templateDirectoryPath As String = String.Empty
-        Dim websitePath As String = UtilCommon.GetSettingValue("webpath")
+        Dim websitePath As String = Utility.GetSettingValue("webpath")
 
         'need to check the exist directory 
         For Each pagecontent As Page In parentPage.Pages
@@ -1270,7 +1270,7 @@ Public NotInheritable Class UtilDirectory
             targetCubFile.Created = DateTime.Now
             targetCubFile.Modified = targetCubFile.Created
 
-            targetCubFile.Fk_DocumentStore_id = UtilCommon.GetFk_Document_id(objFile, fileName)
+            targetCubFile.Fk_DocumentStore_id = Utility.GetFk_Document_id(objFile, fileName)
 
             targetCubFile.Insert()
         Else
@@ -1281,7 +1281,7 @@ Public NotInheritable Class UtilDirectory
             targetCubFile.LastUser = Identity.ContactId
             targetCubFile.Update()
 
-            targetCubFile.Fk_DocumentStore_id = UtilCommon.GetFk_Document_id(objFile, fileName)
+            targetCubFile.Fk_DocumentStore_id = Utility.GetFk_Document_id(objFile, fileName)
             targetCubFile.Update_DocumentStore_id()
         End If
 
@@ -1653,7 +1653,7 @@ Public NotInheritable Class UtilDirectory
                 If (HttpContext.Current IsNot Nothing) Then
                     filePath = HttpContext.Current.Server.MapPath(oldEntryFile(1).Properties("templatepath").Value)
                 Else
-                    filePath = System.IO.Path.Combine(UtilCommon.GetSettingValue("webpath").TrimEnd("\".ToCharArray), oldEntryFile(1).Properties("templatepath").Value.Replace("/", "\").Trim("\".ToCharArray))
+                    filePath = System.IO.Path.Combine(Utility.GetSettingValue("webpath").TrimEnd("\".ToCharArray), oldEntryFile(1).Properties("templatepath").Value.Replace("/", "\").Trim("\".ToCharArray))
                 End If
 
                 MakeFolder(filePath)

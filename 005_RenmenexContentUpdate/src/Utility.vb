@@ -1508,7 +1508,7 @@ Public NotInheritable Class Utility
     Public Shared Function IsContainPlaceHolderControl(page As Obj, placeHolderId As Integer, templateFullPath As String) As Boolean
         Dim result As Boolean = False
         If Not String.IsNullOrEmpty(templateFullPath) Then
-            If File.Exists(templateFullPath) Then
+            If IO.File.Exists(templateFullPath) Then
                 ' read template file
                 Dim sr = New IO.StreamReader(templateFullPath)
                 Dim sTemplate As String = sr.ReadToEnd()
@@ -2068,7 +2068,7 @@ Public NotInheritable Class Utility
         Return str
     End Function
 
-    Public Shared Sub UpdateFileStatus(tempPath As String, fileName As String, objFile As Obj, request As HttpRequest)
+    Public Overloads Shared Sub UpdateFileStatus(tempPath As String, fileName As String, objFile As Obj, request As HttpRequest)
         Dim dbfile = New CubFile
         dbfile.LoadByFilePath(tempPath, fileName)
         If dbfile.FileID > 0 Then
@@ -2424,7 +2424,7 @@ Public NotInheritable Class Utility
         Return listDetailPageIds
     End Function
 
-    Public Shared Function RemoveInActiveEntry(containers As Containers) As Containers
+    Public Overloads Shared Function RemoveInActiveEntry(containers As Containers) As Containers
         Dim result As New Containers()
 
         Try

@@ -526,7 +526,7 @@ Public Class Workflow
                         ' on, its planned date is now or later (to the second), and it is either
                         ' checked or has no checkbox. Held steps still advance to the next task
                         ' below.
-                        If isNewsletterStartControlActive And atask.PlannedDate <> "" AndAlso (DateDiff(DateInterval.Second, Now, atask.PlannedDate) >= 0) And (atask.Checked Or Not atask.CheckBox) Then
+                        If isNewsletterStartControlActive And atask.PlannedDate <> "" AndAlso (DateDiff(DateInterval.Second, Now, CDate(atask.PlannedDate)) >= 0) And (atask.Checked Or Not atask.CheckBox) Then
                             WorkflowInfo.WriteMessage(String.Format("Task {0} is scheduled to {1}", atask.Id, atask.PlannedDate))
                             isScheduledTasksPresent = True
                         Else

@@ -98,7 +98,7 @@ Public Class XmlReader
             p.Start()
             While Not eventHandled
                 While Not eventHandled
-                    Application.DoEvents()
+                    System.Windows.Forms.Application.DoEvents()
                     WriteMessage("... XML Reader is running...")
                 End While
             End While
@@ -244,7 +244,7 @@ Public Class XmlReader
     Private Sub TimeDelay(ByVal t As Integer)
         Dim start As Integer = System.Environment.TickCount
         While Not System.Environment.TickCount - start > t
-            Application.DoEvents()
+            System.Windows.Forms.Application.DoEvents()
         End While
     End Sub
 

@@ -104,7 +104,7 @@ namespace Renmenex.ContentUpdate
             string currentPath = BasicDefinition.FilePath + @"\" + BasicDefinition.FileName;
             currentPath = currentPath.Replace(@"\\", @"\");
 
-            return File.Exists(currentPath);
+            return System.IO.File.Exists(currentPath);
         }
 
         /// <summary>
@@ -161,7 +161,7 @@ namespace Renmenex.ContentUpdate
                     string currentPath = BasicDefinition.FilePath + @"\" + BasicDefinition.FileName;
                     currentPath = currentPath.Replace(@"\\", @"\");
 
-                    File.Delete(currentPath);
+                    System.IO.File.Delete(currentPath);
                     isDeleteOk = true;
                 }
             }
@@ -224,7 +224,7 @@ namespace Renmenex.ContentUpdate
                 DatabaseManager.WriteMessage(" Copy current file to archive: " + destinationFullPath);
                 // Overwrites an archive copy of the same name, which can happen when two runs fall
                 // within the same second.
-                File.Copy(copyFullPath, destinationFullPath, true);
+                System.IO.File.Copy(copyFullPath, destinationFullPath, true);
                 isCopyOk = true;
             }
             catch (Exception ex)

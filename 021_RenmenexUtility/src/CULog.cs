@@ -16,6 +16,11 @@ namespace Renmenex.Utility
     /// </summary>
     public static class CULog
     {
+        private static string __DefaultDirectory
+        {
+            get { return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "App_Data", "Log") + Path.DirectorySeparatorChar; }
+        }
+
         /// <summary>
         /// Core file writer that the other __SaveAsFile overloads delegate to. ".log" is always
         /// appended to the name.
@@ -36,7 +41,8 @@ namespace Renmenex.Utility
             {
                 string hDirectory = "";
 
-                string aDirectory = "E:\\Log\\W3SVC393\\";
+                // Without the setting the log goes to App_Data/Log/ of the application folder.
+                string aDirectory = __DefaultDirectory;
 
                 // A name that already holds a drive path such as "X:\..." is used as is, and the
                 // configured or default folder is ignored.
@@ -104,10 +110,10 @@ namespace Renmenex.Utility
                 try
                 {
                     _oErrorMessage = System.Environment.NewLine + "###Log: " + _aContent + System.Environment.NewLine + "###Error: " + ex.Message;
-                    // Last-resort error file with a fixed path, overwritten on every failure so it
+                    // Last-resort error file in the default folder, overwritten on every failure so it
                     // only holds the latest error. Its own failure is swallowed below, so this
                     // catch never throws.
-                    File.WriteAllText(@"E:\Renmenex.Error.Utility.log", _aContent + System.Environment.NewLine + _oErrorMessage);
+                    File.WriteAllText(__DefaultDirectory + "Renmenex.Error.Utility.log", _aContent + System.Environment.NewLine + _oErrorMessage);
                 }
                 catch 
 	            {

@@ -30,6 +30,15 @@ namespace Renmenex.Utility
         /// <returns></returns>
         public static bool __SaveAsFile(string _aUrl, string _aFilePath, bool _aUTF8Bom, out string _oErrorMessage)
         {
+            return __SaveAsFile(_aUrl, _aFilePath, _aUTF8Bom, out _oErrorMessage, false);
+        }
+
+        /// <summary>
+        /// Download website and save it on file; with _aTrim the leading and trailing white space of the
+        /// page is left out (a generated XML or JSON file must start with its first character)
+        /// </summary>
+        public static bool __SaveAsFile(string _aUrl, string _aFilePath, bool _aUTF8Bom, out string _oErrorMessage, bool _aTrim)
+        {
 
             try
             {
@@ -38,6 +47,7 @@ namespace Renmenex.Utility
 
                 if (oWebClient.__GetAsString(_aUrl, out sWebSource, out _oErrorMessage))
                 {
+                    if (_aTrim) sWebSource = sWebSource.Trim();
 
                     if (!_aFilePath.Equals("") && CUFile.__SaveUTF8FromString(_aFilePath, sWebSource, _aUTF8Bom, out _oErrorMessage))
                     {

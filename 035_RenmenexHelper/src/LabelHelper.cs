@@ -18,7 +18,8 @@ namespace Renmenex.Helper
         NOTIFY,
         PROD,
         SHOP,
-        SURVEY
+        SURVEY,
+        SM_UI
     }
 
     public enum LabelType

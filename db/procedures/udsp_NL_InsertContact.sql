@@ -1,0 +1,22 @@
+-- udsp_NL_InsertContact (036 Contact.AddNew, the parameters of Contact.fillParams): a new contact; its id goes
+-- back in OUTPUT @contact_id (partner and test_recipient never NULL: Contact.fillFields reads them with Convert.ToBoolean).
+INSERT INTO NL_CONTACT (fk_title_id, firstname, surname, fk_salutation_id, address_1, address_2, postbox, 
+postalcode, city, region, countrycode, email, date_of_birth, fk_sex_id, fk_maritalstatus_id, fk_language_id, 
+password, phone, phone_company, fax, mobile, web, company, company_formation, fk_position_id, fk_job_id, 
+fk_branch_id, fk_departement_id, fk_employee_id, fk_contactstatus_id, fk_mailformat_id, fk_last_user_id, 
+bounce_counter, comment, source, fk_contacttype_id, test_recipient, code, middlename, job_position, job, branch, 
+departement, employee, phone3, phone4, phone5, email2, web2, supplement1, supplement2, supplement3, supplement4, 
+supplement5, fk_supplement1_id, fk_supplement2_id, fk_supplement3_id, fk_supplement4_id, fk_region_id, district, 
+fk_district_id, username, partner, status_change_date, IP, fk_salutationLong_id, fk_InvestorType_Id, InvestorType, 
+FamiliarSalutation, TrackingConfirmation, last_user_date, subscriber_date)
+VALUES (@fk_title_id, @firstname, @surname, @fk_salutation_id, @address_1, @address_2, @postbox, @postalcode, 
+@city, @region, @countrycode, @email, NULLIF(@date_of_birth, ''), @fk_sex_id, @fk_maritalstatus_id, @fk_language_id, @password, 
+@phone, @phone_company, @fax, @mobile, @web, @company, @company_formation, @fk_position_id, @fk_job_id, 
+@fk_branch_id, @fk_departement_id, @fk_employee_id, @fk_contactstatus_id, @fk_mailformat_id, @fk_last_user_id, 
+@bounce_counter, @comment, @source, @fk_contacttype_id, COALESCE(@test_recipient, 0), @code, @middlename, @job_position, @job, 
+@branch, @departement, @employee, @phone3, @phone4, @phone5, @email2, @web2, @supplement1, @supplement2, 
+@supplement3, @supplement4, @supplement5, @fk_supplement1_id, @fk_supplement2_id, @fk_supplement3_id, 
+@fk_supplement4_id, @fk_region_id, @district, @fk_district_id, @username, COALESCE(@partner, 0), @status_change_date, @IP, 
+@fk_salutationLong_id, @fk_InvestorType_Id, @InvestorType, COALESCE(@FamiliarSalutation, 0), 
+COALESCE(@TrackingConfirmation, 0), CURRENT_TIMESTAMP, CURRENT_TIMESTAMP);
+SELECT last_insert_rowid() AS [@contact_id];

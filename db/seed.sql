@@ -1,0 +1,179 @@
+-- Rows a fresh install needs, run after db/tables/*.sql when the SQL Server stand-in makes a new database
+-- (stubs/sqlserver, --init). SQLite syntax; each part appends its rows in a block headed "-- NNN ...".
+
+-- 035 Renmenex.Helper: product settings that 027 reads through SettingHelper.GetSetting("PROD", key)
+-- (category and specification ids of the product seed), and the SM_UI program labels of 031's reports
+-- in German (language 0) and English (language 3).
+INSERT INTO PROD_Code_GeneralSettings (Setting_Key, Setting_Value, hide) VALUES
+    ('ProductType_Category_Id', '1', 0),
+    ('Brand_Category_id', '2', 0),
+    ('Display_Specification_id', '1', 0);
+INSERT INTO SM_UI_Code_LabelProgram (SM_UI_Code_LabelProgram_id, Label_Key) VALUES
+    (1, 'LblGeneral_State'), (2, 'LblResults_Average'), (3, 'LblResults_ColorAnswer'),
+    (4, 'LblResults_ColorQuestionLevel1'), (5, 'LblResults_ColorQuestionLevel2'), (6, 'LblResults_ColorQuestionRoot'),
+    (7, 'LblResults_ColorStructure'), (8, 'LblResults_Comment'), (9, 'LblResults_ContactAddress'),
+    (10, 'LblResults_ContactCity'), (11, 'LblResults_ContactCompany'), (12, 'LblResults_ContactFirstname'),
+    (13, 'LblResults_ContactId'), (14, 'LblResults_ContactLastname'), (15, 'LblResults_ContactMail'),
+    (16, 'LblResults_ContactPhone'), (17, 'LblResults_ContactPostalcode'), (18, 'LblResults_ContactSalutation'),
+    (19, 'LblResults_DateSearch'), (20, 'LblResults_Name'), (21, 'LblResults_Note'),
+    (22, 'LblResults_ParticipationStart'), (23, 'LblResults_PercentAnswered'), (24, 'LblResults_Selection'),
+    (25, 'LblResults_Survey'), (26, 'LblResults_SurveyOnlineSelect'), (27, 'LblResults_TotalPersonAnswered');
+INSERT INTO SM_UI_Code_LabelProgram_Lang (fk_SM_UI_Code_LabelProgram_id, fk_language_id, Label) VALUES
+    (1, 0, 'Status'), (1, 3, 'State'),
+    (2, 0, 'Durchschnitt'), (2, 3, 'Average'),
+    (3, 0, 'Antwort'), (3, 3, 'Answer'),
+    (4, 0, 'Frage Ebene 1'), (4, 3, 'Question level 1'),
+    (5, 0, 'Frage Ebene 2'), (5, 3, 'Question level 2'),
+    (6, 0, 'Hauptfrage'), (6, 3, 'Main question'),
+    (7, 0, 'Farben'), (7, 3, 'Colours'),
+    (8, 0, 'Kommentar'), (8, 3, 'Comment'),
+    (9, 0, 'Adresse'), (9, 3, 'Address'),
+    (10, 0, 'Ort'), (10, 3, 'City'),
+    (11, 0, 'Firma'), (11, 3, 'Company'),
+    (12, 0, 'Vorname'), (12, 3, 'First name'),
+    (13, 0, 'Kontakt-Nr.'), (13, 3, 'Contact id'),
+    (14, 0, 'Nachname'), (14, 3, 'Last name'),
+    (15, 0, 'E-Mail'), (15, 3, 'E-mail'),
+    (16, 0, 'Telefon'), (16, 3, 'Phone'),
+    (17, 0, 'PLZ'), (17, 3, 'Postal code'),
+    (18, 0, 'Anrede'), (18, 3, 'Salutation'),
+    (19, 0, 'Zeitraum'), (19, 3, 'Period'),
+    (20, 0, 'Name'), (20, 3, 'Name'),
+    (21, 0, 'Hinweis'), (21, 3, 'Note'),
+    (22, 0, 'Teilnahmebeginn'), (22, 3, 'Participation start'),
+    (23, 0, 'Prozent beantwortet'), (23, 3, 'Percent answered'),
+    (24, 0, 'Auswahl'), (24, 3, 'Selection'),
+    (25, 0, 'Umfrage'), (25, 3, 'Survey'),
+    (26, 0, 'Online-Umfrage'), (26, 3, 'Online survey'),
+    (27, 0, 'Anzahl Antwortende'), (27, 3, 'Total answered');
+-- end 035
+-- 016 Renmenex.Labelling: the languages (0 German, 3 English, as 005's DefinedLanguageId numbers them) and the
+-- UILabelling texts that the CU back end's shell and admin screens of 013 ask getString for
+-- (bar, tool_link, LockedObjects, CUSettings).
+INSERT INTO [LANGUAGE] (language_id, name, active, dir, name2) VALUES
+    (0, 'Deutsch', 1, 'de', 'de'),
+    (3, 'English', 1, 'en', 'en');
+INSERT INTO UILabelling (label_key, fk_language_id, label_value) VALUES
+    ('LanguageLabel', 0, 'Sprache'), ('LanguageLabel', 3, 'Language'),
+    ('HelpButton', 0, 'Hilfe'), ('HelpButton', 3, 'Help'),
+    ('ProfileLabel', 0, 'Profil'), ('ProfileLabel', 3, 'Profile'),
+    ('LogOutButton', 0, 'Abmelden'), ('LogOutButton', 3, 'Log out'),
+    ('LogOutConfirmMessage', 0, 'Wollen Sie sich wirklich abmelden?'), ('LogOutConfirmMessage', 3, 'Do you really want to log out?'),
+    ('LinkLabel', 0, 'Link'), ('LinkLabel', 3, 'Link'),
+    ('SameFrameLabel', 0, 'Im gleichen Fenster'), ('SameFrameLabel', 3, 'Same frame'),
+    ('NewWindowLabel', 0, 'Neues Fenster'), ('NewWindowLabel', 3, 'New window'),
+    ('OtherLabel', 0, 'Anderes'), ('OtherLabel', 3, 'Other'),
+    ('OpenInLabel', 0, 'Öffnen in'), ('OpenInLabel', 3, 'Open in'),
+    ('LockedObject_LockedPages', 0, 'Gesperrte Seiten'), ('LockedObject_LockedPages', 3, 'Locked pages'),
+    ('LockedObject_Pages', 0, 'Seiten'), ('LockedObject_Pages', 3, 'Pages'),
+    ('SettingManagementLabel', 0, 'Einstellungen verwalten'), ('SettingManagementLabel', 3, 'Settings management'),
+    ('NewEntryButton', 0, 'Neuer Eintrag'), ('NewEntryButton', 3, 'New entry'),
+    ('NewSettingLabel', 0, 'Neue Einstellung'), ('NewSettingLabel', 3, 'New setting'),
+    ('IDLabel', 0, 'ID'), ('IDLabel', 3, 'ID'),
+    ('KeyLabel', 0, 'Schlüssel'), ('KeyLabel', 3, 'Key'),
+    ('ValueLabel', 0, 'Wert'), ('ValueLabel', 3, 'Value'),
+    ('SaveButton', 0, 'Speichern'), ('SaveButton', 3, 'Save'),
+    ('CancelButton', 0, 'Abbrechen'), ('CancelButton', 3, 'Cancel'),
+    ('DeleteButton', 0, 'Löschen'), ('DeleteButton', 3, 'Delete'),
+    ('ConfirmDeleteLabel', 0, 'Diesen Eintrag löschen?'), ('ConfirmDeleteLabel', 3, 'Delete this entry?'),
+    ('RequiredFieldLabel', 0, 'Pflichtfeld'), ('RequiredFieldLabel', 3, 'Required field'),
+    ('KeyExistedLabel', 0, '{0} existiert bereits.'), ('KeyExistedLabel', 3, '{0} already exists.'),
+    ('MessageSaveLabel', 0, 'Der Eintrag wurde gespeichert.'), ('MessageSaveLabel', 3, 'The entry was saved.'),
+    ('MessageDeleteLabel', 0, 'Der Eintrag wurde gelöscht.'), ('MessageDeleteLabel', 3, 'The entry was deleted.');
+-- end 016
+-- 005 Renmenex.ContentUpdate: settings the core reads, the object classes and their properties, the root
+-- object with a web and its start page, the class events, the registered workflow tasks (task ids: 0 Start as
+-- Workflow.StartTask finds it, 23 the newsletter delivery as Task.IsNewsletterDeliveryTask knows it; taskname
+-- names the class Renmenex.ContentUpdate.<Taskname> unless processname names the type) and a default workflow.
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES
+    ('DefaultLanguage', '0'), ('UsingDevLog', '1'), ('UsingObjHistory', '0'), ('NewsletterStartControl', '0'),
+    ('DisableWorkflowMonitoring', '1'), ('ObjectEvents', 'true'), ('webpath', '/'), ('FileStore', '0');
+INSERT INTO OBJ_CLASS (obj_class_id, classname) VALUES
+    (0, 'Root'), (1, 'Web'), (2, 'Rubric'), (3, 'Page'), (4, 'Container'), (5, 'Field'), (6, 'Image'),
+    (7, 'ObjectSet'), (8, 'Trash'), (9, 'File'), (10, 'Thread'), (11, 'Entry'), (12, 'Link'), (14, 'DateField'),
+    (21, 'Delivery'), (22, 'Outbox'), (23, 'Mail'), (24, 'Archiv'), (25, 'Course'), (31, 'Contact'),
+    (40, 'RSSFeed'), (43, 'Survey'), (44, 'Question'), (45, 'Answer'), (50, 'HOPN'), (54, 'Form'),
+    (61, 'Statistic'), (62, 'CUS_DOWNLOAD'), (63, 'CUS_KAMPAGNE'), (64, 'Report'), (65, 'Video'),
+    (71, 'Product'), (72, 'ProductCategory'), (73, 'ProductDownloadType'), (74, 'ProductList'), (75, 'ContactVoting'),
+    (76, 'ProdImage'), (80, 'SearchIndex'), (90, 'Blog'), (91, 'BlogPage'), (92, 'Author'), (93, 'Theme'),
+    (94, 'BlogTag'), (95, 'ContentPageList'), (96, 'EventList'), (101, 'ContentField'), (102, 'AttribText'),
+    (103, 'Label'), (300, 'Area');
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES
+    (1, 'Value'), (2, 'Caption'), (3, 'Description'), (4, 'Filename'), (5, 'Path'), (6, 'TemplatePath'),
+    (7, 'UrlRewrite'), (8, 'ContainerType'), (9, 'Archive'), (10, 'Points');
+-- Caption and Description per language for every class; the others one value for all languages.
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT obj_class_id, 2, 0, 1 FROM OBJ_CLASS UNION ALL SELECT obj_class_id, 3, 0, 1 FROM OBJ_CLASS;
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES
+    (5, 1, 0, 1), (44, 1, 0, 1), (45, 1, 0, 1), (45, 10, 1, 1), (6, 4, 1, 1), (9, 4, 1, 1),
+    (1, 5, 1, 1), (1, 6, 1, 1), (1, 7, 1, 1), (3, 5, 1, 1), (3, 6, 1, 1), (3, 7, 1, 1), (3, 9, 1, 1), (4, 8, 1, 1);
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (1, 'Root', 0, 'Root'), (2, 'Web', 1, 'Web'), (3, 'index', 3, 'Startseite');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (1, 2, 0, 'Root'), (2, 2, 0, 'Web'), (2, 5, 0, '/'), (3, 2, 0, 'Startseite'), (3, 2, 3, 'Home');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (1, 2, 1, 3, 1), (2, 3, 1, 3, 1);
+INSERT INTO EVENT (event_id, eventname, class_id) VALUES
+    (1, 'Save', 3), (2, 'Publish', 3), (3, 'Create', 3), (4, 'Delete', 3),
+    (5, 'Save', 4), (6, 'Publish', 4), (7, 'Create', 4), (8, 'Delete', 4),
+    (9, 'Save', 23), (10, 'Publish', 23);
+INSERT INTO TASK (task_id, taskname, processname, param1caption, param2caption) VALUES
+    (0, 'Start', NULL, 'Escalation (minutes)', NULL), (99, 'End', NULL, NULL, NULL),
+    (1, 'Switch', NULL, NULL, NULL), (2, 'Pause', NULL, 'Days', 'Hours'), (3, 'DataCheck', NULL, 'Procedure', NULL),
+    (4, 'StartWorkflow', NULL, 'Object', 'Event'), (5, 'Active', NULL, NULL, NULL), (6, 'AddRelation', NULL, 'Parent', NULL),
+    (7, 'RemoveAllRelations', NULL, NULL, NULL), (8, 'NewsletterArchive', NULL, NULL, NULL),
+    (9, 'Archive', 'Renmenex.ContentUpdate.Archive', NULL, NULL), (10, 'ArchiveByDate', NULL, NULL, NULL),
+    (11, 'Delete', NULL, NULL, NULL), (12, 'DeleteObject', NULL, NULL, NULL), (13, 'DeleteObjFiles', NULL, NULL, NULL),
+    (14, 'Lock', NULL, NULL, NULL), (15, 'Unlock', NULL, NULL, NULL), (16, 'ObjectStatusSet', NULL, 'Status', NULL),
+    (17, 'SetCaption', NULL, NULL, NULL), (18, 'SetProperty', NULL, 'Source', 'Target'), (19, 'SetSurvey', NULL, NULL, NULL),
+    (20, 'CreateContentTemplate', NULL, NULL, NULL), (21, 'ShadowCopy', NULL, 'List', NULL),
+    (22, 'Publish', NULL, 'Objects', 'Webs'), (23, 'StartDelivery', 'Renmenex.ContentUpdate.SendNewsletter', NULL, NULL),
+    (24, 'PublishExtended', NULL, 'Objects', 'Webs'), (25, 'PageDelete', NULL, NULL, NULL),
+    (26, 'SynchronizeFile', NULL, NULL, NULL), (27, 'RetrieveFileInformation', NULL, NULL, NULL),
+    (28, 'RetrieveFileExtended', NULL, NULL, NULL), (29, 'CleanUpIntranetFiles', NULL, NULL, NULL),
+    (30, 'GenerateResourceFile', NULL, NULL, NULL), (31, 'DataExchange', NULL, NULL, NULL),
+    (32, 'SyncReferenceObject', NULL, NULL, NULL), (33, 'ProductData', NULL, NULL, NULL),
+    (34, 'SendTestNewsletter', NULL, NULL, NULL), (35, 'CreateNewsletter', NULL, NULL, NULL),
+    (36, 'StartWokflow', NULL, NULL, NULL), (37, 'CreateLessonLetters', NULL, NULL, NULL),
+    (38, 'ArchiveNewsletterPdf', NULL, NULL, NULL), (39, 'ExpirationMailer', NULL, NULL, NULL),
+    (40, 'SendMail', NULL, 'Recipient', 'Subject'), (42, 'SendMessage', NULL, 'Role', 'Subject'),
+    (43, 'FavoritesRemarks', NULL, NULL, NULL), (44, 'XmlExport', NULL, NULL, NULL), (45, 'XmlImport', NULL, NULL, NULL),
+    (46, 'XmlReader', NULL, 'Program', NULL), (47, 'RunSQL', NULL, NULL, NULL), (48, 'SendRequest', NULL, 'Url', NULL),
+    (49, 'PdfBatchConvert', NULL, NULL, NULL), (50, 'ImportAddress', NULL, NULL, NULL), (51, 'SendNewsletter', NULL, NULL, NULL);
+-- The administrator: login admin / admin (role 10, which Identity.IsAdmin checks).
+INSERT INTO ROLE (role_id, rolename, status) VALUES (10, 'Administrator', 1), (2, 'Editor', 1);
+INSERT INTO [USER] (user_id, username, password, fk_language_id, fk_contentlanguage_id) VALUES (1, 'admin', 'admin', 0, 0);
+INSERT INTO CU_CONTACT (contact_id, username, password, role_id, UILanguage_id, ContentLanguage_id, Status, Active,
+    partadmin, imageadmin, fileadmin, setExecutable, internal, deletePage)
+    VALUES (1, 'admin', 'admin', 10, 0, 0, 1, 1, 1, 1, 1, 1, 1, 1);
+INSERT INTO CU_CONTACT_USER (contact_id, user_id, status) VALUES (1, 1, 1);
+INSERT INTO WORKFLOW (workflow_id, name, hourly, active) VALUES (1, 'Standard', 0, 1);
+INSERT INTO WORKFLOW_TASK (workflow_task_id, workflow_id, task_id, stepnr, caption, connector0) VALUES
+    (1, 1, 0, 1, 'Start', 2), (2, 1, 99, 2, 'End', 0);
+-- end 005
+
+-- 036 Renmenex.Contact: salutations and a title (German 0, English 3; salutation_id 0 is the greeting of contacts
+-- without one), the newsletter categories and topics the forms offer, a single and a double opt-in form, and two
+-- contacts with their subscriptions (Anna: newsletter "Produkte" and events "Seminare"; Ben, her colleague, linked
+-- as her child contact: "Messen").
+INSERT INTO NL_SALUTATION (salutation_id, fk_language_id, salutation, salutation_text, position) VALUES
+    (0, 0, '', 'Sehr geehrte Damen und Herren', 0), (0, 3, '', 'Dear Sir or Madam', 0),
+    (1, 0, 'Herr', 'Sehr geehrter Herr', 1), (1, 3, 'Mr', 'Dear Mr', 1),
+    (2, 0, 'Frau', 'Sehr geehrte Frau', 2), (2, 3, 'Ms', 'Dear Ms', 2);
+INSERT INTO NL_TITLE (title_id, fk_language_id, title) VALUES (1, 0, 'Dr.'), (1, 3, 'Dr.');
+INSERT INTO NL_CATEGORIES (categories_id, fk_language_id, categories, type, position) VALUES
+    (1, 0, 'Newsletter', 1, 1), (1, 3, 'Newsletter', 1, 1), (2, 0, 'Veranstaltungen', 1, 2), (2, 3, 'Events', 1, 2);
+INSERT INTO NL_TOPICS (topics_id, fk_language_id, topics, position) VALUES
+    (1, 0, 'Produkte', 1), (1, 3, 'Products', 1), (2, 0, 'Messen', 2), (2, 3, 'Fairs', 2),
+    (3, 0, 'Seminare', 3), (3, 3, 'Seminars', 3);
+INSERT INTO NL_CATEGORIES_TOPICS (categories_topics_id, fk_categories_id, fk_topics_id, position) VALUES
+    (1, 1, 1, 1), (2, 2, 2, 2), (3, 2, 3, 3);
+INSERT INTO NL_FORM (form_id, name, optIn, status, publicForm) VALUES
+    (1, 'Newsletter-Anmeldung', 1, 1, 1), (2, 'Anmeldung mit Bestätigung (Double-Opt-In)', 2, 1, 1);
+INSERT INTO NL_CONTACT (contact_id, fk_salutation_id, firstname, surname, email, fk_language_id, username, password, code,
+    company, city, postalcode, countrycode, fk_contactstatus_id, fk_contacttype_id, fk_mailformat_id) VALUES
+    (1, 2, 'Anna', 'Muster', 'anna.muster@example.com', 0, 'anna', 'Anna2024', 'k3v9x2m7q1', 'Muster AG', 'Bern', '3000', 'CH', 3, 1, 1),
+    (2, 1, 'Ben', 'Beispiel', 'ben.beispiel@example.com', 3, 'ben', 'Ben2024', 'p8d4w6z2r5', 'Muster AG', 'Bern', '3000', 'CH', 3, 1, 1);
+INSERT INTO NL_CONTACT_CATEGORIES_TOPICS (fk_contact_id, fk_categories_topics_id, checked, fk_form_id) VALUES
+    (1, 1, 1, 1), (1, 3, 1, 1), (2, 2, 1, 1);
+INSERT INTO NL_RELATION (parent_contact_id, child_contact_id) VALUES (1, 2);
+-- end 036

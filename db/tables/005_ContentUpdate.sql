@@ -1,0 +1,230 @@
+-- 005 Renmenex.ContentUpdate: the core tables (objects, their classes, properties, values and relations,
+-- settings, log) and the workflow engine's (TASK, WORKFLOW, WORKFLOW_TASK, OBJ_WORKFLOW, OBJ_WORKFLOW_TASK,
+-- WORKFLOWINFO and its detail), names and columns as the code spells them. [LANGUAGE] is 016's.
+
+-- Objects: Obj.Load/PopulateData, ObjAdmin.
+CREATE TABLE IF NOT EXISTS OBJ (
+    obj_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    objname NVARCHAR(255),
+    obj_class_id INT NOT NULL DEFAULT 0,
+    caption NVARCHAR(500),
+    created DATETIME DEFAULT CURRENT_TIMESTAMP,
+    modified DATETIME DEFAULT CURRENT_TIMESTAMP,
+    last_user INT NOT NULL DEFAULT 0,
+    Status_Obj INT NOT NULL DEFAULT 1,
+    status INT NOT NULL DEFAULT 1
+);
+
+-- Object classes and the properties each class has (lang_type 0 per language, 1 one for all, 2 falls back to
+-- the default language; inheritance_mode 1 = not inherited).
+CREATE TABLE IF NOT EXISTS OBJ_CLASS (
+    obj_class_id INT NOT NULL PRIMARY KEY,
+    classname NVARCHAR(100),
+    caption NVARCHAR(100)
+);
+CREATE TABLE IF NOT EXISTS OBJ_PROP_FIELD (
+    obj_prop_field_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    propertyname NVARCHAR(100) NOT NULL COLLATE NOCASE,
+    caption NVARCHAR(100)
+);
+CREATE TABLE IF NOT EXISTS OBJ_CLASS_PROP_FIELD (
+    obj_class_id INT NOT NULL,
+    obj_prop_field_id INT NOT NULL,
+    lang_type INT NOT NULL DEFAULT 1,
+    inheritance_mode INT NOT NULL DEFAULT 1,
+    sort INT NOT NULL DEFAULT 0,
+    PRIMARY KEY (obj_class_id, obj_prop_field_id)
+);
+
+-- Property values per object and language; long texts beside them (CUProperty, udsp_Create/Update_Property).
+CREATE TABLE IF NOT EXISTS OBJ_PROP_VALUE (
+    obj_prop_value_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    obj_id INT NOT NULL,
+    obj_prop_field_id INT NOT NULL,
+    language_id INT NOT NULL DEFAULT 0,
+    [value] NVARCHAR(500),
+    last_user INT NOT NULL DEFAULT 0,
+    modified DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+CREATE INDEX IF NOT EXISTS IX_OBJ_PROP_VALUE_obj ON OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id);
+CREATE TABLE IF NOT EXISTS LONGTEXT (
+    obj_prop_value_id INT NOT NULL PRIMARY KEY,
+    longtext NTEXT
+);
+
+-- Relations (type 1 hierarchical, 2 master, 3 inheriting, ...; status 1 changed, 3 published, 9 deleted).
+CREATE TABLE IF NOT EXISTS OBJ_RELATIONS (
+    obj_relations_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    parent_obj_id INT NOT NULL,
+    child_obj_id INT NOT NULL,
+    type INT NOT NULL DEFAULT 1,
+    mode INT NOT NULL DEFAULT 0,
+    status INT NOT NULL DEFAULT 1,
+    position INT NOT NULL DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS OBJ_LANGUAGE (
+    obj_id INT NOT NULL,
+    language_id INT NOT NULL,
+    PRIMARY KEY (obj_id, language_id)
+);
+
+-- History rows the udsp_Hist_* procedures write when the setting UsingObjHistory is on.
+CREATE TABLE IF NOT EXISTS OBJ_PROP_VALUE_HIST (
+    obj_prop_value_hist_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    obj_prop_value_id INT, obj_id INT, obj_prop_field_id INT, language_id INT, [value] NVARCHAR(500),
+    parent_container_id INT, activity_history INT, fk_contact_id_history INT,
+    date_history DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+CREATE TABLE IF NOT EXISTS OBJ_WORKFLOW_HIST (
+    obj_workflow_hist_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    obj_id INT, workflow_id INT, role_id INT, event_id INT, activity_history INT, fk_contact_id_history INT,
+    date_history DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+
+-- Settings (Utility.GetSettingValue, UtilCommon.IsSettingTrue).
+CREATE TABLE IF NOT EXISTS CU_SETTINGS (
+    cu_settings_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    cu_key NVARCHAR(100) NOT NULL COLLATE NOCASE,
+    cu_value NVARCHAR(4000)
+);
+
+-- DevLog.Write/Append and WorkflowInfo.SetEnd.
+CREATE TABLE IF NOT EXISTS DEVLOG (
+    DevLogID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Area NVARCHAR(100), Class NVARCHAR(255), [File] NVARCHAR(255), Attributes NVARCHAR(4000), [Value] NTEXT,
+    [UId] NVARCHAR(50), Hide BIT DEFAULT 0, date_Created DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+
+-- Workflow engine. TASK: the registered task kinds (processname "file.dll;Type", "Type" or empty = by taskname).
+CREATE TABLE IF NOT EXISTS TASK (
+    task_id INT NOT NULL PRIMARY KEY,
+    taskname NVARCHAR(100) NOT NULL,
+    processname NVARCHAR(255),
+    url NVARCHAR(255), symbol NVARCHAR(255),
+    param1caption NVARCHAR(255), param2caption NVARCHAR(255), param3caption NVARCHAR(255), param4caption NVARCHAR(255),
+    param5caption NVARCHAR(255), param6caption NVARCHAR(255), param7caption NVARCHAR(255),
+    param1default NVARCHAR(255), param2default NVARCHAR(255), param3default NVARCHAR(255), param4default NVARCHAR(255),
+    param5default NVARCHAR(255), param6default NVARCHAR(255), param7default NVARCHAR(255),
+    active BIT NOT NULL DEFAULT 1
+);
+CREATE TABLE IF NOT EXISTS WORKFLOW (
+    workflow_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    name NVARCHAR(255),
+    hourly INT NOT NULL DEFAULT 0,
+    active BIT NOT NULL DEFAULT 1
+);
+-- The steps of a workflow: connector0/1 are the next step when the result is empty or 0 / anything else.
+CREATE TABLE IF NOT EXISTS WORKFLOW_TASK (
+    workflow_task_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    workflow_id INT NOT NULL,
+    task_id INT NOT NULL,
+    stepnr INT NOT NULL DEFAULT 0,
+    caption NVARCHAR(255),
+    Param1value NVARCHAR(4000), Param2value NVARCHAR(4000), Param3value NVARCHAR(4000), Param4value NVARCHAR(4000),
+    Param5value NVARCHAR(4000), Param6value NVARCHAR(4000), Param7value NVARCHAR(4000),
+    basedate INT NOT NULL DEFAULT 0, addDays INT NOT NULL DEFAULT 0,
+    autoschedule BIT NOT NULL DEFAULT 0, manualschedule BIT NOT NULL DEFAULT 0,
+    checkbox BIT NOT NULL DEFAULT 0, checkboxdefault BIT NOT NULL DEFAULT 0,
+    connector0 INT NOT NULL DEFAULT 0, connector1 INT NOT NULL DEFAULT 0,
+    leftpos NVARCHAR(20), toppos NVARCHAR(20)
+);
+-- A workflow assigned to an object for an event (1 = edit/save, ...) and role (-1 = any).
+CREATE TABLE IF NOT EXISTS OBJ_WORKFLOW (
+    obj_workflow_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    obj_id INT NOT NULL,
+    workflow_id INT NOT NULL,
+    event_id INT NOT NULL DEFAULT 1,
+    role_id INT NOT NULL DEFAULT -1,
+    language_id INT NOT NULL DEFAULT -1,
+    active BIT NOT NULL DEFAULT 1,
+    DisableMonitoring NVARCHAR(10),
+    nexttaskid INT,
+    Executable BIT NOT NULL DEFAULT 1
+);
+-- The state of each step for an object: its data (task XML), planned date, check box, result, done.
+CREATE TABLE IF NOT EXISTS OBJ_WORKFLOW_TASK (
+    obj_workflow_task_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    obj_workflow_id INT NOT NULL,
+    workflow_task_id INT NOT NULL,
+    plannedDate DATETIME, plannedDate_history DATETIME,
+    checked BIT DEFAULT 0, checked_History BIT,
+    selected NVARCHAR(255),
+    done DATETIME,
+    result NVARCHAR(4000),
+    data NTEXT
+);
+-- One row per run (AddWorkflowInfo), its messages in the detail table (udsp_Insert_WorkflowInfo_Detail),
+-- joined into info/debuginfo at the end (udsp_Update_WorkflowInfo).
+CREATE TABLE IF NOT EXISTS WORKFLOWINFO (
+    workflowInfo_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    obj_id INT, workflow_id INT, contact_id INT NOT NULL DEFAULT 0,
+    startdate DATETIME DEFAULT CURRENT_TIMESTAMP, enddate DATETIME,
+    running BIT NOT NULL DEFAULT 0,
+    info NTEXT, debuginfo NTEXT
+);
+CREATE TABLE IF NOT EXISTS WORKFLOWINFO_DETAIL (
+    workflowInfo_detail_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_workflowInfo_id INT NOT NULL,
+    info NVARCHAR(2000),
+    infoType BIT NOT NULL DEFAULT 0,
+    created DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+
+-- Speaking URLs of pages per language (UrlRewriteUtils): saved by the editors, recorded with the live path by
+-- publishing; is_forward marks a row whose old live path forwards to the speaking URL.
+CREATE TABLE IF NOT EXISTS URL_REWRITE (
+    url_rewrite_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    web_id INT NOT NULL DEFAULT 0, obj_id INT NOT NULL, language_id INT NOT NULL DEFAULT 0,
+    page_name NVARCHAR(255), url_rewrite NVARCHAR(500) COLLATE NOCASE, page_live_path NVARCHAR(500),
+    is_forward BIT NOT NULL DEFAULT 0, user_id INT, modified DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+
+-- Survey scores (Question, Answer, Survey).
+CREATE TABLE IF NOT EXISTS CP_SCORE (
+    score_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    survey_id INT, question_id INT, answer_id INT, ticket NVARCHAR(100),
+    points INT DEFAULT 0, answer_text NVARCHAR(4000), status INT DEFAULT 0
+);
+
+-- The events of each class whose workflow an object starts (CUEvents: Obj.Events("Save"|"Publish"|...)).
+CREATE TABLE IF NOT EXISTS EVENT (
+    event_id INT NOT NULL PRIMARY KEY,
+    eventname NVARCHAR(50) NOT NULL COLLATE NOCASE,
+    class_id INT NOT NULL
+);
+
+-- Back-end users: Security.Validate (a [USER] row, or a CU_CONTACT with an active CU_CONTACT_USER row), User,
+-- Users, Identity (role and contact by username), Roles. Passwords are compared as stored.
+CREATE TABLE IF NOT EXISTS [USER] (
+    user_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    username NVARCHAR(100) NOT NULL COLLATE NOCASE,
+    password NVARCHAR(100),
+    fk_language_id INT NOT NULL DEFAULT 0,
+    fk_contentlanguage_id INT NOT NULL DEFAULT 0,
+    status INT NOT NULL DEFAULT 1
+);
+CREATE TABLE IF NOT EXISTS ROLE (
+    role_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    rolename NVARCHAR(100),
+    status INT NOT NULL DEFAULT 1
+);
+CREATE TABLE IF NOT EXISTS CU_CONTACT (
+    contact_id INT NOT NULL PRIMARY KEY,
+    username NVARCHAR(100) COLLATE NOCASE,
+    password NVARCHAR(100),
+    role_id INT NOT NULL DEFAULT 0,
+    UILanguage_id INT NOT NULL DEFAULT 0,
+    ContentLanguage_id INT NOT NULL DEFAULT 0,
+    Status INT NOT NULL DEFAULT 1,
+    Active BIT NOT NULL DEFAULT 1,
+    partadmin BIT, imageadmin BIT, pictureDisable BIT, fileadmin BIT, fileDisable BIT, setExecutable BIT,
+    internal BIT, deletePage BIT, CopyNewsletter BIT, DeleteNewsLetter BIT, NewsletterStatistic BIT,
+    NewsletterTestPersonSetting BIT, AdditionalSelection NVARCHAR(4000), SelectionDefinition NVARCHAR(4000),
+    DragNDropNavigation BIT, ExtranetUserAdmin BIT, ObjectStatus INT, AddNewCategories BIT
+);
+CREATE TABLE IF NOT EXISTS CU_CONTACT_USER (
+    contact_id INT NOT NULL,
+    user_id INT NOT NULL,
+    status INT NOT NULL DEFAULT 1,
+    PRIMARY KEY (contact_id, user_id)
+);

@@ -1,0 +1,131 @@
+-- 036 Renmenex.Contact: contacts, their newsletter category topics, relations, public hashes, forms and the
+-- notification queue, names as the code spells them (Contact.fillFields/fillParams, Address, Utility,
+-- CategoriesTopics, SubscriptionNotification).
+-- NL_CONTACT: fk_contactstatus_id < 11 is an active contact (3 opted in, 2 waiting for confirmation,
+-- 9/10 unsubscribed, 200 replaced, 99+ deleted); partner and test_recipient are read with Convert.ToBoolean.
+CREATE TABLE IF NOT EXISTS NL_CONTACT (
+    contact_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_title_id INT DEFAULT 0, firstname NVARCHAR(50), surname NVARCHAR(50), middlename NVARCHAR(50),
+    fk_salutation_id INT DEFAULT 0, fk_salutationLong_id INT DEFAULT 0,
+    address_1 NVARCHAR(100), address_2 NVARCHAR(100), postbox NVARCHAR(50), postalcode NVARCHAR(20), city NVARCHAR(50),
+    region NVARCHAR(50), fk_region_id INT DEFAULT 0, district NVARCHAR(50), fk_district_id INT DEFAULT 0,
+    countrycode NVARCHAR(10), email NVARCHAR(100) COLLATE NOCASE, email2 NVARCHAR(100), date_of_birth DATETIME,
+    fk_sex_id INT DEFAULT 0, fk_maritalstatus_id INT DEFAULT 0, fk_language_id INT DEFAULT 0,
+    username NVARCHAR(100), password NVARCHAR(50), code NVARCHAR(50),
+    phone NVARCHAR(50), phone_company NVARCHAR(50), phone3 NVARCHAR(50), phone4 NVARCHAR(50), phone5 NVARCHAR(50),
+    fax NVARCHAR(50), mobile NVARCHAR(50), web NVARCHAR(100), web2 NVARCHAR(100),
+    company NVARCHAR(100), company_formation NVARCHAR(100), fk_position_id INT DEFAULT 0, job_position NVARCHAR(100),
+    fk_job_id INT DEFAULT 0, job NVARCHAR(100), fk_branch_id INT DEFAULT 0, branch NVARCHAR(100),
+    fk_departement_id INT DEFAULT 0, departement NVARCHAR(100), fk_employee_id INT DEFAULT 0, employee NVARCHAR(100),
+    fk_contactstatus_id INT DEFAULT 3, fk_mailformat_id INT DEFAULT 1, fk_contacttype_id INT DEFAULT 1,
+    fk_last_user_id INT DEFAULT 0, last_user_date DATETIME, bounce_counter INT DEFAULT 0,
+    comment NVARCHAR(4000), source NVARCHAR(100), test_recipient BIT NOT NULL DEFAULT 0, partner BIT NOT NULL DEFAULT 0,
+    supplement1 NVARCHAR(100), supplement2 NVARCHAR(100), supplement3 NVARCHAR(100), supplement4 NVARCHAR(100),
+    supplement5 NVARCHAR(100), fk_supplement1_id INT DEFAULT 0, fk_supplement2_id INT DEFAULT 0,
+    fk_supplement3_id INT DEFAULT 0, fk_supplement4_id INT DEFAULT 0,
+    fk_InvestorType_Id INT DEFAULT 0, InvestorType NVARCHAR(100), IP NVARCHAR(50),
+    FamiliarSalutation BIT DEFAULT 0, TrackingConfirmation BIT DEFAULT 0,
+    subscriber_date DATETIME DEFAULT CURRENT_TIMESTAMP, status_change_date DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+
+-- _CUB_log_NL_CONTACT: one row per saved version of a contact (udsp_NL_InsertContactHistory), read by
+-- GetLatestHistoryEntries and the change approval (IsChangeRequest rows wait for approval).
+CREATE TABLE IF NOT EXISTS _CUB_log_NL_CONTACT (
+    _CUB_log_NL_CONTACT_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_contact_id INT NOT NULL, version INT NOT NULL, modification_type NVARCHAR(50),
+    IsChangeRequest BIT DEFAULT 0, change_type BIT DEFAULT 0, change_contact_id INT, created DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_title_id INT, firstname NVARCHAR(50), surname NVARCHAR(50), middlename NVARCHAR(50), fk_salutation_id INT,
+    fk_salutationLong_id INT, address_1 NVARCHAR(100), address_2 NVARCHAR(100), postbox NVARCHAR(50),
+    postalcode NVARCHAR(20), city NVARCHAR(50), region NVARCHAR(50), fk_region_id INT, district NVARCHAR(50),
+    fk_district_id INT, countrycode NVARCHAR(10), email NVARCHAR(100), email2 NVARCHAR(100), date_of_birth DATETIME,
+    fk_sex_id INT, fk_maritalstatus_id INT, fk_language_id INT, username NVARCHAR(100), password NVARCHAR(50),
+    code NVARCHAR(50), phone NVARCHAR(50), phone_company NVARCHAR(50), phone3 NVARCHAR(50), phone4 NVARCHAR(50),
+    phone5 NVARCHAR(50), fax NVARCHAR(50), mobile NVARCHAR(50), web NVARCHAR(100), web2 NVARCHAR(100),
+    company NVARCHAR(100), company_formation NVARCHAR(100), fk_position_id INT, job_position NVARCHAR(100),
+    fk_job_id INT, job NVARCHAR(100), fk_branch_id INT, branch NVARCHAR(100), fk_departement_id INT,
+    departement NVARCHAR(100), fk_employee_id INT, employee NVARCHAR(100), fk_contactstatus_id INT,
+    fk_mailformat_id INT, fk_contacttype_id INT, fk_last_user_id INT, last_user_date DATETIME, bounce_counter INT,
+    comment NVARCHAR(4000), source NVARCHAR(100), test_recipient BIT NOT NULL DEFAULT 0, partner BIT NOT NULL DEFAULT 0,
+    supplement1 NVARCHAR(100), supplement2 NVARCHAR(100), supplement3 NVARCHAR(100), supplement4 NVARCHAR(100),
+    supplement5 NVARCHAR(100), fk_supplement1_id INT, fk_supplement2_id INT, fk_supplement3_id INT,
+    fk_supplement4_id INT, fk_InvestorType_Id INT, InvestorType NVARCHAR(100), IP NVARCHAR(50),
+    subscriber_date DATETIME, status_change_date DATETIME
+);
+
+-- Newsletter categories and topics, one row per language under the same id; NL_CATEGORIES_TOPICS joins them
+-- (categories_topics_id is the "cattop" id the forms post as CatTopicID).
+CREATE TABLE IF NOT EXISTS NL_CATEGORIES (
+    categories_id INT NOT NULL, fk_language_id INT NOT NULL, categories NVARCHAR(100), description NVARCHAR(1000),
+    type INT DEFAULT 1, status INT DEFAULT 1, position INT DEFAULT 0, PRIMARY KEY (categories_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_TOPICS (
+    topics_id INT NOT NULL, fk_language_id INT NOT NULL, topics NVARCHAR(100), smsrecipient BIT DEFAULT 0,
+    status INT DEFAULT 1, position INT DEFAULT 0, PRIMARY KEY (topics_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_CATEGORIES_TOPICS (
+    categories_topics_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_categories_id INT NOT NULL, fk_topics_id INT,
+    fk_parent_topics_id INT DEFAULT 0, status INT DEFAULT 1, position INT DEFAULT 0
+);
+-- A contact's subscriptions: checked 1 subscribed, 0 unsubscribed or waiting for the double opt-in.
+CREATE TABLE IF NOT EXISTS NL_CONTACT_CATEGORIES_TOPICS (
+    fk_contact_id INT NOT NULL, fk_categories_topics_id INT NOT NULL, checked BIT NOT NULL DEFAULT 1,
+    fk_form_id INT, fk_obj_id INT, enrolment_date DATETIME DEFAULT CURRENT_TIMESTAMP, modified DATETIME,
+    PRIMARY KEY (fk_contact_id, fk_categories_topics_id)
+);
+
+-- Contact relations (Contact.CreateRelation/DeleteRelation, getParentRelation, Address.saveParentRelation).
+CREATE TABLE IF NOT EXISTS NL_RELATION (
+    parent_contact_id INT NOT NULL, child_contact_id INT NOT NULL, created DATETIME DEFAULT CURRENT_TIMESTAMP,
+    PRIMARY KEY (parent_contact_id, child_contact_id)
+);
+
+-- Public access hash of a contact (ContactHashUtility.Generate, udsp_CONT_Get_By_HashIP).
+CREATE TABLE IF NOT EXISTS CONT_Data_ContactPublicAccessHash (
+    fk_contact_id INT NOT NULL PRIMARY KEY, Hash NVARCHAR(64) NOT NULL, created DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+
+-- Salutations and titles per language (Utility.ReplaceContact reads salutation_id 0 as the default greeting).
+CREATE TABLE IF NOT EXISTS NL_SALUTATION (
+    salutation_id INT NOT NULL, fk_language_id INT NOT NULL, salutation NVARCHAR(50), salutation_text NVARCHAR(100),
+    status INT DEFAULT 1, position INT DEFAULT 0, PRIMARY KEY (salutation_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_TITLE (
+    title_id INT NOT NULL, fk_language_id INT NOT NULL, title NVARCHAR(50), status INT DEFAULT 1,
+    PRIMARY KEY (title_id, fk_language_id)
+);
+
+-- Public forms: optIn 1 single, 2 double opt-in (SubscriptionNotification FormOptInEnum.Double), 3 with
+-- confirmation mail; NL_FORMULARFIELDS maps a form's own field names to contact fields (Address.getCompareFormFields).
+CREATE TABLE IF NOT EXISTS NL_FORM (
+    form_id INTEGER PRIMARY KEY, name NVARCHAR(100), optIn INT DEFAULT 1, status INT DEFAULT 1, publicForm BIT DEFAULT 1
+);
+CREATE TABLE IF NOT EXISTS NL_FORMULARFIELDS (
+    formularfields_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_formularID INT NOT NULL, formularCompany NVARCHAR(100),
+    formularNewsletterPro NVARCHAR(100), fk_field_id INT DEFAULT 0
+);
+
+-- Subscriptions made through a form, waiting for their notification mail (SubscriptionNotification).
+CREATE TABLE IF NOT EXISTS CONT_Data_ContactCatSubscriptionNotification (
+    CONT_Data_ContactCatSubscriptionNotification_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_contact_id INT NOT NULL, fk_categories_topics_id INT NOT NULL, fk_form_id INT, fk_FormType_id INT,
+    fk_ContactNotificationRule_id INT, fk_RuleAction_id INT, DoubleOptIn BIT DEFAULT 0, Confirmed BIT DEFAULT 0,
+    fk_NOTIFY_Data_NotificationDelivery_id INT, created DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+-- The queue the notification server works off (udsp_CONT_InsertNotificationDeliveries and the Notification stand-in).
+CREATE TABLE IF NOT EXISTS NOTIFY_Data_NotificationDelivery (
+    NOTIFY_Data_NotificationDelivery_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_NOTIFY_Base_NotificationService_id INT, fk_NOTIFY_Code_NotificationOrigin_id INT, fk_language_id INT,
+    fk_NOTIFY_Code_DeliveryState_id INT, fk_NOTIFY_Code_DeliveryType_id INT, UID_CreateDelivery INT,
+    eMail_fk_obj_id_Template INT, eMail_SenderAddress NVARCHAR(100), eMail_Subject NVARCHAR(255),
+    eMail_HTML NTEXT, eMail_PlainText NTEXT, Date_CreateDelivery DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+CREATE TABLE IF NOT EXISTS NOTIFY_Data_NotificationDeliveryContact (
+    NOTIFY_Data_NotificationDeliveryContact_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_NOTIFY_Data_NotificationDelivery_id INT NOT NULL, fk_contact_id INT NOT NULL, Salutation NVARCHAR(50),
+    Firstname NVARCHAR(50), LastName NVARCHAR(50), Mobile NVARCHAR(50), eMail NVARCHAR(100),
+    fk_NOTIFY_Code_DeliveryContactState_id INT, fk_NOTIFY_Code_DeliveryContactType_id INT, fk_MailFormat INT
+);
+CREATE TABLE IF NOT EXISTS NOTIFY_Data_NotificationDeliveryContactPlaceholder (
+    NOTIFY_Data_NotificationDeliveryContactPlaceholder_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_NOTIFY_Data_NotificationDeliveryContact_id INT NOT NULL, PlaceholderName NVARCHAR(100), PlaceholderValue NVARCHAR(1000)
+);

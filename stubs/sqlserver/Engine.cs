@@ -1,0 +1,589 @@
+// SQL Server stand-in: the SQL side. Runs T-SQL batches, procedures (db/procedures/<name>.sql), sp_executesql,
+// transactions and bulk loads on SQLite, with only the translations DESIGN "Database" lists.
+using System;
+using System.Collections.Generic;
+using System.Data;
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Text;
+using System.Text.RegularExpressions;
+using Microsoft.Data.Sqlite;
+
+namespace SqlServerStandIn
+{
+    enum K { Word, Var, Sys, Str, Num, Op }
+
+    class Tok
+    {
+        public K Kind; public string S;
+        public Tok(K k, string s) { Kind = k; S = s; }
+        public string Up => S.ToUpperInvariant();
+        public bool Is(string w) => Kind == K.Word && string.Equals(S, w, StringComparison.OrdinalIgnoreCase);
+        public override string ToString() => S;
+    }
+
+    class Stmt { public List<Tok> Toks; public List<Stmt> Block; public Stmt Then, Else; }
+
+    class SqlError : Exception { public int Number; public SqlError(string m, int n = 50000) : base(m) { Number = n; } }
+    class ReturnSignal : Exception { }
+
+    class Engine
+    {
+        public SqliteConnection Db;
+        readonly string procDir;
+        Dictionary<string, object> vars = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
+        W w; bool inProc, noCount, fmtOnly; int tranCount; long tranId, rowCount; string bulkTable;
+        static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
+
+        public Engine(string file, string procedures)
+        {
+            procDir = procedures;
+            Db = new SqliteConnection("Data Source=" + file + ";Default Timeout=30;Pooling=False");
+            Db.Open();
+            Functions.Register(Db);
+            // INFORMATION_SCHEMA.PARAMETERS, which the SqlHelper stand-in asks for a procedure's parameters, from the procedure files.
+            Raw("ATTACH DATABASE ':memory:' AS INFORMATION_SCHEMA; CREATE TABLE INFORMATION_SCHEMA.PARAMETERS (SPECIFIC_NAME nvarchar, ORDINAL_POSITION int, PARAMETER_NAME nvarchar, PARAMETER_MODE nvarchar)");
+            // The catalog views that the given SQL asks for (005 UtilCommon: sys.objects, INFORMATION_SCHEMA.COLUMNS, OBJECT_ID).
+            Raw("ATTACH DATABASE ':memory:' AS sys; CREATE TABLE sys.objects (object_id int, name nvarchar, type nvarchar); CREATE TABLE INFORMATION_SCHEMA.COLUMNS (TABLE_NAME nvarchar, COLUMN_NAME nvarchar, DATA_TYPE nvarchar); INSERT INTO INFORMATION_SCHEMA.COLUMNS SELECT m.name, p.name, p.type FROM main.sqlite_master m, pragma_table_info(m.name) p WHERE m.type = 'table'");
+            Db.CreateFunction("OBJECT_ID", (object n) => (object)null);
+            if (!Directory.Exists(procDir)) return;
+            using (var c = Db.CreateCommand())
+            {
+                c.CommandText = "INSERT INTO INFORMATION_SCHEMA.PARAMETERS VALUES (@s, @o, @n, @m)";
+                foreach (var f in Directory.GetFiles(procDir, "*.sql"))
+                {
+                    int o = 0;
+                    foreach (var p in ProcParams(f))
+                    {
+                        c.Parameters.Clear();
+                        c.Parameters.AddWithValue("@s", Path.GetFileNameWithoutExtension(f)); c.Parameters.AddWithValue("@o", ++o);
+                        c.Parameters.AddWithValue("@n", p.Name); c.Parameters.AddWithValue("@m", p.Out ? "INOUT" : "IN");
+                        c.ExecuteNonQuery();
+                    }
+                }
+            }
+        }
+
+        public void Close() { try { if (tranCount > 0) Raw("ROLLBACK"); Db.Close(); } catch { } }
+        public void Reset() { if (tranCount > 0) { Raw("ROLLBACK"); tranCount = 0; } noCount = fmtOnly = false; }
+        void Raw(string sql) { using (var c = Db.CreateCommand()) { c.CommandText = sql; c.ExecuteNonQuery(); } }
+
+        /// <summary>A whole SQLite script (db/tables, db/seed.sql), translated, run as it is.</summary>
+        public void Script(string sql) => Raw(Render(Translate(Lex(sql))));
+
+        // ---------- requests ----------
+
+        public void Batch(string sql, W w)
+        {
+            this.w = w; inProc = false; vars.Clear();
+            var m = Regex.Match(sql, @"^\s*insert\s+bulk\s+(\S+)", RegexOptions.IgnoreCase);
+            if (m.Success) { bulkTable = Render(Translate(Lex(m.Groups[1].Value))); w.Done(0xFD, 0, 0, 0); return; }
+            var toks = Lex(sql);
+            // A batch may begin with a procedure call without EXEC ("[objectproperties] 1, 2, 3, 'x'").
+            var first = string.Concat(toks.TakeWhile(x => x.Kind == K.Word || x.S == ".").Select(x => x.S));
+            if (first.Length > 0 && !Starts.Contains(first) && ProcFile(ProcName(first)) != null) toks.Insert(0, new Tok(K.Word, "EXEC"));
+            try { Run(Parse(toks)); w.Done(0xFD, 0, 0, 0); }
+            catch (ReturnSignal) { w.Done(0xFD, 0, 0, 0); }
+            catch (Exception ex) { Fail(ex, 0xFD); }
+        }
+
+        void Fail(Exception ex, byte done)
+        {
+            var msg = ex is SqliteException se ? se.Message : ex.Message;
+            int number = ex is SqlError e ? e.Number : msg.Contains("UNIQUE constraint failed") ? 2627 : 50000;
+            w.Error(number, msg); w.Done(done, 0x02, 0, 0);
+        }
+
+        public void Rpc(R r, W w)
+        {
+            this.w = w; r.SkipAllHeaders();
+            try { Rpcs(r); } catch (Exception ex) { Fail(ex, 0xFE); }
+        }
+
+        void Rpcs(R r)
+        {
+            while (r.More)
+            {
+                int nl = r.U16(); string name = nl == 0xFFFF ? (r.U16() == 10 ? "sp_executesql" : "sp_unknown") : r.Chars(nl);
+                r.U16();
+                var ps = new List<(string Name, bool Out, T Type, object Value)>();
+                while (r.More && r.B[r.Pos] != 0xFF && r.B[r.Pos] != 0x80 && r.B[r.Pos] != 0xFE)
+                {
+                    var pn = r.BVarChar(); bool output = (r.U8() & 1) != 0; var t = T.ReadInfo(r);
+                    ps.Add((pn, output, t, t.ReadValue(r)));
+                }
+                if (r.More) r.U8();
+                Call(name, ps, r.More ? 1 : 0);
+            }
+        }
+
+        void Call(string name, List<(string Name, bool Out, T Type, object Value)> ps, int more)
+        {
+            vars = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase); inProc = true; bool nc = noCount;
+            try
+            {
+                var proc = ProcName(name);
+                if (proc.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase))
+                {
+                    foreach (var p in ps.Skip(2)) vars[p.Name] = Conv.ToDb(p.Value);
+                    RunBody(Parse(Lex(ps[0].Value.ToString())));
+                }
+                else
+                {
+                    foreach (var p in ps) vars[p.Name] = Conv.ToDb(p.Value);
+                    RunProc(proc);
+                }
+                w.U8(0x79); w.I32(vars.TryGetValue("@RETURN_VALUE", out var rv) && !(rv is DBNull) ? (int)Conv.ToLong(rv) : 0);
+                int ordinal = 0;
+                foreach (var p in ps)
+                {
+                    ordinal++;
+                    if (!p.Out) continue;
+                    var t = p.Type.Returned();
+                    w.U8(0xAC); w.U16(ordinal - 1); w.BVarChar(p.Name); w.U8(1); w.I32(0); w.U16(1); t.WriteInfo(w);
+                    t.WriteValue(w, vars.TryGetValue(p.Name, out var v) ? v : DBNull.Value);
+                }
+                w.Done(0xFE, more, 0, 0);
+            }
+            catch (Exception ex) { Fail(ex, 0xFE); }
+            finally { inProc = false; noCount = nc; }
+        }
+
+        static string ProcName(string name) => name.Split('.').Last().Trim('[', ']', ' ');
+
+        void RunProc(string name)
+        {
+            var file = ProcFile(name);
+            if (file == null) throw new SqlError("Could not find stored procedure '" + name + "'.", 2812);
+            RunBody(Parse(Lex(File.ReadAllText(file))));
+        }
+
+        void RunBody(List<Stmt> body) { try { Run(body); } catch (ReturnSignal) { } }
+
+        /// <summary>The parameters that a procedure file lists in its first line: "-- @a int, @b nvarchar(50) OUTPUT".</summary>
+        static List<(string Name, bool Out)> ProcParams(string file)
+        {
+            var first = file != null ? File.ReadLines(file).FirstOrDefault() ?? "" : "";
+            return Regex.Matches(first.StartsWith("--") ? first : "", @"(@\w+)(\s+\w+(\s*\([^)]*\))?)?(\s+OUT(PUT)?\b)?", RegexOptions.IgnoreCase)
+                .Cast<Match>().Select(x => (x.Groups[1].Value, x.Groups[4].Success)).ToList();
+        }
+
+        string ProcFile(string name)
+        {
+            var file = Path.Combine(procDir, name + ".sql");
+            if (File.Exists(file)) return file;
+            return Directory.Exists(procDir) ? Directory.GetFiles(procDir, "*.sql").FirstOrDefault(f =>
+                Path.GetFileNameWithoutExtension(f).Equals(name, StringComparison.OrdinalIgnoreCase)) : null;
+        }
+
+        public void TransactionManager(R r, W w)
+        {
+            this.w = w; r.SkipAllHeaders();
+            try
+            {
+                int req = r.U16();
+                if (req == 5) Begin();
+                else if (req == 7 || req == 8)
+                {
+                    var save = r.BVarChar();
+                    if (req == 8 && save.Length > 0) Raw("ROLLBACK TO \"" + save + "\"");
+                    else End(req == 7);
+                    if (r.More && (r.U8() & 1) != 0) Begin();
+                }
+                else if (req == 9) Raw("SAVEPOINT \"" + r.BVarChar() + "\"");
+                else throw new SqlError("Distributed transactions are not supported.");
+                w.Done(0xFD, 0, 0, 0);
+            }
+            catch (Exception ex) { Fail(ex, 0xFD); }
+        }
+
+        void Begin()
+        {
+            if (tranCount++ > 0) return;
+            Raw("BEGIN IMMEDIATE"); tranId++;
+            w.EnvChange(8, BitConverter.GetBytes(tranId), new byte[0]);
+        }
+
+        void End(bool commit)
+        {
+            if (tranCount == 0) throw new SqlError("The " + (commit ? "COMMIT" : "ROLLBACK") + " TRANSACTION request has no corresponding BEGIN TRANSACTION.", 3902);
+            if (commit && --tranCount > 0) return;
+            tranCount = 0; Raw(commit ? "COMMIT" : "ROLLBACK");
+            w.EnvChange(commit ? 9 : 10, new byte[0], BitConverter.GetBytes(tranId));
+        }
+
+        /// <summary>The rows of SqlBulkCopy, after its INSERT BULK statement.</summary>
+        public void BulkLoad(R r, W w)
+        {
+            this.w = w; long n = 0;
+            try
+            {
+                if (r.U8() != 0x81) throw new SqlError("bulk load without COLMETADATA");
+                var cols = new List<T>();
+                for (int i = r.U16(); i > 0; i--)
+                {
+                    r.I32(); r.U16(); var t = T.ReadInfo(r);
+                    if (t.Long) for (int p = r.U8(); p > 0; p--) r.Chars(r.U16());
+                    t.Name = r.BVarChar(); cols.Add(t);
+                }
+                using (var c = Db.CreateCommand())
+                {
+                    c.CommandText = "INSERT INTO " + bulkTable + " (" + string.Join(",", cols.Select(x => "[" + x.Name + "]")) + ") VALUES ("
+                        + string.Join(",", cols.Select((x, i) => "@p" + i)) + ")";
+                    for (int i = 0; i < cols.Count; i++) c.Parameters.Add(new SqliteParameter("@p" + i, null));
+                    while (r.More && r.U8() == 0xD1)
+                    {
+                        for (int i = 0; i < cols.Count; i++) c.Parameters[i].Value = Conv.ToDb(cols[i].ReadValue(r));
+                        c.ExecuteNonQuery(); n++;
+                    }
+                }
+                w.Done(0xFD, 0x10, 0, n);
+            }
+            catch (Exception ex) { Fail(ex, 0xFD); }
+        }
+
+        // ---------- lexer and translation ----------
+
+        static List<Tok> Lex(string s)
+        {
+            var t = new List<Tok>(); int i = 0, n = s.Length;
+            while (i < n)
+            {
+                char c = s[i]; int st = i;
+                if (char.IsWhiteSpace(c)) { i++; continue; }
+                if (c == '-' && i + 1 < n && s[i + 1] == '-') { while (i < n && s[i] != '\n') i++; continue; }
+                if (c == '/' && i + 1 < n && s[i + 1] == '*') { i = s.IndexOf("*/", i + 2, StringComparison.Ordinal); i = i < 0 ? n : i + 2; continue; }
+                if ((c == 'N' || c == 'n') && i + 1 < n && s[i + 1] == '\'') { i++; st = i; c = '\''; }
+                if (c == '\'' || c == '"' || c == '[')
+                {
+                    char end = c == '[' ? ']' : c; i++;
+                    while (i < n && (s[i] != end || (i + 1 < n && s[i + 1] == end && (i += 1) > 0))) i++;
+                    i++; t.Add(new Tok(c == '\'' ? K.Str : K.Word, s.Substring(st, Math.Min(i, n) - st))); continue;
+                }
+                if (c == '0' && i + 1 < n && (s[i + 1] == 'x' || s[i + 1] == 'X'))
+                {
+                    i += 2; while (i < n && Uri.IsHexDigit(s[i])) i++;
+                    t.Add(new Tok(K.Str, "X'" + s.Substring(st + 2, i - st - 2) + "'")); continue;
+                }
+                if (char.IsDigit(c) || c == '.' && i + 1 < n && char.IsDigit(s[i + 1]))
+                {
+                    while (i < n && (char.IsDigit(s[i]) || s[i] == '.')) i++;
+                    if (i < n && (s[i] == 'e' || s[i] == 'E')) { i++; if (i < n && (s[i] == '+' || s[i] == '-')) i++; while (i < n && char.IsDigit(s[i])) i++; }
+                    t.Add(new Tok(K.Num, s.Substring(st, i - st))); continue;
+                }
+                if (char.IsLetter(c) || c == '_' || c == '#' || c == '@')
+                {
+                    i++; while (i < n && (char.IsLetterOrDigit(s[i]) || s[i] == '_' || s[i] == '$' || s[i] == '#' || s[i] == '@')) i++;
+                    var word = s.Substring(st, i - st);
+                    t.Add(new Tok(word.StartsWith("@@") ? K.Sys : word[0] == '@' ? K.Var : K.Word, word)); continue;
+                }
+                var two = i + 1 < n ? s.Substring(i, 2) : "";
+                if (two == "<>" || two == "<=" || two == ">=" || two == "!=" || two == "||" || two == "!<" || two == "!>") { i += 2; t.Add(new Tok(K.Op, two)); continue; }
+                i++; t.Add(new Tok(K.Op, c.ToString()));
+            }
+            return t;
+        }
+
+        static string Render(List<Tok> t) => string.Join(" ", t.Select(x => x.S));
+
+        static readonly HashSet<string> ChainBreak = new HashSet<string>(StringComparer.OrdinalIgnoreCase)
+            { ",", "AS", "FROM", "WHERE", "AND", "OR", "THEN", "ELSE", "WHEN", "END", "SELECT", "SET", "VALUES", "ON", "ORDER", "GROUP", "=", "<", ">", "<>", "<=", ">=", "!=", ";", "LIKE", "IN", "BY", "CASE", "HAVING", "UNION" };
+
+        /// <summary>TOP n to LIMIT n, dbo. dropped, + beside a string literal to ||, T-SQL calls to SQLite functions, @@ variables.</summary>
+        List<Tok> Translate(List<Tok> t)
+        {
+            var o = new List<Tok>(); var limits = new Stack<(int Depth, List<Tok> Limit)>();
+            var plus = new Dictionary<int, (List<int> At, bool Concat)>(); int depth = 0;
+            void Flush(int d) { if (plus.TryGetValue(d, out var p)) { if (p.Concat) foreach (var k in p.At) o[k] = new Tok(K.Op, "||"); plus.Remove(d); } }
+            for (int i = 0; i < t.Count; i++)
+            {
+                var x = t[i]; Tok next = i + 1 < t.Count ? t[i + 1] : null;
+                if ((x.Is("dbo") || x.Is("[dbo]")) && next != null && next.S == ".") { i++; continue; }
+                if (x.Is("TOP") && o.Count > 0 && (o[o.Count - 1].Is("SELECT") || o[o.Count - 1].Is("DISTINCT")) && next != null)
+                {
+                    var lim = new List<Tok> { new Tok(K.Word, "LIMIT") };
+                    if (next.S == "(") { int d = 0; do { lim.Add(t[++i]); d += t[i].S == "(" ? 1 : t[i].S == ")" ? -1 : 0; } while (d > 0); }
+                    else lim.Add(t[++i]);
+                    if (i + 1 < t.Count && t[i + 1].Is("PERCENT")) i++;
+                    limits.Push((depth, lim)); continue;
+                }
+                if (x.S == "(") depth++;
+                if (x.S == ")")
+                {
+                    Flush(depth);
+                    while (limits.Count > 0 && limits.Peek().Depth == depth) o.AddRange(limits.Pop().Limit);
+                    depth--; o.Add(x); continue;
+                }
+                if (ChainBreak.Contains(x.S)) Flush(depth);
+                if (x.S == "+")
+                {
+                    if (!plus.ContainsKey(depth)) plus[depth] = (new List<int>(), false);
+                    var p = plus[depth]; p.At.Add(o.Count);
+                    plus[depth] = (p.At, p.Concat || o.Count > 0 && o[o.Count - 1].Kind == K.Str || next != null && next.Kind == K.Str);
+                }
+                else if (next != null && next.S == "(" && x.Kind == K.Word)
+                {
+                    var up = x.Up;
+                    if (up == "ISNULL") x = new Tok(K.Word, "IFNULL");
+                    else if (up == "SCOPE_IDENTITY") x = new Tok(K.Word, "last_insert_rowid");
+                    else if ((up == "DATEADD" || up == "DATEDIFF" || up == "DATEPART" || up == "DATENAME") && i + 2 < t.Count && t[i + 2].Kind == K.Word)
+                    { o.Add(x); o.Add(next); o.Add(new Tok(K.Str, "'" + t[i + 2].S + "'")); i += 2; depth++; continue; }
+                    else if (up == "CONVERT")
+                    {
+                        int j = i + 2, d = 0; var type = new List<string>();
+                        for (; j < t.Count && !(d == 0 && (t[j].S == "," || t[j].S == ")")); j++) { d += t[j].S == "(" ? 1 : t[j].S == ")" ? -1 : 0; type.Add(t[j].S); }
+                        o.Add(x); o.Add(next); o.Add(new Tok(K.Str, "'" + string.Join("", type) + "'")); i = j - 1; depth++; continue;
+                    }
+                }
+                else if (x.Kind == K.Sys)
+                {
+                    var up = x.Up;
+                    if (up == "@@IDENTITY") { o.Add(new Tok(K.Word, "last_insert_rowid")); o.Add(new Tok(K.Op, "(")); x = new Tok(K.Op, ")"); }
+                    else x = new Tok(K.Num, up == "@@ROWCOUNT" ? rowCount.ToString(Inv) : up == "@@TRANCOUNT" ? tranCount.ToString(Inv) : "0");
+                }
+                o.Add(x);
+            }
+            Flush(0);
+            while (limits.Count > 0) o.AddRange(limits.Pop().Limit);
+            return o;
+        }
+
+        // ---------- parser: statements without semicolons, IF/ELSE, BEGIN/END ----------
+
+        static readonly HashSet<string> Starts = new HashSet<string>(StringComparer.OrdinalIgnoreCase)
+            { "SELECT", "INSERT", "UPDATE", "DELETE", "SET", "DECLARE", "IF", "BEGIN", "RETURN", "EXEC", "EXECUTE", "PRINT", "WHILE", "COMMIT", "ROLLBACK", "CREATE", "DROP", "ALTER", "WITH", "REPLACE", "TRUNCATE", "SAVE" };
+
+        static List<Stmt> Parse(List<Tok> t)
+        {
+            int i = 0; var list = new List<Stmt>();
+            while (i < t.Count) { if (t[i].S == ";") { i++; continue; } list.Add(ParseOne(t, ref i)); }
+            return list;
+        }
+
+        static Stmt ParseOne(List<Tok> t, ref int i)
+        {
+            while (i < t.Count && t[i].S == ";") i++;
+            if (i >= t.Count) return new Stmt { Block = new List<Stmt>() };
+            var x = t[i]; var next = i + 1 < t.Count ? t[i + 1] : null;
+            if (x.Is("BEGIN") && !(next != null && (next.Is("TRAN") || next.Is("TRANSACTION") || next.Is("IMMEDIATE") || next.Is("DEFERRED") || next.S == ";")))
+            {
+                i++; var block = new List<Stmt>();
+                while (i < t.Count && !t[i].Is("END")) { if (t[i].S == ";") { i++; continue; } block.Add(ParseOne(t, ref i)); }
+                i++; return new Stmt { Block = block };
+            }
+            if (x.Is("IF"))
+            {
+                var cond = new List<Tok>(); int d = 0;
+                for (i++; i < t.Count && !(d == 0 && Starts.Contains(t[i].S) && t[i].Kind == K.Word); i++) { d += t[i].S == "(" ? 1 : t[i].S == ")" ? -1 : 0; cond.Add(t[i]); }
+                var s = new Stmt { Toks = cond, Then = ParseOne(t, ref i) };
+                while (i < t.Count && t[i].S == ";") i++;
+                if (i < t.Count && t[i].Is("ELSE")) { i++; s.Else = ParseOne(t, ref i); }
+                return s;
+            }
+            var toks = new List<Tok> { x }; int depth = 0, cases = 0; var first = x.Up; bool sawSet = false, sawSelect = first == "SELECT", sawValues = false;
+            for (i++; i < t.Count; i++)
+            {
+                var y = t[i]; var prev = toks[toks.Count - 1];
+                if (y.S == "(") depth++; else if (y.S == ")") depth--;
+                if (depth == 0 && y.Kind == K.Word)
+                {
+                    var u = y.Up;
+                    if (u == "CASE") cases++;
+                    else if (u == "END" && cases > 0) cases--;
+                    else if (cases == 0 && (u == "END" || u == "ELSE")) break;
+                    else if (cases == 0 && Starts.Contains(u))
+                    {
+                        bool cont = u == "SELECT" && ((first == "INSERT" || first == "CREATE" || first == "WITH" || first == "REPLACE") && !sawSelect && !sawValues
+                                                      || prev.Is("UNION") || prev.Is("ALL") || prev.Is("EXCEPT") || prev.Is("INTERSECT"))
+                                 || u == "SET" && first == "UPDATE" && !sawSet
+                                 || (u == "DELETE" || u == "UPDATE") && (prev.Is("ON") || prev.Is("FOR") || prev.Is("OF"))
+                                 || u == "IF" && (prev.Is("TABLE") || prev.Is("INDEX") || prev.Is("VIEW") || prev.Is("TRIGGER"))
+                                 || u == "REPLACE" && (prev.Is("OR") || prev.S == "(" || prev.S == ",")
+                                 || (u == "WITH" || u == "SET" || u == "DELETE" || u == "INSERT") && first == "CREATE"
+                                 || first == "BEGIN" && (u == "TRAN" || u == "TRANSACTION")
+                                 || u == "WITH" && first != "WITH" || u == "CREATE" && first == "CREATE" || u == "DROP" && prev.Is("ON");
+                        if (!cont) break;
+                        sawSet |= u == "SET"; sawSelect |= u == "SELECT";
+                    }
+                    sawValues |= u == "VALUES";
+                }
+                if (depth == 0 && y.S == ";") { i++; break; }
+                toks.Add(y);
+            }
+            return new Stmt { Toks = toks };
+        }
+
+        // ---------- execution ----------
+
+        void Run(List<Stmt> list) { foreach (var s in list) Run(s); }
+
+        void Run(Stmt s)
+        {
+            if (s.Block != null) { Run(s.Block); return; }
+            if (s.Then != null) { if (Conv.ToLong(Eval(Sel("CASE WHEN", s.Toks, "THEN 1 ELSE 0 END")) ?? 0L) != 0) Run(s.Then); else if (s.Else != null) Run(s.Else); return; }
+            var t = s.Toks; var u = t[0].Up;
+            Tok at(int k) => k < t.Count ? t[k] : new Tok(K.Op, "");
+            switch (u)
+            {
+                case "DECLARE":
+                    foreach (var part in SplitTop(t.Skip(1).ToList(), ","))
+                    {
+                        int eq = part.FindIndex(x => x.S == "=");
+                        vars[part[0].S] = eq < 0 ? DBNull.Value : Eval(Sel("", part.Skip(eq + 1).ToList(), ""));
+                    }
+                    return;
+                case "SET":
+                    if (at(1).Kind == K.Var) { vars[t[1].S] = Eval(Sel("", t.Skip(3).ToList(), "")); return; }
+                    if (at(1).Is("NOCOUNT")) noCount = at(2).Is("ON");
+                    if (at(1).Is("FMTONLY")) fmtOnly = at(2).Is("ON");
+                    return;
+                case "PRINT": return;
+                case "RETURN":
+                    if (t.Count > 1) vars["@RETURN_VALUE"] = Eval(Sel("", t.Skip(1).ToList(), ""));
+                    throw new ReturnSignal();
+                case "BEGIN": Begin(); return;
+                case "COMMIT": End(true); return;
+                case "ROLLBACK":
+                    if (at(1).Is("TO") || at(2).Is("TO")) { Raw(Render(t)); return; }
+                    End(false); return;
+                case "SAVE": Raw("SAVEPOINT \"" + t.Last().S.Trim('[', ']') + "\""); return;
+                case "EXEC": case "EXECUTE": Exec(t); return;
+                case "WHILE": throw new SqlError("WHILE is not supported by the SQL Server stand-in.");
+            }
+            // SELECT @v = expr, ... : the values of the last row go into the variables.
+            List<string> assign = null;
+            if (u == "SELECT")
+            {
+                var rest = new List<Tok> { t[0] }; int d = 0; bool itemStart = true;
+                for (int k = 1; k < t.Count; k++)
+                {
+                    var x = t[k];
+                    if (d == 0 && itemStart && x.Kind == K.Var && at(k + 1).S == "=") { (assign ?? (assign = new List<string>())).Add(x.S); k++; itemStart = false; continue; }
+                    d += x.S == "(" ? 1 : x.S == ")" ? -1 : 0;
+                    itemStart = d == 0 && (x.S == "," || x.Is("TOP") || x.Is("DISTINCT") || rest.Last().Is("TOP") && x.Kind == K.Num);
+                    rest.Add(x);
+                }
+                if (assign != null) t = rest;
+            }
+            var q = Query(t);
+            if (q.Names == null) { if (!noCount && (u == "INSERT" || u == "UPDATE" || u == "DELETE" || u == "REPLACE")) w.Done(inProc ? (byte)0xFF : (byte)0xFD, 0x11, u == "INSERT" ? 0xC3 : u == "DELETE" ? 0xC4 : 0xC5, q.Affected); return; }
+            if (assign != null || q.Names.All(n => n.StartsWith("@")))
+            {
+                var names = assign ?? q.Names;
+                if (q.Rows.Count > 0) for (int k = 0; k < names.Count && k < q.Names.Count; k++) vars[names[k]] = q.Rows.Last()[k];
+                return;
+            }
+            Result(q, fmtOnly ? IdentityColumns(t) : null);
+        }
+
+        class QR { public List<string> Names, Decl; public List<object[]> Rows; public int Affected; }
+
+        QR Query(List<Tok> raw)
+        {
+            var t = Translate(raw);
+            using (var c = Db.CreateCommand())
+            {
+                c.CommandText = Render(t);
+                foreach (var v in t.Where(x => x.Kind == K.Var).Select(x => x.S).Distinct())
+                    c.Parameters.AddWithValue(v, vars.TryGetValue(v, out var val) ? val ?? DBNull.Value : DBNull.Value);
+                using (var rd = c.ExecuteReader())
+                {
+                    var q = new QR();
+                    if (rd.FieldCount > 0)
+                    {
+                        q.Names = new List<string>(); q.Decl = new List<string>(); q.Rows = new List<object[]>();
+                        for (int k = 0; k < rd.FieldCount; k++) { q.Names.Add(rd.GetName(k)); q.Decl.Add(rd.GetDataTypeName(k)); }
+                        if (q.Decl.Any(d => Regex.IsMatch(d, @"^\s*(decimal|numeric)\s*$", RegexOptions.IgnoreCase)))
+                        {
+                            // Microsoft.Data.Sqlite drops "(p,s)" from the declared type; the scale is needed.
+                            SQLitePCL.raw.sqlite3_prepare_v2(Db.Handle, c.CommandText, out var stmt);
+                            for (int k = 0; k < rd.FieldCount; k++) q.Decl[k] = SQLitePCL.raw.sqlite3_column_decltype(stmt, k).utf8_to_string() ?? q.Decl[k];
+                            stmt.Dispose();
+                        }
+                        while (rd.Read()) { var row = new object[rd.FieldCount]; rd.GetValues(row); q.Rows.Add(row); }
+                        rowCount = q.Rows.Count;
+                    }
+                    else rowCount = q.Affected = rd.RecordsAffected;
+                    return q;
+                }
+            }
+        }
+
+        static List<Tok> Sel(string pre, List<Tok> expr, string post)
+        {
+            var l = Lex("SELECT " + pre); l.AddRange(expr); l.AddRange(Lex(post)); return l;
+        }
+
+        object Eval(List<Tok> sel)
+        {
+            var q = Query(sel);
+            return q.Rows != null && q.Rows.Count > 0 ? q.Rows[0][0] : DBNull.Value;
+        }
+
+        static List<List<Tok>> SplitTop(List<Tok> t, string sep)
+        {
+            var r = new List<List<Tok>> { new List<Tok>() }; int d = 0;
+            foreach (var x in t)
+            {
+                d += x.S == "(" ? 1 : x.S == ")" ? -1 : 0;
+                if (d == 0 && x.S == sep) r.Add(new List<Tok>()); else r.Last().Add(x);
+            }
+            return r;
+        }
+
+        void Result(QR q, HashSet<string> identity)
+        {
+            var cols = q.Names.Select((n, k) => { var c = T.FromDecl(q.Decl[k], q.Rows.Select(r => r[k])); c.Name = n; return c; }).ToList();
+            if (identity != null) foreach (var c in cols) if (identity.Contains(c.Name)) c.Flags = 0x10;
+            w.U8(0x81); w.U16(cols.Count);
+            foreach (var c in cols) { w.I32(0); w.U16(c.Flags); c.WriteInfo(w); w.BVarChar(c.Name); }
+            if (!fmtOnly)
+                foreach (var row in q.Rows) { w.U8(0xD1); for (int k = 0; k < cols.Count; k++) cols[k].WriteValue(w, row[k]); }
+            w.Done(inProc ? (byte)0xFF : (byte)0xFD, noCount ? 0x01 : 0x11, 0xC1, fmtOnly ? 0 : q.Rows.Count);
+        }
+
+        /// <summary>SqlBulkCopy asks for "SET FMTONLY ON select * from T": its INTEGER PRIMARY KEY is the identity column.</summary>
+        HashSet<string> IdentityColumns(List<Tok> t)
+        {
+            var r = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
+            var from = t.FindIndex(x => x.Is("FROM"));
+            if (from < 0) return r;
+            var q = Query(Lex("SELECT name, type, pk FROM pragma_table_info('" + Translate(t.Skip(from + 1).ToList()).Last().S.Trim('[', ']') + "')"));
+            foreach (var row in q.Rows) if (Conv.ToLong(row[2]) == 1 && row[1].ToString().Equals("INTEGER", StringComparison.OrdinalIgnoreCase)) r.Add(row[0].ToString());
+            return r;
+        }
+
+        /// <summary>EXEC [@r =] proc args (named or positional, by the procedure file's first-line list), and sp_tablecollations_100.</summary>
+        void Exec(List<Tok> t)
+        {
+            int k = 1; string retVar = null;
+            if (t.Count > 2 && t[1].Kind == K.Var && t[2].S == "=") { retVar = t[1].S; k = 3; }
+            var name = new StringBuilder();
+            for (; k < t.Count && (t[k].Kind == K.Word || t[k].S == "."); k++) name.Append(t[k].S);
+            var proc = ProcName(name.ToString());
+            var args = k < t.Count ? SplitTop(t.Skip(k).ToList(), ",") : new List<List<Tok>>();
+            if (proc.Equals("sp_tablecollations_100", StringComparison.OrdinalIgnoreCase))
+            {
+                var table = Translate(Lex(args[0][0].S.Trim('\''))).Last().S.Trim('[', ']');
+                var q = Query(Lex("SELECT cid + 1 AS colid, name, CAST(NULL AS BLOB) AS tds_collation_28, CAST(NULL AS TEXT) AS collation_name FROM pragma_table_info('" + table + "')"));
+                q.Decl = new List<string> { "int", "nvarchar", "varbinary", "nvarchar" };
+                Result(q, null); return;
+            }
+            var names = ProcParams(ProcFile(proc)).Select(p => p.Name).ToList();
+            var callee = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase); var outs = new List<(string Callee, string Caller)>();
+            for (int a = 0; a < args.Count; a++)
+            {
+                var arg = args[a]; string pn = a < names.Count ? names[a] : "@p" + (a + 1);
+                if (arg.Count > 1 && arg[0].Kind == K.Var && arg[1].S == "=") { pn = arg[0].S; arg = arg.Skip(2).ToList(); }
+                if (arg.Count > 1 && (arg.Last().Is("OUTPUT") || arg.Last().Is("OUT"))) { arg = arg.Take(arg.Count - 1).ToList(); outs.Add((pn, arg[0].S)); }
+                callee[pn] = Eval(Sel("", arg, ""));
+            }
+            var saved = vars; vars = callee; bool wasInProc = inProc, nc = noCount; inProc = true;
+            try { RunProc(proc); }
+            finally { vars = saved; inProc = wasInProc; noCount = nc; }
+            foreach (var o in outs) vars[o.Caller] = callee.TryGetValue(o.Callee, out var v) ? v : DBNull.Value;
+            if (retVar != null) vars[retVar] = callee.TryGetValue("@RETURN_VALUE", out var rv) ? rv : 0L;
+        }
+    }
+}

@@ -1,0 +1,118 @@
+// SQL Server stand-in: the T-SQL functions that the given SQL calls, as SQLite functions on each connection.
+using System;
+using System.Globalization;
+using Microsoft.Data.Sqlite;
+
+namespace SqlServerStandIn
+{
+    static class Functions
+    {
+        static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
+        static bool Null(object v) => v == null || v is DBNull;
+        static string Date(DateTime d) => d.ToString(Conv.DateFormat, Inv);
+
+        public static void Register(SqliteConnection c)
+        {
+            c.CreateFunction("GETDATE", () => Date(DateTime.Now));
+            c.CreateFunction("GETUTCDATE", () => Date(DateTime.UtcNow));
+            c.CreateFunction("NEWID", () => Guid.NewGuid().ToString().ToUpperInvariant());
+            c.CreateFunction("LEN", (object s) => Null(s) ? null : (object)(long)Conv.ToStr(s).TrimEnd(' ').Length);
+            c.CreateFunction("CHARINDEX", (object[] a) =>
+                Null(a[0]) || Null(a[1]) ? null : (object)(long)(Conv.ToStr(a[1]).IndexOf(Conv.ToStr(a[0]),
+                    a.Length > 2 && !Null(a[2]) ? Math.Max(0, (int)Conv.ToLong(a[2]) - 1) : 0, StringComparison.OrdinalIgnoreCase) + 1));
+            c.CreateFunction("YEAR", (object d) => Null(d) ? null : (object)(long)Conv.ToDate(d).Year);
+            c.CreateFunction("MONTH", (object d) => Null(d) ? null : (object)(long)Conv.ToDate(d).Month);
+            c.CreateFunction("DAY", (object d) => Null(d) ? null : (object)(long)Conv.ToDate(d).Day);
+            c.CreateFunction("DATEPART", (string p, object d) => Null(d) ? null : (object)Part(p, Conv.ToDate(d)));
+            c.CreateFunction("DATEADD", (string p, object n, object d) => Null(n) || Null(d) ? null : Date(Add(p, Conv.ToDate(d), Conv.ToLong(n))));
+            c.CreateFunction("DATEDIFF", (string p, object a, object b) => Null(a) || Null(b) ? null : (object)Diff(p, Conv.ToDate(a), Conv.ToDate(b)));
+            c.CreateFunction("CONVERT", (object[] a) => Convert((string)a[0], a[1], a.Length > 2 && !Null(a[2]) ? (int)Conv.ToLong(a[2]) : 0));
+        }
+
+        static string Unit(string p)
+        {
+            switch (p.ToLowerInvariant())
+            {
+                case "year": case "yy": case "yyyy": return "year";
+                case "month": case "mm": case "m": return "month";
+                case "day": case "dd": case "d": case "dayofyear": case "dy": case "y": return "day";
+                case "week": case "wk": case "ww": return "week";
+                case "hour": case "hh": return "hour";
+                case "minute": case "mi": case "n": return "minute";
+                case "second": case "ss": case "s": return "second";
+                case "millisecond": case "ms": return "ms";
+                case "weekday": case "dw": return "weekday";
+                default: throw new ArgumentException("datepart " + p + " is not supported");
+            }
+        }
+
+        static long Part(string p, DateTime d)
+        {
+            switch (Unit(p))
+            {
+                case "year": return d.Year; case "month": return d.Month; case "day": return p.StartsWith("d", StringComparison.OrdinalIgnoreCase) && p.Length > 2 ? d.DayOfYear : d.Day;
+                case "week": return Inv.Calendar.GetWeekOfYear(d, CalendarWeekRule.FirstDay, DayOfWeek.Sunday);
+                case "hour": return d.Hour; case "minute": return d.Minute; case "second": return d.Second; case "ms": return d.Millisecond;
+                default: return (long)d.DayOfWeek + 1;
+            }
+        }
+
+        static DateTime Add(string p, DateTime d, long n)
+        {
+            switch (Unit(p))
+            {
+                case "year": return d.AddYears((int)n); case "month": return d.AddMonths((int)n); case "week": return d.AddDays(7 * n);
+                case "hour": return d.AddHours(n); case "minute": return d.AddMinutes(n); case "second": return d.AddSeconds(n);
+                case "ms": return d.AddMilliseconds(n); default: return d.AddDays(n);
+            }
+        }
+
+        /// <summary>Boundaries crossed between a and b, as T-SQL counts them.</summary>
+        static long Diff(string p, DateTime a, DateTime b)
+        {
+            switch (Unit(p))
+            {
+                case "year": return b.Year - a.Year;
+                case "month": return (b.Year - a.Year) * 12 + b.Month - a.Month;
+                case "week": return ((b.Date - a.Date).Days + (int)a.DayOfWeek - (int)b.DayOfWeek) / 7;
+                case "hour": return (long)(Trunc(b, TimeSpan.TicksPerHour) - Trunc(a, TimeSpan.TicksPerHour)).TotalHours;
+                case "minute": return (long)(Trunc(b, TimeSpan.TicksPerMinute) - Trunc(a, TimeSpan.TicksPerMinute)).TotalMinutes;
+                case "second": return (long)(Trunc(b, TimeSpan.TicksPerSecond) - Trunc(a, TimeSpan.TicksPerSecond)).TotalSeconds;
+                case "ms": return (long)(b - a).TotalMilliseconds;
+                default: return (b.Date - a.Date).Days;
+            }
+        }
+
+        static DateTime Trunc(DateTime d, long unit) => new DateTime(d.Ticks - d.Ticks % unit);
+
+        /// <summary>CONVERT(type, value[, style]) for the types and date styles the SQL uses.</summary>
+        static object Convert(string type, object v, int style)
+        {
+            if (Null(v)) return null;
+            var t = type.ToLowerInvariant(); int paren = t.IndexOf('(');
+            var name = paren < 0 ? t : t.Substring(0, paren);
+            if (name.Contains("int") || name == "bit") { var l = Conv.ToLong(v); return name == "bit" ? (l != 0 ? 1L : 0L) : l; }
+            if (name == "decimal" || name == "numeric" || name == "money" || name == "float" || name == "real") return Conv.ToDouble(v);
+            if (name.Contains("date")) return Date(Conv.ToDate(v));
+            string s;
+            if (style != 0 && v is string ds && DateTime.TryParse(ds, Inv, DateTimeStyles.None, out var d))
+            {
+                switch (style)
+                {
+                    case 101: s = d.ToString("MM/dd/yyyy", Inv); break;
+                    case 103: s = d.ToString("dd/MM/yyyy", Inv); break;
+                    case 104: s = d.ToString("dd.MM.yyyy", Inv); break;
+                    case 105: s = d.ToString("dd-MM-yyyy", Inv); break;
+                    case 108: s = d.ToString("HH:mm:ss", Inv); break;
+                    case 112: s = d.ToString("yyyyMMdd", Inv); break;
+                    case 120: s = d.ToString("yyyy-MM-dd HH:mm:ss", Inv); break;
+                    case 126: s = d.ToString("yyyy-MM-ddTHH:mm:ss.fff", Inv); break;
+                    default: s = Date(d); break;
+                }
+            }
+            else s = Conv.ToStr(v);
+            if (paren > 0 && int.TryParse(t.Substring(paren + 1).TrimEnd(')'), out var len) && s.Length > len) s = s.Substring(0, len);
+            return s;
+        }
+    }
+}
