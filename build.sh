@@ -1,5 +1,5 @@
 #!/usr/bin/env bash
-# Builds every project of build.proj in the two passes of DESIGN.md:
+# Builds the SQL Server stand-in (into artifacts/sqlserver), then every project of build.proj in the two passes of DESIGN.md:
 #  1. reference pass into artifacts/ref (rounds until nothing changes; seeds start the cycles),
 #  2. full pass into artifacts/bin against those reference assemblies.
 # Exits non-zero when a listed project fails its pass; the errors are in artifacts/logs.
@@ -8,7 +8,7 @@ cd "$(dirname "$0")"
 A=artifacts; L=$A/logs; mkdir -p $A/ref $A/bin $L
 MSB="dotnet msbuild build.proj -nologo -nodeReuse:false -m -v:m"
 $MSB -t:ListProjects -p:ResultFile=$PWD/$L/projects.txt -p:SeedFile=$PWD/$L/seeds.txt >/dev/null || exit 1
-$MSB -t:Tools > $L/tools.log 2>&1 || { grep -E "error" $L/tools.log | sort -u | head -40; exit 1; }
+dotnet build stubs/sqlserver/SqlServerStandIn.csproj -nologo -nodeReuse:false -v:m -p:BuildPass=full > $L/tools.log 2>&1 || { grep -E "error" $L/tools.log | sort -u | head -40; exit 1; }
 $MSB -t:Restore > $L/restore.log 2>&1 || { grep -E "error" $L/restore.log | sort -u | head -40; exit 1; }
 
 # seeds: an assembly of the C# part's name with the empty types the VB part's declarations name

@@ -69,5 +69,78 @@ namespace Renmenex.Contact
 
             return returnValue;
         }
+
+        // The members below are the ones the public forms (019) call on Address; they hand on to
+        // Contact and Utility of this part.
+
+        /// <summary>Id of the active contact with this e-mail, "0" when there is none.</summary>
+        public string GetContactID(string email)
+        {
+            return Contact.GetContactID(email).ToString();
+        }
+
+        /// <summary>True when no active contact has this e-mail yet.</summary>
+        public bool CheckISNewUser(string email)
+        {
+            return Contact.CheckEmail(email);
+        }
+
+        /// <summary>Id of the active contact with this user name or e-mail and password, "0" when none.</summary>
+        public string CheckUserEMail(string user, string password)
+        {
+            string id = DB.ExecuteScalar("SELECT TOP 1 contact_id FROM NL_CONTACT WHERE (username = @User OR email = @User) AND password = @Password AND fk_contactstatus_id < 11",
+                new SqlParameter("@User", user), new SqlParameter("@Password", password));
+            return id == "" ? "0" : id;
+        }
+
+        /// <summary>True when the contact with this e-mail is not yet subscribed to one of the comma-separated category topics.</summary>
+        public bool CheckUserCategoriesOptIn(string email, string catTopicIDs)
+        {
+            var subscribed = Utility.GetCategoriesTopicsIdByContact(GetContactID(email));
+            foreach (string id in (catTopicIDs ?? "").Split(','))
+            {
+                int topicId;
+                if (int.TryParse(id.Trim(), out topicId) && topicId > 0 && !subscribed.Contains(topicId))
+                    return true;
+            }
+            return false;
+        }
+
+        /// <summary>True when the form maps its own field names to contact fields (NL_FORMULARFIELDS).</summary>
+        public bool getCompareFormFields(string formId)
+        {
+            return DB.ExecuteScalar("SELECT COUNT(*) FROM NL_FORMULARFIELDS WHERE fk_formularID = @FormularID", new SqlParameter("@FormularID", formId)) != "0";
+        }
+
+        public string getCode()
+        {
+            return new Contact().getCode();
+        }
+
+        public string getPassword()
+        {
+            Contact contact = new Contact();
+            contact.generatePassword();
+            return contact.Password;
+        }
+
+        public void saveParentRelation(string parentContactId, string contactId)
+        {
+            new Contact().CreateRelation(contactId, parentContactId);
+        }
+
+        public string ReplaceContact(Contact contact, string value, string url, string formId)
+        {
+            return Utility.ReplaceContact(contact, value, url, formId);
+        }
+
+        /// <summary>Replaces only the contact's own fields, without the language lookups of ReplaceContact.</summary>
+        public string ReplaceContactLite(Contact contact, string value, string url, string formId)
+        {
+            return value.Replace("[ContactID]", contact.ContactID).Replace("[Salutation]", contact.Salutation)
+                .Replace("[SurName]", contact.SurName).Replace("[LastName]", contact.SurName).Replace("[FirstName]", contact.FirstName)
+                .Replace("[Email]", contact.Email).Replace("[Code]", contact.Code).Replace("[Password]", contact.Password)
+                .Replace("[ContactHash]", contact.GetContactHash()).Replace("[ContactHashDate]", contact.GetContactHashDate());
+        }
     }
 }

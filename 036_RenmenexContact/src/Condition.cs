@@ -540,7 +540,7 @@ namespace Renmenex.Contact
             // Get Newsletter link button/text captions if default language doesn't match UI language
             if (newsletter_id != 0)
             {
-                Obj objNewsletter = new Obj();
+                Renmenex.ContentUpdate.Obj objNewsletter = new Renmenex.ContentUpdate.Obj();
                 objNewsletter.Load(newsletter_id);
                 // The FormID property picks which profile field and which nl_common_B_ container
                 // supply the link captions.
@@ -625,7 +625,7 @@ namespace Renmenex.Contact
             // Get Newsletter link button/text captions if default language doesn't match UI language
             DataRow[] rs =returnTable.Select("id < 0", "newsletter_id");
             int tmp_newsletter_id = 0;
-            Obj objNewsletter = new Obj();
+            Renmenex.ContentUpdate.Obj objNewsletter = new Renmenex.ContentUpdate.Obj();
             string  formId = string.Empty ;
             Field fldProfile = new Field();
             Container conNodarge = new Container();

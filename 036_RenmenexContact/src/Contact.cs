@@ -1043,7 +1043,7 @@ namespace Renmenex.Contact {
         /// <summary>
         /// Generates String xyz zyxyz einer Länge von 10 (Method)
         /// </summary>
-        private string getCode()
+        internal string getCode()
         {
             int I;
             string Result = "";
@@ -1739,7 +1739,7 @@ namespace Renmenex.Contact {
             this.Username = row["username"].ToString();
             this.Partner = Convert.ToBoolean(row["partner"]);
             this.mCode = row["code"].ToString();
-            this.Status_Change_Date = Renmenex.Utility.DBTools.ToDateTime(row["status_change_date"]);
+            this.Status_Change_Date = DBTools.ToDateTime(row["status_change_date"]);
             this.IP = row["IP"].ToString();
             this.InvestorTypeID = row["fk_InvestorType_Id"].ToString();
             this.InvestorType = row["InvestorType"].ToString();
@@ -3894,10 +3894,10 @@ namespace Renmenex.Contact {
                     while (reader.Read())
                     {
                         Renmenex.Shop.Category category = new Renmenex.Shop.Category();
-                        category.ID = Renmenex.Utility.DBTools.ToInt32(reader["category_id"]);
-                        category.LanguageID = Renmenex.Utility.DBTools.ToInt32(reader["language_id"]);
-                        category.Name = Renmenex.Utility.DBTools.ToString(reader["name"]);
-                        category.Text = Renmenex.Utility.DBTools.ToString(reader["text"]);
+                        category.ID = DBTools.ToInt32(reader["category_id"]);
+                        category.LanguageID = DBTools.ToInt32(reader["language_id"]);
+                        category.Name = DBTools.ToString(reader["name"]);
+                        category.Text = DBTools.ToString(reader["text"]);
                         categories.Add(category);
                     }
                 }

@@ -57,7 +57,7 @@ namespace Renmenex.Contact
             if (!ShowAll) sql += " visible = 1 AND ";
             sql += "fk_language_id = @Language ORDER BY position DESC, country ASC";
 
-            var reader = Utility.DB.ExecuteReader(sql, new SqlParameter("Language", this.LanguageID));
+            var reader = DB.ExecuteReader(sql, new SqlParameter("Language", this.LanguageID));
             while (reader.Read())
             {
                 this.Add(new Country

@@ -40,7 +40,7 @@ namespace Renmenex.Contact
 			}
 		}
 
-		public static System.Data.DataSet ExecuteDataset(string cmdText, System.Data.SqlClient.SqlParameter[] sqlParams)
+		public static System.Data.DataSet ExecuteDataset(string cmdText, params System.Data.SqlClient.SqlParameter[] sqlParams)
   {
 			System.Data.DataSet ds = new System.Data.DataSet();
 			int maxcount = 4;
@@ -102,7 +102,7 @@ namespace Renmenex.Contact
 			}
 		}
 
-		public static System.Data.DataSet GetDataset(string cmdText, System.Data.SqlClient.SqlParameter[] sqlParams)
+		public static System.Data.DataSet GetDataset(string cmdText, params System.Data.SqlClient.SqlParameter[] sqlParams)
   {
 			System.Data.DataSet ds = new System.Data.DataSet();
 			int maxcount = 4;
@@ -204,7 +204,7 @@ namespace Renmenex.Contact
 			return null;
 		}
 
-		public static System.Data.SqlClient.SqlDataReader ExecuteReader(string cmdText, System.Data.SqlClient.SqlParameter[] sqlParams)
+		public static System.Data.SqlClient.SqlDataReader ExecuteReader(string cmdText, params System.Data.SqlClient.SqlParameter[] sqlParams)
   {
 
 			return Microsoft.ApplicationBlocks.Data.SqlHelper.ExecuteReader(Connection, CommandType.Text, cmdText, sqlParams);
@@ -257,7 +257,7 @@ namespace Renmenex.Contact
 			return null;
 		}
 
-		public static string ExecuteScalar(string cmdText, System.Data.SqlClient.SqlParameter[] sqlParams)
+		public static string ExecuteScalar(string cmdText, params System.Data.SqlClient.SqlParameter[] sqlParams)
   {
 			object o = null;
 			int maxcount = 4;
@@ -297,7 +297,7 @@ namespace Renmenex.Contact
 			return 0;
 		}
 
-		public static void ExecuteNonQuery(string cmdText, System.Data.SqlClient.SqlParameter[] sqlParams)
+		public static void ExecuteNonQuery(string cmdText, params System.Data.SqlClient.SqlParameter[] sqlParams)
   {
 			int maxcount = 4;
 			bool retry = true;
@@ -315,7 +315,7 @@ namespace Renmenex.Contact
 			}
 		}
 
-		public static System.Data.DataSet GetDatasetSP(string spName, System.Data.SqlClient.SqlParameter[] sqlParams)
+		public static System.Data.DataSet GetDatasetSP(string spName, params System.Data.SqlClient.SqlParameter[] sqlParams)
   {
 			DataSet ds = new System.Data.DataSet();
 			int maxcount = 4;
@@ -335,7 +335,7 @@ namespace Renmenex.Contact
 			return ds;
 		}
 
-		public static int Execute(string spName, System.Data.SqlClient.SqlParameter[] sqlParams)
+		public static int Execute(string spName, params System.Data.SqlClient.SqlParameter[] sqlParams)
   {
 			int maxcount = 4;
 			bool retry = true;
@@ -383,7 +383,7 @@ namespace Renmenex.Contact
 			return null;
 		}
 
-		public static int ExecuteNonQuerySP(string spName, System.Data.SqlClient.SqlParameter[] sqlParams)
+		public static int ExecuteNonQuerySP(string spName, params System.Data.SqlClient.SqlParameter[] sqlParams)
   {
 			int maxcount = 4;
 			bool retry = true;
@@ -403,7 +403,7 @@ namespace Renmenex.Contact
 			return 0;
 		}
 
-		public static object ExecuteScalarSP(string spName, System.Data.SqlClient.SqlParameter[] sqlParams)
+		public static object ExecuteScalarSP(string spName, params System.Data.SqlClient.SqlParameter[] sqlParams)
   {
 			int maxcount = 4;
 			bool retry = true;

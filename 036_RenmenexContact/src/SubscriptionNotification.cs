@@ -369,7 +369,7 @@ namespace Renmenex.Contact
             if (int.TryParse(formObjectId, out formObjectIdInt) && formObjectIdInt > 0)
             {
                 // Init the domain object
-                Obj PAGE_MAIN = new Obj(formObjectIdInt);
+                Renmenex.ContentUpdate.Obj PAGE_MAIN = new Renmenex.ContentUpdate.Obj(formObjectIdInt);
 
                 int.TryParse(PAGE_MAIN.Properties["FormID"].Value, out formId);
             }
@@ -572,7 +572,7 @@ namespace Renmenex.Contact
         private static string GetEmailSenderByTemplateObj(int objTemplateId, out string emailSubject)
         {
             string sender = string.Empty;
-            var objEMailTemplate = new Obj(objTemplateId);
+            var objEMailTemplate = new Renmenex.ContentUpdate.Obj(objTemplateId);
             emailSubject = objEMailTemplate.Properties["Subject"].Value;
             sender = objEMailTemplate.Properties["Sender"].Value;
             // check regex email 
@@ -671,7 +671,7 @@ namespace Renmenex.Contact
             Objects parentObjs = emailTemplateObj.GetParentObjects((int)ObjClassTypeEnum.Web);
             if (parentObjs != null && parentObjs.Count > 0)
             {
-                Obj objWeb = parentObjs[1];
+                Renmenex.ContentUpdate.Obj objWeb = parentObjs[1];
                 string server = objWeb.Properties["TemplateServer"].Value.Trim();
                 if (!string.IsNullOrEmpty(server))
                 {
@@ -829,7 +829,7 @@ namespace Renmenex.Contact
         /// </summary>
         public static string GetPreviewArchivLink(string nlDeviveryId)
         { string output = string.Empty;
-            Obj PAGE_MAIN = new Obj();
+            Renmenex.ContentUpdate.Obj PAGE_MAIN = new Renmenex.ContentUpdate.Obj();
             PAGE_MAIN.Load(GetNlDeliveryObjId(nlDeliveryID:(nlDeviveryId)));
             string formId = PAGE_MAIN.Properties["FormID"].Value;
 
