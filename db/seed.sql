@@ -176,4 +176,9 @@ INSERT INTO NL_CONTACT (contact_id, fk_salutation_id, firstname, surname, email,
 INSERT INTO NL_CONTACT_CATEGORIES_TOPICS (fk_contact_id, fk_categories_topics_id, checked, fk_form_id) VALUES
     (1, 1, 1, 1), (1, 3, 1, 1), (2, 2, 1, 1);
 INSERT INTO NL_RELATION (parent_contact_id, child_contact_id) VALUES (1, 2);
+-- the double opt-in form's notification rule (form type 1, a form): its mail reports the events topics
+INSERT INTO CONT_Data_ContactNotificationRule (CONT_Data_ContactNotificationRule_id, fk_form_id, fk_FormType_id,
+    EMailSenderAddress, EMailSubject) VALUES (1, 2, 1, 'newsletter@example.com', 'Ihre Anmeldung');
+INSERT INTO CONT_Data_ContactNotificationRuleCategoriesTopics (fk_ContactNotificationRule_id, fk_categories_topics_id,
+    fk_RuleAction_id) VALUES (1, 2, 1), (1, 3, 1);
 -- end 036

@@ -104,7 +104,20 @@ CREATE TABLE IF NOT EXISTS NL_FORMULARFIELDS (
     formularNewsletterPro NVARCHAR(100), fk_field_id INT DEFAULT 0
 );
 
--- Subscriptions made through a form, waiting for their notification mail (SubscriptionNotification).
+-- The notification rule of a form (udsp_CONT_GetContactNotificationRule): which template, sender and subject the
+-- subscription mail has, and the category topics whose subscription it reports, per rule action.
+CREATE TABLE IF NOT EXISTS CONT_Data_ContactNotificationRule (
+    CONT_Data_ContactNotificationRule_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_form_id INT NOT NULL, fk_FormType_id INT NOT NULL,
+    fk_ContactNotificationRuleType_id INT NOT NULL DEFAULT 1, fk_NOTIFY_Base_NotificationService_id INT NOT NULL DEFAULT 1,
+    fk_NOTIFY_Code_NotificationOrigin_id INT NOT NULL DEFAULT 1, fk_obj_id_EMailTemplate INT NOT NULL DEFAULT 0,
+    EMailSenderAddress NVARCHAR(100), EMailSubject NVARCHAR(255), status INT DEFAULT 1
+);
+CREATE TABLE IF NOT EXISTS CONT_Data_ContactNotificationRuleCategoriesTopics (
+    fk_ContactNotificationRule_id INT NOT NULL, fk_categories_topics_id INT NOT NULL, fk_RuleAction_id INT NOT NULL,
+    PRIMARY KEY (fk_ContactNotificationRule_id, fk_categories_topics_id, fk_RuleAction_id)
+);
+-- Subscriptions made through a form, waiting for their notification mail (SubscriptionNotification); with double
+-- opt-in they wait for the confirmation (Confirmed) before the mail is queued.
 CREATE TABLE IF NOT EXISTS CONT_Data_ContactCatSubscriptionNotification (
     CONT_Data_ContactCatSubscriptionNotification_id INTEGER PRIMARY KEY AUTOINCREMENT,
     fk_contact_id INT NOT NULL, fk_categories_topics_id INT NOT NULL, fk_form_id INT, fk_FormType_id INT,

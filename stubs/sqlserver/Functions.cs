@@ -1,5 +1,6 @@
 // SQL Server stand-in: the T-SQL functions that the given SQL calls, as SQLite functions on each connection.
 using System;
+using System.Collections.Generic;
 using System.Globalization;
 using Microsoft.Data.Sqlite;
 
@@ -85,6 +86,10 @@ namespace SqlServerStandIn
 
         static DateTime Trunc(DateTime d, long unit) => new DateTime(d.Ticks - d.Ticks % unit);
 
+        static readonly Dictionary<int, string> Styles = new Dictionary<int, string> {
+            { 101, "MM/dd/yyyy" }, { 103, "dd/MM/yyyy" }, { 104, "dd.MM.yyyy" }, { 105, "dd-MM-yyyy" }, { 108, "HH:mm:ss" },
+            { 112, "yyyyMMdd" }, { 120, "yyyy-MM-dd HH:mm:ss" }, { 126, "yyyy-MM-ddTHH:mm:ss.fff" } };
+
         /// <summary>CONVERT(type, value[, style]) for the types and date styles the SQL uses.</summary>
         static object Convert(string type, object v, int style)
         {
@@ -93,22 +98,12 @@ namespace SqlServerStandIn
             var name = paren < 0 ? t : t.Substring(0, paren);
             if (name.Contains("int") || name == "bit") { var l = Conv.ToLong(v); return name == "bit" ? (l != 0 ? 1L : 0L) : l; }
             if (name == "decimal" || name == "numeric" || name == "money" || name == "float" || name == "real") return Conv.ToDouble(v);
-            if (name.Contains("date")) return Date(Conv.ToDate(v));
+            if (name.Contains("date")) return Date(v is string text && Styles.TryGetValue(style, out var sf)
+                && DateTime.TryParseExact(text.Trim(), new[] { sf, sf + " HH:mm:ss" }, Inv, DateTimeStyles.None, out var parsed) ? parsed : Conv.ToDate(v));
             string s;
             if (style != 0 && v is string ds && DateTime.TryParse(ds, Inv, DateTimeStyles.None, out var d))
             {
-                switch (style)
-                {
-                    case 101: s = d.ToString("MM/dd/yyyy", Inv); break;
-                    case 103: s = d.ToString("dd/MM/yyyy", Inv); break;
-                    case 104: s = d.ToString("dd.MM.yyyy", Inv); break;
-                    case 105: s = d.ToString("dd-MM-yyyy", Inv); break;
-                    case 108: s = d.ToString("HH:mm:ss", Inv); break;
-                    case 112: s = d.ToString("yyyyMMdd", Inv); break;
-                    case 120: s = d.ToString("yyyy-MM-dd HH:mm:ss", Inv); break;
-                    case 126: s = d.ToString("yyyy-MM-ddTHH:mm:ss.fff", Inv); break;
-                    default: s = Date(d); break;
-                }
+                s = Styles.TryGetValue(style, out var f) ? d.ToString(f, Inv) : Date(d);
             }
             else s = Conv.ToStr(v);
             if (paren > 0 && int.TryParse(t.Substring(paren + 1).TrimEnd(')'), out var len) && s.Length > len) s = s.Substring(0, len);
