@@ -1,3 +1,6 @@
+// System.IO stands outside the namespace so that File is this program's CU file, not System.IO.File.
+using System.IO;
+
 namespace Renmenex.ContentUpdate.CUBusinessLogic
 {
 
@@ -5,7 +8,6 @@ namespace Renmenex.ContentUpdate.CUBusinessLogic
 
 	using System;
 	using System.Data.SqlClient;
-	using System.IO;
 	using DetailFileInfo;
 	using Labelling;
 

@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using Renmenex.Contact.Datatypes.Released;
 namespace Renmenex.Shop
 {
     /// <summary>

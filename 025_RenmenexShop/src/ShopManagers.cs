@@ -3,8 +3,6 @@ using System.Linq;
 using Microsoft.ApplicationBlocks.Data;
 using System.Data;
 using System.Data.SqlClient;
-using Renmenex.ContentUpdate.Managers;
-using Renmenex.ContentUpdate.Is24;
 
 namespace Renmenex.Shop
 {

@@ -7,7 +7,6 @@ namespace Renmenex.Shop
     using System.Data;
     using System.Data.SqlClient;
     using Microsoft.ApplicationBlocks.Data;
-    using NoLicData;
 
     #endregion
 

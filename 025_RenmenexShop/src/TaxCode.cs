@@ -5,7 +5,6 @@ namespace Renmenex.Shop
     using System;
     using System.Data;
     using System.Data.SqlClient;
-    using NoLicData;
 
     #endregion
 

@@ -6,7 +6,6 @@ namespace Renmenex.Shop
     using System.Collections.Generic;
     using System.Data.SqlClient;
     using Microsoft.ApplicationBlocks.Data;
-    using NoLicData;
 
     #endregion
 
