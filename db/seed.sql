@@ -155,11 +155,20 @@ INSERT INTO WORKFLOW_TASK (workflow_task_id, workflow_id, task_id, stepnr, capti
 -- without one), the newsletter categories and topics the forms offer, a single and a double opt-in form, and two
 -- contacts with their subscriptions (Anna: newsletter "Produkte" and events "Seminare"; Ben, her colleague, linked
 -- as her child contact: "Messen").
-INSERT INTO NL_SALUTATION (salutation_id, fk_language_id, salutation, salutation_text, position) VALUES
-    (0, 0, '', 'Sehr geehrte Damen und Herren', 0), (0, 3, '', 'Dear Sir or Madam', 0),
-    (1, 0, 'Herr', 'Sehr geehrter Herr', 1), (1, 3, 'Mr', 'Dear Mr', 1),
-    (2, 0, 'Frau', 'Sehr geehrte Frau', 2), (2, 3, 'Ms', 'Dear Ms', 2);
+INSERT INTO NL_SALUTATION (salutation_id, fk_language_id, salutation, salutationX, salutation_text, fk_sex_id, position) VALUES
+    (0, 0, '', '', 'Sehr geehrte Damen und Herren', 0, 0), (0, 3, '', '', 'Dear Sir or Madam', 0, 0),
+    (1, 0, 'Herr', 'Herren', 'Sehr geehrter Herr', 1, 1), (1, 3, 'Mr', 'Messrs', 'Dear Mr', 1, 1),
+    (2, 0, 'Frau', 'Frauen', 'Sehr geehrte Frau', 2, 2), (2, 3, 'Ms', 'Mses', 'Dear Ms', 2, 2);
 INSERT INTO NL_TITLE (title_id, fk_language_id, title) VALUES (1, 0, 'Dr.'), (1, 3, 'Dr.');
+INSERT INTO NL_SEX (sex_id, fk_language_id, sex, sex_abbr, fk_sexidentifier_id) VALUES
+    (1, 0, 'männlich', 'm', 1), (1, 3, 'male', 'm', 1), (2, 0, 'weiblich', 'w', 2), (2, 3, 'female', 'f', 2);
+INSERT INTO NL_COUNTRY (country_id, fk_language_id, country, country_code, ISOA2, ISOA3, position) VALUES
+    (1, 0, 'Schweiz', 'CH', 'CH', 'CHE', 2), (1, 3, 'Switzerland', 'CH', 'CH', 'CHE', 2),
+    (2, 0, 'Deutschland', 'DE', 'DE', 'DEU', 1), (2, 3, 'Germany', 'DE', 'DE', 'DEU', 1);
+INSERT INTO NL_CONTACTSTATUS (contactstatus_id, fk_language_id, contactstatus) VALUES
+    (2, 0, 'Bestätigung ausstehend'), (2, 3, 'Confirmation pending'), (3, 0, 'Aktiv'), (3, 3, 'Active'),
+    (10, 0, 'Abgemeldet'), (10, 3, 'Unsubscribed');
+INSERT INTO NL_MailFormat (mailformat_id, mailformat) VALUES (1, 'HTML'), (2, 'Text');
 INSERT INTO NL_CATEGORIES (categories_id, fk_language_id, categories, type, position) VALUES
     (1, 0, 'Newsletter', 1, 1), (1, 3, 'Newsletter', 1, 1), (2, 0, 'Veranstaltungen', 1, 2), (2, 3, 'Events', 1, 2);
 INSERT INTO NL_TOPICS (topics_id, fk_language_id, topics, position) VALUES
@@ -167,8 +176,14 @@ INSERT INTO NL_TOPICS (topics_id, fk_language_id, topics, position) VALUES
     (3, 0, 'Seminare', 3), (3, 3, 'Seminars', 3);
 INSERT INTO NL_CATEGORIES_TOPICS (categories_topics_id, fk_categories_id, fk_topics_id, position) VALUES
     (1, 1, 1, 1), (2, 2, 2, 2), (3, 2, 3, 3);
-INSERT INTO NL_FORM (form_id, name, optIn, status, publicForm) VALUES
+INSERT INTO NL_FORM (form_id, formName, optIn, status, publicForm) VALUES
     (1, 'Newsletter-Anmeldung', 1, 1, 1), (2, 'Anmeldung mit Bestätigung (Double-Opt-In)', 2, 1, 1);
+INSERT INTO NL_FORMFIELD (formfield_id, formfield, param_type, fk_panel_id, position) VALUES
+    (1, 'Salutation', 'int', 1, 1), (2, 'FirstName', 'string', 1, 2), (3, 'SurName', 'string', 1, 3),
+    (4, 'Email', 'string', 3, 4), (5, 'Company', 'string', 2, 5), (6, 'City', 'string', 2, 6);
+INSERT INTO NL_FORM_FORMFIELD (fk_form_id, fk_formfield_id, visible, obligatory, position) VALUES
+    (1, 1, 1, 0, 1), (1, 2, 1, 1, 2), (1, 3, 1, 1, 3), (1, 4, 1, 1, 4), (1, 5, 0, 0, 5), (1, 6, 1, 0, 6),
+    (2, 2, 1, 1, 1), (2, 3, 1, 1, 2), (2, 4, 1, 1, 3);
 INSERT INTO NL_CONTACT (contact_id, fk_salutation_id, firstname, surname, email, fk_language_id, username, password, code,
     company, city, postalcode, countrycode, fk_contactstatus_id, fk_contacttype_id, fk_mailformat_id) VALUES
     (1, 2, 'Anna', 'Muster', 'anna.muster@example.com', 0, 'anna', 'Anna2024', 'k3v9x2m7q1', 'Muster AG', 'Bern', '3000', 'CH', 3, 1, 1),
@@ -176,9 +191,138 @@ INSERT INTO NL_CONTACT (contact_id, fk_salutation_id, firstname, surname, email,
 INSERT INTO NL_CONTACT_CATEGORIES_TOPICS (fk_contact_id, fk_categories_topics_id, checked, fk_form_id) VALUES
     (1, 1, 1, 1), (1, 3, 1, 1), (2, 2, 1, 1);
 INSERT INTO NL_RELATION (parent_contact_id, child_contact_id) VALUES (1, 2);
+-- the start page (005's object 3) offers all three topics on its registration form, "Produkte" preselected
+INSERT INTO NL_OBJ_CATEGORIES_TOPICS (fk_obj_id, fk_categories_topics_id, checked) VALUES (3, 1, 1), (3, 2, 0), (3, 3, 0);
 -- the double opt-in form's notification rule (form type 1, a form): its mail reports the events topics
 INSERT INTO CONT_Data_ContactNotificationRule (CONT_Data_ContactNotificationRule_id, fk_form_id, fk_FormType_id,
     EMailSenderAddress, EMailSubject) VALUES (1, 2, 1, 'newsletter@example.com', 'Ihre Anmeldung');
 INSERT INTO CONT_Data_ContactNotificationRuleCategoriesTopics (fk_ContactNotificationRule_id, fk_categories_topics_id,
     fk_RuleAction_id) VALUES (1, 2, 1), (1, 3, 1);
 -- end 036
+
+-- 025 Renmenex.Shop: the shop's settings (order numbers from 1000, CHF, shipping and low-quantity surcharges; no
+-- card-payment account), the CU settings the shop reads (status changes allowed, orders shown on a contact, new shop
+-- contacts subscribed to the newsletter topic 1 of 036), tax codes (8.1 % normal, 2.6 % reduced), quantity units,
+-- a manufacturer, the payment types (1 in advance, 2 on invoice, 3 credit card) and card companies, the order
+-- statuses (German 0, English 3), two categories under the top level and three active products in them.
+INSERT INTO SHOP_SETTINGS (shop_setting_key, shop_setting_value) VALUES
+    ('orderNr_startingNumber', '1000'), ('OrderNr_Format', '000000'), ('postfinance_currency', 'CHF'),
+    ('postfinance_language', 'de_DE'), ('postfinance_sha_method', 'SHA1'),
+    ('Shop_ShippingCostsDomesticExcl', '9.00'), ('Shop_ShippingCostsDomesticVatRate', '8.1'),
+    ('Shop_ShippingCostsInternationalExcl', '25.00'), ('Shop_ShippingCostsInternationalVatRate', '0'),
+    ('Shop_ShippingCostsDomesticCountryID', '41'), ('Shop_LowQuantitySurchargeExcl', '5.00'),
+    ('Shop_LowQuantitySurchargeVatRate', '8.1'), ('Shop_LowQuantitySurchargeThresholdExcl', '50.00'),
+    ('Shop_PDF_LowQuantitySavedWithoutTax', '0'), ('Shop_PDF_ShippingCostsSavedWithoutTax', '0');
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES
+    ('SHOP_AllowEditOrderStatus', 'true'), ('SHOP_ContactShopOrders', '1'),
+    ('SHOP_NumberOfOrdersToDisplayOnContactShopOrders', '18'), ('SHOP_NewsletterCategory', '1'),
+    ('SHOP_OriginCategory', '0');
+INSERT INTO SHOP_TAXCODE (taxcode_id, taxRate, status, taxType) VALUES (1, 8.1, 1, 1), (2, 2.6, 1, 2);
+INSERT INTO SHOP_QUANTITYUNIT (quantityunit_id, fk_language_id, quantityunit, status) VALUES
+    (1, 0, 'Stück', 1), (1, 3, 'piece', 1), (2, 0, 'Packung', 1), (2, 3, 'pack', 1);
+INSERT INTO SHOP_MANUFACTURER (manufacturer_id, manufacturer, status) VALUES (1, 'Muster AG', 1);
+INSERT INTO SHOP_PAYMENT (payment_id, fk_language_id, paymentMethod, status, show_ccard) VALUES
+    (1, 0, 'Vorauskasse', 1, 0), (1, 3, 'Payment in advance', 1, 0), (2, 0, 'Rechnung', 1, 0),
+    (2, 3, 'Invoice', 1, 0), (3, 0, 'Kreditkarte', 1, 1), (3, 3, 'Credit card', 1, 1);
+INSERT INTO SHOP_CCARD_COMPANY (ccard_company_id, ccard_company, status) VALUES (1, 'MasterCard', 1), (2, 'Visa', 1);
+INSERT INTO SHOP_ORDERSTATUS (id, language_id, name, active) VALUES
+    (0, 0, 'Neu', 1), (0, 3, 'New', 1), (1, 0, 'Versandt', 1), (1, 3, 'Shipped', 1),
+    (2, 0, 'Zahlung ausstehend', 1), (2, 3, 'Payment pending', 1), (3, 0, 'Bezahlt', 1), (3, 3, 'Paid', 1);
+INSERT INTO SHOP_CATEGORY (category_id, language_id, name, text) VALUES
+    (2, 0, 'Bücher', 'Fachbücher'), (2, 3, 'Books', 'Reference books'),
+    (3, 0, 'Kurse', 'Kurse und Seminare'), (3, 3, 'Courses', 'Courses and seminars');
+INSERT INTO SHOP_CATEGORYRELATION (category_id, childcategory_id, level, status, position) VALUES (0, 2, 1, 1, 1), (0, 3, 1, 1, 2);
+INSERT INTO SHOP_PRODUCT (product_id, productNr, price, status, taxcode_id, quantityUnit, manufacturer, position,
+    activeDate, expireDate) VALUES
+    (1, 'B-100', 49.00, 3, 2, 1, 1, 1, '2020-01-01 00:00:00', '2099-12-31 00:00:00'),
+    (2, 'B-200', 29.50, 3, 2, 1, 1, 2, '2020-01-01 00:00:00', '2099-12-31 00:00:00'),
+    (3, 'K-100', 480.00, 3, 1, 2, 1, 3, '2020-01-01 00:00:00', '2099-12-31 00:00:00');
+INSERT INTO SHOP_PRODUCTDESCRIPTION (product_id, language_id, description1, description2, text1) VALUES
+    (1, 0, 'Handbuch Redaktion', 'Gebunden, 320 Seiten', 'Das Handbuch für Redaktionen.'),
+    (1, 3, 'Editorial handbook', 'Hardcover, 320 pages', 'The handbook for editors.'),
+    (2, 0, 'Newsletter-Praxis', 'Broschiert, 120 Seiten', 'Newsletter planen und versenden.'),
+    (2, 3, 'Newsletter practice', 'Paperback, 120 pages', 'Planning and sending newsletters.'),
+    (3, 0, 'Redaktionskurs', 'Zwei Tage', 'Kurs für neue Redaktorinnen und Redaktoren.'),
+    (3, 3, 'Editorial course', 'Two days', 'Course for new editors.');
+INSERT INTO SHOP_PRODUCT_CATEGORY (product_id, category_id) VALUES (1, 2), (2, 2), (3, 3);
+INSERT INTO SHOP_QUANTITYPRICING (product_id, quantity, price, type) VALUES (2, 10, 25.00, 1);
+-- end 025
+
+-- 047 Renmenex.SessionState: a front-end (extranet) contact to try the login with: username "extranet",
+-- e-mail extranet@example.com, password "Extranet2024", subscribed to "Produkte" (category topic 1) and "Seminare" (3),
+-- with the rights read (1) and download (2) for the extended mode; the login form 47 locks a contact out after
+-- three failed logins in a row.
+INSERT INTO NL_CONTACT (fk_salutation_id, firstname, surname, email, fk_language_id, username, password, code,
+    company, city, postalcode, countrycode, fk_contactstatus_id, fk_contacttype_id, fk_mailformat_id) VALUES
+    (1, 'Erich', 'Extra', 'extranet@example.com', 0, 'extranet', 'Extranet2024', 'e4x7t2r9n1', 'Muster AG', 'Bern', '3000', 'CH', 3, 1, 1);
+INSERT INTO NL_FORM (form_id, formName, optIn, status, publicForm, MaxNumberUnsuccessfullyLogin, BlockingUnsuccessfullyLoginMessage) VALUES
+    (47, 'Extranet-Login', 1, 1, 0, 3, 'Ihr Zugang ist nach zu vielen Fehlversuchen gesperrt.');
+INSERT INTO NL_CONTACT_CATEGORIES_TOPICS (fk_contact_id, fk_categories_topics_id, checked, fk_form_id)
+    SELECT contact_id, 1, 1, 47 FROM NL_CONTACT WHERE username = 'extranet'
+    UNION ALL SELECT contact_id, 3, 1, 47 FROM NL_CONTACT WHERE username = 'extranet';
+INSERT INTO NL_RIGHTS (rights_id, name, status) VALUES (1, 'Lesen', 1), (2, 'Herunterladen', 1);
+INSERT INTO NL_CONTACT_CATEGORIES_TOPICS_RIGHTS (fk_contact_id, fk_categories_topics_id, fk_rights_id)
+    SELECT contact_id, 1, 1 FROM NL_CONTACT WHERE username = 'extranet'
+    UNION ALL SELECT contact_id, 1, 2 FROM NL_CONTACT WHERE username = 'extranet'
+    UNION ALL SELECT contact_id, 3, 1 FROM NL_CONTACT WHERE username = 'extranet';
+-- end 047
+-- 006 Renmenex.ContentUpdate.CUBusinessLogic (document management): the document rights by the ids of
+-- Right.RightEnum (1 download, 2 upload, 3 modify, 4 delete; kept where a part above has made the id already),
+-- the file object's properties that the upload and the document manager read (FileUpload: template path, store,
+-- size, type, date, author, legend, PDF browser; DocumentManager_FieldToDisplay: the field lists, and the Rows
+-- of a container's field), and the captions of the file properties the document manager shows.
+INSERT OR IGNORE INTO NL_RIGHTS (rights_id, name, status) VALUES (1, 'Download', 1), (2, 'Upload', 1), (3, 'Modify', 1), (4, 'Delete', 1);
+INSERT INTO OBJ_PROP_FIELD (propertyname)
+    SELECT n FROM (SELECT 'FileStore' AS n UNION ALL SELECT 'Size' UNION ALL SELECT 'Filetype' UNION ALL SELECT 'Date'
+        UNION ALL SELECT 'Author' UNION ALL SELECT 'Legend' UNION ALL SELECT 'UsePDFBrowser'
+        UNION ALL SELECT 'FieldsToDisplayOnDocumentManagerTable' UNION ALL SELECT 'FieldsToEditInDocumentManager'
+        UNION ALL SELECT 'FieldToDisplayOnInformation' UNION ALL SELECT 'Rows')
+    WHERE n NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 9, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('Path', 'TemplatePath', 'FileStore',
+        'Size', 'Filetype', 'Date', 'Author', 'Legend', 'UsePDFBrowser', 'FieldsToDisplayOnDocumentManagerTable',
+        'FieldsToEditInDocumentManager', 'FieldToDisplayOnInformation')
+    UNION ALL SELECT 5, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'Rows';
+INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUES
+    ('FileManager_FileProperty_Size', 0, 'Grösse (KB)'), ('FileManager_FileProperty_Size', 3, 'Size (KB)'),
+    ('FileManager_FileProperty_Filetype', 0, 'Dateityp'), ('FileManager_FileProperty_Filetype', 3, 'File type'),
+    ('FileManager_FileProperty_Caption', 0, 'Titel'), ('FileManager_FileProperty_Caption', 3, 'Title'),
+    ('FileManager_FileProperty_Filename', 0, 'Dateiname'), ('FileManager_FileProperty_Filename', 3, 'File name'),
+    ('FileManager_FileProperty_Date', 0, 'Datum'), ('FileManager_FileProperty_Date', 3, 'Date'),
+    ('FileManager_FileProperty_Author', 0, 'Autor'), ('FileManager_FileProperty_Author', 3, 'Author'),
+    ('FileManager_FileProperty_Legend', 0, 'Legende'), ('FileManager_FileProperty_Legend', 3, 'Legend'),
+    ('UploadFileFailedMessage', 0, 'Die Datei konnte nicht hochgeladen werden'), ('UploadFileFailedMessage', 3, 'The file could not be uploaded');
+-- end 006
+
+-- 044 Renmenex.ContentUpdate (public-site controls): the start page "index" (3) of the web shows through its
+-- template /templates/start.aspx (property Template): container "content" with a field, an image, a link, a
+-- file and a list "news" of two entries; placeholder container "main" (ContainerType 1) with the part
+-- "teaser" (template /templates/teaser.ascx); a second page "about" for the navigation; the newsletter
+-- landing page "landing" (/templates/landing.aspx).
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (4401, 'Template');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES
+    (3, 4401, 1, 1), (4, 4401, 1, 1), (12, 1, 0, 1);
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (4401, 'content', 4, 'Inhalt'), (4402, 'title', 5, 'Titel'), (4403, 'logo', 6, 'Logo'),
+    (4404, 'partner', 12, 'Partner'), (4405, 'brochure', 9, 'Broschüre'), (4406, 'news', 7, 'News'),
+    (4407, 'entry1', 4, 'Eintrag 1'), (4408, 'entry2', 4, 'Eintrag 2'), (4409, 'headline', 5, 'Schlagzeile'),
+    (4410, 'headline', 5, 'Schlagzeile'), (4411, 'main', 4, 'Hauptbereich'), (4412, 'teaser', 4, 'Teaser'),
+    (4413, 'text', 5, 'Text'), (4414, 'about', 3, 'Über uns'), (4415, 'landing', 3, 'Aktion');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (3, 4401, 0, '/templates/start.aspx'), (4414, 4401, 0, '/templates/start.aspx'),
+    (4415, 4401, 0, '/templates/landing.aspx'),
+    (4414, 2, 0, 'Über uns'), (4414, 2, 3, 'About us'), (4415, 2, 0, 'Aktion'), (4415, 2, 3, 'Campaign'),
+    (4402, 1, 0, 'Willkommen bei Renmenex'), (4402, 1, 3, 'Welcome to Renmenex'),
+    (4403, 4, 0, 'logo.png'), (4405, 4, 0, 'broschuere.pdf'),
+    (4404, 1, 0, 'http://www.example.com/partner'), (4404, 1, 3, 'http://www.example.com/partner'),
+    (4404, 2, 0, 'Unser Partner'), (4404, 2, 3, 'Our partner'),
+    (4409, 1, 0, 'Neue Produkte im Herbst'), (4409, 1, 3, 'New products this autumn'),
+    (4410, 1, 0, 'Messe in Bern'), (4410, 1, 3, 'Fair in Bern'),
+    (4411, 8, 0, '1'), (4412, 4401, 0, '/templates/teaser.ascx'),
+    (4413, 1, 0, 'Teaser des Hauptbereichs'), (4413, 1, 3, 'Teaser of the main area');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (3, 4401, 1, 3, 1), (4401, 4402, 1, 3, 1), (4401, 4403, 1, 3, 2), (4401, 4404, 1, 3, 3), (4401, 4405, 1, 3, 4),
+    (4401, 4406, 1, 3, 5), (4406, 4407, 1, 3, 1), (4406, 4408, 1, 3, 2), (4407, 4409, 1, 3, 1), (4408, 4410, 1, 3, 1),
+    (3, 4411, 1, 3, 2), (4411, 4412, 1, 3, 1), (4412, 4413, 1, 3, 1),
+    (2, 4414, 1, 3, 2), (2, 4415, 1, 3, 3), (4415, 4401, 1, 3, 1);
+-- end 044

@@ -43,7 +43,8 @@ namespace Renmenex.Shop
 			City,
 			ProductsCount,
 			TotalCosts,
-			Status
+			Status,
+			DateDesc
 		}
 
 
@@ -194,7 +195,7 @@ namespace Renmenex.Shop
 				{
 					mShippingAddress = new OrderAddress();
 					mShippingAddress.OrderID = mID;
-					mShippingAddress.AddressTypeID = (int)AddressType.Shipping;
+					mShippingAddress.AddressTypeID = (int)OrderAddress.OrderAddress_Type.Shipping;
 					mShippingAddress.Load();
 				}
 
@@ -210,7 +211,7 @@ namespace Renmenex.Shop
 				{
 					mBillingAddress = new OrderAddress();
 					mBillingAddress.OrderID = mID;
-					mBillingAddress.AddressTypeID = (int)AddressType.Billing;
+					mBillingAddress.AddressTypeID = (int)OrderAddress.OrderAddress_Type.Billing;
 					mBillingAddress.Load();
 				}
 
@@ -339,9 +340,9 @@ namespace Renmenex.Shop
 		{
 
 			int status;
-			// Payment method 3 starts the order in CreditcardPending; every other payment method
+			// Payment method 3 starts the order in PaymentPending; every other payment method
 			// starts it in New.
-			status = PaymentID == 3 ? (int)OrderState.CreditcardPending : (int) OrderState.New;
+			status = PaymentID == 3 ? (int)OrderStatus.OrderStatusType.PaymentPending : (int) OrderStatus.OrderStatusType.New;
 
 			CreateNewOrder(status);
 		}

@@ -653,7 +653,7 @@ namespace Renmenex.Shop
         /// </summary>
         private void LoadImages()
         {
-            if (Utility.GetSettingValue("ShopImageList") != "")
+            if (Renmenex.ContentUpdate.Utility.GetSettingValue("ShopImageList") != "")
             {
                 SqlParameter[] parameters = {new SqlParameter("ProductId", ID)};
                 string strSql = "SELECT obj_id FROM SHOP_PRODUCT_IMAGE WHERE product_id = @ProductId ";
@@ -677,7 +677,7 @@ namespace Renmenex.Shop
         {
             this.mFiles = new Files();
             // With the ShopFileList setting empty the list stays empty.
-            if (Utility.GetSettingValue("ShopFileList") != "")
+            if (Renmenex.ContentUpdate.Utility.GetSettingValue("ShopFileList") != "")
             {
                 SqlParameter[] parameters = { new SqlParameter("ProductId", ID) };
                 const string strSql = "SELECT obj_id FROM SHOP_PRODUCT_FILE WHERE product_id = @ProductId ";

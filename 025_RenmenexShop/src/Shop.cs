@@ -198,8 +198,8 @@ namespace Renmenex.Shop
             objParam[13] = new SqlParameter("@subscribeToNewsletter", SqlDbType.Bit) {Value = subscribeToNewsletter};
             objParam[14] = new SqlParameter("@fk_salutation_id", SqlDbType.Int) {Value = SalutationId};
             objParam[15] = new SqlParameter("@fk_language_id", SqlDbType.Int) { Value = languageId };
-            var newsletterCategory = int.Parse(Utility.GetSettingValue("SHOP_NewsletterCategory"));
-            var originCategory = int.Parse(Utility.GetSettingValue("SHOP_OriginCategory"));
+            var newsletterCategory = int.Parse(Renmenex.ContentUpdate.Utility.GetSettingValue("SHOP_NewsletterCategory"));
+            var originCategory = int.Parse(Renmenex.ContentUpdate.Utility.GetSettingValue("SHOP_OriginCategory"));
             objParam[16] = new SqlParameter("@SHOP_NewsletterCategory", SqlDbType.Int) { Value = newsletterCategory };
             objParam[17] = new SqlParameter("@SHOP_OriginCategory", SqlDbType.Int) { Value = originCategory };
             objParam[18] = new SqlParameter("@password", SqlDbType.VarChar, 50) { Value = password};

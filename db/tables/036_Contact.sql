@@ -66,6 +66,13 @@ CREATE TABLE IF NOT EXISTS NL_CATEGORIES_TOPICS (
     categories_topics_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_categories_id INT NOT NULL, fk_topics_id INT,
     fk_parent_topics_id INT DEFAULT 0, status INT DEFAULT 1, position INT DEFAULT 0
 );
+-- The category topics a page or form object offers (Categories.Save*ObjCategory, CategoriesTopics): checked is
+-- preselected, visible shown, mandatory must be kept, the other flags as the CU editor sets them.
+CREATE TABLE IF NOT EXISTS NL_OBJ_CATEGORIES_TOPICS (
+    fk_obj_id INT NOT NULL, fk_categories_topics_id INT NOT NULL, checked BIT NOT NULL DEFAULT 1, visible BIT NOT NULL DEFAULT 1,
+    mandatory BIT NOT NULL DEFAULT 0, LockVisibleForEditor BIT NOT NULL DEFAULT 0, PasswordCheck BIT NOT NULL DEFAULT 0,
+    LoginCheck BIT NOT NULL DEFAULT 0, PRIMARY KEY (fk_obj_id, fk_categories_topics_id)
+);
 -- A contact's subscriptions: checked 1 subscribed, 0 unsubscribed or waiting for the double opt-in.
 CREATE TABLE IF NOT EXISTS NL_CONTACT_CATEGORIES_TOPICS (
     fk_contact_id INT NOT NULL, fk_categories_topics_id INT NOT NULL, checked BIT NOT NULL DEFAULT 1,
@@ -84,20 +91,92 @@ CREATE TABLE IF NOT EXISTS CONT_Data_ContactPublicAccessHash (
     fk_contact_id INT NOT NULL PRIMARY KEY, Hash NVARCHAR(64) NOT NULL, created DATETIME DEFAULT CURRENT_TIMESTAMP
 );
 
--- Salutations and titles per language (Utility.ReplaceContact reads salutation_id 0 as the default greeting).
+-- The lookup lists of the contact forms' drop-downs, one row per id and language (LoadableList reads them with
+-- "SELECT * FROM <table> WHERE fk_language_id = @LanguageId"; the classes read the columns below). Utility.ReplaceContact
+-- takes salutation_id 0 as the greeting of contacts without a salutation.
 CREATE TABLE IF NOT EXISTS NL_SALUTATION (
-    salutation_id INT NOT NULL, fk_language_id INT NOT NULL, salutation NVARCHAR(50), salutation_text NVARCHAR(100),
-    status INT DEFAULT 1, position INT DEFAULT 0, PRIMARY KEY (salutation_id, fk_language_id)
+    salutation_id INT NOT NULL, fk_language_id INT NOT NULL, salutation NVARCHAR(50), salutationX NVARCHAR(50),
+    salutation_text NVARCHAR(100), fk_sex_id INT DEFAULT 0, status INT DEFAULT 1, position INT DEFAULT 0,
+    PRIMARY KEY (salutation_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_SALUTATIONLONG (
+    salutationLong_id INT NOT NULL, fk_language_id INT NOT NULL, salutationLong NVARCHAR(100), salutationLongX NVARCHAR(100),
+    salutationLong_text NVARCHAR(200), fk_sex_id INT DEFAULT 0, status INT DEFAULT 1, PRIMARY KEY (salutationLong_id, fk_language_id)
 );
 CREATE TABLE IF NOT EXISTS NL_TITLE (
     title_id INT NOT NULL, fk_language_id INT NOT NULL, title NVARCHAR(50), status INT DEFAULT 1,
     PRIMARY KEY (title_id, fk_language_id)
 );
+CREATE TABLE IF NOT EXISTS NL_SEX (
+    sex_id INT NOT NULL, fk_language_id INT NOT NULL, sex NVARCHAR(50), sex_abbr NVARCHAR(10), fk_sexidentifier_id INT DEFAULT 0,
+    status INT DEFAULT 1, PRIMARY KEY (sex_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_COUNTRY (
+    country_id INT NOT NULL, fk_language_id INT NOT NULL, country NVARCHAR(100), country_code NVARCHAR(10), ISOA2 NVARCHAR(2),
+    ISOA3 NVARCHAR(3), visible BIT DEFAULT 1, position INT DEFAULT 0, PRIMARY KEY (country_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_CONTACTSTATUS (
+    contactstatus_id INT NOT NULL, fk_language_id INT NOT NULL, contactstatus NVARCHAR(100), PRIMARY KEY (contactstatus_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_MailFormat (
+    mailformat_id INT NOT NULL PRIMARY KEY, mailformat NVARCHAR(50), status INT DEFAULT 1, visible BIT DEFAULT 1
+);
+CREATE TABLE IF NOT EXISTS NL_Region (
+    region_id INT NOT NULL, fk_language_id INT NOT NULL, region NVARCHAR(100), status INT DEFAULT 1, PRIMARY KEY (region_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_DISTRICT (
+    district_id INT NOT NULL, fk_language_id INT NOT NULL, district NVARCHAR(100), status INT DEFAULT 1, PRIMARY KEY (district_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_POSITION (
+    position_id INT NOT NULL, fk_language_id INT NOT NULL, position_name NVARCHAR(100), status INT DEFAULT 1, PRIMARY KEY (position_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_JOB (
+    job_id INT NOT NULL, fk_language_id INT NOT NULL, job NVARCHAR(100), status INT DEFAULT 1, PRIMARY KEY (job_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_BRANCH (
+    branch_id INT NOT NULL, fk_language_id INT NOT NULL, branch NVARCHAR(100), status INT DEFAULT 1, PRIMARY KEY (branch_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_DEPARTEMENT (
+    departement_id INT NOT NULL, fk_language_id INT NOT NULL, departement NVARCHAR(100), status INT DEFAULT 1,
+    PRIMARY KEY (departement_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_MaritalStatus (
+    marital_status_id INT NOT NULL, fk_language_id INT NOT NULL, marital_status NVARCHAR(100), status INT DEFAULT 1,
+    PRIMARY KEY (marital_status_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_INVESTORTYPE (
+    investorType_Id INT NOT NULL, fk_language_id INT NOT NULL, investorType NVARCHAR(100), status INT DEFAULT 1,
+    PRIMARY KEY (investorType_Id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_EMPLOYEES (employees_id INT NOT NULL PRIMARY KEY, employees NVARCHAR(50));
+CREATE TABLE IF NOT EXISTS NL_SUPPLEMENT1 (supplement_id INT NOT NULL, fk_language_id INT NOT NULL, supplement NVARCHAR(100), status INT DEFAULT 1, PRIMARY KEY (supplement_id, fk_language_id));
+CREATE TABLE IF NOT EXISTS NL_SUPPLEMENT2 (supplement_id INT NOT NULL, fk_language_id INT NOT NULL, supplement NVARCHAR(100), status INT DEFAULT 1, PRIMARY KEY (supplement_id, fk_language_id));
+CREATE TABLE IF NOT EXISTS NL_SUPPLEMENT3 (supplement_id INT NOT NULL, fk_language_id INT NOT NULL, supplement NVARCHAR(100), status INT DEFAULT 1, PRIMARY KEY (supplement_id, fk_language_id));
+CREATE TABLE IF NOT EXISTS NL_SUPPLEMENT4 (supplement_id INT NOT NULL, fk_language_id INT NOT NULL, supplement NVARCHAR(100), status INT DEFAULT 1, PRIMARY KEY (supplement_id, fk_language_id));
 
 -- Public forms: optIn 1 single, 2 double opt-in (SubscriptionNotification FormOptInEnum.Double), 3 with
 -- confirmation mail; NL_FORMULARFIELDS maps a form's own field names to contact fields (Address.getCompareFormFields).
 CREATE TABLE IF NOT EXISTS NL_FORM (
-    form_id INTEGER PRIMARY KEY, name NVARCHAR(100), optIn INT DEFAULT 1, status INT DEFAULT 1, publicForm BIT DEFAULT 1
+    form_id INTEGER PRIMARY KEY, formName NVARCHAR(100), formText NVARCHAR(4000), optIn INT DEFAULT 1, optOut INT DEFAULT 1,
+    status INT DEFAULT 1, publicForm BIT DEFAULT 1, enabled BIT DEFAULT 1, password BIT DEFAULT 0, passwordCreate BIT DEFAULT 0,
+    passwordGenerate BIT DEFAULT 0, passwordLength INT DEFAULT 8, ActiveHashValue BIT DEFAULT 0, LimitNumberEmailSend INT DEFAULT 0,
+    MaxNumberUnsuccessfullyLogin INT DEFAULT 0, BlockingUnsuccessfullyLoginMessage NVARCHAR(1000), DifferentPasswordInForm BIT DEFAULT 0
+);
+-- The contact fields a form shows (Formfield: NL_FORMFIELD names the field as the form's controls do, txb<formfield>;
+-- NL_FORM_FORMFIELD says per form whether it is visible, mandatory, hidden and on which panel).
+CREATE TABLE IF NOT EXISTS NL_FORMFIELD (
+    formfield_id INTEGER PRIMARY KEY, formfield NVARCHAR(100) NOT NULL, short_name NVARCHAR(50), param_type NVARCHAR(50),
+    fk_panel_id INT DEFAULT 1, position INT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS NL_FORM_FORMFIELD (
+    fk_form_id INT NOT NULL, fk_formfield_id INT NOT NULL, visible BIT NOT NULL DEFAULT 1, obligatory BIT NOT NULL DEFAULT 0,
+    hidden BIT NOT NULL DEFAULT 0, enabled BIT NOT NULL DEFAULT 1, overwrite BIT NOT NULL DEFAULT 1, position INT DEFAULT 0,
+    PRIMARY KEY (fk_form_id, fk_formfield_id)
+);
+-- The form masks' own label texts per language (Labelling: GetString(key), LoadCategory by label_cat).
+CREATE TABLE IF NOT EXISTS MASK_LABELLING (
+    label_key NVARCHAR(255) NOT NULL COLLATE NOCASE, fk_language_id INT NOT NULL, label_value NVARCHAR(4000), label_cat INT DEFAULT 0,
+    PRIMARY KEY (label_key, fk_language_id)
 );
 CREATE TABLE IF NOT EXISTS NL_FORMULARFIELDS (
     formularfields_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_formularID INT NOT NULL, formularCompany NVARCHAR(100),

@@ -308,6 +308,7 @@ namespace SqlServerStandIn
                     if (i + 1 < t.Count && t[i + 1].Is("PERCENT")) i++;
                     limits.Push((depth, lim)); continue;
                 }
+                if (x.Is("DELETE") && o.Count == 0 && next != null && !next.Is("FROM")) { o.Add(x); o.Add(new Tok(K.Word, "FROM")); continue; }
                 if (x.S == "(") depth++;
                 if (x.S == ")")
                 {
@@ -328,7 +329,7 @@ namespace SqlServerStandIn
                     if (up == "ISNULL") x = new Tok(K.Word, "IFNULL");
                     else if (up == "SCOPE_IDENTITY") x = new Tok(K.Word, "last_insert_rowid");
                     else if ((up == "DATEADD" || up == "DATEDIFF" || up == "DATEPART" || up == "DATENAME") && i + 2 < t.Count && t[i + 2].Kind == K.Word)
-                    { o.Add(x); o.Add(next); o.Add(new Tok(K.Str, "'" + t[i + 2].S + "'")); i += 2; depth++; continue; }
+                    { o.Add(x); o.Add(next); o.Add(new Tok(K.Str, "'" + t[i + 2].S.Trim('[', ']') + "'")); i += 2; depth++; continue; }
                     else if (up == "CONVERT")
                     {
                         int j = i + 2, d = 0; var type = new List<string>();
