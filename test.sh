@@ -8,7 +8,7 @@ free() { python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); 
 export RUN=$ROOT/run/test HTTP_PORT=$(free) SQL_PORT=$(free) FCGI_PORT=$(free)
 NO_BUILD=1 ./start.sh --detach || { ./start.sh stop; exit 1; }
 export CU_BASE_URL=http://127.0.0.1:$HTTP_PORT
-export CU_DSN="Data Source=127.0.0.1,$SQL_PORT;Initial Catalog=cu;User ID=cu;Password=cu"
+export CU_DSN="Data Source=127.0.0.1,$SQL_PORT;Initial Catalog=cu;User ID=cu;Password=cu;Enlist=false"
 export CU_RUN=$RUN MONO_IOMAP=all
 passed=0; failed=0; rc=0
 for t in tests/CSharp/CSharpTests.csproj tests/VB/VBTests.vbproj; do

@@ -8,7 +8,7 @@ namespace Tests
     public static class Site
     {
         public static readonly string BaseUrl = (Environment.GetEnvironmentVariable("CU_BASE_URL") ?? "http://127.0.0.1:8080").TrimEnd('/');
-        public static readonly string Dsn = Environment.GetEnvironmentVariable("CU_DSN") ?? "Data Source=127.0.0.1,1433;Initial Catalog=cu;User ID=cu;Password=cu";
+        public static readonly string Dsn = Environment.GetEnvironmentVariable("CU_DSN") ?? "Data Source=127.0.0.1,1433;Initial Catalog=cu;User ID=cu;Password=cu;Enlist=false";
 
         /// <summary>Inside a request Mono reads the settings from the application's web.config for the whole
         /// process: the application folder is then the test folder, whose web.config test.sh writes from test.config.</summary>

@@ -4,7 +4,7 @@ Imports System.Net.Http
 ''' <summary>The started applications (test.sh sets CU_BASE_URL and CU_DSN).</summary>
 Public Module Site
     Public ReadOnly BaseUrl As String = If(Environment.GetEnvironmentVariable("CU_BASE_URL"), "http://127.0.0.1:8080").TrimEnd("/"c)
-    Public ReadOnly Dsn As String = If(Environment.GetEnvironmentVariable("CU_DSN"), "Data Source=127.0.0.1,1433;Initial Catalog=cu;User ID=cu;Password=cu")
+    Public ReadOnly Dsn As String = If(Environment.GetEnvironmentVariable("CU_DSN"), "Data Source=127.0.0.1,1433;Initial Catalog=cu;User ID=cu;Password=cu;Enlist=false")
 
     Public Function Client(Optional followRedirects As Boolean = False, Optional cookies As CookieContainer = Nothing) As HttpClient
         Dim handler As New HttpClientHandler With {.AllowAutoRedirect = followRedirects, .CookieContainer = If(cookies, New CookieContainer())}
