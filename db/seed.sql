@@ -198,6 +198,22 @@ INSERT INTO CONT_Data_ContactNotificationRule (CONT_Data_ContactNotificationRule
     EMailSenderAddress, EMailSubject) VALUES (1, 2, 1, 'newsletter@example.com', 'Ihre Anmeldung');
 INSERT INTO CONT_Data_ContactNotificationRuleCategoriesTopics (fk_ContactNotificationRule_id, fk_categories_topics_id,
     fk_RuleAction_id) VALUES (1, 2, 1), (1, 3, 1);
+-- CRM lookup lists: one business unit, activity types (super type 0 activities, 1 offers' follow-ups), states,
+-- a project type, offer types and a document type (the contact's files, object set "Dokumente").
+INSERT INTO CR_BUSINESSUNIT (businessunit_id, fk_language_id, unitname) VALUES (1, 0, 'Allgemein'), (1, 3, 'General');
+INSERT INTO CR_ACTIVITYTYPE (activitytype_id, fk_language_id, activitytype, super_type) VALUES
+    (1, 0, 'Telefonat', 0), (1, 3, 'Phone call', 0), (2, 0, 'Besuch', 0), (2, 3, 'Visit', 0);
+INSERT INTO CR_ACTIVITYSTATUS (activitystatus_id, fk_language_id, statusname, color) VALUES
+    (1, 0, 'offen', 'red'), (1, 3, 'open', 'red'), (2, 0, 'erledigt', 'green'), (2, 3, 'done', 'green');
+INSERT INTO CR_PROJECTTYPE (projecttype_id, businessunit_id, projecttype) VALUES (1, 1, 'Beratung');
+INSERT INTO CR_OFFERTTYPE (offerttype_id, fk_language_id, typename) VALUES (1, 0, 'Angebot'), (1, 3, 'Quotation');
+INSERT INTO CR_DOCUMENTTYPE (ID, fk_language_id, caption, objectsetname, showfields) VALUES
+    (1, 0, 'Dokumente', 'Dokumente', 'title'), (1, 3, 'Documents', 'Dokumente', 'title');
+-- the send intervals and hours a course subscriber chooses from
+INSERT INTO NL_COURSE_INTERVAL (interval_id, fk_language_id, description, days) VALUES
+    (1, 0, 'täglich', 1), (1, 3, 'daily', 1), (2, 0, 'wöchentlich', 7), (2, 3, 'weekly', 7);
+INSERT INTO NL_COURSE_HOUR (hour_id, fk_language_id, description) VALUES
+    (1, 0, '08:00'), (1, 3, '8 am'), (2, 0, '18:00'), (2, 3, '6 pm');
 -- end 036
 
 -- 025 Renmenex.Shop: the shop's settings (order numbers from 1000, CHF, shipping and low-quantity surcharges; no

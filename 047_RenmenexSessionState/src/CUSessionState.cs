@@ -67,7 +67,8 @@ namespace Renmenex.SessionState{
     XmlDocument xdoc;
     Dictionary<int, string> _secureDimension;
     public const string WebServiceDocumentManagerRoot = "WebServiceDocumentManagerRoot";
-    public const string TokenGeneratorToken = "<TOKEN_GENERATOR_TOKEN>";
+    //shared secret of the token service, from the setting of that name (no default)
+    public static string TokenGeneratorToken { get { return ConfigurationManager.AppSettings["TokenGeneratorToken"]; } }
     public const string SessionStateIdentification="CUSessionState";
     #endregion Session Content
     #region Function Content

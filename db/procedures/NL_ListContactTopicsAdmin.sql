@@ -1,7 +1,7 @@
 -- NL_ListContactTopicsAdmin(@language_id, @contact_id) (036 Categories.Load; 001 ContactCategories lists each
--- category's topics with a box checked when the contact is subscribed): every active topic of the language.
+-- category's topics with a box checked when the contact is subscribed; checked and visible are bits, as 001 compares "True"):
 SELECT ct.categories_topics_id, ct.fk_categories_id, ct.fk_topics_id, t.topics AS Topic,
-    CASE WHEN cct.checked = 1 THEN 1 ELSE 0 END AS checked, 1 AS visible,
+    cct.checked, ct.visible,
     0 AS CategoryEditText, 0 AS ShowText, '' AS TopicText, 0 AS IndividualLanguage
 FROM NL_CATEGORIES_TOPICS ct
     INNER JOIN NL_TOPICS t ON t.topics_id = ct.fk_topics_id AND t.fk_language_id = @language_id

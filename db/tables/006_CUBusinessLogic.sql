@@ -1,14 +1,6 @@
 -- 006 Renmenex.ContentUpdate.CUBusinessLogic (document management: rights on files, fields to display, file
 -- upload) reads and writes these through 005's CubFile, CubFileObject, DBFile and Obj; names as the code spells them.
-
--- The category topics an object is assigned to (Obj.GetCategoriesTopicsList); a front-end user's rights on
--- these topics (047's NL_CONTACT_CATEGORIES_TOPICS_RIGHTS) decide the document actions (Action, Right).
-CREATE TABLE IF NOT EXISTS NL_OBJ_CATEGORIES_TOPICS (
-    fk_obj_id INT NOT NULL,
-    fk_categories_topics_id INT NOT NULL,
-    checked BIT NOT NULL DEFAULT 1,
-    PRIMARY KEY (fk_obj_id, fk_categories_topics_id)
-);
+-- The category topics of a document's container (Obj.GetCategoriesTopicsList) are 036's NL_OBJ_CATEGORIES_TOPICS.
 
 -- The uploaded files of a template path (CubFile: ReadRecord's columns); a file kept in the database store
 -- points at its documentstore row (fk_DocumentStore_id > 0). Checked out: fk_contact_id_checkedout > 0.

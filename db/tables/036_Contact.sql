@@ -64,7 +64,7 @@ CREATE TABLE IF NOT EXISTS NL_TOPICS (
 );
 CREATE TABLE IF NOT EXISTS NL_CATEGORIES_TOPICS (
     categories_topics_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_categories_id INT NOT NULL, fk_topics_id INT,
-    fk_parent_topics_id INT DEFAULT 0, status INT DEFAULT 1, position INT DEFAULT 0
+    fk_parent_topics_id INT DEFAULT 0, status INT DEFAULT 1, position INT DEFAULT 0, visible BIT NOT NULL DEFAULT 1
 );
 -- The category topics a page or form object offers (Categories.Save*ObjCategory, CategoriesTopics): checked is
 -- preselected, visible shown, mandatory must be kept, the other flags as the CU editor sets them.
@@ -220,4 +220,72 @@ CREATE TABLE IF NOT EXISTS NOTIFY_Data_NotificationDeliveryContact (
 CREATE TABLE IF NOT EXISTS NOTIFY_Data_NotificationDeliveryContactPlaceholder (
     NOTIFY_Data_NotificationDeliveryContactPlaceholder_id INTEGER PRIMARY KEY AUTOINCREMENT,
     fk_NOTIFY_Data_NotificationDeliveryContact_id INT NOT NULL, PlaceholderName NVARCHAR(100), PlaceholderValue NVARCHAR(1000)
+);
+
+-- CRM (001's activity, offer and document tabs of a contact): activities and offers of a contact (a company's:
+-- fk_company_id), soft-deleted with status 0; their lookup lists per language. The saves (CR_SaveActivity,
+-- CR_SaveOffert) pass no business unit: it is the default unit 1.
+CREATE TABLE IF NOT EXISTS CR_ACTIVITY (
+    activity_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_company_id INT DEFAULT 0, fk_contact_id INT DEFAULT 0,
+    fk_parentactivity_id INT DEFAULT 0, fk_businessunit_id INT DEFAULT 1, fk_responsible_id INT, fk_activitytype_id INT,
+    fk_activitystatus_id INT, fk_projecttype_id INT, activitydate DATETIME, notice NTEXT, fk_owner_id INT,
+    status INT NOT NULL DEFAULT 1, priority INT NOT NULL DEFAULT 0,
+    created DATETIME DEFAULT CURRENT_TIMESTAMP, modified DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+CREATE TABLE IF NOT EXISTS CR_OFFER (
+    offer_id INTEGER PRIMARY KEY AUTOINCREMENT, offer_nr NVARCHAR(50), fk_company_id INT DEFAULT 0, fk_contact_id INT DEFAULT 0,
+    fk_businessunit_id INT DEFAULT 1, fk_responsible_id INT, fk_offertype_id INT, fk_activitystatus_id INT, fk_projecttype_id INT,
+    offerdate DATETIME, notice NTEXT, licencefee DECIMAL(18, 2), service DECIMAL(18, 2), subscription DECIMAL(18, 2),
+    rating NVARCHAR(50), startdate DATETIME, enddate DATETIME, partner NVARCHAR(50), fk_partner_id INT DEFAULT 0,
+    path NVARCHAR(128), fk_owner_id INT, status INT NOT NULL DEFAULT 1, priority INT NOT NULL DEFAULT 0,
+    created DATETIME DEFAULT CURRENT_TIMESTAMP, modified DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+-- A contact's documents: content objects (fk_documentobj_id) of a document type, which names the object set.
+CREATE TABLE IF NOT EXISTS CR_DOCUMENT (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT, fk_contact_id INT NOT NULL, fk_documenttype_id INT NOT NULL, fk_documentobj_id INT NOT NULL
+);
+CREATE TABLE IF NOT EXISTS CR_DOCUMENTTYPE (
+    ID INT NOT NULL, fk_language_id INT NOT NULL, caption NVARCHAR(100), objectsetname NVARCHAR(100), showfields NVARCHAR(500),
+    PRIMARY KEY (ID, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS CR_BUSINESSUNIT (
+    businessunit_id INT NOT NULL, fk_language_id INT NOT NULL, unitname NVARCHAR(100), PRIMARY KEY (businessunit_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS CR_ACTIVITYTYPE (
+    activitytype_id INT NOT NULL, fk_language_id INT NOT NULL, activitytype NVARCHAR(100), super_type INT DEFAULT 0,
+    PRIMARY KEY (activitytype_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS CR_ACTIVITYSTATUS (
+    activitystatus_id INT NOT NULL, fk_language_id INT NOT NULL, statusname NVARCHAR(100), color NVARCHAR(20),
+    PRIMARY KEY (activitystatus_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS CR_PROJECTTYPE (
+    projecttype_id INT NOT NULL PRIMARY KEY, businessunit_id INT DEFAULT 1, projecttype NVARCHAR(100)
+);
+CREATE TABLE IF NOT EXISTS CR_OFFERTTYPE (
+    offerttype_id INT NOT NULL, fk_language_id INT NOT NULL, typename NVARCHAR(100), PRIMARY KEY (offerttype_id, fk_language_id)
+);
+
+-- Courses (lesson letters sent in an interval; 019 CourseRegistration, 013's course tools): a course is the content
+-- object of the lesson letter (course_id = its obj_id); a contact's subscription of it (status 3 active), the
+-- contact's absences, and the offered send intervals and hours per language.
+CREATE TABLE IF NOT EXISTS NL_COURSE (
+    course_id INT NOT NULL PRIMARY KEY, fk_interval_id INT DEFAULT 1, interval_visible BIT NOT NULL DEFAULT 1,
+    fk_hour_id INT DEFAULT 1, hour_visible BIT NOT NULL DEFAULT 1, status INT NOT NULL DEFAULT 3, created DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+CREATE TABLE IF NOT EXISTS NL_COURSE_CONTACT (
+    course_contact_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_course_id INT NOT NULL, fk_contact_id INT NOT NULL,
+    last_fk_obj_id INT DEFAULT 0, last_send DATETIME DEFAULT CURRENT_TIMESTAMP, lesson_interval INT DEFAULT 1, lesson_hour INT DEFAULT 1,
+    status INT NOT NULL DEFAULT 3, created DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+CREATE TABLE IF NOT EXISTS NL_ABSENCE (
+    absence_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_contact_id INT NOT NULL, startdate DATETIME, enddate DATETIME,
+    status INT NOT NULL DEFAULT 1
+);
+CREATE TABLE IF NOT EXISTS NL_COURSE_INTERVAL (
+    interval_id INT NOT NULL, fk_language_id INT NOT NULL, description NVARCHAR(100), days INT DEFAULT 1, status INT DEFAULT 1,
+    PRIMARY KEY (interval_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_COURSE_HOUR (
+    hour_id INT NOT NULL, fk_language_id INT NOT NULL, description NVARCHAR(100), status INT DEFAULT 1, PRIMARY KEY (hour_id, fk_language_id)
 );

@@ -167,7 +167,7 @@ namespace CULogin
 
             // check if file exists at path given, otherwise map the path
             var _FilePath =  System.IO.Path.Combine(path, fileName);
-            _FilePath = File.Exists(_FilePath) ? _FilePath : Server.MapPath(_FilePath);
+            _FilePath = System.IO.File.Exists(_FilePath) ? _FilePath : Server.MapPath(_FilePath);
             
             fStrea = new FileStream(_FilePath, FileMode.Open);
             l_Laenge = fStrea.Length;
@@ -196,7 +196,7 @@ namespace CULogin
                         {
                             var filePath = Server.MapPath(Path.Combine(fileObj.Properties["path"].Value,
                                                                        fileObj.Properties["FileName"].Value));
-                            if (File.Exists(filePath))
+                            if (System.IO.File.Exists(filePath))
                                 filePaths.Add(filePath);
                         }
                     }

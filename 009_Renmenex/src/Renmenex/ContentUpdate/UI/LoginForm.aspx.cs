@@ -189,7 +189,7 @@ namespace Renmenex.ContentUpdate.UI
         string vPassword = Renmenex.Utility.CUSecurity.__Encrypt(vPasswordDecrypt, Renmenex.ContentUpdate.WebServices.SecurePagesLogin.Helper.SettingHelper.GetSetting("CONT", "SecurePagesLogin_SharedKey"));
 
         //check login
-        bool vLoginOk = Renmenex.ContentUpdate.WebServices.SecurePagesLogin.DataAccess.DataService.Login(vUserName, vPassword, vPasswordDecrypt, System.Web.HttpContext.Current.Request.UserHostAddress, vFormDefId, ref vErrorCode, ref vErrorMessage);
+        bool vLoginOk = Renmenex.ContentUpdate.WebServices.SecurePagesLogin.DataAccess.DataService.Login(vUserName, vPassword, vPasswordDecrypt, System.Web.HttpContext.Current.Request.UserHostAddress, vFormDefId, out vErrorCode, out vErrorMessage);
 
         //set login bypass password
         if (vLoginOk)
