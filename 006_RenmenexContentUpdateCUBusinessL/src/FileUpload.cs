@@ -270,7 +270,7 @@ namespace Renmenex.ContentUpdate.CUBusinessLogic
 			int FileSize = postedFile.ContentLength;
 			if (FileTypeTest(FileType))
 			{
-				if (File.FileStore == FileStoreStatus.fileSaveStorage_Storage)
+				if (File.FileStore == FileStoreStatus.Database)
 				{
 					DBFile objDBFile = new DBFile();
 					byte[] FileData = new byte[FileSize+1];
@@ -322,7 +322,7 @@ namespace Renmenex.ContentUpdate.CUBusinessLogic
 				// set valid flag when saving - otherwise container will disappear
 				foreach (Relation objRel in File.Relations)
 				{
-						objRel.Status = RelationStatus.Valid;
+						objRel.Status = RelationStatus.Changed;
 				}
 			}
 			
@@ -499,8 +499,8 @@ namespace Renmenex.ContentUpdate.CUBusinessLogic
 
 			// check if this file is used in another container as well.
 
-			// Status.Orphaned if there's no connection to a container
-			// Status.InUsed if there is connection already to a container
+			// Status.None if there's no connection to a container
+			// Status.Enable or Status.Disable if there is connection already to a container
 			Status status = File.CheckFileStatus(templatepath, fileName, File.FileStore);
 
 			// Save in lnk_file_entry the new CubFile and the content container
@@ -520,7 +520,7 @@ namespace Renmenex.ContentUpdate.CUBusinessLogic
 					DevLog.Write("UpdateStatus_CubFile", "error: " + ex.Message);
 				}
 
-				if (status != Status.Orphaned)
+				if (status != Status.None)
 				{
 					CubFile.Inused = true; // true even CubFile.disabled = true
 				}
@@ -600,7 +600,7 @@ namespace Renmenex.ContentUpdate.CUBusinessLogic
 		{
 			int retVal = 0;
 
-			if (File.FileStore == FileStoreStatus.fileSaveStorage_Storage)
+			if (File.FileStore == FileStoreStatus.Database)
 			{
 				DBFile dbFile = new DBFile();
 				dbFile.Path = File.Properties["templatepath"].Value;

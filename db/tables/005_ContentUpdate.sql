@@ -11,8 +11,7 @@ CREATE TABLE IF NOT EXISTS OBJ (
     created DATETIME DEFAULT CURRENT_TIMESTAMP,
     modified DATETIME DEFAULT CURRENT_TIMESTAMP,
     last_user INT NOT NULL DEFAULT 0,
-    Status_Obj INT NOT NULL DEFAULT 1,
-    status INT NOT NULL DEFAULT 1
+    Status_Obj INT NOT NULL DEFAULT 1
 );
 
 -- Object classes and the properties each class has (lang_type 0 per language, 1 one for all, 2 falls back to
