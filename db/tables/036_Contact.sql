@@ -34,6 +34,7 @@ CREATE TABLE IF NOT EXISTS _CUB_log_NL_CONTACT (
     _CUB_log_NL_CONTACT_id INTEGER PRIMARY KEY AUTOINCREMENT,
     fk_contact_id INT NOT NULL, version INT NOT NULL, modification_type NVARCHAR(50),
     IsChangeRequest BIT DEFAULT 0, change_type BIT DEFAULT 0, change_contact_id INT, created DATETIME DEFAULT CURRENT_TIMESTAMP,
+    modified_date DATETIME,
     fk_title_id INT, firstname NVARCHAR(50), surname NVARCHAR(50), middlename NVARCHAR(50), fk_salutation_id INT,
     fk_salutationLong_id INT, address_1 NVARCHAR(100), address_2 NVARCHAR(100), postbox NVARCHAR(50),
     postalcode NVARCHAR(20), city NVARCHAR(50), region NVARCHAR(50), fk_region_id INT, district NVARCHAR(50),
@@ -80,6 +81,12 @@ CREATE TABLE IF NOT EXISTS NL_CONTACT_CATEGORIES_TOPICS (
     PRIMARY KEY (fk_contact_id, fk_categories_topics_id)
 );
 
+-- The shop categories of the products a contact bought (Contact.AddShopCategory, GetShopCategories).
+CREATE TABLE IF NOT EXISTS web_contact_Productcategory (
+    fk_contact_id INT NOT NULL, fk_shopcategory_id INT NOT NULL, created DATETIME DEFAULT CURRENT_TIMESTAMP,
+    PRIMARY KEY (fk_contact_id, fk_shopcategory_id)
+);
+
 -- Contact relations (Contact.CreateRelation/DeleteRelation, getParentRelation, Address.saveParentRelation).
 CREATE TABLE IF NOT EXISTS NL_RELATION (
     parent_contact_id INT NOT NULL, child_contact_id INT NOT NULL, created DATETIME DEFAULT CURRENT_TIMESTAMP,
@@ -114,6 +121,9 @@ CREATE TABLE IF NOT EXISTS NL_SEX (
 CREATE TABLE IF NOT EXISTS NL_COUNTRY (
     country_id INT NOT NULL, fk_language_id INT NOT NULL, country NVARCHAR(100), country_code NVARCHAR(10), ISOA2 NVARCHAR(2),
     ISOA3 NVARCHAR(3), visible BIT DEFAULT 1, position INT DEFAULT 0, PRIMARY KEY (country_id, fk_language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_CONTACTTYPE (
+    contact_type_id INT NOT NULL, fk_language_id INT NOT NULL, type NVARCHAR(100), PRIMARY KEY (contact_type_id, fk_language_id)
 );
 CREATE TABLE IF NOT EXISTS NL_CONTACTSTATUS (
     contactstatus_id INT NOT NULL, fk_language_id INT NOT NULL, contactstatus NVARCHAR(100), PRIMARY KEY (contactstatus_id, fk_language_id)
@@ -288,4 +298,30 @@ CREATE TABLE IF NOT EXISTS NL_COURSE_INTERVAL (
 );
 CREATE TABLE IF NOT EXISTS NL_COURSE_HOUR (
     hour_id INT NOT NULL, fk_language_id INT NOT NULL, description NVARCHAR(100), status INT DEFAULT 1, PRIMARY KEY (hour_id, fk_language_id)
+);
+
+-- The contact history's further parts: the topics a change request asks for (_CUB_log_NL_Contact_Categories, copied
+-- to the contact on approval), and the addresses a contact had before a merge or deletion (OldAddressDataAccess).
+CREATE TABLE IF NOT EXISTS _CUB_log_NL_Contact_Categories (
+    _CUB_log_NL_Contact_Categories_Id INTEGER PRIMARY KEY AUTOINCREMENT, _CUB_log_NL_Contact_id INT NOT NULL,
+    categoryTopicId INT, language INT
+);
+CREATE TABLE IF NOT EXISTS CONT_Data_OldAddress (
+    oldaddress_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_CUB_log_NL_Contact_referenced INT, firstname NVARCHAR(50),
+    surname NVARCHAR(50), address_1 NVARCHAR(100), postalcode NVARCHAR(20), city NVARCHAR(50), phone NVARCHAR(50),
+    email NVARCHAR(100), comment NVARCHAR(4000)
+);
+-- The media (ways of delivery) a contact accepts (001 ContactCategories: Contact.searchMedia/saveMedia/deleteMedia).
+CREATE TABLE IF NOT EXISTS NL_MEDIA (
+    media_id INT NOT NULL PRIMARY KEY, media NVARCHAR(100), status INT DEFAULT 1, position INT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS NL_CONTACT_MEDIA (
+    fk_contact_id INT NOT NULL, fk_media_id INT NOT NULL, created DATETIME DEFAULT CURRENT_TIMESTAMP,
+    PRIMARY KEY (fk_contact_id, fk_media_id)
+);
+-- The login attempts of the public forms (Contact.WriteWebLog; the password is kept masked).
+CREATE TABLE IF NOT EXISTS NL_WEBLOG (
+    weblog_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_contact_id INT, fk_language_id INT, ip NVARCHAR(50), browser NVARCHAR(50),
+    version NVARCHAR(50), os NVARCHAR(50), passed BIT, email NVARCHAR(50), pw NVARCHAR(50), userAgent NVARCHAR(50),
+    created DATETIME DEFAULT CURRENT_TIMESTAMP
 );
