@@ -30,17 +30,17 @@ for round in 1 2 3 4 5 6 7 8; do
   prev=$now
 done
 fail=0
-while IFS='|' read -r name full proj; do
-  [ -f $L/ok-ref/$name ] && continue
+while IFS='|' read -r full proj; do
+  [ -f $L/ok-ref/${proj//\//_} ] && continue
   echo "REFERENCE PASS FAILED: $proj"; fail=1
   grep -E "error (CS|BC)" $L/ref-round$round.log | grep -F "[$proj" | sort -u | head -20
 done < $L/projects.txt
 
 rm -rf $L/ok-full; mkdir -p $L/ok-full
 $MSB -t:FullPass -p:BuildMarks=$PWD/$L/ok-full > $L/full.log 2>&1
-while IFS='|' read -r name full proj; do
+while IFS='|' read -r full proj; do
   [ "$full" = "false" ] && continue
-  [ -f $L/ok-full/$name ] && continue
+  [ -f $L/ok-full/${proj//\//_} ] && continue
   echo "FULL PASS FAILED: $proj"; fail=1
   grep -E "error (CS|BC)" $L/full.log | grep -F "[$proj" | sort -u | head -20
 done < $L/projects.txt

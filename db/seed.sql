@@ -169,6 +169,7 @@ INSERT INTO NL_CONTACTSTATUS (contactstatus_id, fk_language_id, contactstatus) V
     (2, 0, 'Bestätigung ausstehend'), (2, 3, 'Confirmation pending'), (3, 0, 'Aktiv'), (3, 3, 'Active'),
     (10, 0, 'Abgemeldet'), (10, 3, 'Unsubscribed');
 INSERT INTO NL_MailFormat (mailformat_id, mailformat) VALUES (1, 'HTML'), (2, 'Text');
+INSERT INTO NL_MEDIA (media_id, media, position) VALUES (1, 'E-Mail', 1), (2, 'Post', 2);
 INSERT INTO NL_CONTACTTYPE (contact_type_id, fk_language_id, type) VALUES
     (1, 0, 'Person'), (1, 3, 'Person'), (2, 0, 'Firma'), (2, 3, 'Company');
 INSERT INTO NL_CATEGORIES (categories_id, fk_language_id, categories, type, position) VALUES
@@ -312,3 +313,40 @@ INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUE
     ('UploadFileFailedMessage', 0, 'Die Datei konnte nicht hochgeladen werden'), ('UploadFileFailedMessage', 3, 'The file could not be uploaded');
 -- end 006
 
+-- 044 Renmenex.ContentUpdate (public-site controls): the start page "index" (3) of the web shows through its
+-- template /templates/start.aspx (property Template): container "content" with a field, an image, a link and
+-- a list "news" of two entries; placeholder container "main" (ContainerType 1) with the part "teaser" (template
+-- /templates/teaser.ascx: a field and a file, which CUFile resolves at Init, when only a part already holds its
+-- container); a second page "about" for the navigation; the newsletter landing page "landing".
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (4401, 'Template');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES
+    (3, 4401, 1, 1), (4, 4401, 1, 1), (12, 1, 0, 1);
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (4401, 'content', 4, 'Inhalt'), (4402, 'title', 5, 'Titel'), (4403, 'logo', 6, 'Logo'),
+    (4404, 'partner', 12, 'Partner'), (4405, 'brochure', 9, 'Broschüre'), (4406, 'news', 7, 'News'),
+    (4407, 'entry1', 4, 'Eintrag 1'), (4408, 'entry2', 4, 'Eintrag 2'), (4409, 'headline', 5, 'Schlagzeile'),
+    (4410, 'headline', 5, 'Schlagzeile'), (4411, 'main', 4, 'Hauptbereich'), (4412, 'teaser', 4, 'Teaser'),
+    (4413, 'text', 5, 'Text'), (4414, 'about', 3, 'Über uns'), (4415, 'landing', 3, 'Aktion');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (3, 4401, 0, '/templates/start.aspx'), (4414, 4401, 0, '/templates/start.aspx'),
+    (4415, 4401, 0, '/templates/landing.aspx'),
+    (4414, 2, 0, 'Über uns'), (4414, 2, 3, 'About us'), (4415, 2, 0, 'Aktion'), (4415, 2, 3, 'Campaign'),
+    (4403, 4, 0, 'logo.png'), (4405, 4, 0, 'broschuere.pdf'),
+    (4404, 1, 0, 'http://www.example.com/partner'), (4404, 1, 3, 'http://www.example.com/partner'),
+    (4404, 2, 0, 'Unser Partner'), (4404, 2, 3, 'Our partner'),
+    (4411, 8, 0, '1'), (4412, 4401, 0, '/templates/teaser.ascx');
+-- A field's text (property Value) lives in LONGTEXT, its value row holding the marker 'LongText'.
+INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (4401, 4402, 1, 0, 'LongText'), (4402, 4402, 1, 3, 'LongText'), (4403, 4409, 1, 0, 'LongText'),
+    (4404, 4409, 1, 3, 'LongText'), (4405, 4410, 1, 0, 'LongText'), (4406, 4410, 1, 3, 'LongText'),
+    (4407, 4413, 1, 0, 'LongText'), (4408, 4413, 1, 3, 'LongText');
+INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES
+    (4401, 'Willkommen bei Renmenex'), (4402, 'Welcome to Renmenex'), (4403, 'Neue Produkte im Herbst'),
+    (4404, 'New products this autumn'), (4405, 'Messe in Bern'), (4406, 'Fair in Bern'),
+    (4407, 'Teaser des Hauptbereichs'), (4408, 'Teaser of the main area');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (3, 4401, 1, 3, 1), (4401, 4402, 1, 3, 1), (4401, 4403, 1, 3, 2), (4401, 4404, 1, 3, 3), (4412, 4405, 1, 3, 2),
+    (4401, 4406, 1, 3, 5), (4406, 4407, 1, 3, 1), (4406, 4408, 1, 3, 2), (4407, 4409, 1, 3, 1), (4408, 4410, 1, 3, 1),
+    (3, 4411, 1, 3, 2), (4411, 4412, 1, 3, 1), (4412, 4413, 1, 3, 1),
+    (2, 4414, 1, 3, 2), (2, 4415, 1, 3, 3), (4415, 4401, 1, 3, 1);
+-- end 044

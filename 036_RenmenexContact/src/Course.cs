@@ -327,11 +327,11 @@ namespace Renmenex.Contact
 		}
 
 		/// <summary>
-		/// Returns "" when nothing matches, unlike checkCourse, which returns "0".
+		/// Returns "0" when nothing matches, as checkCourse does.
 		/// </summary>
 		public string checkCourseContact(int CourseID, int ContactID)
 		{
-			string CourseContactIDResult	= "";
+			string CourseContactIDResult	= "0";
 
 			SqlParameter[] sqlParams		= new SqlParameter[2];
             sqlParams[0]					= new SqlParameter("@CourseID", CourseID);

@@ -44,7 +44,7 @@ namespace Renmenex.Contact
              && dto.ContactNotificationRuleId > 0
              && categoryTopicIds != null && categoryTopicIds.Any())
             {
-                List<int> categoriesTopicsInRule = GetCategoriesTopicsInRule(1, ruleAction);
+                List<int> categoriesTopicsInRule = GetCategoriesTopicsInRule(dto.ContactNotificationRuleId, ruleAction);
 
                 //get subscription category topics by notification rule's category topic intersect the ones inserted or edited
                 List<int> subscriptionTopicsInRule = GetSubscriptionCategoriesTopicsInRule(

@@ -77,13 +77,13 @@ Public Class CUContainer
                     Exit Do
                 ElseIf TypeOf pc Is CUPage Then
                     Dim prt As CUPage = CType(pc, CUPage)
-                    cs = prt.cp.Containers
-                    Container.Preview = prt.cp.Preview
-                    Container.LanguageCode = prt.cp.LanguageCode
-                    Container.IsMail = prt.cp.IsMail
-                    GetCUPageContainer = prt.cp.Preview
-                    lngCode = prt.cp.LanguageCode
-                    setIsMail = prt.cp.IsMail
+                    cs = prt.MyCUPage.Containers
+                    Container.Preview = prt.MyCUPage.Preview
+                    Container.LanguageCode = prt.MyCUPage.LanguageCode
+                    Container.IsMail = prt.MyCUPage.IsMail
+                    GetCUPageContainer = prt.MyCUPage.Preview
+                    lngCode = prt.MyCUPage.LanguageCode
+                    setIsMail = prt.MyCUPage.IsMail
                     setPreview = True
                     testcuPage = True
                     setLanguage = True

@@ -51,7 +51,7 @@ Public Class CUControl
         Get
             If mCUPage Is Nothing Then
                 If TypeOf Me.Page Is CUPage Then
-                    mCUPage = CType(Me.Page, CUPage).b
+                    mCUPage = CType(Me.Page, CUPage).MyCUPage
                     loadContainer()
                 End If
             End If
@@ -127,7 +127,7 @@ Public Class CUControl
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If mCUPage Is Nothing Then
             Try
-                mCUPage = CType(Me.Page, CUPage).b
+                mCUPage = CType(Me.Page, CUPage).MyCUPage
             Catch ex As Exception
             End Try
         End If

@@ -108,8 +108,8 @@ Public Class CUField
                 ' language and mail flag and always ends the walk.
                 If TypeOf objCtl Is CUPage Then
                     Dim objCUpage As CUPage = objCtl
-                    languageId = objCUpage.PageObject.LanguageCode
-                    cuPageAsParent = objCUpage.PageObject.IsMail
+                    languageId = objCUpage.MyCUPage.LanguageCode
+                    cuPageAsParent = objCUpage.MyCUPage.IsMail
                     Exit While
                 End If
 

@@ -134,7 +134,7 @@ Public Class CUFileManager
 	Public Sub New()
 		' Read once at construction. If the key is missing, this is Nothing and the WS token
 		' is removed from the template.
-		mWSRootPath = Configuration.ConfigurationManager.AppSettings(ConfigKey_WebServiceForDocumentManagerRootPath)
+		mWSRootPath = System.Configuration.ConfigurationManager.AppSettings(ConfigKey_WebServiceForDocumentManagerRootPath)
 	End Sub
 
 	Public Property Preview() As Boolean

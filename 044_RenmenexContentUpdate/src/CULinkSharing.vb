@@ -159,12 +159,12 @@ Public Class CULinkSharing
                 ElseIf TypeOf ParentControl Is CUPage Then
                     CUPage = ParentControl
                     mMail = New Mail
-                    mMail.Load(CUPage.CUPage.Id)
-                    If CUPage.CUPage.GetParentObjects(ObjType.Course).Count > 0 Then
-                        CourseID = CUPage.CUPage.GetParentObjects(ObjType.Course)(1).Id.ToString
+                    mMail.Load(CUPage.MyCUPage.Id)
+                    If CUPage.MyCUPage.GetParentObjects(ObjType.Course).Count > 0 Then
+                        CourseID = CUPage.MyCUPage.GetParentObjects(ObjType.Course)(1).Id.ToString
                     End If
                     If mObjectID = "" Then
-                        mObjectID = CUPage.CUPage.Id.ToString
+                        mObjectID = CUPage.MyCUPage.Id.ToString
                     End If
                     Exit Do
                 End If

@@ -293,10 +293,10 @@ Public Class CUObjectSet
                         End Try
 
                         If sHtml.ToLower.IndexOf("[enter]") >= 0 Then
-                            UtilCommon.UpdateIndividualContent(delivery_id, c.Id, lang, sIstr, c.Position, sHtml, String.Empty, UpdateIndividualContentStatus.OK)
+                            UtilCommon.UpdateIndividualContent(delivery_id, c.Id, lang, sIstr, c.Position, sHtml, String.Empty, UpdateIndividualContentStatus.PlainText)
                         Else
                             ' Bild
-                            UtilCommon.UpdateIndividualContent(delivery_id, c.Id, lang, sIstr, c.Position, String.Empty, sHtml, UpdateIndividualContentStatus.Image)
+                            UtilCommon.UpdateIndividualContent(delivery_id, c.Id, lang, sIstr, c.Position, String.Empty, sHtml, UpdateIndividualContentStatus.HtmlText)
                         End If
 
                         ' individual contents eines kontaktes  löschen um doppelte werte zu verhindern

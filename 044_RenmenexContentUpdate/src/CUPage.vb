@@ -58,14 +58,14 @@ Public Class CUPage
             If _CUSourceId = -2 Then
                 _CUControl.Admin.Copy(_CUTargetId, True)
             Else
-                If _CUTargetId > 0 Then ObjAdmin.InsertRelation(_CUTargetId, _CUControl.Id, RelationMode.XRM_Replace, RelationType.Reference)
+                If _CUTargetId > 0 Then ObjAdmin.InsertRelation(_CUTargetId, _CUControl.Id, RelationMode.Normal, RelationType.Hierarchical)
             End If
             If _CUSourceId > 0 Then
                 _CUControl.DeleteRelationTo(_CUSourceId)
             End If
         End If
 
-        Dim area As Area
+        Dim area As Obj
         Dim cont As Container
         'Bereiche
         For Each area In MyCUPage.Areas

@@ -16,8 +16,8 @@ Public Class CUSurvey
 
     Protected Overrides Sub OnInit(ByVal e As System.EventArgs)
         MyBase.OnInit(e)
-        Page = New Page
-        Page.Load(CInt(Request.QueryString("si")))
+        MyCUPage = New Page
+        MyCUPage.Load(CInt(Request.QueryString("si")))
         LoadPlaceholder(Me)
         mSurvey = New Survey
         If FindControl("SurveyTitle") IsNot Nothing Then

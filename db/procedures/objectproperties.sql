@@ -3,7 +3,7 @@
 -- as a text batch "[objectproperties] id, class, language, 'filter'" (Obj.LoadProperties).
 SELECT f.obj_prop_field_id, f.propertyname, cpf.lang_type, cpf.inheritance_mode,
        COALESCE(v.obj_prop_value_id, 0) AS obj_prop_value_id,
-       COALESCE(lt.longtext, v.[value]) AS [value], v.obj_id
+       COALESCE(lt.[value], v.[value]) AS [value], v.obj_id
 FROM OBJ_CLASS_PROP_FIELD cpf
 INNER JOIN OBJ_PROP_FIELD f ON f.obj_prop_field_id = cpf.obj_prop_field_id
 LEFT JOIN OBJ_PROP_VALUE v ON v.obj_prop_value_id = (

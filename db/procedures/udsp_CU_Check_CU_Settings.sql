@@ -4,4 +4,4 @@
 SELECT CASE WHEN EXISTS (SELECT 1 FROM CU_SETTINGS WHERE cu_settings_id = @cu_settings_id
                          AND (@old_cu_settings_id IS NULL OR cu_settings_id <> @old_cu_settings_id)) THEN 'id' ELSE '' END
     || CASE WHEN EXISTS (SELECT 1 FROM CU_SETTINGS WHERE cu_key = @cu_key
-                         AND (@old_cu_settings_id IS NULL OR cu_settings_id <> @old_cu_settings_id)) THEN ',key' ELSE '' END;
+                         AND (@old_cu_settings_id IS NULL OR cu_settings_id <> @old_cu_settings_id)) THEN ',key' ELSE '' END AS result;

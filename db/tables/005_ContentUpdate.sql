@@ -48,7 +48,7 @@ CREATE TABLE IF NOT EXISTS OBJ_PROP_VALUE (
 CREATE INDEX IF NOT EXISTS IX_OBJ_PROP_VALUE_obj ON OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id);
 CREATE TABLE IF NOT EXISTS LONGTEXT (
     obj_prop_value_id INT NOT NULL PRIMARY KEY,
-    longtext NTEXT
+    [value] NTEXT
 );
 
 -- Relations (type 1 hierarchical, 2 master, 3 inheriting, ...; status 1 changed, 3 published, 9 deleted).
