@@ -187,7 +187,7 @@ Partial Public Class ContainerEditor
                                 If isBlogMode Then
                                     ' Object Sets are enabled if we are in async mode, it means sub containers are open, or
                                     ' if isn't async mode, ObjectsSets must be enable only if there is not an open sub container
-                                    Trace.WriteLine("=== Rendering ObjectSetId: " & elementObj.Id & " - " & elementObj.ObjName)
+                                    System.Diagnostics.Trace.WriteLine("=== Rendering ObjectSetId: " & elementObj.Id & " - " & elementObj.ObjName)
 
                                     ' render Object Set List
                                     Me.RenderObjectSet(writer, elementObj)
@@ -268,7 +268,7 @@ Partial Public Class ContainerEditor
                             writer.WriteLine()
                         End If
                     Catch ex As Exception
-                        Trace.WriteLine("Render() error: " & ex.Message)
+                        System.Diagnostics.Trace.WriteLine("Render() error: " & ex.Message)
                     End Try
 
                     ' end pro/rel table
@@ -443,7 +443,7 @@ Partial Public Class ContainerEditor
                         Try
                             Me.mObjectSetWebUI.RenderControl(writer)
                         Catch ex As Exception
-                            Trace.WriteLine("ContainerEditor.Render() render objectSet error: " & ex.Message)
+                            System.Diagnostics.Trace.WriteLine("ContainerEditor.Render() render objectSet error: " & ex.Message)
                         End Try
                     End If
 
@@ -524,7 +524,7 @@ Partial Public Class ContainerEditor
                 writer.WriteLine()
             End If
         Catch ex As Exception
-            Trace.WriteLine("Render() - Error: " & ex.Message)
+            System.Diagnostics.Trace.WriteLine("Render() - Error: " & ex.Message)
         End Try
 
 
@@ -590,7 +590,7 @@ Partial Public Class ContainerEditor
                     End If
                 Next cont
             Else
-                Trace.WriteLine("mLevel: " & mLevel)
+                System.Diagnostics.Trace.WriteLine("mLevel: " & mLevel)
             End If
         Else
             ' A preset container or PreOpen counts as already active, so the first-container
@@ -664,7 +664,7 @@ Partial Public Class ContainerEditor
             mContainers = New Containers()
             ' From here on mContainers is never Nothing. A standalone container becomes a
             ' one-item list.
-            Trace.WriteLine("Add obj:" & Me.mContainer.ObjName & " - " & Me.mContainer.Id)
+            System.Diagnostics.Trace.WriteLine("Add obj:" & Me.mContainer.ObjName & " - " & Me.mContainer.Id)
             mContainers.AddObj(Me.mContainer.ObjName, Me.mContainer)
         End If
 
@@ -689,7 +689,7 @@ Partial Public Class ContainerEditor
                 Me.SubContainerUI.isForm = Me.isForm
                 Me.SubContainerUI.PagerParameters = Me.PagerParameters
                 Me.SubContainerUI.Newsletter = Me.Newsletter
-                Trace.WriteLine("mContainer.LoadData: " & Me.mContainer.Id & ", Name: " & Me.mContainer.ObjName & " - set me.IsActive=false")
+                System.Diagnostics.Trace.WriteLine("mContainer.LoadData: " & Me.mContainer.Id & ", Name: " & Me.mContainer.ObjName & " - set me.IsActive=false")
                 Me.SubContainerUI.LoadData(False)
                 ' Assigned after the child's LoadData, so this value overrides whatever the
                 ' child took over from this editor during loading.
@@ -801,7 +801,7 @@ Partial Public Class ContainerEditor
                         ' "3-17-42" for container 42 becomes "3-17". The path must contain
                         ' that segment, or Substring throws.
                         ParentContainerUI.OpenPath = Me.mOpenPath.Substring(0, Me.mOpenPath.IndexOf("-" & Me.mContainer.Id))
-                        Trace.WriteLine("Save() - set isVisible to false")
+                        System.Diagnostics.Trace.WriteLine("Save() - set isVisible to false")
                         Me.isVisible = False
                         Me.IsActive = False
                         Me.ParentContainerUI.IsActive = True

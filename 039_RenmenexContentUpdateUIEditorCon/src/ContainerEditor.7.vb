@@ -40,7 +40,7 @@ Partial Public Class ContainerEditor
                 cubImage.Disabled = False
             End If
             cubImage.Hide = False
-            cubImage.LastUser = UtilText.GetUserId(Context.Request)
+            cubImage.LastUser = Utility.UserID(Context.Request)
             cubImage.Update()
         End If
     End Sub
@@ -62,7 +62,7 @@ Partial Public Class ContainerEditor
                 cubFi.Disabled = False
             End If
             cubFi.Hide = False
-            cubFi.LastUser = UtilText.GetUserId(Context.Request)
+            cubFi.LastUser = Utility.UserID(Context.Request)
             cubFi.Update()
         End If
 
@@ -82,7 +82,7 @@ Partial Public Class ContainerEditor
                     cubFi.Disabled = False
                 End If
                 cubFi.Hide = False
-                cubFi.LastUser = UtilText.GetUserId(Context.Request)
+                cubFi.LastUser = Utility.UserID(Context.Request)
                 cubFi.Update()
             End If
 

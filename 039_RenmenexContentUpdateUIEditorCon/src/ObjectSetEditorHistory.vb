@@ -740,7 +740,7 @@ Private Sub MakeGrid(ByVal writer As HtmlTextWriter, ByVal objectsetID As Intege
                         End If
                         If columnName.ToLower.Contains("datetime_") Then
                             Dim Datum As Date
-                            If DateTime.TryParseExact(value, "u", System.Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, Datum) Then
+                            If DateTime.TryParseExact(value, "u", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, Datum) Then
 
 
                                 If Datum.Year = 1 Then

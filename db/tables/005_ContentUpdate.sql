@@ -227,3 +227,10 @@ CREATE TABLE IF NOT EXISTS CU_CONTACT_USER (
     status INT NOT NULL DEFAULT 1,
     PRIMARY KEY (contact_id, user_id)
 );
+
+-- The users and groups with rights on an object (OBJ_USER.mode as 039's editors read it).
+CREATE TABLE IF NOT EXISTS OBJ_USER (
+    user_id INT NOT NULL,
+    obj_id INT NOT NULL,
+    mode INT NOT NULL DEFAULT 0
+);
