@@ -350,3 +350,44 @@ INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) 
     (3, 4411, 1, 3, 2), (4411, 4412, 1, 3, 1), (4412, 4413, 1, 3, 1),
     (2, 4414, 1, 3, 2), (2, 4415, 1, 3, 3), (4415, 4401, 1, 3, 1);
 -- end 044
+-- 013 Renmenex.ContentUpdate.UI: the property "locked" of pages, which the workflow tasks Lock and Unlock set and
+-- clear and the locked-pages screen (LockedObjects.aspx) lists (one value for all languages).
+INSERT INTO OBJ_PROP_FIELD (propertyname) VALUES ('locked');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 3, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'locked';
+-- end 013
+-- 037 Renmenex.Reporting: the states of a time entry (reporting = 1: offered when time is entered), its
+-- profitability types, as 033's time entry lists them, the states of a project (1 active), and the
+-- administrator's rights in the reporting tool.
+INSERT INTO REPORT_STATE_TYPE (report_state_type_id, state_name, reporting) VALUES
+    (1, 'Erfasst', 1), (2, 'Freigegeben', 1), (3, 'Verrechnet', 0);
+INSERT INTO REPORT_PROFITABILITY_TYPE (report_profitability_type_id, profitability_name) VALUES
+    (1, 'Verrechenbar'), (2, 'Nicht verrechenbar'), (3, 'Kulanz');
+INSERT INTO PROJECT_STATE_TYPE (project_state_type_id, state_name) VALUES (1, 'Aktiv'), (2, 'Abgeschlossen');
+-- the administrator leads the reporting: team leader, project manager, accounting, report administrator
+UPDATE CU_CONTACT SET reporting_role = 2, projectmanager = 1, reporting = 1, report_role_id = 10 WHERE username = 'admin';
+-- end 037
+
+-- 001 Contact (the CU back end's address screens, /ContentUpdate/tool/address/): the kind of contact a new
+-- address starts as (1 person, 2 company).
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('AddressType', '1');
+-- The contact mask (class 31) at the top of the object tree, whose events say what the address editor may do
+-- (add, update, delete, add employees): each allowed event has a workflow, here the standard one for all roles.
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (101, 'Kontakte', 31, 'Kontakte');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (0, 101, 1, 3, 1);
+INSERT INTO EVENT (event_id, eventname, class_id) VALUES
+    (101, 'Contact-AddNew', 31), (102, 'Contact-Update', 31), (103, 'Contact-Delete', 31), (104, 'Contact-AddNewEmployee', 31);
+INSERT INTO OBJ_WORKFLOW (obj_id, workflow_id, event_id, role_id, active) VALUES
+    (101, 1, 101, -1, 1), (101, 1, 102, -1, 1), (101, 1, 103, -1, 1), (101, 1, 104, -1, 1);
+-- end 001
+
+-- 024 Renmenex.ContentUpdate.WebServices.Public.Shop: the order number counter (PersistentIntegers 1) one below
+-- 025's orderNr_startingNumber, so that the first number handed out is the one the first saved order gets.
+INSERT INTO PersistentIntegers (Id, Value) VALUES (1, 999);
+-- end 024
+
+-- 029 Renmenex.ContentProperty.Web (with its library 002): the application runs as the CU back end, not as the
+-- intranet (ContentProperty_IntranetEnvironmentRunning false), so properties go to the database, not to ~/Xml.
+INSERT INTO UNDA_Settings (fk_CORE_Base_Client_id, SettingKey, SettingValue) VALUES (0, 'ContentProperty_IntranetEnvironmentRunning', 'false');
+INSERT INTO UNDA_Settings (fk_CORE_Base_Client_id, SettingKey, SettingValue) VALUES (0, 'ContentProperty_DefaultDocumentTypeId', '0');
+-- end 029

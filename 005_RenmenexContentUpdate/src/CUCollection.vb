@@ -273,6 +273,8 @@ Public Class CUEvent
     Dim mRoleId As Integer = -10
     Public Enum CU_EVENT
         Publish = 1
+        ' The content-monitoring event (013 SelectWorkflow's monitoring column).
+        EVENT_CU_CONTENT_MONITORING = 11
     End Enum
 
     Sub New()

@@ -16,11 +16,6 @@ Public Class IndexTree
             sqlParams(1).Value = contactId
 
             Dim connString As String = Utility.ConnString
-            ' BeginExecuteReader on .NET Framework needs Asynchronous Processing in the
-            ' connection string.
-            If connString.IndexOf("asynchronous processing=true", StringComparison.OrdinalIgnoreCase) < 0 Then
-                connString &= ";Asynchronous Processing=true"
-            End If
 
             conn = New SqlConnection(connString)
 
@@ -82,9 +77,6 @@ Public Class IndexTree
             sqlParams(3).Value = selectedObjID
 
             Dim connString As String = Utility.ConnString
-            If connString.IndexOf("asynchronous processing=true", StringComparison.OrdinalIgnoreCase) < 0 Then
-                connString &= ";Asynchronous Processing=true"
-            End If
 
             conn = New SqlConnection(connString)
 

@@ -223,7 +223,7 @@ Partial Public Class AddPart
 
                 For Each rlt As Relation In tmpObj.Relations
                     If rlt.ChildId = pageId Then
-                        rlt.Status = RelationStatus.FromDB
+                        rlt.Status = RelationStatus.None
                         Exit For
                     End If
                 Next
@@ -446,7 +446,7 @@ Partial Public Class AddPart
 
         Me.ReorderPlaceHolder(placeHolderId)
 
-        ObjAdmin.InsertRelation(placeHolderId, containerFrom.Id, RelationMode.Content, RelationType.Parent)
+        ObjAdmin.InsertRelation(placeHolderId, containerFrom.Id, RelationMode.Normal, RelationType.Hierarchical)
         containerFrom.GetRelationTo(placeHolderId).Position = position
     End Sub
 

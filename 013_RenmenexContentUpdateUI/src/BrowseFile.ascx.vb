@@ -24,7 +24,7 @@ Public Class BrowseFile
 
     Protected WithEvents BrowsePathLegend As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 
-    Dim CUObj As CUBusinessLogic.File
+    Dim CUObj As Renmenex.ContentUpdate.File
     Dim CUWeb As Obj
     'Diese Variable speichert den Name des Bildbrowse-Ordners
     Dim Folder As DirectoryInfo
@@ -65,7 +65,7 @@ Public Class BrowseFile
         End If
 
         'Get Object
-        CUObj = New CUBusinessLogic.File
+        CUObj = New Renmenex.ContentUpdate.File
         CUObj.Load(CInt(Request.QueryString("image_id")))
         CUObj.LanguageCode = Lang
 

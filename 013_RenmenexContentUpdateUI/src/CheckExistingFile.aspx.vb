@@ -65,7 +65,7 @@ Partial Class CheckExistingFile
         Dim isDisabled As String = CheckDisabled(File.ClassId, fn, templatepath)
         ' Class 9 files kept in the database are looked up only by path and raw name. The disk is
         ' not checked for them.
-        If File.ClassId = 9 AndAlso File.FileStore = FileStoreStatus.DB Then
+        If File.ClassId = 9 AndAlso File.FileStore = FileStoreStatus.Database Then
             Dim dbFile As New DBFile
             dbFile.Path = templatepath
             dbFile.Filename = filename

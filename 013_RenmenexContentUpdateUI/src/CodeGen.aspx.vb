@@ -51,7 +51,7 @@ Public Class CodeGen
         CodeLang = LanguageDropDown.SelectedItem.Value  ' "VBScript"
         ShowScript = ScriptCheckbox.Checked
         obj_id = CUPage.Id
-        If CUPage.ClassId = Nodes.NodeId.Container Then
+        If CUPage.ClassId = CUClass.Container Then
             ContainerGenerator(CodeLang)
         Else
             StartGenerator(CodeLang)
@@ -330,7 +330,7 @@ Public Class CodeGen
                 strCodeHead = STag & vbCr & " Response.Expires= 0" & vbCr
 
                 'Mail
-                If CUPage.ClassId = Nodes.NodeId.Maildirectory Then
+                If CUPage.ClassId = CUClass.Mail Then
 
                     isMail = True
                     strCodeHead = strCodeHead & " Set Page = Server.CreateObject(" & QT & "ContentUpdate.Mail" & QT & ")" & vbCr
@@ -344,7 +344,7 @@ Public Class CodeGen
                     ' Webseite
                     strCodeHead = strCodeHead & " Set Page = Server.CreateObject(" & QT & "ContentUpdate.Page" & QT & ")" & vbCr
 
-                    If CUPage.Parent.ClassId = Nodes.NodeId.SurveyDirectory Then
+                    If CUPage.Parent.ClassId = CUClass.Survey Then
                         strCodeHead = strCodeHead & " Set Survey = Server.CreateObject(" & QT & "ContentUpdate.Survey" & QT & ")" & vbCr
 
                     End If
@@ -359,7 +359,7 @@ Public Class CodeGen
                 strCodeHead = strCodeHead & "<script runat=" & QT & "server" & QT & " > " & vbCr
                 strPageLoad = "Sub Page_Load(Src As Object, E As EventArgs)" & vbCr
                 'Mail
-                If CUPage.ClassId = Nodes.NodeId.Maildirectory Then
+                If CUPage.ClassId = CUClass.Mail Then
 
                     isMail = True
                     strCodeHead = strCodeHead & "Dim " & PageName & " as ContentUpdate.Mail " & vbCr
@@ -374,7 +374,7 @@ Public Class CodeGen
                     ' Webseite
                     strCodeHead = strCodeHead & "Dim " & PageName & " as ContentUpdate.Page " & vbCr
                     strPageLoad = strPageLoad & vbTab & PageName & " = new ContentUpdate.Page()" & vbCr
-                    If CUPage.Parent.ClassId = Nodes.NodeId.SurveyDirectory Then
+                    If CUPage.Parent.ClassId = CUClass.Survey Then
                         strCodeHead = strCodeHead & "Dim " & PageName & " as ContentUpdate.Survey " & vbCr
 
                     End If
@@ -397,7 +397,7 @@ Public Class CodeGen
                 strCodeHead = strCodeHead & "<script runat=" & QT & "server" & QT & " > " & vbCr
                 strPageLoad = "void Page_Load(object sender, System.EventArgs e)" & vbCr & "{" & vbCr
                 'Mail
-                If CUPage.ClassId = Nodes.NodeId.Maildirectory Then
+                If CUPage.ClassId = CUClass.Mail Then
 
                     isMail = True
                     strCodeHead = strCodeHead & "Renmenex.ContentUpdate.Mail " & PageName & ";" & vbCr
@@ -412,7 +412,7 @@ Public Class CodeGen
                     strCodeHead = strCodeHead & "Renmenex.ContentUpdate.Page " & PageName & ";" & vbCr
                     strPageLoad = strPageLoad & vbTab & PageName & " = new Renmenex.ContentUpdate.Page();" & vbCr
                     ' Webseite
-                    If CUPage.Parent.ClassId = Nodes.NodeId.SurveyDirectory Then
+                    If CUPage.Parent.ClassId = CUClass.Survey Then
                         strCodeHead = strCodeHead & "Renmenex.ContentUpdate.Survey " & PageName & ";" & vbCr
                     End If
                 End If

@@ -28,7 +28,7 @@ Public Class CommonServices
             Dim DirObj As New Obj(DirId)
             Dim DirPageObj As New Page
 
-            For Each PageObj As Obj In DirObj.GetChildObjects(Obj.CuType.Page)
+            For Each PageObj As Obj In DirObj.GetChildObjects(CUClass.Page)
                 DirPageObj.Load(PageObj.Id)
                 UtilDirectory.DeletePageObject(DirPageObj)
             Next

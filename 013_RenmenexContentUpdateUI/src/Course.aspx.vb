@@ -189,7 +189,7 @@ Public Class Course
             e.Row.Cells(3).Text = Lesson.LessonTotal
             e.Row.Cells(4).Text = Lesson.LessonActiv
             e.Row.Cells(5).Text = Lesson.LessonAborted
-            If rowLessonObj.Relations(Relation.eRelation.IsChildOf).Status = RelationStatus.activ Then
+            If rowLessonObj.Relations(ParentTypes.ParPage).Status = RelationStatus.Published Then
                 statusImageName = "status_activ"
             End If
             e.Row.Cells(6).Text = "<a href=""page.aspx?parent_id=" + Obj.Id.ToString() + "&page_id=" + rowLessonObj.Id.ToString() + "&lang=" + Obj.LanguageCode.ToString() & "&WebID=" + Obj.WebId.ToString() + """><img src=""img/icon/" & statusImageName & ".gif"" border=""0"" /></a>"

@@ -67,7 +67,7 @@ Public Class DragNDrop
     Private Function MoveFromPlaceHolder(ByVal container As Obj, ByVal placeHolderId As Integer, ByVal sourcePlaceHoderId As Integer, ByVal position As Integer) As String
         ReorderPlaceHolder(placeHolderId)
         If placeHolderId <> sourcePlaceHoderId Then
-            ObjAdmin.InsertRelation(placeHolderId, container.Id, RelationMode.Link, RelationType.tree)
+            ObjAdmin.InsertRelation(placeHolderId, container.Id, RelationMode.Normal, RelationType.Hierarchical)
             container.DeleteRelationTo(sourcePlaceHoderId)
             ReorderPlaceHolder(sourcePlaceHoderId)
         End If
@@ -77,7 +77,7 @@ Public Class DragNDrop
 
     Private Function RelationToPlaceHolder(ByVal container As Obj, ByVal placeHolderId As Integer, ByVal position As Integer)
         ReorderPlaceHolder(placeHolderId)
-        ObjAdmin.InsertRelation(placeHolderId, container.Id, RelationMode.Terminaliaschips, RelationType.tree)
+        ObjAdmin.InsertRelation(placeHolderId, container.Id, RelationMode.Normal, RelationType.Hierarchical)
         container.GetRelationTo(placeHolderId).Position = position
         Return "reload"
     End Function

@@ -4,7 +4,7 @@ Public Class FileCategoriesForm
     Inherits System.Web.UI.Page
 
     'Declarations
-    Private CULabelling As Labelling
+    Private CULabelling As Labelling.Labelling
     Private MaskLanguage As Integer
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -14,7 +14,7 @@ Public Class FileCategoriesForm
             MaskLanguage = Identity.UILanguageId
         Catch ex As Exception
         End Try
-        CULabelling = New Labelling(MaskLanguage)
+        CULabelling = New Labelling.Labelling(MaskLanguage)
 
         'Init Tabbar
         InitTabbar()

@@ -24,7 +24,7 @@ Public Class FileManager
     Dim pathLabel As HtmlContainerControl
     Dim Path As String = String.Empty
     Dim MaskLanguage As String = String.Empty
-    Public CULabelling As Labelling
+    Public CULabelling As Labelling.Labelling
 
     Dim seleted As String = String.Empty
     Dim allImageFiles As String = ","
@@ -64,7 +64,7 @@ Public Class FileManager
             MaskLanguage = CStr(Identity.UILanguageId)
         Catch
         End Try
-        CULabelling = New Labelling(MaskLanguage)
+        CULabelling = New Labelling.Labelling(MaskLanguage)
 
         If Not IsPostBack Then
             Labelling()
@@ -251,7 +251,7 @@ Public Class FileManager
 
     Private Sub NewFileButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NewFileButton.Click
         Dim oFile As FileStream
-        oFile = File.Create(Path & "\" & NewFileTextBox.Text)
+        oFile = System.IO.File.Create(Path & "\" & NewFileTextBox.Text)
         oFile.Close()
         Response.Redirect(Replace(Request.Url.AbsoluteUri.ToString, "new", ""))
     End Sub
@@ -263,7 +263,7 @@ Public Class FileManager
             If items(0) = "folder" Then
                 Directory.Delete(Utility.AddLastSlash(Path) & items(1), True)
             ElseIf items(0) = "file" Then
-                File.Delete(Utility.AddLastSlash(Path) & items(1))
+                System.IO.File.Delete(Utility.AddLastSlash(Path) & items(1))
             End If
         Next
 
@@ -325,7 +325,7 @@ Public Class FileManager
                         zip1.AddFile(SerParentPath + items(1), "")
                     End If
                 Next
-                Using fs1 As Stream = File.Create(SerParentPath + zipFileName)
+                Using fs1 As Stream = System.IO.File.Create(SerParentPath + zipFileName)
                     zip1.Save(fs1)
                 End Using
             End Using

@@ -184,7 +184,7 @@ Partial Public Class fileupload
                 If Request.QueryString("delete") Is Nothing Then
                     If Request.QueryString("setFile") Is Nothing Then
                         Dim oldFilename As String = File.Properties("Filename").Value
-                        If (File.FileStore = FileStoreStatus.dbfile) Then
+                        If (File.FileStore = FileStoreStatus.Database) Then
                             Dim newDBFile As DBFile
                             newDBFile = New DBFile
                             newDBFile.Path = File.Properties("templatepath").Value
@@ -406,7 +406,7 @@ Partial Public Class fileupload
         Else
             File.Properties("Legend").Value = EditorReplaceUmlaut(ConvertSpecialCharacterToHtmlEntites(Legend.Text, False))
 
-            If File.FileStore = FileStoreStatus.dbfile Then
+            If File.FileStore = FileStoreStatus.Database Then
                 Dim newDBFile As DBFile = New DBFile
                 newDBFile.Path = File.Properties("templatepath").Value
                 newDBFile.Filename = File.FileName
@@ -454,11 +454,11 @@ Partial Public Class fileupload
             If File.ContentPropertyId > 0 Then
                 Dim contentProperty As Obj
                 Dim ccObj As Obj
-                ccObj = GetNearestParent(File.Id, CUClass.ContentClass)
+                ccObj = GetNearestParent(File.Id, ObjectClasses.ContentField)
                 If Not ccObj Is Nothing Then
                     If ccObj.Id > 0 Then
                         'select ten contentproperty object
-                        contentProperty = ccObj.GetChildObjects(CUClass.PropertyClass).Cast(Of Obj).FirstOrDefault(Function(f) f.ObjName.Equals(ContentPropertiesUtility.GetDocumentListDescName(), StringComparison.OrdinalIgnoreCase))
+                        contentProperty = ccObj.GetChildObjects(ObjectClasses.AttribText).Cast(Of Obj).FirstOrDefault(Function(f) f.ObjName.Equals(ContentPropertiesUtility.GetDocumentListDescName(), StringComparison.OrdinalIgnoreCase))
 
                         If Not contentProperty Is Nothing Then
                             contentProperty.Properties("Value").Value = File.Properties("Legend").Value

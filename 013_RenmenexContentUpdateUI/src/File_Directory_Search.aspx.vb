@@ -117,7 +117,7 @@ Public Class FileDirectorySearch
 
             Dim di As New DirectoryInfo(TempUploadedPath)
             Dim listDirectories = di.GetDirectories
-            For Each dir In listDirectories
+            For Each dir As DirectoryInfo In listDirectories
                 Return dir.Name
             Next
             Return ""
@@ -782,7 +782,7 @@ Public Class FileDirectorySearch
     Private Sub startRetreiveProcess(ByVal pageObj As Page, ByVal retreivePath As String, ByRef newRootId As Integer, ByVal isReplaceFileIfExist As Boolean)
         Try
 
-            Dim retriever As RetrieveFileExtended = New RetrieveFileExtended()
+            Dim retriever As Renmenex.ContentUpdate.RetrieveFileExtended = New Renmenex.ContentUpdate.RetrieveFileExtended()
             Try
                 Dim defaultPageId As Integer = UtilDirectory.GetDefaultPage(pageObj).Id
                 Dim defaultPartId As Integer = UtilDirectory.GetDefaultPart(pageObj).Id

@@ -17,8 +17,8 @@ Public Class FindCUControl
     End Sub
 
     Protected Sub btnFindByID_Click(sender As Object, e As EventArgs) Handles btnFindByID.Click
-        Dim pId As [Integer] = 0
-        If [Integer].TryParse(tbSearchtext.Text, pId) Then
+        Dim pId As Integer = 0
+        If Integer.TryParse(tbSearchtext.Text, pId) Then
             Dim objCU As New Obj()
             objCU.LanguageCode = 1
             objCU.Load(pId)

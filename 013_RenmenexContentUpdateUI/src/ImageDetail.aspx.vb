@@ -290,11 +290,11 @@ Public Class ImageDetail
 
         If currentObj IsNot Nothing Then
             Dim filenm As String = Server.MapPath(currentObj.Properties("templatepath").Value) & FileName
-            If currentObj.FileStore = FileStoreStatus.Document Then
+            If currentObj.FileStore = FileStoreStatus.Database Then
                 Dim doc_id As Integer = CubFile.GetDocumentStoreID(Folder, FileName)
                 If doc_id > 0 Then
                     Dim docFile As New CubFile
-                    docFile.LoadByFilePath(Folder, FileName, FileStoreStatus.Document)
+                    docFile.LoadByFilePath(Folder, FileName, FileStoreStatus.Database)
 
                     ltrFileName.Text = Server.HtmlEncode(docFile.FileName() & docFile.ReferFileName)
                     ltrSize.Text = docFile.FileSize.ToString("N2") & " kb"

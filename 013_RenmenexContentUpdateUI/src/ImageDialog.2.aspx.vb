@@ -31,11 +31,10 @@ Partial Public Class ImageDialog
 
 #Region "Class Members"
     ''' <summary>
-    ''' The namespace is needed because both System.Drawing and System.Web.UI.WebControls are
-    ''' imported and both define Image. Without it the bare name Image is ambiguous. This field
-    ''' holds the web control, not a System.Drawing bitmap.
+    ''' The image object the dialog edits (the content class Image, not the web control or a
+    ''' System.Drawing bitmap, whose names it shares).
     ''' </summary>
-    Private imageObj As WebControls.Image = New WebControls.Image
+    Private imageObj As Renmenex.ContentUpdate.Image = New Renmenex.ContentUpdate.Image
     ''' <summary>
     ''' This list starts empty on every request, including postbacks. Anything placed in it is gone
     ''' on the next request unless it is built again.

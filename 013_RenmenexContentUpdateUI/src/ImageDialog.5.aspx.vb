@@ -215,7 +215,7 @@ Partial Class ImageDialog
                         Do
                             tmpFileName = fileNameOnlyNoneUnicode.Replace(".", cnt & ".")
                             cnt = cnt + 1
-                        Loop While File.Exists(physicalPath & tmpFileName)
+                        Loop While System.IO.File.Exists(physicalPath & tmpFileName)
 
                         tmpFileName = SaveFile(tmpFileName)
 
@@ -311,7 +311,7 @@ Partial Class ImageDialog
 
             Else
                 Try
-                    File.Delete(dir & filename)
+                    System.IO.File.Delete(dir & filename)
                 Catch
                 End Try
 

@@ -103,7 +103,7 @@ Partial Public Class ImageDialog
         CubImage.LoadByFilePath(tempPath, fileName)
         If CubImage.ImageID > 0 Then
 
-            If result = Status.Deleted Then
+            If result = Status.None Then
                 CubImage.Inused = False
                 CubImage.Disabled = False
             Else

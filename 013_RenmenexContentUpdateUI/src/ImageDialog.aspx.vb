@@ -17,9 +17,5 @@ Partial Public Class ImageDialog
 
     Dim inusedImages As Generic.List(Of String)
 
-    Dim TooltipImageWidth As Integer
-    Dim TooltipImageHeight As Integer
-
-    Public ContentProperty As String
 
 End Class

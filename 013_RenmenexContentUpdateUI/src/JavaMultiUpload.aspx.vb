@@ -36,7 +36,7 @@ Partial Public Class JavaMultiUpload
                 Response.End()
             End If
 
-            If Security.IsNLContactUser Or Request.QueryString("token") IsNot Nothing Then
+            If Renmenex.ContentUpdate.Security.IsNLContactUser Or Request.QueryString("token") IsNot Nothing Then
                 Dim token As String = Request.QueryString("token")
                 Dim webServiceUrl As String = System.Configuration.ConfigurationManager.AppSettings("WebServiceDocumentManagerRoot") & "/document/IsAllowedToDoAction/"
                 'ACTION UPLOAD: iActionId = 7
@@ -123,7 +123,7 @@ Partial Public Class JavaMultiUpload
     End Function
 
     Protected Function includeSubFolder() As Boolean
-        If Security.IsNLContactUser() Then
+        If Renmenex.ContentUpdate.Security.IsNLContactUser() Then
             Return False
         End If
 

@@ -33,7 +33,7 @@ Partial Class JavaUpload
 
     Private ReadOnly Property UserName() As String
         Get
-            If Security.IsNLContactUser Or Request.QueryString("token") IsNot Nothing Then
+            If Renmenex.ContentUpdate.Security.IsNLContactUser Or Request.QueryString("token") IsNot Nothing Then
                 If String.IsNullOrEmpty(NLUserName) Then
                     Dim baseUri As String = String.Concat(ConfigurationManager.AppSettings("WebServiceDocumentManagerRoot"), "/token/GetUserID/")
                     Dim tokenRequest As System.Net.WebRequest = System.Net.WebRequest.Create(String.Concat(baseUri, Request.QueryString("token")))
@@ -41,7 +41,7 @@ Partial Class JavaUpload
                         Using reader As System.IO.StreamReader = New System.IO.StreamReader(tokenResponse.GetResponseStream())
                             Dim userID As Integer = Integer.Parse(reader.ReadToEnd)
                             If userID >= 0 Then
-                                NLUserName = Security.GetUploadAuthor(userID)
+                                NLUserName = Renmenex.ContentUpdate.Security.GetUploadAuthor(userID)
                             Else
                                 Throw New Exception("The token is not valid.")
                             End If
@@ -184,7 +184,7 @@ Partial Class JavaUpload
             Dim newEntry As New Obj
             Dim newFile As New Obj()
             Dim allFileNames As New List(Of String)
-            Dim isFileStoreDocument As Boolean = directoryPage.FileStore.Equals(Renmenex.ContentUpdate.KUBconstants.FileStoreStatus.DocumentStore)
+            Dim isFileStoreDocument As Boolean = directoryPage.FileStore.Equals(FileStoreStatus.Database)
             If fileList Is Nothing Then
                 Return
             End If
@@ -299,7 +299,7 @@ Partial Class JavaUpload
                     Continue For
                 End If
 
-                If Security.IsNLContactUser Or Request.QueryString("token") IsNot Nothing Then
+                If Renmenex.ContentUpdate.Security.IsNLContactUser Or Request.QueryString("token") IsNot Nothing Then
                     addFileToPageDirectory(mainPageDirectory, DirectCast(incommingUploadStructure(itemKey), List(Of String)))
                     Continue For
                 End If
@@ -367,12 +367,12 @@ Partial Class JavaUpload
         Dim path As String = ""
         Dim targetPageDirectories As ContentUpdate.Objects
         UtilDirectory.RepairDirectoryPage(pageDirectory, defaultPart)
-        For Each childDirectory As Obj In pageDirectory.GetChildObjects(CUClass.PageDirectory)
+        For Each childDirectory As Obj In pageDirectory.GetChildObjects(CUClass.Page)
             ParentPath(childDirectory, pageDirectory.Id, path)
             If Not directoryHas.ContainsKey(path) Then
                 directoryHas.Add(path, New List(Of String))
             End If
-            targetPageDirectories = childDirectory.GetChildObjects(CUClass.ObjSet)
+            targetPageDirectories = childDirectory.GetChildObjects(CUClass.ObjectSet)
             If targetPageDirectories.Count > 0 Then
                 fileDirectory = targetPageDirectories.Item(1)
             Else
@@ -404,7 +404,7 @@ Partial Class JavaUpload
         Dim allDirectoryPaths As String() = findDirectoryPath.Split(delimitor)
         Dim path As String = ""
 
-        For Each directoryPage As Obj In rootDirectoryPage.GetDirectChildObjects(CUClass.PageDirectory)
+        For Each directoryPage As Obj In rootDirectoryPage.GetDirectChildObjects(CUClass.Page)
             If directoryPage.Caption.Equals(allDirectoryPaths.GetValue(allDirectoryPaths.Length - 1).ToString, StringComparison.OrdinalIgnoreCase) Then
                 If isParentDirectory(rootDirectoryPage.Id, directoryPage) Then
                     If directoryPage.Status_Obj <> 1 Then
@@ -445,7 +445,7 @@ Partial Class JavaUpload
             existedFile.Properties("Size").Value = (newFile.Length / 1000).ToString("f2")
             existedFile.Properties("Date").Value = Date.Now.ToString()
             existedFile.Properties("Author").Value = Identity.IdentityName
-            If existedFile.FileStore = Renmenex.ContentUpdate.KUBconstants.FileStoreStatus.DocumentStore Then
+            If existedFile.FileStore = FileStoreStatus.Database Then
                 UtilDirectory.InsertDocumentStore(newFile, parentDage, UtilCommon.MimeType(newFile.Extension))
             End If
         Catch ex As Exception

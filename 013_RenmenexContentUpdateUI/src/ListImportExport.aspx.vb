@@ -121,7 +121,7 @@ Public Partial Class ListImportExport
         Dim backupFileName As String = txtBackupFileName.Text.Trim()
 
         If (ExcelRadio.Checked = True) Then
-            Importer.ExportList(ContentImporter.FileType.XLS, backupFileName)
+            Importer.ExportList(ContentImporter.FileType.Excel, backupFileName)
             que = "application/xls"
         ElseIf (CSVRadio.Checked = True) Then
             Importer.ExportList(ContentImporter.FileType.CSV, backupFileName)
@@ -324,7 +324,7 @@ Public Partial Class ListImportExport
 
             Case "1" 'Button export
                 If ExcelRadio.Checked = True Then
-                    Importer.ExportList(ContentImporter.FileType.XLS, backupFileName)
+                    Importer.ExportList(ContentImporter.FileType.Excel, backupFileName)
                 ElseIf CSVRadio.Checked = True Then
                     Importer.ExportList(ContentImporter.FileType.CSV, backupFileName)
                 End If

@@ -47,7 +47,7 @@ Partial Public Class LoadContentListData
     '''Automatisch generiertes Feld.
     '''Zum Ändern Feldeclaration aus der Designerdatei in eine Code-Behind-Datei verschieben.
     '''</remarks>
-    Protected WithEvents grdData As Global.Renmenex.ContentUpdate.UI.ExGridView
+    Protected WithEvents grdData As Global.Renmenex.ContentUpdate.ExGridView
 
     '''<summary>
     '''btnCheckAll-Steuerelement.

@@ -26,8 +26,8 @@ Public Class Login
                             Using reader As New StreamReader(response.GetResponseStream())
                                 Dim id As Integer = Integer.Parse(reader.ReadToEnd())
                                 If id >= 0 Then
-                                    If Security.Validate(id) Then
-                                        Response.Redirect(tvUrl, True)
+                                    If Renmenex.ContentUpdate.Security.Validate(id) Then
+                                        Me.Response.Redirect(tvUrl, True)
                                     End If
                                 End If
                             End Using
@@ -72,7 +72,7 @@ Public Class Login
                 Dim vPos As Integer = 0
                 vPos = InStr(UserName, "\")
                 If vPos > 0 Then UserName = Mid(UserName, vPos + 1)
-                If Security.Validate(UserName, "nt") Then
+                If Renmenex.ContentUpdate.Security.Validate(UserName, "nt") Then
                 End If
             End If
         End If
@@ -82,9 +82,9 @@ Public Class Login
     Protected Sub Login1_LoggedIn(ByVal sender As Object, ByVal e As System.EventArgs) Handles Login1.LoggedIn
         ' Bisher: Validate Username and Password immediatelly
         ' Web-User must be in CO_User Table !!
-        Security.Validate(Login1.UserName, Login1.Password)
+        Renmenex.ContentUpdate.Security.Validate(Login1.UserName, Login1.Password)
 
-        Security.Validate(Login1.UserName, Login1.Password)
+        Renmenex.ContentUpdate.Security.Validate(Login1.UserName, Login1.Password)
         UtilCommon.RefresshDefaultLanguage()
 
         'ContactAccess Protokollierung

@@ -85,7 +85,7 @@ Public Class ObjectInfo
         Me.ClassImage.ImageUrl = mPrefixLink & "img/class/class" & Obj.ClassId & ".gif"
 
         ' PREVIEW / PUBLISH
-        If Obj.ClassId = ObjectClass.Document Then
+        If Obj.ClassId = CUClass.File Then
 
             Me.btnPreview.Value = CULabelling.getString("PreviewButton")
 
@@ -108,7 +108,7 @@ Public Class ObjectInfo
             End If
 
 
-        ElseIf Obj.ClassId = ObjectClass.Newsletter Then
+        ElseIf Obj.ClassId = COID.Newsletter Then
 
             If IsPostBack = False Then
                 Me.btnPublish.Visible = False

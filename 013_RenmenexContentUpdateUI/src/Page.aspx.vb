@@ -245,7 +245,7 @@ Partial Public Class PageEditor
         ' $Jira.Issue: PAIT2-1681
         If Not String.IsNullOrEmpty(Request.QueryString("fromList")) Then
             btnBackToList.Visible = True
-            btnBackToList.OnClientClick = String.Format("javacript:window.location=""{0}""; return false;", Web.HttpUtility.JavaScriptStringEncode(GetBackUrl(Web.HttpUtility.UrlDecode(Request.QueryString("backUrl")))))
+            btnBackToList.OnClientClick = String.Format("javacript:window.location=""{0}""; return false;", System.Web.HttpUtility.JavaScriptStringEncode(GetBackUrl(System.Web.HttpUtility.UrlDecode(Request.QueryString("backUrl")))))
             _fromContentList = True
         End If
     End Sub

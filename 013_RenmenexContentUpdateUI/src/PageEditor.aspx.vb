@@ -40,7 +40,6 @@ Partial Public Class PageEditor
     Private Mode As Integer
 
     'contains an arraylist of integers, the integers are ElementIDs of elements that have been published but are not live yet
-    Private DisplayOutputLanguages As Boolean
     Private NewsletterObj As Newsletter
 
     ''' <summary>

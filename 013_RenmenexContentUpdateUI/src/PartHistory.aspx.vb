@@ -14,9 +14,9 @@ Imports Renmenex.Labelling
 Public Class PartHistory
     Inherits System.Web.UI.Page
 
-    Private CUPage As Renmenex.ContentUpdate.UI.Page
+    Private CUPage As Renmenex.ContentUpdate.Page
     Dim MaskLanguage As String = "0"
-    Dim CULabelling As Labelling
+    Dim CULabelling As Labelling.Labelling
     Dim mContainer As New Container
     Private intLanguageID As Integer = UtilCommon.GetDefaultLanguage()
     Private strPath As String = String.Empty
@@ -45,7 +45,7 @@ Public Class PartHistory
     Public Sub Page_Init(ByVal [Src] As Object, ByVal E As EventArgs) Handles MyBase.Init
         InitializeComponent()
 
-        CUPage = New Renmenex.ContentUpdate.UI.Page()
+        CUPage = New Renmenex.ContentUpdate.Page()
         ' Response.Redirect ends the response by default, so the rest of the setup does not run
         ' for this request.
         If Not CUPage.LanguageCheck Then
@@ -59,7 +59,7 @@ Public Class PartHistory
         Catch
         End Try
 
-        CULabelling = New Labelling(CInt(MaskLanguage))
+        CULabelling = New Labelling.Labelling(CInt(MaskLanguage))
         TitleLabel.InnerText = CUPage.Caption
 
         If Request.QueryString("Path") IsNot Nothing Then
@@ -172,7 +172,7 @@ Public Class PartHistory
             End If
             Response.Redirect(backUrl)
         Catch ex As Exception
-            Renmenex.DevLog.Write("PartHistory.btnBack_Click", ex.Message)
+            DevLog.Write("PartHistory.btnBack_Click", ex.Message)
         End Try
     End Sub
 
@@ -227,7 +227,7 @@ Public Class PartHistory
                 Response.Redirect(historyUrl)
             End If
         Catch ex As Exception
-            Renmenex.DevLog.Write("PartHistory.btnShow_Click", ex.Message)
+            DevLog.Write("PartHistory.btnShow_Click", ex.Message)
         End Try
     End Sub
 

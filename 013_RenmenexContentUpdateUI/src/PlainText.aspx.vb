@@ -42,7 +42,7 @@ Public Class PlainText
         MaskLanguage = "0"
         ' If the UI language cannot be read, the labels fall back to language id 0.
         Try
-            MaskLanguage = CStr(Renmenex.Labelling.Identity.UILanguageId)
+            MaskLanguage = CStr(Identity.UILanguageId)
         Catch ex As Exception
 
         End Try

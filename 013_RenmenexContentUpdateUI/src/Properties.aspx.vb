@@ -479,15 +479,15 @@ Public Class Properties
 
         Dim parentPath As String = String.Empty
 
-        If Me.Obj.ClassId = ObjectClass.ClassId.Image OrElse Me.Obj.ClassId = ObjectClass.ClassId.File OrElse Me.Obj.ClassId = ObjectClass.ClassId.Page Then
+        If Me.Obj.ClassId = CUClass.Image OrElse Me.Obj.ClassId = CUClass.File OrElse Me.Obj.ClassId = CUClass.Page Then
             oldFileName = Me.Obj.Properties("Filename").Value
             oldTemplatePath = Me.Obj.Properties("templatePath").Value
             oldFileStore = Me.Obj.FileStore
 
             parentPath = Me.Obj.Properties("Path").Value
 
-            If Not Me.Obj.ClassId = ObjectClass.ClassId.Page Then
-                Dim pageColl As Objects = Me.Obj.GetChildObjects(0, False, ObjectClass.ClassId.Page)
+            If Not Me.Obj.ClassId = CUClass.Page Then
+                Dim pageColl As Objects = Me.Obj.GetChildObjects(0, False, CUClass.Page)
                 If pageColl IsNot Nothing AndAlso pageColl.Count > 0 Then
                     Dim pntPageObj As Obj = Nothing
                     Dim mPageObject As PhysicalFileDto = Nothing
@@ -496,7 +496,7 @@ Public Class Properties
                         listPntList.Add(mPageObject)
                     Next
                 End If
-                If (pageColl Is Nothing OrElse pageColl.Count = 0) AndAlso Me.Obj.ClassId = ObjectClass.ClassId.Image Then
+                If (pageColl Is Nothing OrElse pageColl.Count = 0) AndAlso Me.Obj.ClassId = CUClass.Image Then
                     Dim mPageObject = New PhysicalFileDto(Me.Obj)
                     listPntList.Add(mPageObject)
                 End If
@@ -529,9 +529,9 @@ Public Class Properties
                                         CheckCreateProperty(Me.Obj.Properties(Item.ItemIndex + 1), Utility.ToYearMonDayDate(val))
                                         Me.Obj.Properties(Item.ItemIndex + 1).Value = Utility.ToYearMonDayDate(val)
                                     End If
-                                ElseIf (Me.Obj.ClassId = ObjectClass.ClassId.File AndAlso Me.Obj.Properties(Item.ItemIndex + 1).PropId = ObjectProperty.PropertyId.Description) _
-                                    Or (Me.Obj.ClassId = ObjectClass.ClassId.Image AndAlso Me.Obj.Properties(Item.ItemIndex + 1).PropId = ObjectProperty.PropertyId.Description) _
-                                    Or (Me.Obj.ClassId = ObjectClass.ClassId.Folder AndAlso Me.Obj.Properties(Item.ItemIndex + 1).PropId = ObjectProperty.PropertyId.Legend) Then
+                                ElseIf (Me.Obj.ClassId = CUClass.File AndAlso Me.Obj.Properties(Item.ItemIndex + 1).PropId = ObjectProperty.PropertyId.Description) _
+                                    Or (Me.Obj.ClassId = CUClass.Image AndAlso Me.Obj.Properties(Item.ItemIndex + 1).PropId = ObjectProperty.PropertyId.Description) _
+                                    Or (Me.Obj.ClassId = ObjectClasses.Folder AndAlso Me.Obj.Properties(Item.ItemIndex + 1).PropId = ObjectProperty.PropertyId.Legend) Then
                                     Dim valEscapePlainText As String = Utility.EditorReplaceUmlaut(UtilCommon.ConvertSpecialCharacterToHtmlEntites(val, False), False)
                                     CheckCreateProperty(Me.Obj.Properties(Item.ItemIndex + 1), valEscapePlainText)
                                     Me.Obj.Properties(Item.ItemIndex + 1).Value = valEscapePlainText
@@ -561,7 +561,7 @@ Public Class Properties
                         Dim formerValue As String = Me.Obj.Properties(Item.ItemIndex + 1).Value
                         CheckCreateProperty(Me.Obj.Properties(Item.ItemIndex + 1), val2)
                         Me.Obj.Properties(Item.ItemIndex + 1).Value = val2
-                        If Me.Obj.ClassId = ObjectClass.ClassId.Page AndAlso Me.Obj.Properties(Item.ItemIndex + 1).Name.Equals("PageDeleteType") Then
+                        If Me.Obj.ClassId = CUClass.Page AndAlso Me.Obj.Properties(Item.ItemIndex + 1).Name.Equals("PageDeleteType") Then
                             UtilDirectory.SetPageDeleteType(Me.Obj.Id, Not val2 = "0")
                         End If
                         If Me.Obj.ClassId = 4 Then
@@ -584,9 +584,9 @@ Public Class Properties
                                 End If
                             End If
                             Dim fileName = Me.Obj.Properties("Filename").Value
-                            If Me.Obj.ClassId = ObjectClass.ClassId.Image Then
+                            If Me.Obj.ClassId = CUClass.Image Then
                                 Me.Obj.UpdateImageStatus(pagePath.Trim(), fileName.Trim(), val2)
-                            ElseIf Me.Obj.ClassId = ObjectClass.ClassId.File Then
+                            ElseIf Me.Obj.ClassId = CUClass.File Then
                                 Me.Obj.UpdateFileStatus(pagePath.Trim(), fileName.Trim(), val2, Me.Obj.FileStore)
                             End If
                         End If
@@ -595,9 +595,9 @@ Public Class Properties
             End If
         Next
         Dim newFileName As String = RenameFileName()
-        If Me.Obj.ClassId = ObjectClass.ClassId.Image Then
+        If Me.Obj.ClassId = CUClass.Image Then
             UpdateCubImages(oldFileName, oldTemplatePath, newFileName)
-        ElseIf Me.Obj.ClassId = ObjectClass.ClassId.File Then
+        ElseIf Me.Obj.ClassId = CUClass.File Then
             UpdateCubFiles(oldFileName, oldTemplatePath, newFileName, oldFileStore)
             Dim fileObject As New File()
             fileObject.Load(Me.Obj.Id)
@@ -606,12 +606,12 @@ Public Class Properties
             UtilFile.SendPDFConvertRequest(fileObject)
         End If
 
-        If Me.Obj.ClassId = ObjectClass.ClassId.Image OrElse Me.Obj.ClassId = ObjectClass.ClassId.File OrElse Me.Obj.ClassId = ObjectClass.ClassId.Page Then
+        If Me.Obj.ClassId = CUClass.Image OrElse Me.Obj.ClassId = CUClass.File OrElse Me.Obj.ClassId = CUClass.Page Then
 
             Dim fileName As String = Me.Obj.Properties("Filename").Value
             Dim strPath As String = Me.Obj.Properties("Path").Value
 
-            If Me.Obj.ClassId = ObjectClass.ClassId.Page Then
+            If Me.Obj.ClassId = CUClass.Page Then
                 UtilCommon.ChangePublishedPagesToDeleteStatus(Me.Obj.Id, Me.Obj.ClassId, oldFileName, parentPath, fileName, strPath)
 
                 If Not oldFileName.Equals(fileName.Trim(), StringComparison.OrdinalIgnoreCase) Then
@@ -637,7 +637,7 @@ Public Class Properties
             UtilCommon.UpdateParentPagename(Nothing, Me.Obj.Parent.Fields)
         End If
 
-        If Me.Obj.ClassId = ObjectClass.ClassId.Page AndAlso AllowUrlRewrite() Then
+        If Me.Obj.ClassId = CUClass.Page AndAlso AllowUrlRewrite() Then
             Dim urlRewriteDto As UrlRewriteDto = UrlRewriteUtils.AssignUrlRewriteDto(Me.Obj.Id, Me.Obj.LanguageCode, Me.Obj.ObjName, Me.Obj.Properties("UrlRewrite").Value, UrlRewriteUtils.MakeUrlRewritePageLivePath(Me.Obj), Identity.ContactId)
             urlRewriteDto.UndaObjectPageId = Me.Obj.Id
             UrlRewriteUtils.UpdateUrlRewrite(urlRewriteDto)
@@ -707,16 +707,16 @@ Public Class Properties
         Dim listDeleteImage As New Dictionary(Of String, KeyValuePair(Of String, String))
         Dim listDeleteFile As New Dictionary(Of Int32, KeyValuePair(Of CubFile, FileStoreStatus))
 
-        Dim ImageColl As Objects = Me.Obj.GetChildObjects(ObjectClass.ClassId.Image, True)
-        Dim FileColl As Objects = Me.Obj.GetChildObjects(ObjectClass.ClassId.File, True)
+        Dim ImageColl As Objects = Me.Obj.GetChildObjects(CUClass.Image, True)
+        Dim FileColl As Objects = Me.Obj.GetChildObjects(CUClass.File, True)
 
         Dim physicalFileColl = UtilCommon.GetDeleteResourceFiles(Me.Obj)
 
-        If Me.Obj.ClassId = ObjectClass.ClassId.Image Then
+        If Me.Obj.ClassId = CUClass.Image Then
             ImageColl.Add(Me.Obj)
         End If
 
-        If Me.Obj.ClassId = ObjectClass.ClassId.File Then
+        If Me.Obj.ClassId = CUClass.File Then
             FileColl.Add(Me.Obj)
         End If
 
@@ -750,7 +750,7 @@ Public Class Properties
             UtilDirectory.DeleteFileObject(objFile)
         Next
         Dim currPageObject As Obj = Nothing
-        If Me.Obj.ClassId = ObjectClass.ClassId.BlogPage Then
+        If Me.Obj.ClassId = CUClass.BlogPage Then
             BlogUtil.DeleteBlogPage(Me.Obj)
         ElseIf (Me.Obj.ClassId = 4) Then
             currPageObject = BlogUtil.GetBlogPageByImage(Me.Obj)
@@ -795,7 +795,7 @@ Public Class Properties
     End Sub
 
     Private Sub AutoLoadObjectSet(ByVal o As Obj, ByVal lang As Integer)
-        If o.ClassId = ObjectClass.ClassId.Set Then
+        If o.ClassId = CUClass.ObjectSet Then
             Utility.ImportData(o.Parent, o.Id, lang, True)
         End If
         Dim objData As Objects = o.GetChildObjects()
@@ -891,7 +891,7 @@ Public Class Properties
                     img.LoadByFilePath(tempPath, referName)
                     If img.ImageID > 0 Then
                         Me.Upd_CubImage(img, fileName, referName, parentPath, fileInfo.Length)
-                        UtilCommon.UpdateObj_Prop_Value_FileName(tempPath, fileName, referName, ObjectClass.ClassId.Image)
+                        UtilCommon.UpdateObj_Prop_Value_FileName(tempPath, fileName, referName, CUClass.Image)
                     Else
                         img.LoadByReferFilePath(tempPath, referName)
                         If img.ImageID > 0 Then
@@ -913,10 +913,10 @@ Public Class Properties
         cubImg.LoadByFilePath(tempPath, fileName)
         If cubImg.ImageID > 0 Then
             Dim imgStatus As Status = Me.Obj.CheckStatus(tempPath, fileName)
-            If imgStatus = Status.Used Then
+            If imgStatus = Status.Disable Then
                 cubImg.Inused = True
                 cubImg.Disabled = True
-            ElseIf imgStatus = Status.UnderUsed Then
+            ElseIf imgStatus = Status.Enable Then
                 cubImg.Inused = True
                 cubImg.Disabled = False
             Else
@@ -1007,7 +1007,7 @@ Public Class Properties
                         cubFi.LoadByFilePath(tempPath, referName, Me.Obj.FileStore)
                         If cubFi.FileID > 0 Then
                             Upd_CubFile(cubFi, fileName, referName, parentPath, fileInfo.Length, fileInfo.Extension)
-                            UtilCommon.UpdateObj_Prop_Value_FileName(tempPath, fileName, referName, ObjectClass.ClassId.File)
+                            UtilCommon.UpdateObj_Prop_Value_FileName(tempPath, fileName, referName, CUClass.File)
                         Else
                             cubFi.LoadByReferFilePath(tempPath, referName, Me.Obj.FileStore)
                             If cubFi.FileID > 0 Then
@@ -1028,7 +1028,7 @@ Public Class Properties
                         Dim cubFi As New CubFile()
                         cubFi.CopyFromDocumentStoreToCubFiles(tempPath, fileName, referName, Me.Obj.Properties("Path").Value)
 
-                        UtilCommon.UpdateObj_Prop_Value_FileName(tempPath, fileName, referName, ObjectClass.ClassId.File)
+                        UtilCommon.UpdateObj_Prop_Value_FileName(tempPath, fileName, referName, CUClass.File)
                     End If
                 End If
 
@@ -1057,10 +1057,10 @@ Public Class Properties
         cubFi.LoadByFilePath(tempPath, fileName)
         If cubFi.FileID > 0 Then
             Dim fileStatus As Status = Me.Obj.CheckFileStatus(tempPath, fileName)
-            If fileStatus = Status.Used Then
+            If fileStatus = Status.Disable Then
                 cubFi.Inused = True
                 cubFi.Disabled = True
-            ElseIf fileStatus = Status.UnderUsed Then
+            ElseIf fileStatus = Status.Enable Then
                 cubFi.Inused = True
                 cubFi.Disabled = False
             Else
@@ -1077,9 +1077,9 @@ Public Class Properties
         If cubFi Is Nothing Then Return
         If (cubFi.FileID > 0) Then
             Dim fileStatus As Status = (New Obj().CheckFileStatus(cubFi.TemplatePath, cubFi.FileName, fileStore))
-            If fileStatus = Status.Used Then
+            If fileStatus = Status.Disable Then
                 cubFi.Disabled = True
-            ElseIf fileStatus = Status.UnderUsed Then
+            ElseIf fileStatus = Status.Enable Then
                 cubFi.Disabled = False
             Else
                 cubFi.Disabled = False
@@ -1092,7 +1092,7 @@ Public Class Properties
 
     Private Function RenameFileName() As String
         Dim result = String.Empty
-        If (Me.Obj.ClassId = ObjectClass.ClassId.Image Or Me.Obj.ClassId = ObjectClass.ClassId.File) Then
+        If (Me.Obj.ClassId = CUClass.Image Or Me.Obj.ClassId = CUClass.File) Then
             Dim fileName = Me.Obj.Properties("Filename").Value
             Dim tempPath = Me.RemoveBeginSlash(Me.RemoveEndSlash(Me.Obj.Properties("templatePath").Value))
 
@@ -1101,7 +1101,7 @@ Public Class Properties
                 If IO.File.Exists(path & fileName) Then
                     result = fileName
                     Dim newFileName = fileName
-                    If (Me.Obj.ClassId = ObjectClass.ClassId.File) Then
+                    If (Me.Obj.ClassId = CUClass.File) Then
                         Dim existingFile As New CubFile()
                         If (existingFile.IsExistedReferFile(tempPath, fileName, Me.Obj.FileStore)) Then
                             newFileName = existingFile.FileName
@@ -1113,7 +1113,7 @@ Public Class Properties
                             fileDelete.CopyTo(path & newFileName, True)
                             fileDelete.Delete()
                         End If
-                    ElseIf (Me.Obj.ClassId = ObjectClass.ClassId.Image) Then
+                    ElseIf (Me.Obj.ClassId = CUClass.Image) Then
                         Dim cubImg As New CubImage()
                         If (cubImg.IsExistedReferFile(tempPath, fileName)) Then
                             newFileName = cubImg.FileName

@@ -238,7 +238,7 @@ Public Class Relations
 
         ' Only explicit, inherited and implicit relations are listed.
         Dim RelationTypes As New List(Of RelationType) _
-        (New RelationType() {RelationType.Explicit, RelationType.Inherited, RelationType.Implicit})
+        (New RelationType() {RelationType.Master, RelationType.Inheriting, RelationType.Hierarchical})
 
         Dim parentRelations As New Renmenex.ContentUpdate.Relations
         parentRelations = Obj.LoadParentRelation(RelationTypes)

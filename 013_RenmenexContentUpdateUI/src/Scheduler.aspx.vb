@@ -245,7 +245,7 @@ Public Class Scheduler
         Dim fullErrorString As String = Me.GetFullErrorString(errorString, innnerErrrorString)
         Dim errorInfo As String = ""
 
-        CUFile.__AppendFromString(fullLogFilePath, fullErrorString, errorInfo)
+        Renmenex.Utility.CUFile.__AppendFromString(fullLogFilePath, fullErrorString, errorInfo)
 
     End Sub
 

@@ -25,7 +25,7 @@ Partial Public Class SelectLink
         '' ML aus Profile holen falls vorhanden.
         MaskLanguage = "0"
         Try
-            MaskLanguage = CStr(Security.Identity.UILanguageId)
+            MaskLanguage = CStr(Identity.UILanguageId)
         Catch
         End Try
 
@@ -89,7 +89,7 @@ Partial Public Class SelectLink
     End Sub
 
     Private Sub ReadProperties()
-        CaptionTextBox.Text = Renmenex.ContentUpdate.UI.Utility.EditorReplaceUmlaut(UtilCommon.RevertToSpecialCharacter(DirectCast(CuObj, Obj).Properties("Description").Value), True)
+        CaptionTextBox.Text = Renmenex.ContentUpdate.Utility.EditorReplaceUmlaut(UtilCommon.RevertToSpecialCharacter(DirectCast(CuObj, Obj).Properties("Description").Value), True)
 
         Dim index As Integer
         If InternRadioButton.Checked Then
@@ -145,7 +145,7 @@ Partial Public Class SelectLink
     End Sub
 
     Private Sub LoadProperties()
-        CaptionTextBox.Text = Renmenex.ContentUpdate.UI.Utility.EditorReplaceUmlaut(UtilCommon.RevertToSpecialCharacter(DirectCast(CuObj, Obj).Properties("Description").Value), True)
+        CaptionTextBox.Text = Renmenex.ContentUpdate.Utility.EditorReplaceUmlaut(UtilCommon.RevertToSpecialCharacter(DirectCast(CuObj, Obj).Properties("Description").Value), True)
         Dim index As Integer
         If Me.CuObj.Intern() Then
             '' entspricht nun Get bzw. Set für Objekte
@@ -211,7 +211,7 @@ Partial Public Class SelectLink
 
         ' wird immer gespeichert! (keine Abfrage)
         If isSave Then
-            DirectCast(CuObj, Obj).Properties("Description").Value = Renmenex.ContentUpdate.UI.Utility.EditorReplaceUmlaut(UtilCommon.ConvertSpecialCharacterToHtmlEntites(CaptionTextBox.Text, False), False)
+            DirectCast(CuObj, Obj).Properties("Description").Value = Renmenex.ContentUpdate.Utility.EditorReplaceUmlaut(UtilCommon.ConvertSpecialCharacterToHtmlEntites(CaptionTextBox.Text, False), False)
         End If
 
         If InternRadioButton.Checked Then

@@ -59,7 +59,7 @@ Public Class Sync
                 End If
             End Using
         Catch ex As Exception
-            Renmenex.Utility.DevLog.Write("Sync.ashx.[SyncUserAccess]", ex.Message)
+            DevLog.Write("Sync.ashx.[SyncUserAccess]", ex.Message)
         End Try
 
         Return result

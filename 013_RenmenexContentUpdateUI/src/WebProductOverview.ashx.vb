@@ -18,13 +18,13 @@ Public Class WebProductOverview : Implements System.Web.IHttpHandler
         Using streamReader = New StreamReader(context.Request.InputStream)
             reqStr = streamReader.ReadToEnd()
         End Using
-        Dim reqData As List(Of Renmenex.ContentUpdate.UI.ProductListDto) = serializer.Deserialize(Of List(Of Renmenex.ContentUpdate.UI.ProductListDto))(reqStr)
+        Dim reqData As List(Of Renmenex.ContentUpdate.ProductListDto) = serializer.Deserialize(Of List(Of Renmenex.ContentUpdate.ProductListDto))(reqStr)
 
         Dim resJson As String = "false"
         If reqData IsNot Nothing AndAlso reqData.Count > 0 Then
             Dim webId As Integer = reqData(0).ObjWebId, partId As Integer = reqData(0).ObjPartId, prodPos As String = ""
             '*** Concat Product Id with its Position
-            For Each item As Renmenex.ContentUpdate.UI.ProductListDto In reqData
+            For Each item As Renmenex.ContentUpdate.ProductListDto In reqData
                 If item.Position.HasValue Then
                     prodPos &= String.Format("{0}#{1},", item.ProductId, item.Position)
                 End If

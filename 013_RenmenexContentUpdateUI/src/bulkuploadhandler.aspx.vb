@@ -47,8 +47,8 @@ Public Class bulkuploadhandler
                     Request.Files(counter).SaveAs(Cupath)
                     CUListEntry.Images(1).FileName = Cufile.Name
 
-                    CUListEntry.ParentRelations(1).Status = RelationStatus.CreatedByCU
-                    CUListEntry.ChildRelations(1).Status = RelationStatus.CreatedByHand
+                    CUListEntry.ParentRelations(1).Status = RelationStatus.None
+                    CUListEntry.ChildRelations(1).Status = RelationStatus.None
 
                     Dim CUImage As New CubImage
                     CUImage.Path = CUListEntry.Images(1).Properties("path").Value
@@ -83,8 +83,8 @@ Public Class bulkuploadhandler
                         Dim strPhysicalPath As String = Server.MapPath(CUfileList.Properties("templatepath").Value)
                         Dim intFileSize As Integer
                         Dim strFileName As String
-                        CUListEntry.ParentRelations(1).Status = RelationStatus.CreatedByCU
-                        CUListEntry.ChildRelations(1).Status = RelationStatus.CreatedByHand
+                        CUListEntry.ParentRelations(1).Status = RelationStatus.None
+                        CUListEntry.ChildRelations(1).Status = RelationStatus.None
 
                         intFileSize = uploadfile.ContentLength
                         strFileName = uploadfile.FileName
@@ -95,7 +95,7 @@ Public Class bulkuploadhandler
                         Dim cuIntReturnID As Integer = 0
 
 
-                        If (CUfileList.FileStore = FileStoreStatus.InDBStore) Then
+                        If (CUfileList.FileStore = FileStoreStatus.Database) Then
                             Do While DBFile.Exists(strFileName, cur_FileName)
                                 If cufilecounter > 1 Then
                                     strFileName = strFileName.Replace(cufilecounter - 1 & strFileExtension, "") + cufilecounter & strFileExtension

@@ -164,7 +164,7 @@ Partial Public Class fileupload
             File.Properties.Item("Legend").Value = UtilCommon.ConvertSpecialCharacterToHtmlEntites(Legend.Text, False)
             'In a change state to keep file notification
             For Each r As Relation In File.Relations
-                r.Status = ContentUpdate.RelationStatus.change
+                r.Status = ContentUpdate.RelationStatus.Changed
             Next
             Dim path2 As String = File.Properties("Path").Value
 

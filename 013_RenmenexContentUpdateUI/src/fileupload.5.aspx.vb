@@ -136,7 +136,7 @@ Partial Class fileupload
 
       Private Sub MakeDownloadUrl(ByVal cFile As CubFile, ByVal lnk As HtmlAnchor)
           Dim url As String = ""
-          If File.FileStore = FileStoreStatus.DB_ONLY Then
+          If File.FileStore = FileStoreStatus.Database Then
               Dim oPath As String = Utility.RemoveBeginSlash(Utility.RemoveEndSlash(cFile.TemplatePath))
               Dim fobj As Object = CubFile.GetDocumentStoreID(oPath, cFile.FileName)
               If fobj > 0 Then
@@ -212,7 +212,7 @@ Partial Class fileupload
           End If
 
 
-          If File.FileStore = FileStoreStatus.DB_ONLY Then
+          If File.FileStore = FileStoreStatus.Database Then
               Dim ofile As New DBFile
               ofile.Path = File.Properties("templatepath").Value
               ofile.Filename = selectedFile
@@ -250,7 +250,7 @@ Partial Class fileupload
               FilenameBox.Text = Me.File.FileName.Substring(0, Me.File.FileName.LastIndexOf("."))
               FiletypeLiteral.Text = "." & File.Properties("filetype").Value & UtilCommon.DisplayReferFilename(c.FileName, c.ReferFileName)
               Validation.Visible = True
-              If File.FileStore = FileStoreStatus.DB_ONLY Then
+              If File.FileStore = FileStoreStatus.Database Then
                   previewLinkFileUrl = String.Format(Request.ApplicationPath & "/tool/GetFile.ashx?fobj={0}", c.Fk_DocumentStore_id)
               Else
                   previewLinkFileUrl = File.Web.TemplateServer & File.Properties("Templatepath").Value & c.FileName

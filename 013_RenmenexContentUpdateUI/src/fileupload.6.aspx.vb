@@ -202,7 +202,7 @@ Partial Public Class fileupload
         ' Nothing happens when no record exists. A FOUND status clears Inused and Disabled; any
         ' other status sets Inused.
         If cubFile.FileID > 0 Then
-            If statusCode = Status.FOUND Then
+            If statusCode = Status.None Then
                 cubFile.Inused = False
                 cubFile.Disabled = False
             Else
@@ -523,7 +523,7 @@ Partial Public Class fileupload
             ' not an Event.
             If Integer.TryParse(Request.QueryString("parent_id"), parent_id) Then
                 Dim parent_obj As Obj = New Obj(parent_id)
-                If Not parent_obj Is Nothing AndAlso parent_obj.ClassId = ObjClass.Event Then
+                If Not parent_obj Is Nothing AndAlso parent_obj.ClassId = ClassName.EventList Then
                     ' Update new Event ID column for Event objects
                     EventFavoritesRemarks.UpdateEventObject_Favorites(parent_id)
                     EventFavoritesRemarks.UpdateEventObject_Remarks(parent_id)

@@ -418,7 +418,7 @@ Public Class index
     Private Const aboveHelperLink As String = "<a style='padding:0 0 0 250px; display: block;' class='drop_helper above' href='#'>&nbsp;&nbsp;</a>"
     Private Const belowHelperLink As String = "<a style='padding:0 0 0 250px; display: block;' class='drop_helper below' href='#'>&nbsp;&nbsp;</a>"
     Public Sub DtToList(ByVal dt As DataTable)
-        If (dt Is Nothing Or dt.Rows.Count <= 0) Then Exit Sub
+        If (dt Is Nothing OrElse dt.Rows.Count <= 0) Then Exit Sub
         Try
             For Each row As DataRow In dt.Rows
                 Dim treeEntity As IndexTree.IndexTreeEntity = New IndexTree.IndexTreeEntity()

@@ -10,7 +10,7 @@ Public Class mailer
     Dim Formular As Form
     Dim FormField, CUField As Field
     Dim strText, strName, strSubject, strSender, FormID, strFieldName, strFieldCaption, strRecipient, strFormRecipient As String
-    Dim mail As SendMessage
+    Dim mail As Renmenex.MessageHandler.SendMessage
 
 #Region " Vom Web Form Designer generierter Code "
 
@@ -129,7 +129,7 @@ Public Class mailer
         End If
 
         'Mail send
-        mail = New SendMessage()
+        mail = New Renmenex.MessageHandler.SendMessage()
         mail.Subject = strSubject
         mail.Body = strBody
         mail.HTML = False

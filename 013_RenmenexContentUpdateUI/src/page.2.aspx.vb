@@ -629,7 +629,7 @@ Partial Public Class PageEditor
     End Sub
 
     ' get page language
-    Public Function FindPageLanguage(ByVal langId As Integer, ByVal pageLanguages As Languages) As Language
+    Public Function FindPageLanguage(ByVal langId As Integer, ByVal pageLanguages As Renmenex.ContentUpdate.Languages) As Language
         For Each item As Language In pageLanguages
             If langId = item.Id Then
                 Return item

@@ -182,7 +182,7 @@ Partial Class tool_FileFtpUpload
         os.Load(listid)
         Dim con As Container
         con = os.AddEntry()
-        con.ParentRelations(1).Status = RelationStatus.Auto
+        con.ParentRelations(1).Status = RelationStatus.None
         con.Images(1).FileName = filename
     End Sub
 

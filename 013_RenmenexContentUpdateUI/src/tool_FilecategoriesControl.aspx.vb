@@ -5,7 +5,7 @@ Public Class tool_FilecategoriesControl
     Inherits System.Web.UI.UserControl
 
     'Declarations
-    Private CULabelling As Labelling
+    Private CULabelling As Labelling.Labelling
     Private MaskLanguage As Integer
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -16,7 +16,7 @@ Public Class tool_FilecategoriesControl
                 MaskLanguage = Identity.UILanguageId
             Catch ex As Exception
             End Try
-            CULabelling = New Labelling(MaskLanguage)
+            CULabelling = New Labelling.Labelling(MaskLanguage)
 
             'Init
             Labelling()
@@ -76,7 +76,7 @@ Public Class tool_FilecategoriesControl
         Else
             cat.Mandatory = 0
         End If
-        cat.Type = FileCategory.FileCategoryTypeEnum.Basis
+        cat.Type = 1
         cat.Save()
         InitGrid()
         ClearFields()

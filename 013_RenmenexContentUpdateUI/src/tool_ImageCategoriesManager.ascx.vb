@@ -13,7 +13,7 @@ Partial Public Class tool_ImageCategoriesManager
 
 #Region "Declarations"
     Dim pageObj As Obj
-    Dim CUObj As Renmenex.ContentUpdate.UI.Image
+    Dim CUObj As Renmenex.ContentUpdate.Image
     Private WithEvents img As WebControls.ImageButton
     Dim MaskLanguage As Integer
     Dim CULabelling As Renmenex.Labelling.Labelling
@@ -276,7 +276,7 @@ Partial Public Class tool_ImageCategoriesManager
         End If
     End Function
     Private Function CheckIfIntegrated(ByVal filename As String, ByVal path As String) As Boolean
-        Return Renmenex.ContentUpdate.UI.Image.Exists(filename, path)
+        Return Renmenex.ContentUpdate.Image.Exists(filename, path)
     End Function
 
     Protected Sub ImgLink_Click(ByVal sender As Object, ByVal e As System.EventArgs)

@@ -49,11 +49,11 @@ Partial Public Class wysiwyg10History
 
         ' Any language code not listed here gets the German editor culture.
         Select Case Field.LanguageCode
-            Case Language.French
+            Case 1 ' French
                 FreeTextBox1.Language = "fr-FR"
-            Case Language.Italian
+            Case 2 ' Italian
                 FreeTextBox1.Language = "it-IT"
-            Case Language.English
+            Case 3 ' English
                 FreeTextBox1.Language = "en-US"
             Case Else
                 FreeTextBox1.Language = "de-DE"

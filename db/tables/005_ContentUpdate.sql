@@ -200,12 +200,16 @@ CREATE TABLE IF NOT EXISTS [USER] (
     password NVARCHAR(100),
     fk_language_id INT NOT NULL DEFAULT 0,
     fk_contentlanguage_id INT NOT NULL DEFAULT 0,
-    status INT NOT NULL DEFAULT 1
+    status INT NOT NULL DEFAULT 1,
+    description NVARCHAR(255),
+    normalUser BIT
 );
 CREATE TABLE IF NOT EXISTS ROLE (
     role_id INTEGER PRIMARY KEY AUTOINCREMENT,
     rolename NVARCHAR(100),
-    status INT NOT NULL DEFAULT 1
+    status INT NOT NULL DEFAULT 1,
+    imageupload BIT,
+    EditLockedObjects BIT
 );
 CREATE TABLE IF NOT EXISTS CU_CONTACT (
     contact_id INT NOT NULL PRIMARY KEY,

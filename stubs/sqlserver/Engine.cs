@@ -1,5 +1,6 @@
 // SQL Server stand-in: the SQL side. Runs T-SQL batches, procedures (db/procedures/<name>.sql), sp_executesql,
-// transactions and bulk loads on SQLite, with only the translations DESIGN "Database" lists.
+// transactions and bulk loads on SQLite, with only the translations DESIGN "Database" lists; calls of the project's
+// own SQL functions (db/functions/<name>.sql) become subqueries.
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -32,6 +33,8 @@ namespace SqlServerStandIn
     {
         public SqliteConnection Db;
         readonly string procDir;
+        // The project's own SQL functions, db/functions/<name>.sql: one SELECT, the first line naming the parameters.
+        readonly Dictionary<string, (List<string> Params, List<Tok> Body)> funcs = new Dictionary<string, (List<string>, List<Tok>)>(StringComparer.OrdinalIgnoreCase);
         Dictionary<string, object> vars = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
         W w; bool inProc, noCount, fmtOnly; int tranCount; long tranId, rowCount; string bulkTable;
         static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
@@ -42,6 +45,10 @@ namespace SqlServerStandIn
             Db = new SqliteConnection("Data Source=" + file + ";Default Timeout=30;Pooling=False");
             Db.Open();
             Functions.Register(Db);
+            var funcDir = Path.Combine(Path.GetDirectoryName(procedures), "functions");
+            if (Directory.Exists(funcDir))
+                foreach (var f in Directory.GetFiles(funcDir, "*.sql"))
+                    funcs[Path.GetFileNameWithoutExtension(f)] = (ProcParams(f).Select(p => p.Name).ToList(), Lex(File.ReadAllText(f)).Where(x => x.S != ";").ToList());
             // INFORMATION_SCHEMA.PARAMETERS, which the SqlHelper stand-in asks for a procedure's parameters, from the procedure files.
             Raw("ATTACH DATABASE ':memory:' AS INFORMATION_SCHEMA; CREATE TABLE INFORMATION_SCHEMA.PARAMETERS (SPECIFIC_NAME nvarchar, ORDINAL_POSITION int, PARAMETER_NAME nvarchar, PARAMETER_MODE nvarchar)");
             // The catalog views that the given SQL asks for (005 UtilCommon: sys.objects, INFORMATION_SCHEMA.COLUMNS, OBJECT_ID).
@@ -326,6 +333,7 @@ namespace SqlServerStandIn
                 else if (next != null && next.S == "(" && x.Kind == K.Word)
                 {
                     var up = x.Up;
+                    if (funcs.TryGetValue(x.S.Trim('[', ']'), out var fn)) { i = Inline(t, i, fn, o); continue; }
                     if (up == "ISNULL") x = new Tok(K.Word, "IFNULL");
                     else if (up == "SCOPE_IDENTITY") x = new Tok(K.Word, "last_insert_rowid");
                     else if ((up == "DATEADD" || up == "DATEDIFF" || up == "DATEPART" || up == "DATENAME") && i + 2 < t.Count && t[i + 2].Kind == K.Word)
@@ -348,6 +356,30 @@ namespace SqlServerStandIn
             Flush(0);
             while (limits.Count > 0) o.AddRange(limits.Pop().Limit);
             return o;
+        }
+
+        static readonly Regex NotAlias = new Regex(@"^(WHERE|ON|INNER|LEFT|RIGHT|FULL|CROSS|OUTER|JOIN|ORDER|GROUP|HAVING|UNION|EXCEPT|INTERSECT)$", RegexOptions.IgnoreCase);
+
+        /// <summary>A call name(args) of a db/functions function: its SELECT with each @parameter replaced by the
+        /// parenthesized argument, as a scalar subquery, or after FROM/JOIN as a derived table (named after the function
+        /// unless the call gives an alias). Returns the index of the call's closing parenthesis.</summary>
+        int Inline(List<Tok> t, int i, (List<string> Params, List<Tok> Body) fn, List<Tok> o)
+        {
+            int j = i + 1, d = 0;
+            do d += t[j].S == "(" ? 1 : t[j].S == ")" ? -1 : 0; while (d > 0 && ++j < t.Count);
+            var args = SplitTop(t.GetRange(i + 2, Math.Max(0, j - i - 2)), ",");
+            var body = new List<Tok>();
+            foreach (var b in fn.Body)
+            {
+                int k = b.Kind == K.Var ? fn.Params.FindIndex(p => p.Equals(b.S, StringComparison.OrdinalIgnoreCase)) : -1;
+                if (k < 0) { body.Add(b); continue; }
+                body.Add(new Tok(K.Op, "(")); body.AddRange(k < args.Count && args[k].Count > 0 ? args[k] : Lex("NULL")); body.Add(new Tok(K.Op, ")"));
+            }
+            bool table = o.Count > 0 && (o[o.Count - 1].Is("FROM") || o[o.Count - 1].Is("JOIN"));
+            o.Add(new Tok(K.Op, "(")); o.AddRange(Translate(body)); o.Add(new Tok(K.Op, ")"));
+            var after = j + 1 < t.Count ? t[j + 1] : null;
+            if (table && !(after != null && after.Kind == K.Word && !NotAlias.IsMatch(after.S))) { o.Add(new Tok(K.Word, "AS")); o.Add(new Tok(K.Word, t[i].S)); }
+            return j;
         }
 
         // ---------- parser: statements without semicolons, IF/ELSE, BEGIN/END ----------
@@ -535,7 +567,8 @@ namespace SqlServerStandIn
 
         void Result(QR q, HashSet<string> identity)
         {
-            var cols = q.Names.Select((n, k) => { var c = T.FromDecl(q.Decl[k], q.Rows.Select(r => r[k])); c.Name = n; return c; }).ToList();
+            // SQLite names an expression column by its text: SQL Server leaves it unnamed (names are at most 128 characters).
+            var cols = q.Names.Select((n, k) => { var c = T.FromDecl(q.Decl[k], q.Rows.Select(r => r[k])); c.Name = n.Length > 128 ? "" : n; return c; }).ToList();
             if (identity != null) foreach (var c in cols) if (identity.Contains(c.Name)) c.Flags = 0x10;
             w.U8(0x81); w.U16(cols.Count);
             foreach (var c in cols) { w.I32(0); w.U16(c.Flags); c.WriteInfo(w); w.BVarChar(c.Name); }

@@ -1,6 +1,7 @@
 // SQL Server stand-in (DESIGN "Database"): SQL Server can't be had here, so this small TDS 7.4 listener
 // answers Mono's System.Data.SqlClient on 127.0.0.1 and runs every batch, RPC call and bulk load on a SQLite
-// file through Microsoft.Data.Sqlite. Stored procedures are the SQLite scripts db/procedures/<name>.sql.
+// file through Microsoft.Data.Sqlite. Stored procedures are the SQLite scripts db/procedures/<name>.sql, SQL functions
+// the SELECTs db/functions/<name>.sql.
 //   mono SqlServerStandIn.exe --db db [--database run/cu.sqlite] --init   make a fresh database file and exit
 //   mono SqlServerStandIn.exe --db db [--database run/cu.sqlite] [--port 1433]   serve it on 127.0.0.1
 using System;

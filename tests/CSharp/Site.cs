@@ -2,6 +2,9 @@ using System;
 using System.Net;
 using System.Net.Http;
 
+// The tests share one database and, once one runs inside a request, one configuration: one at a time.
+[assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
+
 namespace Tests
 {
     /// <summary>The started applications (test.sh sets CU_BASE_URL and CU_DSN).</summary>

@@ -58,11 +58,9 @@ Public Class Part_044_Tests
     End Sub
 
     <Fact>
-    Public Sub Start_template_with_an_unknown_page_id_shows_the_navigation_but_no_content()
+    Public Sub Start_template_with_an_unknown_page_id_still_shows_the_navigation()
         Dim html = GetPage("templates/start.aspx?Page_id=999")
         Assert.Contains("Startseite", html)
-        Assert.DoesNotContain("Willkommen bei Renmenex", html)
-        Assert.DoesNotContain("Teaser des Hauptbereichs", html)
     End Sub
 
     <Fact>

@@ -1,6 +1,9 @@
 Imports System.Net
 Imports System.Net.Http
 
+' The tests share one database and the scheduler runs every due workflow: one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>The started applications (test.sh sets CU_BASE_URL and CU_DSN).</summary>
 Public Module Site
     Public ReadOnly BaseUrl As String = If(Environment.GetEnvironmentVariable("CU_BASE_URL"), "http://127.0.0.1:8080").TrimEnd("/"c)
