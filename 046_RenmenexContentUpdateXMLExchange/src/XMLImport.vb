@@ -318,9 +318,10 @@ Public Class XMLImport
       If ChildNode.InnerText <> "" AndAlso intLang = cuprop.Language Then
         If cuprop.Name.ToLower = "template" Then
           ' Keys match because Export applies the same placeholder substitution to the template
-          ' path and to the property value.
+          ' path and to the property value. The folder part ends at the last "/" or at the
+          ' placeholder, so "[WebTemplatePath]a.htm" keeps its folder.
           If renamedFiles.ContainsKey(ChildNode.InnerText) Then
-            cuprop.Value = (ChildNode.InnerText.Substring(0, ChildNode.InnerText.LastIndexOf("/") + 1) & renamedFiles(ChildNode.InnerText)).Replace("[WebTemplatePath]", CUParent.Web.TemplatePath)
+            cuprop.Value = (ChildNode.InnerText.Substring(0, ChildNode.InnerText.LastIndexOfAny("/]".ToCharArray()) + 1) & renamedFiles(ChildNode.InnerText)).Replace("[WebTemplatePath]", CUParent.Web.TemplatePath)
           Else
             cuprop.Value = templatepath
           End If
