@@ -36,6 +36,8 @@ done
 # the database: fresh from db/, and the SQL Server stand-in
 SQLS="mono artifacts/sqlserver/SqlServerStandIn.exe --db $ROOT/db --database $RUN/data/cu.sqlite"
 $SQLS --init > $RUN/logs/dbinit.log 2>&1 || { cat $RUN/logs/dbinit.log; exit 1; }
+# the CU setting webpath: the public site's folder of this checkout
+python3 -c "import sqlite3,sys;c=sqlite3.connect(sys.argv[1]);c.execute(\"UPDATE CU_SETTINGS SET cu_value=? WHERE cu_key='webpath'\",(sys.argv[2],));c.commit()" $RUN/data/cu.sqlite $RUN/sites/root
 $SQLS --port $SQL_PORT > $RUN/logs/sqlserver.log 2>&1 &
 echo $! > $RUN/sqlserver.pid
 

@@ -1,12 +1,13 @@
--- udsp_GetParentObjects(@obj_id, @class_id): 005 Obj.GetParentObjects/ParentObjects, the objects the object hangs on
--- directly (relations not deleted), of the class @class_id or of any class with 0; the hierarchical parent last.
--- @class_id 99 asks for every ancestor up to the root, nearest first (013 index/adminIndex open the tree along that
--- path; NewObject refuses them as new parents).
-SELECT obj_id, objName, obj_class_id FROM (
-    SELECT o.obj_id, o.objname AS objName, o.obj_class_id, 0 AS lvl, r.type AS rtype, r.obj_relations_id AS rid
-    FROM OBJ_RELATIONS r INNER JOIN OBJ o ON o.obj_id = r.parent_obj_id
-    WHERE r.child_obj_id = @obj_id AND r.status < 9 AND COALESCE(@class_id, 0) <> 99
-      AND (COALESCE(@class_id, 0) = 0 OR o.obj_class_id = @class_id)
-    UNION ALL
-    SELECT gp.obj_id, gp.ObjName, gp.obj_class_id, gp.level, 0, 0 FROM GetParentObjects(0, @obj_id) gp WHERE @class_id = 99)
-ORDER BY lvl, rtype DESC, rid;
+-- udsp_GetParentObjects(@obj_id, @class_id): 005 Obj.GetParentObjects/ParentObjects: the objects above @obj_id
+-- (relations not deleted, up through all levels, as Web's search for the web above a page's container needs),
+-- of the class @class_id or of any class with 0 or 99 (99: every ancestor, as 013 index/adminIndex open the tree
+-- along that path); the nearest first.
+WITH RECURSIVE up(obj_id, depth, rtype, rid) AS (
+    SELECT r.parent_obj_id, 1, r.type, r.obj_relations_id FROM OBJ_RELATIONS r WHERE r.child_obj_id = @obj_id AND r.status < 9
+    UNION
+    SELECT r.parent_obj_id, up.depth + 1, r.type, r.obj_relations_id FROM OBJ_RELATIONS r INNER JOIN up ON r.child_obj_id = up.obj_id
+    WHERE r.status < 9 AND up.depth < 50)
+SELECT o.obj_id, o.objname AS objName, o.obj_class_id
+FROM OBJ o INNER JOIN (SELECT obj_id, MIN(depth) AS depth, MAX(rtype) AS rtype, MIN(rid) AS rid FROM up GROUP BY obj_id) a ON a.obj_id = o.obj_id
+WHERE COALESCE(@class_id, 0) IN (0, 99) OR o.obj_class_id = @class_id
+ORDER BY a.depth, a.rtype DESC, a.rid;

@@ -46,3 +46,15 @@ CREATE TABLE IF NOT EXISTS UNDA_Data_Obj_Frontend_Mapping (
     fk_UNDA_Data_Obj_id INTEGER,
     Hide BIT NOT NULL DEFAULT 0
 );
+CREATE TABLE IF NOT EXISTS UNDA_Code_PropertyBasic (
+    UNDA_Code_PropertyBasic_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_CORE_Base_Client_id INTEGER NOT NULL DEFAULT 0,
+    fk_UNDA_Data_Obj_id_Web INTEGER NOT NULL DEFAULT 0,
+    Active BIT NOT NULL DEFAULT 1
+);
+CREATE TABLE IF NOT EXISTS UNDA_Code_PropertyBasic_Lang (
+    UNDA_Code_PropertyBasic_Lang_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_UNDA_Code_PropertyBasic_id INTEGER NOT NULL,
+    fk_CORE_Code_Language_id INTEGER NOT NULL,
+    PropertySettingName TEXT
+);

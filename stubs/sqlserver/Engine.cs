@@ -279,6 +279,9 @@ namespace SqlServerStandIn
                     if (i < n && (s[i] == 'e' || s[i] == 'E')) { i++; if (i < n && (s[i] == '+' || s[i] == '-')) i++; while (i < n && char.IsDigit(s[i])) i++; }
                     t.Add(new Tok(K.Num, s.Substring(st, i - st))); continue;
                 }
+                // $IDENTITY, the table's identity column, is SQLite's rowid (the INTEGER PRIMARY KEY).
+                if (c == '$' && string.Compare(s, i + 1, "IDENTITY", 0, 8, StringComparison.OrdinalIgnoreCase) == 0 && (i + 9 >= n || !char.IsLetterOrDigit(s[i + 9])))
+                { i += 9; t.Add(new Tok(K.Word, "rowid")); continue; }
                 if (char.IsLetter(c) || c == '_' || c == '#' || c == '@')
                 {
                     i++; while (i < n && (char.IsLetterOrDigit(s[i]) || s[i] == '_' || s[i] == '$' || s[i] == '#' || s[i] == '@')) i++;
@@ -303,9 +306,22 @@ namespace SqlServerStandIn
             var o = new List<Tok>(); var limits = new Stack<(int Depth, List<Tok> Limit)>();
             var plus = new Dictionary<int, (List<int> At, bool Concat)>(); int depth = 0;
             void Flush(int d) { if (plus.TryGetValue(d, out var p)) { if (p.Concat) foreach (var k in p.At) o[k] = new Tok(K.Op, "||"); plus.Remove(d); } }
+            var onCont = new HashSet<int>(); var onClose = new HashSet<int>();
             for (int i = 0; i < t.Count; i++)
             {
                 var x = t[i]; Tok next = i + 1 < t.Count ? t[i + 1] : null;
+                if (onClose.Remove(i)) o.Add(new Tok(K.Op, ")"));
+                // Nested joins "A JOIN B JOIN C ON c1 ON c2" (SQLite has no deferred ON): the inner joins' conditions
+                // are joined into one, "JOIN C ON (c1) AND (c2)".
+                if (x.Is("ON"))
+                {
+                    Flush(depth); int e = OnEnd(t, i + 1); bool more = e < t.Count && t[e].Is("ON");
+                    if (onCont.Remove(i)) { o.Add(new Tok(K.Op, ")")); o.Add(new Tok(K.Word, "AND")); o.Add(new Tok(K.Op, "(")); }
+                    else if (more) { o.Add(x); o.Add(new Tok(K.Op, "(")); }
+                    else { o.Add(x); continue; }
+                    if (more) onCont.Add(e); else onClose.Add(e);
+                    continue;
+                }
                 if ((x.Is("dbo") || x.Is("[dbo]")) && next != null && next.S == ".") { i++; continue; }
                 if (x.Is("TOP") && o.Count > 0 && (o[o.Count - 1].Is("SELECT") || o[o.Count - 1].Is("DISTINCT")) && next != null)
                 {
@@ -353,9 +369,25 @@ namespace SqlServerStandIn
                 }
                 o.Add(x);
             }
+            if (onClose.Remove(t.Count)) o.Add(new Tok(K.Op, ")"));
             Flush(0);
             while (limits.Count > 0) o.AddRange(limits.Pop().Limit);
             return o;
+        }
+
+        static readonly Regex OnStop = new Regex(@"^(ON|JOIN|INNER|LEFT|RIGHT|FULL|CROSS|WHERE|GROUP|ORDER|HAVING|UNION|EXCEPT|INTERSECT|;)$", RegexOptions.IgnoreCase);
+
+        /// <summary>Where the condition of the ON before s ends: the next join, clause or closing parenthesis at its level.</summary>
+        static int OnEnd(List<Tok> t, int s)
+        {
+            int d = 0, j = s;
+            for (; j < t.Count; j++)
+            {
+                if (t[j].S == "(") d++;
+                else if (t[j].S == ")") { if (d == 0) break; d--; }
+                else if (d == 0 && (t[j].Kind == K.Word || t[j].S == ";") && (OnStop.IsMatch(t[j].S) || Starts.Contains(t[j].S))) break;
+            }
+            return j;
         }
 
         static readonly Regex NotAlias = new Regex(@"^(WHERE|ON|INNER|LEFT|RIGHT|FULL|CROSS|OUTER|JOIN|ORDER|GROUP|HAVING|UNION|EXCEPT|INTERSECT)$", RegexOptions.IgnoreCase);

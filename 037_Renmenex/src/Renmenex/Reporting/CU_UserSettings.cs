@@ -22,7 +22,7 @@ namespace Renmenex.Reporting
         /// Each setting's value is joined to FromTable on IdentityField, and TextField supplies the
         /// shown text. Table and field names are inserted as written.
         /// </summary>
-        public static void FillDropDown(ref DropDownList DropDown, Page page, string FromTable, string IdentityField, string TextField)
+        public static void FillDropDown(ref DropDownList DropDown, System.Web.UI.Page page, string FromTable, string IdentityField, string TextField)
         {
             // The intranet user id is inserted without quotes. Page and control ids are compared
             // case-insensitively through UPPER.
@@ -45,7 +45,7 @@ namespace Renmenex.Reporting
         /// <summary>
         /// Same query for an explicitly given user id, which is quoted as a string literal.
         /// </summary>
-        public static void FillDropDown(ref DropDownList DropDown, string UserID, Page page, string FromTable, string IdentityField, string TextField)
+        public static void FillDropDown(ref DropDownList DropDown, string UserID, System.Web.UI.Page page, string FromTable, string IdentityField, string TextField)
         {
             Utility.FillDropDown(ref DropDown, string.Format(@"
                     SELECT value, {1}.{3} as 'text'
@@ -67,7 +67,7 @@ namespace Renmenex.Reporting
         /// Adds a condition on a FromTable column. Because that condition sits in WHERE over the
         /// outer-joined table, setting rows with no match in FromTable are dropped.
         /// </summary>
-        public static void FillDropDown(ref DropDownList DropDown, Page page, string FromTable, string IdentityField, string TextField, string DependencyCompareField, string DependencyCompareValue)
+        public static void FillDropDown(ref DropDownList DropDown, System.Web.UI.Page page, string FromTable, string IdentityField, string TextField, string DependencyCompareField, string DependencyCompareValue)
         {
             Utility.FillDropDown(ref DropDown, string.Format(@"
                     SELECT value, {1}.{3} as 'text'
@@ -95,7 +95,7 @@ namespace Renmenex.Reporting
         /// <summary>
         /// Dependent variant for an explicitly given user id.
         /// </summary>
-        public static void FillDropDown(ref DropDownList DropDown, string UserID, Page page, string FromTable, string IdentityField, string TextField, string DependencyCompareField, string DependencyCompareValue)
+        public static void FillDropDown(ref DropDownList DropDown, string UserID, System.Web.UI.Page page, string FromTable, string IdentityField, string TextField, string DependencyCompareField, string DependencyCompareValue)
         {
             Utility.FillDropDown(ref DropDown, string.Format(@"
                     SELECT value, {1}.{3} as 'text'

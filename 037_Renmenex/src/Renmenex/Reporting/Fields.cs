@@ -47,7 +47,7 @@ namespace Renmenex.Reporting
                 {
                     string column_name = rdr.GetName(item);
                     Field field = new Field();
-                    Type type = DB.GetType(schemaTable.Rows[item]["DataType"].ToString());
+                    Type type = (Type)DB.GetType(schemaTable.Rows[item]["DataType"].ToString());
 
                     // With a keyword set, keeps only columns whose name starts with it. For
                     // example, with keyword "F_", column "F_Total" gets label "Total"; Replace
