@@ -181,7 +181,6 @@ namespace Tests
 
         static void InRequest(System.Action action)
         {
-            Site.AsWebApplication();
             HttpContext.Current = new HttpContext(new TestRequest());
             try { action(); }
             finally { HttpContext.Current = null; }

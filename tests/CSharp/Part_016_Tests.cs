@@ -8,11 +8,6 @@ namespace Tests
     /// <summary>016 Labelling.getString as its callers make the call, inside a request, against the stand-in (CU_DSN).</summary>
     public class Part_016_Tests
     {
-        static Part_016_Tests()
-        {
-            Site.AsWebApplication();
-        }
-
         private static string Label(int language, string key)
         {
             HttpContext.Current = new HttpContext(new HttpRequest("", "http://localhost/", ""), new HttpResponse(new StringWriter()));

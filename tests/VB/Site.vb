@@ -3,6 +3,19 @@ Imports System.Net.Http
 
 ' The tests share one database and the scheduler runs every due workflow: one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+<Assembly: TestFramework("Tests.Framework", "VBTests")>
+
+''' <summary>Once code runs inside a request, Mono reads the settings of the whole process from the application's
+''' web.config (test.sh writes it from test.config): so every test runs as that application, from the start.</summary>
+Public Class Framework
+    Inherits Xunit.Sdk.XunitTestFramework
+    Public Sub New(sink As Xunit.Abstractions.IMessageSink)
+        MyBase.New(sink)
+        AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
+        AppDomain.CurrentDomain.SetData(".appVPath", "/")
+        AppDomain.CurrentDomain.SetData(".:!MonoAspNetHostedApp!:.", "yes")
+    End Sub
+End Class
 
 ''' <summary>The started applications (test.sh sets CU_BASE_URL and CU_DSN).</summary>
 Public Module Site
