@@ -29,7 +29,7 @@ for app in root ContentUpdate ContentProperty Survey; do
 done
 grep -v '^#' web/apps.txt | while read -r src app dest; do
   [ -n "$src" ] || continue
-  (cd $src && find . -type f \( -name '*.aspx' -o -name '*.ascx' -o -name '*.asmx' -o -name '*.ashx' -o -name '*.master' -o -name '*.asax' -o -name '*.js' -o -name '*.css' -o -name '*.config' \) \
+  (cd $src && find . -type f \( -name '*.aspx' -o -name '*.ascx' -o -name '*.asmx' -o -name '*.ashx' -o -name '*.master' -o -name '*.asax' -o -name '*.js' -o -name '*.css' -o -name '*.config' -o -name '*.cshtml' \) \
      -exec install -D -m 644 {} "$RUN/sites/$app/$dest/{}" \;)
 done
 

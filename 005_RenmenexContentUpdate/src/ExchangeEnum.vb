@@ -60,6 +60,9 @@ Public Enum CUClass
     Theme = 93
     BlogTag = 94
     ContentPageList = 95
+    ' Another version's names (029).
+    ContentList = ContentPageList
+    VLHDossiers = -1
     Area = 300
     None = 0
 End Enum
@@ -114,6 +117,8 @@ Public Enum RelationMode
     DontChangeName = 6
     ShadowCopy = 8
     FromPartLibrary = 9
+    ' Another version's name (029).
+    Link = ShadowCopy
 End Enum
 
 ''' <summary>
@@ -126,6 +131,9 @@ Public Enum RelationStatus
     Published = 3
     Deleted = 9
     Modified = Changed
+    ' Another version's names (029).
+    WaitingForFirstPublish = None
+    Good = Published
 End Enum
 
 Public Enum RelationType
@@ -138,6 +146,7 @@ Public Enum RelationType
     RELATION = Master
     StructuredData = Hierarchical
     UnStructuredData = Master
+    Normal = Hierarchical
 End Enum
 
 ''' <summary>

@@ -115,7 +115,7 @@ namespace Renmenex.ContentProperty.Controls
                 if (parentControl.GetType().BaseType == typeof(CUPage) || (parentControl.Page != null && parentControl.Page.GetType().BaseType == typeof(CUPage)))
                 {
                     var cuPage = GetCuPage(parentControl);
-                    if (cuPage != null) obj = cuPage.CUPage;
+                    if (cuPage != null) obj = cuPage.MyCUPage;
                 }
                 else if (parentControl.GetType().BaseType == typeof(CUContainer))
                 {

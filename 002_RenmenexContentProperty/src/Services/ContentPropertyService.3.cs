@@ -3,9 +3,7 @@ using Renmenex.ContentProperty.Domain.Code;
 using Renmenex.ContentProperty.Domain.Data;
 using Renmenex.ContentProperty.Domain.Dto;
 using Renmenex.ContentProperty.Domain.Setting;
-using Renmenex.ContentProperty.Domain.UnitOfWork;
 using Renmenex.ContentProperty.Domain.Xml;
-using Renmenex.ContentProperty.Framework.Data.Base;
 using Renmenex.ContentProperty.Services.Dto;
 using NLog;
 using System;
@@ -399,7 +397,7 @@ namespace Renmenex.ContentProperty.Services
                 // the same way with the visitor role.
                 if (!destinationProperies.Accesses.Exists(
                         it => it.fk_CONT_Data_Contact_id == commandCopy.ContactId
-                        && it.fk_UNDA_Base_ContactLoginRole_id == (int)LoginRoleEnum.Owner))
+                        && it.fk_UNDA_Base_ContactLoginRole_id == (int)LoginRole.Owner))
                 {
                     destinationProperies.Accesses.Add(new DataObjAccess
                     {
@@ -407,7 +405,7 @@ namespace Renmenex.ContentProperty.Services
                         fk_CORE_Base_Client_id = commandCopy.ClientId,
                         fk_CONT_Base_ContactLogin_Group_id = 0,
                         fk_CONT_Data_Contact_id = commandCopy.ContactId,
-                        fk_UNDA_Base_ContactLoginRole_id = (int)LoginRoleEnum.Owner,
+                        fk_UNDA_Base_ContactLoginRole_id = (int)LoginRole.Owner,
                         UserID_Created = commandCopy.ContactId,
                         Date_Created = DateTime.Now,
                         IsLock = false,
@@ -425,7 +423,7 @@ namespace Renmenex.ContentProperty.Services
                 }
                 if (!destinationProperies.Accesses.Exists(
                         it => it.fk_CONT_Data_Contact_id == commandCopy.ContactId
-                        && it.fk_UNDA_Base_ContactLoginRole_id == (int)LoginRoleEnum.Visitor))
+                        && it.fk_UNDA_Base_ContactLoginRole_id == (int)LoginRole.Visitor))
                 {
                     destinationProperies.Accesses.Add(new DataObjAccess
                     {
@@ -433,7 +431,7 @@ namespace Renmenex.ContentProperty.Services
                         fk_CORE_Base_Client_id = commandCopy.ClientId,
                         fk_CONT_Base_ContactLogin_Group_id = 0,
                         fk_CONT_Data_Contact_id = commandCopy.ContactId,
-                        fk_UNDA_Base_ContactLoginRole_id = (int)LoginRoleEnum.Visitor,
+                        fk_UNDA_Base_ContactLoginRole_id = (int)LoginRole.Visitor,
                         UserID_Created = commandCopy.ContactId,
                         Date_Created = DateTime.Now,
                         IsLock = false,

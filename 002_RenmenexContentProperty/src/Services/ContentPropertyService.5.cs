@@ -1,11 +1,9 @@
 namespace Renmenex.ContentProperty.Services
 {
-    using Base;
     using NLog;
     using Domain.Dto;
     using Domain.Code;
     using Domain.Base;
-    using Domain.Entities;
     using System.Data;
     using Dapper;
     using System;

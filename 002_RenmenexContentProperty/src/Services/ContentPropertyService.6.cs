@@ -8,7 +8,6 @@ using Renmenex.ContentProperty.Domain.Base;
 using Renmenex.ContentProperty.Domain.Code;
 using Renmenex.ContentProperty.Domain.Xml;
 using Renmenex.ContentProperty.Services.Dto;
-using Renmenex.ContentProperty.Services.XmlMapping;
 using System.Data;
 using Renmenex.ContentProperty.Domain.Setting;
 
@@ -323,7 +322,7 @@ namespace Renmenex.ContentProperty.Services
         /// 8 with none gives "5-1,2#8". Other fields give distinct content ids joined with ",",
         /// such as "5,8". No matching contents gives an empty string.
         /// </summary>
-        private static string GetContentIds(FieldDto field, PropertyContentType? type, LoginRole? role)
+        private static string GetContentIds(FieldDto field, PropertyContentType? type = null, LoginRole? role = null)
         {
             var ids = "";
             var contents = GetContents(field, type, role);
@@ -348,7 +347,7 @@ namespace Renmenex.ContentProperty.Services
         /// pass null to skip that filter. A null field or empty contents gives an empty list, never
         /// null.
         /// </summary>
-        private static List<ContentDto> GetContents(FieldDto field, PropertyContentType? type, LoginRole? role)
+        private static List<ContentDto> GetContents(FieldDto field, PropertyContentType? type = null, LoginRole? role = null)
         {
             var contentDtos = new List<ContentDto>();
             if (field != null && field.Contents != null && field.Contents.Any())

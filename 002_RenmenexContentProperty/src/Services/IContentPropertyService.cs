@@ -43,7 +43,7 @@ namespace Renmenex.ContentProperty.Services
         void DeleteObjContentByObjIds(DeleteObjContentByObjIdCommand command);
         int InsertBaseContent(InsertBaseContentCommand command);
         bool SaveObjUserAccess(int objId, int clientId, int userId);
-        bool AllowLoadPanelContacts(int objId, int clientId);
+        bool AllowLoadPanelContacts(int objId, int clientId = 0);
         bool ImportCalendarContent(ImportCalendarContentCommand command);
         /// <summary>
         /// The total is returned through the out parameter beside the returned list, so paging

@@ -342,7 +342,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
 
                     if (command.ClassId == 3 && command.ObjId.HasValue)
                     {
-                        var deField = command.Fields.FirstOrDefault(f => f.FieldKey == FieldKey.Title);
+                        var deField = command.Fields.FirstOrDefault(f => f.FieldKey == FieldKey.CoFi_ContentName);
                         if (deField != null) Renmenex.ContentUpdate.ContentPropertiesUtility.SaveCuContentTitle(command.ClientId, command.ObjId.Value, command.LanguageId, deField.StringValue);
                         ContentPropertiesUtility.SetPlannedDateWhenContentPropertyExpired(command.ObjId.Value);
                     }
@@ -394,7 +394,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
                         publishListDocument.FilePath = docObj.PathInfo.Path;
                         publishListDocument.Legend = docObj.Properties["Legend"].Value;
                         publishListDocument.UsePdfBrowser = UtilCommon.IsTrue(docObj.Properties["UsePDFBrowser"].Value);
-                        publishListDocument.ObjIdList = Utility.GetDirectParentId(documentObjId, CUClass.VLHDossiers);
+                        publishListDocument.ObjIdList = ContentUpdate.Utility.GetDirectParentId(documentObjId, CUClass.VLHDossiers);
                     }
                 }
             }
@@ -448,7 +448,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
 
             if (!_xmlService.ExistPropertyXmlFile(string.Format("{0}{1}", sourceId, destinationId), null))
             {
-                var command = new CopyContentPropertyCommand
+                var command = new Domain.Dto.CopyContentPropertyCommand
                 {
                     ClientId = clientId,
                     ContactId = contactId,

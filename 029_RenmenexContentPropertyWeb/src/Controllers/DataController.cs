@@ -53,7 +53,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
                 foreach (var page in result.Pages)
                 {
                     var title = "";
-                    var contentObjValue = service.GetContentProperties(new GetContentObjValueCommand
+                    var contentObjValue = service.GetContentProperties(new Render.Domain.GetContentObjValueCommand
                     {
                         ObjId = page.fk_UNDA_Data_Obj_id_Page,
                         ClientId = 0,

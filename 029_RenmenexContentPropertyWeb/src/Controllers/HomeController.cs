@@ -5,7 +5,7 @@ using System.Web.Mvc;
 using Renmenex.ContentProperty.Domain.Data;
 using Renmenex.ContentProperty.Domain.Dto;
 using Renmenex.ContentProperty.Domain.Setting;
-using Renmenex.ContentProperty.Render.Service;
+using RService = Renmenex.ContentProperty.Render.Service;
 using Renmenex.ContentProperty.Services;
 using Renmenex.ContentProperty.Services.Dto;
 using Renmenex.ContentProperty.Web.Lib;

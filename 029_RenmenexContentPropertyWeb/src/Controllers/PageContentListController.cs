@@ -34,7 +34,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
                 webId = 0;
             if (!langId.HasValue)
                 langId = 0;
-            var psList = _data.LoadContentPageListWithAllProperties(Id.Value, Utility.GetClientIdFromCuSetting(),
+            var psList = _data.LoadContentPageListWithAllProperties(Id.Value, ContentUpdate.Utility.GetClientIdFromCuSetting(),
                 3, Identity.ContactId, langId.Value);
 
             var model = new PageContentListItem()
@@ -126,7 +126,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
 
         PageContentItem LoadItemData(int objId, int langId)
         {
-            ContentProperties contentProperties = _controlService.GetContentProperties(new GetContentObjValueCommand()
+            ContentProperties contentProperties = _controlService.GetContentProperties(new Render.Domain.GetContentObjValueCommand()
             {
                 ObjId = objId,
                 ClientId = 0,

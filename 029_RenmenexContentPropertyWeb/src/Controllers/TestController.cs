@@ -34,7 +34,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
 
         public JsonResult Generate(int objId)
         {
-            _xmlService.CreatePropertyXmlFile(objId, isWebFrontEnd: false);
+            _xmlService.CreatePropertyXmlFile(objId, isSelectionDefinition: false);
             
             return Json(new { success = true}, JsonRequestBehavior.AllowGet);
         }

@@ -13,6 +13,8 @@ using Renmenex.ContentProperty.Services;
 using Renmenex.ContentProperty.Web.Lib;
 using Renmenex.ContentUpdate;
 using Renmenex.ObjectXml;
+using Renmenex.Utility.Extension;
+using Obj = Renmenex.ContentUpdate.Obj;
 using NLog;
 
 namespace Renmenex.ContentProperty.Web.Controllers
@@ -69,7 +71,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
                     _contentPropertyService.SavePublishDocument(newPublishList);
                     if (property.ClassId == 3 && property.ObjId.HasValue)
                     {
-                        var titleField = property.Fields.FirstOrDefault(f => f.FieldKey == FieldKey.FT_TEXT_1);
+                        var titleField = property.Fields.FirstOrDefault(f => f.FieldKey == FieldKey.CoFi_ContentName);
                         if (titleField != null)
                         {
                             ContentPropertiesUtility.SaveCuContentTitle(property.ClientId,
@@ -92,13 +94,13 @@ namespace Renmenex.ContentProperty.Web.Controllers
                         var oldId = baseContentOrigin.Content.UNDA_Base_ContentOrigin_id;
                         var insertBaseContentCommand = BuildInsertBaseContentCommand(
                             baseContentOrigin.Content.fk_CORE_Base_Client_id,
-                            baseContentOrigin.Content.UserID_Created.GetValueOrDefault(), 0, FieldKey.CP2_ORIGIN,
+                            baseContentOrigin.Content.UserID_Created.GetValueOrDefault(), 0, FieldKey.CoFi_ContentOrigin,
                             contentLanguage.fk_CORE_Code_Language_id, contentLanguage.GroupName, 0,
                             baseContentOrigin.Content.fk_UNDA_Data_Obj_id_Web, 0,
                             baseContentOrigin.Content.Active.GetValueOrDefault(),
                             baseContentOrigin.Content.isPublic.GetValueOrDefault());
                         var newId = _contentPropertyService.InsertBaseContent(insertBaseContentCommand);
-                        UpdateDataWithNewBase(contentProperty, oldId, newId, FieldKey.CP2_ORIGIN);
+                        UpdateDataWithNewBase(contentProperty, oldId, newId, FieldKey.CoFi_ContentOrigin);
                     }
                 }
             }
@@ -112,14 +114,14 @@ namespace Renmenex.ContentProperty.Web.Controllers
                         var oldId = contentType.Content.UNDA_Base_ContentType_id;
                         var insertBaseContentCommand = BuildInsertBaseContentCommand(
                             contentType.Content.fk_CORE_Base_Client_id,
-                            contentType.Content.UserID_Created.GetValueOrDefault(), 0, FieldKey.CP2_TYPE,
+                            contentType.Content.UserID_Created.GetValueOrDefault(), 0, FieldKey.CoFi_ContentType,
                             contentTypeLanguage.fk_CORE_Code_Language_id, contentTypeLanguage.Type, 0,
                             contentType.Content.fk_UNDA_Data_Obj_id_Web, 0,
                             contentType.Content.Active.GetValueOrDefault(),
                             contentType.Content.isPublic.GetValueOrDefault());
 
                         var newId = _contentPropertyService.InsertBaseContent(insertBaseContentCommand);
-                        UpdateDataWithNewBase(contentProperty, oldId, newId, FieldKey.CP2_TYPE);
+                        UpdateDataWithNewBase(contentProperty, oldId, newId, FieldKey.CoFi_ContentType);
                     }
                 }
             }
@@ -133,13 +135,13 @@ namespace Renmenex.ContentProperty.Web.Controllers
                         var oldId = contentTheme.Content.UNDA_Base_ContentThemes_id;
                         var insertBaseContentCommand = BuildInsertBaseContentCommand(
                             contentTheme.Content.fk_CORE_Base_Client_id,
-                            contentTheme.Content.UserID_Created.GetValueOrDefault(), 0, FieldKey.CP2_THEME,
+                            contentTheme.Content.UserID_Created.GetValueOrDefault(), 0, FieldKey.CoFi_ContentTheme,
                             contentThemeLanguage.fk_CORE_Code_Language_id, contentThemeLanguage.Theme, 0,
                             contentTheme.Content.fk_UNDA_Data_Obj_id_Web, 0, contentTheme.Content.Active.GetValueOrDefault(),
                             contentTheme.Content.isPublic.GetValueOrDefault());
 
                         var newId = _contentPropertyService.InsertBaseContent(insertBaseContentCommand);
-                        UpdateDataWithNewBase(contentProperty, oldId, newId, FieldKey.CP2_THEME);
+                        UpdateDataWithNewBase(contentProperty, oldId, newId, FieldKey.CoFi_ContentTheme);
                     }
                 }
             }
@@ -153,13 +155,13 @@ namespace Renmenex.ContentProperty.Web.Controllers
                         var oldId = contentTag.Content.UNDA_Base_ContentTags_id;
                         var insertBaseContentCommand = BuildInsertBaseContentCommand(
                             contentTag.Content.fk_CORE_Base_Client_id,
-                            contentTag.Content.UserID_Created.GetValueOrDefault(), 0, FieldKey.CP2_TAG,
+                            contentTag.Content.UserID_Created.GetValueOrDefault(), 0, FieldKey.CoFi_ContentTag,
                             contentTagLanguage.fk_CORE_Code_Language_id, contentTagLanguage.Tag, 0,
                             contentTag.Content.fk_UNDA_Data_Obj_id_Web, 0, contentTag.Content.Active.GetValueOrDefault(),
                             contentTag.Content.isPublic.GetValueOrDefault());
 
                         var newId = _contentPropertyService.InsertBaseContent(insertBaseContentCommand);
-                        UpdateDataWithNewBase(contentProperty, oldId, newId, FieldKey.CP2_TAG);
+                        UpdateDataWithNewBase(contentProperty, oldId, newId, FieldKey.CoFi_ContentTag);
                     }
                 }
             }
@@ -173,13 +175,13 @@ namespace Renmenex.ContentProperty.Web.Controllers
                         var oldId = contentTag.Content.UNDA_Base_ContentProjects_id;
                         var insertBaseContentCommand = BuildInsertBaseContentCommand(
                             contentTag.Content.fk_CORE_Base_Client_id,
-                            contentTag.Content.UserID_Created.GetValueOrDefault(), 0, FieldKey.CP2_PROJECTS,
+                            contentTag.Content.UserID_Created.GetValueOrDefault(), 0, FieldKey.CoFi_ContentProject,
                             contentProjectLanguage.fk_CORE_Code_Language_id, contentProjectLanguage.ProjectName, 0,
                             contentTag.Content.fk_UNDA_Data_Obj_id_Web, 0, contentTag.Content.Active.GetValueOrDefault(),
                             contentTag.Content.isPublic.GetValueOrDefault());
 
                         var newId = _contentPropertyService.InsertBaseContent(insertBaseContentCommand);
-                        UpdateDataWithNewBase(contentProperty, oldId, newId, FieldKey.CP2_PROJECTS);
+                        UpdateDataWithNewBase(contentProperty, oldId, newId, FieldKey.CoFi_ContentProject);
                     }
                 }
             }
@@ -193,14 +195,14 @@ namespace Renmenex.ContentProperty.Web.Controllers
                         var oldId = contentTag.Content.UNDA_Base_ContentDossiers_id;
                         var insertBaseContentCommand = BuildInsertBaseContentCommand(
                             contentTag.Content.fk_CORE_Base_Client_id,
-                            contentTag.Content.UserID_Created.GetValueOrDefault(), 0, FieldKey.CP2_DOSSIER,
+                            contentTag.Content.UserID_Created.GetValueOrDefault(), 0, FieldKey.CoFi_ContentDossier,
                             contentDossierLanguage.fk_CORE_Code_Language_id, contentDossierLanguage.DossierName, 0,
                             contentTag.Content.fk_UNDA_Data_Obj_id_Web, 0,
                             contentTag.Content.Active.GetValueOrDefault(),
                             contentTag.Content.isPublic.GetValueOrDefault());
 
                         var newId = _contentPropertyService.InsertBaseContent(insertBaseContentCommand);
-                        UpdateDataWithNewBase(contentProperty, oldId, newId, FieldKey.CP2_DOSSIER);
+                        UpdateDataWithNewBase(contentProperty, oldId, newId, FieldKey.CoFi_ContentDossier);
                     }
                 }
             }
@@ -215,7 +217,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
                         var insertBaseContentCommand = BuildInsertBaseContentCommand(
                             contentMeetingPlace.Content.fk_CORE_Base_Client_id,
                             contentMeetingPlace.Content.UserID_Created.GetValueOrDefault(), 0,
-                            FieldKey.FN_GEOGRAPHIC_COORDINATES_INT,
+                            FieldKey.CoFi_ContentMeetingPlace,
                             contentMeetingPlaceLanguage.fk_CORE_Code_Language_id,
                             contentMeetingPlaceLanguage.MeetingPlace, 0,
                             contentMeetingPlace.Content.fk_UNDA_Data_Obj_id_Web, 0,
@@ -223,7 +225,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
                             contentMeetingPlace.Content.isPublic.GetValueOrDefault());
 
                         var newId = _contentPropertyService.InsertBaseContent(insertBaseContentCommand);
-                        UpdateDataWithNewBase(contentProperty, oldId, newId, FieldKey.FN_GEOGRAPHIC_COORDINATES_INT);
+                        UpdateDataWithNewBase(contentProperty, oldId, newId, FieldKey.CoFi_ContentMeetingPlace);
                     }
                 }
             }
@@ -416,7 +418,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
             }
             var cuPageObj = new Obj(objId);
             string sCaption = $"{cuPageObj.Caption}";
-            sCaption = Utility.ReplaceCharacter(sCaption).ReplaceMultiCharactersToOne('-');
+            sCaption = ContentUpdate.Utility.ReplaceCharacter(sCaption).ReplaceMultiCharactersToOne('-');
 
 
             cuPageObj.ObjName = sCaption;
@@ -429,7 +431,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
             {
                 cuPageObj.LanguageCode = iDefaultLangId; // sprache festlegen, da es eine einsprachige Seite ist
                 cuPageObj.Caption = sSingleLanguageCaption; // und den Caption dazu 
-                Utility.DeletePageCaptions(cuPageObj.Id, iDefaultLangId); //und pageCaption-Datensatz löschen
+                ContentUpdate.Utility.DeletePageCaptions(cuPageObj.Id, iDefaultLangId); //und pageCaption-Datensatz löschen
             }
             else
             {

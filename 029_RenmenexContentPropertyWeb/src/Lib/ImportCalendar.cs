@@ -250,9 +250,9 @@ namespace Renmenex.ContentProperty.Web.Lib
                         {
                             if(t.Name.Equals("publish", StringComparison.CurrentCultureIgnoreCase))
                             {
-                                t.get_XmlData("PublishSubPages").Value = "all";
-                                t.get_XmlData("PublishImages").Value = "all";
-                                t.get_XmlData("PublishFiles").Value = "all";
+                                t["PublishSubPages"].Value = "all";
+                                t["PublishImages"].Value = "all";
+                                t["PublishFiles"].Value = "all";
                                 break;
                             }
                         }

@@ -106,7 +106,7 @@ namespace Renmenex.ContentProperty.Web.Lib
         /// because both rely on the ids created by AddObj. The contact id stays 0 when the text is
         /// not a number.
         /// </summary>
-        public async Task Start(string contactId)
+        public async System.Threading.Tasks.Task Start(string contactId)
         {
             int.TryParse(contactId, out _contactId);
 

@@ -80,6 +80,9 @@ namespace Renmenex.ContentProperty.Domain.Code
         CoFi_RightsUserGroupRoleBased,
         CoFi_RightsUserContent,
         CoFi_Settings_AllowFilterBy,
+        // Keys of the other version with no field of their own here.
+        BaseContentObjId,
+        BaseContentTransferUnitId,
     }
 
     /// <summary>
@@ -117,7 +120,10 @@ namespace Renmenex.ContentProperty.Domain.Code
         Origin,
         Contact,
         ContactLogin,
-        ContactLoginGroup
+        ContactLoginGroup,
+        // Another version's names: base contents of every kind carry None here.
+        Basic = None,
+        Dossier = None
     }
     /// <summary>
     /// Values are spaced rather than consecutive, leaving room for new rights between levels;
@@ -142,6 +148,8 @@ namespace Renmenex.ContentProperty.Domain.Code
     public enum UploadOrigin
     {
         Backend = 1,
-        Intranet = 2
+        Intranet = 2,
+        // A document linked from the back end.
+        Link = Backend
     }
 }

@@ -877,7 +877,7 @@ namespace Renmenex.ContentProperty.Domain.Xml
         /// role id 0 when none is given. Accesses is added to without a null check, so it must
         /// already exist; ClearData creates it. Empty input adds nothing.
         /// </summary>
-        public static void MakeObjAccessDataForXml(ObjFullPropertyDto fullPropertyDto, SaveObjContentPropertiesCommand command, List<ContentDto> contents, PropertyContentType type, LoginRole? role)
+        public static void MakeObjAccessDataForXml(ObjFullPropertyDto fullPropertyDto, SaveObjContentPropertiesCommand command, List<ContentDto> contents, PropertyContentType type, LoginRole? role = null)
         {
             if (contents == null || !contents.Any() || fullPropertyDto == null) return;
 

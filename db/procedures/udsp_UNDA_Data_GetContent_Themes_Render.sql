@@ -1,0 +1,5 @@
+-- udsp_UNDA_Data_GetContent_Themes_Render(@PropertiesId, @LanguageId, @ContactId): the names of the themes chosen for a property record, in the language (038 ContentProperties).
+SELECT l.Theme FROM UNDA_Data_ObjContent_Themes d
+JOIN UNDA_Base_ContentThemes_Lang l ON l.fk_UNDA_Base_ContentThemes_id = d.fk_UNDA_Base_ContentThemes_id AND l.fk_CORE_Code_Language_id = @LanguageId AND COALESCE(l.Hide, 0) = 0
+WHERE d.fk_UNDA_Data_ObjContent_Properties_id = @PropertiesId AND COALESCE(d.Hide, 0) = 0
+ORDER BY l.Theme;
