@@ -370,9 +370,75 @@ INSERT INTO PROJECT_STATE_TYPE (project_state_type_id, state_name) VALUES (1, 'A
 UPDATE CU_CONTACT SET reporting_role = 2, projectmanager = 1, reporting = 1, report_role_id = 10 WHERE username = 'admin';
 -- end 037
 
+-- 001 Contact (the CU back end's address screens, /ContentUpdate/tool/address/): the kind of contact a new
+-- address starts as (1 person, 2 company).
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('AddressType', '1');
+-- The contact mask (class 31) at the top of the object tree, whose events say what the address editor may do
+-- (add, update, delete, add employees): each allowed event has a workflow, here the standard one for all roles.
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (101, 'Kontakte', 31, 'Kontakte');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (1, 101, 1, 3, 2);
+INSERT INTO EVENT (event_id, eventname, class_id) VALUES
+    (101, 'Contact-AddNew', 31), (102, 'Contact-Update', 31), (103, 'Contact-Delete', 31), (104, 'Contact-AddNewEmployee', 31);
+INSERT INTO OBJ_WORKFLOW (obj_id, workflow_id, event_id, role_id, active) VALUES
+    (101, 1, 101, -1, 1), (101, 1, 102, -1, 1), (101, 1, 103, -1, 1), (101, 1, 104, -1, 1);
+-- A person to find and edit in the address screens (country 1, Switzerland, by its id as Contact saves it).
+INSERT INTO NL_CONTACT (contact_id, fk_salutation_id, firstname, surname, email, fk_language_id, username, password,
+    company, address_1, city, postalcode, countrycode, fk_contactstatus_id, fk_contacttype_id, fk_mailformat_id) VALUES
+    (101, 2, 'Carla', 'Kontaktova', 'carla.kontaktova@example.com', 0, 'carla', 'Carla2024', 'Kontor GmbH',
+     'Marktgasse 1', 'Thun', '3600', '1', 3, 1, 1);
+-- the address editor's messages (Renmenex.Contact.Labelling)
+INSERT INTO MASK_LABELLING (label_key, fk_language_id, label_value) VALUES
+    ('messageSave', 0, 'Die Adresse wurde gespeichert.'), ('messageSave', 3, 'The address has been saved.'),
+    ('messageSave2', 0, 'Diese E-Mail-Adresse ist bereits vergeben.'), ('messageSave2', 3, 'This e-mail address is already in use.'),
+    ('messageSearch', 0, 'Kontakte gefunden'), ('messageSearch', 3, 'contacts found');
+-- the address screens' titles and the product search's texts (Renmenex.Labelling)
+INSERT INTO UILabelling (label_key, fk_language_id, label_value) VALUES
+    ('ContactLabel', 0, 'Kontakt'), ('ContactLabel', 3, 'Contact'),
+    ('ContactSearchTitleLabel', 0, 'Kontaktsuche'), ('ContactSearchTitleLabel', 3, 'Contact search'),
+    ('SearchButton', 0, 'Suchen'), ('SearchButton', 3, 'Search'),
+    ('SerialLabel', 0, 'Seriennummer'), ('SerialLabel', 3, 'Serial number'),
+    ('SearchErrorMessage', 0, 'Bitte mindestens ein Suchfeld ausfüllen.'), ('SearchErrorMessage', 3, 'Please fill in at least one search field.');
+-- a few Swiss postcodes for the postcode lookup
+INSERT INTO NL_POSTALCODE (postal_code, city, fk_Country_Id) VALUES
+    ('3000', 'Bern', 1), ('3600', 'Thun', 1), ('3700', 'Spiez', 1), ('8000', 'Zürich', 1);
+-- an order of hers with a serial and a licence number, which the contact search by product finds her by
+INSERT INTO SHOP_ORDER (order_id, contact_id, status, created, orderDate) VALUES
+    (101, 101, 1, '2024-03-01 10:00:00', '2024-03-01 10:00:00');
+INSERT INTO SHOP_ORDER_PRODUCT (order_id, product_id, quantity, price, total, serial, licence) VALUES
+    (101, 0, 1, 0, 0, 'SN-4711', 'LIC-0815');
+-- end 001
 
 
+-- 008 Renmenex.ContentUpdate.Templates: the workflow task that renders a page's PDF per language (GeneratePdf: the
+-- template url, the folder, the file name pattern), loaded from its assembly as Task.loadProcess takes "file;type".
+INSERT INTO TASK (task_id, taskname, processname, param1caption, param2caption, param3caption)
+    SELECT MAX(task_id) + 1, 'GeneratePdf', 'RenmenexContentUpdateTemplates.dll;Renmenex.ContentUpdate.Templates.PDF.GeneratePdf',
+        'Template', 'Folder', 'Filename' FROM TASK;
+-- end 008
 
+-- 024 Renmenex.ContentUpdate.WebServices.Public.Shop: the order number counter (PersistentIntegers 1) one below
+-- 025's orderNr_startingNumber, so that the first number handed out is the one the first saved order gets.
+INSERT INTO PersistentIntegers (Id, Value) VALUES (1, 999);
+-- the order confirmation mail of SaveOrderHandler.CallMailer: the CU container "orderconfirmationlabel" (under the
+-- web) with the fields the mail needs, in German (language 0; a field's text in LONGTEXT, its value row 'LongText');
+-- the labels and templates not given stay empty.
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (2401, 'orderconfirmationlabel', 4, 'Bestellbestätigung'), (2402, 'email_subject', 5, 'Betreff'),
+    (2403, 'email_template', 5, 'Vorlage'), (2404, 'email_bodyintro', 5, 'Einleitung'),
+    (2405, 'email_sendermail', 5, 'Absender'), (2406, 'email_productitemtemplate', 5, 'Produktzeile'),
+    (2407, 'email_ordernumber', 5, 'Bestellnummer');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (2, 2401, 1, 3, 24), (2401, 2402, 1, 3, 1), (2401, 2403, 1, 3, 2), (2401, 2404, 1, 3, 3), (2401, 2405, 1, 3, 4),
+    (2401, 2406, 1, 3, 5), (2401, 2407, 1, 3, 6);
+INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (2402, 2402, 1, 0, 'LongText'), (2403, 2403, 1, 0, 'LongText'), (2404, 2404, 1, 0, 'LongText'),
+    (2405, 2405, 1, 0, 'LongText'), (2406, 2406, 1, 0, 'LongText'), (2407, 2407, 1, 0, 'LongText');
+INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES
+    (2402, 'Ihre Bestellung'),
+    (2403, '<p>[BodyIntro]</p><p>[OrderNumberLabel]: [OrderNumberValue]</p><table>[ProductsList]</table><p>[TotalOrderValue]</p>[ShippingAddress]'),
+    (2404, 'Vielen Dank für Ihre Bestellung.'), (2405, 'shop@example.com'),
+    (2406, '<tr><td>[ProductName]</td><td>[Quantity]</td><td>[YourAmount]</td></tr>'), (2407, 'Bestellnummer');
+-- end 024
 
 -- 029 Renmenex.ContentProperty.Web (with its library 002): the application runs as the CU back end, not as the
 -- intranet (ContentProperty_IntranetEnvironmentRunning false), so properties go to the database, not to ~/Xml.
@@ -396,5 +462,29 @@ INSERT INTO UNDA_Code_PropertyDetail_Lang (fk_UNDA_Code_PropertyDetail_id, fk_CO
 INSERT INTO UNDA_Code_PropertyDetail_Lang (fk_UNDA_Code_PropertyDetail_id, fk_CORE_Code_Language_id, FieldLabel) VALUES (2, 3, 'Date');
 -- end 029
 
+-- 019 Renmenex.PublicForms.UI: the lookup lists of the public forms' address fields start with an empty choice
+-- (id 0, which a form's range validator refuses where it makes the field mandatory), in German (0) and English (3).
+INSERT INTO NL_TITLE (title_id, fk_language_id, title) VALUES (0, 0, ''), (0, 3, '');
+INSERT INTO NL_POSITION (position_id, fk_language_id, position_name) VALUES (0, 0, ''), (0, 3, '');
+INSERT INTO NL_JOB (job_id, fk_language_id, job) VALUES (0, 0, ''), (0, 3, '');
+INSERT INTO NL_BRANCH (branch_id, fk_language_id, branch) VALUES (0, 0, ''), (0, 3, '');
+INSERT INTO NL_DEPARTEMENT (departement_id, fk_language_id, departement) VALUES (0, 0, ''), (0, 3, '');
+INSERT INTO NL_MaritalStatus (marital_status_id, fk_language_id, marital_status) VALUES (0, 0, ''), (0, 3, '');
+INSERT INTO NL_INVESTORTYPE (investorType_Id, fk_language_id, investorType) VALUES (0, 0, ''), (0, 3, '');
+INSERT INTO NL_Region (region_id, fk_language_id, region) VALUES (0, 0, ''), (0, 3, '');
+INSERT INTO NL_DISTRICT (district_id, fk_language_id, district) VALUES (0, 0, ''), (0, 3, '');
+INSERT INTO NL_EMPLOYEES (employees_id, employees) VALUES (0, '');
+INSERT INTO NL_SUPPLEMENT1 (supplement_id, fk_language_id, supplement) VALUES (0, 0, ''), (0, 3, '');
+INSERT INTO NL_SUPPLEMENT2 (supplement_id, fk_language_id, supplement) VALUES (0, 0, ''), (0, 3, '');
+INSERT INTO NL_SUPPLEMENT3 (supplement_id, fk_language_id, supplement) VALUES (0, 0, ''), (0, 3, '');
+INSERT INTO NL_SUPPLEMENT4 (supplement_id, fk_language_id, supplement) VALUES (0, 0, ''), (0, 3, '');
+-- The topics the newsletter forms 1 and 2 offer (the topic control lists a form's topics by its id).
+INSERT INTO NL_OBJ_CATEGORIES_TOPICS (fk_obj_id, fk_categories_topics_id, checked, visible) VALUES
+    (1, 1, 0, 1), (1, 2, 0, 1), (1, 3, 0, 1), (2, 1, 0, 1), (2, 2, 0, 1);
+-- end 019
 
 
+-- 045 Shop admin (/ContentUpdate/tool/ShopAdmin/): the contact's shop orders tab that 001's address screens offer
+-- (SHOP_ContactShopOrders, 025) opens OrdersPerUser.
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('SHOP_PathToOrdersPerUser', '~/tool/ShopAdmin/OrdersPerUser.aspx');
+-- end 045

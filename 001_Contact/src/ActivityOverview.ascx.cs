@@ -11,11 +11,12 @@ using Renmenex.Contact;
 using Renmenex.Labelling;
 using System.Globalization;
 using System.Web.Profile;
+using Utility = Renmenex.ContentUpdate.Utility;
 
 public class ActivityOverview : System.Web.UI.UserControl
 {
     private int IndexID = -1;
-    protected Labelling CULabelling;
+    protected Renmenex.Labelling.Labelling CULabelling;
 
     protected Renmenex.Contact.Contact Contact;
 
@@ -55,7 +56,7 @@ public class ActivityOverview : System.Web.UI.UserControl
         {
         }
 
-        CULabelling = new Labelling(MaskLanguage);
+        CULabelling = new Renmenex.Labelling.Labelling(MaskLanguage);
         NewImageButton.Enabled = true;
         if (Request.QueryString["ContactID"] != null && Request.QueryString["ContactID"] != "")
         {

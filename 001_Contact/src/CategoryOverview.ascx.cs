@@ -13,6 +13,8 @@ using Renmenex.ContentUpdate;
 using Renmenex.Shop;
 using Renmenex.Contact;
 using Renmenex.Contact.UI.Controls;
+using Category = Renmenex.Shop.Category;
+using Product = Renmenex.Shop.Product;
 
 #endregion
 
@@ -159,7 +161,7 @@ public class infocontrols_CategoryOverview : System.Web.UI.UserControl
     private bool mSelectParentCategory;
     private bool mSelectEditCategory;
     private bool mAddCatToProduct;
-    Product p;
+    Renmenex.Shop.Product p;
     private string[] mCustomAttributes;
     protected Literal ScriptLiteral;
     protected Repeater CatR;

@@ -12,6 +12,7 @@ using Renmenex.ContentUpdate;
 using Microsoft.ApplicationBlocks.Data;
 using System.Data.SqlClient;
 using Renmenex.Labelling;
+using Utility = Renmenex.ContentUpdate.Utility;
 
 public partial class infocontrols_OffertInfo : System.Web.UI.UserControl
 {

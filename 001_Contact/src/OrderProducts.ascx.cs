@@ -8,11 +8,11 @@ using System.Web.UI.WebControls.WebParts;
 using System.Web.UI.HtmlControls;
 
 using Renmenex.ContentUpdate;
-using Renmenex.ContentUpdate.Data;
 using Renmenex.Shop;
 using Renmenex.MultiText;
 using Renmenex.Contact;
 using Renmenex.Labelling;
+using Product = Renmenex.Shop.Product;
 
 public partial class OrderProductsEditor : System.Web.UI.UserControl
 {
@@ -20,7 +20,7 @@ public partial class OrderProductsEditor : System.Web.UI.UserControl
     Customer Contact;
     Country     Country;
 
-    public Labelling CULabelling;
+    public Renmenex.Labelling.Labelling CULabelling;
 
     // ------------------------------------------------------------------------
     // Page Load and Pre Render
@@ -46,7 +46,7 @@ public partial class OrderProductsEditor : System.Web.UI.UserControl
             {
 
             }
-            CULabelling = new Labelling(MaskLanguage);
+            CULabelling = new Renmenex.Labelling.Labelling(MaskLanguage);
 
             // Contact data
             Contact = new Customer();

@@ -11,6 +11,7 @@ using System.Web.UI.WebControls.WebParts;
 using Renmenex.Labelling;
 using Renmenex.ContentUpdate;
 using Renmenex.Shop;
+using Image = System.Web.UI.WebControls.Image;
 
 
 public partial class Activity_infocontrols_ProductInfo : System.Web.UI.UserControl

@@ -12,6 +12,7 @@ using Renmenex.Utility;
 
 
 using Renmenex.Contact;
+using Image = System.Web.UI.WebControls.Image;
 
 public partial class infocontrols_RelationInfo : System.Web.UI.UserControl
 {

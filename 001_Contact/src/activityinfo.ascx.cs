@@ -10,6 +10,7 @@ using System.Resources;
 using Renmenex.Contact;
 using Renmenex.Contact.UI;
 using Renmenex.ContentUpdate;
+using Utility = Renmenex.ContentUpdate.Utility;
 
 using Calendar = System.Web.UI.WebControls.Calendar;
 

@@ -134,6 +134,8 @@ Public Enum RelationStatus
     ' Another version's names (029).
     WaitingForFirstPublish = None
     Good = Published
+    ' Another version's name (045).
+    AutomaticallyAdd = Changed
 End Enum
 
 Public Enum RelationType

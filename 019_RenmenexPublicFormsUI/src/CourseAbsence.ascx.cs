@@ -11,7 +11,6 @@ namespace Renmenex.PublicForms.UI
 
 
     using Renmenex.Contact;
-    using Entities = Renmenex.Contact.DAL.Entities;
     using ALD = Microsoft.ApplicationBlocks.Data;
     using Renmenex.ContentUpdate;
     using System.Globalization;

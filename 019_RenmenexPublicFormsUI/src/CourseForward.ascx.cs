@@ -69,7 +69,7 @@ namespace Renmenex.PublicForms.UI {
             CULanguage      = new Renmenex.ContentUpdate.Language();
             CULabelling     = new Renmenex.ContentUpdate.Field();
 
-            this.Contact.Load((SqlDataReader)this.Query.CourseSettingsQuery(Request.QueryString["p"]));
+            this.Contact.Load(this.Query.CourseSettingsQuery(Request.QueryString["p"]));
             if ( this.Query.NLDeliveryID == "0" )
             {
                 if(this.Visible == true)

@@ -40,7 +40,7 @@ namespace Renmenex.PublicForms.UI
             CULanguage      = new Renmenex.ContentUpdate.Language();
             CULabelling     = new Renmenex.ContentUpdate.Field();
 
-            this.Contact.Load((SqlDataReader)this.Query.CourseSettingsQuery(this.Utility.GetQueryString("p", "")));
+            this.Contact.Load(this.Query.CourseSettingsQuery(this.Utility.GetQueryString("p", "")));
 
             // Labelling
             CULabelling.LanguageCode = Convert.ToInt32(CULanguage.GetActiveLanguage(this.Contact.LanguageID));

@@ -55,7 +55,7 @@ namespace Renmenex.PublicForms.UI {
             CULanguage      = new Renmenex.ContentUpdate.Language();
             CULabelling     = new Renmenex.ContentUpdate.Field();
 
-            this.Contact.Load((SqlDataReader)this.Query.CourseSettingsQuery(this.Utility.GetQueryString("p", "")));
+            this.Contact.Load(this.Query.CourseSettingsQuery(this.Utility.GetQueryString("p", "")));
 
             Course.CourseID = Convert.ToInt32(this.Query.CourseID);
             Course.searchCourse();

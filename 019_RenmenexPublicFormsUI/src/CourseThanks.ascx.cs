@@ -24,8 +24,8 @@ namespace Renmenex.PublicForms.UI
     {
         private Query Query = new Query();
         private Address Address = new Address();
-        private Utility.Utility Utility = new Utility.Utility();
-        private Utility.UtilityCheck UtilityCheck = new UtilityCheck();
+        private Utility Utility = new Utility();
+        private UtilityCheck UtilityCheck = new UtilityCheck();
 
         // Point members ContentUpdate
         protected ContentUpdate.Language CULanguage;

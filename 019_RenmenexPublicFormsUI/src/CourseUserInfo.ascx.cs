@@ -24,8 +24,8 @@ namespace Renmenex.PublicForms.UI
     public class CourseUserInfo : UserControl
     {
         private Query Query = new Query();
-        private Utility.Utility Utility = new Utility.Utility();
-        private Utility.UtilityCheck UtilityCheck = new UtilityCheck();
+        private Utility Utility = new Utility();
+        private UtilityCheck UtilityCheck = new UtilityCheck();
 
         // Configuration settings
         protected Contact.Contact Contact;

@@ -4,6 +4,7 @@ using System.Text;
 using System.Web.UI.HtmlControls;
 using Renmenex.Contact;
 using Renmenex.ContentUpdate;
+using Obj = Renmenex.ContentUpdate.Obj;
 
 namespace Renmenex.PublicForms.UI
 {

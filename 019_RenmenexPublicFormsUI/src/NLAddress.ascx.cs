@@ -8,7 +8,6 @@ using System.Web.UI.HtmlControls;
 using System.Drawing;
 using Microsoft.ApplicationBlocks.Data;
 using Renmenex.ContentUpdate;
-using Renmenex.ContentUpdate.UI.CUControls;
 using Renmenex.Contact;
 using Renmenex.Contact.UI.Controls;
 using Renmenex.Utility;

@@ -1,4 +1,6 @@
 using Renmenex.Contact;
+using DBTools = Renmenex.Contact.DBTools;
+using SendMessage = Renmenex.MessageHandler.SendMessage;
 using Renmenex.ContentUpdate;
 using Renmenex.MessageHandler;
 using Renmenex.PublicForms.UI;

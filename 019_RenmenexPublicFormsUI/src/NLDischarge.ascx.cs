@@ -10,7 +10,6 @@ using System.Web.UI.HtmlControls;
 using Renmenex.ContentUpdate;
 using Renmenex.Contact;
 using Renmenex.Contact.UI.Controls;
-using Renmenex.PublicArchive;
 
 namespace Renmenex.PublicForms.UI
 {

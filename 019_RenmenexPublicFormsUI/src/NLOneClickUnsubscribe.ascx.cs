@@ -9,6 +9,7 @@ using System.Web.UI.WebControls.WebParts;
 using System.Web.UI.HtmlControls;
 using System.Text.RegularExpressions;
 using Renmenex.Contact;
+using SendMessage = Renmenex.MessageHandler.SendMessage;
 using Renmenex.ContentUpdate;
 using Renmenex.MessageHandler;
 using Renmenex.Utility;

@@ -284,7 +284,7 @@ public class NLPassword : System.Web.UI.UserControl
             //Link zurück zum Anmeldeformular
 
             clsCULabelling.LoadByName("nl_Password_B_" + FormLabel);
-            ContentUpdate.Obj tBackToForm = clsCULabelling.GetDirectChildObjects((int)ContentUpdate.Defines.ClassIDs.Page).FindByObjName("BackToForm");
+            ContentUpdate.Obj tBackToForm = clsCULabelling.GetDirectChildObjects(ContentUpdate.ClassName.Page).FindByObjName("BackToForm");
             string tLinkText = string.Empty;
             string tLinkHref = tBackToForm != null ? ContentUpdate.UtilCommon.GetLinkInfo(tBackToForm.Id, ref tLinkText, false, true) : string.Empty;
             MessageInfo.InnerHtml = string.IsNullOrEmpty(tLinkHref)

@@ -10,7 +10,9 @@ using System.Web.UI.HtmlControls;
 using System.Web.UI.WebControls;
 using System.Web.UI.WebControls.WebParts;
 using Renmenex.Contact;
+using SendMessage = Renmenex.MessageHandler.SendMessage;
 using Renmenex.ContentUpdate;
+using Obj = Renmenex.ContentUpdate.Obj;
 using Renmenex.MessageHandler;
 using Renmenex.Utility;
 

@@ -19,10 +19,12 @@ using System.Web.Configuration;
 using Microsoft.ApplicationBlocks.Data;
 
 using Renmenex.ContentUpdate;
-using Renmenex.ContentUpdate.UI.CUControls;
+using DBTools = Renmenex.Contact.DBTools;
+using Obj = Renmenex.ContentUpdate.Obj;
 using Renmenex.Contact;
 using Renmenex.Contact.UI.Controls;
 using Renmenex.MessageHandler;
+using SendMessage = Renmenex.MessageHandler.SendMessage;
 using Renmenex.Utility;
 using Renmenex.Notification;
 using System.Diagnostics;

@@ -13,6 +13,7 @@ using System.Web.UI.HtmlControls;
 using System.Reflection;
 
 using Renmenex.Contact;
+using DB = Renmenex.Contact.DB;
 using Renmenex.Labelling;
 using Renmenex.ContentUpdate;
 

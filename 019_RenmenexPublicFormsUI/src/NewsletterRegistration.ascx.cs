@@ -367,9 +367,9 @@ namespace Renmenex.PublicForms.UI
             // Visibility and the categories control setup run on every request, postbacks
             // included, so the form keeps the same shape after a failed validation.
             setVisible(VisibleForm);
-            ((Renmenex.ContentUpdate.UI.CUControls.Categories.Categories)Categories1).LanguageID = Language;
-            ((Renmenex.ContentUpdate.UI.CUControls.Categories.Categories)Categories1).ObjID = VisibleForm.ToString();
-            ((Renmenex.ContentUpdate.UI.CUControls.Categories.Categories)Categories1).ContactID = null;
+            ((CategoriesControl)Categories1).LanguageID = Language;
+            ((CategoriesControl)Categories1).ObjID = VisibleForm.ToString();
+            ((CategoriesControl)Categories1).ContactID = null;
 
             // Validator settings and list items are applied only on the first load. On postback
             // they come back from view state, which keeps the user's selections from being reset.
@@ -563,7 +563,7 @@ namespace Renmenex.PublicForms.UI
                     // Search reads back the ID the save assigned. SaveContactCategories needs that
                     // ID, so Search must come before it.
                     Contact.Search(); //zeitweilige ID wird ausgelesen
-                    ((Renmenex.ContentUpdate.UI.CUControls.Categories.Categories)Categories1).SaveContactCategories(Contact.ContactID);
+                    ((CategoriesControl)Categories1).SaveContactCategories(Contact.ContactID);
                     this.BuildEmail("user_reg_mail", false);
                 }
                 else

@@ -10,7 +10,6 @@ using Renmenex.Contact;
 using Renmenex.ContentUpdate;
 using Renmenex.MessageHandler;
 using Renmenex.Utility;
-using Renmenex.Survey;
 
 namespace Renmenex.PublicForms.UI
 {
@@ -19,7 +18,7 @@ namespace Renmenex.PublicForms.UI
         Address Address = new Address();
         Renmenex.MessageHandler.SendMessage SendMessage = new Renmenex.MessageHandler.SendMessage();
         PublicCategories PublicCategories = new PublicCategories();
-        Renmenex.Utility.Utility Utility = new Renmenex.Utility.Utility();
+        Utility Utility = new Utility();
 
         protected Language CULanguage;
         protected Field CULabelling;

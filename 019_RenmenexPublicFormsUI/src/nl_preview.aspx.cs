@@ -4,6 +4,7 @@ using System.Web;
 using System.Web.UI;
 using System.Web.UI.HtmlControls;
 using Renmenex.Contact;
+using File = System.IO.File;
 using Renmenex.ContentUpdate;
 using Renmenex.Labelling;
 using Renmenex.SessionState;

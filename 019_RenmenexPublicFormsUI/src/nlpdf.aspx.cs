@@ -8,6 +8,8 @@ using System.Web.UI.HtmlControls;
 using System.Web.UI.WebControls;
 using System.Web.UI.WebControls.WebParts;
 using Renmenex.ContentUpdate;
+using File = System.IO.File;
+using Obj = Renmenex.ContentUpdate.Obj;
 using Microsoft.ApplicationBlocks.Data;
 using System.Data.SqlClient;
 using System.Collections.Generic;

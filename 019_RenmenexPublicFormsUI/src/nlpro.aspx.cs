@@ -7,9 +7,9 @@ using System.Web.UI.WebControls;
 using System.Web.UI.WebControls.WebParts;
 using System.Web.UI.HtmlControls;
 using Renmenex.ContentUpdate;
+using Obj = Renmenex.ContentUpdate.Obj;
 using Renmenex.Contact;
 using Renmenex.SessionState;
-using Renmenex.Contact.Workflow;
 using Renmenex.Utility;
 using Renmenex.Notification;
 

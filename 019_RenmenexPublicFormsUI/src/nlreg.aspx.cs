@@ -5,7 +5,6 @@ using System.Web.UI.HtmlControls;
 using System.Web.UI.WebControls;
 using Renmenex.ContentUpdate;
 using Renmenex.MessageHandler;
-using Renmenex.PublicForms.UI.Controls;
 using Renmenex.SessionState;
 using Renmenex.Utility;
 

@@ -5,7 +5,6 @@ using System.Web;
 using System.Web.UI.HtmlControls;
 using System.Web.UI.WebControls;
 using Renmenex.ContentUpdate;
-using Renmenex.PublicForms.UI.Controls;
 using Renmenex.Utility;
 
 #endregion

@@ -14,7 +14,7 @@ using System.Web.UI.WebControls;
 using Renmenex.Contact;
 using Renmenex.ContentUpdate;
 using Renmenex.MessageHandler;
-using Renmenex.PublicForms.UI.Controls;
+using SendMessage = Renmenex.MessageHandler.SendMessage;
 using Renmenex.SessionState;
 using Renmenex.Utility;
 

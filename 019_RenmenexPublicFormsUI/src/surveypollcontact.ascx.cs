@@ -7,7 +7,7 @@ using System.Web.UI.WebControls;
 using Renmenex.ContentUpdate;
 using Renmenex.Contact;
 using Renmenex.MessageHandler;
-using Renmenex.ContentUpdate.UI;
+using SendMessage = Renmenex.MessageHandler.SendMessage;
 namespace Renmenex.PublicForms.UI
 {
 

@@ -8,7 +8,6 @@ using System.Web.UI.WebControls;
 using System.Web.UI.WebControls.WebParts;
 using System.Web.UI.HtmlControls;
 using Renmenex.ContentUpdate;
-using Renmenex.ContentUpdate.UI.CUControls;
 
 namespace Renmenex.PublicForms.UI
 {

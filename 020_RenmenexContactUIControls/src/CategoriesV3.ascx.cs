@@ -1,8 +1,6 @@
 using System;
 using System.Web.UI;
 using System.Web.UI.WebControls;
-using Renmenex.Contact.Common;
-using Renmenex.Contact.UI.Resources.Web;
 
 namespace Renmenex.Contact.UI.Controls
 {

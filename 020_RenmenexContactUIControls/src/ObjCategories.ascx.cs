@@ -770,7 +770,7 @@ namespace Renmenex.Contact.UI.Controls
         {
             // Per-language choices exist only when the setting "individualTopicLanguage" is "1".
             // Any other value returns an empty table.
-            if (Utility.GetSettingValue("individualTopicLanguage") == "1")
+            if (Renmenex.ContentUpdate.Utility.GetSettingValue("individualTopicLanguage") == "1")
             {
                 string language = string.Empty;
                 if (Request.QueryString["ln"] != null) language = Request.QueryString["ln"];
@@ -793,7 +793,7 @@ namespace Renmenex.Contact.UI.Controls
                 }
 
                 if (string.IsNullOrEmpty(language))
-                    language = Utility.GetSettingValue("defaultLanguage");
+                    language = Renmenex.ContentUpdate.Utility.GetSettingValue("defaultLanguage");
 
                 SqlParameter[] paras;
                 StringBuilder sb = new StringBuilder();

@@ -59,9 +59,9 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
             int maxOrderID = Order.GetMaxOrderNumber();
 
             // Get next order number and set it
-            int nextOrderNumber = PersistentIntegers.GetValue(PersistentIntegers.IntegerDefinition.OrderNumber);
+            int nextOrderNumber = PersistentIntegers.GetValue(PersistentIntegers.IntegerDefinition.ShopOrderNumberCounter);
             int newNextOrderNumber = ((maxOrderID > nextOrderNumber) ? maxOrderID : nextOrderNumber) + 1;
-            PersistentIntegers.SetValue(PersistentIntegers.IntegerDefinition.OrderNumber, newNextOrderNumber);
+            PersistentIntegers.SetValue(PersistentIntegers.IntegerDefinition.ShopOrderNumberCounter, newNextOrderNumber);
 
             return newNextOrderNumber;
         }

@@ -31,10 +31,7 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
                     }
                     else
                     {
-                        if (!(result is string))
-                        {
-                            returnValue = result.ToString();
-                        }
+                        returnValue = result.ToString();
                     }
                 }
                 else

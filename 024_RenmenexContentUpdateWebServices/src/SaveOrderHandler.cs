@@ -491,7 +491,7 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
                                 if (parsedOrderNr == 0) // correct order number
                                 {
                                     // Call the mailer here
-                                    CallMailer(dto, orderNr);
+                                    CallMailer(dto, new Order(dto.OrderId).PDFPath);
                                 }
                                 else // error accoured and we need to take the order number from the DB
                                 {
@@ -501,7 +501,7 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
                             else // exception return codes
                             {   
                                 // Call the mailer here
-                                CallMailer(dto, orderNr);
+                                CallMailer(dto, new Order(dto.OrderId).PDFPath);
                             }
                         }
                     }

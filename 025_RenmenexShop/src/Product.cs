@@ -334,7 +334,7 @@ namespace Renmenex.Shop
             {
                 Created = System.DateTime.Now.ToString(System.Globalization.CultureInfo.InvariantCulture);
             }
-            parameters[2].Value = System.Convert.ToDateTime(Created);
+            parameters[2].Value = System.Convert.ToDateTime(Created, System.Globalization.CultureInfo.InvariantCulture);
 
             parameters[3] = new SqlParameter("@status", SqlDbType.Int);
             parameters[3].Value = this.Status;

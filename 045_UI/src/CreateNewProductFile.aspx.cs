@@ -5,6 +5,7 @@ using System.Web.UI.WebControls;
 using Renmenex.ContentUpdate;
 using Renmenex.ContentUpdate.Templates;
 using Renmenex.Shop;
+using Product = Renmenex.Shop.Product;
 
 public partial class CreateNewProductFile : System.Web.UI.Page
 {

@@ -170,7 +170,8 @@ CREATE TABLE IF NOT EXISTS NL_FORM (
     form_id INTEGER PRIMARY KEY, formName NVARCHAR(100), formText NVARCHAR(4000), optIn INT DEFAULT 1, optOut INT DEFAULT 1,
     status INT DEFAULT 1, publicForm BIT DEFAULT 1, enabled BIT DEFAULT 1, password BIT DEFAULT 0, passwordCreate BIT DEFAULT 0,
     passwordGenerate BIT DEFAULT 0, passwordLength INT DEFAULT 8, ActiveHashValue BIT DEFAULT 0, LimitNumberEmailSend INT DEFAULT 0,
-    MaxNumberUnsuccessfullyLogin INT DEFAULT 0, BlockingUnsuccessfullyLoginMessage NVARCHAR(1000), DifferentPasswordInForm BIT DEFAULT 0
+    MaxNumberUnsuccessfullyLogin INT DEFAULT 0, BlockingUnsuccessfullyLoginMessage NVARCHAR(1000), DifferentPasswordInForm BIT DEFAULT 0,
+    formPosition INT DEFAULT 0, OptInCat INT DEFAULT 0, compareForm INT DEFAULT 0
 );
 -- The contact fields a form shows (Formfield: NL_FORMFIELD names the field as the form's controls do, txb<formfield>;
 -- NL_FORM_FORMFIELD says per form whether it is visible, mandatory, hidden and on which panel).
@@ -181,6 +182,7 @@ CREATE TABLE IF NOT EXISTS NL_FORMFIELD (
 CREATE TABLE IF NOT EXISTS NL_FORM_FORMFIELD (
     fk_form_id INT NOT NULL, fk_formfield_id INT NOT NULL, visible BIT NOT NULL DEFAULT 1, obligatory BIT NOT NULL DEFAULT 0,
     hidden BIT NOT NULL DEFAULT 0, enabled BIT NOT NULL DEFAULT 1, overwrite BIT NOT NULL DEFAULT 1, position INT DEFAULT 0,
+    mandatory_area BIT NOT NULL DEFAULT 0,
     PRIMARY KEY (fk_form_id, fk_formfield_id)
 );
 -- The form masks' own label texts per language (Labelling: GetString(key), LoadCategory by label_cat).

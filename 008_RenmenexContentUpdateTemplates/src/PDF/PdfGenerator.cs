@@ -307,7 +307,7 @@ namespace Renmenex.ContentUpdate.Templates.PDF
                 else
                 {
                     localPath = HttpContext.Current.Server.MapPath(templateFullPathUri.AbsolutePath);
-                    if (!File.Exists(localPath.Replace(".aspx", ".xml"))) return;
+                    if (!System.IO.File.Exists(localPath.Replace(".aspx", ".xml"))) return;
                     if (string.IsNullOrEmpty(localPath)) return;
                     xml.Load(localPath.Replace(".aspx", ".xml"));
                 }

@@ -30,14 +30,14 @@ namespace Renmenex.Contact.UI
 
         protected void Page_Load(object sender, System.EventArgs e)
         {
-            // When ContactID is present and not blank it is stored in the shared CUPage.ContactId.
+            // When ContactID is present and not blank it is stored in the shared MyCUPage.ContactId.
             // Text that is not a number makes Convert.ToInt32 throw.
             if ((Request.QueryString["ContactID"] != null))
             {
                 ContactID = Request.QueryString["ContactID"].ToString();
                 if (ContactID != "")
                 {
-                    CUPage.ContactId = Convert.ToInt32(ContactID);
+                    MyCUPage.ContactId = Convert.ToInt32(ContactID);
                 }
             }
 
@@ -56,7 +56,7 @@ namespace Renmenex.Contact.UI
             CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(MaskLanguage));
             TitleLabel.InnerText = CULabelling.getString("InfoLabel");
 
-            if (CUPage.Preview)
+            if (MyCUPage.Preview)
             {
                 TabBar1.Visible = false;
             }
@@ -70,9 +70,9 @@ namespace Renmenex.Contact.UI
 
             // Arrange mode adds the drag-and-drop script and the library stylesheet; otherwise the
             // link is not rendered at all.
-            if (CUPage.Arrange)
+            if (MyCUPage.Arrange)
             {
-                DragAndDrop.Text = CUPage.DragNDropScript;
+                DragAndDrop.Text = MyCUPage.DragNDropScript;
                 CssLiteral.Attributes.Add("href", "../css/library.css");
             }
             else

@@ -4,7 +4,6 @@ using System.Data.SqlClient;
 using Microsoft.ApplicationBlocks.Data;
 using Renmenex.ContentUpdate;
 using Renmenex.ContentUpdate.UI;
-using Renmenex.ContentUpdate.UI.CUControls;
 using Renmenex.ContentUpdate.UI.EditorControls;
 using Renmenex.Labelling;
 using System.Text;

@@ -8,14 +8,11 @@ using System.Web.UI.HtmlControls;
 using System.Data.SqlClient;
 using Microsoft.ApplicationBlocks.Data;
 using Renmenex.Contact;
-using Renmenex.Contact.Relationmanagement;
 using Renmenex.ContentUpdate;
 using Renmenex.Contact.UI.Address;
 using Renmenex.Labelling;
 using Renmenex.Utility;
-using Renmenex.ContentUpdate.UI.CUControls;
 using Renmenex.MultiText;
-using Renmenex.MultiText.UI;
 
 namespace Renmenex.Contact.RelationManagement.UI
 {
@@ -27,8 +24,8 @@ namespace Renmenex.Contact.RelationManagement.UI
 		#region "Member Variables"
 
 		//Business Object declaration statements
-		protected Renmenex.Contact.RelationManagement.UI.Labelling LocRM;
-		protected Renmenex.Contact.RelationManagement.UI.Categories Cats;
+		protected Renmenex.Contact.Labelling LocRM;
+		protected Renmenex.Contact.Categories Cats;
 		protected System.Data.DataView dv;
 		protected Renmenex.Contact.Contact Contact;
 		protected Renmenex.Contact.Contact Company;
@@ -127,7 +124,7 @@ namespace Renmenex.Contact.RelationManagement.UI
 			}
 			// The outer address tab bar is built for every request, with the activity caption
 			// selected so this page shows as the active address tab.
-			Address.AddressTabBar(TabBar1, CULabelling, ContactID.ToString());
+			Renmenex.Contact.UI.Address.Address.AddressTabBar(TabBar1, CULabelling, ContactID.ToString());
 			TabBar1.SetSelectedTabBasedOnCaption(CULabelling.getString("ActivityLabel"));
 
             // TabBarB must run before showTab, because it sets the showTab* indices that showTab

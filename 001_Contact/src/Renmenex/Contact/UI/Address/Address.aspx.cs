@@ -81,7 +81,7 @@ namespace Renmenex.Contact.UI.Address
                 // depends on the viewer's rights.
                 user.Load(Convert.ToInt32(Identity.ContactId));
 
-                Obj infoObjDisplayConditional = new Obj();
+                Renmenex.ContentUpdate.Obj infoObjDisplayConditional = new Renmenex.ContentUpdate.Obj();
                 // A positive Id means a "ContactInfo" object exists; its Id goes into the Info tab
                 // link as page_ID.
                 infoObjDisplayConditional.LoadByName("ContactInfo");

@@ -13,13 +13,12 @@ using System.Web.UI.WebControls;
 using System.Web.UI.WebControls.WebParts;
 using Renmenex.ContentUpdate;
 using System.Data.OleDb;
-using Renmenex.ContentUpdate.UI.CUControls;
 using Renmenex.Contact;
 using Renmenex.Contact.UI.Address.controls;
 
 namespace Renmenex.Contact.UI.Address
 {
-    public partial class PendingContactChanges : Page
+    public partial class PendingContactChanges : System.Web.UI.Page
     {
         int? _maskLanguage;
         protected Renmenex.Labelling.Labelling CULabelling;
@@ -321,7 +320,7 @@ namespace Renmenex.Contact.UI.Address
                         checkboxForChangeRequestValue.Checked = false;
                     }
                 }
-                else if (changeValue.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.TextBox)
+                else if (changeValue.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.Textbox)
                 {
                     try
                     {
@@ -334,7 +333,7 @@ namespace Renmenex.Contact.UI.Address
                     {
                     }
                 }
-                else if (changeValue.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.NoValue)
+                else if (changeValue.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.NotEditable)
                 {
                     //Nur Anzeige
                     try
@@ -596,12 +595,12 @@ namespace Renmenex.Contact.UI.Address
                             case PendingContactChange.ControlTypeToEdit.DropDown:
                                 relevantChangeValue.valueToUse = dropDownListInComparisonValues.SelectedValue;
                                 break;
-                            case PendingContactChange.ControlTypeToEdit.TextBox:
+                            case PendingContactChange.ControlTypeToEdit.Textbox:
                                 relevantChangeValue.valueToUse = textBoxInComparisonValues.Text;
                                 break;
-                            case PendingContactChange.ControlTypeToEdit.NoValue:
+                            case PendingContactChange.ControlTypeToEdit.NotEditable:
                                 break;
-                            case PendingContactChange.ControlTypeToEdit.None:
+                            default:
                                 break;
                         }
                     }

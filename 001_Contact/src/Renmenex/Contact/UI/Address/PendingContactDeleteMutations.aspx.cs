@@ -451,7 +451,7 @@ namespace Renmenex.Contact.UI.Address
 
                 identifier.Value = pccvalue.valueInformation.LabelIdentifier;
                 lblLabelName.Text = LocRM.GetString(pccvalue.valueInformation.LabelIdentifier);
-                if (pccvalue.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.CountryCode)
+                if (pccvalue.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.DropDown)
                 {
                     System.Web.UI.WebControls.DropDownList ddl = new DropDownList();
                     if (FillDropDown(ref ddl, pccvalue.valueInformation.LabelIdentifier))
@@ -465,7 +465,7 @@ namespace Renmenex.Contact.UI.Address
                         catch (Exception) { }
                     }
                 }
-                else if (pccvalue.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.CheckBox)
+                else if (pccvalue.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.Checkbox)
                 {
                     label.Visible = false;
                     chbox.Visible = true;
@@ -475,7 +475,7 @@ namespace Renmenex.Contact.UI.Address
                     }
                     catch (Exception) { chbox.Checked = false; }
                 }
-                else if (pccvalue.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.TextBox)
+                else if (pccvalue.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.Textbox)
                 {
                     try
                     {
@@ -483,7 +483,7 @@ namespace Renmenex.Contact.UI.Address
                     }
                     catch (Exception) { }
                 }
-                else if (pccvalue.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.NotForChangeRequest)
+                else if (pccvalue.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.NotEditable)
                 {
                     try
                     {

@@ -4,8 +4,6 @@ using System.Linq;
 using System.Web;
 using System.Web.UI;
 using System.Web.UI.WebControls;
-using Renmenex.ContentUpdate.UI.Address.controls.Find;
-using Renmenex.Contact.History;
 using Renmenex.Contact.UI.Address.controls;
 using System.Runtime.Serialization.Json;
 using Renmenex.ContentUpdate;
@@ -13,10 +11,7 @@ using System.Data.SqlClient;
 using System.Web.UI.WebControls.WebParts;
 using Renmenex.Contact;
 using System.Xml.Serialization;
-using Renmenex.ContentUpdate.UI.EditorControls.Library;
 using System.Data;
-using Renmenex.ContentUpdate.General;
-using Renmenex.ContentUpdate.MailClient;
 using Renmenex.Shop;
 
 namespace Renmenex.Contact.UI.Address
@@ -343,7 +338,7 @@ namespace Renmenex.Contact.UI.Address
 
                 switch (val.valueInformation.ControlType)
                 {
-                    case PendingContactChange.ControlTypeToEdit.dropdown:
+                    case PendingContactChange.ControlTypeToEdit.DropDown:
                         DropDownList ddlValueChangeRequest = new DropDownList();
                         if (FillDropDown(ref ddlValueChangeRequest, val.valueInformation.LabelIdentifier))
                         {
@@ -356,21 +351,21 @@ namespace Renmenex.Contact.UI.Address
                             catch (Exception) { }
                         }
                         break;
-                    case PendingContactChange.ControlTypeToEdit.checkbox:
+                    case PendingContactChange.ControlTypeToEdit.Checkbox:
                         LabelForChangeRequestedValue.Visible = false;
                         CheckBoxForChangeRequestedValue.Visible = true;
                         try { CheckBoxForChangeRequestedValue.Checked = Convert.ToBoolean(val.valueChangeRequest); }
                         catch (Exception) { CheckBoxForChangeRequestedValue.Checked = false; }
                         break;
-                    case PendingContactChange.ControlTypeToEdit.textbox:
+                    case PendingContactChange.ControlTypeToEdit.Textbox:
                         try { LabelForChangeRequestedValue.Text = val.valueChangeRequest.ToString(); }
                         catch (Exception) { }
                         break;
-                    case PendingContactChange.ControlTypeToEdit.longText:
+                    default:
                         try { LabelForChangeRequestedValue.Text = val.valueChangeRequest.ToString(); }
                         catch (Exception) { }
                         break;
-                    case PendingContactChange.ControlTypeToEdit.hidden:
+                    case PendingContactChange.ControlTypeToEdit.NotEditable:
                         break;
                 }
             }

@@ -24,7 +24,7 @@ namespace Renmenex.Contact.UI.Address
             get { return _maskLanguage ?? 0; }
         }
         protected Renmenex.Labelling.Labelling CULabelling;
-        protected Localisation.Labelling LocRM;
+        protected Renmenex.Contact.Labelling LocRM;
 
         private int? userID;
 
@@ -110,7 +110,7 @@ namespace Renmenex.Contact.UI.Address
             catch { }
 
             CULabelling = new Renmenex.Labelling.Labelling(this.MaskLanguage);
-            LocRM = new Localisation.Labelling(this.MaskLanguage.ToString());
+            LocRM = new Renmenex.Contact.Labelling(this.MaskLanguage.ToString());
 
             Labelling();
 
@@ -211,7 +211,7 @@ namespace Renmenex.Contact.UI.Address
                     break;
                 case "LanguageID":
                     Languages languages = new Languages();
-                    languages.Load();
+                    languages.Load(0);
                     ddl.DataSource = languages;
                     ddl.DataTextField = "Name";
                     break;
@@ -476,7 +476,7 @@ namespace Renmenex.Contact.UI.Address
             DisplaySearch(oAddress.LoadByContactLogID(contactHistoryID), newRequestsContact.Username);
         }
 
-        protected void DisplaySearch(Renmenex.ContentUpdate.IOldAddressData oAddress, string username)
+        protected void DisplaySearch(Renmenex.Contact.IOldAddressData oAddress, string username)
         {
             this.searchPart.Visible = true;
 
@@ -549,7 +549,7 @@ namespace Renmenex.Contact.UI.Address
 
                 labelDescription.Text = LocRM.GetString(value.valueInformation.LabelIdentifier);
 
-                if (value.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.DropdownMenu & FillDropDown(ref dropDown, value.valueInformation.LabelIdentifier))
+                if (value.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.DropDown & FillDropDown(ref dropDown, value.valueInformation.LabelIdentifier))
                 {
                     dropDown.Visible = true;
                     try
@@ -581,7 +581,7 @@ namespace Renmenex.Contact.UI.Address
                     catch (Exception ex)
                     { }
                 }
-                else if (value.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.ToggleBox)
+                else if (value.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.Checkbox)
                 {
                     toggleBox.Visible = true;
                     try
@@ -616,7 +616,7 @@ namespace Renmenex.Contact.UI.Address
                         checkboxForChangeRequestValue.Checked = false;
                     }
                 }
-                else if (value.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.TextBox)
+                else if (value.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.Textbox)
                 {
                     try
                     {
@@ -628,7 +628,7 @@ namespace Renmenex.Contact.UI.Address
                     catch (Exception ex)
                     { }
                 }
-                else if (value.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.outOfRange)
+                else if (value.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.NotEditable)
                 {
                     try
                     {
@@ -671,18 +671,18 @@ namespace Renmenex.Contact.UI.Address
 
                         switch (entity.valueInformation.ControlType)
                         {
-                            case PendingContactChange.ControlTypeToEdit.ToggleBox:
+                            case PendingContactChange.ControlTypeToEdit.Checkbox:
                                 entity.valueToUse = toggleBox.Checked;
                                 break;
-                            case PendingContactChange.ControlTypeToEdit.DropdownMenu:
+                            case PendingContactChange.ControlTypeToEdit.DropDown:
                                 entity.valueToUse = dropDown.SelectedValue;
                                 break;
-                            case PendingContactChange.ControlTypeToEdit.TextBox:
+                            case PendingContactChange.ControlTypeToEdit.Textbox:
                                 entity.valueToUse = textBox.Text;
                                 break;
-                            case PendingContactChange.ControlTypeToEdit.outOfRange:
+                            case PendingContactChange.ControlTypeToEdit.NotEditable:
                                 break;
-                            case PendingContactChange.ControlTypeToEdit.notObservedFeature:
+                            default:
                                 break;
                         }
                     }

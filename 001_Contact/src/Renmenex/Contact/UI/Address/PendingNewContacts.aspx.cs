@@ -10,7 +10,7 @@ using Renmenex.Labelling;
 
 namespace Renmenex.Contact.UI.Address
 {
-    public class PendingNewContacts : Page
+    public class PendingNewContacts : System.Web.UI.Page
     {
         private int? _maskLanguage;
 
@@ -495,7 +495,7 @@ namespace Renmenex.Contact.UI.Address
 
                 LabelWhatWasSubmited.Text = LocRM.GetString(dataBoundItem.valueInformation.LabelIdentifier);
 
-                if ((dataBoundItem.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.DropDownList) &
+                if ((dataBoundItem.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.DropDown) &
                     (FillDropDown(ref ddl, dataBoundItem.valueInformation.LabelIdentifier)))
                 {
                     ddl.Visible = true;
@@ -528,7 +528,7 @@ namespace Renmenex.Contact.UI.Address
                     }
 
                 }
-                else if (dataBoundItem.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.CheckBox)
+                else if (dataBoundItem.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.Checkbox)
                 {
                     #region zuerst LabelWhatWasSubmited
                     Checkbox.Visible = true;
@@ -576,7 +576,7 @@ namespace Renmenex.Contact.UI.Address
                     }
                 }
 
-                else if (dataBoundItem.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.Label)
+                else if (dataBoundItem.valueInformation.ControlType == PendingContactChange.ControlTypeToEdit.NotEditable)
                 {
                     try
                     {
@@ -610,7 +610,7 @@ namespace Renmenex.Contact.UI.Address
 
         private void LoadCategoriesIntoLists()
         {
-            CategoriesInRequest.SetCategoriesList(new CategoriesList(FormLang: MaskLanguage, GfmMode: 2, ContactHistoryId: GridViewNewContactsToApprove.SelectedValue as int? ?? -1));
+            CategoriesInRequest.SetCategoriesList(new CategoriesList(formLang: MaskLanguage, formId: 2, contactId: null, changeRequestId: GridViewNewContactsToApprove.SelectedValue as int? ?? -1));
             CategoriesToApply.SetCategoriesList(CategoriesInRequest.CategoriesAndTopics);
         }
 
@@ -642,18 +642,18 @@ namespace Renmenex.Contact.UI.Address
 
                         switch (wegMitIt.valueInformation.ControlType)
                         {
-                            case PendingContactChange.ControlTypeToEdit.CheckBox: //"CheckBox":
+                            case PendingContactChange.ControlTypeToEdit.Checkbox: //"CheckBox":
                                 wegMitIt.valueToUse = Checkbox.Checked;
                                 break;
-                            case PendingContactChange.ControlTypeToEdit.DropDownList: //"DropDownList":
+                            case PendingContactChange.ControlTypeToEdit.DropDown: //"DropDownList":
                                 wegMitIt.valueToUse = ddl.SelectedValue;
                                 break;
                             case PendingContactChange.ControlTypeToEdit.Textbox: //"TextBox":
                                 wegMitIt.valueToUse = Textbox.Text;
                                 break;
-                            case PendingContactChange.ControlTypeToEdit.Label://"Label":
+                            case PendingContactChange.ControlTypeToEdit.NotEditable://"Label":
                                 break;
-                            case PendingContactChange.ControlTypeToEdit.Unknown://"Unknown":
+                            default://"Unknown":
                                 break;
                         }
                     }

@@ -11,7 +11,7 @@ namespace Renmenex.Contact.UI.Address
     using System.Web.UI.HtmlControls;
     using System.Web.UI.WebControls;
 
-    public class SecureAreaLogin : Page
+    public class SecureAreaLogin : System.Web.UI.Page
     {
         protected string MaskLanguage;
         protected Labelling CULabelling;

@@ -499,7 +499,7 @@ namespace Renmenex.Contact.UI.Address
 
             if (int.TryParse(fk_NL_SELECTION_DEFINITION_id, out selectionDefinitionId))
             {
-                dt = Address.Condition.GetFieldsBySelectionDefination(selectionDefinitionId, 1, MaskLanguage);
+                dt = Renmenex.Contact.Condition.GetFieldsBySelectionDefination(selectionDefinitionId, 1, MaskLanguage);
             }
 
             return dt;
@@ -523,7 +523,7 @@ namespace Renmenex.Contact.UI.Address
             if (ddlAddressField.Items.Count > 0 && ddlAddressField.Visible && ddlAddressField.SelectedIndex >= 0)
             {
                 string[] nameValue = ddlAddressField.SelectedValue.Split("|".ToCharArray());
-                ddlAddressCondition.DataSource = Address.Condition.GetFunctions(int.Parse(nameValue[1]), MaskLanguage);
+                ddlAddressCondition.DataSource = Renmenex.Contact.Condition.GetFunctions(int.Parse(nameValue[1]), MaskLanguage);
                 ddlAddressCondition.DataTextField = "FunctionName";
                 ddlAddressCondition.DataValueField = "_CUB_sys_ConditionFunction_id";
                 ddlAddressCondition.DataBind();
@@ -602,7 +602,7 @@ namespace Renmenex.Contact.UI.Address
             txtAddressValue.Visible = false;
             txtAddressValue.Text = string.Empty;
             ddlAddressValue.Visible = true;
-            ddlAddressValue.DataSource = Address.Condition.GetData(tableName, MaskLanguage);
+            ddlAddressValue.DataSource = Renmenex.Contact.Condition.GetData(tableName, MaskLanguage);
             ddlAddressValue.DataTextField = "name";
             ddlAddressValue.DataValueField = "id";
             ddlAddressValue.DataBind();
@@ -692,7 +692,7 @@ namespace Renmenex.Contact.UI.Address
 
             if (int.TryParse(fk_NL_SELECTION_DEFINITION_id, out selectionDefinitionId))
             {
-                dt = Address.Condition.GetCategories(MaskLanguage, selectionDefinitionId);
+                dt = Renmenex.Contact.Condition.GetCategories(MaskLanguage, selectionDefinitionId);
             }
 
             return dt;
@@ -716,7 +716,7 @@ namespace Renmenex.Contact.UI.Address
 
             if (int.TryParse(ddlCategory.SelectedValue, out catId) && selectionDefinitionId > 0)
             {
-                ddlCatTopic.DataSource = Address.Condition.GetCatTopics(catId, MaskLanguage, selectionDefinitionId);
+                ddlCatTopic.DataSource = Renmenex.Contact.Condition.GetCatTopics(catId, MaskLanguage, selectionDefinitionId);
                 ddlCatTopic.DataValueField = "categories_topics_id";
                 ddlCatTopic.DataTextField = "topics";
                 ddlCatTopic.DataBind();
@@ -725,7 +725,7 @@ namespace Renmenex.Contact.UI.Address
 
         private void BindCategoryField()
         {
-            ddlCategoryField.DataSource = Address.Condition.GetCategoriesField(MaskLanguage);
+            ddlCategoryField.DataSource = Renmenex.Contact.Condition.GetCategoriesField(MaskLanguage);
             ddlCategoryField.DataValueField = "value";
             ddlCategoryField.DataTextField = "name";
             ddlCategoryField.DataBind();
@@ -739,7 +739,7 @@ namespace Renmenex.Contact.UI.Address
 
             if (tableName != string.Empty)
             {
-                ddlCategoryValue.DataSource = Address.Condition.GetData(tableName, MaskLanguage);
+                ddlCategoryValue.DataSource = Renmenex.Contact.Condition.GetData(tableName, MaskLanguage);
                 ddlCategoryValue.DataTextField = "name";
                 ddlCategoryValue.DataValueField = "id";
                 ddlCategoryValue.DataBind();
@@ -762,7 +762,7 @@ namespace Renmenex.Contact.UI.Address
                 string[] nameValue = ddlCategoryField.SelectedValue.Split("|".ToCharArray());
 
                 // load GroupId from GroupName column
-                ddlCategoryCondition.DataSource = Address.Condition.GetFunctions(int.Parse(nameValue[1]), MaskLanguage);
+                ddlCategoryCondition.DataSource = Renmenex.Contact.Condition.GetFunctions(int.Parse(nameValue[1]), MaskLanguage);
                 ddlCategoryCondition.DataTextField = "FunctionName";
                 ddlCategoryCondition.DataValueField = "_CUB_sys_ConditionFunction_id";
                 ddlCategoryCondition.DataBind();
@@ -847,7 +847,7 @@ namespace Renmenex.Contact.UI.Address
 
             if (int.TryParse(fk_NL_SELECTION_DEFINITION_id, out selectionDefinitionId))
             {
-                dt = Address.Condition.GetNewsletterOutbox(MaskLanguage, UtilCommon.GetDefaultLanguage(), selectionDefinitionId);
+                dt = Renmenex.Contact.Condition.GetNewsletterOutbox(MaskLanguage, UtilCommon.GetDefaultLanguage(), selectionDefinitionId);
             }
 
             return dt;
@@ -871,7 +871,7 @@ namespace Renmenex.Contact.UI.Address
 
             if (ddlNewsletterOutbox.SelectedIndex >= 0 && int.TryParse(ddlNewsletterOutbox.SelectedValue, out outboxId) && selectionDefinitionId > 0)
             {
-                ddlNewsletterTemplate.DataSource = Address.Condition.GetNewsletterTemplate(outboxId, MaskLanguage, UtilCommon.GetDefaultLanguage(), selectionDefinitionId);
+                ddlNewsletterTemplate.DataSource = Renmenex.Contact.Condition.GetNewsletterTemplate(outboxId, MaskLanguage, UtilCommon.GetDefaultLanguage(), selectionDefinitionId);
                 ddlNewsletterTemplate.DataValueField = "id";
                 ddlNewsletterTemplate.DataTextField = "name";
                 ddlNewsletterTemplate.DataBind();
@@ -887,7 +887,7 @@ namespace Renmenex.Contact.UI.Address
 
             if (ddlNewsletterTemplate.SelectedIndex >= 0 && int.TryParse(ddlNewsletterTemplate.SelectedValue, out templateId))
             {
-                ddlNewsletter.DataSource = Address.Condition.GetNewsletter(templateId, MaskLanguage);
+                ddlNewsletter.DataSource = Renmenex.Contact.Condition.GetNewsletter(templateId, MaskLanguage);
                 ddlNewsletter.DataValueField = "id";
                 ddlNewsletter.DataTextField = "name";
                 ddlNewsletter.DataBind();
@@ -900,7 +900,7 @@ namespace Renmenex.Contact.UI.Address
             int newsletterId = 0;
             if (ddlNewsletter.SelectedIndex >= 0 && int.TryParse(ddlNewsletter.SelectedValue, out newsletterId))
             {
-                DataTable dt = Address.Condition.GetLink(newsletterId, MaskLanguage);
+                DataTable dt = Renmenex.Contact.Condition.GetLink(newsletterId, MaskLanguage);
                 ddlLink.DataSource = Renmenex.ContentUpdate.Utility.TableReplaceUmlaut(dt, "name", true);
                 ddlLink.DataValueField = "id";
                 ddlLink.DataTextField = "name";
@@ -914,7 +914,7 @@ namespace Renmenex.Contact.UI.Address
             if (ddlNewsletter.Items.Count <= 0)
                 return;
 
-            DataTable newsletterField = Address.Condition.GetNewsletterField(MaskLanguage);
+            DataTable newsletterField = Renmenex.Contact.Condition.GetNewsletterField(MaskLanguage);
 
             if (ddlNewsletter.SelectedIndex > 0)
             {
@@ -952,7 +952,7 @@ namespace Renmenex.Contact.UI.Address
                 string[] nameValue = ddlNewsletterField.SelectedValue.Split("|".ToCharArray());
 
                 // load GroupId from GroupName column
-                ddlNewsletterCondition.DataSource = Address.Condition.GetFunctions(int.Parse(nameValue[1]), MaskLanguage);
+                ddlNewsletterCondition.DataSource = Renmenex.Contact.Condition.GetFunctions(int.Parse(nameValue[1]), MaskLanguage);
                 ddlNewsletterCondition.DataTextField = "FunctionName";
                 ddlNewsletterCondition.DataValueField = "_CUB_sys_ConditionFunction_id";
                 ddlNewsletterCondition.DataBind();
@@ -968,7 +968,7 @@ namespace Renmenex.Contact.UI.Address
 
             if (tableName != string.Empty)
             {
-                ddlNewsletterValue.DataSource = Address.Condition.GetData(tableName, MaskLanguage);
+                ddlNewsletterValue.DataSource = Renmenex.Contact.Condition.GetData(tableName, MaskLanguage);
                 ddlNewsletterValue.DataTextField = "name";
                 ddlNewsletterValue.DataValueField = "id";
                 ddlNewsletterValue.DataBind();

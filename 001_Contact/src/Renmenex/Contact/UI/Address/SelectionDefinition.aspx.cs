@@ -11,12 +11,14 @@ namespace Renmenex.Contact.UI.Address
     using Renmenex.Labelling;
     using Renmenex.Contact;
     using Renmenex.ContentUpdate;
+    using DB = Renmenex.Contact.DB;
+    using Utility = Renmenex.Contact.Utility;
     
     public partial class SelectionDefinition : System.Web.UI.Page
     {
         private static readonly string[] SortFields = { "nl_selection_definition_id", "definition_Name", "status" };
 
-        protected Labelling CULabelling;
+        protected Renmenex.Labelling.Labelling CULabelling;
 
         protected int MaskLanguage;
 
@@ -148,7 +150,7 @@ namespace Renmenex.Contact.UI.Address
                 uilanguage = 0;
             }
 
-            CULabelling = new Labelling(uilanguage);
+            CULabelling = new Renmenex.Labelling.Labelling(uilanguage);
 
             Labelling();
             SetTabBar();

@@ -46,6 +46,6 @@ namespace Renmenex.Contact.UI.Address {
         /// Automatisch generiertes Feld.
         /// Um den Wert zu ändern, legen Sie das Feld "Modifizieren" im Designer fest.
         /// </remarks>
-        protected global::SelectionBasisControl AddressControl1;
+        protected global::Renmenex.Contact.UI.SelectionBasisControl AddressControl1;
     }
 }

@@ -23,7 +23,7 @@ namespace Renmenex.Shop.Admin.UI {
         protected string usableTemplates = string.Empty;
         protected string orderStatuses = string.Empty;
 
-        protected Labelling CULabelling;
+        protected Renmenex.Labelling.Labelling CULabelling;
 
         protected void Page_Load(object sender, EventArgs e) {
             int? contactId = Helper.ParseNullableInt(Request.Params["ContactID"]);
@@ -54,12 +54,12 @@ namespace Renmenex.Shop.Admin.UI {
             return serializer.Serialize(orderStatuses);
         }
 
-        private static Labelling initCULabelling(int languageId) {
+        private static Renmenex.Labelling.Labelling initCULabelling(int languageId) {
             string MaskLanguage = "0";
             try {
                 MaskLanguage = languageId.ToString();
             } catch { }
-            return new Labelling(Convert.ToInt32(MaskLanguage));
+            return new Renmenex.Labelling.Labelling(Convert.ToInt32(MaskLanguage));
         }
 
         [WebMethod]
@@ -97,7 +97,7 @@ namespace Renmenex.Shop.Admin.UI {
         public static string GetProducts(int orderId) {
             List<SimpleOrderProduct> products = SimpleOrderProduct.GetListOfSimpleOrderProducts(orderId);
 
-            Labelling cuLabelling = initCULabelling(Identity.UILanguageId);
+            Renmenex.Labelling.Labelling cuLabelling = initCULabelling(Identity.UILanguageId);
             Order o = new Order(orderId);
 
             if (o.ShippingCosts > 0) {

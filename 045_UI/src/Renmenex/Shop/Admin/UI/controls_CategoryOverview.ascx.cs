@@ -12,6 +12,7 @@ namespace Renmenex.Shop.Admin.UI
     using Renmenex.ContentUpdate.Templates;
     using Renmenex.Labelling;
     using Renmenex.Shop;
+    using Product = Renmenex.Shop.Product;
 
 
     public partial class controls_CategoryOverview : System.Web.UI.UserControl

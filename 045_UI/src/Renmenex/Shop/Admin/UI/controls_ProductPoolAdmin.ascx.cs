@@ -12,6 +12,7 @@ namespace Renmenex.Shop.Admin.UI
     using Renmenex.ContentUpdate;
     using Renmenex.Labelling;
     using Renmenex.Shop;
+    using Product = Renmenex.Shop.Product;
 
     public partial class controls_ProductPoolAdmin : System.Web.UI.UserControl
     {

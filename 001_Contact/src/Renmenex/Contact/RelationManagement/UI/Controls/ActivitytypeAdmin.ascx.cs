@@ -6,7 +6,6 @@ namespace Renmenex.Contact.RelationManagement.UI.Controls {
 	using System.Web.UI.HtmlControls;
 	using System.Data.SqlClient;
 	using Microsoft.ApplicationBlocks.Data;
-	using Renmenex.Contact.Relationmanagement;
 	using Renmenex.Utility;
 	using Renmenex.Labelling;
 	using Renmenex.ContentUpdate;
@@ -18,7 +17,7 @@ namespace Renmenex.Contact.RelationManagement.UI.Controls {
 		#region "Variables"
 		protected System.Data.DataSet DSLanguage;
 		protected System.Data.DataSet DSTable;
-		protected Renmenex.Contact.RelationManagement.UI.Labelling LocRM;                    
+		protected Renmenex.Contact.Labelling LocRM;                    
 		#endregion
 
 		#region "Member Variables"
@@ -65,7 +64,7 @@ namespace Renmenex.Contact.RelationManagement.UI.Controls {
 			MaskLanguage="0";
 			// Falls back to language 0 if the identity cannot supply a UI language.
 			try{MaskLanguage = Identity.UILanguageId.ToString();}catch{}
-			LocRM = new Renmenex.Contact.RelationManagement.UI.Labelling(MaskLanguage);
+			LocRM = new Renmenex.Contact.Labelling(MaskLanguage);
 			CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(MaskLanguage));
 
             if (! Page.IsPostBack)
@@ -177,7 +176,7 @@ namespace Renmenex.Contact.RelationManagement.UI.Controls {
 			{
 				// Uses the next id after the current maximum. On an empty table, MAX returns NULL
 				// and its string form is empty, so the first id becomes "1".
-				Nr = DB.GetScalar("Select max(activityType_id)+1 From CR_ACTIVITYTYPE ").ToString();
+				Nr = Renmenex.Contact.DB.GetScalar("Select max(activityType_id)+1 From CR_ACTIVITYTYPE ").ToString();
 				
 				if(Nr == "")
 				{
@@ -197,7 +196,7 @@ namespace Renmenex.Contact.RelationManagement.UI.Controls {
 			// Types saved here are always top-level, matching the super_type=0 filter in LoadGrid.
 			sqlParam[3].Value = "0";
 
-			DB.ExecuteNonQuerySP("CR_SaveActivitytype", sqlParam);
+			Renmenex.Contact.DB.ExecuteNonQuerySP("CR_SaveActivitytype", sqlParam);
 			clear();
 
 		}

@@ -4,7 +4,6 @@ using System.Web;
 using System.Web.UI.WebControls;
 using System.Web.UI.HtmlControls;
 using Microsoft.ApplicationBlocks.Data;
-using Renmenex.Contact.Relationmanagement;
 
 namespace Renmenex.Contact.RelationManagement.UI.Controls
 {
@@ -14,7 +13,7 @@ namespace Renmenex.Contact.RelationManagement.UI.Controls
 	public class CompetitionOverview : System.Web.UI.UserControl
 	{
 		#region "Variables"
-		protected Renmenex.Contact.RelationManagement.UI.Labelling LocRM;
+		protected Renmenex.Contact.Labelling LocRM;
 		protected System.Data.DataSet DSShow;
 		protected System.Data.DataSet DSSurvey;
 		protected System.Data.DataSet DSCount;

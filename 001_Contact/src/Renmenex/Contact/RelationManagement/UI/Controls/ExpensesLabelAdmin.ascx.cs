@@ -9,9 +9,7 @@ using System.Web.UI.WebControls.WebParts;
 using System.Web.UI.HtmlControls;
 
 using Renmenex.ContentUpdate;
-using Renmenex.ContentUpdate.UI.CUControls.Administration;
 
-using Renmenex.ContentUpdate.Contacts;
 
 using Renmenex.Labelling;
 

@@ -9,11 +9,7 @@ using System.Web.UI.WebControls.WebParts;
 using System.Web.UI.HtmlControls;
 
 using Renmenex.ContentUpdate;
-using Renmenex.ContentUpdate.UI.Controls;
-using Renmenex.ContentUpdate.Contacts;
 
-using Renmenex.ContentUpdate.Templates.Layout;
-using Renmenex.ContentUpdate.UI.CUControls;
 
 using Renmenex.ContentUpdate.UI;
 
@@ -304,7 +300,7 @@ namespace Renmenex.Contact.RelationManagement.UI.Controls
 
             try
             {
-                Obj objNewsletter = new Obj(newsletterID);
+                Renmenex.ContentUpdate.Obj objNewsletter = new Renmenex.ContentUpdate.Obj(newsletterID);
 
                 string BaseUrl = "";
                 // Only class 23 objects can supply their own PublicURL. Otherwise, or if that
@@ -587,7 +583,7 @@ namespace Renmenex.Contact.RelationManagement.UI.Controls
 
             if (newsletterID > 0)
             {
-                Obj objNewsletter = new Obj();
+                Renmenex.ContentUpdate.Obj objNewsletter = new Renmenex.ContentUpdate.Obj();
                 objNewsletter.Load(newsletterID);
 
                 string formID = objNewsletter.Properties["FormID"].Value;

@@ -15,9 +15,9 @@ namespace Renmenex.Contact.UI.Address.controls
     using System.Linq;
     using Renmenex.ContentUpdate;
     using Renmenex.Contact;
-    using Renmenex.Contact.UI.Common;
     using Renmenex.Labelling;
     using Renmenex.Utility;
+    using DB = Renmenex.Contact.DB;
 
     public partial class AddressControl : System.Web.UI.UserControl
     {
@@ -27,7 +27,7 @@ namespace Renmenex.Contact.UI.Address.controls
 
         protected Renmenex.Contact.Contact Contact;
         protected Renmenex.Contact.Formfield Formfield;
-        protected Renmenex.Labelling.Labelling LocRM;
+        protected Renmenex.Contact.Labelling LocRM;
 
         protected System.Web.UI.WebControls.HyperLink bag_interests;
         protected System.Web.UI.HtmlControls.HtmlForm company;
@@ -657,7 +657,7 @@ namespace Renmenex.Contact.UI.Address.controls
             }
 
             Trace.Write("Punkt3");
-            LocRM = new Renmenex.Labelling.Labelling(MaskLanguage.ToString());
+            LocRM = new Renmenex.Contact.Labelling(MaskLanguage.ToString());
             bagContact = LocRM.GetString("contact");
             CopyToClipBoard = CULabelling.getString("ClipBoardCopyLabel");
 

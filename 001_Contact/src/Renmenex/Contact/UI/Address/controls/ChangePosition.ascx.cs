@@ -8,11 +8,8 @@ using System.Web.UI.WebControls;
 using System.Web.UI.WebControls.WebParts;
 using System.Web.UI.HtmlControls;
 
-using Renmenex.Lead;
 using Renmenex.Contact;
-using Renmenex.Contact.Email;
-using Renmenex.ContentUpdate.Success;
-using Renmenex.ContentUpdate.Utility;
+using static Renmenex.ContentUpdate.Utility;
 using Renmenex.ContentUpdate;
 using System.Data.SqlClient;
 using Microsoft.ApplicationBlocks.Data;

@@ -16,6 +16,8 @@ namespace Renmenex.Contact.UI.Address.controls
     using System.Globalization;
     using Renmenex.Labelling;
     using Microsoft.ApplicationBlocks.Data;
+    using DB = Renmenex.Contact.DB;
+    using Obj = Renmenex.Contact.Obj;
 
     public class ContactCategories : UserControl
     {

@@ -18,9 +18,9 @@ namespace Renmenex.Contact.UI.Address.controls
 	public class ContactOverviewControl : System.Web.UI.UserControl
 	{
 		public Renmenex.Contact.Contact Contact;
-		protected Renmenex.ContentUpdate.Labelling LocRM;
+		protected Renmenex.Contact.Labelling LocRM;
         private Renmenex.Contact.Address AddressClass = new Renmenex.Contact.Address();
-		protected Renmenex.ContentUpdate.Formfield Formfield;
+		protected Renmenex.Contact.Formfield Formfield;
 		public int FormId; 
 		protected System.Web.UI.WebControls.HyperLink bag_interests;
 		protected System.Web.UI.HtmlControls.HtmlForm company;
@@ -286,7 +286,7 @@ namespace Renmenex.Contact.UI.Address.controls
             CULabelling = new Renmenex.Labelling.Labelling(MaskLanguage);
 			Trace.Write("Punkt3");
 
-			LocRM = new Renmenex.ContentUpdate.Labelling(MaskLanguage.ToString());
+			LocRM = new Renmenex.Contact.Labelling(MaskLanguage.ToString());
 			bagContact = LocRM.GetString("contact");
             CopyToClipBoard = CULabelling.getString("ClipBoardCopyLabel");
             

@@ -21,7 +21,7 @@ namespace Renmenex.Contact.UI.Address.controls
     {
         #region Variables
 
-        protected Renmenex.Labelling.Labelling LocRM;
+        protected Renmenex.Contact.Labelling LocRM;
         protected Formfield Formfield;
         protected DataSet DSInfo;
         protected DataSet DSPanel;
@@ -65,7 +65,7 @@ namespace Renmenex.Contact.UI.Address.controls
             {
             }
 
-            LocRM = new Renmenex.Labelling.Labelling(MaskLanguage);
+            LocRM = new Renmenex.Contact.Labelling(MaskLanguage);
             this.Formfield = new Formfield();
 
             // Copied here because FormID and inpFormText are public fields set by the hosting

@@ -12,7 +12,6 @@ using System.Text.RegularExpressions;
 
 using Renmenex.ContentUpdate;
 using Renmenex.ContentUpdate.UI.EditorControls;
-using Renmenex.ContentUpdate.UI.CUControls;
 using Renmenex.Labelling;
 using Renmenex.Utility;
 

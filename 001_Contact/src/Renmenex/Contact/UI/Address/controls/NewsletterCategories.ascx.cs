@@ -12,15 +12,13 @@ namespace Renmenex.Contact.UI.Address.controls {
     using System.Web.UI.WebControls.WebParts;
 
     using Renmenex.ContentUpdate;
-    using Renmenex.ContentUpdate.Logging;
-    using Renmenex.ContentUpdate.UI.CUControls;
     using Renmenex.ContentUpdate.UI.EditorControls;
-    using Renmenex.ContentUpdate.UtilHistory;
+    using static Renmenex.ContentUpdate.UtilHistory;
 
     using Microsoft.ApplicationBlocks.Data;
 
     using Renmenex.Contact;
-    using Renmenex.Contact.UI.CMSAddress;
+    using Obj = Renmenex.ContentUpdate.Obj;
 
     /// <summary>
     /// Shows newsletter categories and their topics for a contact (ContactID) or a page (ObjID). On
@@ -180,7 +178,7 @@ namespace Renmenex.Contact.UI.Address.controls {
             #endregion
             /* Im Kontakt soll diese Vererbung nicht abgeschaltet werden*/
             if (Request.Url.AbsoluteUri.IndexOf("Contact") == -1 && Request.QueryString["obj_id"] != null) {
-                Obj actObj = new Obj();
+                Renmenex.Contact.Obj actObj = new Renmenex.Contact.Obj();
                 actObj.Load(iObjId);
                 if (actObj.ClassID != 23) {
                     this.VisibleLiteral.Text = "style='display:block'";

@@ -6,8 +6,6 @@ using System.Web.UI.WebControls;
 using System.Web.UI.HtmlControls;
 
 using Renmenex.ContentUpdate;
-using Renmenex.Contact.Permission;
-using Renmenex.Contact.Newsletter;
 
 namespace Renmenex.Contact.UI.Address.controls
 {
@@ -41,7 +39,7 @@ namespace Renmenex.Contact.UI.Address.controls
                 return;
 
             newsletterID = Request.QueryString["obj_id"];
-            Obj objNews = new Obj();
+            Renmenex.ContentUpdate.Obj objNews = new Renmenex.ContentUpdate.Obj();
 
             ltHeader.Text = CULabelling.getString("AdvancedSelectionLabel");
 

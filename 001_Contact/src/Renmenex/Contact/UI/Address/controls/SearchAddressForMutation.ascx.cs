@@ -8,9 +8,6 @@ using System.Web.UI.HtmlControls;
 using System.Data;
 
 using Renmenex.ContentUpdate;
-using Renmenex.ContentUpdate.Management.Schema;
-using Renmenex.Contact.UI.Address.utility;
-using Renmenex.Contact.UI.Address.data.interfaces;
 
 
 namespace Renmenex.Contact.UI.Address.controls

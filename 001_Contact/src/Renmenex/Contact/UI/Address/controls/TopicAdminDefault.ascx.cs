@@ -8,16 +8,11 @@ using System.Web.UI.WebControls;
 using System.Web.UI.WebControls.WebParts;
 using System.Web.UI.HtmlControls;
 using Microsoft.ApplicationBlocks.Data;
-using Renmenex.ContentUpdate.Identity;
-using Renmenex.Contact.Services.admin;
+using static Renmenex.ContentUpdate.Identity;
 using System.Linq;
 using Renmenex.MultiText;
-using Renmenex.ContentUpdate.UI.CUControls;
 using Renmenex.ContentUpdate;
 using Renmenex.Labelling;
-using Renmenex.Contact.Services.ayCommon;
-using Renmenex.Contact.UI.Services.ayCommon;
-using Renmenex.Contact.Services.ay.ayAddress;
 
 namespace Renmenex.Contact.UI.Address.controls
 {

@@ -6,7 +6,7 @@ using System.Web.UI.HtmlControls;
 using System.Collections.Generic;
 using Renmenex.Contact;
 using System.Web.UI;
-using Renmenex.ContentUpdate.UtilHistory;
+using static Renmenex.ContentUpdate.UtilHistory;
 using Renmenex.Utility;
 using Renmenex.ContentUpdate;
 
@@ -452,7 +452,7 @@ namespace Renmenex.Contact.UI.Address.controls
 			{
 				int objId = 0;
 				int.TryParse(ObjID, out objId);
-				Obj objDetails = new Obj(objId);
+				Renmenex.ContentUpdate.Obj objDetails = new Renmenex.ContentUpdate.Obj(objId);
 				if (objDetails.ClassId == (int)TargetObject.Newsletter)
 				{
 					if (getDimensionCondition(objId) == "1")
@@ -521,7 +521,7 @@ namespace Renmenex.Contact.UI.Address.controls
 			if (!string.IsNullOrEmpty(ObjID))
 			{
 				int.TryParse(ObjID, out objId);
-				Obj objDetails = new Obj(objId);
+				Renmenex.ContentUpdate.Obj objDetails = new Renmenex.ContentUpdate.Obj(objId);
 				if (objDetails.ClassId != (int)TargetObject.Newsletter)
 				{
 					return;

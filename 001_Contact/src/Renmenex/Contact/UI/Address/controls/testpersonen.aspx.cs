@@ -10,7 +10,6 @@ using System.Web.UI.WebControls.WebParts;
 using Renmenex.ContentUpdate;
 using Renmenex.ContentUpdate.UI;
 using Microsoft.ApplicationBlocks.Data;
-using Renmenex.Contact.UI.AddressContact;
 using System.Data.SqlClient;
 
 namespace Renmenex.Contact.UI.Address.controls
@@ -18,7 +17,7 @@ namespace Renmenex.Contact.UI.Address.controls
     public class testpersonen : System.Web.UI.UserControl
     {
         protected Renmenex.Labelling.Labelling CULabelling;
-        protected Renmenex.Contact.UI.AddressContact.Contact Contact;
+        protected Renmenex.Contact.Contact Contact;
         protected DataSet DSTestRecipient;
         protected string sqlString;
         private int MaskLanguage;
@@ -73,8 +72,8 @@ namespace Renmenex.Contact.UI.Address.controls
             }
             CULabelling = new Renmenex.Labelling.Labelling(MaskLanguage);
             this.Labelling();
-            Contact = new Renmenex.Contact.UI.AddressContact.Contact();
-            TestPersonSetting = Utility.GetSettingValue("NewsletterTestPersonSetting");
+            Contact = new Renmenex.Contact.Contact();
+            TestPersonSetting = Renmenex.ContentUpdate.Utility.GetSettingValue("NewsletterTestPersonSetting");
 
             SqlDataReader sqlDr = SqlHelper.ExecuteReader(DB.Connection,
                 CommandType.Text, "SELECT top 1 * FROM NL_CATEGORIES_TOPICS WHERE categories_topics_id =0");
@@ -89,8 +88,8 @@ namespace Renmenex.Contact.UI.Address.controls
             }
 
             string strUserSerial = "0";
-            if (Request.Cookies["UserID" + Utility.GetSettingValue("serialnr")] != null)
-                strUserSerial = Request.Cookies["UserID" + Utility.GetSettingValue("serialnr")].Value;
+            if (Request.Cookies["UserID" + Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")] != null)
+                strUserSerial = Request.Cookies["UserID" + Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")].Value;
             LoginUser = new User(Int32.Parse(strUserSerial));
 
             //Grid
@@ -149,8 +148,8 @@ namespace Renmenex.Contact.UI.Address.controls
 
             LinkButton nColumn = (LinkButton)sender;
             String[] strArg = nColumn.CommandArgument.Split('|');
-            String strColumnName = Utility.Base64Decode2(strArg[0]);
-            String strSortOrder = Utility.Base64Decode2(strArg[1]);
+            String strColumnName = Renmenex.ContentUpdate.Utility.Base64Decode2(strArg[0]);
+            String strSortOrder = Renmenex.ContentUpdate.Utility.Base64Decode2(strArg[1]);
 
             this.dgdBind(strColumnName, strSortOrder);
         }

@@ -104,7 +104,7 @@ namespace Renmenex.Contact.UI.tool.Address
             Contact contact = null;
             string hash = Request.QueryString["hash"];
         
-            Obj formObj = new Obj();
+            Renmenex.ContentUpdate.Obj formObj = new Renmenex.ContentUpdate.Obj();
             formObj.LoadByName("public_access_" + formId);
             formObj.LanguageCode = MaskLanguage;
 
@@ -142,7 +142,7 @@ namespace Renmenex.Contact.UI.tool.Address
 
                 try
                 {
-                    string imgSrc = ((Obj)formObj.Images["logo"]).Properties["TemplatePath"].Value + ((Obj)formObj.Images["logo"]).Properties["FileName"].Value;
+                    string imgSrc = ((Renmenex.ContentUpdate.Obj)formObj.Images["logo"]).Properties["TemplatePath"].Value + ((Renmenex.ContentUpdate.Obj)formObj.Images["logo"]).Properties["FileName"].Value;
                     if (!string.IsNullOrEmpty(imgSrc))
                     {
                         this.imgLogo.Visible = true;

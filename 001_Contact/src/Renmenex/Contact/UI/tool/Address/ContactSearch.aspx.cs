@@ -19,7 +19,7 @@ namespace Renmenex.Contact.UI.tool.Address
     {
         protected Renmenex.Labelling.Labelling CULabelling;
         protected Int32 MaskLanguage;
-        protected global::Labelling LocRM;
+        protected Renmenex.Contact.Labelling LocRM;
 
         //  sets Labelling and big title
         protected void Page_Load(object sender, EventArgs e)
@@ -31,7 +31,7 @@ namespace Renmenex.Contact.UI.tool.Address
             catch { }
 
             CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(MaskLanguage));
-            LocRM = new global::Labelling((MaskLanguage).ToString());
+            LocRM = new Renmenex.Contact.Labelling((MaskLanguage).ToString());
             Labelling();
         }
 

@@ -10,7 +10,7 @@ namespace Renmenex.Contact.UI.tool.Address
     using Renmenex.Contact.UI.Address.controls;
 
 
-    public partial class ObjCategories : Page
+    public partial class ObjCategories : System.Web.UI.Page
     {
         #region Variables
         protected string ObjID;

@@ -5,7 +5,6 @@ namespace Renmenex.Contact.UI.tool.Address
     using System.Web.UI;
     using System.Web.UI.HtmlControls;
     using System.Web.UI.WebControls;
-    using Renmenex.MultiText.Shop;
 
     public partial class ProductCategoriesSearch : System.Web.UI.Page
     {

@@ -10,7 +10,7 @@ namespace Renmenex.Contact.UI.tool.Address
     using Microsoft.ApplicationBlocks.Data;
 
 
-    public partial class SecureAreaLoginCuForm : Page
+    public partial class SecureAreaLoginCuForm : System.Web.UI.Page
     {
         #region Declaration
 

@@ -29,7 +29,7 @@ namespace Renmenex.Contact.UI.tool.Address
             if ("" != tid && "" != lang && int.TryParse(tid, out topicId) && int.TryParse(lang, out languageId))
             {
                 string query = "Select text from NL_TOPICS where topics_id = " + topicId + " and fk_language_id = " + languageId;
-                DataSet ds = Renmenex.ContentUpdate.DB.GetDataset(query);
+                DataSet ds = Renmenex.Contact.DB.GetDataset(query);
                 // Only the first matching row is shown.
                 if (0 < ds.Tables[0].Rows.Count) litWysiwyg.Text = ds.Tables[0].Rows[0]["text"].ToString();
             }

@@ -9,7 +9,6 @@ namespace Renmenex.Contact.UI.tool.Address
     using System.Web.UI.WebControls.WebParts;
     using Renmenex.ContentUpdate;
     using Renmenex.ContentUpdate.UI.EditorControls;
-    using Renmenex.ContentUpdate.UI.Controls;
 
     public partial class contactworkflow : System.Web.UI.Page
     {

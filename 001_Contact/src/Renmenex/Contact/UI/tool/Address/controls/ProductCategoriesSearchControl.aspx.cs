@@ -8,13 +8,11 @@ using System.Web.UI.WebControls.WebParts;
 using System.Web.UI.HtmlControls;
 using System.Data.SqlClient;
 using Renmenex.Labelling;
-using Renmenex.Taxing;
 using Renmenex.Shop;
 using Renmenex.Contact;
 using Renmenex.Utility;
 using Renmenex.ContentUpdate;
 using Renmenex.ContentUpdate.UI;
-using Renmenex.ContentUpdate.UI.CUControls;
 using Renmenex.ContentUpdate.UI.EditorControls;
 
 namespace Renmenex.Contact.UI.tool.Address.controls

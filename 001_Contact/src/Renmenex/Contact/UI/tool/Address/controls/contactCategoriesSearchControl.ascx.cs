@@ -281,11 +281,11 @@ namespace Renmenex.Contact.UI.tool.Address.controls
             // The AddressType setting replaces the default "1". A non-empty "ct" query value
             // overrides both. Later code converts FormType with Convert.ToInt32, so it must be
             // numeric.
-            FormType = SqlDB.DB.GetScalar("SELECT cu_value FROM CU_SETTINGS WHERE cu_key = N'AddressType'").ToString();
+            FormType = Renmenex.Contact.DB.GetScalar("SELECT cu_value FROM CU_SETTINGS WHERE cu_key = N'AddressType'").ToString();
             if (Request.QueryString["ct"] != null && Request.QueryString["ct"] != "")
                 FormType = Request.QueryString["ct"];
             
-            contactCategories = new Renmenex.Contact.UI.tool.Address.controls.Categories();
+            contactCategories = new Renmenex.Contact.Categories();
 
             CULabelling = new Renmenex.Labelling.Labelling(MaskLanguage);
             DBLabelling = new Renmenex.Contact.Labelling(MaskLanguage.ToString());
@@ -592,7 +592,7 @@ namespace Renmenex.Contact.UI.tool.Address.controls
                 // Both values go through Convert.ToInt32, so only integers reach the SQL text. A
                 // non-numeric value throws instead. Nothing runs while either list is still on its
                 // "-1" placeholder.
-                SqlDB.DB.Execute("UPDATE NL_CATEGORIES_TOPICS SET type = " + Convert.ToInt32(CategoryContactDropDown.SelectedValue) + " WHERE (categories_topics_id = " + Convert.ToInt32(CategoriesRadioButtonList.SelectedValue) + ")");
+                Renmenex.Contact.DB.Execute("UPDATE NL_CATEGORIES_TOPICS SET type = " + Convert.ToInt32(CategoryContactDropDown.SelectedValue) + " WHERE (categories_topics_id = " + Convert.ToInt32(CategoriesRadioButtonList.SelectedValue) + ")");
                 searchTopic = new SearchTopic(Convert.ToInt32(CategoriesRadioButtonList.SelectedValue));
                 // The relation type is stored first, so SetCategories runs against the updated
                 // row.
@@ -1205,14 +1205,14 @@ namespace Renmenex.Contact.UI.tool.Address.controls
             if (CategoriesTextBox.Text != "")
             {
                 //CategoryName darf nicht vorhanden sein
-                if (SqlDB.DB.GetScalar("SELECT COUNT(topics_id) AS test FROM NL_TOPICS WHERE (topics = N'" + CategoriesTextBox.Text.Replace("'", "''") + "')").ToString() == "0")
+                if (Renmenex.Contact.DB.GetScalar("SELECT COUNT(topics_id) AS test FROM NL_TOPICS WHERE (topics = N'" + CategoriesTextBox.Text.Replace("'", "''") + "')").ToString() == "0")
                 {
                     //SQL proc block
                     SqlParameter[] parameters = new SqlParameter[6];
                     // The new topic id is the current maximum plus one, read before the insert.
                     // Example: a maximum of 41 gives 42. With no rows the query yields NULL, which
                     // turns into an empty string, so the fallback below gives 1.
-                    string TopicID = SqlDB.DB.GetScalar("SELECT max(fk_topics_id)+1 FROM NL_CATEGORIES_TOPICS ").ToString();
+                    string TopicID = Renmenex.Contact.DB.GetScalar("SELECT max(fk_topics_id)+1 FROM NL_CATEGORIES_TOPICS ").ToString();
                     if (TopicID == "") TopicID = "1";
                     parameters[0] = new SqlParameter("@categories_id", SqlDbType.Int);
                     parameters[0].Value = "101";
@@ -1227,14 +1227,14 @@ namespace Renmenex.Contact.UI.tool.Address.controls
                     parameters[5] = new SqlParameter("@parent_topics_id", SqlDbType.Int);
                     parameters[5].Value = "0";
 
-                    SqlDB.DB.ExecuteNonQuerySP("NL_SaveTopic", parameters);
+                    Renmenex.Contact.DB.ExecuteNonQuerySP("NL_SaveTopic", parameters);
 
                     // Both lookups find the row NL_SaveTopic wrote through the id picked above. If
                     // another save takes the same id at the same time, these reads may hit its
                     // row.
-                    string catID = SqlDB.DB.GetScalar("SELECT fk_categories_id FROM NL_CATEGORIES_TOPICS WHERE fk_topics_id = " + TopicID).ToString();
+                    string catID = Renmenex.Contact.DB.GetScalar("SELECT fk_categories_id FROM NL_CATEGORIES_TOPICS WHERE fk_topics_id = " + TopicID).ToString();
                     string[] topicID = new string[1];
-                    topicID[0] = SqlDB.DB.GetScalar("SELECT categories_topics_id FROM NL_CATEGORIES_TOPICS WHERE fk_topics_id = " + TopicID).ToString();
+                    topicID[0] = Renmenex.Contact.DB.GetScalar("SELECT categories_topics_id FROM NL_CATEGORIES_TOPICS WHERE fk_topics_id = " + TopicID).ToString();
 
                     fillContact();
                     // Kept at "100" so the saved search contact matches the value the web dialog

@@ -182,7 +182,7 @@ namespace Renmenex.Contact.UI.tool.Address.infocontrols
                 {
                     Literal lt = new Literal();
 
-                    Obj o = cont.Objects[int.Parse(gv.Columns[cl].SortExpression)];
+                    Renmenex.ContentUpdate.Obj o = cont.Objects[int.Parse(gv.Columns[cl].SortExpression)];
 
                     if (o.ClassId == 5)
                     {
@@ -337,7 +337,7 @@ namespace Renmenex.Contact.UI.tool.Address.infocontrols
             // Draw form
             FieldList.InnerHtml = "<ul>";
 
-            foreach (Obj o in cont.Objects)
+            foreach (Renmenex.ContentUpdate.Obj o in cont.Objects)
             {
 
                 if (o.ClassId == 5) // Field
@@ -394,7 +394,7 @@ namespace Renmenex.Contact.UI.tool.Address.infocontrols
 
 
             // Saving fields...
-            foreach (Obj o in cont.Objects)
+            foreach (Renmenex.ContentUpdate.Obj o in cont.Objects)
             {
                 if (o.ClassId == 5) // Field
                 {

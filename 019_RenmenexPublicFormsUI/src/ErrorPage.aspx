@@ -1,0 +1,19 @@
+<%@ Page Language="C#" AutoEventWireup="true" Inherits="Renmenex.PublicForms.UI.ErrorPage" %>
+<!DOCTYPE html>
+<html>
+<head id="head" runat="server">
+<asp:Literal ID="Favicon" runat="server"></asp:Literal>
+</head>
+<body>
+<form id="form1" runat="server">
+<div id="LogoLabel" runat="server"></div>
+<a id="LogoUrl" runat="server"></a>
+<div id="TitleH1" runat="server"></div>
+<div id="IntroH2" runat="server"></div>
+<div id="TextLabel" runat="server"></div>
+<div id="FooterDiv" runat="server"></div>
+<div id="FooterLabel" runat="server"></div>
+<div id="FooterLinks" runat="server"></div>
+</form>
+</body>
+</html>

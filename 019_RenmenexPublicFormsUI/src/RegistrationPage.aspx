@@ -1,0 +1,15 @@
+<%@ Page Language="C#" AutoEventWireup="true" Inherits="Renmenex.PublicForms.UI.RegistrationPage" %>
+<%@ Register TagPrefix="uc" TagName="NewsletterRegistration" Src="~/NewsletterRegistration.ascx" %>
+<!DOCTYPE html>
+<html>
+<head id="head" runat="server">
+</head>
+<body>
+<form id="form1" runat="server">
+<div id="TitleH1" runat="server"></div>
+<div id="IntroH2" runat="server"></div>
+<uc:NewsletterRegistration ID="NewsletterRegistration1" runat="server" />
+<div id="FooterDiv" runat="server"></div>
+</form>
+</body>
+</html>

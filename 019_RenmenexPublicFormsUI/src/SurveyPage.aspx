@@ -1,0 +1,19 @@
+<%@ Page Language="C#" AutoEventWireup="true" Inherits="Renmenex.PublicForms.UI.SurveyPage" %>
+<!DOCTYPE html>
+<html>
+<head id="head" runat="server">
+</head>
+<body>
+<form id="form1" runat="server">
+<input id="SurveyID" runat="server" type="hidden" />
+<input id="ContainerID" runat="server" type="hidden" />
+<input id="Ticket" runat="server" type="hidden" />
+<input id="ContactID" runat="server" type="hidden" />
+<input id="CurrentControl" runat="server" type="hidden" />
+<input id="CurrentPosition" runat="server" type="hidden" />
+<input id="NextStep" runat="server" type="hidden" />
+<div id="SurveyTitle" runat="server"></div>
+<a id="RenderedURL" runat="server"></a>
+</form>
+</body>
+</html>

@@ -1,0 +1,23 @@
+<%@ Page Language="C#" AutoEventWireup="true" Inherits="Renmenex.PublicForms.UI.nlreg" %>
+<%@ Register TagPrefix="uc" TagName="NLRegistration" Src="~/NLRegistration.ascx" %>
+<%@ Register TagPrefix="uc" TagName="NLThanks" Src="~/NLThanks.ascx" %>
+<!DOCTYPE html>
+<html>
+<head id="head" runat="server">
+<link id="FormStyle" runat="server" rel="stylesheet" type="text/css" />
+<asp:Literal ID="Favicon" runat="server"></asp:Literal>
+</head>
+<body>
+<form id="form1" runat="server">
+<div id="LogoLabel" runat="server"></div>
+<a id="LogoUrl" runat="server"></a>
+<div id="TitleH1" runat="server"></div>
+<div id="IntroH2" runat="server"></div>
+<uc:NLRegistration ID="NLRegistration1" runat="server" Visible="false" />
+<uc:NLThanks ID="NLThanks1" runat="server" Visible="false" />
+<div id="FooterDiv" runat="server"></div>
+<div id="FooterLabel" runat="server"></div>
+<div id="FooterLinks" runat="server"></div>
+</form>
+</body>
+</html>

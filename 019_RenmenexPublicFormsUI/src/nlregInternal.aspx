@@ -1,0 +1,19 @@
+<%@ Page Language="C#" AutoEventWireup="true" Inherits="Renmenex.PublicForms.UI.nlregInternal" %>
+<%@ Register TagPrefix="uc" TagName="NLRegistration" Src="~/NLRegistration.ascx" %>
+<%@ Register TagPrefix="uc" TagName="NLThanks" Src="~/NLThanks.ascx" %>
+<!DOCTYPE html>
+<html>
+<head id="head" runat="server">
+<link id="FormStyle" runat="server" rel="stylesheet" type="text/css" />
+</head>
+<body>
+<form id="form1" runat="server">
+<asp:Literal ID="IpRestricted" runat="server" Visible="false"></asp:Literal>
+<div id="TitleH1" runat="server"></div>
+<div id="IntroH2" runat="server"></div>
+<uc:NLRegistration ID="NLRegistration1" runat="server" Visible="false" />
+<uc:NLThanks ID="NLThanks1" runat="server" Visible="false" />
+<div id="FooterDiv" runat="server"></div>
+</form>
+</body>
+</html>

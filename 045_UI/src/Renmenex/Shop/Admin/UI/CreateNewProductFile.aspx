@@ -1,0 +1,1 @@
+<%@ Page Language="C#" AutoEventWireup="true" Inherits="CreateNewProductFile" %><asp:Literal ID="returnLiteral" runat="server" />

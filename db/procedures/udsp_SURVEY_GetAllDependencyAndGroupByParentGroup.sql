@@ -1,0 +1,9 @@
+-- udsp_SURVEY_GetAllDependencyAndGroupByParentGroup(@parentId, @isStructure): the dependency tree of a structure (isStructure 1) or question: a row per group (ParentId: its parent group, null at the root) and per dependency (GroupId: its group). (031/022 survey editor)
+WITH RECURSIVE g(id, parent, type) AS (
+    SELECT SURVEY_Base_DependencyGroup_id, NULL, fk_SURVEY_Code_GroupType_id FROM SURVEY_Base_DependencyGroup
+    WHERE fk_Parent_id = @parentId AND IsStructure = @isStructure AND fk_SURVEY_Base_DependencyGroup_id_Parent IS NULL
+    UNION ALL SELECT d.SURVEY_Base_DependencyGroup_id, g.id, d.fk_SURVEY_Code_GroupType_id FROM SURVEY_Base_DependencyGroup d JOIN g ON d.fk_SURVEY_Base_DependencyGroup_id_Parent = g.id)
+SELECT parent AS ParentId, id AS GroupId, type AS GroupTypeId, NULL AS DependencyId, NULL AS QuestionId, NULL AS AnswerId FROM g
+UNION ALL
+SELECT g.parent, g.id, g.type, d.SURVEY_Base_Dependency_id, d.fk_SURVEY_Base_Question_id, d.fk_SURVEY_Base_Answer_id
+FROM SURVEY_Base_Dependency d JOIN g ON d.fk_SURVEY_Base_DependencyGroup_id = g.id;

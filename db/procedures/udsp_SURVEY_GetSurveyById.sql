@@ -1,0 +1,5 @@
+-- udsp_SURVEY_GetSurveyById(@id, @languageId): one survey with its name in the language. (031/022 survey editor)
+SELECT s.SURVEY_Base_Survey_id AS Id, l.SurveyName, s.Created_Date AS CreatedDate, s.TemplatePath
+FROM SURVEY_Base_Survey s
+JOIN SURVEY_Base_Survey_Lang l ON l.fk_SURVEY_Base_Survey_id = s.SURVEY_Base_Survey_id AND l.fk_Language_id = @languageId
+WHERE s.SURVEY_Base_Survey_id = @id AND s.IsDeleted = 0;

@@ -1,0 +1,5 @@
+-- udsp_SURVEY_Select_ListProgressState_Backend(@languageId): the progress states of filled-in surveys, named in the language. (031/022 survey editor)
+SELECT p.SURVEY_Code_SurveyProgressState_id, l.SURVEY_Code_SurveyProgressState_Lang_id, l.fk_Language_id, l.ProgressStateName
+FROM SURVEY_Code_SurveyProgressState p
+LEFT JOIN SURVEY_Code_SurveyProgressState_Lang l ON l.fk_SURVEY_Code_SurveyProgressState_id = p.SURVEY_Code_SurveyProgressState_id AND l.fk_Language_id = COALESCE(@languageId, 0)
+ORDER BY p.SURVEY_Code_SurveyProgressState_id;

@@ -1,0 +1,47 @@
+-- 034 Renmenex.Product (the product admin of 023 edits it through 034's models): products, categories and their
+-- relations, specification types and values, certificates, download types, images, accessories, articles and
+-- downloads. A *_Name table holds the language-dependent texts of its row (one row per fk_language_id).
+-- Every base/code row carries the audit columns the models read (date_/fk_Contact_Id_ Created/Modified) and hide
+-- (1: deleted).
+CREATE TABLE IF NOT EXISTS PROD_base_Product (
+    PROD_base_Product_id INTEGER PRIMARY KEY AUTOINCREMENT, product_nr NVARCHAR(50) COLLATE NOCASE, weight INT DEFAULT 0,
+    product_switch BIT DEFAULT 0, accessories_switch BIT DEFAULT 0, active BIT DEFAULT 0, position INT DEFAULT 0,
+    date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_base_Product_Name (
+    PROD_base_Product_Name_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Product_id INT NOT NULL, fk_language_id INT NOT NULL,
+    product_name NVARCHAR(200) COLLATE NOCASE, usage NTEXT, advantages NTEXT, description NTEXT, technicalDescription NTEXT
+);
+CREATE TABLE IF NOT EXISTS PROD_base_Category (
+    PROD_base_Category_id INTEGER PRIMARY KEY AUTOINCREMENT, category_product BIT DEFAULT 0, category_accessories BIT DEFAULT 0,
+    category_nr INT DEFAULT 0, image NVARCHAR(200), active BIT DEFAULT 0,
+    date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_base_Category_Name (
+    PROD_base_Category_Name_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Category_id INT NOT NULL, fk_language_id INT NOT NULL,
+    categoryName NVARCHAR(200) COLLATE NOCASE, description NTEXT
+);
+-- the category tree: parent 0 is the top level
+CREATE TABLE IF NOT EXISTS PROD_base_Category_Relation (
+    PROD_base_Category_Relation_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Category_id_parent INT NOT NULL,
+    fk_PROD_base_Category_id_child INT NOT NULL, position INT DEFAULT 0,
+    date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP, hide BIT DEFAULT 0
+);
+-- product_accessories_switch: 1 the product's product categories, 2 its accessory categories
+CREATE TABLE IF NOT EXISTS PROD_base_Product_Category (
+    PROD_base_Product_Category_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Product_id INT NOT NULL,
+    fk_PROD_base_Category_id INT NOT NULL, product_accessories_switch INT DEFAULT 1, active BIT DEFAULT 1,
+    date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_code_Download_Type (
+    PROD_code_Download_Type_id INTEGER PRIMARY KEY AUTOINCREMENT, active BIT DEFAULT 0,
+    date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_code_Download_Type_Name (
+    PROD_code_Download_Type_Name_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_code_Download_Type_id INT NOT NULL,
+    fk_language_id INT NOT NULL, downloadTypeName NVARCHAR(50) COLLATE NOCASE
+);

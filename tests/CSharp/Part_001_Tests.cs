@@ -1,0 +1,145 @@
+using System.Collections.Generic;
+using System.Data.SqlClient;
+using System.Net;
+using System.Net.Http;
+using System.Text.RegularExpressions;
+using Xunit;
+
+namespace Tests
+{
+    /// <summary>001 Contact: the CU back end's address screens under /ContentUpdate/tool/address/, driven as the
+    /// administrator (admin / admin, 013's login). Address.aspx hosts the address editor (AddressControl) with its
+    /// search; ContactSearch.aspx finds contacts by the products they ordered. Seeded contact (db/seed.sql, 001):
+    /// 101 Carla Kontaktova, Thun, carla.kontaktova@example.com; 036 seeds Ben with ben.beispiel@example.com.</summary>
+    public class Part_001_Tests
+    {
+        const string Editor = "ContentUpdate/tool/address/address.aspx";
+
+        static HttpClient LoggedIn()
+        {
+            var client = Site.Client(false, new CookieContainer());
+            var login = Fields(client.GetAsync("ContentUpdate/tool/Login.aspx").Result.Content.ReadAsStringAsync().Result);
+            login["Login1$UserName"] = "admin"; login["Login1$Password"] = "admin"; login["Login1$LoginButton"] = "Login";
+            Assert.Equal(HttpStatusCode.Redirect, client.PostAsync("ContentUpdate/tool/Login.aspx", new FormUrlEncodedContent(login)).Result.StatusCode);
+            return client;
+        }
+
+        /// <summary>The values a browser posts back from the page: hidden and text fields, checked boxes, the selected options.</summary>
+        static Dictionary<string, string> Fields(string html)
+        {
+            var f = new Dictionary<string, string>();
+            foreach (Match m in Regex.Matches(html, "<input([^>]*)>"))
+            {
+                string a = m.Groups[1].Value, type = Attr(a, "type") ?? "text", name = Attr(a, "name");
+                if (name == null || type == "submit" || type == "image" || type == "button" || (type == "checkbox" && !a.Contains("checked"))) continue;
+                f[name] = Attr(a, "value") ?? (type == "checkbox" ? "on" : "");
+            }
+            foreach (Match m in Regex.Matches(html, "<select[^>]*name=\"([^\"]*)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
+            {
+                var o = Regex.Match(m.Groups[2].Value, "<option selected=\"selected\" value=\"([^\"]*)\"");
+                if (!o.Success) o = Regex.Match(m.Groups[2].Value, "<option[^>]*value=\"([^\"]*)\"");
+                if (o.Success) f[WebUtility.HtmlDecode(m.Groups[1].Value)] = WebUtility.HtmlDecode(o.Groups[1].Value);
+            }
+            return f;
+        }
+
+        static string Attr(string tag, string name)
+        {
+            var m = Regex.Match(tag, name + "=\"([^\"]*)\"");
+            return m.Success ? WebUtility.HtmlDecode(m.Groups[1].Value) : null;
+        }
+
+        /// <summary>Loads the page, then posts it back with the given field values and the button that was pressed.</summary>
+        static HttpResponseMessage PostBack(HttpClient client, string url, params string[] values)
+        {
+            var page = client.GetAsync(url).Result;
+            Assert.Equal(HttpStatusCode.OK, page.StatusCode);
+            var f = Fields(page.Content.ReadAsStringAsync().Result);
+            for (int i = 0; i < values.Length; i += 2) f[values[i]] = values[i + 1];
+            return client.PostAsync(url, new FormUrlEncodedContent(f)).Result;
+        }
+
+        static object Scalar(string sql)
+        {
+            using (var cn = new SqlConnection(Site.Dsn))
+            {
+                cn.Open();
+                return new SqlCommand(sql, cn).ExecuteScalar();
+            }
+        }
+
+        [Fact]
+        public void SearchByNameListsTheSeededContact()
+        {
+            using (var client = LoggedIn())
+            {
+                var found = PostBack(client, Editor, "AddressControl1$txbSurName", "Kontaktova",
+                    "AddressControl1$ddlContactStatus", "3", "AddressControl1$butSearch", "");
+                Assert.Equal(HttpStatusCode.OK, found.StatusCode);
+                string list = Regex.Match(found.Content.ReadAsStringAsync().Result, "id=\"AddressControl1_PeopleGrid\".*?</table>", RegexOptions.Singleline).Value;
+                Assert.Contains("address.aspx?ContactID=101", list);
+                Assert.Contains("carla.kontaktova@example.com", list);
+                Assert.DoesNotContain("ben.beispiel", list);
+            }
+        }
+
+        [Fact]
+        public void EditorShowsTheContactAndSavesTheChange()
+        {
+            using (var client = LoggedIn())
+            {
+                string page = client.GetAsync(Editor + "?ContactID=101").Result.Content.ReadAsStringAsync().Result;
+                Assert.Matches("value=\"Kontaktova\" name=\"AddressControl1\\$txbSurName\"", page);
+
+                var saved = PostBack(client, Editor + "?ContactID=101", "AddressControl1$txbCity", "Spiez",
+                    "AddressControl1$txbPostalCode", "3700", "AddressControl1$butSave", "");
+                Assert.Equal(HttpStatusCode.Redirect, saved.StatusCode);
+                Assert.Equal("/ContentUpdate/tool/address/address.aspx?ContactID=101", saved.Headers.Location.OriginalString);
+                Assert.Equal("Spiez", Scalar("SELECT city FROM NL_CONTACT WHERE contact_id = 101"));
+                Assert.Equal("3700", Scalar("SELECT postalcode FROM NL_CONTACT WHERE contact_id = 101"));
+            }
+        }
+
+        [Fact]
+        public void SavingAnEmailThatAnotherContactHasIsRefused()
+        {
+            using (var client = LoggedIn())
+            {
+                var refused = PostBack(client, Editor + "?ContactID=101", "AddressControl1$txbEmail", "ben.beispiel@example.com",
+                    "AddressControl1$butSave", "");
+                Assert.Equal(HttpStatusCode.OK, refused.StatusCode);
+                string page = refused.Content.ReadAsStringAsync().Result;
+                Assert.Contains("Diese E-Mail-Adresse ist bereits vergeben.", page);
+                Assert.Contains("address.aspx?ContactID=2", Regex.Match(page, "id=\"AddressControl1_PeopleGrid\".*?</table>", RegexOptions.Singleline).Value);
+                Assert.Equal("carla.kontaktova@example.com", Scalar("SELECT email FROM NL_CONTACT WHERE contact_id = 101"));
+            }
+        }
+
+        [Fact]
+        public void PostcodeLookupOffersTheMatchingCitiesOrNone()
+        {
+            using (var client = LoggedIn())
+            {
+                Assert.Equal("[3600 - Thun]", client.GetStringAsync("ContentUpdate/tool/address/PLZLookup.aspx?plz=36").Result.Trim());
+                Assert.Equal("[3700 - Spiez]", client.GetStringAsync("ContentUpdate/tool/address/PLZLookup.aspx?city=Sp&CountryId=1").Result.Trim());
+                Assert.Equal("NOENTRIES", client.GetStringAsync("ContentUpdate/tool/address/PLZLookup.aspx?plz=99").Result.Trim());
+            }
+        }
+
+        [Fact]
+        public void ProductSearchFindsTheContactByTheSerialOrAsksForAValue()
+        {
+            using (var client = LoggedIn())
+            {
+                const string search = "ContentUpdate/tool/address/ContactSearch.aspx";
+                var found = PostBack(client, search, "SerialTextBox", "SN-4711", "SearchButton", "");
+                Assert.Equal(HttpStatusCode.Redirect, found.StatusCode);
+                Assert.EndsWith("Address.aspx?contactid=101", found.Headers.Location.OriginalString);
+
+                var empty = PostBack(client, search, "SearchButton", "");
+                Assert.Equal(HttpStatusCode.OK, empty.StatusCode);
+                Assert.Contains("Bitte mindestens ein Suchfeld ausfüllen.", empty.Content.ReadAsStringAsync().Result);
+            }
+        }
+    }
+}

@@ -1,0 +1,178 @@
+using System;
+using System.Collections.Generic;
+using System.Data.SqlClient;
+using System.Net;
+using System.Net.Http;
+using System.Text.RegularExpressions;
+using Xunit;
+
+namespace Tests
+{
+    /// <summary>019 Renmenex.PublicForms.UI, the public forms on "/": the newsletter registration (nlreg.aspx?fi=, its
+    /// NLRegistration control), the double opt-in confirmation (doi.aspx), the profile (nlpro.aspx: address p=1,
+    /// unsubscription p=3). Seeded forms (db/seed.sql, 036 and 019): 1 single opt-in (first name, surname and e-mail
+    /// mandatory), 2 double opt-in; both offer the topics 1 "Produkte" and 2 "Messen", form 1 also 3 "Seminare".</summary>
+    public class Part_019_Tests
+    {
+        const string Reg = "NLRegistration1$";
+
+        // GET a form, then the postback its button makes: the page's hidden fields (__VIEWSTATE, __EVENTVALIDATION)
+        // with the given values.
+        static HttpResponseMessage Postback(HttpClient client, string url, params string[] nameValues)
+        {
+            var get = client.GetAsync(url).Result;
+            Assert.Equal(HttpStatusCode.OK, get.StatusCode);
+            string page = get.Content.ReadAsStringAsync().Result;
+            var form = new List<KeyValuePair<string, string>>();
+            foreach (Match input in Regex.Matches(page, "<input[^>]*type=\"hidden\"[^>]*>"))
+            {
+                var name = Regex.Match(input.Value, "name=\"([^\"]+)\"");
+                var value = Regex.Match(input.Value, "value=\"([^\"]*)\"");
+                if (name.Success) form.Add(new KeyValuePair<string, string>(name.Groups[1].Value, WebUtility.HtmlDecode(value.Groups[1].Value)));
+            }
+            for (int i = 0; i < nameValues.Length; i += 2) form.Add(new KeyValuePair<string, string>(nameValues[i], nameValues[i + 1]));
+            return client.PostAsync(url, new FormUrlEncodedContent(form)).Result;
+        }
+
+        static object Scalar(string sql, string value)
+        {
+            using (var cn = new SqlConnection(Site.Dsn))
+            {
+                cn.Open();
+                var cmd = new SqlCommand(sql, cn);
+                cmd.Parameters.AddWithValue("@value", value);
+                return cmd.ExecuteScalar();
+            }
+        }
+
+        static string Status(string email)
+        {
+            return Convert.ToString(Scalar("SELECT fk_contactstatus_id FROM NL_CONTACT WHERE email = @value", email));
+        }
+
+        static HttpResponseMessage Register(HttpClient client, int form, string firstName, string email, params string[] topics)
+        {
+            var values = new List<string> { Reg + "txbFirstName", firstName, Reg + "txbSurName", "Tester", Reg + "txbEmail", email };
+            foreach (string topic in topics) { values.Add("CatTopicID"); values.Add(topic); }
+            values.Add(Reg + "butSave"); values.Add("Speichern");
+            return Postback(client, "nlreg.aspx?fi=" + form, values.ToArray());
+        }
+
+        static string Unique(string name)
+        {
+            return name + "." + Guid.NewGuid().ToString("N").Substring(0, 8) + "@example.com";
+        }
+
+        [Fact]
+        public void RegistrationSavesAnActiveContactWithTheChosenTopics()
+        {
+            string email = Unique("reg");
+            using (var client = Site.Client())
+            {
+                var saved = Register(client, 1, "Hans", email, "1", "3");
+                Assert.Equal(HttpStatusCode.Found, saved.StatusCode);
+                Assert.EndsWith("nlreg.aspx?fi=1&p=2", saved.Headers.Location.OriginalString);
+            }
+            Assert.Equal("3", Status(email));
+            Assert.Equal("Hans", Scalar("SELECT firstname FROM NL_CONTACT WHERE email = @value", email));
+            const string topics = "SELECT COUNT(*) FROM NL_CONTACT_CATEGORIES_TOPICS t INNER JOIN NL_CONTACT c ON c.contact_id = t.fk_contact_id WHERE c.email = @value AND t.checked = 1";
+            Assert.Equal(2, Convert.ToInt32(Scalar(topics, email)));
+            Assert.Equal(2, Convert.ToInt32(Scalar(topics + " AND t.fk_categories_topics_id IN (1, 3)", email)));
+        }
+
+        [Fact]
+        public void RegistrationWithAnEmptyMandatoryFieldOrAWrongEmailIsRefused()
+        {
+            string email = Unique("empty");
+            using (var client = Site.Client())
+            {
+                var refused = Register(client, 1, "", email);
+                Assert.Equal(HttpStatusCode.OK, refused.StatusCode);
+                string page = refused.Content.ReadAsStringAsync().Result;
+                Assert.Contains("ErrorLine FirstName", page);
+                Assert.Contains("NLRegistration1_titleSaveUnSuccess", page);
+
+                page = Register(client, 1, "Hans", "no-email-address").Content.ReadAsStringAsync().Result;
+                Assert.Contains("ErrorLine Email", page);
+            }
+            Assert.Null(Scalar("SELECT contact_id FROM NL_CONTACT WHERE email = @value", email));
+            Assert.Null(Scalar("SELECT contact_id FROM NL_CONTACT WHERE email = @value", "no-email-address"));
+        }
+
+        [Fact]
+        public void DoubleOptInContactIsPendingUntilItConfirmsItsLink()
+        {
+            string email = Unique("doi");
+            using (var client = Site.Client())
+            {
+                Assert.Equal(HttpStatusCode.Found, Register(client, 2, "Dora", email, "2").StatusCode);
+                Assert.Equal("2", Status(email));
+                string id = Convert.ToString(Scalar("SELECT contact_id FROM NL_CONTACT WHERE email = @value", email));
+                string code = Convert.ToString(Scalar("SELECT code FROM NL_CONTACT WHERE email = @value", email));
+
+                // a link with a wrong code goes to the error page
+                var wrong = client.GetAsync("doi.aspx?ci=" + id + "&co=wrong&fi=2").Result;
+                Assert.Equal(HttpStatusCode.Found, wrong.StatusCode);
+                Assert.Contains("er.aspx", wrong.Headers.Location.OriginalString);
+                Assert.Equal("2", Status(email));
+
+                var confirmed = Postback(client, "doi.aspx?ci=" + id + "&co=" + code + "&fi=2", "ActivButton", "Aktivieren");
+                Assert.Equal(HttpStatusCode.OK, confirmed.StatusCode);
+            }
+            Assert.Equal("3", Status(email));
+        }
+
+        [Fact]
+        public void ProfileSavesTheAddressAndUnsubscribingEndsTheSubscription()
+        {
+            string email = Unique("profile");
+            using (var client = Site.Client())
+            {
+                Register(client, 1, "Paula", email, "1");
+                string id = Convert.ToString(Scalar("SELECT contact_id FROM NL_CONTACT WHERE email = @value", email));
+                string code = Convert.ToString(Scalar("SELECT code FROM NL_CONTACT WHERE email = @value", email));
+                string profile = "nlpro.aspx?ci=" + id + "&co=" + code + "&fi=1";
+
+                var saved = Postback(client, profile, "NLAddress1$txbFirstName", "Paulina", "NLAddress1$txbSurName", "Tester",
+                    "NLAddress1$txbEmail", email, "NLAddress1$butSave", "Speichern");
+                Assert.Equal(HttpStatusCode.OK, saved.StatusCode);
+                Assert.Equal("Paulina", Scalar("SELECT firstname FROM NL_CONTACT WHERE email = @value", email));
+
+                var unsubscribed = Postback(client, profile + "&p=3", "NLDischarge1$DischargeOKButton", "Abmelden");
+                Assert.Equal(HttpStatusCode.Found, unsubscribed.StatusCode);
+                Assert.Contains("nltnk.aspx?fi=1", unsubscribed.Headers.Location.OriginalString);
+                Assert.Equal("9", Status(email));
+
+                // the profile link of an unsubscribed contact is no longer valid
+                var closed = client.GetAsync(profile).Result;
+                Assert.Equal(HttpStatusCode.Found, closed.StatusCode);
+                Assert.Contains("er.aspx", closed.Headers.Location.OriginalString);
+            }
+        }
+        [Fact]
+        public void NewsletterLinkClickIsCountedAndRedirectsToItsTarget()
+        {
+            string target = "http://www.example.com/" + Guid.NewGuid().ToString("N") + "?a=1&b=2";
+            using (var client = Site.Client())
+            {
+                var click = client.GetAsync("dr.aspx?nd=5&oi=77&ci=1&tg=" + Uri.EscapeDataString(target.Replace("&", "|"))).Result;
+                Assert.Equal(HttpStatusCode.Found, click.StatusCode);
+                Assert.Equal(target, click.Headers.Location.OriginalString);
+            }
+            Assert.Equal("5|1|77|12", Convert.ToString(Scalar("SELECT fk_newsletterdelivery_id || '|' || fk_contact_id || '|' || fk_obj_id || '|' || obj_type FROM NL_DELIVERY_CLICKACTION WHERE target = @value", target)));
+        }
+
+        [Fact]
+        public void OpeningAMailLoadsTheTrackingImageAndCountsTheOpen()
+        {
+            string deliveryContact = new Random().Next(100000, 999999).ToString();
+            using (var client = Site.Client())
+            {
+                var image = client.GetAsync("OpenTrackingImage.aspx?cdid=" + deliveryContact).Result;
+                Assert.Equal(HttpStatusCode.OK, image.StatusCode);
+                Assert.Equal("image/gif", image.Content.Headers.ContentType.MediaType);
+            }
+            Assert.Equal(1, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM NL_DELIVERY_OPEN WHERE fk_deliverycontact_id = @value", deliveryContact)));
+        }
+    }
+}
