@@ -483,8 +483,257 @@ INSERT INTO NL_OBJ_CATEGORIES_TOPICS (fk_obj_id, fk_categories_topics_id, checke
     (1, 1, 0, 1), (1, 2, 0, 1), (1, 3, 0, 1), (2, 1, 0, 1), (2, 2, 0, 1);
 -- end 019
 
+-- 031 Renmenex.SurveyManagement: the survey editor's codes (settings 1..9 as SurveySettings numbers them, question
+-- and answer types, dependency group types, the progress states of filled-in surveys) and a survey "Kundenzufriedenheit"
+-- (German 0, English 3) with one page, two questions, two answers (a rating with values 1..3 and a text), a contact
+-- question with the address fields, one published version and one finished result (rating 3, a suggestion; the
+-- respondent's address in the result's Adr_ columns).
+INSERT INTO SURVEY_Code_Setting (SURVEY_Code_Setting_id, Name, DefaultValue) VALUES
+ (1, 'FtpServer', ''), (2, 'FtpUser', ''), (3, 'FtpPassword', ''), (4, 'Protocol', 'SMB'), (5, 'FileName', 'survey.html'),
+ (6, 'FtpFolder', ''), (7, 'LocalFolder', '~/SurveyOnline'), (8, 'FtpImageFolder', ''), (9, 'LocalImageFolder', '~/SurveyOnline/images');
+INSERT INTO SURVEY_Code_QuestionType (SURVEY_Code_QuestionType_id, TemplatePath, Name) VALUES
+ (1, 'QuestionSingleChoice.cshtml', 'Single choice'), (2, 'QuestionMultipleChoice.cshtml', 'Multiple choice'), (3, 'QuestionText.cshtml', 'Text');
+INSERT INTO SURVEY_Code_AnswerType (SURVEY_Code_AnswerType_id, AnswerTypeName) VALUES (1, 'Option'), (2, 'Text'), (3, 'Rating');
+INSERT INTO SURVEY_Code_GroupType (SURVEY_Code_GroupType_id, GroupTypeName) VALUES (1, 'AND'), (2, 'OR');
+INSERT INTO SURVEY_Code_SurveyProgressState (SURVEY_Code_SurveyProgressState_id) VALUES (1), (2);
+INSERT INTO SURVEY_Code_SurveyProgressState_Lang (fk_SURVEY_Code_SurveyProgressState_id, fk_Language_id, ProgressStateName) VALUES
+ (1, 0, 'Begonnen'), (2, 0, 'Abgeschlossen'), (1, 3, 'Started'), (2, 3, 'Finished');
+INSERT INTO SURVEY_Base_Survey (SURVEY_Base_Survey_id, TemplatePath, Created_Date, UserID_Created) VALUES (1, '~/Views/SurveyTemplates/Survey.cshtml', '2024-01-10 09:00:00', 1);
+INSERT INTO SURVEY_Base_Survey_Lang (fk_SURVEY_Base_Survey_id, fk_Language_id, SurveyName) VALUES (1, 0, 'Kundenzufriedenheit'), (1, 3, 'Customer satisfaction');
+INSERT INTO SURVEY_Base_Structure (SURVEY_Base_Structure_id, fk_SURVEY_Base_Survey_id, Position, TemplatePath, ImageFolderPath) VALUES (1, 1, 1, 'Structure.cshtml', '~/SurveyImages/survey1');
+INSERT INTO SURVEY_Base_Question (SURVEY_Base_Question_id, fk_SURVEY_Base_Structure_id, fk_SURVEY_Code_QuestionType_id, Position, CalculateAnswerAverage) VALUES
+ (1, 1, 1, 1, 1), (2, 1, 3, 2, 0);
+INSERT INTO SURVEY_Base_Answer (SURVEY_Base_Answer_id, fk_SURVEY_Base_Survey_id, fk_SURVEY_Code_AnswerType_id) VALUES (1, 1, 3), (2, 1, 2);
+INSERT INTO SURVEY_Base_QuestionAnswer (fk_SURVEY_Base_Question_id, fk_SURVEY_Base_Answer_id, Position) VALUES (1, 1, 1), (2, 2, 1);
+INSERT INTO SURVEY_Base_AnswerValue (SURVEY_Base_AnswerValue_id, fk_SURVEY_Base_Answer_id, Position) VALUES (1, 1, 1), (2, 1, 2), (3, 1, 3);
+INSERT INTO SURVEY_Base_Text_Lang (Kind, fk_id, fk_Language_id, Name, Comment, Header, Value) VALUES
+ ('S', 1, 0, 'Ihre Meinung', NULL, NULL, NULL), ('S', 1, 3, 'Your opinion', NULL, NULL, NULL),
+ ('Q', 1, 0, 'Wie zufrieden sind Sie?', NULL, 'Zufriedenheit', NULL), ('Q', 1, 3, 'How satisfied are you?', NULL, 'Satisfaction', NULL),
+ ('Q', 2, 0, 'Was können wir besser machen?', NULL, NULL, NULL), ('Q', 2, 3, 'What can we do better?', NULL, NULL, NULL),
+ ('A', 1, 0, 'Bewertung', NULL, NULL, NULL), ('A', 1, 3, 'Rating', NULL, NULL, NULL),
+ ('A', 2, 0, 'Ihr Vorschlag', NULL, NULL, NULL), ('A', 2, 3, 'Your suggestion', NULL, NULL, NULL),
+ ('V', 1, 0, 'wenig', NULL, NULL, '1'), ('V', 2, 0, 'mittel', NULL, NULL, '2'), ('V', 3, 0, 'sehr', NULL, NULL, '3'),
+ ('V', 1, 3, 'little', NULL, NULL, '1'), ('V', 2, 3, 'fairly', NULL, NULL, '2'), ('V', 3, 3, 'very', NULL, NULL, '3');
+-- the respondent's address: a contact question (IsContactInfo) with an answer per contact field
+INSERT INTO SURVEY_Base_Question (SURVEY_Base_Question_id, fk_SURVEY_Base_Structure_id, fk_SURVEY_Code_QuestionType_id, Position, CalculateAnswerAverage, IsContactInfo) VALUES (3, 1, 3, 3, 0, 1);
+INSERT INTO SURVEY_Base_Text_Lang (Kind, fk_id, fk_Language_id, Name) VALUES ('Q', 3, 0, 'Ihre Angaben'), ('Q', 3, 3, 'About you');
+INSERT INTO SURVEY_Base_Answer (SURVEY_Base_Answer_id, fk_SURVEY_Base_Survey_id, fk_SURVEY_Code_AnswerType_id) VALUES (3, 1, 2), (4, 1, 2), (5, 1, 2), (6, 1, 2), (7, 1, 2), (8, 1, 2), (9, 1, 2), (10, 1, 2), (11, 1, 2);
+INSERT INTO SURVEY_Base_QuestionAnswer (fk_SURVEY_Base_Question_id, fk_SURVEY_Base_Answer_id, Position) VALUES (3, 3, 1), (3, 4, 2), (3, 5, 3), (3, 6, 4), (3, 7, 5), (3, 8, 6), (3, 9, 7), (3, 10, 8), (3, 11, 9);
+INSERT INTO SURVEY_Base_Text_Lang (Kind, fk_id, fk_Language_id, Name) VALUES ('A', 3, 0, 'Anrede'), ('A', 4, 0, 'Name'), ('A', 5, 0, 'Vorname'), ('A', 6, 0, 'Firma'),
+ ('A', 7, 0, 'Adresse'), ('A', 8, 0, 'PLZ'), ('A', 9, 0, 'Ort'), ('A', 10, 0, 'Telefon'), ('A', 11, 0, 'E-Mail');
+INSERT INTO SURVEY_Base_QuestionContactField (fk_SURVEY_Base_Question_id, fk_SURVEY_Base_Answer_id, fk_Language_id, ContactFieldName, IsMandatory, FieldType) VALUES
+ (3, 4, 0, 'Lastname', 1, 0), (3, 5, 0, 'Firstname', 0, 0), (3, 11, 0, 'Email', 1, 0);
+INSERT INTO SURVEY_Base_SurveyOnline (SURVEY_Base_SurveyOnline_id, fk_SURVEY_Base_Survey_id, Publication_Date, TemplatePath, UserID_Created) VALUES (1, 1, '2024-02-01 08:00:00', '~/Views/SurveyTemplates/Survey.cshtml', 1);
+INSERT INTO SURVEY_Base_SurveyOnline_Lang (fk_SURVEY_Base_SurveyOnline_id, fk_Language_id, SurveyName) VALUES (1, 0, 'Kundenzufriedenheit'), (1, 3, 'Customer satisfaction');
+INSERT INTO SURVEY_Data_SurveyResultSummary (SURVEY_Data_SurveyResultSummary_id, fk_SURVEY_Base_SurveyOnline_id, fk_SURVEY_Base_Survey_id, fk_SURVEY_Code_SurveyProgressState_id,
+ fk_Language_id, fk_Contact_id, Started_Date, Finished_Date, Adr_Firstname, Adr_Lastname, Adr_Email) VALUES
+ (1, 1, 1, 2, 0, NULL, '2024-02-03 10:00:00', '2024-02-03 10:05:00', 'Anna', 'Muster', 'anna@example.com');
+INSERT INTO SURVEY_Data_SurveyResult (fk_SURVEY_Data_SurveyResultSummary_id, fk_SURVEY_Base_Question_id, fk_SURVEY_Base_Answer_id, SurveyValue, Answered_Date) VALUES
+ (1, 1, 1, '3', '2024-02-03 10:02:00'), (1, 2, 2, 'Schnellere Lieferung', '2024-02-03 10:04:00');
+-- end 031
 
 -- 045 Shop admin (/ContentUpdate/tool/ShopAdmin/): the contact's shop orders tab that 001's address screens offer
 -- (SHOP_ContactShopOrders, 025) opens OrdersPerUser.
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('SHOP_PathToOrdersPerUser', '~/tool/ShopAdmin/OrdersPerUser.aspx');
 -- end 045
+-- 017 Renmenex.StatisticUI (Tools/STAT): the condition fields of selection criteria (90 a date, 91 category topics,
+-- 1 a plain value), the output file type (SpreadsheetML .xls) and the labels of the statistics screens
+-- (STAT_Base_Label, German 0 and English 3). Statistic definitions are the installation's own (none here).
+INSERT INTO STAT_Code_ConditionField (STAT_Code_ConditionField_id, ConditionField, TypeName) VALUES
+    (1, 'Value', 'text'), (90, 'Date', 'date'), (91, 'CategoryTopicsList', 'Category_CheboxList');
+INSERT INTO STAT_Code_OutputFileType (STAT_Code_OutputFileType_Id, fk_language_id, [Text], Active) VALUES
+    (1, 0, 'Excel (.xls)', 1), (1, 3, 'Excel (.xls)', 1);
+INSERT INTO STAT_Base_Label (Label_Id, Label_ModulKey, Label_Key, Label_Value, fk__CUB_LANGUAGES_ID) VALUES
+    (1, 'STAT', 'AdUpdate', 'Aktualisieren', 0), (1, 'STAT', 'AdUpdate', 'Refresh', 3),
+    (2, 'STAT', 'Added', 'Erstellt', 0), (2, 'STAT', 'Added', 'Added', 3),
+    (3, 'STAT', 'All', 'Alle', 0), (3, 'STAT', 'All', 'All', 3),
+    (4, 'STAT', 'AvailableDownload', 'Zum Download bereit', 0), (4, 'STAT', 'AvailableDownload', 'Available for download', 3),
+    (5, 'STAT', 'AvailableRights', 'Verfügbare Rechte', 0), (5, 'STAT', 'AvailableRights', 'Available rights', 3),
+    (6, 'STAT', 'CheckSucess', 'Die Selektion ist gültig.', 0), (6, 'STAT', 'CheckSucess', 'The selection is valid.', 3),
+    (7, 'STAT', 'Close', 'Schliessen', 0), (7, 'STAT', 'Close', 'Close', 3),
+    (8, 'STAT', 'CompiledAndCancel', 'Statistik abbrechen', 0), (8, 'STAT', 'CompiledAndCancel', 'Cancel statistic', 3),
+    (9, 'STAT', 'Creator', 'Ersteller', 0), (9, 'STAT', 'Creator', 'Creator', 3),
+    (10, 'STAT', 'CurrentStatistics', 'Laufende Statistiken', 0), (10, 'STAT', 'CurrentStatistics', 'Running statistics', 3),
+    (11, 'STAT', 'DefinedRights', 'Vergebene Rechte', 0), (11, 'STAT', 'DefinedRights', 'Defined rights', 3),
+    (12, 'STAT', 'DeleteConfirmMessage', 'Wollen Sie diesen Eintrag wirklich löschen?', 0), (12, 'STAT', 'DeleteConfirmMessage', 'Do you really want to delete this entry?', 3),
+    (13, 'STAT', 'DesNote', 'Bemerkung', 0), (13, 'STAT', 'DesNote', 'Note', 3),
+    (14, 'STAT', 'FeritgestelltOn', 'Fertiggestellt am', 0), (14, 'STAT', 'FeritgestelltOn', 'Finished at', 3),
+    (15, 'STAT', 'Generate', 'Erstellen', 0), (15, 'STAT', 'Generate', 'Generate', 3),
+    (16, 'STAT', 'GroupOrUserToAccess', 'Gruppen oder Benutzer mit Zugriff', 0), (16, 'STAT', 'GroupOrUserToAccess', 'Groups or users with access', 3),
+    (17, 'STAT', 'ListCurStatistics', 'Liste der laufenden Statistiken', 0), (17, 'STAT', 'ListCurStatistics', 'List of running statistics', 3),
+    (18, 'STAT', 'MyOwn', 'Meine', 0), (18, 'STAT', 'MyOwn', 'Mine', 3),
+    (19, 'STAT', 'No', 'Nr.', 0), (19, 'STAT', 'No', 'No.', 3),
+    (20, 'STAT', 'NoClose', 'Nein, schliessen', 0), (20, 'STAT', 'NoClose', 'No, close', 3),
+    (21, 'STAT', 'NoticeTo', 'Benachrichtigen an', 0), (21, 'STAT', 'NoticeTo', 'Notify', 3),
+    (22, 'STAT', 'Notification', 'Benachrichtigung', 0), (22, 'STAT', 'Notification', 'Notification', 3),
+    (23, 'STAT', 'NotificationBody', 'Die Statistik [Name] ist erstellt.', 0), (23, 'STAT', 'NotificationBody', 'The statistic [Name] is ready.', 3),
+    (24, 'STAT', 'NotificationSubject', 'Statistik erstellt', 0), (24, 'STAT', 'NotificationSubject', 'Statistic ready', 3),
+    (25, 'STAT', 'OutputFileType', 'Ausgabeformat', 0), (25, 'STAT', 'OutputFileType', 'Output file type', 3),
+    (26, 'STAT', 'Pages', 'Seiten', 0), (26, 'STAT', 'Pages', 'Pages', 3),
+    (27, 'STAT', 'Reset', 'Zurücksetzen', 0), (27, 'STAT', 'Reset', 'Reset', 3),
+    (28, 'STAT', 'Rights', 'Rechte', 0), (28, 'STAT', 'Rights', 'Rights', 3),
+    (29, 'STAT', 'RightsOfStat', 'Rechte der Statistik', 0), (29, 'STAT', 'RightsOfStat', 'Rights of the statistic', 3),
+    (30, 'STAT', 'SearchStatistics', 'Statistiken suchen', 0), (30, 'STAT', 'SearchStatistics', 'Search statistics', 3),
+    (31, 'STAT', 'SelectionGroup', 'Selektionsgruppe', 0), (31, 'STAT', 'SelectionGroup', 'Selection group', 3),
+    (32, 'STAT', 'Selections', 'Selektionen', 0), (32, 'STAT', 'Selections', 'Selections', 3),
+    (33, 'STAT', 'StartSucess', 'Die Statistik wird erstellt.', 0), (33, 'STAT', 'StartSucess', 'The statistic is being generated.', 3),
+    (34, 'STAT', 'StartedAt', 'Gestartet am', 0), (34, 'STAT', 'StartedAt', 'Started at', 3),
+    (35, 'STAT', 'StartedBy', 'Gestartet von', 0), (35, 'STAT', 'StartedBy', 'Started by', 3),
+    (36, 'STAT', 'StatRunning', 'Die Statistik läuft bereits.', 0), (36, 'STAT', 'StatRunning', 'The statistic is already running.', 3),
+    (37, 'STAT', 'Statistics', 'Statistiken', 0), (37, 'STAT', 'Statistics', 'Statistics', 3),
+    (38, 'STAT', 'StatisticsDefinition', 'Statistikdefinition', 0), (38, 'STAT', 'StatisticsDefinition', 'Statistic definition', 3),
+    (39, 'STAT', 'StatisticsDelete', 'Statistik löschen', 0), (39, 'STAT', 'StatisticsDelete', 'Delete statistic', 3),
+    (40, 'STAT', 'StatisticsGroup', 'Statistikgruppe', 0), (40, 'STAT', 'StatisticsGroup', 'Statistic group', 3),
+    (41, 'STAT', 'StatisticsName', 'Statistikname', 0), (41, 'STAT', 'StatisticsName', 'Statistic name', 3),
+    (42, 'STAT', 'StatisticsNotice', 'Laufende Statistiken können abgebrochen werden.', 0), (42, 'STAT', 'StatisticsNotice', 'Running statistics can be cancelled.', 3),
+    (43, 'STAT', 'StatisticsOverview', 'Übersicht', 0), (43, 'STAT', 'StatisticsOverview', 'Overview', 3),
+    (44, 'STAT', 'StatisticsProducedHis', 'Erstellte Statistiken', 0), (44, 'STAT', 'StatisticsProducedHis', 'Produced statistics', 3),
+    (45, 'STAT', 'StatisticsProperties', 'Eigenschaften', 0), (45, 'STAT', 'StatisticsProperties', 'Properties', 3),
+    (46, 'STAT', 'StatisticsSelection', 'Statistik auswählen', 0), (46, 'STAT', 'StatisticsSelection', 'Select a statistic', 3),
+    (47, 'STAT', 'StatisticsStart', 'Statistik starten', 0), (47, 'STAT', 'StatisticsStart', 'Start a statistic', 3),
+    (48, 'STAT', 'StatisticsTitle', 'Titel', 0), (48, 'STAT', 'StatisticsTitle', 'Title', 3),
+    (49, 'STAT', 'UpdateSearch', 'Suche aktualisieren', 0), (49, 'STAT', 'UpdateSearch', 'Update search', 3),
+    (50, 'STAT', 'YesClear', 'Ja, löschen', 0), (50, 'STAT', 'YesClear', 'Yes, delete', 3),
+    (51, 'STAT', 'Cancel', 'Abbrechen', 0), (51, 'STAT', 'Cancel', 'Cancel', 3),
+    (52, 'STAT', 'And', 'und', 0), (52, 'STAT', 'And', 'and', 3),
+    (53, 'STAT', 'Or', 'oder', 0), (53, 'STAT', 'Or', 'or', 3),
+    (54, 'STAT', 'Apply', 'Übernehmen', 0), (54, 'STAT', 'Apply', 'Apply', 3),
+    (55, 'STAT', 'SelectCats', 'Kategorien wählen', 0), (55, 'STAT', 'SelectCats', 'Select categories', 3);
+-- end 017
+-- 034 Renmenex.Product: the product catalogue that 023's admin edits (German 0, English 3): the top categories
+-- 1 product types and 2 brands (035's ProductType_Category_Id and Brand_Category_id) with their children, three
+-- products (two products, one accessory) in them, and two download types.
+INSERT INTO PROD_base_Category (PROD_base_Category_id, category_product, category_accessories, category_nr, active) VALUES
+    (1, 1, 0, 100, 1), (2, 1, 0, 200, 1), (3, 1, 0, 110, 1), (4, 1, 0, 120, 1), (5, 1, 1, 210, 1);
+INSERT INTO PROD_base_Category_Name (fk_PROD_base_Category_id, fk_language_id, categoryName) VALUES
+    (1, 0, 'Produkttypen'), (1, 3, 'Product types'), (2, 0, 'Marken'), (2, 3, 'Brands'),
+    (3, 0, 'Pumpen'), (3, 3, 'Pumps'), (4, 0, 'Ventile'), (4, 3, 'Valves'), (5, 0, 'Renmenex'), (5, 3, 'Renmenex');
+INSERT INTO PROD_base_Category_Relation (fk_PROD_base_Category_id_parent, fk_PROD_base_Category_id_child, position) VALUES
+    (0, 1, 1), (0, 2, 2), (1, 3, 1), (1, 4, 2), (2, 5, 1);
+INSERT INTO PROD_base_Product (PROD_base_Product_id, product_nr, weight, product_switch, accessories_switch, active) VALUES
+    (1, 'P-100', 12, 1, 0, 1), (2, 'V-200', 3, 1, 0, 1), (3, 'Z-10', 0, 0, 1, 1);
+INSERT INTO PROD_base_Product_Name (fk_PROD_base_Product_id, fk_language_id, product_name, description) VALUES
+    (1, 0, 'Kreiselpumpe', 'Kreiselpumpe aus Edelstahl'), (1, 3, 'Centrifugal pump', 'Stainless steel centrifugal pump'),
+    (2, 0, 'Kugelventil', 'Kugelventil DN 25'), (2, 3, 'Ball valve', 'Ball valve DN 25'),
+    (3, 0, 'Dichtungssatz', 'Dichtungen zur Kreiselpumpe'), (3, 3, 'Seal kit', 'Seals for the centrifugal pump');
+INSERT INTO PROD_base_Product_Category (fk_PROD_base_Product_id, fk_PROD_base_Category_id, product_accessories_switch) VALUES
+    (1, 3, 1), (1, 5, 1), (2, 4, 1), (2, 5, 1), (3, 5, 2);
+INSERT INTO PROD_code_Download_Type (PROD_code_Download_Type_id, active) VALUES (1, 1), (2, 1);
+INSERT INTO PROD_code_Download_Type_Name (fk_PROD_code_Download_Type_id, fk_language_id, downloadTypeName) VALUES
+    (1, 0, 'Datenblatt'), (1, 3, 'Data sheet'), (2, 0, 'Handbuch'), (2, 3, 'Manual');
+-- end 034
+-- 023 Renmenex.ProductAdmin: the UILabelling texts (German 0, English 3) of the product admin screens.
+INSERT INTO UILabelling (label_key, fk_language_id, label_value) VALUES
+    ('PROD_Accessories', 0, 'Zubehör'), ('PROD_Accessories', 3, 'Accessories'),
+    ('PROD_AccessoriesProduct', 0, 'Zubehörprodukt'), ('PROD_AccessoriesProduct', 3, 'Accessory product'),
+    ('PROD_AccessoriesProductNr', 0, 'Zubehör-Nr.'), ('PROD_AccessoriesProductNr', 3, 'Accessory no.'),
+    ('PROD_AccessoriesSwitch', 0, 'Zubehör'), ('PROD_AccessoriesSwitch', 3, 'Accessory'),
+    ('PROD_Active', 0, 'Aktiv'), ('PROD_Active', 3, 'Active'),
+    ('PROD_AddChild', 0, 'Unterkategorie hinzufügen'), ('PROD_AddChild', 3, 'Add subcategory'),
+    ('PROD_Articles', 0, 'Artikel'), ('PROD_Articles', 3, 'Articles'),
+    ('PROD_BasicTechnicalData', 0, 'Technische Grunddaten'), ('PROD_BasicTechnicalData', 3, 'Basic technical data'),
+    ('PROD_Cancel', 0, 'Abbrechen'), ('PROD_Cancel', 3, 'Cancel'),
+    ('PROD_CannotDeleteThisEntry', 0, 'Dieser Eintrag kann nicht gelöscht werden'), ('PROD_CannotDeleteThisEntry', 3, 'This entry cannot be deleted'),
+    ('PROD_Caption', 0, 'Bildtext'), ('PROD_Caption', 3, 'Caption'),
+    ('PROD_Categories', 0, 'Kategorien'), ('PROD_Categories', 3, 'Categories'),
+    ('PROD_Category', 0, 'Kategorie'), ('PROD_Category', 3, 'Category'),
+    ('PROD_CategoryAccessories', 0, 'Zubehörkategorie'), ('PROD_CategoryAccessories', 3, 'Accessory category'),
+    ('PROD_CategoryName', 0, 'Kategoriename'), ('PROD_CategoryName', 3, 'Category name'),
+    ('PROD_CategoryNr', 0, 'Kategorie-Nr.'), ('PROD_CategoryNr', 3, 'Category no.'),
+    ('PROD_CategoryProduct', 0, 'Produktkategorie'), ('PROD_CategoryProduct', 3, 'Product category'),
+    ('PROD_Certificate', 0, 'Zertifikat'), ('PROD_Certificate', 3, 'Certificate'),
+    ('PROD_Certificates', 0, 'Zertifikate'), ('PROD_Certificates', 3, 'Certificates'),
+    ('PROD_Choose', 0, 'Wählen'), ('PROD_Choose', 3, 'Choose'),
+    ('PROD_ConfirmDeleteEntry', 0, 'Wollen Sie diesen Eintrag wirklich löschen?'), ('PROD_ConfirmDeleteEntry', 3, 'Do you really want to delete this entry?'),
+    ('PROD_CorrectVal', 0, 'Bitte einen gültigen Wert eingeben'), ('PROD_CorrectVal', 3, 'Please enter a valid value'),
+    ('PROD_Date', 0, 'Datum'), ('PROD_Date', 3, 'Date'),
+    ('PROD_Delete', 0, 'Löschen'), ('PROD_Delete', 3, 'Delete'),
+    ('PROD_DeleteImageConfirm', 0, 'Wollen Sie dieses Bild wirklich löschen?'), ('PROD_DeleteImageConfirm', 3, 'Do you really want to delete this image?'),
+    ('PROD_Description', 0, 'Beschreibung'), ('PROD_Description', 3, 'Description'),
+    ('PROD_Document', 0, 'Dokument'), ('PROD_Document', 3, 'Document'),
+    ('PROD_Download', 0, 'Download'), ('PROD_Download', 3, 'Download'),
+    ('PROD_DownloadTypeName', 0, 'Downloadtyp'), ('PROD_DownloadTypeName', 3, 'Download type'),
+    ('PROD_DownloadTypes', 0, 'Downloadtypen'), ('PROD_DownloadTypes', 3, 'Download types'),
+    ('PROD_EditImage', 0, 'Bild bearbeiten'), ('PROD_EditImage', 3, 'Edit image'),
+    ('PROD_Entry', 0, 'Eintrag'), ('PROD_Entry', 3, 'Entry'),
+    ('PROD_EntryExist', 0, 'Ein Eintrag mit diesem Namen existiert bereits'), ('PROD_EntryExist', 3, 'An entry with this name already exists'),
+    ('PROD_EntryWasDeleted', 0, 'Der Eintrag wurde gelöscht'), ('PROD_EntryWasDeleted', 3, 'The entry was deleted'),
+    ('PROD_FoundEntries', 0, 'Gefundene Einträge'), ('PROD_FoundEntries', 3, 'Entries found'),
+    ('PROD_ID', 0, 'ID'), ('PROD_ID', 3, 'ID'),
+    ('PROD_Image', 0, 'Bild'), ('PROD_Image', 3, 'Image'),
+    ('PROD_ImageCaption', 0, 'Bildtext'), ('PROD_ImageCaption', 3, 'Image caption'),
+    ('PROD_ImageName', 0, 'Bildname'), ('PROD_ImageName', 3, 'Image name'),
+    ('PROD_ImageUpload', 0, 'Bild hochladen'), ('PROD_ImageUpload', 3, 'Upload image'),
+    ('PROD_Images', 0, 'Bilder'), ('PROD_Images', 3, 'Images'),
+    ('PROD_Inactive', 0, 'Inaktiv'), ('PROD_Inactive', 3, 'Inactive'),
+    ('PROD_LabelOfCertificate', 0, 'Zertifikatsbild'), ('PROD_LabelOfCertificate', 3, 'Certificate image'),
+    ('PROD_Language', 0, 'Sprache'), ('PROD_Language', 3, 'Language'),
+    ('PROD_NewEntry', 0, 'Neuer Eintrag'), ('PROD_NewEntry', 3, 'New entry'),
+    ('PROD_NewName', 0, 'Neuer Name'), ('PROD_NewName', 3, 'New name'),
+    ('PROD_NoEntryFound', 0, 'Kein Eintrag gefunden'), ('PROD_NoEntryFound', 3, 'No entry found'),
+    ('PROD_OK', 0, 'OK'), ('PROD_OK', 3, 'OK'),
+    ('PROD_Overwrite', 0, 'Überschreiben'), ('PROD_Overwrite', 3, 'Overwrite'),
+    ('PROD_OverwriteImageConfirm', 0, 'Die Datei existiert bereits. Überschreiben?'), ('PROD_OverwriteImageConfirm', 3, 'The file exists already. Overwrite it?'),
+    ('PROD_ParentCategory', 0, 'Oberkategorie'), ('PROD_ParentCategory', 3, 'Parent category'),
+    ('PROD_Pos', 0, 'Pos.'), ('PROD_Pos', 3, 'Pos.'),
+    ('PROD_Position', 0, 'Position'), ('PROD_Position', 3, 'Position'),
+    ('PROD_Product', 0, 'Produkt'), ('PROD_Product', 3, 'Product'),
+    ('PROD_ProductDetails', 0, 'Produktdetails'), ('PROD_ProductDetails', 3, 'Product details'),
+    ('PROD_ProductID', 0, 'Produkt-ID'), ('PROD_ProductID', 3, 'Product id'),
+    ('PROD_ProductManagement', 0, 'Produktverwaltung'), ('PROD_ProductManagement', 3, 'Product management'),
+    ('PROD_ProductName', 0, 'Produktname'), ('PROD_ProductName', 3, 'Product name'),
+    ('PROD_ProductNr', 0, 'Produkt-Nr.'), ('PROD_ProductNr', 3, 'Product no.'),
+    ('PROD_ProductSearch', 0, 'Produktsuche'), ('PROD_ProductSearch', 3, 'Product search'),
+    ('PROD_ProductSwitch', 0, 'Produkt'), ('PROD_ProductSwitch', 3, 'Product'),
+    ('PROD_Save', 0, 'Speichern'), ('PROD_Save', 3, 'Save'),
+    ('PROD_SaveDataError', 0, 'Fehler beim Speichern'), ('PROD_SaveDataError', 3, 'The data could not be saved'),
+    ('PROD_SavedSuccessfully', 0, 'wurde gespeichert'), ('PROD_SavedSuccessfully', 3, 'was saved'),
+    ('PROD_Select', 0, 'Auswählen'), ('PROD_Select', 3, 'Select'),
+    ('PROD_SelectAll', 0, 'Alle auswählen'), ('PROD_SelectAll', 3, 'Select all'),
+    ('PROD_ShowImages', 0, 'Bilder anzeigen'), ('PROD_ShowImages', 3, 'Show images'),
+    ('PROD_ShowImagesName', 0, 'Bildnamen anzeigen'), ('PROD_ShowImagesName', 3, 'Show image names'),
+    ('PROD_Size', 0, 'Grösse'), ('PROD_Size', 3, 'Size'),
+    ('PROD_Specification', 0, 'Spezifikation'), ('PROD_Specification', 3, 'Specification'),
+    ('PROD_SpecificationTypeName', 0, 'Spezifikationstyp'), ('PROD_SpecificationTypeName', 3, 'Specification type'),
+    ('PROD_SpecificationTypes', 0, 'Spezifikationstypen'), ('PROD_SpecificationTypes', 3, 'Specification types'),
+    ('PROD_Specifications', 0, 'Spezifikationen'), ('PROD_Specifications', 3, 'Specifications'),
+    ('PROD_Status', 0, 'Status'), ('PROD_Status', 3, 'Status'),
+    ('PROD_Type', 0, 'Typ'), ('PROD_Type', 3, 'Type'),
+    ('PROD_TypeName', 0, 'Typname'), ('PROD_TypeName', 3, 'Type name'),
+    ('PROD_Upload', 0, 'Hochladen'), ('PROD_Upload', 3, 'Upload'),
+    ('PROD_result{0}', 0, '{0} Einträge gefunden'), ('PROD_result{0}', 3, '{0} entries found'),
+    ('PROD_TechnicalDescription', 0, 'Technische Beschreibung'), ('PROD_TechnicalDescription', 3, 'Technical description'),
+    ('PROD_Usage', 0, 'Anwendung'), ('PROD_Usage', 3, 'Usage'),
+    ('PROD_Advantages', 0, 'Vorteile'), ('PROD_Advantages', 3, 'Advantages');
+-- end 023
+-- 048 Renmenex.ContentUpdate.WebServices.SecurePagesLogin (UserAccount.asmx at /PortalAdmin/tool/, 009's login
+-- form): the CONT settings (the key that encrypts the passwords, hours an activation or reset link holds, the
+-- hosts whose pages may call the service, the pages the answers and mails link to), the password rule of form 1
+-- (8 to 19 characters with a digit and a lower-case letter, not one of the last 3, 3 failed logins lock) and the
+-- mail texts (object securemail_common, its fields as EmailHelper reads them; [url] is the link).
+INSERT INTO CONT_Code_GeneralSettings (Setting_Key, Setting_Value, hide) VALUES
+    ('SecurePagesLogin_SharedKey', 'SecurePagesLogin-048', 0), ('SecurePagesLogin_ActivationExpire', '48', 0),
+    ('SecurePagesLogin_AllowHost', '127.0.0.1 localhost', 0), ('SecurePagesLogin_DefaultURL', '/', 0),
+    ('SecurePagesLogin_ActivateURL', '/login.aspx', 0), ('SecurePagesLogin_ResetPwdURL_1', '/login.aspx', 0),
+    ('SecurePagesLogin_LandingPage', '/', 0);
+INSERT INTO FORM_Base_PasswordRule (FORM_Base_PasswordRule_id, fk_FORM_Base_FormDefinition_id, Length, MaxLength,
+    HistoryCheck, ExpireDays, PasswordAboutToExpired, FailedAllow, Char, Number, SpecialChar, UpperLowerCase)
+    VALUES (1, 1, 8, 20, 3, 0, 0, 3, 1, 1, 0, 0);
+INSERT INTO FORM_Base_PasswordRule_Lang (fk_FORM_Base_PasswordRule_id, fk_CORE_Code_Language_id, Message, LockMessage, ExpireMessage) VALUES
+    (1, 0, 'Das Passwort braucht 8 bis 19 Zeichen, eine Ziffer und einen Kleinbuchstaben.', 'Ihr Zugang ist gesperrt.', 'Ihr Passwort ist abgelaufen.'),
+    (1, 3, 'The password needs 8 to 19 characters, a digit and a lower-case letter.', 'Your account is locked.', 'Your password has expired.');
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (4801, 'securemail_common', 4, 'Mails Secure Pages'), (4802, 'sender', 5, 'Absender'), (4803, 'senderalias', 5, 'Absendername'),
+    (4804, 'subject_activate', 5, 'Betreff Aktivierung'), (4805, 'body_activate', 5, 'Text Aktivierung'),
+    (4806, 'subject_reset_pwd', 5, 'Betreff Passwort'), (4807, 'body_reset_pwd', 5, 'Text Passwort');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (2, 4801, 1, 3, 9), (4801, 4802, 1, 3, 1), (4801, 4803, 1, 3, 2), (4801, 4804, 1, 3, 3), (4801, 4805, 1, 3, 4),
+    (4801, 4806, 1, 3, 5), (4801, 4807, 1, 3, 6);
+INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (4801, 4802, 1, 0, 'LongText'), (4802, 4803, 1, 0, 'LongText'), (4803, 4804, 1, 0, 'LongText'),
+    (4804, 4805, 1, 0, 'LongText'), (4805, 4806, 1, 0, 'LongText'), (4806, 4807, 1, 0, 'LongText');
+INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES
+    (4801, 'noreply@example.com'), (4802, 'Renmenex'), (4803, 'Ihr Zugang: bitte aktivieren'),
+    (4804, 'Bitte aktivieren Sie Ihren Zugang: [url]'), (4805, 'Ihr neues Passwort'),
+    (4806, 'Hier setzen Sie Ihr neues Passwort: [url]');
+-- end 048

@@ -5,7 +5,6 @@ using Microsoft.ApplicationBlocks.Data;
 using System.Data.SqlClient;
 using System.Data;
 using Renmenex.ContentUpdate;
-using Renmenex.MessageHandler.Business;
 using System.Web.SessionState;
 
 using System.Web;

@@ -9,6 +9,8 @@ using System.Text;
 using Renmenex.MessageHandler;
 using Ionic.Zip;
 using System.Data;
+using File = System.IO.File;
+using SendMessage = Renmenex.MessageHandler.SendMessage;
 
 
 namespace Renmenex.StatisticUI
@@ -46,7 +48,8 @@ namespace Renmenex.StatisticUI
 
             // Step 2 : Use StoredProcedure get data from Database
 
-            SqlConnection conn = new SqlConnection(DB.Connection + "Asynchronous Processing=true;");
+            // No "Asynchronous Processing=true": .NET 4.5 ignores it and Mono's SqlClient refuses it.
+            SqlConnection conn = new SqlConnection(DB.Connection);
             // SQL_Script holds a stored procedure name, not free SQL, because the command type is
             // StoredProcedure.
             SqlCommand command = new SqlCommand(dicStat["SQL_Script"].ToString(), conn);

@@ -147,7 +147,7 @@ public class StatSelection : UserControl {
                     DevLog.Write(typeof(StatSelection).ToString(), "StatSelection.ascx.cs", "", "ThreadID=" + thread.ManagedThreadId);
 
                     string msg = string.Format("{0}<br />{1}", CULabelling.getString("CheckSucess"), CULabelling.getString("StartSucess"));
-                    ltOutput.Text = string.Format(@"<script type='text/javascript'>popupWindow('{0}'); document.location='ListStatsOverview.aspx';</script>)", msg);
+                    ltOutput.Text = string.Format(@"<script type='text/javascript'>popupWindow('{0}'); document.location='ListStats.aspx?currentView=vwListStatsOverview';</script>)", msg);
                 }
                 else
                 {

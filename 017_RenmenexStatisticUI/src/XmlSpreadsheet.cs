@@ -8,6 +8,7 @@ using Renmenex.ContentUpdate;
 using System.Xml;
 using System.Data.SqlClient;
 using System.IO;
+using File = System.IO.File;
 
 public class XmlSpreadsheet {
     // xml template

@@ -11,6 +11,7 @@ using System.Xml.Linq;
 using Renmenex.Labelling;
 using Renmenex.ContentUpdate;
 using Renmenex.Product;
+using Utility = Renmenex.Product.Utility;
 
 namespace Renmenex.ProductAdmin
 {

@@ -2,12 +2,15 @@ namespace Renmenex.ProductAdmin
 {
     using Renmenex.ContentUpdate;
     using Renmenex.Product;
+    using Utility = Renmenex.Product.Utility;
     using System;
     using System.Data;
     using System.IO;
+    using File = System.IO.File;
     using System.Web.UI;
     using System.Web.UI.HtmlControls;
     using System.Web.UI.WebControls;
+    using Image = System.Web.UI.WebControls.Image;
     
     /// <summary>
     /// Admin user control for one product's images. It lists the images in a grid, edits a single

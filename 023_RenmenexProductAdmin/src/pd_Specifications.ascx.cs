@@ -7,6 +7,7 @@ using System.Web.UI.WebControls;
 using Renmenex.ContentUpdate;
 using Renmenex.Labelling;
 using Renmenex.Product;
+using Utility = Renmenex.Product.Utility;
 
 namespace Renmenex.ProductAdmin
 {

@@ -4,6 +4,7 @@ using System.Linq;
 using System.Web;
 using System.Web.UI;
 using System.IO;
+using File = System.IO.File;
 using Renmenex.Labelling;
 using System.Web.UI.WebControls;
 using Utility = Renmenex.Product.Utility;

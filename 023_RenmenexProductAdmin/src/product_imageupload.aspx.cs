@@ -10,6 +10,7 @@ using Renmenex.Product;
 using Renmenex.ContentUpdate;
 using Renmenex.Labelling;
 using System.IO;
+using File = System.IO.File;
 using System.Drawing.Imaging;
 using Utility = Renmenex.Product.Utility;
 

@@ -10,6 +10,7 @@ using System.Web.UI.HtmlControls;
 using System.IO;
 
 using Renmenex.Product;
+using Utility = Renmenex.Product.Utility;
 using Renmenex.MultiText;
 using Renmenex.Labelling;
 using Renmenex.ContentUpdate;

@@ -5,7 +5,7 @@ namespace Renmenex.SurveyManagement.UI
     public static class WebApiConfig
     {
         /// <summary>
-        /// ActionApi is tried first. Web API anchors the id constraint, so only ids with no digit
+        /// ActionApi is tried first. Web API anchors the id constraint, so only an absent id or one with no digit
         /// match, e.g. "abc" but not "12" or "a1".
         /// </summary>
         public static void Register(HttpConfiguration config)
@@ -15,7 +15,7 @@ namespace Renmenex.SurveyManagement.UI
                 name: "ActionApi",
                 routeTemplate: "api/{controller}/{action}/{id}",
                 defaults: new { id = RouteParameter.Optional },
-                constraints: new { id = @"[^0-9]+" }
+                constraints: new { id = @"[^0-9]*" }
                 );
 
 

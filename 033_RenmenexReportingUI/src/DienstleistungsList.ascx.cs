@@ -130,7 +130,7 @@ namespace Renmenex.Reporting.UI
 
         DataRowView data = (DataRowView)e.Row.DataItem;
         // Replaces the raw active flag with a Yes or No label in the current language.
-        if (DB.ToBoolean(data["active"]))
+        if (Renmenex.Reporting.DB.ToBoolean(data["active"]))
           active.Text = CULabelling.getString("YesLabel");
         else
           active.Text = CULabelling.getString("NoLabel");

@@ -258,7 +258,7 @@ namespace Renmenex.Product
         #endregion
 
         #region image
-        public static void GetHeightWidth(string setting_key, out int height, out int width)
+        public static void GetHeightWidth(string setting_key, ref int height, ref int width)
         {
             string heightwidth = GetSettingValue(setting_key);
 

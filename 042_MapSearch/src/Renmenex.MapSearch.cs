@@ -948,7 +948,7 @@ namespace MapSearch
                 myReader.Close();
 
                 // save file at live path
-                File.Copy(pathJSON, pathJSONLive, true);
+                System.IO.File.Copy(pathJSON, pathJSONLive, true);
 
 
                 // Log
@@ -1000,7 +1000,7 @@ namespace MapSearch
             // Copy excel template and save the copy to the stores-file directory
             try
             {
-                File.Copy(pathXLSTemplate, pathXLS, true);
+                System.IO.File.Copy(pathXLSTemplate, pathXLS, true);
 
                 // Log
                 WriteDebugInfo("Made copy of template file.\n" +
@@ -1438,7 +1438,7 @@ namespace MapSearch
         {
 #if DEBUG
             if (Debugger.IsAttached)
-                Debug.WriteLine(debugInfo);
+                System.Diagnostics.Debug.WriteLine(debugInfo);
 #endif
         }
 

@@ -43,7 +43,7 @@ namespace Renmenex.DocumentManagement.Public
                             downloadForbidden = false;
                             if (file.Id > 0)
                             {
-                                if (file.FileStore == Renmenex.ContentUpdate.FileStoreStatus.DB)
+                                if (file.FileStore == Renmenex.ContentUpdate.FileStoreStatus.Database)
                                 {
                                     Renmenex.ContentUpdate.Obj container = file.ParentObjects[file.ParentObjects.Count];
                                     container.ContactId = userID;
@@ -174,11 +174,11 @@ namespace Renmenex.DocumentManagement.Public
         private static bool IsAllowedToDownload(int userID, ContentUpdate.File file)
         {
             bool allowDownload = false;
-            if (Renmenex.ContentUpdate.CUBusinessLogic.Action.AllowUserToDoActionOnFile(Renmenex.ContentUpdate.CUBusinessLogic.Action.ActionEnum.Control, userID, file))
+            if (Renmenex.ContentUpdate.CUBusinessLogic.Action.AllowUserToDoActionOnFile(Renmenex.ContentUpdate.CUBusinessLogic.Action.ActionEnum.DownloadForEditing, userID, file))
             {
                 allowDownload=true;                
             }
-            else if (Renmenex.ContentUpdate.CUBusinessLogic.Action.AllowUserToDoActionOnFile(Renmenex.ContentUpdate.CUBusinessLogic.Action.ActionEnum.Download, userID, file))
+            else if (Renmenex.ContentUpdate.CUBusinessLogic.Action.AllowUserToDoActionOnFile(Renmenex.ContentUpdate.CUBusinessLogic.Action.ActionEnum.DowloadingForViewing, userID, file))
             {
                 allowDownload=true;
             }

@@ -185,7 +185,7 @@ namespace Renmenex.MessageHandler.UI.Controls
                 {
                     if (messages[_index].Language != "")
                     {
-                        e.Row.Cells[2].Text = messages[_index].Language;
+                        e.Row.Cells[3].Text = messages[_index].Language;
                     }
                     else
                     {

@@ -5,7 +5,7 @@ namespace Renmenex.StatisticUI.Tools
     using System.Web.UI.HtmlControls;
     using Renmenex.ContentUpdate;
 
-    public class ListStats : Page
+    public class ListStats : System.Web.UI.Page
     {
         protected HtmlHead Head1;
         protected HtmlForm form1;

@@ -32,7 +32,7 @@ namespace Renmenex.SurveyManagement.DAL.Repositories
         {
             using (var db = new SurveyEntities())
             {
-                var outTotalAnswer = new System.Data.Objects.ObjectParameter("totalAnswer", typeof(int));
+                var outTotalAnswer = new System.Data.Entity.Core.Objects.ObjectParameter("totalAnswer", typeof(int));
                 // ToList must run before the output parameter is read, because the procedure fills
                 // the value only after its results have been read.
                 var result = db.udsp_SURVEY_GetAnswersNotAssignToQuestion(outTotalAnswer, questionId, languageId, answerName, answerType, sortColumn, isAscending, pageIndex, pageSize).ToList();
@@ -100,7 +100,7 @@ namespace Renmenex.SurveyManagement.DAL.Repositories
         {
             using (var db = new SurveyEntities())
             {
-                var outTotalAnswerValue = new System.Data.Objects.ObjectParameter("totalAnswerValue", typeof(int));
+                var outTotalAnswerValue = new System.Data.Entity.Core.Objects.ObjectParameter("totalAnswerValue", typeof(int));
                 // As above, the results are read before the output count.
                 var result = db.udsp_SURVEY_GetAnswerValueByAnswer(outTotalAnswerValue, surveyId, answerId, languageId, pageIndex, pageSize).ToList();
                 totalAnswerValue = (int)outTotalAnswerValue.Value;

@@ -1,8 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using Renmenex.SurveyManagement.DAL.Contracts;
-using Renmenex.SurveyManagement.DAL.Formatters;
 
 namespace  Renmenex.SurveyManagement.DAL.Repositories
 {

@@ -1,6 +1,4 @@
 using System;
-using Renmenex.SurveyManagement.DAL.Contracts;
-using Renmenex.SurveyManagement.DAL.Formatters;
 using Microsoft.ApplicationBlocks.Data;
 using Renmenex.Helper;
 using System.Data.SqlClient;

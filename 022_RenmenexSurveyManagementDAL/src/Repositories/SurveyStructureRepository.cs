@@ -1,12 +1,10 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using System.Data.Objects;
-using Renmenex.SurveyManagement.DAL.Utility;
+using System.Data.Entity.Core.Objects;
 using Microsoft.ApplicationBlocks.Data;
 using System.Data.SqlClient;
-using Renmenex.Common.Helper.Extensions;
-using System.Data.EntityClient;
+using System.Data.Entity.Core.EntityClient;
 
 namespace Renmenex.SurveyManagement.DAL.Repositories
 {

@@ -96,7 +96,7 @@ namespace Renmenex.SurveyManagement.UI.ApiControllers
             var dependencies = QuestionRepository.LoadDependencies(questionId);
             // SingleOrDefault returns null when there are no dependencies and throws when
             // conversion yields more than one root.
-            var root = DependencyItem.ConvertDependencies(dependencies).SingleOrDefault();
+            var root = DependencyItem.ConvertDependencies(dependencies, null).SingleOrDefault();
             return root;
         }
 

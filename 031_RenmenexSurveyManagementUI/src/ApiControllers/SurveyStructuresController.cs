@@ -8,6 +8,7 @@ using Renmenex.SurveyManagement.DAL;
 using Renmenex.SurveyManagement.DAL.Repositories;
 using Renmenex.ContentUpdate;
 using System.IO;
+using File = System.IO.File;
 using System.Threading.Tasks;
 using Newtonsoft.Json;
 using Renmenex.SurveyManagement.UI.DTO;

@@ -133,7 +133,7 @@ namespace Renmenex.SurveyManagement.UI.BLL
                     , HeaderAnswer = s.Header
                     , HasAverage = s.CalculateAnswerAverage ?? false
                     , HasInputValue = s.HasInputValue ?? false
-                    , IsContactInfo = s.IsContactInfo ?? 0
+                    , IsContactInfo = s.IsContactInfo ?? false
                     , TotalPersonTakePart = s.TotalPersonTakePartInQuestion ?? 0
                     , MainSurveyId = s.SurveyId ?? 0
                     , MainStructureId = s.StructureId ?? 0
@@ -197,7 +197,7 @@ namespace Renmenex.SurveyManagement.UI.BLL
                     , HeaderAnswer = s.Header
                     , HasAverage = false
                     , HasInputValue = (s.HasInputValue ?? 0) == 1
-                    , IsContactInfo = s.IsContactInfo ?? 0
+                    , IsContactInfo = s.IsContactInfo ?? false
                     , AnsweredDate = s.AnsweredDate
                     , SurveyValue=s.SurveyValue
                 });

@@ -24,7 +24,7 @@ namespace Renmenex.SurveyManagement.UI.BLL
                 AnswerId = s.AnswerOnlineId ?? 0,
                 Name = s.Name,
                 AnswerType = s.AnswerTypeId,
-                IsContactInfo = s.IsContactInfo ?? 0,
+                IsContactInfo = s.IsContactInfo ?? false,
                 Level = s.Level ?? 0,
             }).ToList();
 

@@ -13,6 +13,7 @@ using NPOI.SS.UserModel;
 using Renmenex.SurveyManagement.UI.UIHelper;
 using Newtonsoft.Json.Linq;
 using Renmenex.Helper;
+using LabelHelper = Renmenex.SurveyManagement.UI.UIHelper.LabelHelper;
 using WebSupergoo.ABCpdf8;
 
 namespace Renmenex.SurveyManagement.UI.Controllers

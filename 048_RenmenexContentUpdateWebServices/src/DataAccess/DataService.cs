@@ -4,6 +4,7 @@ namespace Renmenex.ContentUpdate.WebServices.SecurePagesLogin.DataAccess
     using Dapper;
     using Helper;
     using System;
+    using System.Collections.Generic;
     using System.Data;
     using System.Data.SqlClient;
     using System.Linq;
@@ -31,7 +32,7 @@ namespace Renmenex.ContentUpdate.WebServices.SecurePagesLogin.DataAccess
             userEmail = username;
             using (var conn = new SqlConnection(SettingHelper.GetAppSetting("DSN")))
             {
-                var r = conn.Query("udsp_CONT_SecurePages_Login",
+                var r = (IDictionary<string, object>)conn.Query("udsp_CONT_SecurePages_Login",
                     new { Email = username, password = pwd, alternativepWord = alternativePwd, IP = clientIp, FormDefId = formDefId },
                     commandType: CommandType.StoredProcedure).FirstOrDefault();
                 if (r == null) return success;
@@ -49,7 +50,7 @@ namespace Renmenex.ContentUpdate.WebServices.SecurePagesLogin.DataAccess
             int registerResult = 0;
             using (var conn = new SqlConnection(SettingHelper.GetAppSetting("DSN")))
             {
-                var r = conn.Query("udsp_CONT_SecurePages_Register",
+                var r = (IDictionary<string, object>)conn.Query("udsp_CONT_SecurePages_Register",
                     new
                         {
                             SalutationId = salutationId,
@@ -77,7 +78,7 @@ namespace Renmenex.ContentUpdate.WebServices.SecurePagesLogin.DataAccess
                             var topicId = 0;
                             if (int.TryParse(c, out topicId))
                             {
-                                conn.Execute("NL_SaveContactCategoryTopic", new { topicId, contactId, add = true },
+                                conn.Execute("NL_SaveContactCategoryTopic", new { fk_categories_topics_id = topicId, fk_contact_id = contactId, @checked = true },
                                      commandType: CommandType.StoredProcedure);
                             }
                         }
@@ -162,7 +163,7 @@ namespace Renmenex.ContentUpdate.WebServices.SecurePagesLogin.DataAccess
             using (var conn = new SqlConnection(SettingHelper.GetAppSetting("DSN")))
             {
                 userEmail = username;
-                var r = conn.Query("udsp_CONT_SecurePages_RequestPassword",
+                var r = (IDictionary<string, object>)conn.Query("udsp_CONT_SecurePages_RequestPassword",
                     new { Email = username, HashCode = hashCode, DateExpire = expireDate, FormId = formDefId },
                     commandType: CommandType.StoredProcedure).First();
                 userEmail = r["Email"].ToString();

@@ -4,6 +4,7 @@ namespace Renmenex.ProductAdmin.tool.Product.controls
     using System.Collections.Generic;
     using System.Data;
     using System.IO;
+    using File = System.IO.File;
     using System.Web.UI.HtmlControls;
     using System.Web.UI.WebControls;
     using Renmenex.ContentUpdate;
@@ -11,6 +12,7 @@ namespace Renmenex.ProductAdmin.tool.Product.controls
     using Renmenex.MultiText;
     using Renmenex.ProductAdmin.tool.Product.controls;
     using Renmenex.Product;
+    using Utility = Renmenex.Product.Utility;
 
     /// <summary>
     /// The ps_ Certificates.

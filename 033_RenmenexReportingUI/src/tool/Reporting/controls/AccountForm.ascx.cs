@@ -12,7 +12,7 @@ using System.Web.SessionState;
 namespace Renmenex.Reporting.UI.tool.Reporting.controls {
     public partial class AccountForm : System.Web.UI.UserControl {
 
-        protected Labelling CULabelling;
+        protected Renmenex.Labelling.Labelling CULabelling;
         protected int MaskLanguage;
 
 
@@ -44,7 +44,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls {
                 MaskLanguage = Identity.UILanguageId;
             } catch {
             }
-            CULabelling = new Labelling(Convert.ToInt32(MaskLanguage));
+            CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(MaskLanguage));
 
             if (!IsPostBack) {
                 Labelling();

@@ -16,6 +16,14 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
 {
     public partial class CompanySearch : System.Web.UI.UserControl
     {
+        /// <summary>
+        /// The modes of SearchProjectFormResult.SetSearchMode: after a project search the search fields are hidden (2).
+        /// </summary>
+        public static class SearchMode
+        {
+            public const int OnlyProjectSearch = 2;
+        }
+
         protected void Page_Load(object sender, EventArgs e)
         {
             try
@@ -27,7 +35,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
             {
             }
 
-            CULabelling = new Labelling(Convert.ToInt32(MaskLanguage));
+            CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(MaskLanguage));
 
             //Wenn noch nicht geladen
             if (!IsPostBack)
@@ -351,7 +359,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
 
         #region VariableDeclaration
 
-        protected Labelling CULabelling;
+        protected Renmenex.Labelling.Labelling CULabelling;
         protected int MaskLanguage;
 
         #endregion

@@ -94,7 +94,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
             this.KontaktpersonDDL.Items.Clear();
 
             // Data keys are the database ids that CopyButton_Click later reads back by row index.
-            DataTable dt = Project.GetSubprojects(ProjectID, false);
+            DataSet dt = Project.GetSubprojects(ProjectID, false);
             this.SubProjectGrid.DataSource = dt;
             this.SubProjectGrid.DataKeyNames = new string[1] { "sub_project_id" };
             this.SubProjectGrid.DataBind();

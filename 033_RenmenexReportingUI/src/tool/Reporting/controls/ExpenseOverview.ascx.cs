@@ -150,7 +150,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
             if (this.CU_Contact != null && this.CU_Contact != "" && this.CU_Contact != "0"
                 && CurrentReportDate != null && CurrentReportDate != "" && CurrentReportDate != "0")
                 {
-                ExpenseGrid.DataSource = Expenses.GetExpenses(CurrentReportDate, this.CU_Contact);
+                ExpenseGrid.DataSource = Renmenex.Reporting.Expenses.GetExpenses(CurrentReportDate, this.CU_Contact);
                 ExpenseGrid.DataBind();
             }
         }
@@ -172,7 +172,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
                 Literal projektliteral = (Literal)e.Row.FindControl("projektliteral");
                 ImageButton editbutton = (ImageButton)e.Row.FindControl("EditButton");
                 ImageButton copybutton = (ImageButton)e.Row.FindControl("CopyButton");
-                Image deletebutton = (Image)e.Row.FindControl("DeleteImage");
+                System.Web.UI.WebControls.Image deletebutton = (System.Web.UI.WebControls.Image)e.Row.FindControl("DeleteImage");
                 HyperLink cancelbutton = (HyperLink)e.Row.FindControl("CancelButton");
                 LinkButton okbutton = (LinkButton)e.Row.FindControl("OkButton");
                 HtmlContainerControl deletelabel = (HtmlContainerControl)e.Row.FindControl("DeleteLabel");
@@ -230,7 +230,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
         protected void DeleteExpense(object sender, object e)
         {
             LinkButton deletebutton = (LinkButton)sender;
-            Expenses.DeleteExpense(deletebutton.CommandArgument);
+            Renmenex.Reporting.Expenses.DeleteExpense(deletebutton.CommandArgument);
             // Rebinding after the delete removes the row and recomputes the daily total.
             InitGrid();
         }

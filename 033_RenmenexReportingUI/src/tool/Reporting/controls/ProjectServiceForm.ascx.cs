@@ -14,7 +14,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
 {
     public partial class ProjectServiceForm : System.Web.UI.UserControl
     {
-        protected Labelling CULabelling;
+        protected Renmenex.Labelling.Labelling CULabelling;
 
         public string Mainproject_id
         {
@@ -47,7 +47,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
             {
             }
 
-            CULabelling = new Labelling(Convert.ToInt32(MaskLanguage));
+            CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(MaskLanguage));
 
             if (!IsPostBack)
             {

@@ -13,7 +13,7 @@ using System.Web.SessionState;
 namespace Renmenex.Reporting.UI.tool.Reporting.controls {
     public partial class SearchProjectForm : System.Web.UI.UserControl {
 
-        protected Labelling CULabelling;
+        protected Renmenex.Labelling.Labelling CULabelling;
         protected int MaskLanguage;
 
         public event Delegates.ActionEventHandler TriggerAction;
@@ -25,7 +25,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls {
             try {
                 MaskLanguage = Identity.UILanguageId;
             } catch { }
-            CULabelling = new Labelling(Convert.ToInt32(MaskLanguage));
+            CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(MaskLanguage));
 
             if (!IsPostBack) {
                 Labelling();

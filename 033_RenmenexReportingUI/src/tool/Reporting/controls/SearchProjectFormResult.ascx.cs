@@ -90,7 +90,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
 
         #region VariableDeclaration
 
-        protected Labelling CULabelling;
+        protected Renmenex.Labelling.Labelling CULabelling;
         protected int MaskLanguage;
 
         #endregion
@@ -110,7 +110,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
             {
             }
 
-            CULabelling = new Labelling(Convert.ToInt32(MaskLanguage));
+            CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(MaskLanguage));
 
             //Wenn noch nicht geladen
             if (!IsPostBack)

@@ -133,7 +133,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
 
                 ImageButton copybutton = (ImageButton)e.Row.FindControl("CopyButton");
 
-                Image deleteimage = (Image)e.Row.FindControl("DeleteImage");
+                System.Web.UI.WebControls.Image deleteimage = (System.Web.UI.WebControls.Image)e.Row.FindControl("DeleteImage");
 
                 HyperLink cancelbutton = (HyperLink)e.Row.FindControl("CancelButton");
 

@@ -9,7 +9,6 @@ using Renmenex;
 using Renmenex.Reporting;
 using Renmenex.ContentUpdate;
 using Renmenex.Contact;
-using Renmenex.ProjectTask;
 using Renmenex.Labelling;
 
 namespace Renmenex.Reporting.UI.tool.Reporting.controls
