@@ -488,34 +488,10 @@ INSERT INTO NL_OBJ_CATEGORIES_TOPICS (fk_obj_id, fk_categories_topics_id, checke
 -- (SHOP_ContactShopOrders, 025) opens OrdersPerUser.
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('SHOP_PathToOrdersPerUser', '~/tool/ShopAdmin/OrdersPerUser.aspx');
 -- end 045
--- 048 Renmenex.ContentUpdate.WebServices.SecurePagesLogin (UserAccount.asmx at /PortalAdmin/tool/, 009's login
--- form): the CONT settings (the key that encrypts the passwords, hours an activation or reset link holds, the
--- hosts whose pages may call the service, the pages the answers and mails link to), the password rule of form 1
--- (8 to 19 characters with a digit and a lower-case letter, not one of the last 3, 3 failed logins lock) and the
--- mail texts (object securemail_common, its fields as EmailHelper reads them; [url] is the link).
-INSERT INTO CONT_Code_GeneralSettings (Setting_Key, Setting_Value, hide) VALUES
-    ('SecurePagesLogin_SharedKey', 'SecurePagesLogin-048', 0), ('SecurePagesLogin_ActivationExpire', '48', 0),
-    ('SecurePagesLogin_AllowHost', '127.0.0.1 localhost', 0), ('SecurePagesLogin_DefaultURL', '/', 0),
-    ('SecurePagesLogin_ActivateURL', '/login.aspx', 0), ('SecurePagesLogin_ResetPwdURL_1', '/login.aspx', 0),
-    ('SecurePagesLogin_LandingPage', '/', 0);
-INSERT INTO FORM_Base_PasswordRule (FORM_Base_PasswordRule_id, fk_FORM_Base_FormDefinition_id, Length, MaxLength,
-    HistoryCheck, ExpireDays, PasswordAboutToExpired, FailedAllow, Char, Number, SpecialChar, UpperLowerCase)
-    VALUES (1, 1, 8, 20, 3, 0, 0, 3, 1, 1, 0, 0);
-INSERT INTO FORM_Base_PasswordRule_Lang (fk_FORM_Base_PasswordRule_id, fk_CORE_Code_Language_id, Message, LockMessage, ExpireMessage) VALUES
-    (1, 0, 'Das Passwort braucht 8 bis 19 Zeichen, eine Ziffer und einen Kleinbuchstaben.', 'Ihr Zugang ist gesperrt.', 'Ihr Passwort ist abgelaufen.'),
-    (1, 3, 'The password needs 8 to 19 characters, a digit and a lower-case letter.', 'Your account is locked.', 'Your password has expired.');
-INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
-    (4801, 'securemail_common', 4, 'Mails Secure Pages'), (4802, 'sender', 5, 'Absender'), (4803, 'senderalias', 5, 'Absendername'),
-    (4804, 'subject_activate', 5, 'Betreff Aktivierung'), (4805, 'body_activate', 5, 'Text Aktivierung'),
-    (4806, 'subject_reset_pwd', 5, 'Betreff Passwort'), (4807, 'body_reset_pwd', 5, 'Text Passwort');
-INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
-    (2, 4801, 1, 3, 9), (4801, 4802, 1, 3, 1), (4801, 4803, 1, 3, 2), (4801, 4804, 1, 3, 3), (4801, 4805, 1, 3, 4),
-    (4801, 4806, 1, 3, 5), (4801, 4807, 1, 3, 6);
-INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES
-    (4801, 4802, 1, 0, 'LongText'), (4802, 4803, 1, 0, 'LongText'), (4803, 4804, 1, 0, 'LongText'),
-    (4804, 4805, 1, 0, 'LongText'), (4805, 4806, 1, 0, 'LongText'), (4806, 4807, 1, 0, 'LongText');
-INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES
-    (4801, 'noreply@example.com'), (4802, 'Renmenex'), (4803, 'Ihr Zugang: bitte aktivieren'),
-    (4804, 'Bitte aktivieren Sie Ihren Zugang: [url]'), (4805, 'Ihr neues Passwort'),
-    (4806, 'Hier setzen Sie Ihr neues Passwort: [url]');
--- end 048
+-- 018 Renmenex.ContentUpdate.WebServices.Voting (Vote.asmx): the referrer hosts the service answers (VOTE AllowHost:
+-- the public site on this machine), and the end of a voting, property DateTo (yyyy-mm-dd) of the ContactVoting object.
+INSERT INTO VOTE_Code_GeneralSettings (Setting_Key, Setting_Value, hide) VALUES ('AllowHost', 'localhost,127.0.0.1', 0);
+INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'DateTo' WHERE 'DateTo' NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 75, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'DateTo';
+-- end 018
