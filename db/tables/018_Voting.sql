@@ -8,3 +8,10 @@ CREATE TABLE IF NOT EXISTS VOTE_Data_Vote (
     answerValue NVARCHAR(4000),
     last_update DATETIME DEFAULT CURRENT_TIMESTAMP
 );
+-- SettingHelper.GetSetting("VOTE", key): the Vote service's settings (AllowHost: the referrer hosts it answers), rows with hide = 0.
+CREATE TABLE IF NOT EXISTS VOTE_Code_GeneralSettings (
+    VOTE_Code_GeneralSettings_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    Setting_Key NVARCHAR(100) NOT NULL,
+    Setting_Value NVARCHAR(4000),
+    hide BIT NOT NULL DEFAULT 0
+);
