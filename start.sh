@@ -27,6 +27,8 @@ for app in root ContentUpdate ContentProperty Survey; do
   cp artifacts/bin/*.dll $d/bin/ 2>/dev/null
   sed -i "s/127\.0\.0\.1,1433/127.0.0.1,$SQL_PORT/g; s|@RUN@|$RUN|g" $d/web.config
 done
+# each MVC application keeps its own controllers: the other's would be scanned by its area and controller registration
+rm -f $RUN/sites/Survey/bin/RenmenexContentPropertyWeb.dll $RUN/sites/ContentProperty/bin/RenmenexSurveyManagementUI.dll
 grep -v '^#' web/apps.txt | while read -r src app dest; do
   [ -n "$src" ] || continue
   (cd $src && find . -type f \( -name '*.aspx' -o -name '*.ascx' -o -name '*.asmx' -o -name '*.ashx' -o -name '*.master' -o -name '*.asax' -o -name '*.js' -o -name '*.css' -o -name '*.config' -o -name '*.cshtml' \) \

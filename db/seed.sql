@@ -483,11 +483,94 @@ INSERT INTO NL_OBJ_CATEGORIES_TOPICS (fk_obj_id, fk_categories_topics_id, checke
     (1, 1, 0, 1), (1, 2, 0, 1), (1, 3, 0, 1), (2, 1, 0, 1), (2, 2, 0, 1);
 -- end 019
 
+-- 031 Renmenex.SurveyManagement: the survey editor's codes (settings 1..9 as SurveySettings numbers them, question
+-- and answer types, dependency group types, the progress states of filled-in surveys) and a survey "Kundenzufriedenheit"
+-- (German 0, English 3) with one page, two questions, two answers (a rating with values 1..3 and a text), a contact
+-- question with the address fields, one published version and one finished result (rating 3, a suggestion; the
+-- respondent's address in the result's Adr_ columns).
+INSERT INTO SURVEY_Code_Setting (SURVEY_Code_Setting_id, Name, DefaultValue) VALUES
+ (1, 'FtpServer', ''), (2, 'FtpUser', ''), (3, 'FtpPassword', ''), (4, 'Protocol', 'SMB'), (5, 'FileName', 'survey.html'),
+ (6, 'FtpFolder', ''), (7, 'LocalFolder', '~/SurveyOnline'), (8, 'FtpImageFolder', ''), (9, 'LocalImageFolder', '~/SurveyOnline/images');
+INSERT INTO SURVEY_Code_QuestionType (SURVEY_Code_QuestionType_id, TemplatePath, Name) VALUES
+ (1, 'QuestionSingleChoice.cshtml', 'Single choice'), (2, 'QuestionMultipleChoice.cshtml', 'Multiple choice'), (3, 'QuestionText.cshtml', 'Text');
+INSERT INTO SURVEY_Code_AnswerType (SURVEY_Code_AnswerType_id, AnswerTypeName) VALUES (1, 'Option'), (2, 'Text'), (3, 'Rating');
+INSERT INTO SURVEY_Code_GroupType (SURVEY_Code_GroupType_id, GroupTypeName) VALUES (1, 'AND'), (2, 'OR');
+INSERT INTO SURVEY_Code_SurveyProgressState (SURVEY_Code_SurveyProgressState_id) VALUES (1), (2);
+INSERT INTO SURVEY_Code_SurveyProgressState_Lang (fk_SURVEY_Code_SurveyProgressState_id, fk_Language_id, ProgressStateName) VALUES
+ (1, 0, 'Begonnen'), (2, 0, 'Abgeschlossen'), (1, 3, 'Started'), (2, 3, 'Finished');
+INSERT INTO SURVEY_Base_Survey (SURVEY_Base_Survey_id, TemplatePath, Created_Date, UserID_Created) VALUES (1, '~/Views/SurveyTemplates/Survey.cshtml', '2024-01-10 09:00:00', 1);
+INSERT INTO SURVEY_Base_Survey_Lang (fk_SURVEY_Base_Survey_id, fk_Language_id, SurveyName) VALUES (1, 0, 'Kundenzufriedenheit'), (1, 3, 'Customer satisfaction');
+INSERT INTO SURVEY_Base_Structure (SURVEY_Base_Structure_id, fk_SURVEY_Base_Survey_id, Position, TemplatePath, ImageFolderPath) VALUES (1, 1, 1, 'Structure.cshtml', '~/SurveyImages/survey1');
+INSERT INTO SURVEY_Base_Question (SURVEY_Base_Question_id, fk_SURVEY_Base_Structure_id, fk_SURVEY_Code_QuestionType_id, Position, CalculateAnswerAverage) VALUES
+ (1, 1, 1, 1, 1), (2, 1, 3, 2, 0);
+INSERT INTO SURVEY_Base_Answer (SURVEY_Base_Answer_id, fk_SURVEY_Base_Survey_id, fk_SURVEY_Code_AnswerType_id) VALUES (1, 1, 3), (2, 1, 2);
+INSERT INTO SURVEY_Base_QuestionAnswer (fk_SURVEY_Base_Question_id, fk_SURVEY_Base_Answer_id, Position) VALUES (1, 1, 1), (2, 2, 1);
+INSERT INTO SURVEY_Base_AnswerValue (SURVEY_Base_AnswerValue_id, fk_SURVEY_Base_Answer_id, Position) VALUES (1, 1, 1), (2, 1, 2), (3, 1, 3);
+INSERT INTO SURVEY_Base_Text_Lang (Kind, fk_id, fk_Language_id, Name, Comment, Header, Value) VALUES
+ ('S', 1, 0, 'Ihre Meinung', NULL, NULL, NULL), ('S', 1, 3, 'Your opinion', NULL, NULL, NULL),
+ ('Q', 1, 0, 'Wie zufrieden sind Sie?', NULL, 'Zufriedenheit', NULL), ('Q', 1, 3, 'How satisfied are you?', NULL, 'Satisfaction', NULL),
+ ('Q', 2, 0, 'Was können wir besser machen?', NULL, NULL, NULL), ('Q', 2, 3, 'What can we do better?', NULL, NULL, NULL),
+ ('A', 1, 0, 'Bewertung', NULL, NULL, NULL), ('A', 1, 3, 'Rating', NULL, NULL, NULL),
+ ('A', 2, 0, 'Ihr Vorschlag', NULL, NULL, NULL), ('A', 2, 3, 'Your suggestion', NULL, NULL, NULL),
+ ('V', 1, 0, 'wenig', NULL, NULL, '1'), ('V', 2, 0, 'mittel', NULL, NULL, '2'), ('V', 3, 0, 'sehr', NULL, NULL, '3'),
+ ('V', 1, 3, 'little', NULL, NULL, '1'), ('V', 2, 3, 'fairly', NULL, NULL, '2'), ('V', 3, 3, 'very', NULL, NULL, '3');
+-- the respondent's address: a contact question (IsContactInfo) with an answer per contact field
+INSERT INTO SURVEY_Base_Question (SURVEY_Base_Question_id, fk_SURVEY_Base_Structure_id, fk_SURVEY_Code_QuestionType_id, Position, CalculateAnswerAverage, IsContactInfo) VALUES (3, 1, 3, 3, 0, 1);
+INSERT INTO SURVEY_Base_Text_Lang (Kind, fk_id, fk_Language_id, Name) VALUES ('Q', 3, 0, 'Ihre Angaben'), ('Q', 3, 3, 'About you');
+INSERT INTO SURVEY_Base_Answer (SURVEY_Base_Answer_id, fk_SURVEY_Base_Survey_id, fk_SURVEY_Code_AnswerType_id) VALUES (3, 1, 2), (4, 1, 2), (5, 1, 2), (6, 1, 2), (7, 1, 2), (8, 1, 2), (9, 1, 2), (10, 1, 2), (11, 1, 2);
+INSERT INTO SURVEY_Base_QuestionAnswer (fk_SURVEY_Base_Question_id, fk_SURVEY_Base_Answer_id, Position) VALUES (3, 3, 1), (3, 4, 2), (3, 5, 3), (3, 6, 4), (3, 7, 5), (3, 8, 6), (3, 9, 7), (3, 10, 8), (3, 11, 9);
+INSERT INTO SURVEY_Base_Text_Lang (Kind, fk_id, fk_Language_id, Name) VALUES ('A', 3, 0, 'Anrede'), ('A', 4, 0, 'Name'), ('A', 5, 0, 'Vorname'), ('A', 6, 0, 'Firma'),
+ ('A', 7, 0, 'Adresse'), ('A', 8, 0, 'PLZ'), ('A', 9, 0, 'Ort'), ('A', 10, 0, 'Telefon'), ('A', 11, 0, 'E-Mail');
+INSERT INTO SURVEY_Base_QuestionContactField (fk_SURVEY_Base_Question_id, fk_SURVEY_Base_Answer_id, fk_Language_id, ContactFieldName, IsMandatory, FieldType) VALUES
+ (3, 4, 0, 'Lastname', 1, 0), (3, 5, 0, 'Firstname', 0, 0), (3, 11, 0, 'Email', 1, 0);
+INSERT INTO SURVEY_Base_SurveyOnline (SURVEY_Base_SurveyOnline_id, fk_SURVEY_Base_Survey_id, Publication_Date, TemplatePath, UserID_Created) VALUES (1, 1, '2024-02-01 08:00:00', '~/Views/SurveyTemplates/Survey.cshtml', 1);
+INSERT INTO SURVEY_Base_SurveyOnline_Lang (fk_SURVEY_Base_SurveyOnline_id, fk_Language_id, SurveyName) VALUES (1, 0, 'Kundenzufriedenheit'), (1, 3, 'Customer satisfaction');
+INSERT INTO SURVEY_Data_SurveyResultSummary (SURVEY_Data_SurveyResultSummary_id, fk_SURVEY_Base_SurveyOnline_id, fk_SURVEY_Base_Survey_id, fk_SURVEY_Code_SurveyProgressState_id,
+ fk_Language_id, fk_Contact_id, Started_Date, Finished_Date, Adr_Firstname, Adr_Lastname, Adr_Email) VALUES
+ (1, 1, 1, 2, 0, NULL, '2024-02-03 10:00:00', '2024-02-03 10:05:00', 'Anna', 'Muster', 'anna@example.com');
+INSERT INTO SURVEY_Data_SurveyResult (fk_SURVEY_Data_SurveyResultSummary_id, fk_SURVEY_Base_Question_id, fk_SURVEY_Base_Answer_id, SurveyValue, Answered_Date) VALUES
+ (1, 1, 1, '3', '2024-02-03 10:02:00'), (1, 2, 2, 'Schnellere Lieferung', '2024-02-03 10:04:00');
+-- end 031
 
 -- 045 Shop admin (/ContentUpdate/tool/ShopAdmin/): the contact's shop orders tab that 001's address screens offer
 -- (SHOP_ContactShopOrders, 025) opens OrdersPerUser.
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('SHOP_PathToOrdersPerUser', '~/tool/ShopAdmin/OrdersPerUser.aspx');
 -- end 045
+-- 048 Renmenex.ContentUpdate.WebServices.SecurePagesLogin (UserAccount.asmx at /PortalAdmin/tool/, 009's login
+-- form): the CONT settings (the key that encrypts the passwords, hours an activation or reset link holds, the
+-- hosts whose pages may call the service, the pages the answers and mails link to), the password rule of form 1
+-- (8 to 19 characters with a digit and a lower-case letter, not one of the last 3, 3 failed logins lock) and the
+-- mail texts (object securemail_common, its fields as EmailHelper reads them; [url] is the link).
+INSERT INTO CONT_Code_GeneralSettings (Setting_Key, Setting_Value, hide) VALUES
+    ('SecurePagesLogin_SharedKey', 'SecurePagesLogin-048', 0), ('SecurePagesLogin_ActivationExpire', '48', 0),
+    ('SecurePagesLogin_AllowHost', '127.0.0.1 localhost', 0), ('SecurePagesLogin_DefaultURL', '/', 0),
+    ('SecurePagesLogin_ActivateURL', '/login.aspx', 0), ('SecurePagesLogin_ResetPwdURL_1', '/login.aspx', 0),
+    ('SecurePagesLogin_LandingPage', '/', 0);
+INSERT INTO FORM_Base_PasswordRule (FORM_Base_PasswordRule_id, fk_FORM_Base_FormDefinition_id, Length, MaxLength,
+    HistoryCheck, ExpireDays, PasswordAboutToExpired, FailedAllow, Char, Number, SpecialChar, UpperLowerCase)
+    VALUES (1, 1, 8, 20, 3, 0, 0, 3, 1, 1, 0, 0);
+INSERT INTO FORM_Base_PasswordRule_Lang (fk_FORM_Base_PasswordRule_id, fk_CORE_Code_Language_id, Message, LockMessage, ExpireMessage) VALUES
+    (1, 0, 'Das Passwort braucht 8 bis 19 Zeichen, eine Ziffer und einen Kleinbuchstaben.', 'Ihr Zugang ist gesperrt.', 'Ihr Passwort ist abgelaufen.'),
+    (1, 3, 'The password needs 8 to 19 characters, a digit and a lower-case letter.', 'Your account is locked.', 'Your password has expired.');
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (4801, 'securemail_common', 4, 'Mails Secure Pages'), (4802, 'sender', 5, 'Absender'), (4803, 'senderalias', 5, 'Absendername'),
+    (4804, 'subject_activate', 5, 'Betreff Aktivierung'), (4805, 'body_activate', 5, 'Text Aktivierung'),
+    (4806, 'subject_reset_pwd', 5, 'Betreff Passwort'), (4807, 'body_reset_pwd', 5, 'Text Passwort');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (2, 4801, 1, 3, 9), (4801, 4802, 1, 3, 1), (4801, 4803, 1, 3, 2), (4801, 4804, 1, 3, 3), (4801, 4805, 1, 3, 4),
+    (4801, 4806, 1, 3, 5), (4801, 4807, 1, 3, 6);
+INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (4801, 4802, 1, 0, 'LongText'), (4802, 4803, 1, 0, 'LongText'), (4803, 4804, 1, 0, 'LongText'),
+    (4804, 4805, 1, 0, 'LongText'), (4805, 4806, 1, 0, 'LongText'), (4806, 4807, 1, 0, 'LongText');
+INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES
+    (4801, 'noreply@example.com'), (4802, 'Renmenex'), (4803, 'Ihr Zugang: bitte aktivieren'),
+    (4804, 'Bitte aktivieren Sie Ihren Zugang: [url]'), (4805, 'Ihr neues Passwort'),
+    (4806, 'Hier setzen Sie Ihr neues Passwort: [url]');
+-- end 048
+-- 014 Renmenex.WebServices.ContactAccess: this installation's database in the list of customer databases (DBID 1:
+-- the web service's apiKey "1" records object access here).
+INSERT INTO DBList (DBID, DBName, Customer, CUURL) VALUES (1, 'cu', 'Renmenex', '/ContentUpdate/');
+-- end 014
 -- 018 Renmenex.ContentUpdate.WebServices.Voting (Vote.asmx): the referrer hosts the service answers (VOTE AllowHost:
 -- the public site on this machine), and the end of a voting, property DateTo (yyyy-mm-dd) of the ContactVoting object.
 INSERT INTO VOTE_Code_GeneralSettings (Setting_Key, Setting_Value, hide) VALUES ('AllowHost', 'localhost,127.0.0.1', 0);
@@ -495,3 +578,4 @@ INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'DateTo' WHERE 'DateTo' NOT IN 
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 75, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'DateTo';
 -- end 018
+

@@ -1,9 +1,7 @@
 using System.Web;
 using System.Web.Services;
 using System.Web.Services.Protocols;
-using Renmenex.ContentUpdate.Impl;
 using Renmenex.ContentUpdate;
-using Renmenex.ContentUpdate.Utils;
 
 namespace Renmenex.WebServices.ContactAccess
 {

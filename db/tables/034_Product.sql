@@ -45,3 +45,30 @@ CREATE TABLE IF NOT EXISTS PROD_code_Download_Type_Name (
     PROD_code_Download_Type_Name_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_code_Download_Type_id INT NOT NULL,
     fk_language_id INT NOT NULL, downloadTypeName NVARCHAR(50) COLLATE NOCASE
 );
+CREATE TABLE IF NOT EXISTS PROD_code_Specification_Type (
+    PROD_code_Specification_Type_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_code_Specification_Main_Type_id INT, position INT DEFAULT 0, active BIT DEFAULT 0,
+    date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_code_Specification_Type_Name (
+    PROD_code_Specification_Type_Name_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_code_Specification_Type_id INT NOT NULL, fk_language_id INT NOT NULL,
+    specificationTypeName NVARCHAR(100) COLLATE NOCASE
+);
+CREATE TABLE IF NOT EXISTS PROD_code_Specification (
+    PROD_code_Specification_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_code_Specification_Type_id INT DEFAULT 0, active BIT DEFAULT 0,
+    date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_code_Specification_Name (
+    PROD_code_Specification_Name_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_code_Specification_id INT NOT NULL, fk_language_id INT NOT NULL,
+    specificationName NVARCHAR(100) COLLATE NOCASE
+);
+CREATE TABLE IF NOT EXISTS PROD_code_Certificate (
+    PROD_code_Certificate_id INTEGER PRIMARY KEY AUTOINCREMENT, active BIT DEFAULT 0, position INT DEFAULT 0,
+    date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_code_Certificate_Name (
+    PROD_code_Certificate_Name_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_code_Certificate_id INT NOT NULL, fk_language_id INT NOT NULL,
+    imageName NVARCHAR(200) COLLATE NOCASE, certificateName NVARCHAR(200) COLLATE NOCASE
+);

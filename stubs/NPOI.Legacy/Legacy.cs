@@ -158,7 +158,8 @@ namespace NPOI.SS.UserModel
         internal Sheet(R.ISheet real) { Real = real; }
 
         public Row CreateRow(int rownum) { return new Row(Real.CreateRow(rownum)); }
-        public void SetColumnWidth(int columnIndex, int width) { Real.SetColumnWidth(columnIndex, width); }
+        // NPOI 1.x took any width; the served NPOI refuses more than 255 characters.
+        public void SetColumnWidth(int columnIndex, int width) { Real.SetColumnWidth(columnIndex, System.Math.Min(width, 255 * 256)); }
         public void SetDefaultColumnStyle(int column, CellStyle style) { Real.SetDefaultColumnStyle(column, style.Real); }
         public void CreateFreezePane(int colSplit, int rowSplit) { Real.CreateFreezePane(colSplit, rowSplit); }
     }

@@ -134,7 +134,11 @@ namespace SqlServerStandIn
                 if (proc.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase))
                 {
                     foreach (var p in ps.Skip(2)) vars[p.Name] = Conv.ToDb(p.Value);
-                    RunBody(Parse(Lex(ps[0].Value.ToString())));
+                    var toks = Lex(ps[0].Value.ToString());
+                    // a parameterized text that starts with a procedure name runs that procedure (EF's SqlQuery sends it so)
+                    var first = string.Concat(toks.TakeWhile(x => x.Kind == K.Word || x.S == ".").Select(x => x.S));
+                    if (first.Length > 0 && !Starts.Contains(first) && ProcFile(ProcName(first)) != null) toks.Insert(0, new Tok(K.Word, "EXEC"));
+                    RunBody(Parse(toks));
                 }
                 else
                 {

@@ -1,0 +1,9 @@
+-- udsp_PROD_Select_Specification_Type(@PROD_code_Specification_Type_id, @fk_language_id)
+-- (034 Model_PROD_code_Specification_Type._Read/_ReadAll): one row, or without an id every row that is not deleted, with its name in
+-- @fk_language_id.
+SELECT t.PROD_code_Specification_Type_id, t.fk_PROD_code_Specification_Main_Type_id, t.position, t.active, n.PROD_code_Specification_Type_Name_id, n.fk_language_id, n.specificationTypeName,
+    t.date_Created, t.date_Modified, t.fk_Contact_Id_Created, t.fk_Contact_Id_Modified, t.hide
+FROM PROD_code_Specification_Type t
+INNER JOIN PROD_code_Specification_Type_Name n ON n.fk_PROD_code_Specification_Type_id = t.PROD_code_Specification_Type_id AND n.fk_language_id = @fk_language_id
+WHERE t.hide = 0 AND (@PROD_code_Specification_Type_id IS NULL OR t.PROD_code_Specification_Type_id = @PROD_code_Specification_Type_id)
+ORDER BY t.position, t.PROD_code_Specification_Type_id;

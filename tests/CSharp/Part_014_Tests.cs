@@ -1,0 +1,54 @@
+using System;
+using System.Data.SqlClient;
+using System.Net;
+using System.Net.Http;
+using System.Text;
+using Xunit;
+
+namespace Tests
+{
+    /// <summary>014's SOAP service /WebServices/ContactAccess.asmx: UpdateObjAccess(apiKey, contactId, objId) records
+    /// the access in the customer database whose DBList id the apiKey is (seed: 1, this database).</summary>
+    public class Part_014_Tests
+    {
+        static HttpStatusCode UpdateObjAccess(string apiKey, int contactId, int objId)
+        {
+            string envelope = "<?xml version=\"1.0\" encoding=\"utf-8\"?><soap:Envelope xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\"><soap:Body>"
+                + "<UpdateObjAccess xmlns=\"http://www.webservices.example/\"><apiKey>" + apiKey + "</apiKey><contactId>" + contactId
+                + "</contactId><objId>" + objId + "</objId></UpdateObjAccess></soap:Body></soap:Envelope>";
+            using (var client = Site.Client())
+            {
+                var request = new HttpRequestMessage(HttpMethod.Post, "WebServices/ContactAccess.asmx")
+                {
+                    Content = new StringContent(envelope, Encoding.UTF8, "text/xml")
+                };
+                request.Headers.Add("SOAPAction", "\"http://www.webservices.example/UpdateObjAccess\"");
+                return client.SendAsync(request).Result.StatusCode;
+            }
+        }
+
+        static long Accesses(int contactId, int objId)
+        {
+            using (var conn = new SqlConnection(Site.Dsn))
+            using (var cmd = new SqlCommand("SELECT COUNT(*) FROM OBJ_CONTACT_ACCESS WHERE fk_contact_id = @c AND fk_obj_id = @o", conn))
+            {
+                cmd.Parameters.AddWithValue("@c", contactId);
+                cmd.Parameters.AddWithValue("@o", objId);
+                conn.Open();
+                return Convert.ToInt64(cmd.ExecuteScalar());
+            }
+        }
+
+        [Fact]
+        public void UpdateObjAccessRecordsTheAccessOnlyForAKnownDatabaseId()
+        {
+            int contactId = new Random().Next(100000, 900000);
+            Assert.Equal(HttpStatusCode.OK, UpdateObjAccess("1", contactId, 3));
+            Assert.Equal(1L, Accesses(contactId, 3));
+
+            Assert.Equal(HttpStatusCode.OK, UpdateObjAccess("77", contactId, 4414));
+            Assert.Equal(HttpStatusCode.OK, UpdateObjAccess("key", contactId, 4414));
+            Assert.Equal(0L, Accesses(contactId, 4414));
+        }
+    }
+}
