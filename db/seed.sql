@@ -536,6 +536,70 @@ INSERT INTO SURVEY_Data_SurveyResult (fk_SURVEY_Data_SurveyResultSummary_id, fk_
 -- (SHOP_ContactShopOrders, 025) opens OrdersPerUser.
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('SHOP_PathToOrdersPerUser', '~/tool/ShopAdmin/OrdersPerUser.aspx');
 -- end 045
+-- 017 Renmenex.StatisticUI (Tools/STAT): the condition fields of selection criteria (90 a date, 91 category topics,
+-- 1 a plain value), the output file type (SpreadsheetML .xls) and the labels of the statistics screens
+-- (STAT_Base_Label, German 0 and English 3). Statistic definitions are the installation's own (none here).
+INSERT INTO STAT_Code_ConditionField (STAT_Code_ConditionField_id, ConditionField, TypeName) VALUES
+    (1, 'Value', 'text'), (90, 'Date', 'date'), (91, 'CategoryTopicsList', 'Category_CheboxList');
+INSERT INTO STAT_Code_OutputFileType (STAT_Code_OutputFileType_Id, fk_language_id, [Text], Active) VALUES
+    (1, 0, 'Excel (.xls)', 1), (1, 3, 'Excel (.xls)', 1);
+INSERT INTO STAT_Base_Label (Label_Id, Label_ModulKey, Label_Key, Label_Value, fk__CUB_LANGUAGES_ID) VALUES
+    (1, 'STAT', 'AdUpdate', 'Aktualisieren', 0), (1, 'STAT', 'AdUpdate', 'Refresh', 3),
+    (2, 'STAT', 'Added', 'Erstellt', 0), (2, 'STAT', 'Added', 'Added', 3),
+    (3, 'STAT', 'All', 'Alle', 0), (3, 'STAT', 'All', 'All', 3),
+    (4, 'STAT', 'AvailableDownload', 'Zum Download bereit', 0), (4, 'STAT', 'AvailableDownload', 'Available for download', 3),
+    (5, 'STAT', 'AvailableRights', 'Verfügbare Rechte', 0), (5, 'STAT', 'AvailableRights', 'Available rights', 3),
+    (6, 'STAT', 'CheckSucess', 'Die Selektion ist gültig.', 0), (6, 'STAT', 'CheckSucess', 'The selection is valid.', 3),
+    (7, 'STAT', 'Close', 'Schliessen', 0), (7, 'STAT', 'Close', 'Close', 3),
+    (8, 'STAT', 'CompiledAndCancel', 'Statistik abbrechen', 0), (8, 'STAT', 'CompiledAndCancel', 'Cancel statistic', 3),
+    (9, 'STAT', 'Creator', 'Ersteller', 0), (9, 'STAT', 'Creator', 'Creator', 3),
+    (10, 'STAT', 'CurrentStatistics', 'Laufende Statistiken', 0), (10, 'STAT', 'CurrentStatistics', 'Running statistics', 3),
+    (11, 'STAT', 'DefinedRights', 'Vergebene Rechte', 0), (11, 'STAT', 'DefinedRights', 'Defined rights', 3),
+    (12, 'STAT', 'DeleteConfirmMessage', 'Wollen Sie diesen Eintrag wirklich löschen?', 0), (12, 'STAT', 'DeleteConfirmMessage', 'Do you really want to delete this entry?', 3),
+    (13, 'STAT', 'DesNote', 'Bemerkung', 0), (13, 'STAT', 'DesNote', 'Note', 3),
+    (14, 'STAT', 'FeritgestelltOn', 'Fertiggestellt am', 0), (14, 'STAT', 'FeritgestelltOn', 'Finished at', 3),
+    (15, 'STAT', 'Generate', 'Erstellen', 0), (15, 'STAT', 'Generate', 'Generate', 3),
+    (16, 'STAT', 'GroupOrUserToAccess', 'Gruppen oder Benutzer mit Zugriff', 0), (16, 'STAT', 'GroupOrUserToAccess', 'Groups or users with access', 3),
+    (17, 'STAT', 'ListCurStatistics', 'Liste der laufenden Statistiken', 0), (17, 'STAT', 'ListCurStatistics', 'List of running statistics', 3),
+    (18, 'STAT', 'MyOwn', 'Meine', 0), (18, 'STAT', 'MyOwn', 'Mine', 3),
+    (19, 'STAT', 'No', 'Nr.', 0), (19, 'STAT', 'No', 'No.', 3),
+    (20, 'STAT', 'NoClose', 'Nein, schliessen', 0), (20, 'STAT', 'NoClose', 'No, close', 3),
+    (21, 'STAT', 'NoticeTo', 'Benachrichtigen an', 0), (21, 'STAT', 'NoticeTo', 'Notify', 3),
+    (22, 'STAT', 'Notification', 'Benachrichtigung', 0), (22, 'STAT', 'Notification', 'Notification', 3),
+    (23, 'STAT', 'NotificationBody', 'Die Statistik [Name] ist erstellt.', 0), (23, 'STAT', 'NotificationBody', 'The statistic [Name] is ready.', 3),
+    (24, 'STAT', 'NotificationSubject', 'Statistik erstellt', 0), (24, 'STAT', 'NotificationSubject', 'Statistic ready', 3),
+    (25, 'STAT', 'OutputFileType', 'Ausgabeformat', 0), (25, 'STAT', 'OutputFileType', 'Output file type', 3),
+    (26, 'STAT', 'Pages', 'Seiten', 0), (26, 'STAT', 'Pages', 'Pages', 3),
+    (27, 'STAT', 'Reset', 'Zurücksetzen', 0), (27, 'STAT', 'Reset', 'Reset', 3),
+    (28, 'STAT', 'Rights', 'Rechte', 0), (28, 'STAT', 'Rights', 'Rights', 3),
+    (29, 'STAT', 'RightsOfStat', 'Rechte der Statistik', 0), (29, 'STAT', 'RightsOfStat', 'Rights of the statistic', 3),
+    (30, 'STAT', 'SearchStatistics', 'Statistiken suchen', 0), (30, 'STAT', 'SearchStatistics', 'Search statistics', 3),
+    (31, 'STAT', 'SelectionGroup', 'Selektionsgruppe', 0), (31, 'STAT', 'SelectionGroup', 'Selection group', 3),
+    (32, 'STAT', 'Selections', 'Selektionen', 0), (32, 'STAT', 'Selections', 'Selections', 3),
+    (33, 'STAT', 'StartSucess', 'Die Statistik wird erstellt.', 0), (33, 'STAT', 'StartSucess', 'The statistic is being generated.', 3),
+    (34, 'STAT', 'StartedAt', 'Gestartet am', 0), (34, 'STAT', 'StartedAt', 'Started at', 3),
+    (35, 'STAT', 'StartedBy', 'Gestartet von', 0), (35, 'STAT', 'StartedBy', 'Started by', 3),
+    (36, 'STAT', 'StatRunning', 'Die Statistik läuft bereits.', 0), (36, 'STAT', 'StatRunning', 'The statistic is already running.', 3),
+    (37, 'STAT', 'Statistics', 'Statistiken', 0), (37, 'STAT', 'Statistics', 'Statistics', 3),
+    (38, 'STAT', 'StatisticsDefinition', 'Statistikdefinition', 0), (38, 'STAT', 'StatisticsDefinition', 'Statistic definition', 3),
+    (39, 'STAT', 'StatisticsDelete', 'Statistik löschen', 0), (39, 'STAT', 'StatisticsDelete', 'Delete statistic', 3),
+    (40, 'STAT', 'StatisticsGroup', 'Statistikgruppe', 0), (40, 'STAT', 'StatisticsGroup', 'Statistic group', 3),
+    (41, 'STAT', 'StatisticsName', 'Statistikname', 0), (41, 'STAT', 'StatisticsName', 'Statistic name', 3),
+    (42, 'STAT', 'StatisticsNotice', 'Laufende Statistiken können abgebrochen werden.', 0), (42, 'STAT', 'StatisticsNotice', 'Running statistics can be cancelled.', 3),
+    (43, 'STAT', 'StatisticsOverview', 'Übersicht', 0), (43, 'STAT', 'StatisticsOverview', 'Overview', 3),
+    (44, 'STAT', 'StatisticsProducedHis', 'Erstellte Statistiken', 0), (44, 'STAT', 'StatisticsProducedHis', 'Produced statistics', 3),
+    (45, 'STAT', 'StatisticsProperties', 'Eigenschaften', 0), (45, 'STAT', 'StatisticsProperties', 'Properties', 3),
+    (46, 'STAT', 'StatisticsSelection', 'Statistik auswählen', 0), (46, 'STAT', 'StatisticsSelection', 'Select a statistic', 3),
+    (47, 'STAT', 'StatisticsStart', 'Statistik starten', 0), (47, 'STAT', 'StatisticsStart', 'Start a statistic', 3),
+    (48, 'STAT', 'StatisticsTitle', 'Titel', 0), (48, 'STAT', 'StatisticsTitle', 'Title', 3),
+    (49, 'STAT', 'UpdateSearch', 'Suche aktualisieren', 0), (49, 'STAT', 'UpdateSearch', 'Update search', 3),
+    (50, 'STAT', 'YesClear', 'Ja, löschen', 0), (50, 'STAT', 'YesClear', 'Yes, delete', 3),
+    (51, 'STAT', 'Cancel', 'Abbrechen', 0), (51, 'STAT', 'Cancel', 'Cancel', 3),
+    (52, 'STAT', 'And', 'und', 0), (52, 'STAT', 'And', 'and', 3),
+    (53, 'STAT', 'Or', 'oder', 0), (53, 'STAT', 'Or', 'or', 3),
+    (54, 'STAT', 'Apply', 'Übernehmen', 0), (54, 'STAT', 'Apply', 'Apply', 3),
+    (55, 'STAT', 'SelectCats', 'Kategorien wählen', 0), (55, 'STAT', 'SelectCats', 'Select categories', 3);
+-- end 017
 -- 048 Renmenex.ContentUpdate.WebServices.SecurePagesLogin (UserAccount.asmx at /PortalAdmin/tool/, 009's login
 -- form): the CONT settings (the key that encrypts the passwords, hours an activation or reset link holds, the
 -- hosts whose pages may call the service, the pages the answers and mails link to), the password rule of form 1
@@ -567,6 +631,34 @@ INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES
     (4804, 'Bitte aktivieren Sie Ihren Zugang: [url]'), (4805, 'Ihr neues Passwort'),
     (4806, 'Hier setzen Sie Ihr neues Passwort: [url]');
 -- end 048
+-- 007 Renmenex.MessageHandler.UI: the texts of the sent-mails overview (tool/MessageHandler/UI/MessagesOver.aspx)
+-- that 016's UILabelling has not yet (German 0, English 3); a key another part seeds first stays as it is.
+INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUES
+    ('CUEmailAdmin', 0, 'E-Mail-Verwaltung'), ('CUEmailAdmin', 3, 'E-mail administration'),
+    ('CloseButton', 0, 'Schliessen'), ('CloseButton', 3, 'Close'),
+    ('CollapseLabel', 0, 'zuklappen'), ('CollapseLabel', 3, 'collapse'),
+    ('DateFromLabel', 0, 'Gesendet von'), ('DateFromLabel', 3, 'Sent from'),
+    ('DateToLabel', 0, 'bis'), ('DateToLabel', 3, 'to'),
+    ('DeleteQuestionMessage', 0, 'Wollen Sie diese E-Mail wirklich löschen?'), ('DeleteQuestionMessage', 3, 'Do you really want to delete this e-mail?'),
+    ('DeletedLabel', 0, 'Gelöscht'), ('DeletedLabel', 3, 'Deleted'),
+    ('DetailButton', 0, 'Details'), ('DetailButton', 3, 'Details'),
+    ('EmailsLabel', 0, 'E-Mails'), ('EmailsLabel', 3, 'E-mails'),
+    ('ExpandLabel', 0, 'aufklappen'), ('ExpandLabel', 3, 'expand'),
+    ('FromURLLabel', 0, 'Formular-URL'), ('FromURLLabel', 3, 'Form URL'),
+    ('IPLabel', 0, 'IP'), ('IPLabel', 3, 'IP'),
+    ('MailFromLabel', 0, 'Von'), ('MailFromLabel', 3, 'From'),
+    ('MailToLabel', 0, 'An'), ('MailToLabel', 3, 'To'),
+    ('ModifiedLabel', 0, 'Geändert'), ('ModifiedLabel', 3, 'Modified'),
+    ('OpenLabel', 0, 'Geöffnet'), ('OpenLabel', 3, 'Opened'),
+    ('RedirectURLLabel', 0, 'Weiterleitung'), ('RedirectURLLabel', 3, 'Redirect URL'),
+    ('RenmenexContactLabel', 0, 'Kontakte'), ('RenmenexContactLabel', 3, 'Contacts'),
+    ('SearchCountLabel', 0, 'Gefunden:'), ('SearchCountLabel', 3, 'Found:'),
+    ('SenderLabel', 0, 'Absender'), ('SenderLabel', 3, 'Sender'),
+    ('SentLabel', 0, 'Gesendet'), ('SentLabel', 3, 'Sent'),
+    ('StatusLabel', 0, 'Status'), ('StatusLabel', 3, 'Status'),
+    ('SubjectLabel', 0, 'Betreff'), ('SubjectLabel', 3, 'Subject'),
+    ('UnreadLabel', 0, 'Ungelesen'), ('UnreadLabel', 3, 'Unread');
+-- end 007
 -- 014 Renmenex.WebServices.ContactAccess: this installation's database in the list of customer databases (DBID 1:
 -- the web service's apiKey "1" records object access here).
 INSERT INTO DBList (DBID, DBName, Customer, CUURL) VALUES (1, 'cu', 'Renmenex', '/ContentUpdate/');

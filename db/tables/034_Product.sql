@@ -72,3 +72,9 @@ CREATE TABLE IF NOT EXISTS PROD_code_Certificate_Name (
     PROD_code_Certificate_Name_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_code_Certificate_id INT NOT NULL, fk_language_id INT NOT NULL,
     imageName NVARCHAR(200) COLLATE NOCASE, certificateName NVARCHAR(200) COLLATE NOCASE
 );
+CREATE TABLE IF NOT EXISTS PROD_base_Product_Specification (
+    PROD_base_Product_Specification_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Product_id INT NOT NULL,
+    fk_PROD_code_Specification_id INT NOT NULL, position INT DEFAULT 0, active BIT DEFAULT 1,
+    date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
+);

@@ -183,29 +183,29 @@ namespace Renmenex.MessageHandler.UI.Controls
             {
                 if (e.Row.RowType == DataControlRowType.DataRow)
                 {
-                    if (messages[_index].Language != "")
+                    if (messages[e.Row.DataItemIndex].Language != "")
                     {
-                        e.Row.Cells[3].Text = messages[_index].Language;
+                        e.Row.Cells[3].Text = messages[e.Row.DataItemIndex].Language;
                     }
                     else
                     {
                         // Languageabfrage
                         if (DBTools.DSN != string.Empty)
                         {
-                            if (messages[_index].LanguageID != 99)
+                            if (messages[e.Row.DataItemIndex].LanguageID != 99)
                             {
                                 string _lang = SqlHelper.ExecuteScalar(DBTools.DSN, CommandType.Text,
                                                                      "SELECT TOP 1 name FROM LANGUAGE " +
                                                                      "WHERE " +
                                                                      "language_id = @language_id",
-                                                                     new SqlParameter("@language_id", messages[_index].LanguageID)
+                                                                     new SqlParameter("@language_id", messages[e.Row.DataItemIndex].LanguageID)
                                                                      ).ToString();
                                 e.Row.Cells[3].Text = _lang;
                             }
                         }
                     }
 
-                    switch (messages[_index].Status)
+                    switch (messages[e.Row.DataItemIndex].Status)
                     {
                         case 5:
                             e.Row.Cells[5].Text = CULabelling.getString("OpenLabel");

@@ -1,0 +1,37 @@
+<%@ Control Language="C#" AutoEventWireup="true" Inherits="Renmenex.StatisticUI.Tools.STAT.controls.ListStatsOverview" %>
+<%@ Register TagPrefix="stat" TagName="Paging" Src="Paging.ascx" %>
+<h2 id="StatisticsProducedHisLabel" runat="server"></h2>
+<div>
+    <asp:TextBox ID="txtStatsTitle" runat="server" /> <asp:TextBox ID="txtStatsName" runat="server" />
+    <asp:TextBox ID="txtStatsGroup" runat="server" /> <asp:TextBox ID="txtContact" runat="server" />
+    <asp:TextBox ID="txtFrom" runat="server" /> <asp:TextBox ID="txtTo" runat="server" />
+    <asp:LinkButton ID="btnSearch" runat="server" OnClick="btnSearch_Click" />
+</div>
+<h3 id="AvailableDownloadLabel" runat="server"></h3>
+<stat:Paging ID="Paging1" runat="server" />
+<asp:GridView ID="gvStatsDef" runat="server" AutoGenerateColumns="false" OnRowDataBound="gvStatsDef_RowDataBound">
+    <Columns>
+        <asp:TemplateField><ItemTemplate><asp:ImageButton ID="btnDownLoad" runat="server" ImageUrl="../img/STAT/excel.gif" AlternateText="xls" OnClick="btnDownload_Click" /></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><ItemTemplate><asp:ImageButton ID="btnDownLoadZip" runat="server" ImageUrl="../img/STAT/zip.gif" AlternateText="zip" OnClick="btnDownloadZip_Click" /></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><ItemTemplate><asp:ImageButton ID="btnDelete" runat="server" ImageUrl="../img/STAT/delete.gif" AlternateText="x" CommandArgument='<%# Eval("STAT_Data_Statistic_Id") %>' OnClick="btnDelete_Click" /></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><ItemTemplate><a href="#" class="statInfoToggle" data-id='<%# Eval("STAT_Data_Statistic_Id") %>'>i</a></ItemTemplate></asp:TemplateField>
+        <asp:BoundField DataField="STAT_Data_Statistic_Id" />
+        <asp:BoundField DataField="StatisticTitle" />
+        <asp:BoundField DataField="StatisticName" />
+        <asp:BoundField DataField="StatisicGroup" />
+        <asp:BoundField DataField="Creator" />
+        <asp:BoundField DataField="Date_Created" DataFormatString="{0:dd.MM.yyyy HH:mm}" />
+    </Columns>
+</asp:GridView>
+<asp:PlaceHolder ID="plhInfo" runat="server" />
+<div id="divBottomSearch" runat="server">
+    <asp:LinkButton ID="btnSearch2" runat="server" OnClick="btnSearch_Click" />
+    <stat:Paging ID="Paging2" runat="server" />
+</div>
+<asp:Panel ID="pnlComfirmDelete" runat="server" Visible="false">
+    <asp:Label ID="lblConfirmDelete" runat="server" />
+    <asp:ImageButton ID="ImageButton4" runat="server" ImageUrl="../img/STAT/close.gif" AlternateText="x" OnClick="btnComfirmDelete_Cancel_Click" />
+    <p><asp:Literal ID="lblConfirmDeleteEntry" runat="server" /></p>
+    <asp:Button ID="btnComfirmDelete_Delete" runat="server" OnClick="btnComfirmDelete_Delete_Click" />
+    <asp:Button ID="btnComfirmDelete_Cancel" runat="server" OnClick="btnComfirmDelete_Cancel_Click" />
+</asp:Panel>
