@@ -21,7 +21,7 @@ stop
 [ "${NO_BUILD:-}" = 1 ] || ./build.sh || exit 1
 
 # the applications
-rm -rf $RUN/sites; mkdir -p $RUN/sites $RUN/logs $RUN/data $RUN/mail
+rm -rf $RUN/sites; mkdir -p $RUN/sites $RUN/logs $RUN/data $RUN/mail $RUN/sites/ContentUpdate/support_files
 for app in root ContentUpdate ContentProperty Survey; do
   d=$RUN/sites/$app; mkdir -p $d/bin; cp -r web/$app/. $d/
   cp artifacts/bin/*.dll $d/bin/ 2>/dev/null

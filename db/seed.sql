@@ -670,4 +670,56 @@ INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'DateTo' WHERE 'DateTo' NOT IN 
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 75, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'DateTo';
 -- end 018
+-- 042 MapSearch (/MapSearch/Default.aspx, the branch addresses): the six branch types, their names as the page's
+-- check boxes read them (CU fields MapSearchKat0..5 in the container "mapsearch" under the web, text in LONGTEXT),
+-- the page labels (German, as the pages read them with Labelling(0)), a few towns for SendCoordinates.aspx, and the
+-- two workflow tasks (MapSearchJSON: Address.BuildJSON into Value1, copied to Value2; MapSearchImport: the Excel
+-- files of folder Value1, archived to Value2).
+INSERT INTO FILIALE_TYPE (id_filialetype, description) VALUES
+    (1, 'Filiale'), (2, 'Agentur'), (3, 'Bancomat'), (4, 'Beratung'), (5, 'Partner'), (6, 'Service');
+INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('mapsearch', 4, 'MapSearch');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position)
+    SELECT 2, obj_id, 1, 1, 90 FROM OBJ WHERE objname = 'mapsearch' AND obj_class_id = 4;
+INSERT INTO OBJ (objname, obj_class_id, caption) VALUES
+    ('MapSearchKat0', 5, 'Filiale'), ('MapSearchKat1', 5, 'Agentur'), ('MapSearchKat2', 5, 'Bancomat'),
+    ('MapSearchKat3', 5, 'Beratung'), ('MapSearchKat4', 5, 'Partner'), ('MapSearchKat5', 5, 'Service');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position)
+    SELECT c.obj_id, f.obj_id, 1, 1, CAST(substr(f.objname, 13) AS INT) + 1 FROM OBJ c, OBJ f
+    WHERE c.objname = 'mapsearch' AND c.obj_class_id = 4 AND f.objname LIKE 'MapSearchKat_' AND f.obj_class_id = 5;
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
+    SELECT obj_id, 1, 0, 'LongText' FROM OBJ WHERE objname LIKE 'MapSearchKat_' AND obj_class_id = 5;
+INSERT INTO LONGTEXT (obj_prop_value_id, [value])
+    SELECT v.obj_prop_value_id, o.caption FROM OBJ o INNER JOIN OBJ_PROP_VALUE v ON v.obj_id = o.obj_id AND v.obj_prop_field_id = 1
+    WHERE o.objname LIKE 'MapSearchKat_' AND o.obj_class_id = 5;
+INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUES
+    ('MapSearchTitleLabel', 0, 'Filialen'), ('MapSearchFilialenTypLabel', 0, 'Filialtyp'),
+    ('MapSearchAdressdatenLabel', 0, 'Adressdaten'), ('MapSearchIDLabel', 0, 'ID'), ('MapSearchNameLabel', 0, 'Name'),
+    ('MapSearchZusatzLabel', 0, 'Zusatz'), ('MapSearchStrasseLabel', 0, 'Strasse'), ('MapSearchPlzLabel', 0, 'PLZ'),
+    ('MapSearchOrtLabel', 0, 'Ort'), ('MapSearchTelefonLabel', 0, 'Telefon'), ('MapSearchWebLabel', 0, 'Web'),
+    ('MapSearchOeffungsZeitenLabel', 0, 'Öffnungszeiten'), ('MapSearchExternalIDLabel', 0, 'Externe ID'),
+    ('MapSearchFilialenTableLabel', 0, 'Filialen'), ('MapSearchSpeichernButton', 0, 'Speichern'),
+    ('MapSearchAbbrechenButton', 0, 'Abbrechen'), ('MapSearchUpdateButton', 0, 'Aktualisieren'),
+    ('MapSearchBuildXMLButton', 0, 'JSON erstellen'), ('MapSearchExportExcelButton', 0, 'Excel exportieren'),
+    ('MapSearchImportExcelButton', 0, 'Excel importieren'), ('MapSearchDownloadXLSHyperLink', 0, 'Excel herunterladen'),
+    ('MapSearchDeletEntryButton', 0, 'Eintrag löschen'), ('MapSearchDeletAllButton', 0, 'Adressen löschen'),
+    ('MapSearchHeaderID', 0, 'ID'), ('MapSearchHeaderTyp', 0, 'Typ'), ('MapSearchHeaderName', 0, 'Name'),
+    ('MapSearchHeaderZusatz', 0, 'Zusatz'), ('MapSearchHeaderPlz', 0, 'PLZ'), ('MapSearchHeaderOrt', 0, 'Ort'),
+    ('MapSearchCategoryDeleteLabel', 0, 'Adressen dieser Filialtypen löschen'),
+    ('MapSearchConfirmDeleteLabel', 0, 'Sollen die Adressen wirklich gelöscht werden?'),
+    ('MapSearchDeleteAllFinalButton', 0, 'Löschen'), ('MapSearchDeleteAllFinalConfirmButton', 0, 'Endgültig löschen');
+INSERT INTO FILIALE_ORT_KOORDINATEN (PLZ, Ort, Laengengrad, Breitengrad) VALUES
+    (3000, 'Bern', 7.4474, 46.948), (8001, 'Zürich', 8.5417, 47.3769), (4001, 'Basel', 7.5886, 47.5596),
+    (1201, 'Genève', 6.1432, 46.2044);
+INSERT INTO TASK (task_id, taskname, processname, param1caption, param2caption)
+    SELECT MAX(task_id) + 1, 'MapSearchJSON', 'MapSearch.dll;MapSearch.Script', 'JSON file', 'JSON file live' FROM TASK;
+INSERT INTO TASK (task_id, taskname, processname, param1caption, param2caption)
+    SELECT MAX(task_id) + 1, 'MapSearchImport', 'MapSearch.dll;MapSearch.Address', 'Import folder', 'Archive folder' FROM TASK;
+-- end 042
 
+-- 028 Renmenex.Reports.UI (the statistics screens, /ContentUpdate/tool/Reports): where showreport.aspx finds the
+-- reports (the report server of this machine, its folder) and what it hands them (the database's owner and server).
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES
+    ('ReportServer', 'http://localhost/ReportServer'), ('ReportFolder', 'Reports'), ('DBOwner', 'dbo'), ('dbserver', 'localhost');
+-- the contact id of the installation's own company, whose staff the activity and offer statistics list (none yet)
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('CompanyID', '0');
+-- end 028

@@ -5,6 +5,8 @@ Public Enum DeliveryType
     Test = 0
     Newsletter = 1
     LessonLetter = 2
+    ' Another version's name (028).
+    All = Calculation
 End Enum
 
 Public Enum DeliveryStatus
@@ -20,6 +22,8 @@ Public Enum DeliveryStatus
     IsReadyToDeliver = ReadyToSend
     vergabe = ReadyToSend
     bearbeitung = Wait
+    ' Another version's name (028).
+    Process = bearbeitung
 End Enum
 
 Public Enum Status

@@ -17,7 +17,7 @@ using Renmenex.Reports.UI;
 
 public partial class Belmelix_Reports : System.Web.UI.Page
 {
-    protected Labelling CULabelling;  // Labelling
+    protected Renmenex.Labelling.Labelling CULabelling;  // Labelling
 
     protected int MaskLanguage = 0;
 
@@ -48,7 +48,7 @@ public partial class Belmelix_Reports : System.Web.UI.Page
         {
         }
 
-        CULabelling = new Labelling(this.MaskLanguage);
+        CULabelling = new Renmenex.Labelling.Labelling(this.MaskLanguage);
 
         // These query values are only stored here and are not checked on this page.
         RubricID = Request.QueryString["rid"];

@@ -22,7 +22,7 @@ public partial class Newsletter_Overview : System.Web.UI.Page
 {
     #region "member delcarations"
 
-    protected Labelling CULabelling;
+    protected Renmenex.Labelling.Labelling CULabelling;
     private UtilityReport UtilityReport = new UtilityReport();
     protected int MaskLanguage;
 
@@ -81,7 +81,7 @@ public partial class Newsletter_Overview : System.Web.UI.Page
         catch
         { }
 
-        CULabelling = new Labelling(MaskLanguage);
+        CULabelling = new Renmenex.Labelling.Labelling(MaskLanguage);
 
         RubricID = Request.QueryString["rid"];
         TemplateRubricID = Request.QueryString["tid"];
@@ -141,7 +141,7 @@ public partial class Newsletter_Overview : System.Web.UI.Page
         StatisticTypeDropDown.Items.Insert(2, CULabelling.getString("DeliveryAddressLabel"));
         StatisticTypeDropDown.Items[2].Value = "2";
 
-        Obj tmpObj = new Obj(Convert.ToInt32(CUObjID));
+        Renmenex.ContentUpdate.Obj tmpObj = new Renmenex.ContentUpdate.Obj(Convert.ToInt32(CUObjID));
 
         NLKatDropDownList.AppendDataBoundItems = true;
         NLKatDropDownList.Items.Add(new ListItem(CULabelling.getString("SelectFolderLabel"), CUObjID));
@@ -200,7 +200,7 @@ public partial class Newsletter_Overview : System.Web.UI.Page
         int initPageSize = source == null || source.Tables[0].Rows.Count <= 0 ? 20 : RSSource.Tables[0].Rows.Count;
 
         int userPageSize = 0;
-        int.TryParse(Utility.GetSettingValue("ContactActivityPaging"), out userPageSize);
+        int.TryParse(Renmenex.ContentUpdate.Utility.GetSettingValue("ContactActivityPaging"), out userPageSize);
         return userPageSize > 0 ? userPageSize : initPageSize;
     }
 
@@ -240,7 +240,7 @@ public partial class Newsletter_Overview : System.Web.UI.Page
                 string s = "";
                 SqlParameter[] paramDeliveryN = { new SqlParameter("@ni", RSSource.Tables[0].Rows[i]["obj_id"]) };
                 string sqlDeliveryN = "SELECT newsletterdelivery_id, fk_language_id FROM NL_DELIVERY WHERE (newsletter_id = @ni) AND (obj_type = 23) AND (test = 1) AND (status > 2)";
-                reader = SqlHelper.ExecuteReader(DB.Connection, CommandType.Text, sqlDeliveryN, paramDeliveryN);
+                reader = SqlHelper.ExecuteReader(Renmenex.Contact.DB.Connection, CommandType.Text, sqlDeliveryN, paramDeliveryN);
                 string URL = UtilityReport.GetNewsletterPublicURL(RSSource.Tables[0].Rows[i]["obj_id"].ToString());
                 while (reader.Read())
                 {

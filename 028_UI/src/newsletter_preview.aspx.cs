@@ -16,7 +16,7 @@ using Renmenex.Labelling;
 
 public partial class Newsletter_Preview : System.Web.UI.Page
 {
-    protected Labelling CULabelling;
+    protected Renmenex.Labelling.Labelling CULabelling;
     protected int MaskLanguage;
     protected string ObjID;
     public String genPreview;
@@ -31,7 +31,7 @@ public partial class Newsletter_Preview : System.Web.UI.Page
         catch
         { }
 
-        CULabelling = new Labelling(MaskLanguage);
+        CULabelling = new Renmenex.Labelling.Labelling(MaskLanguage);
 
         try
         {

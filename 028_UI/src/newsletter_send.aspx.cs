@@ -24,7 +24,7 @@ public partial class Newsletter_Send : System.Web.UI.Page
 {
     #region "member delcarations"
 
-    protected Labelling CULabelling;
+    protected Renmenex.Labelling.Labelling CULabelling;
     private UtilityReport UtilityReport = new UtilityReport();
     protected int MaskLanguage;
 
@@ -53,7 +53,7 @@ public partial class Newsletter_Send : System.Web.UI.Page
         catch
         { }
 
-        CULabelling = new Labelling(MaskLanguage);
+        CULabelling = new Renmenex.Labelling.Labelling(MaskLanguage);
 
         RubricID = Request.QueryString["rid"];
         TemplateRubricID = Request.QueryString["tid"];
@@ -104,7 +104,7 @@ public partial class Newsletter_Send : System.Web.UI.Page
         // 97 DBID
         string sql = "SELECT OBJ.obj_id, OBJ_PROP_VALUE.value, OBJ.obj_class_id\r\n                       FROM OBJ INNER JOIN OBJ_RELATIONS ON OBJ.obj_id = OBJ_RELATIONS.child_obj_id\r\n\t\t                        INNER JOIN OBJ_PROP_VALUE ON OBJ.obj_id = OBJ_PROP_VALUE.obj_id\r\n                       WHERE OBJ_RELATIONS.parent_obj_id = 97 AND obj_class_id = 22 AND (OBJ_PROP_VALUE.obj_prop_field_id = 0)";
 
-        System.Data.SqlClient.SqlDataAdapter SAHierarchy = new SqlDataAdapter(sql, DB.Connection);
+        System.Data.SqlClient.SqlDataAdapter SAHierarchy = new SqlDataAdapter(sql, Renmenex.Contact.DB.Connection);
 
         DataSet DS = new DataSet();
         SAHierarchy.Fill(DS);
@@ -217,7 +217,7 @@ public partial class Newsletter_Send : System.Web.UI.Page
                 string s = "";
                 SqlParameter[] paramDeliveryN = { new SqlParameter("@ni", RSSource.Tables[0].Rows[i]["obj_id"]) };
                 string sqlDeliveryN = "SELECT newsletterdelivery_id, fk_language_id FROM NL_DELIVERY WHERE (newsletter_id = @ni) AND (obj_type = 23) AND (test = 1) AND (status > 2)";
-                reader = SqlHelper.ExecuteReader(DB.Connection, CommandType.Text, sqlDeliveryN, paramDeliveryN);
+                reader = SqlHelper.ExecuteReader(Renmenex.Contact.DB.Connection, CommandType.Text, sqlDeliveryN, paramDeliveryN);
                 string URL = UtilityReport.GetNewsletterPublicURL(RSSource.Tables[0].Rows[i]["obj_id"].ToString());
                 while (reader.Read())
                 {

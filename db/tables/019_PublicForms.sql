@@ -4,7 +4,7 @@
 -- their recipients; the forms check a link's delivery id against them and read the mail object and language.
 CREATE TABLE IF NOT EXISTS NL_DELIVERY (
     delivery_id INTEGER PRIMARY KEY AUTOINCREMENT, newsletterdelivery_id INT, newsletter_id INT, fk_obj_id INT, obj_type INT DEFAULT 23,
-    fk_language_id INT DEFAULT 0, status INT DEFAULT 0, HTMLMail NTEXT, Text NTEXT, PlainText NTEXT,
+    fk_language_id INT DEFAULT 0, status INT DEFAULT 0, HTMLMail NTEXT, Text NTEXT, PlainText NTEXT, test INT DEFAULT 0,
     created DATETIME DEFAULT CURRENT_TIMESTAMP
 );
 CREATE TABLE IF NOT EXISTS NL_DELIVERY_CONTACT (

@@ -78,3 +78,16 @@ CREATE TABLE IF NOT EXISTS PROD_base_Product_Specification (
     date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
     fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
 );
+-- an accessory (a product with accessories_switch) of a product, chosen from an accessory category
+CREATE TABLE IF NOT EXISTS PROD_base_Product_Accessories (
+    PROD_base_Product_Accessories_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Product_id INT NOT NULL,
+    fk_PROD_base_Product_id_Accessories INT NOT NULL, fk_PROD_base_Category_id INT DEFAULT 0, position INT DEFAULT 0, active BIT DEFAULT 1,
+    date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_base_Product_Certificate (
+    PROD_base_Product_Certificate_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Product_id INT NOT NULL,
+    fk_PROD_code_Certificate_id INT NOT NULL, position INT DEFAULT 0, active BIT DEFAULT 1,
+    date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
+);

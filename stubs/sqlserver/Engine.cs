@@ -283,13 +283,14 @@ namespace SqlServerStandIn
                     if (i < n && (s[i] == 'e' || s[i] == 'E')) { i++; if (i < n && (s[i] == '+' || s[i] == '-')) i++; while (i < n && char.IsDigit(s[i])) i++; }
                     t.Add(new Tok(K.Num, s.Substring(st, i - st))); continue;
                 }
-                // $IDENTITY, the table's identity column, is SQLite's rowid (the INTEGER PRIMARY KEY).
+                // $IDENTITY and IDENTITYCOL, the table's identity column, are SQLite's rowid (the INTEGER PRIMARY KEY).
                 if (c == '$' && string.Compare(s, i + 1, "IDENTITY", 0, 8, StringComparison.OrdinalIgnoreCase) == 0 && (i + 9 >= n || !char.IsLetterOrDigit(s[i + 9])))
                 { i += 9; t.Add(new Tok(K.Word, "rowid")); continue; }
                 if (char.IsLetter(c) || c == '_' || c == '#' || c == '@')
                 {
                     i++; while (i < n && (char.IsLetterOrDigit(s[i]) || s[i] == '_' || s[i] == '$' || s[i] == '#' || s[i] == '@')) i++;
                     var word = s.Substring(st, i - st);
+                    if (word.Equals("IDENTITYCOL", StringComparison.OrdinalIgnoreCase)) word = "rowid";
                     t.Add(new Tok(word.StartsWith("@@") ? K.Sys : word[0] == '@' ? K.Var : K.Word, word)); continue;
                 }
                 var two = i + 1 < n ? s.Substring(i, 2) : "";

@@ -225,7 +225,7 @@ namespace Renmenex.Reports.UI
                 }
 
                 if (string.IsNullOrEmpty(baseURL))
-                    baseURL = Utility.GetPublicUrl();
+                    baseURL = Renmenex.ContentUpdate.Utility.GetPublicUrl();
             }
             catch (Exception ex)
             {

@@ -13,7 +13,7 @@ namespace Renmenex.Reports.UI.tool.Reports
 {
     public partial class Admin_CUStats : System.Web.UI.Page
     {
-        protected Labelling CULabelling;  // Labelling
+        protected Renmenex.Labelling.Labelling CULabelling;  // Labelling
 
         protected int MaskLanguage = 0;
 
@@ -33,7 +33,7 @@ namespace Renmenex.Reports.UI.tool.Reports
             {
             }
 
-            CULabelling = new Labelling(this.MaskLanguage);
+            CULabelling = new Renmenex.Labelling.Labelling(this.MaskLanguage);
             ObjID = "0";
 
             try

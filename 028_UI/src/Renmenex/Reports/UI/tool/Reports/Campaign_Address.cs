@@ -17,7 +17,7 @@ namespace Renmenex.Reports.UI.tool.Reports
     /// Campaign address report page. The user picks a campaign from the active or archive list plus
     /// a statistic type, action type, language and date range, then opens the matching report.
     /// </summary>
-    public class Campaign_Address : Page
+    public class Campaign_Address : System.Web.UI.Page
     {
         protected Renmenex.Labelling.Labelling CULabelling;
         protected Renmenex.Contact.Labelling DBLabelling;

@@ -17,7 +17,7 @@ namespace Renmenex.Reports.UI.tool.Reports
     /// Campaign overview page. It shares its grid, sorting and list logic with the address page,
     /// but has a single statistic type.
     /// </summary>
-    public class Campaign_Overview : Page
+    public class Campaign_Overview : System.Web.UI.Page
     {
         protected Renmenex.Labelling.Labelling CULabelling;
         protected Renmenex.Contact.Labelling DBLabelling;

@@ -119,7 +119,7 @@ namespace Renmenex.Reports.UI.tool.Reports
 
       // oid must parse as an integer or the first load throws; the folder list is made up of that
       // object's navigation rubrics.
-      Obj FOrd = new Obj(Convert.ToInt32(CUObjID)) ;
+      Renmenex.ContentUpdate.Obj FOrd = new Renmenex.ContentUpdate.Obj(Convert.ToInt32(CUObjID)) ;
 
       NLKatDropDownList.DataSource = FOrd.Rubrics.NaviRubrics ;
       NLKatDropDownList.DataTextField = "ObjName" ;
@@ -196,7 +196,7 @@ namespace Renmenex.Reports.UI.tool.Reports
           // One query per data row gathers the test deliveries of that newsletter, one preview
           // link per language.
           string sql = "SELECT newsletterdelivery_id, fk_language_id FROM NL_DELIVERY WHERE (newsletter_id = @ni) AND (obj_type = 23) AND (test = 1) AND (status > 2)" ;
-          TestRS = SqlHelper.ExecuteReader(DB.Connection, CommandType.Text, sql, param) ;
+          TestRS = SqlHelper.ExecuteReader(Renmenex.Contact.DB.Connection, CommandType.Text, sql, param) ;
 
           string _url_ = UtilityReport.GetNewsletterPublicURL(RSSource.Tables[0].Rows[nv]["obj_id"].ToString()) ;
           while (TestRS.Read())

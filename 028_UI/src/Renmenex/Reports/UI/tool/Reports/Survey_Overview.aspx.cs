@@ -18,7 +18,7 @@ namespace Renmenex.Reports.UI.tool.Reports
     public class Survey_Overview : System.Web.UI.Page
     {
         private UtilityReport UtilityReport = new UtilityReport();
-        protected Labelling CULabelling; protected int MaskLanguage; protected DataSet RSSource;
+        protected Renmenex.Labelling.Labelling CULabelling; protected int MaskLanguage; protected DataSet RSSource;
         protected string RubricID, ArchivID, ObjID, PageText;
         protected int sortIndex = 0;
         protected string sortExpression = "survey_caption";
@@ -51,7 +51,7 @@ namespace Renmenex.Reports.UI.tool.Reports
             // An exception while reading the UI language is swallowed, so labels fall back to
             // language 0.
             try { MaskLanguage = Identity.UILanguageId; } catch { }
-            CULabelling = new Labelling(MaskLanguage);
+            CULabelling = new Renmenex.Labelling.Labelling(MaskLanguage);
             RubricID = Request.QueryString["rid"];
             ArchivID = Request.QueryString["aid"];
             // The address tab link is rebuilt on every request from the query string, so it keeps

@@ -1,0 +1,30 @@
+<%@ Page Language="C#" AutoEventWireup="true" CodeBehind="Contact_New_Subscription.aspx.cs" Inherits="Contact_New_Subscription" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server"><title>Contact_New_Subscription</title></head>
+<body>
+<form id="DeliveryOverviewForm" runat="server">
+  <div id="TitleLabel" runat="server"></div>
+  <a id="Tab1" runat="server"></a>
+  <a id="Tab2" runat="server"></a>
+  <a id="Tab3" runat="server"></a>
+  <a id="Tab4" runat="server"></a>
+  <table><tr><td id="TdTab5" runat="server"></td></tr></table>
+  <a id="Tab5" runat="server"></a>
+  <div id="TitlePartLabel" runat="server"></div>
+  <asp:ValidationSummary ID="summary" runat="server" />
+  <div id="StatisticTypeLabel" runat="server"></div>
+  <asp:DropDownList ID="StatisticTypeDropDown" runat="server" />
+  <asp:CheckBox ID="FromCheckBox" runat="server" />
+  <div id="DateFromLabel" runat="server"></div>
+  <asp:TextBox ID="DatumTextBox" runat="server" />
+  <asp:CustomValidator ID="cusvDateFrom" runat="server" />
+  <asp:CheckBox ID="ToCheckBox" runat="server" />
+  <div id="DateToLabel" runat="server"></div>
+  <asp:TextBox ID="DateToTextBox" runat="server" />
+  <asp:CustomValidator ID="cusDateTo" runat="server" />
+  <asp:Button ID="GenerateButton" runat="server" OnClick="GenerateButton_Click" />
+  <div id="ContainerInfoPanel" runat="server"></div>
+</form>
+</body>
+</html>

@@ -1,0 +1,1 @@
+<%@ Application Codebehind="Global.asax.cs" Inherits="Renmenex.Reporting.UI.Global" Language="C#" %>

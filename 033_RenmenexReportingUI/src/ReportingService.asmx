@@ -1,0 +1,1 @@
+<%@ WebService Language="C#" CodeBehind="ReportingService.asmx.cs" Class="Renmenex.Reporting.UI.ReportingService" %>

@@ -1,0 +1,85 @@
+using System;
+using System.Data.SqlClient;
+using System.Net;
+using System.Text.RegularExpressions;
+using Xunit;
+
+namespace Tests
+{
+    /// <summary>
+    /// 028: the statistics screens of /ContentUpdate/tool/Reports over HTTP after a real login: the filter pages send
+    /// their choice to showreport.aspx, which hands the report server the report with a ticket of its own.
+    /// </summary>
+    public class Part_028_Tests
+    {
+        private const string Reports = "tool/Reports/";
+
+        private static object Scalar(string sql, params object[] values)
+        {
+            using (var cn = new SqlConnection(Site.Dsn))
+            using (var cmd = new SqlCommand(sql, cn))
+            {
+                for (int i = 0; i < values.Length; i++) cmd.Parameters.AddWithValue("@p" + i, values[i]);
+                cn.Open();
+                return cmd.ExecuteScalar();
+            }
+        }
+
+        [Fact]
+        public void Showreport_links_the_report_on_the_report_server_with_a_new_ticket_and_the_query_and_refuses_a_path()
+        {
+            var b = new Part_033_Tests.Browser();
+            string page = b.Get(Reports + "showreport.aspx?report=RE_Accounting_Report&accounting_id=7&kunde=Zeitwerk");
+            var link = Regex.Match(page, "<a href=\"(http://localhost/ReportServer\\?/Reports/RE_Accounting_Report&amp;rs:Command=Render&amp;owner=dbo&amp;ticket=(\\w+)[^\"]*)\"");
+            Assert.True(link.Success, page);
+            Assert.Contains("&amp;db=cu&amp;server=localhost&amp;accounting_id=7&amp;kunde=Zeitwerk&amp;lang=0", link.Groups[1].Value);
+            Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT status FROM RS_REPORT_SESSION WHERE rs_session = @p0", link.Groups[2].Value)));
+
+            page = b.Get(Reports + "showreport.aspx?report=..%2Fother%2Freport");
+            Assert.NotEqual(HttpStatusCode.OK, b.Last.StatusCode);
+            Assert.Contains("Invalid report name.", page);
+            Assert.DoesNotContain("/ReportServer?", page);
+        }
+
+        [Fact]
+        public void Project_overview_lists_the_customers_projects_and_sub_projects_and_opens_the_report_for_them()
+        {
+            string name = "Statistik " + Guid.NewGuid().ToString("N").Substring(0, 6);
+            int company = Convert.ToInt32(Scalar("INSERT INTO NL_CONTACT (company, fk_contacttype_id, fk_contactstatus_id) VALUES (@p0, 2, 1); SELECT @@IDENTITY", name));
+            int project = Convert.ToInt32(Scalar("INSERT INTO MAIN_PROJECT (project_name, fk_company_id, project_state_type_id, active) VALUES ('Auswertung', @p0, 1, 1); SELECT @@IDENTITY", company));
+            int sub = Convert.ToInt32(Scalar("INSERT INTO SUB_PROJECT (fk_main_project_id, sub_project_name, active) VALUES (@p0, 'Analyse', 1); SELECT @@IDENTITY", project));
+            var b = new Part_033_Tests.Browser();
+            string url = Reports + "Project_Overview.aspx";
+            b.Get(url);
+            b.Post(url, "CompanyDropDown", company.ToString(), "__EVENTTARGET", "CompanyDropDown");
+            Assert.Contains("<option value=\"" + project + "\">Auswertung</option>", b.Page);
+            b.Post(url, "ProjekteDropDown", project.ToString(), "__EVENTTARGET", "ProjekteDropDown");
+            Assert.Contains("<option value=\"" + sub + "\">Analyse</option>", b.Page);
+
+            b.Post(url, "SubProjekteDropDown", sub.ToString(), "FromCheckBox", "on", "DatumTextBox", "01.01.2026", "GenerateButton", "x");
+            Assert.Equal(HttpStatusCode.Redirect, b.Last.StatusCode);
+            string location = b.Last.Headers.Location.OriginalString;
+            Assert.StartsWith("/ContentUpdate/tool/Reports/showreport.aspx?report=re_reportlist&", location);
+            Assert.Contains("&company_id=" + company + "&project=" + project + "&subproject=" + sub + "&", location);
+            Assert.EndsWith("&von=01.01.2026", location);
+        }
+
+        [Fact]
+        public void Category_statistics_send_the_chosen_topics_and_employee_report_the_period()
+        {
+            var b = new Part_033_Tests.Browser();
+            string url = Reports + "Contact_Categories_Address.aspx";
+            b.Get(url);
+            string topic = Regex.Match(b.Page, "name=\"CatTopicID\"").Success ? Regex.Match(b.Page, "value=\"(\\d+)\" id=\"CatTopicID\"").Groups[1].Value : "";
+            Assert.NotEqual("", topic);
+            b.Post(url, "CatTopicID", topic, "GenerateButton", "x");
+            Assert.Contains("&cattopicid=" + topic + "&", b.Last.Headers.Location.OriginalString);
+
+            url = Reports + "employee_report.aspx";
+            b.Get(url);
+            b.Post(url, "DateFromTextBox", "01.01.2026", "DateToTextBox", "31.12.2026", "GenerateButton", "x");
+            Assert.Contains("showreport.aspx?report=re_employee_report&", b.Last.Headers.Location.OriginalString);
+            Assert.Contains("&von=01.01.2026&bis=31.12.2026&", b.Last.Headers.Location.OriginalString);
+        }
+    }
+}
