@@ -723,3 +723,5 @@ INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES
 -- the contact id of the installation's own company, whose staff the activity and offer statistics list (none yet)
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('CompanyID', '0');
 -- end 028
+
+

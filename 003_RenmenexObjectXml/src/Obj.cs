@@ -52,7 +52,7 @@ namespace Renmenex.ObjectXml
         /// </summary>
         public string GetProp(PropField propField)
         {
-            if (propField == PropField.Value && this.obj_class_id == (int) ObjClass.Text)
+            if (propField == PropField.Value && this.obj_class_id == (int) CuClass.Text)
                 return System.Net.WebUtility.HtmlDecode(this.GetProp((int) propField));
             else
                 return this.GetProp((int)propField);
@@ -99,7 +99,7 @@ namespace Renmenex.ObjectXml
         /// </summary>
         public string GetView()
         {
-            if (obj_class_id == (int)ObjClass.ObjectSet && this.IsContainsImage)
+            if (obj_class_id == (int)CuClass.ContainerSet && this.IsContainsImage)
                 return Common.FieldViews[700];
             else
                 return Common.FieldViews.ContainsKey(this.obj_class_id)

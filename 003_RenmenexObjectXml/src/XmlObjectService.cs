@@ -72,7 +72,7 @@ namespace Renmenex.ObjectXml
             {
                 // The caption of a file description is mirrored only when the batch has fewer than
                 // 3 changes.
-                if (changes.Count < 3 && objectChangeDto.ClassId == (int) ObjectClasses.FileDesc &&
+                if (changes.Count < 3 && objectChangeDto.ClassId == (int) CuClass.Text &&
                     objectChangeDto.PropFieldId == (int) PropField.Caption)
                 {
                     SaveFileDesc(objectChangeDto);
@@ -156,7 +156,7 @@ namespace Renmenex.ObjectXml
                 var obj = objXml.ParseObj();
                 if (obj != null)
                 {
-                    if (obj.obj_class_id == (int) ObjectClasses.FileDesc && obj.objname == "part_dokumentenliste_desc")
+                    if (obj.obj_class_id == (int) CuClass.Text && obj.objname == "part_dokumentenliste_desc")
                     {
                         // The legend is taken to be the object whose id is one higher than the
                         // description's id. For example, description 120 has its legend at 121.
@@ -422,7 +422,7 @@ namespace Renmenex.ObjectXml
             foreach (var field in list)
             {
                 field.Properties = Query("obj_prop_value", "obj_id", field.obj_id.ToString()).Select(p => p.ParseProp()).ToList();
-                if (field.obj_class_id == (int) ObjectClasses.ObjectSet)
+                if (field.obj_class_id == (int) CuClass.ContainerSet)
                 {
                     // Each object set is filled only once per loaded document;
                     // _loadedContainerSets is reset only by Load. Later requests leave its header
@@ -476,7 +476,7 @@ namespace Renmenex.ObjectXml
             if (obj.Containers.Count > 0 && obj.Containers[0].Fields.Count > 0)
             {
                 containers = obj.Containers[0].Fields; //load header at first container
-                obj.IsContainsImage = obj.Containers[0].Fields.Any(f => f.obj_class_id == (int) ObjectClasses.Image);
+                obj.IsContainsImage = obj.Containers[0].Fields.Any(f => f.obj_class_id == (int) CuClass.Image);
             }
 
             return containers;
@@ -626,7 +626,7 @@ namespace Renmenex.ObjectXml
                 {
                     // Object sets are copied with their contents; other fields are copied without
                     // their children.
-                    if (subObj.obj_class_id == (int)ObjectClasses.ObjectSet)
+                    if (subObj.obj_class_id == (int)CuClass.ContainerSet)
                     {
                         CopyObjectFrom(subObj, sourceObj.obj_id, true, editorService);
                     }
@@ -740,7 +740,7 @@ namespace Renmenex.ObjectXml
                     RecycleBin.Add(el);
                 }
 
-                if (obj.obj_class_id == (int) ObjectClasses.FileObj)
+                if (obj.obj_class_id == (int) CuClass.File)
                 {
                     // File object ids build up as a comma-terminated list, for example "12,15,".
                     deleteFileIds += string.Format("{0},", obj.obj_id);

@@ -142,6 +142,9 @@ namespace Renmenex.ContentProperty.Services
         }
 
         public void CleanBeforeImport(int clientId, int parentObjid) { throw new NotImplementedException("CleanBeforeImport"); }
-        public void UpdateLastUser(int pageId, int lastUserId) { throw new NotImplementedException("UpdateLastUser"); }
+        public void UpdateLastUser(int pageId, int lastUserId)
+        {
+            _dbConnection.Execute("UPDATE OBJ SET last_user = @lastUserId, modified = GETDATE() WHERE obj_id = @pageId", new { pageId, lastUserId });
+        }
     }
 }
