@@ -29,11 +29,17 @@ for app in root ContentUpdate ContentProperty Survey; do
 done
 # each MVC application keeps its own controllers: the other's would be scanned by its area and controller registration
 rm -f $RUN/sites/Survey/bin/RenmenexContentPropertyWeb.dll $RUN/sites/ContentProperty/bin/RenmenexSurveyManagementUI.dll
-grep -v '^#' web/apps.txt | while read -r src app dest; do
+set -f
+grep -v '^#' web/apps.txt | while read -r src app dest names; do
   [ -n "$src" ] || continue
+  if [ -n "$names" ]; then   # only these files of the folder (a folder whose markup goes to several places)
+    for n in $names; do (cd $src && find . -maxdepth 1 -type f -name "$n" -exec install -D -m 644 {} "$RUN/sites/$app/$dest/{}" \;); done
+    continue
+  fi
   (cd $src && find . -type f \( -name '*.aspx' -o -name '*.ascx' -o -name '*.asmx' -o -name '*.ashx' -o -name '*.master' -o -name '*.asax' -o -name '*.js' -o -name '*.css' -o -name '*.config' -o -name '*.cshtml' \) \
      -exec install -D -m 644 {} "$RUN/sites/$app/$dest/{}" \;)
 done
+set +f
 
 # the database: fresh from db/, and the SQL Server stand-in
 SQLS="mono artifacts/sqlserver/SqlServerStandIn.exe --db $ROOT/db --database $RUN/data/cu.sqlite"

@@ -600,6 +600,148 @@ INSERT INTO STAT_Base_Label (Label_Id, Label_ModulKey, Label_Key, Label_Value, f
     (54, 'STAT', 'Apply', 'Übernehmen', 0), (54, 'STAT', 'Apply', 'Apply', 3),
     (55, 'STAT', 'SelectCats', 'Kategorien wählen', 0), (55, 'STAT', 'SelectCats', 'Select categories', 3);
 -- end 017
+-- 034 Renmenex.Product: the product catalogue that 023's admin edits (German 0, English 3): the top categories
+-- 1 product types and 2 brands (035's ProductType_Category_Id and Brand_Category_id) with their children, the
+-- accessory category 6, three products (two products, one accessory) in them, two download types, specification types and values, a certificate.
+-- The admin's settings: its image and certificate folders (in each the uploaded original and three sizes,
+-- "width x height"), the editor size.
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES
+    ('PROD_Image_Path_Origin', 'files/product/images/origin'), ('PROD_Image_Path_ProductMnt', 'files/product/images/productmnt'),
+    ('PROD_Image_Path_Size1', 'files/product/images/size1'), ('PROD_Image_Path_Size2', 'files/product/images/size2'),
+    ('PROD_Image_Size_ProductMnt', '120x90'), ('PROD_Image_Size_Size1', '320x240'), ('PROD_Image_Size_Size2', '640x480'),
+    ('PROD_Certificate_Path_Origin', 'files/product/certificates/origin'),
+    ('PROD_Certificate_Path_ProductMnt', 'files/product/certificates/productmnt'),
+    ('PROD_Certificate_Path_Size1', 'files/product/certificates/size1'),
+    ('PROD_Certificate_Path_Size2', 'files/product/certificates/size2'),
+    ('PROD_Certificate_Size_ProductMnt', '80x80'), ('PROD_Certificate_Size_Size1', '160x160'), ('PROD_Certificate_Size_Size2', '320x320'),
+    ('PROD_wysiwyg_width', '380'), ('PROD_wysiwyg_height', '160');
+INSERT INTO PROD_base_Category (PROD_base_Category_id, category_product, category_accessories, category_nr, active) VALUES
+    (1, 1, 0, 100, 1), (2, 1, 0, 200, 1), (3, 1, 0, 110, 1), (4, 1, 0, 120, 1), (5, 1, 0, 210, 1), (6, 0, 1, 300, 1);
+INSERT INTO PROD_base_Category_Name (fk_PROD_base_Category_id, fk_language_id, categoryName) VALUES
+    (1, 0, 'Produkttypen'), (1, 3, 'Product types'), (2, 0, 'Marken'), (2, 3, 'Brands'),
+    (3, 0, 'Pumpen'), (3, 3, 'Pumps'), (4, 0, 'Ventile'), (4, 3, 'Valves'), (5, 0, 'Renmenex'), (5, 3, 'Renmenex'),
+    (6, 0, 'Dichtungen'), (6, 3, 'Seals');
+INSERT INTO PROD_base_Category_Relation (fk_PROD_base_Category_id_parent, fk_PROD_base_Category_id_child, position) VALUES
+    (0, 1, 1), (0, 2, 2), (0, 6, 3), (1, 3, 1), (1, 4, 2), (2, 5, 1);
+INSERT INTO PROD_base_Product (PROD_base_Product_id, product_nr, weight, product_switch, accessories_switch, active) VALUES
+    (1, 'P-100', 12, 1, 0, 1), (2, 'V-200', 3, 1, 0, 1), (3, 'Z-10', 0, 0, 1, 1);
+INSERT INTO PROD_base_Product_Name (fk_PROD_base_Product_id, fk_language_id, product_name, description) VALUES
+    (1, 0, 'Kreiselpumpe', 'Kreiselpumpe aus Edelstahl'), (1, 3, 'Centrifugal pump', 'Stainless steel centrifugal pump'),
+    (2, 0, 'Kugelventil', 'Kugelventil DN 25'), (2, 3, 'Ball valve', 'Ball valve DN 25'),
+    (3, 0, 'Dichtungssatz', 'Dichtungen zur Kreiselpumpe'), (3, 3, 'Seal kit', 'Seals for the centrifugal pump');
+INSERT INTO PROD_base_Product_Category (fk_PROD_base_Product_id, fk_PROD_base_Category_id, product_accessories_switch) VALUES
+    (1, 3, 1), (1, 5, 1), (2, 4, 1), (2, 5, 1), (3, 6, 2);
+INSERT INTO PROD_code_Download_Type (PROD_code_Download_Type_id, active) VALUES (1, 1), (2, 1);
+INSERT INTO PROD_code_Download_Type_Name (fk_PROD_code_Download_Type_id, fk_language_id, downloadTypeName) VALUES
+    (1, 0, 'Datenblatt'), (1, 3, 'Data sheet'), (2, 0, 'Handbuch'), (2, 3, 'Manual');
+-- specification types 1 connection (035's Display_Specification_id) and 2 material with their values, a certificate
+INSERT INTO PROD_code_Specification_Type (PROD_code_Specification_Type_id, position, active) VALUES (1, 1, 1), (2, 2, 1);
+INSERT INTO PROD_code_Specification_Type_Name (fk_PROD_code_Specification_Type_id, fk_language_id, specificationTypeName) VALUES
+    (1, 0, 'Anschluss'), (1, 3, 'Connection'), (2, 0, 'Material'), (2, 3, 'Material');
+INSERT INTO PROD_code_Specification (PROD_code_Specification_id, fk_PROD_code_Specification_Type_id, active) VALUES (1, 1, 1), (2, 2, 1), (3, 2, 1);
+INSERT INTO PROD_code_Specification_Name (fk_PROD_code_Specification_id, fk_language_id, specificationName) VALUES
+    (1, 0, 'DN 25'), (1, 3, 'DN 25'), (2, 0, 'Edelstahl'), (2, 3, 'Stainless steel'), (3, 0, 'Messing'), (3, 3, 'Brass');
+INSERT INTO PROD_code_Certificate (PROD_code_Certificate_id, position, active) VALUES (1, 1, 1);
+INSERT INTO PROD_code_Certificate_Name (fk_PROD_code_Certificate_id, fk_language_id, certificateName, imageName) VALUES
+    (1, 0, 'CE-Konformität', 'ce.jpg'), (1, 3, 'CE conformity', 'ce.jpg');
+INSERT INTO PROD_base_Product_Specification (fk_PROD_base_Product_id, fk_PROD_code_Specification_id, position) VALUES
+    (1, 1, 1), (1, 2, 2), (2, 1, 1), (2, 3, 2);
+INSERT INTO PROD_base_Product_Accessories (fk_PROD_base_Product_id, fk_PROD_base_Product_id_Accessories, fk_PROD_base_Category_id, position) VALUES
+    (1, 3, 6, 1);
+INSERT INTO PROD_base_Product_Certificate (fk_PROD_base_Product_id, fk_PROD_code_Certificate_id, position) VALUES (1, 1, 1);
+INSERT INTO PROD_code_ImageLangSetting (PROD_code_ImageLangSetting_id, position) VALUES (1, 1), (2, 2);
+INSERT INTO PROD_code_ImageLangSetting_Name (fk_PROD_code_ImageLangSetting_id, fk_language_id, ImageLangSetting_Name) VALUES
+    (1, 0, 'Alle Sprachen'), (1, 3, 'All languages'), (2, 0, 'Nur diese Sprache'), (2, 3, 'This language only');
+INSERT INTO PROD_base_Article (PROD_base_Article_id, fk_PROD_base_Product_id, article_nr, position) VALUES (1, 1, 'P-100-230', 1);
+INSERT INTO PROD_base_Article_Name (fk_PROD_base_Article_id, fk_language_id, article_name, description) VALUES
+    (1, 0, 'Kreiselpumpe 230 V', '<p>Mit Netzkabel</p>'), (1, 3, 'Centrifugal pump 230 V', '<p>With mains cable</p>');
+-- end 034
+-- 023 Renmenex.ProductAdmin: the UILabelling texts (German 0, English 3) of the product admin screens.
+INSERT INTO UILabelling (label_key, fk_language_id, label_value) VALUES
+    ('PROD_Accessories', 0, 'Zubehör'), ('PROD_Accessories', 3, 'Accessories'),
+    ('PROD_AccessoriesProduct', 0, 'Zubehörprodukt'), ('PROD_AccessoriesProduct', 3, 'Accessory product'),
+    ('PROD_AccessoriesProductNr', 0, 'Zubehör-Nr.'), ('PROD_AccessoriesProductNr', 3, 'Accessory no.'),
+    ('PROD_AccessoriesSwitch', 0, 'Zubehör'), ('PROD_AccessoriesSwitch', 3, 'Accessory'),
+    ('PROD_Active', 0, 'Aktiv'), ('PROD_Active', 3, 'Active'),
+    ('PROD_AddChild', 0, 'Unterkategorie hinzufügen'), ('PROD_AddChild', 3, 'Add subcategory'),
+    ('PROD_Articles', 0, 'Artikel'), ('PROD_Articles', 3, 'Articles'),
+    ('PROD_BasicTechnicalData', 0, 'Technische Grunddaten'), ('PROD_BasicTechnicalData', 3, 'Basic technical data'),
+    ('PROD_Cancel', 0, 'Abbrechen'), ('PROD_Cancel', 3, 'Cancel'),
+    ('PROD_CannotDeleteThisEntry', 0, 'Dieser Eintrag kann nicht gelöscht werden'), ('PROD_CannotDeleteThisEntry', 3, 'This entry cannot be deleted'),
+    ('PROD_Caption', 0, 'Bildtext'), ('PROD_Caption', 3, 'Caption'),
+    ('PROD_Categories', 0, 'Kategorien'), ('PROD_Categories', 3, 'Categories'),
+    ('PROD_Category', 0, 'Kategorie'), ('PROD_Category', 3, 'Category'),
+    ('PROD_CategoryAccessories', 0, 'Zubehörkategorie'), ('PROD_CategoryAccessories', 3, 'Accessory category'),
+    ('PROD_CategoryName', 0, 'Kategoriename'), ('PROD_CategoryName', 3, 'Category name'),
+    ('PROD_CategoryNr', 0, 'Kategorie-Nr.'), ('PROD_CategoryNr', 3, 'Category no.'),
+    ('PROD_CategoryProduct', 0, 'Produktkategorie'), ('PROD_CategoryProduct', 3, 'Product category'),
+    ('PROD_Certificate', 0, 'Zertifikat'), ('PROD_Certificate', 3, 'Certificate'),
+    ('PROD_Certificates', 0, 'Zertifikate'), ('PROD_Certificates', 3, 'Certificates'),
+    ('PROD_Choose', 0, 'Wählen'), ('PROD_Choose', 3, 'Choose'),
+    ('PROD_ConfirmDeleteEntry', 0, 'Wollen Sie diesen Eintrag wirklich löschen?'), ('PROD_ConfirmDeleteEntry', 3, 'Do you really want to delete this entry?'),
+    ('PROD_CorrectVal', 0, 'Bitte einen gültigen Wert eingeben'), ('PROD_CorrectVal', 3, 'Please enter a valid value'),
+    ('PROD_Date', 0, 'Datum'), ('PROD_Date', 3, 'Date'),
+    ('PROD_Delete', 0, 'Löschen'), ('PROD_Delete', 3, 'Delete'),
+    ('PROD_DeleteImageConfirm', 0, 'Wollen Sie dieses Bild wirklich löschen?'), ('PROD_DeleteImageConfirm', 3, 'Do you really want to delete this image?'),
+    ('PROD_Description', 0, 'Beschreibung'), ('PROD_Description', 3, 'Description'),
+    ('PROD_Document', 0, 'Dokument'), ('PROD_Document', 3, 'Document'),
+    ('PROD_Download', 0, 'Download'), ('PROD_Download', 3, 'Download'),
+    ('PROD_DownloadTypeName', 0, 'Downloadtyp'), ('PROD_DownloadTypeName', 3, 'Download type'),
+    ('PROD_DownloadTypes', 0, 'Downloadtypen'), ('PROD_DownloadTypes', 3, 'Download types'),
+    ('PROD_EditImage', 0, 'Bild bearbeiten'), ('PROD_EditImage', 3, 'Edit image'),
+    ('PROD_Entry', 0, 'Eintrag'), ('PROD_Entry', 3, 'Entry'),
+    ('PROD_EntryExist', 0, 'Ein Eintrag mit diesem Namen existiert bereits'), ('PROD_EntryExist', 3, 'An entry with this name already exists'),
+    ('PROD_EntryWasDeleted', 0, 'Der Eintrag wurde gelöscht'), ('PROD_EntryWasDeleted', 3, 'The entry was deleted'),
+    ('PROD_FoundEntries', 0, 'Gefundene Einträge'), ('PROD_FoundEntries', 3, 'Entries found'),
+    ('PROD_ID', 0, 'ID'), ('PROD_ID', 3, 'ID'),
+    ('PROD_Image', 0, 'Bild'), ('PROD_Image', 3, 'Image'),
+    ('PROD_ImageCaption', 0, 'Bildtext'), ('PROD_ImageCaption', 3, 'Image caption'),
+    ('PROD_ImageName', 0, 'Bildname'), ('PROD_ImageName', 3, 'Image name'),
+    ('PROD_ImageUpload', 0, 'Bild hochladen'), ('PROD_ImageUpload', 3, 'Upload image'),
+    ('PROD_Images', 0, 'Bilder'), ('PROD_Images', 3, 'Images'),
+    ('PROD_Inactive', 0, 'Inaktiv'), ('PROD_Inactive', 3, 'Inactive'),
+    ('PROD_LabelOfCertificate', 0, 'Zertifikatsbild'), ('PROD_LabelOfCertificate', 3, 'Certificate image'),
+    ('PROD_Language', 0, 'Sprache'), ('PROD_Language', 3, 'Language'),
+    ('PROD_NewEntry', 0, 'Neuer Eintrag'), ('PROD_NewEntry', 3, 'New entry'),
+    ('PROD_NewName', 0, 'Neuer Name'), ('PROD_NewName', 3, 'New name'),
+    ('PROD_NoEntryFound', 0, 'Kein Eintrag gefunden'), ('PROD_NoEntryFound', 3, 'No entry found'),
+    ('PROD_OK', 0, 'OK'), ('PROD_OK', 3, 'OK'),
+    ('PROD_Overwrite', 0, 'Überschreiben'), ('PROD_Overwrite', 3, 'Overwrite'),
+    ('PROD_OverwriteImageConfirm', 0, 'Die Datei existiert bereits. Überschreiben?'), ('PROD_OverwriteImageConfirm', 3, 'The file exists already. Overwrite it?'),
+    ('PROD_ParentCategory', 0, 'Oberkategorie'), ('PROD_ParentCategory', 3, 'Parent category'),
+    ('PROD_Pos', 0, 'Pos.'), ('PROD_Pos', 3, 'Pos.'),
+    ('PROD_Position', 0, 'Position'), ('PROD_Position', 3, 'Position'),
+    ('PROD_Product', 0, 'Produkt'), ('PROD_Product', 3, 'Product'),
+    ('PROD_ProductDetails', 0, 'Produktdetails'), ('PROD_ProductDetails', 3, 'Product details'),
+    ('PROD_ProductID', 0, 'Produkt-ID'), ('PROD_ProductID', 3, 'Product id'),
+    ('PROD_ProductManagement', 0, 'Produktverwaltung'), ('PROD_ProductManagement', 3, 'Product management'),
+    ('PROD_ProductName', 0, 'Produktname'), ('PROD_ProductName', 3, 'Product name'),
+    ('PROD_ProductNr', 0, 'Produkt-Nr.'), ('PROD_ProductNr', 3, 'Product no.'),
+    ('PROD_ProductSearch', 0, 'Produktsuche'), ('PROD_ProductSearch', 3, 'Product search'),
+    ('PROD_ProductSwitch', 0, 'Produkt'), ('PROD_ProductSwitch', 3, 'Product'),
+    ('PROD_Save', 0, 'Speichern'), ('PROD_Save', 3, 'Save'),
+    ('PROD_SaveDataError', 0, 'Fehler beim Speichern'), ('PROD_SaveDataError', 3, 'The data could not be saved'),
+    ('PROD_SavedSuccessfully', 0, 'wurde gespeichert'), ('PROD_SavedSuccessfully', 3, 'was saved'),
+    ('PROD_Select', 0, 'Auswählen'), ('PROD_Select', 3, 'Select'),
+    ('PROD_SelectAll', 0, 'Alle auswählen'), ('PROD_SelectAll', 3, 'Select all'),
+    ('PROD_ShowImages', 0, 'Bilder anzeigen'), ('PROD_ShowImages', 3, 'Show images'),
+    ('PROD_ShowImagesName', 0, 'Bildnamen anzeigen'), ('PROD_ShowImagesName', 3, 'Show image names'),
+    ('PROD_Size', 0, 'Grösse'), ('PROD_Size', 3, 'Size'),
+    ('PROD_Specification', 0, 'Spezifikation'), ('PROD_Specification', 3, 'Specification'),
+    ('PROD_SpecificationTypeName', 0, 'Spezifikationstyp'), ('PROD_SpecificationTypeName', 3, 'Specification type'),
+    ('PROD_SpecificationTypes', 0, 'Spezifikationstypen'), ('PROD_SpecificationTypes', 3, 'Specification types'),
+    ('PROD_Specifications', 0, 'Spezifikationen'), ('PROD_Specifications', 3, 'Specifications'),
+    ('PROD_Status', 0, 'Status'), ('PROD_Status', 3, 'Status'),
+    ('PROD_Type', 0, 'Typ'), ('PROD_Type', 3, 'Type'),
+    ('PROD_TypeName', 0, 'Typname'), ('PROD_TypeName', 3, 'Type name'),
+    ('PROD_Upload', 0, 'Hochladen'), ('PROD_Upload', 3, 'Upload'),
+    ('PROD_result{0}', 0, '{0} Einträge gefunden'), ('PROD_result{0}', 3, '{0} entries found'),
+    ('PROD_TechnicalDescription', 0, 'Technische Beschreibung'), ('PROD_TechnicalDescription', 3, 'Technical description'),
+    ('PROD_Usage', 0, 'Anwendung'), ('PROD_Usage', 3, 'Usage'),
+    ('PROD_Advantages', 0, 'Vorteile'), ('PROD_Advantages', 3, 'Advantages'),
+    ('PROD_ArticleNr', 0, 'Artikel-Nr.'), ('PROD_ArticleNr', 3, 'Article no.'),
+    ('PROD_ArticleName', 0, 'Artikelname'), ('PROD_ArticleName', 3, 'Article name');
+-- end 023
 -- 048 Renmenex.ContentUpdate.WebServices.SecurePagesLogin (UserAccount.asmx at /PortalAdmin/tool/, 009's login
 -- form): the CONT settings (the key that encrypts the passwords, hours an activation or reset link holds, the
 -- hosts whose pages may call the service, the pages the answers and mails link to), the password rule of form 1

@@ -565,7 +565,9 @@ namespace Renmenex.ProductAdmin
             // Both trees can share this handler because the tree is taken from sender. The
             // redirect reloads the page with the chosen category in "detaid".
             TreeView tv = (TreeView)sender;
-            if (int.TryParse(tv.SelectedValue, out _property_id))
+            // Mono raises this event also when LoadDataToInputFields selects the node on a first
+            // load; only a click (a postback) redirects.
+            if (IsPostBack && int.TryParse(tv.SelectedValue, out _property_id))
             {
                 Utility.Redirect(this.Page, tv.SelectedValue, "");
             }

@@ -11,6 +11,8 @@ namespace Renmenex.ProductControls
     using Renmenex.ContentUpdate;
     using Renmenex.Helper;
     using Renmenex.ProductManagement.Core;
+    using Product = Renmenex.ProductManagement.Core.Product;
+    using ProductCategory = Renmenex.ProductManagement.Core.ProductCategory;
     using Renmenex.ProductManagement.Core.DAL;
     
     [ToolboxData("<{0}:CUProductCategory runat=server></{0}:CUProductCategory>")]

@@ -4,6 +4,7 @@ using System.Web.UI.WebControls;
 using Renmenex.ContentUpdate;
 using Renmenex.Helper;
 using Renmenex.ProductManagement.Core;
+using Product = Renmenex.ProductManagement.Core.Product;
 using Renmenex.ProductManagement.Core.DAL;
 using Renmenex.ProductManagement.Core.Models;
 using Renmenex.ProductManagement.Core.Utils;

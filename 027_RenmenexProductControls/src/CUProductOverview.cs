@@ -9,6 +9,7 @@ namespace Renmenex.ProductControls
 
     using Renmenex.ContentUpdate;
     using Renmenex.ProductManagement.Core;
+    using Product = Renmenex.ProductManagement.Core.Product;
     using Renmenex.ProductManagement.Core.DAL;
 
     using Page = Renmenex.ContentUpdate.Page;

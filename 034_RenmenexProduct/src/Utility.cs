@@ -233,7 +233,8 @@ namespace Renmenex.Product
             if (part2.StartsWith("/") || part2.StartsWith("\\"))
                 part2 = part2.Substring(1);
 
-            fullpath = part1 + @"\" + part2;
+            // "/" serves virtual paths (MapPath, which on Mono takes no "\"), URLs and file paths alike.
+            fullpath = part1 + "/" + part2;
 
             return fullpath;
         }

@@ -91,3 +91,32 @@ CREATE TABLE IF NOT EXISTS PROD_base_Product_Certificate (
     date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
     fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
 );
+-- for which languages a product image is shown (the image form's choice)
+CREATE TABLE IF NOT EXISTS PROD_code_ImageLangSetting (
+    PROD_code_ImageLangSetting_id INTEGER PRIMARY KEY AUTOINCREMENT, position INT DEFAULT 0, active BIT DEFAULT 1,
+    date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_code_ImageLangSetting_Name (
+    PROD_code_ImageLangSetting_Name_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_code_ImageLangSetting_id INT NOT NULL,
+    fk_language_id INT NOT NULL, ImageLangSetting_Name NVARCHAR(100) COLLATE NOCASE
+);
+-- a product's image: one row per language (fk_language_id) it was entered in
+CREATE TABLE IF NOT EXISTS PROD_base_Product_Image (
+    PROD_base_Product_Image_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Product_id INT NOT NULL,
+    fk_PROD_code_ImageLangSetting_id INT DEFAULT 0, fk_language_id INT NOT NULL, ImageName NVARCHAR(200) COLLATE NOCASE,
+    Description NVARCHAR(1000), position INT DEFAULT 0, active BIT DEFAULT 1,
+    date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
+);
+-- the articles (order numbers) of a product, with their names and descriptions per language
+CREATE TABLE IF NOT EXISTS PROD_base_Article (
+    PROD_base_Article_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Product_id INT NOT NULL, article_nr NVARCHAR(50) COLLATE NOCASE,
+    active BIT DEFAULT 1, position INT DEFAULT 0,
+    date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_base_Article_Name (
+    PROD_base_Article_Name_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Article_id INT NOT NULL, fk_language_id INT NOT NULL,
+    article_name NVARCHAR(200) COLLATE NOCASE, description NTEXT
+);

@@ -6,6 +6,7 @@ using System.Text;
 using Renmenex.ContentUpdate;
 using System.Data.SqlClient;
 using System.Data;
+using Dapper;
 
 namespace Renmenex.ProductManagement.Core.DAL
 {

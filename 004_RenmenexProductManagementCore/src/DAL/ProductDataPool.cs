@@ -987,9 +987,9 @@ namespace Renmenex.ProductManagement.Core.DAL
                     },
                     commandType: CommandType.StoredProcedure)
                     .ToDictionary(
-                        kv => int.Parse(kv["PageId"].ToString()),
-                        kv => !string.IsNullOrEmpty(kv["ProductId"].ToString())
-                            ? int.Parse(kv["ProductId"].ToString()) : 0
+                        kv => (int)int.Parse(kv["PageId"].ToString()),
+                        kv => (int)(!string.IsNullOrEmpty(kv["ProductId"].ToString())
+                            ? int.Parse(kv["ProductId"].ToString()) : 0)
                     );
         }
 

@@ -1,0 +1,1 @@
+<%@ Page Language="C#" AutoEventWireup="true" Inherits="Renmenex.ProductAdmin.tool.product_checkfile" %>
