@@ -866,4 +866,30 @@ INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('CompanyID', '0');
 -- end 028
 
+-- 015 Renmenex.ContentUpdate (hotel directory): the workflow tasks, loaded from their assembly as Task.loadProcess
+-- takes "file;type": HotelJsonImport (the hotel feeds of the settings object "aloom-di-settings" of the workflow's
+-- page into the CU list "verwaltung_objekte_culist") and HotelJsonTransfer (Value1 the list: its JSON data files
+-- zipped, uploaded by FTP, then the import service called).
+INSERT INTO TASK (task_id, taskname, processname, param1caption, param2caption)
+    SELECT MAX(task_id) + 1, 'HotelJsonImport', 'RenmenexContentUpdate015.dll;Renmenex.ContentUpdate.HotelJsonImport', NULL, NULL FROM TASK;
+INSERT INTO TASK (task_id, taskname, processname, param1caption, param2caption)
+    SELECT MAX(task_id) + 1, 'HotelJsonTransfer', 'RenmenexContentUpdate015.dll;Renmenex.ContentUpdate.HotelJsonTransfer', 'List', NULL FROM TASK;
+-- The properties they read: a field's check box (wysiwyg 2: checked when Value is its Options), the web's data
+-- folders (DataResourceLocalPath in the application, DataResourcePath on the FTP server) and its FTP access.
+INSERT INTO OBJ_PROP_FIELD (propertyname)
+    SELECT n FROM (SELECT 'wysiwyg' AS n UNION ALL SELECT 'Options' UNION ALL SELECT 'DataResourceLocalPath'
+        UNION ALL SELECT 'DataResourcePath' UNION ALL SELECT 'TransferProtocol' UNION ALL SELECT 'FTPServer'
+        UNION ALL SELECT 'FTPUser' UNION ALL SELECT 'FTPPassword' UNION ALL SELECT 'ftpnectionMode'
+        UNION ALL SELECT 'FtpEncryptionMode')
+    WHERE n NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 5, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('wysiwyg', 'Options')
+    UNION ALL SELECT 1, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('DataResourceLocalPath',
+        'DataResourcePath', 'TransferProtocol', 'FTPServer', 'FTPUser', 'FTPPassword', 'ftpnectionMode', 'FtpEncryptionMode');
+-- end 015
 
+-- 026 Renmenex.ContentUpdate: the workflow task ExportExcel (Value1 the stored procedure, Value2 the CU list that
+-- gets a new entry with the result as .xls), loaded from its assembly as Task.loadProcess takes "file;type".
+INSERT INTO TASK (task_id, taskname, processname, param1caption, param2caption)
+    SELECT MAX(task_id) + 1, 'ExportExcel', 'RenmenexContentUpdate026.dll;Renmenex.ContentUpdate.ExportExcel', 'Procedure', 'List' FROM TASK;
+-- end 026

@@ -44,9 +44,9 @@ namespace Renmenex.ContentUpdate
     public override void OnStart()
     {
       this.jsonFolderPath =
-          System.Web.HttpContext.Current.Server.MapPath(@"~\HotelExchange\");
+          System.Web.HttpContext.Current.Server.MapPath("~/HotelExchange/");
       this.xmlFolderPath =
-          System.Web.HttpContext.Current.Server.MapPath(@"~\HotelExchange\");
+          System.Web.HttpContext.Current.Server.MapPath("~/HotelExchange/");
 
       this._noValueLabelField = new Field();
       this._noValueLabelField.WebId = this.Workflow.Obj.Web.Id;
@@ -141,7 +141,7 @@ namespace Renmenex.ContentUpdate
             Directory.CreateDirectory(this.jsonFolderPath);
           }
 
-          File.WriteAllText(filename, newHotelJson, System.Text.Encoding.UTF8);
+          System.IO.File.WriteAllText(filename, newHotelJson, System.Text.Encoding.UTF8);
 
           //history
           var historyFolder = Path.Combine(this.jsonFolderPath, "Archive/" + DateTime.Now.ToString("yyyy-MM-dd"));
@@ -151,7 +151,7 @@ namespace Renmenex.ContentUpdate
           }
 
           filename = Path.Combine(historyFolder, city + ".json");
-          File.WriteAllText(filename, newHotelJson, System.Text.Encoding.UTF8);
+          System.IO.File.WriteAllText(filename, newHotelJson, System.Text.Encoding.UTF8);
         }
         catch (Exception e)
         {
@@ -845,8 +845,8 @@ namespace Renmenex.ContentUpdate
           var jsonContent = _webClient.DownloadString(new Uri(url));
           return jsonContent;
         }
-        else if (File.Exists(url))
-          return File.ReadAllText(url);
+        else if (System.IO.File.Exists(url))
+          return System.IO.File.ReadAllText(url);
       }
       catch (Exception e)
       {
@@ -947,7 +947,7 @@ namespace Renmenex.ContentUpdate
     {
       bool changed = false;
       var filePath = Path.Combine(destFolder, filename);
-      if (!File.Exists(filePath))
+      if (!System.IO.File.Exists(filePath))
       {
         //new image
         DownloadImage(url, filePath);

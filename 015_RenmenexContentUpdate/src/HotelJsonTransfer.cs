@@ -21,10 +21,10 @@ namespace Renmenex.ContentUpdate {
         private SecureFTPConnection ftp;
 
         /// <summary>
-        /// Always Master here, so InitFtpSetting reads only the unsuffixed FTP properties; the
-        /// Backup branch is reached only if this field changes.
+        /// Always Main here, so InitFtpSetting reads only the unsuffixed FTP properties; the
+        /// Alternative branch is reached only if this field changes.
         /// </summary>
-        private FTPServerOption SelectedFTPServer = FTPServerOption.Master;
+        private FTPServerOption SelectedFTPServer = FTPServerOption.Main;
         private int ftpEncryptionMode = 0;
 
         public override void OnStart() {
@@ -87,9 +87,9 @@ namespace Renmenex.ContentUpdate {
 
                         // The local archive is removed whether the upload succeeded, failed or was
                         // never attempted, so a failed run leaves nothing to retry from.
-                        if (File.Exists(zipFile)) {
+                        if (System.IO.File.Exists(zipFile)) {
                             WriteMessage(string.Format("Delete file {0} ", zipFile));
-                            File.Delete(zipFile);
+                            System.IO.File.Delete(zipFile);
                         }
                     }
                 }
@@ -127,7 +127,7 @@ namespace Renmenex.ContentUpdate {
         /// when that server name is empty, leaving earlier values in place.
         /// </summary>
         private bool InitFtpSetting(Web web) {
-            if (SelectedFTPServer == FTPServerOption.Master) {
+            if (SelectedFTPServer == FTPServerOption.Main) {
                 if (!string.IsNullOrEmpty(web.Properties["FTPServer"].Value)) {
                     ftpServer = web.Properties["FTPServer"].Value;
                     ftpUser = web.Properties["FTPUser"].Value;
@@ -138,7 +138,7 @@ namespace Renmenex.ContentUpdate {
                     return true;
                 }
             }
-            else if (SelectedFTPServer == FTPServerOption.Backup) {
+            else if (SelectedFTPServer == FTPServerOption.Alternative) {
                 if (!string.IsNullOrEmpty(web.Properties["FTPServer2"].Value)) {
                     ftpServer = web.Properties["FTPServer2"].Value;
                     ftpUser = web.Properties["FTPUser2"].Value;
@@ -171,7 +171,7 @@ namespace Renmenex.ContentUpdate {
             }
 
             WriteMessage("Start transfer file " + fileName);
-            if (!File.Exists(sourcePath)) {
+            if (!System.IO.File.Exists(sourcePath)) {
                 WriteMessage("Cannot find file " + fileName);
                 return false;
             }
