@@ -328,6 +328,8 @@ namespace SqlServerStandIn
                     continue;
                 }
                 if ((x.Is("dbo") || x.Is("[dbo]")) && next != null && next.S == ".") { i++; continue; }
+                // VARCHAR(MAX) and the like: SQLite's types take no MAX
+                if (x.S == "(" && next != null && next.Is("MAX") && i + 2 < t.Count && t[i + 2].S == ")") { i += 2; continue; }
                 if (x.Is("TOP") && o.Count > 0 && (o[o.Count - 1].Is("SELECT") || o[o.Count - 1].Is("DISTINCT")) && next != null)
                 {
                     var lim = new List<Tok> { new Tok(K.Word, "LIMIT") };

@@ -240,7 +240,7 @@ namespace SqlServerStandIn
         public static DateTime ToDate(object v)
         {
             if (v is DateTime dt) return dt;
-            if (v is string s) return DateTime.Parse(s, Inv, DateTimeStyles.AllowWhiteSpaces);
+            if (v is string s) return s.Trim().Length == 0 ? new DateTime(1900, 1, 1) : DateTime.Parse(s, Inv, DateTimeStyles.AllowWhiteSpaces); // '' is 1900-01-01, as in SQL Server
             return new DateTime(1900, 1, 1).AddDays(ToDouble(v));
         }
         /// <summary>A client value as SQLite stores it: dates as text, GUIDs as upper-case text, decimals as REAL.</summary>
