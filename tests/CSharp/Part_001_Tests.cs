@@ -1,9 +1,8 @@
-using System.Collections.Generic;
-using System.Data.SqlClient;
 using System.Net;
 using System.Net.Http;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -15,63 +14,10 @@ namespace Tests
     {
         const string Editor = "ContentUpdate/tool/address/address.aspx";
 
-        static HttpClient LoggedIn()
-        {
-            var client = Site.Client(false, new CookieContainer());
-            var login = Fields(client.GetAsync("ContentUpdate/tool/Login.aspx").Result.Content.ReadAsStringAsync().Result);
-            login["Login1$UserName"] = "admin"; login["Login1$Password"] = "admin"; login["Login1$LoginButton"] = "Login";
-            Assert.Equal(HttpStatusCode.Redirect, client.PostAsync("ContentUpdate/tool/Login.aspx", new FormUrlEncodedContent(login)).Result.StatusCode);
-            return client;
-        }
-
-        /// <summary>The values a browser posts back from the page: hidden and text fields, checked boxes, the selected options.</summary>
-        static Dictionary<string, string> Fields(string html)
-        {
-            var f = new Dictionary<string, string>();
-            foreach (Match m in Regex.Matches(html, "<input([^>]*)>"))
-            {
-                string a = m.Groups[1].Value, type = Attr(a, "type") ?? "text", name = Attr(a, "name");
-                if (name == null || type == "submit" || type == "image" || type == "button" || (type == "checkbox" && !a.Contains("checked"))) continue;
-                f[name] = Attr(a, "value") ?? (type == "checkbox" ? "on" : "");
-            }
-            foreach (Match m in Regex.Matches(html, "<select[^>]*name=\"([^\"]*)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
-            {
-                var o = Regex.Match(m.Groups[2].Value, "<option selected=\"selected\" value=\"([^\"]*)\"");
-                if (!o.Success) o = Regex.Match(m.Groups[2].Value, "<option[^>]*value=\"([^\"]*)\"");
-                if (o.Success) f[WebUtility.HtmlDecode(m.Groups[1].Value)] = WebUtility.HtmlDecode(o.Groups[1].Value);
-            }
-            return f;
-        }
-
-        static string Attr(string tag, string name)
-        {
-            var m = Regex.Match(tag, name + "=\"([^\"]*)\"");
-            return m.Success ? WebUtility.HtmlDecode(m.Groups[1].Value) : null;
-        }
-
-        /// <summary>Loads the page, then posts it back with the given field values and the button that was pressed.</summary>
-        static HttpResponseMessage PostBack(HttpClient client, string url, params string[] values)
-        {
-            var page = client.GetAsync(url).Result;
-            Assert.Equal(HttpStatusCode.OK, page.StatusCode);
-            var f = Fields(page.Content.ReadAsStringAsync().Result);
-            for (int i = 0; i < values.Length; i += 2) f[values[i]] = values[i + 1];
-            return client.PostAsync(url, new FormUrlEncodedContent(f)).Result;
-        }
-
-        static object Scalar(string sql)
-        {
-            using (var cn = new SqlConnection(Site.Dsn))
-            {
-                cn.Open();
-                return new SqlCommand(sql, cn).ExecuteScalar();
-            }
-        }
-
         [Fact]
         public void SearchByNameListsTheSeededContact()
         {
-            using (var client = LoggedIn())
+            using (var client = Admin())
             {
                 var found = PostBack(client, Editor, "AddressControl1$txbSurName", "Kontaktova",
                     "AddressControl1$ddlContactStatus", "3", "AddressControl1$butSearch", "");
@@ -86,7 +32,7 @@ namespace Tests
         [Fact]
         public void EditorShowsTheContactAndSavesTheChange()
         {
-            using (var client = LoggedIn())
+            using (var client = Admin())
             {
                 string page = client.GetAsync(Editor + "?ContactID=101").Result.Content.ReadAsStringAsync().Result;
                 Assert.Matches("value=\"Kontaktova\" name=\"AddressControl1\\$txbSurName\"", page);
@@ -103,7 +49,7 @@ namespace Tests
         [Fact]
         public void SavingAnEmailThatAnotherContactHasIsRefused()
         {
-            using (var client = LoggedIn())
+            using (var client = Admin())
             {
                 var refused = PostBack(client, Editor + "?ContactID=101", "AddressControl1$txbEmail", "ben.beispiel@example.com",
                     "AddressControl1$butSave", "");
@@ -118,7 +64,7 @@ namespace Tests
         [Fact]
         public void PostcodeLookupOffersTheMatchingCitiesOrNone()
         {
-            using (var client = LoggedIn())
+            using (var client = Admin())
             {
                 Assert.Equal("[3600 - Thun]", client.GetStringAsync("ContentUpdate/tool/address/PLZLookup.aspx?plz=36").Result.Trim());
                 Assert.Equal("[3700 - Spiez]", client.GetStringAsync("ContentUpdate/tool/address/PLZLookup.aspx?city=Sp&CountryId=1").Result.Trim());
@@ -129,7 +75,7 @@ namespace Tests
         [Fact]
         public void ProductSearchFindsTheContactByTheSerialOrAsksForAValue()
         {
-            using (var client = LoggedIn())
+            using (var client = Admin())
             {
                 const string search = "ContentUpdate/tool/address/ContactSearch.aspx";
                 var found = PostBack(client, search, "SerialTextBox", "SN-4711", "SearchButton", "");

@@ -1,11 +1,11 @@
 using System;
 using System.Collections.Generic;
-using System.Data.SqlClient;
 using System.Net;
 using System.Net.Http;
 using System.Text;
 using System.Web.Script.Serialization;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -15,17 +15,6 @@ namespace Tests
     /// without a contact, on a container of its own under the seed's start page 3.</summary>
     public class Part_003_Tests
     {
-        static object Scalar(string sql, params object[] nameValues)
-        {
-            using (var conn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, conn))
-            {
-                for (int i = 0; i < nameValues.Length; i += 2) cmd.Parameters.AddWithValue((string)nameValues[i], nameValues[i + 1]);
-                conn.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
-
         /// <summary>A container under page 3 with one text field whose value is "before"; returns both ids.</summary>
         static int[] NewContainerWithText()
         {

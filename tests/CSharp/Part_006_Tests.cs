@@ -1,5 +1,4 @@
 using System;
-using System.Data.SqlClient;
 using System.IO;
 using System.Web;
 using Renmenex.ContentUpdate;
@@ -8,6 +7,7 @@ using Xunit;
 using Action = Renmenex.ContentUpdate.CUBusinessLogic.Action;
 using CUFile = Renmenex.ContentUpdate.File;
 using HttpPostedFile = Renmenex.ContentUpdate.CUBusinessLogic.HttpPostedFile;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -21,30 +21,6 @@ namespace Tests
         {
             // 005's Utility keeps the DSN of the first read: read it from the test config
             Assert.NotEqual("", Utility.ConnString);
-        }
-
-        static object Scalar(string sql, params object[] nameValues)
-        {
-            using (var conn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, conn))
-            {
-                for (int i = 0; i < nameValues.Length; i += 2) cmd.Parameters.AddWithValue((string)nameValues[i], nameValues[i + 1] ?? DBNull.Value);
-                conn.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
-
-        static int NewObj(string name, int classId, int parentId)
-        {
-            int id = Convert.ToInt32(Scalar("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, @c, @n); SELECT last_insert_rowid()", "@n", name, "@c", classId));
-            Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (@p, @o, 1, 1, 1)", "@p", parentId, "@o", id);
-            return id;
-        }
-
-        static void SetProperty(int objId, string name, string value)
-        {
-            Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) " +
-                   "SELECT @o, obj_prop_field_id, 0, @v FROM OBJ_PROP_FIELD WHERE propertyname = @n", "@o", objId, "@n", name, "@v", value);
         }
 
         /// <summary>A container on the start page holding a file object that uses a stored file, the container in a

@@ -4,6 +4,7 @@ using System.Text.RegularExpressions;
 using Renmenex.MessageHandler;
 using Xunit;
 using static Tests.Part_017_Tests;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -41,7 +42,7 @@ namespace Tests
         [Fact]
         public void MailArchivedBy041ShowsUnreadInTheOverviewAndOpens()
         {
-            string subject = Unique("Kontaktanfrage ");
+            string subject = Unique("Kontaktanfrage ", 6);
             int id = Archived(subject);
             var client = Admin();
 
@@ -60,7 +61,7 @@ namespace Tests
         [Fact]
         public void OpenedMailIsDeletedAfterTheQuestionAndNoLongerListedUnread()
         {
-            string subject = Unique("Bestellung ");
+            string subject = Unique("Bestellung ", 6);
             int id = Archived(subject);
             var client = Admin();
 
@@ -74,7 +75,7 @@ namespace Tests
             page = Html(Post(client, Over, page, "MessageOverview1$SubjectDropDown", subject, "MessageOverview1$StatusDropDown", "3", "MessageOverview1$SearchButton", "Suchen"));
             Assert.DoesNotContain("<td>" + subject + "</td>", page);
             Assert.Contains("MessageOverview1_GridRowInfo\">Gefunden: 0</div>", page);
-            page = Html(Post(client, Over, page, "MessageOverview1$SubjectDropDown", "", "MessageOverview1$SenderTextBox", Unique("nobody"), "MessageOverview1$SearchButton", "Suchen"));
+            page = Html(Post(client, Over, page, "MessageOverview1$SubjectDropDown", "", "MessageOverview1$SenderTextBox", Unique("nobody", 6), "MessageOverview1$SearchButton", "Suchen"));
             Assert.Contains("MessageOverview1_GridRowInfo\">Gefunden: 0</div>", page);
         }
     }

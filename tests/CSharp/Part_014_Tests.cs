@@ -1,5 +1,4 @@
 using System;
-using System.Data.SqlClient;
 using System.Net;
 using System.Net.Http;
 using System.Text;
@@ -29,14 +28,7 @@ namespace Tests
 
         static long Accesses(int contactId, int objId)
         {
-            using (var conn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand("SELECT COUNT(*) FROM OBJ_CONTACT_ACCESS WHERE fk_contact_id = @c AND fk_obj_id = @o", conn))
-            {
-                cmd.Parameters.AddWithValue("@c", contactId);
-                cmd.Parameters.AddWithValue("@o", objId);
-                conn.Open();
-                return Convert.ToInt64(cmd.ExecuteScalar());
-            }
+            return Convert.ToInt64(Site.Scalar("SELECT COUNT(*) FROM OBJ_CONTACT_ACCESS WHERE fk_contact_id = @c AND fk_obj_id = @o", "@c", contactId, "@o", objId));
         }
 
         [Fact]

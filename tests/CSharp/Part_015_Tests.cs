@@ -1,9 +1,9 @@
 using System;
-using System.Data.SqlClient;
 using System.IO;
 using System.Net;
 using System.Net.Sockets;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -12,35 +12,6 @@ namespace Tests
     /// the started applications: each runs up to its outside host (the hotel feed, the FTP server), which is not there.</summary>
     public class Part_015_Tests
     {
-        static object Scalar(string sql, params object[] nameValues)
-        {
-            using (var conn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, conn))
-            {
-                for (int i = 0; i < nameValues.Length; i += 2) cmd.Parameters.AddWithValue((string)nameValues[i], nameValues[i + 1] ?? DBNull.Value);
-                conn.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
-
-        static int NewId(string sql, params object[] nameValues)
-        {
-            return Convert.ToInt32(Scalar(sql + "; SELECT @@IDENTITY", nameValues));
-        }
-
-        static int NewObj(string name, int classId, int parentId)
-        {
-            int id = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, @c, @n)", "@n", name, "@c", classId);
-            Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (@p, @o, 1, 1, 1)", "@p", parentId, "@o", id);
-            return id;
-        }
-
-        static void SetProperty(int objId, string name, string value)
-        {
-            Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) " +
-                   "SELECT @o, obj_prop_field_id, 0, @v FROM OBJ_PROP_FIELD WHERE propertyname = @n", "@o", objId, "@n", name, "@v", value);
-        }
-
         /// <summary>A text field: its Value holds the text in LONGTEXT, as a saved field's does.</summary>
         static void Field(int container, string name, string value)
         {
@@ -82,7 +53,7 @@ namespace Tests
 
         static string RunScheduler(int page)
         {
-            string run = Part_017_Tests.Html(Part_017_Tests.Admin().GetAsync(Part_017_Tests.Tool + "Scheduler.aspx?hourly=1").Result);
+            string run = Html(Admin().GetAsync(Part_017_Tests.Tool + "Scheduler.aspx?hourly=1").Result);
             Assert.Contains("objid:" + page + " ", run);
             return Convert.ToString(Scalar("SELECT group_concat(d.info, '|') FROM WORKFLOWINFO i INNER JOIN WORKFLOWINFO_DETAIL d ON d.fk_workflowInfo_id = i.workflowInfo_id WHERE i.obj_id = @o", "@o", page));
         }

@@ -1,5 +1,4 @@
 using System;
-using System.Collections.Generic;
 using System.Data.SqlClient;
 using System.Linq;
 using System.Net;
@@ -7,6 +6,7 @@ using System.Net.Http;
 using System.Text.RegularExpressions;
 using System.Threading;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -17,59 +17,6 @@ namespace Tests
     {
         internal const string Tool = "ContentUpdate/tool/";
         const string Stat = Tool + "STAT/";
-
-        internal static object Scalar(string sql, params SqlParameter[] p)
-        {
-            using (var conn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, conn))
-            {
-                cmd.Parameters.AddRange(p);
-                conn.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
-
-        internal static string Unique(string prefix) { return prefix + Guid.NewGuid().ToString("N").Substring(0, 6); }
-
-        internal static string Html(HttpResponseMessage response)
-        {
-            Assert.Equal(HttpStatusCode.OK, response.StatusCode);
-            return response.Content.ReadAsStringAsync().Result;
-        }
-
-        /// <summary>a client of the back end with the cookie of the administrator's login (013's Login.aspx)</summary>
-        internal static HttpClient Admin()
-        {
-            var client = Site.Client(false, new CookieContainer());
-            string login = Html(client.GetAsync(Tool + "Login.aspx").Result);
-            var done = client.PostAsync(Tool + "Login.aspx", new FormUrlEncodedContent(Form(login,
-                "Login1$UserName", "admin", "Login1$Password", "admin", "Login1$LoginButton", "Login"))).Result;
-            Assert.Equal(HttpStatusCode.Found, done.StatusCode);
-            return client;
-        }
-
-        /// <summary>what a browser posts back from the page: its inputs (checked boxes only, no buttons), each list's
-        /// selected option, with changes</summary>
-        internal static Dictionary<string, string> Form(string page, params string[] changes)
-        {
-            var fields = new Dictionary<string, string>();
-            foreach (Match m in Regex.Matches(page, "<input([^>]*)>"))
-            {
-                var name = Regex.Match(m.Groups[1].Value, "name=\"([^\"]+)\"");
-                var value = Regex.Match(m.Groups[1].Value, "value=\"([^\"]*)\"");
-                string type = Regex.Match(m.Groups[1].Value, "type=\"([^\"]+)\"").Groups[1].Value;
-                if (!name.Success || type == "submit" || type == "image" || ((type == "checkbox" || type == "radio") && !m.Value.Contains("checked"))) continue;
-                fields[name.Groups[1].Value] = WebUtility.HtmlDecode(value.Groups[1].Value);
-            }
-            foreach (Match m in Regex.Matches(page, "<select name=\"([^\"]+)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
-            {
-                var option = Regex.Match(m.Groups[2].Value, "<option selected=\"selected\" value=\"([^\"]*)\"");
-                if (!option.Success) option = Regex.Match(m.Groups[2].Value, "<option[^>]*value=\"([^\"]*)\"");
-                if (option.Success) fields[m.Groups[1].Value] = WebUtility.HtmlDecode(option.Groups[1].Value);
-            }
-            for (int i = 0; i < changes.Length - 1; i += 2) fields[changes[i]] = changes[i + 1];
-            return fields;
-        }
 
         internal static HttpResponseMessage Post(HttpClient client, string url, string page, params string[] changes)
         {
@@ -89,7 +36,7 @@ namespace Tests
         [Fact]
         public void StatisticMadeFromADefinitionRunsInTheBackgroundAndIsDownloadedFromTheOverview()
         {
-            string name = Unique("Gruppen "), title = Unique("Gruppen Dezember ");
+            string name = Unique("Gruppen ", 6), title = Unique("Gruppen Dezember ", 6);
             Definition(name);
             var client = Admin();
 
@@ -103,7 +50,7 @@ namespace Tests
             Assert.Contains("StatSelection1$rptMainSelection$ctl00$selValue", page);
 
             // StatSelection: the date criterion, then generate: a background thread runs the definition's procedure
-            string recipient = Unique("stat") + "@example.com";
+            string recipient = Unique("stat", 6) + "@example.com";
             page = Html(Post(client, Stat + "StartPage.aspx", page, "StatSelection1$rptMainSelection$ctl00$selValue", "01.12.2026",
                 "StatSelection1$cboSwitch", "on", "StatSelection1$txtRecipients", recipient, "StatSelection1$btnGenerate", "Erstellen"));
             Assert.Contains("document.location='ListStats.aspx?currentView=vwListStatsOverview'", page);
@@ -134,7 +81,7 @@ namespace Tests
         [Fact]
         public void RunningStatisticIsNotStartedTwiceAndAnUnknownOneHasNoFile()
         {
-            string name = Unique("Gruppen ");
+            string name = Unique("Gruppen ", 6);
             int definition = Definition(name);
             var copy = new SqlParameter("@oStatID", System.Data.SqlDbType.BigInt) { Direction = System.Data.ParameterDirection.Output };
             using (var conn = new SqlConnection(Site.Dsn))
@@ -162,7 +109,7 @@ namespace Tests
         [Fact]
         public void FinishedStatisticIsDeletedFromTheOverviewAfterTheQuestion()
         {
-            string title = Unique("Alt ");
+            string title = Unique("Alt ", 6);
             Scalar("INSERT INTO STAT_Data_Statistic (StatisticName, StatisticTitle, Output_FileName, fk_STAT_Code_StatisticStatus_id, fk_CONT_Contact_id_Creator, Date_End) " +
                 "VALUES ('Gruppen', @t, 'Statistic_old', 2, 1, CURRENT_TIMESTAMP)", new SqlParameter("@t", title));
             var client = Admin();

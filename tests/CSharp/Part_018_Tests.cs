@@ -1,8 +1,8 @@
 using System;
 using System.Collections.Generic;
-using System.Data.SqlClient;
 using System.Net.Http;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -14,24 +14,6 @@ namespace Tests
     {
         const string Service = "WebServices/Vote.asmx/";
 
-        static object Scalar(string sql, params object[] nameValues)
-        {
-            using (var conn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, conn))
-            {
-                for (int i = 0; i < nameValues.Length; i += 2) cmd.Parameters.AddWithValue((string)nameValues[i], nameValues[i + 1] ?? DBNull.Value);
-                conn.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
-
-        static int NewObj(string name, int classId, int parentId, int status = 1)
-        {
-            int id = Convert.ToInt32(Scalar("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, @c, @n); SELECT last_insert_rowid()", "@n", name, "@c", classId));
-            Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (@p, @o, 1, @s, 1)", "@p", parentId, "@o", id, "@s", status);
-            return id;
-        }
-
         /// <summary>A published voting page under a new parent page, its voting open until dateTo; returns
         /// (parent page, voting page, question 1, its answer, question 2).</summary>
         static int[] VotingPage(string dateTo)
@@ -40,7 +22,7 @@ namespace Tests
             int page = NewObj("vote", 3, parent, 3);
             int container = NewObj("content", 4, page);
             int voting = NewObj("voting", 75, container);
-            Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) SELECT @o, obj_prop_field_id, 0, @v FROM OBJ_PROP_FIELD WHERE propertyname = 'DateTo'", "@o", voting, "@v", dateTo);
+            SetProperty(voting, "DateTo", dateTo);
             int question1 = NewObj("q1", 44, container);
             int answer = NewObj("a1", 45, question1);
             int question2 = NewObj("q2", 44, container);

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using System.Data.SqlClient;
 using System.Net;
 using System.Net.Http;
 using System.Text.RegularExpressions;
@@ -34,16 +33,7 @@ namespace Tests
             return client.PostAsync(url, new FormUrlEncodedContent(form)).Result;
         }
 
-        static object Scalar(string sql, string value)
-        {
-            using (var cn = new SqlConnection(Site.Dsn))
-            {
-                cn.Open();
-                var cmd = new SqlCommand(sql, cn);
-                cmd.Parameters.AddWithValue("@value", value);
-                return cmd.ExecuteScalar();
-            }
-        }
+        static object Scalar(string sql, string value) { return Site.Scalar(sql, "@value", value); }
 
         static string Status(string email)
         {

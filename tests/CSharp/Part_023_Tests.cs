@@ -1,6 +1,4 @@
 using System;
-using System.Collections.Generic;
-using System.Data.SqlClient;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
@@ -8,6 +6,7 @@ using System.Net;
 using System.Net.Http;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -23,54 +22,11 @@ namespace Tests
         const string Settings = "ContentUpdate/tool/Product/ProductSettings.aspx";
         const string Details = "ContentUpdate/tool/Product/ProductDetails.aspx";
 
-        static HttpClient LoggedIn()
-        {
-            var client = Site.Client(false, new CookieContainer());
-            var login = Fields(client.GetAsync("ContentUpdate/tool/Login.aspx").Result.Content.ReadAsStringAsync().Result);
-            login["Login1$UserName"] = "admin"; login["Login1$Password"] = "admin"; login["Login1$LoginButton"] = "Login";
-            Assert.Equal(HttpStatusCode.Redirect, client.PostAsync("ContentUpdate/tool/Login.aspx", new FormUrlEncodedContent(login)).Result.StatusCode);
-            return client;
-        }
-
-        /// <summary>The values a browser posts back from the page: hidden and text fields, checked boxes, the selected options.</summary>
-        static Dictionary<string, string> Fields(string html)
-        {
-            var f = new Dictionary<string, string>();
-            foreach (Match m in Regex.Matches(html, "<input([^>]*)>"))
-            {
-                string a = m.Groups[1].Value, type = Attr(a, "type") ?? "text", name = Attr(a, "name");
-                if (name == null || type == "submit" || type == "image" || (type == "checkbox" && !a.Contains("checked"))) continue;
-                f[name] = Attr(a, "value") ?? (type == "checkbox" ? "on" : "");
-            }
-            foreach (Match m in Regex.Matches(html, "<select[^>]*name=\"([^\"]*)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
-            {
-                var o = Regex.Match(m.Groups[2].Value, "<option selected=\"selected\" value=\"([^\"]*)\"");
-                if (!o.Success) o = Regex.Match(m.Groups[2].Value, "<option[^>]*value=\"([^\"]*)\"");
-                if (o.Success) f[WebUtility.HtmlDecode(m.Groups[1].Value)] = WebUtility.HtmlDecode(o.Groups[1].Value);
-            }
-            return f;
-        }
-
-        static string Attr(string tag, string name)
-        {
-            var m = Regex.Match(tag, "\\b" + name + "=\"([^\"]*)\"");
-            return m.Success ? WebUtility.HtmlDecode(m.Groups[1].Value) : null;
-        }
-
         static string Get(HttpClient client, string url)
         {
             var page = client.GetAsync(url).Result;
             Assert.Equal(HttpStatusCode.OK, page.StatusCode);
             return page.Content.ReadAsStringAsync().Result;
-        }
-
-        /// <summary>Loads the page, then posts it back with the given field values and the button that was pressed.</summary>
-        static HttpResponseMessage PostBack(HttpClient client, string url, params string[] values)
-        {
-            var f = Fields(Get(client, url));
-            for (int i = 0; i < values.Length; i += 2)
-                if (values[i + 1] == null) f.Remove(values[i]); else f[values[i]] = values[i + 1];
-            return client.PostAsync(url, new FormUrlEncodedContent(f)).Result;
         }
 
         /// <summary>The page a redirect of the back end leads to.</summary>
@@ -85,26 +41,15 @@ namespace Tests
             return WebUtility.HtmlDecode(Regex.Match(html, "id=\"" + id + "\"[^>]*>([^<]*)<").Groups[1].Value);
         }
 
-        static object Scalar(string sql, params object[] values)
-        {
-            using (var cn = new SqlConnection(Site.Dsn))
-            {
-                cn.Open();
-                var cmd = new SqlCommand(sql, cn);
-                for (int i = 0; i < values.Length; i++) cmd.Parameters.AddWithValue("@p" + i, values[i]);
-                return cmd.ExecuteScalar();
-            }
-        }
-
         static long TypeId(string name)
         {
-            return Convert.ToInt64(Scalar("SELECT fk_PROD_code_Download_Type_id FROM PROD_code_Download_Type_Name WHERE fk_language_id = 0 AND downloadTypeName = @p0", name));
+            return Convert.ToInt64(ScalarP("SELECT fk_PROD_code_Download_Type_id FROM PROD_code_Download_Type_Name WHERE fk_language_id = 0 AND downloadTypeName = @p0", name));
         }
 
         [Fact]
         public void DownloadTypesListSavesANewTypeAndRefusesANameThatIsTaken()
         {
-            using (var client = LoggedIn())
+            using (var client = Admin())
             {
                 string list = Get(client, Settings + "?tab=0");
                 Assert.Contains("<td>Datenblatt</td><td>Aktiv</td>", list);
@@ -120,14 +65,14 @@ namespace Tests
                 var taken = PostBack(client, Settings + "?tab=0", "ctl01$txtTypeName", "Handbuch", "ctl01$ddlStatus", "True", "ctl01$btnSave", "Speichern");
                 Assert.Contains("msg=exist", taken.Headers.Location.OriginalString);
                 Assert.Equal("Ein Eintrag mit diesem Namen existiert bereits", Text(Follow(client, taken), "ctl01_lblMessage"));
-                Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM PROD_code_Download_Type_Name WHERE downloadTypeName = 'Handbuch'")));
+                Assert.Equal(1L, Convert.ToInt64(ScalarP("SELECT COUNT(*) FROM PROD_code_Download_Type_Name WHERE downloadTypeName = 'Handbuch'")));
             }
         }
 
         [Fact]
         public void EditingADownloadTypeFromTheListChangesItsNameAndStatus()
         {
-            using (var client = LoggedIn())
+            using (var client = Admin())
             {
                 PostBack(client, Settings, "ctl01$txtTypeName", "Zeichnung 023", "ctl01$ddlStatus", "True", "ctl01$btnSave", "Speichern");
                 long id = TypeId("Zeichnung 023");
@@ -145,21 +90,21 @@ namespace Tests
                 var saved = PostBack(client, Settings + "?detaid=" + id, "ctl01$txtTypeName", "Zeichnungen 023", "ctl01$ddlStatus", "False", "ctl01$btnSave", "Speichern");
                 Assert.Contains("msg=ok", saved.Headers.Location.OriginalString);
                 Assert.Equal(id, TypeId("Zeichnungen 023"));
-                Assert.False(Convert.ToBoolean(Scalar("SELECT active FROM PROD_code_Download_Type WHERE PROD_code_Download_Type_id = @p0", id)));
+                Assert.False(Convert.ToBoolean(ScalarP("SELECT active FROM PROD_code_Download_Type WHERE PROD_code_Download_Type_id = @p0", id)));
             }
         }
 
         [Fact]
         public void ProductDetailsSavesANewProductWithItsDescription()
         {
-            using (var client = LoggedIn())
+            using (var client = Admin())
             {
                 var saved = PostBack(client, Details, "ctrlBasic$txtProductNr", "N-023", "ctrlBasic$txtProductName", "Filter 023",
                     "ctrlBasic$cbActive", "on", "ctrlBasic$cbProduct", "on", "wDesc", "<p>Feinfilter</p>", "ctrlBasic$btnSave", "Speichern");
                 Assert.Equal(HttpStatusCode.OK, saved.StatusCode);
-                long id = Convert.ToInt64(Scalar("SELECT PROD_base_Product_id FROM PROD_base_Product WHERE product_nr = 'N-023'"));
+                long id = Convert.ToInt64(ScalarP("SELECT PROD_base_Product_id FROM PROD_base_Product WHERE product_nr = 'N-023'"));
                 Assert.Equal("Eintrag " + id + " wurde gespeichert", Text(saved.Content.ReadAsStringAsync().Result, "ctrlBasic_lbMessage"));
-                Assert.Equal("Filter 023|<p>Feinfilter</p>|1", Scalar("SELECT n.product_name || '|' || n.description || '|' || p.active FROM PROD_base_Product p " +
+                Assert.Equal("Filter 023|<p>Feinfilter</p>|1", ScalarP("SELECT n.product_name || '|' || n.description || '|' || p.active FROM PROD_base_Product p " +
                     "JOIN PROD_base_Product_Name n ON n.fk_PROD_base_Product_id = p.PROD_base_Product_id AND n.fk_language_id = 0 WHERE p.PROD_base_Product_id = @p0", id));
 
                 // reopened, the form holds the product and its description editor the saved text
@@ -173,7 +118,7 @@ namespace Tests
         [Fact]
         public void ProductSearchOpensASingleHitListsSeveralAndReportsNone()
         {
-            using (var client = LoggedIn())
+            using (var client = Admin())
             {
                 var one = PostBack(client, Details, "ctrlBasic$txtProductNr", "V-200", "ctrlBasic$btnSearchProductNr.x", "1", "ctrlBasic$btnSearchProductNr.y", "1");
                 Assert.Equal("/ContentUpdate/tool/Product/ProductDetails.aspx?prodid=2&subtab=0", one.Headers.Location.OriginalString);
@@ -194,29 +139,29 @@ namespace Tests
         [Fact]
         public void DeletingAProductAfterConfirmingHidesIt()
         {
-            using (var client = LoggedIn())
+            using (var client = Admin())
             {
                 PostBack(client, Details, "ctrlBasic$txtProductNr", "D-023", "ctrlBasic$txtProductName", "Weg 023", "ctrlBasic$btnSave", "Speichern");
-                long id = Convert.ToInt64(Scalar("SELECT PROD_base_Product_id FROM PROD_base_Product WHERE product_nr = 'D-023'"));
+                long id = Convert.ToInt64(ScalarP("SELECT PROD_base_Product_id FROM PROD_base_Product WHERE product_nr = 'D-023'"));
                 string url = Details + "?prodid=" + id;
 
                 var asked = PostBack(client, url, "ctrlBasic$btnDelete", "Löschen");
                 string confirm = asked.Content.ReadAsStringAsync().Result;
                 Assert.Contains("ctrlBasic$btnComfirmDelete_Delete", confirm);
-                Assert.Equal(0L, Convert.ToInt64(Scalar("SELECT hide FROM PROD_base_Product WHERE PROD_base_Product_id = @p0", id)));
+                Assert.Equal(0L, Convert.ToInt64(ScalarP("SELECT hide FROM PROD_base_Product WHERE PROD_base_Product_id = @p0", id)));
 
                 // deleted, the page starts an empty form on the same sub tab
                 var f = Fields(confirm); f["ctrlBasic$btnComfirmDelete_Delete"] = "Löschen";
                 var done = client.PostAsync(url, new FormUrlEncodedContent(f)).Result;
                 Assert.Equal("/ContentUpdate/tool/Product/ProductDetails.aspx?subtab=0", done.Headers.Location.OriginalString);
-                Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT hide FROM PROD_base_Product WHERE PROD_base_Product_id = @p0", id)));
+                Assert.Equal(1L, Convert.ToInt64(ScalarP("SELECT hide FROM PROD_base_Product WHERE PROD_base_Product_id = @p0", id)));
                 Assert.DoesNotContain("value=\"D-023\"", Get(client, url));
             }
         }
         [Fact]
         public void CategoryTreeAddsAChildUnderTheChosenCategory()
         {
-            using (var client = LoggedIn())
+            using (var client = Admin())
             {
                 string url = Settings + "?tab=2";
                 var f = Fields(Get(client, url));
@@ -235,9 +180,9 @@ namespace Tests
                 child["ctl01$txtName"] = "Tauchpumpen 023"; child["ctl01$cbProductSwitch"] = "on"; child["ctl01$ddlStatus"] = "True";
                 child["ctl01$txtPosition"] = "1"; child["ctl01$btnSave"] = "Speichern";
                 var saved = client.PostAsync(url, new FormUrlEncodedContent(child)).Result;
-                long id = Convert.ToInt64(Scalar("SELECT fk_PROD_base_Category_id FROM PROD_base_Category_Name WHERE categoryName = 'Tauchpumpen 023'"));
+                long id = Convert.ToInt64(ScalarP("SELECT fk_PROD_base_Category_id FROM PROD_base_Category_Name WHERE categoryName = 'Tauchpumpen 023'"));
                 Assert.Equal("/ContentUpdate/tool/Product/ProductSettings.aspx?tab=2&detaid=" + id + "&msg=ok", saved.Headers.Location.OriginalString);
-                Assert.Equal(3L, Convert.ToInt64(Scalar("SELECT fk_PROD_base_Category_id_parent FROM PROD_base_Category_Relation WHERE fk_PROD_base_Category_id_child = @p0", id)));
+                Assert.Equal(3L, Convert.ToInt64(ScalarP("SELECT fk_PROD_base_Category_id_parent FROM PROD_base_Category_Relation WHERE fk_PROD_base_Category_id_child = @p0", id)));
                 Assert.Contains(">Tauchpumpen 023</a>", Follow(client, saved));
             }
         }
@@ -245,7 +190,7 @@ namespace Tests
         [Fact]
         public void ANewSpecificationValueIsListedAndOfferedForItsType()
         {
-            using (var client = LoggedIn())
+            using (var client = Admin())
             {
                 var saved = PostBack(client, Settings + "?tab=4", "ctl01$ddlType", "2", "ctl01$txtSpecificationName", "Titan 023",
                     "ctl01$ddlStatus", "True", "ctl01$btnSave", "Speichern");
@@ -263,7 +208,7 @@ namespace Tests
         [Fact]
         public void AProductsSpecificationIsChosenFromItsListAndChanged()
         {
-            using (var client = LoggedIn())
+            using (var client = Admin())
             {
                 string url = Details + "?prodid=2&subtab=1";
                 string list = Get(client, url);
@@ -272,14 +217,14 @@ namespace Tests
 
                 var f = Fields(list); f["__EVENTTARGET"] = "ctl01$gvSpecification"; f["__EVENTARGUMENT"] = "Select$1";
                 var chosen = client.PostAsync(url, new FormUrlEncodedContent(f)).Result;
-                long id = Convert.ToInt64(Scalar("SELECT PROD_base_Product_Specification_id FROM PROD_base_Product_Specification WHERE fk_PROD_base_Product_id = 2 AND fk_PROD_code_Specification_id = 3"));
+                long id = Convert.ToInt64(ScalarP("SELECT PROD_base_Product_Specification_id FROM PROD_base_Product_Specification WHERE fk_PROD_base_Product_id = 2 AND fk_PROD_code_Specification_id = 3"));
                 Assert.Equal("/ContentUpdate/tool/Product/ProductDetails.aspx?prodid=2&subtab=1&detaid=" + id, chosen.Headers.Location.OriginalString);
                 string detail = Follow(client, chosen);
                 Assert.Equal("Messing", Fields(detail)["ctl01$txtSpecification"]);
 
                 var saved = PostBack(client, url + "&detaid=" + id, "ctl01$hfSpecificationID", "2", "ctl01$txtSpecification", "Edelstahl", "ctrlBasic$btnSave", "Speichern");
                 Assert.Contains("msg=ok", saved.Headers.Location.OriginalString);
-                Assert.Equal(2L, Convert.ToInt64(Scalar("SELECT fk_PROD_code_Specification_id FROM PROD_base_Product_Specification WHERE PROD_base_Product_Specification_id = @p0", id)));
+                Assert.Equal(2L, Convert.ToInt64(ScalarP("SELECT fk_PROD_code_Specification_id FROM PROD_base_Product_Specification WHERE PROD_base_Product_Specification_id = @p0", id)));
             }
         }
         [Fact]
@@ -292,7 +237,7 @@ namespace Tests
                 bmp.Save(ms, ImageFormat.Png);
                 png = ms.ToArray();
             }
-            using (var client = LoggedIn())
+            using (var client = Admin())
             {
                 string url = "ContentUpdate/tool/Product/product_imageupload.aspx?fi=&lang=0";
                 // the part names quoted, as a browser sends them (Mono's form parser takes no others)
@@ -314,7 +259,7 @@ namespace Tests
         [Fact]
         public void AProductsCategoriesAreTheCheckedOnes()
         {
-            using (var client = LoggedIn())
+            using (var client = Admin())
             {
                 string url = Details + "?prodid=2&subtab=7";
                 // Kugelventil: Ventile (tree path 0_1) and Renmenex (1_0) checked; Pumpen (0_0) is added, Renmenex dropped
@@ -325,14 +270,14 @@ namespace Tests
                 f["ctl01_trvCategories_cs_0_0"] = "on"; f.Remove("ctl01_trvCategories_cs_1_0"); f["ctrlBasic$btnSave"] = "Speichern";
                 string saved = client.PostAsync(url, new FormUrlEncodedContent(f)).Result.Content.ReadAsStringAsync().Result;
                 Assert.Equal("Eintrag 2 wurde gespeichert", Text(saved, "ctrlBasic_lbMessage"));
-                Assert.Equal("3,4", Scalar("SELECT GROUP_CONCAT(fk_PROD_base_Category_id) FROM (SELECT fk_PROD_base_Category_id FROM PROD_base_Product_Category " +
+                Assert.Equal("3,4", ScalarP("SELECT GROUP_CONCAT(fk_PROD_base_Category_id) FROM (SELECT fk_PROD_base_Category_id FROM PROD_base_Product_Category " +
                     "WHERE fk_PROD_base_Product_id = 2 AND product_accessories_switch = 1 AND hide = 0 ORDER BY fk_PROD_base_Category_id)"));
             }
         }
         [Fact]
         public void ANewArticleIsSavedWithItsDescriptionAndListed()
         {
-            using (var client = LoggedIn())
+            using (var client = Admin())
             {
                 string url = Details + "?prodid=1&subtab=3";
                 Assert.Contains("<td>P-100-230</td><td>Kreiselpumpe 230 V</td>", Get(client, url));
@@ -341,9 +286,9 @@ namespace Tests
 
                 var saved = PostBack(client, url + "&detaid=-1", "ctl01$txtArticleNr", "P-100-023", "ctl01$txtArticleName", "Kreiselpumpe 023",
                     "ctl01$txtPosition", "2", "wArticleDesc", "<p>Sonderspannung</p>", "ctrlBasic$btnSave", "Speichern");
-                long id = Convert.ToInt64(Scalar("SELECT PROD_base_Article_id FROM PROD_base_Article WHERE article_nr = 'P-100-023'"));
+                long id = Convert.ToInt64(ScalarP("SELECT PROD_base_Article_id FROM PROD_base_Article WHERE article_nr = 'P-100-023'"));
                 Assert.Equal("/ContentUpdate/tool/Product/ProductDetails.aspx?prodid=1&subtab=3&detaid=" + id + "&msg=ok", saved.Headers.Location.OriginalString);
-                Assert.Equal("Kreiselpumpe 023|<p>Sonderspannung</p>", Scalar("SELECT article_name || '|' || description FROM PROD_base_Article_Name WHERE fk_PROD_base_Article_id = @p0 AND fk_language_id = 0", id));
+                Assert.Equal("Kreiselpumpe 023|<p>Sonderspannung</p>", ScalarP("SELECT article_name || '|' || description FROM PROD_base_Article_Name WHERE fk_PROD_base_Article_id = @p0 AND fk_language_id = 0", id));
                 Assert.Contains("<td>P-100-023</td><td>Kreiselpumpe 023</td>", Follow(client, saved));
             }
         }

@@ -7,6 +7,7 @@ using System.Net.Http;
 using System.Text;
 using System.Web.Script.Serialization;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -16,17 +17,6 @@ namespace Tests
     public class Part_024_Tests
     {
         const string Shop = "WebServices/Public/Shop/";
-
-        static object Scalar(string sql, params SqlParameter[] p)
-        {
-            using (var conn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, conn))
-            {
-                cmd.Parameters.AddRange(p);
-                conn.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
 
         static string Call(HttpClient client, string handler, params string[] nameValues)
         {
@@ -38,8 +28,6 @@ namespace Tests
         }
 
         static string Json(object o) { return new JavaScriptSerializer().Serialize(o); }
-
-        static string Unique(string prefix) { return prefix + Guid.NewGuid().ToString("N").Substring(0, 8); }
 
         static int NewOrderNumber(HttpClient client)
         {

@@ -4,6 +4,7 @@ using System.Data.SqlClient;
 using System.Linq;
 using Renmenex.Shop;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -17,19 +18,6 @@ namespace Tests
             // 005's Utility keeps the DSN of the first read: read it from the test config
             Assert.NotEqual("", Renmenex.ContentUpdate.Utility.ConnString);
         }
-
-        static object Scalar(string sql, params SqlParameter[] p)
-        {
-            using (var conn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, conn))
-            {
-                cmd.Parameters.AddRange(p);
-                conn.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
-
-        static string Unique(string prefix) { return prefix + Guid.NewGuid().ToString("N").Substring(0, 8); }
 
         static Order NewOrderOfContact(int contactId, int productId, int quantity, int lineStatus)
         {

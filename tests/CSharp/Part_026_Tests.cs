@@ -1,8 +1,8 @@
 using System;
-using System.Data.SqlClient;
 using System.IO;
 using Renmenex.ContentUpdate;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -14,35 +14,6 @@ namespace Tests
         static Part_026_Tests()
         {
             Assert.NotEqual("", Utility.ConnString);
-        }
-
-        static object Scalar(string sql, params object[] nameValues)
-        {
-            using (var conn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, conn))
-            {
-                for (int i = 0; i < nameValues.Length; i += 2) cmd.Parameters.AddWithValue((string)nameValues[i], nameValues[i + 1] ?? DBNull.Value);
-                conn.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
-
-        static int NewId(string sql, params object[] nameValues)
-        {
-            return Convert.ToInt32(Scalar(sql + "; SELECT @@IDENTITY", nameValues));
-        }
-
-        static int NewObj(string name, int classId, int parentId, int relationType)
-        {
-            int id = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, @c, @n)", "@n", name, "@c", classId);
-            Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (@p, @o, @t, 1, 1)", "@p", parentId, "@o", id, "@t", relationType);
-            return id;
-        }
-
-        static void SetProperty(int objId, string name, string value)
-        {
-            Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) " +
-                   "SELECT @o, obj_prop_field_id, 0, @v FROM OBJ_PROP_FIELD WHERE propertyname = @n", "@o", objId, "@n", name, "@v", value);
         }
 
         /// <summary>The folder of that name in the web's root (setting webpath, which start.sh sets), made.</summary>
@@ -58,9 +29,9 @@ namespace Tests
         static int ExportList(string folder)
         {
             string tag = Guid.NewGuid().ToString("N").Substring(0, 8);
-            int list = NewObj("export" + tag, 7, 3, 1);
-            int master = NewObj("entry" + tag, 4, list, 2);
-            int file = NewObj("xls" + tag, 9, master, 1);
+            int list = NewObj("export" + tag, 7, 3);
+            int master = NewObj("entry" + tag, 4, list, type: 2);
+            int file = NewObj("xls" + tag, 9, master);
             SetProperty(file, "Filename", "Kontact_[Datetime].xls");
             SetProperty(file, "TemplatePath", "/" + folder + "/");
             return list;

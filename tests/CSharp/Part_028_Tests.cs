@@ -1,8 +1,8 @@
 using System;
-using System.Data.SqlClient;
 using System.Net;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -14,17 +14,6 @@ namespace Tests
     {
         private const string Reports = "tool/Reports/";
 
-        private static object Scalar(string sql, params object[] values)
-        {
-            using (var cn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, cn))
-            {
-                for (int i = 0; i < values.Length; i++) cmd.Parameters.AddWithValue("@p" + i, values[i]);
-                cn.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
-
         [Fact]
         public void Showreport_links_the_report_on_the_report_server_with_a_new_ticket_and_the_query_and_refuses_a_path()
         {
@@ -33,7 +22,7 @@ namespace Tests
             var link = Regex.Match(page, "<a href=\"(http://localhost/ReportServer\\?/Reports/RE_Accounting_Report&amp;rs:Command=Render&amp;owner=dbo&amp;ticket=(\\w+)[^\"]*)\"");
             Assert.True(link.Success, page);
             Assert.Contains("&amp;db=cu&amp;server=localhost&amp;accounting_id=7&amp;kunde=Zeitwerk&amp;lang=0", link.Groups[1].Value);
-            Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT status FROM RS_REPORT_SESSION WHERE rs_session = @p0", link.Groups[2].Value)));
+            Assert.Equal(1L, Convert.ToInt64(ScalarP("SELECT status FROM RS_REPORT_SESSION WHERE rs_session = @p0", link.Groups[2].Value)));
 
             page = b.Get(Reports + "showreport.aspx?report=..%2Fother%2Freport");
             Assert.NotEqual(HttpStatusCode.OK, b.Last.StatusCode);
@@ -45,9 +34,9 @@ namespace Tests
         public void Project_overview_lists_the_customers_projects_and_sub_projects_and_opens_the_report_for_them()
         {
             string name = "Statistik " + Guid.NewGuid().ToString("N").Substring(0, 6);
-            int company = Convert.ToInt32(Scalar("INSERT INTO NL_CONTACT (company, fk_contacttype_id, fk_contactstatus_id) VALUES (@p0, 2, 1); SELECT @@IDENTITY", name));
-            int project = Convert.ToInt32(Scalar("INSERT INTO MAIN_PROJECT (project_name, fk_company_id, project_state_type_id, active) VALUES ('Auswertung', @p0, 1, 1); SELECT @@IDENTITY", company));
-            int sub = Convert.ToInt32(Scalar("INSERT INTO SUB_PROJECT (fk_main_project_id, sub_project_name, active) VALUES (@p0, 'Analyse', 1); SELECT @@IDENTITY", project));
+            int company = Convert.ToInt32(ScalarP("INSERT INTO NL_CONTACT (company, fk_contacttype_id, fk_contactstatus_id) VALUES (@p0, 2, 1); SELECT @@IDENTITY", name));
+            int project = Convert.ToInt32(ScalarP("INSERT INTO MAIN_PROJECT (project_name, fk_company_id, project_state_type_id, active) VALUES ('Auswertung', @p0, 1, 1); SELECT @@IDENTITY", company));
+            int sub = Convert.ToInt32(ScalarP("INSERT INTO SUB_PROJECT (fk_main_project_id, sub_project_name, active) VALUES (@p0, 'Analyse', 1); SELECT @@IDENTITY", project));
             var b = new Part_033_Tests.Browser();
             string url = Reports + "Project_Overview.aspx";
             b.Get(url);

@@ -1,9 +1,9 @@
 using System;
 using System.Collections.Generic;
-using System.Data.SqlClient;
 using System.Net.Http;
 using System.Web.Script.Serialization;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -12,17 +12,6 @@ namespace Tests
     /// Data/GetUserAccess) and the searching helper (SearchingHelper/GetUrlContent), on the database at CU_DSN.</summary>
     public class Part_029_Tests
     {
-        static object Scalar(string sql, params object[] nameValues)
-        {
-            using (var conn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, conn))
-            {
-                for (int i = 0; i < nameValues.Length; i += 2) cmd.Parameters.AddWithValue((string)nameValues[i], nameValues[i + 1] ?? DBNull.Value);
-                conn.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
-
         static string Get(string path)
         {
             using (var client = Site.Client())

@@ -1,13 +1,13 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
-using System.Data.SqlClient;
 using System.Linq;
 using System.Net;
 using System.Net.Http;
 using System.Text;
 using System.Web.Script.Serialization;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -16,17 +16,6 @@ namespace Tests
     /// its exception filter, on the database at CU_DSN (the seed's survey 1 "Kundenzufriedenheit").</summary>
     public class Part_031_Tests
     {
-        static object Scalar(string sql, params object[] nameValues)
-        {
-            using (var conn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, conn))
-            {
-                for (int i = 0; i < nameValues.Length; i += 2) cmd.Parameters.AddWithValue((string)nameValues[i], nameValues[i + 1] ?? DBNull.Value);
-                conn.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
-
         static HttpResponseMessage Send(HttpMethod method, string path, string json = null)
         {
             using (var client = Site.Client())

@@ -1,11 +1,11 @@
 using System;
 using System.Collections.Generic;
-using System.Data.SqlClient;
 using System.Net;
 using System.Net.Http;
 using System.Text;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -18,30 +18,14 @@ namespace Tests
     {
         internal const string App = "ContentUpdate/";
 
-        private static object Scalar(string sql, params object[] values)
-        {
-            using (var cn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, cn))
-            {
-                for (int i = 0; i < values.Length; i++) cmd.Parameters.AddWithValue("@p" + i, values[i]);
-                cn.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
-
-        private static int NewId(string sql, params object[] values)
-        {
-            return Convert.ToInt32(Scalar(sql + "; SELECT @@IDENTITY", values));
-        }
-
         /// <summary>A customer (company) with one active project that has a sub-project and a service.</summary>
         private static int[] Customer(string name)
         {
-            int company = NewId("INSERT INTO NL_CONTACT (company, fk_contacttype_id, fk_contactstatus_id, city) VALUES (@p0, 2, 1, 'Bern')", name);
-            int project = NewId("INSERT INTO MAIN_PROJECT (project_name, fk_company_id, fk_cu_contact_id, project_state_type_id, active) VALUES (@p0, @p1, 1, 1, 1)", name + " Projekt", company);
-            int sub = NewId("INSERT INTO SUB_PROJECT (fk_main_project_id, sub_project_name, active, project_state_type_id, fk_project_state_type_id) VALUES (@p0, 'Konzept', 1, 1, 1)", project);
-            int type = NewId("INSERT INTO SERVICE_TYPE (service_name, active) VALUES ('Beratung', 1)");
-            int rate = NewId("INSERT INTO HOURLY_RATE (fk_main_project_id, fk_service_type_id, rate, active) VALUES (@p0, @p1, 150, 1)", project, type);
+            int company = NewIdP("INSERT INTO NL_CONTACT (company, fk_contacttype_id, fk_contactstatus_id, city) VALUES (@p0, 2, 1, 'Bern')", name);
+            int project = NewIdP("INSERT INTO MAIN_PROJECT (project_name, fk_company_id, fk_cu_contact_id, project_state_type_id, active) VALUES (@p0, @p1, 1, 1, 1)", name + " Projekt", company);
+            int sub = NewIdP("INSERT INTO SUB_PROJECT (fk_main_project_id, sub_project_name, active, project_state_type_id, fk_project_state_type_id) VALUES (@p0, 'Konzept', 1, 1, 1)", project);
+            int type = NewIdP("INSERT INTO SERVICE_TYPE (service_name, active) VALUES ('Beratung', 1)");
+            int rate = NewIdP("INSERT INTO HOURLY_RATE (fk_main_project_id, fk_service_type_id, rate, active) VALUES (@p0, @p1, 150, 1)", project, type);
             return new[] { company, project, sub, rate };
         }
 
@@ -151,8 +135,8 @@ namespace Tests
             b.Post("Leistungserfassung.aspx", "Timeform$TimeFromTextBox", "08:00", "Timeform$TimeToTextBox", "09:30",
                 "Timeform$ServiceDropDown", c[3].ToString(), "Timeform$StatusDropDown", "1", "Timeform$ReportTextBox", "Konzept besprochen",
                 "__EVENTTARGET", "Timeform$SaveButton");
-            Assert.Equal(90L, Convert.ToInt64(Scalar("SELECT duration FROM REPORT WHERE fk_company_id = @p0 AND reporttext = 'Konzept besprochen'", c[0])));
-            Assert.Equal((long)c[2], Convert.ToInt64(Scalar("SELECT fk_sub_project_id FROM REPORT WHERE fk_company_id = @p0", c[0])));
+            Assert.Equal(90L, Convert.ToInt64(ScalarP("SELECT duration FROM REPORT WHERE fk_company_id = @p0 AND reporttext = 'Konzept besprochen'", c[0])));
+            Assert.Equal((long)c[2], Convert.ToInt64(ScalarP("SELECT fk_sub_project_id FROM REPORT WHERE fk_company_id = @p0", c[0])));
             Assert.Contains("<td>08:00<br />09:30</td><td>" + name + "<br />" + name + " Projekt</td>", b.Page);
             Assert.Contains("<td>Konzept besprochen</td><td>01:30</td>", b.Page);
         }
@@ -170,8 +154,8 @@ namespace Tests
                 "Expenseform$CompanySuggestionBox$AutocompleteTextBox", name, "Expenseform$CompanySuggestionBox$HiddenIdentity", "provoke value");
             b.Async("Leistungserfassung.aspx", "ScriptManager1", "leftContent", "Expenseform$SaveButton",
                 "Expenseform$QuantityTextBox", "2", "Expenseform$AmountTextBox", "12.50", "Expenseform$DescriptionTextBox", "Bahnfahrt");
-            Assert.Equal(25.0, Convert.ToDouble(Scalar("SELECT quantity * amount FROM EXPENSE WHERE fk_company_id = @p0 AND description = 'Bahnfahrt'", c[0])));
-            Assert.Equal((long)c[1], Convert.ToInt64(Scalar("SELECT fk_main_project_id FROM EXPENSE WHERE fk_company_id = @p0", c[0])));
+            Assert.Equal(25.0, Convert.ToDouble(ScalarP("SELECT quantity * amount FROM EXPENSE WHERE fk_company_id = @p0 AND description = 'Bahnfahrt'", c[0])));
+            Assert.Equal((long)c[1], Convert.ToInt64(ScalarP("SELECT fk_main_project_id FROM EXPENSE WHERE fk_company_id = @p0", c[0])));
             Assert.Contains("<td>" + name + "</td><td>" + name + " Projekt</td><td>Bahnfahrt</td>", b.Page);
         }
 
@@ -179,9 +163,9 @@ namespace Tests
         public void Project_administration_refuses_a_project_without_name_and_creates_it_with_customer_and_contact()
         {
             string name = "Kunde " + Guid.NewGuid().ToString("N").Substring(0, 6);
-            int company = NewId("INSERT INTO NL_CONTACT (company, fk_contacttype_id, fk_contactstatus_id) VALUES (@p0, 2, 1)", name);
-            int person = NewId("INSERT INTO NL_CONTACT (firstname, surname, fk_contacttype_id, fk_contactstatus_id) VALUES ('Petra', 'Projekt', 1, 1)");
-            Scalar("INSERT INTO NL_RELATION (parent_contact_id, child_contact_id) VALUES (@p0, @p1)", company, person);
+            int company = NewIdP("INSERT INTO NL_CONTACT (company, fk_contacttype_id, fk_contactstatus_id) VALUES (@p0, 2, 1)", name);
+            int person = NewIdP("INSERT INTO NL_CONTACT (firstname, surname, fk_contacttype_id, fk_contactstatus_id) VALUES ('Petra', 'Projekt', 1, 1)");
+            ScalarP("INSERT INTO NL_RELATION (parent_contact_id, child_contact_id) VALUES (@p0, @p1)", company, person);
             var b = new Browser();
             b.Get("tool/Reporting/ProjectManagement.aspx");
             b.Post("tool/Reporting/ProjectManagement.aspx", "pf$KundeSuggestionBox$AutocompleteTextBox", name,
@@ -191,13 +175,13 @@ namespace Tests
             string filled = b.Page;
             b.Post("tool/Reporting/ProjectManagement.aspx", "pf$ProjectNameBox", "", "pf$VerrechnungDDL", "1", "__EVENTTARGET", "pf$SaveButton");
             Assert.Contains("id=\"pf_ProjectNameBox\" class=\" invalid\"", b.Page);
-            Assert.Equal(0L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM MAIN_PROJECT WHERE fk_company_id = @p0", company)));
+            Assert.Equal(0L, Convert.ToInt64(ScalarP("SELECT COUNT(*) FROM MAIN_PROJECT WHERE fk_company_id = @p0", company)));
 
             b.Page = filled;
             b.Post("tool/Reporting/ProjectManagement.aspx", "pf$ProjectNameBox", name + " Intranet", "pf$DauerVonBox", "01.01.2027", "pf$DauerBisBox", "31.12.2027",
                 "pf$VerrechnungDDL", "1", "pf$BeschreibungBox", "Neues Intranet", "__EVENTTARGET", "pf$SaveButton");
-            Assert.Equal((long)person, Convert.ToInt64(Scalar("SELECT fk_contact_id FROM MAIN_PROJECT WHERE fk_company_id = @p0 AND project_name = @p1", company, name + " Intranet")));
-            Assert.Equal("2027-01-01", Convert.ToDateTime(Scalar("SELECT startdate FROM MAIN_PROJECT WHERE fk_company_id = @p0", company)).ToString("yyyy-MM-dd"));
+            Assert.Equal((long)person, Convert.ToInt64(ScalarP("SELECT fk_contact_id FROM MAIN_PROJECT WHERE fk_company_id = @p0 AND project_name = @p1", company, name + " Intranet")));
+            Assert.Equal("2027-01-01", Convert.ToDateTime(ScalarP("SELECT startdate FROM MAIN_PROJECT WHERE fk_company_id = @p0", company)).ToString("yyyy-MM-dd"));
         }
 
         [Fact]
@@ -222,7 +206,7 @@ namespace Tests
         {
             string name = "Verbuchen " + Guid.NewGuid().ToString("N").Substring(0, 6);
             int[] c = Customer(name);
-            int report = NewId("INSERT INTO REPORT (fk_cu_contact_id, startdate, enddate, fk_report_state_type_id, reporttext, fk_company_id, fk_main_project_id, fk_sub_project_id, fk_service_type_id, profitable) " +
+            int report = NewIdP("INSERT INTO REPORT (fk_cu_contact_id, startdate, enddate, fk_report_state_type_id, reporttext, fk_company_id, fk_main_project_id, fk_sub_project_id, fk_service_type_id, profitable) " +
                 "VALUES (1, '2026-03-02 08:00:00', '2026-03-02 10:00:00', 1, 'Workshop', @p0, @p1, @p2, @p3, 1)", c[0], c[1], c[2], c[3]);
             var b = new Browser();
             b.Get("tool/Reporting/ProjectManagement.aspx");
@@ -232,8 +216,8 @@ namespace Tests
             string delta = b.Async("tool/Reporting/ProjectManagement.aspx", "scriptmanager1", "leftContent", "AccountingForm$VerbuchenButton",
                 "AccountingForm$DauerbisBox", "31.03.2026", "AccountingForm$StatusDDL", "2");
             Assert.Contains("|pageRedirect||/ContentUpdate/tool/reports/showreport.aspx?report=RE_Accounting_Report&accounting_id=", delta);
-            Assert.Equal(2L, Convert.ToInt64(Scalar("SELECT fk_report_state_type_id FROM REPORT WHERE report_id = @p0", report)));
-            Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM AccountingOperation WHERE customer_id = @p0", c[0])));
+            Assert.Equal(2L, Convert.ToInt64(ScalarP("SELECT fk_report_state_type_id FROM REPORT WHERE report_id = @p0", report)));
+            Assert.Equal(1L, Convert.ToInt64(ScalarP("SELECT COUNT(*) FROM AccountingOperation WHERE customer_id = @p0", c[0])));
         }
 
         [Fact]
@@ -248,7 +232,7 @@ namespace Tests
             content.Add(new ByteArrayContent(Encoding.UTF8.GetBytes("Sitzung 1")), "FileUploadControl", "protokoll.txt");
             string answer = b.Client.PostAsync(App + url, content).Result.Content.ReadAsStringAsync().Result;
             Assert.StartsWith("<script language='javascript'>filesChanged();window.close();</script>", answer);
-            Assert.Equal(support + "_protokoll_0.txt", Scalar("SELECT fullname FROM SUPPORT_FILES WHERE fk_support_id = @p0 AND filename = 'protokoll.txt'", support));
+            Assert.Equal(support + "_protokoll_0.txt", ScalarP("SELECT fullname FROM SUPPORT_FILES WHERE fk_support_id = @p0 AND filename = 'protokoll.txt'", support));
         }
 
         [Fact]
@@ -266,7 +250,7 @@ namespace Tests
             Assert.Equal("{\"d\":\"01:30\"}", call(b.Client, "GetTotalTime", "{\"start_time\":\"08:00\",\"end_time\":\"09:30\"}").Content.ReadAsStringAsync().Result);
             string control = "Grid" + Guid.NewGuid().ToString("N").Substring(0, 6);
             call(b.Client, "AddUserSetting", "{\"cu_contact_id\":1,\"page_id\":\"Leistungserfassung\",\"control_id\":\"" + control + "\",\"control_type\":\"GridView\",\"value\":7}");
-            Assert.Equal(7L, Convert.ToInt64(Scalar("SELECT value FROM CU_USER_SETTINGS WHERE control_id = @p0", control)));
+            Assert.Equal(7L, Convert.ToInt64(ScalarP("SELECT value FROM CU_USER_SETTINGS WHERE control_id = @p0", control)));
         }
     }
 }

@@ -1,5 +1,4 @@
 using System;
-using System.Data.SqlClient;
 using Renmenex.Product;
 using Xunit;
 
@@ -10,17 +9,6 @@ namespace Tests
     /// Seed (db/seed.sql, 034): download type 1 Datenblatt / Data sheet, 2 Handbuch / Manual.</summary>
     public class Part_034_Tests
     {
-        static void Execute(string sql, params object[] values)
-        {
-            using (var cn = new SqlConnection(Site.Dsn))
-            {
-                cn.Open();
-                var cmd = new SqlCommand(sql, cn);
-                for (int i = 0; i < values.Length; i++) cmd.Parameters.AddWithValue("@p" + i, values[i]);
-                cmd.ExecuteNonQuery();
-            }
-        }
-
         [Fact]
         public void DownloadTypeNameIsTakenOnlyByAnotherTypeOfTheSameLanguage()
         {
@@ -58,7 +46,7 @@ namespace Tests
         public void ImageSizeSettingGivesWidthBeforeHeight()
         {
             // pd_Images and the upload pages size images from settings such as PROD_Image_Size_ProductMnt ("WxH")
-            Execute("INSERT INTO cu_Settings (cu_key, cu_value) VALUES ('PROD_Test034_Size', '200x150')");
+            Site.Scalar("INSERT INTO cu_Settings (cu_key, cu_value) VALUES ('PROD_Test034_Size', '200x150')");
             int height = -1, width = -1;
             Utility.GetHeightWidth("PROD_Test034_Size", ref height, ref width);
             Assert.Equal(200, width);

@@ -6,6 +6,7 @@ using System.Linq;
 using System.Web;
 using Renmenex.Contact;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -19,17 +20,6 @@ namespace Tests
             // test makes a page request, after which Mono reads the settings of a web.config instead
             Assert.NotEqual("; ", DB.Connection);
             Assert.NotEqual("", Renmenex.ContentUpdate.Utility.ConnString);
-        }
-
-        static object Scalar(string sql, params SqlParameter[] p)
-        {
-            using (var conn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, conn))
-            {
-                cmd.Parameters.AddRange(p);
-                conn.Open();
-                return cmd.ExecuteScalar();
-            }
         }
 
         static void SaveNew(Contact contact)

@@ -5,6 +5,7 @@ using System.Globalization;
 using System.Threading;
 using Renmenex.Reporting;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -24,19 +25,6 @@ namespace Tests
         }
 
         public void Dispose() => Thread.CurrentThread.CurrentCulture = culture;
-
-        static object Scalar(string sql, params SqlParameter[] ps)
-        {
-            using (var cn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, cn))
-            {
-                cmd.Parameters.AddRange(ps);
-                cn.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
-
-        static int NewId(string sql, params SqlParameter[] ps) => Convert.ToInt32(Scalar(sql + "; SELECT @@IDENTITY", ps));
 
         /// <summary>A project of the seeded company Muster AG (036's contact 1) with a sub-project and the service
         /// "Beratung" at 150 an hour; returns the hourly rate's id, which a time entry names as its service.</summary>

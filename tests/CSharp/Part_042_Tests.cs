@@ -1,11 +1,11 @@
 using System;
 using System.Collections.Generic;
-using System.Data.SqlClient;
 using System.IO;
 using System.Net;
 using System.Net.Http;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -15,23 +15,6 @@ namespace Tests
     public class Part_042_Tests
     {
         const string Page = "MapSearch/Default.aspx";
-
-        static object Scalar(string sql, params object[] nameValues)
-        {
-            using (var conn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, conn))
-            {
-                for (int i = 0; i < nameValues.Length; i += 2) cmd.Parameters.AddWithValue((string)nameValues[i], nameValues[i + 1] ?? DBNull.Value);
-                conn.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
-
-        static string Html(HttpResponseMessage response)
-        {
-            Assert.Equal(HttpStatusCode.OK, response.StatusCode);
-            return response.Content.ReadAsStringAsync().Result;
-        }
 
         /// <summary>what a browser posts back from the page: its inputs (checked boxes only, no buttons), with changes
         /// (a value of null unchecks a box)</summary>
@@ -59,11 +42,6 @@ namespace Tests
         static long Count(string where, params object[] nameValues)
         {
             return Convert.ToInt64(Scalar("SELECT COUNT(*) FROM FILIALE_ADRESSE WHERE " + where, nameValues));
-        }
-
-        static string Unique(string prefix)
-        {
-            return prefix + Guid.NewGuid().ToString("N").Substring(0, 8);
         }
 
         [Fact]
@@ -137,11 +115,6 @@ namespace Tests
             Assert.Contains("fil[" + i + "][\"Laenge\"] = 7.5886;", live);
             Assert.Contains("fil[" + i + "][\"Strasse\"] = \"Hauptgasse &quot;5&quot;\";", live);
             Assert.Contains("fil[" + i + "][\"FilialeTyp\"] = \"0,0,0,1,0,0\";", live);
-        }
-
-        static int NewId(string sql, params object[] nameValues)
-        {
-            return Convert.ToInt32(Scalar(sql + "; SELECT last_insert_rowid()", nameValues));
         }
 
         [Fact]

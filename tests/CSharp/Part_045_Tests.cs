@@ -4,8 +4,8 @@ using System.Data.SqlClient;
 using System.Net;
 using System.Net.Http;
 using System.Text;
-using System.Text.RegularExpressions;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -16,25 +16,6 @@ namespace Tests
     {
         const string Tool = "ContentUpdate/tool/";
         const string Shop = Tool + "ShopAdmin/";
-
-        static object Scalar(string sql, params SqlParameter[] p)
-        {
-            using (var conn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, conn))
-            {
-                cmd.Parameters.AddRange(p);
-                conn.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
-
-        static string Unique(string prefix) { return prefix + Guid.NewGuid().ToString("N").Substring(0, 6); }
-
-        static string Html(HttpResponseMessage response)
-        {
-            Assert.Equal(HttpStatusCode.OK, response.StatusCode);
-            return response.Content.ReadAsStringAsync().Result;
-        }
 
         /// <summary>a client of the back end, logged in as admin when the back end sends it to its login</summary>
         static HttpClient Admin()
@@ -48,29 +29,6 @@ namespace Tests
                     "Login1$UserName", "admin", "Login1$Password", "admin", "Login1$LoginButton", "Login"))).Wait();
             }
             return client;
-        }
-
-        /// <summary>what a browser posts back from the page: its inputs (checked boxes only, no buttons), each list's
-        /// selected option, with changes</summary>
-        static Dictionary<string, string> Form(string page, params string[] changes)
-        {
-            var fields = new Dictionary<string, string>();
-            foreach (Match m in Regex.Matches(page, "<input([^>]*)>"))
-            {
-                var name = Regex.Match(m.Groups[1].Value, "name=\"([^\"]+)\"");
-                var value = Regex.Match(m.Groups[1].Value, "value=\"([^\"]*)\"");
-                string type = Regex.Match(m.Groups[1].Value, "type=\"([^\"]+)\"").Groups[1].Value;
-                if (!name.Success || type == "submit" || type == "image" || ((type == "checkbox" || type == "radio") && !m.Value.Contains("checked"))) continue;
-                fields[name.Groups[1].Value] = WebUtility.HtmlDecode(value.Groups[1].Value);
-            }
-            foreach (Match m in Regex.Matches(page, "<select name=\"([^\"]+)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
-            {
-                var option = Regex.Match(m.Groups[2].Value, "<option selected=\"selected\" value=\"([^\"]*)\"");
-                if (!option.Success) option = Regex.Match(m.Groups[2].Value, "<option[^>]*value=\"([^\"]*)\"");
-                if (option.Success) fields[m.Groups[1].Value] = WebUtility.HtmlDecode(option.Groups[1].Value);
-            }
-            for (int i = 0; i < changes.Length - 1; i += 2) fields[changes[i]] = changes[i + 1];
-            return fields;
         }
 
         static string Post(HttpClient client, string url, string page, params string[] changes)
@@ -96,7 +54,7 @@ namespace Tests
                 // tab 2: a manufacturer; picking one in the list fills the form
                 url = Shop + "ShopFieldsAdmin.aspx?tab=2&obj_id=2";
                 page = Html(client.GetAsync(url).Result);
-                string name = Unique("Hersteller ");
+                string name = Unique("Hersteller ", 6);
                 page = Post(client, url, page, "ManufacturerAdminControl$ManufacturerTextBox", name, "ManufacturerAdminControl$SaveButton", "Speichern");
                 Assert.Contains(name, page);
                 Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM SHOP_MANUFACTURER WHERE manufacturer = @n", new SqlParameter("n", name))));
@@ -118,7 +76,7 @@ namespace Tests
             {
                 string url = Shop + "ProductAdmin.aspx?obj_id=2";
                 string page = Html(client.GetAsync(url).Result);
-                string nr = Unique("T-");
+                string nr = Unique("T-", 6);
                 Post(client, url, page, "ArticleAdminControl$ArtNrTextBox", nr, "ArticleAdminControl$PriceTextBox", "12.5",
                     "ArticleAdminControl$TitleTextBox", "Testartikel " + nr, "ArticleAdminControl$MwStDropDownList", "2",
                     "ArticleAdminControl$SaveButton", "Speichern");
@@ -129,7 +87,7 @@ namespace Tests
 
                 // an article number nobody has
                 page = Html(client.GetAsync(url).Result);
-                page = Post(client, url, page, "ArticleAdminControl$ArtNrTextBox", Unique("X-"),
+                page = Post(client, url, page, "ArticleAdminControl$ArtNrTextBox", Unique("X-", 6),
                     "ArticleAdminControl$ArtNrSearchButton.x", "1", "ArticleAdminControl$ArtNrSearchButton.y", "1");
                 Assert.Contains("Kein Datensatz", page);
 
@@ -151,7 +109,7 @@ namespace Tests
             var order = new Renmenex.Shop.Order();
             order.CreateNewOrder();
             order.ContactID = 2;
-            order.Comment = Unique("Kontaktbestellung ");
+            order.Comment = Unique("Kontaktbestellung ", 6);
             order.SaveOrder();
             Renmenex.Shop.SimpleOrderProduct.SaveListOfSimpleOrderProducts(new List<Renmenex.Shop.SimpleOrderProduct> {
                 new Renmenex.Shop.SimpleOrderProduct { ProductId = 3, Quantity = 1, Price = 480, Total = 480, ProductName = "Redaktionskurs" } }, order.OrderID);

@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using System.Data.SqlClient;
 using System.Linq;
 using System.Net;
 using System.Net.Http;
@@ -72,11 +71,7 @@ namespace Tests
         [Fact]
         public void LoginFormLocksAfterThreeFailedLoginsInARow()
         {
-            using (var cn = new SqlConnection(Site.Dsn))
-            {
-                cn.Open();
-                new SqlCommand("DELETE FROM NL_CONTACT_LOGINFORM WHERE fk_form_id = 47", cn).ExecuteNonQuery();
-            }
+            Site.Scalar("DELETE FROM NL_CONTACT_LOGINFORM WHERE fk_form_id = 47");
             // a right login clears the count of failed ones
             using (var client = Site.Client())
             {

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using System.Data.SqlClient;
 using System.Net;
 using System.Net.Http;
 using System.Text;
@@ -36,16 +35,7 @@ namespace Tests
             }
         }
 
-        static object Scalar(string sql, string user)
-        {
-            using (var conn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, conn))
-            {
-                cmd.Parameters.AddWithValue("@u", user);
-                conn.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
+        static object Scalar(string sql, string user) { return Site.Scalar(sql, "@u", user); }
 
         // the hash of the link in the last mail to the user
         static string MailedHash(string user)

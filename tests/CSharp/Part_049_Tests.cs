@@ -1,11 +1,11 @@
 using System;
 using System.Collections.Generic;
-using System.Data.SqlClient;
 using System.IO;
 using System.Net;
 using System.Net.Http;
 using System.Text;
 using Xunit;
+using static Tests.Site;
 
 namespace Tests
 {
@@ -15,30 +15,6 @@ namespace Tests
     /// the public site's folder (published) or from the database store (FileStore 1).</summary>
     public class Part_049_Tests
     {
-        static object Scalar(string sql, params object[] nameValues)
-        {
-            using (var conn = new SqlConnection(Site.Dsn))
-            using (var cmd = new SqlCommand(sql, conn))
-            {
-                for (int i = 0; i < nameValues.Length; i += 2) cmd.Parameters.AddWithValue((string)nameValues[i], nameValues[i + 1] ?? DBNull.Value);
-                conn.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
-
-        static int NewObj(string name, int classId, int parentId, int status)
-        {
-            int id = Convert.ToInt32(Scalar("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, @c, @n); SELECT last_insert_rowid()", "@n", name, "@c", classId));
-            Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (@p, @o, 1, @s, 1)", "@p", parentId, "@o", id, "@s", status);
-            return id;
-        }
-
-        static void SetProperty(int objId, string name, string value)
-        {
-            Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) " +
-                   "SELECT @o, obj_prop_field_id, 0, @v FROM OBJ_PROP_FIELD WHERE propertyname = @n", "@o", objId, "@n", name, "@v", value);
-        }
-
         /// <summary>A container on the start page in a category topic of its own, with a published file object
         /// under /files049/; returns (container, file object, file name, topic).</summary>
         static Tuple<int, int, string, int> Document()

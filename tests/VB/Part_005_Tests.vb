@@ -13,18 +13,6 @@ Public Class Part_005_Tests
         DevLog.ConnString = Site.Dsn
     End Sub
 
-    Private Shared Function Scalar(sql As String, ParamArray ps() As SqlParameter) As Object
-        Using cn As New SqlConnection(Site.Dsn), cmd As New SqlCommand(sql, cn)
-            cmd.Parameters.AddRange(ps)
-            cn.Open()
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
-
-    Private Shared Function NewId(sql As String, ParamArray ps() As SqlParameter) As Integer
-        Return CInt(Scalar(sql & "; SELECT @@IDENTITY", ps))
-    End Function
-
     ''' <summary>
     ''' A page with caption "Before" whose hourly workflow has the steps Start, a second step of
     ''' task kind setCaptionTask (its data asks for the caption "After") and End, waiting at Start.
@@ -66,10 +54,6 @@ Public Class Part_005_Tests
         Next
         Assert.True(found, "the scheduler did not list the object's workflow")
     End Sub
-
-    Private Shared Function Caption(objId As Integer) As String
-        Return CStr(Scalar("SELECT [value] FROM OBJ_PROP_VALUE WHERE obj_id = @o AND obj_prop_field_id = 2 AND language_id = 0", New SqlParameter("@o", objId)))
-    End Function
 
     Private Shared Function RunLog(objId As Integer) As String
         Return Convert.ToString(Scalar("SELECT group_concat(d.info, '|') FROM WORKFLOWINFO i INNER JOIN WORKFLOWINFO_DETAIL d ON d.fk_workflowInfo_id = i.workflowInfo_id WHERE i.obj_id = @o", New SqlParameter("@o", objId)))

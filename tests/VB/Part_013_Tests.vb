@@ -12,18 +12,6 @@ Public Class Part_013_Tests
 
     Private Const Tool As String = "ContentUpdate/tool/"
 
-    Private Shared Function Scalar(sql As String, ParamArray ps() As SqlParameter) As Object
-        Using cn As New SqlConnection(Site.Dsn), cmd As New SqlCommand(sql, cn)
-            cmd.Parameters.AddRange(ps)
-            cn.Open()
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
-
-    Private Shared Function NewId(sql As String, ParamArray ps() As SqlParameter) As Integer
-        Return CInt(Scalar(sql & "; SELECT @@IDENTITY", ps))
-    End Function
-
     Private Shared Function Send(client As HttpClient, page As String, Optional form As Dictionary(Of String, String) = Nothing) As HttpResponseMessage
         If form Is Nothing Then Return client.GetAsync(Tool & page).Result
         Return client.PostAsync(Tool & page, New FormUrlEncodedContent(form)).Result
@@ -189,10 +177,6 @@ Public Class Part_013_Tests
         Scalar("INSERT INTO OBJ_WORKFLOW_TASK (obj_workflow_id, workflow_task_id, data) VALUES (@ow, @s, '<task><Caption>After</Caption></task>')",
                New SqlParameter("@ow", objWorkflowId), New SqlParameter("@s", captionStep))
         Return objId
-    End Function
-
-    Private Shared Function Caption(objId As Integer) As String
-        Return CStr(Scalar("SELECT [value] FROM OBJ_PROP_VALUE WHERE obj_id = @o AND obj_prop_field_id = 2 AND language_id = 0", New SqlParameter("@o", objId)))
     End Function
 
     <Fact>

@@ -28,14 +28,6 @@ Public Class Part_046_Tests
         Next
     End Sub
 
-    Private Shared Function Scalar(sql As String, ParamArray ps() As SqlParameter) As Object
-        Using cn As New SqlConnection(Site.Dsn), cmd As New SqlCommand(sql, cn)
-            cmd.Parameters.AddRange(ps)
-            cn.Open()
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
-
     Private Shared Function NewObj(parentId As Integer, classId As Integer, name As String, position As Integer) As Integer
         Dim id = CInt(Scalar("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, @c, @n); SELECT @@IDENTITY",
                              New SqlParameter("@n", name), New SqlParameter("@c", classId)))

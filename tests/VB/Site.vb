@@ -1,3 +1,4 @@
+Imports System.Data.SqlClient
 Imports System.Net
 Imports System.Net.Http
 
@@ -25,5 +26,24 @@ Public Module Site
     Public Function Client(Optional followRedirects As Boolean = False, Optional cookies As CookieContainer = Nothing) As HttpClient
         Dim handler As New HttpClientHandler With {.AllowAutoRedirect = followRedirects, .CookieContainer = If(cookies, New CookieContainer())}
         Return New HttpClient(handler) With {.BaseAddress = New Uri(BaseUrl & "/"), .Timeout = TimeSpan.FromSeconds(120)}
+    End Function
+
+    ''' <summary>The first value that sql answers on the database at Dsn.</summary>
+    Public Function Scalar(sql As String, ParamArray ps() As SqlParameter) As Object
+        Using cn As New SqlConnection(Dsn), cmd As New SqlCommand(sql, cn)
+            cmd.Parameters.AddRange(ps)
+            cn.Open()
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
+
+    ''' <summary>The id of the row that the INSERT sql makes.</summary>
+    Public Function NewId(sql As String, ParamArray ps() As SqlParameter) As Integer
+        Return CInt(Scalar(sql & "; SELECT @@IDENTITY", ps))
+    End Function
+
+    ''' <summary>The object's caption (property field 2) in language 0.</summary>
+    Public Function Caption(objId As Integer) As String
+        Return CStr(Scalar("SELECT [value] FROM OBJ_PROP_VALUE WHERE obj_id = @o AND obj_prop_field_id = 2 AND language_id = 0", New SqlParameter("@o", objId)))
     End Function
 End Module
