@@ -151,6 +151,13 @@ INSERT INTO WORKFLOW_TASK (workflow_task_id, workflow_id, task_id, stepnr, capti
     (1, 1, 0, 1, 'Start', 2), (2, 1, 99, 2, 'End', 0);
 -- The web's template folder (Web.TemplatePath: export, import and publishing of its pages).
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (2, 6, 0, '/templates/');
+-- Publishing (task Publish): a web's TemplateServer (the site that renders its pages' templates) and
+-- TransferProtocol (FTP, SMB: into the folder of its Path, WS), a page's Filename.
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (11, 'TemplateServer'), (12, 'TransferProtocol');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES
+    (1, 11, 1, 1), (1, 12, 1, 1), (3, 4, 1, 1);
+-- Archiving (task Archive): an entry of a list names its archive list in Archive, as a page does.
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (4, 9, 1, 1);
 -- end 005
 
 -- 036 Renmenex.Contact: salutations and a title (German 0, English 3; salutation_id 0 is the greeting of contacts
@@ -357,6 +364,23 @@ INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) 
 INSERT INTO OBJ_PROP_FIELD (propertyname) VALUES ('locked');
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 3, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'locked';
+-- 013 pages: the web (2) and its start page (3) stand in German (0) and English (3), as the page editor
+-- (page.aspx) checks before it opens a page in a language.
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (2, 0), (2, 3), (3, 0), (3, 3);
+-- The start page may be deleted (property Deletable), which offers its page properties in the editor.
+INSERT INTO OBJ_PROP_FIELD (propertyname) VALUES ('Deletable');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 3, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'Deletable';
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
+    SELECT 3, obj_prop_field_id, 0, '1' FROM OBJ_PROP_FIELD WHERE propertyname = 'Deletable';
+-- Which classes an object of a class may hold (005's Obj.Classes through ListClasses, UtilObjClass): the web
+-- holds rubrics and pages, a rubric rubrics and pages, a page subpages (NewObject.aspx offers them).
+INSERT OR IGNORE INTO CLASS_RELATION (parent_class_id, child_class_id) VALUES (0, 1), (1, 2), (1, 3), (2, 2), (2, 3), (3, 3);
+-- 013 file and image dialogs: the image dialog is on (else ImageDialog.aspx sends to image.aspx, which is absent),
+-- and the image class has the file properties the dialog reads and writes.
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('ImageDialog', '1');
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 6, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('Path', 'TemplatePath', 'Size', 'Filetype', 'Legend');
 -- end 013
 -- 037 Renmenex.Reporting: the states of a time entry (reporting = 1: offered when time is entered), its
 -- profitability types, as 033's time entry lists them, the states of a project (1 active), and the

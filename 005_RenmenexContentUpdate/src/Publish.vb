@@ -1130,7 +1130,7 @@ Public Class Publish
                                     ' and then runs the first task of the page's own Publish
                                     ' workflow; nothing is queued.
                                     ParseNSave(pagetoPublishObj.PathInfo.TemplateUrl, pagetoPublishObj.PathInfo.TargetPathWithTemp & targetFile)
-                                    pagetoPublishObj.Events("Publish").Workflow.Tasks(0).Process.Execute()
+                                    pagetoPublishObj.Events("Publish").Workflow.Tasks(1).Process.Execute()
                                 Else
 
                                     targetPath = GetLocalPath(pagetoPublishObj)

@@ -577,7 +577,8 @@ Public NotInheritable Class Utility
     Public Shared Function AddFirstSlash(path As String) As String
         If Not String.IsNullOrEmpty(path) Then path = path.Trim
         If path <> "" Then
-            If Left(path, 1) <> "/" Then
+            ' A path that starts with a backslash (a file system path) has its first slash already.
+            If Left(path, 1) <> "/" AndAlso Left(path, 1) <> "\" Then
                 path = "/" & path
             End If
         End If

@@ -569,7 +569,7 @@ Partial Public Class ImageDialog
 #Region "Check Image"
     Private Function CheckImage(ByVal fullPath As String)
         Dim result As Boolean = True
-        fullPath = fullPath.Replace("/", "\").Replace("\\", "\")
+        fullPath = fullPath.Replace("/", "\").Replace("\\", "\").Replace("\", IO.Path.DirectorySeparatorChar)
 
         If System.IO.File.Exists(fullPath) Then
 

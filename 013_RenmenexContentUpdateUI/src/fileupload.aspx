@@ -1,0 +1,151 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.fileupload" %>
+<%@ Register TagPrefix="cu" Namespace="Renmenex.ContentUpdate.UI" Assembly="RenmenexContentUpdateUI" %>
+<html>
+<head id="Head1" runat="server"><title></title></head>
+<body>
+<form id="form1" runat="server" enctype="multipart/form-data">
+<asp:ScriptManager ID="scriptmanager1" runat="server" />
+<asp:MultiView ID="Views" runat="server"><asp:View ID="ChooseView" runat="server"></asp:View><asp:View ID="ChangeView" runat="server"></asp:View><asp:View ID="DeleteViewVvw" runat="server"></asp:View><asp:View ID="DisableViewVvw" runat="server"></asp:View></asp:MultiView>
+<asp:Literal ID="ScriptLiteral1" runat="server" />
+<asp:Literal ID="ReloadLiteral" runat="server" />
+<asp:Literal ID="ScriptLiteral2" runat="server" />
+<asp:Button ID="HiddenUploadButton" runat="server" />
+<asp:UpdatePanel ID="TabPanel" runat="server" UpdateMode="Conditional"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
+<table><tr><td id="ChooseTab" runat="server"></td></tr></table>
+<asp:LinkButton ID="ChooseTabLink" runat="server" />
+<table><tr><td id="ChangeTab" runat="server"></td></tr></table>
+<asp:LinkButton ID="ChangeTabLink" runat="server" />
+<table><tr><td id="DeleteTab" runat="server"></td></tr></table>
+<asp:LinkButton ID="DeleteTabLink" runat="server" OnClick="DeleteTabLink_Click" />
+<table><tr><td id="DisableTab" runat="server"></td></tr></table>
+<asp:LinkButton ID="DisableTabLink" runat="server" OnClick="DisableTabLink_Click" />
+<asp:UpdateProgress ID="updPrgImage" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
+<asp:UpdatePanel ID="ViewPanel" runat="server" UpdateMode="Conditional"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
+<span id="Validation" runat="server" Visible="false"></span>
+<span id="MessageText" runat="server"></span>
+<span id="TitleLegend" runat="server"></span>
+<input type="file" id="filefield" runat="server" />
+<input type="submit" id="UploadButton" runat="server" />
+<input type="hidden" id="imageid" runat="server" />
+<span id="TemplatePathCaptionChooseLabel" runat="server"></span>
+<span id="TemplatePathValueChooseLabel" runat="server"></span>
+<asp:Label ID="message" runat="server" />
+<asp:UpdatePanel ID="updChooseView" runat="server" UpdateMode="Conditional"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
+<asp:Panel ID="UploadProperties" runat="server" />
+<asp:Label ID="filenameLabel" runat="server" />
+<asp:TextBox ID="FilenameBox" runat="server" />
+<asp:Literal ID="FiletypeLiteral" runat="server" />
+<span id="DescriptionLabel" runat="server"></span>
+<asp:TextBox ID="Legend" runat="server" />
+<span id="liPDFbrowser" runat="server"></span>
+<asp:Label ID="lblPDFBrowser" runat="server" />
+<asp:CheckBox ID="cbkPDFBrowser" runat="server" OnCheckedChanged="cbkPDFBrowser_OnCheckedChanged" />
+<span id="liPDFdownload" runat="server"></span>
+<asp:Label ID="lblPDFDownload" runat="server" />
+<asp:CheckBox ID="cbkPDFDownload" runat="server" />
+<span id="liPDFPrint" runat="server"></span>
+<asp:Label ID="lblPDFPrint" runat="server" />
+<asp:CheckBox ID="cbkPDFPrint" runat="server" />
+<asp:Button ID="btnSaveClose" runat="server" />
+<asp:Button ID="SaveButton" runat="server" />
+<input type="button" id="DeleteButton" runat="server" />
+<input type="button" id="CloseButton" runat="server" />
+<input type="button" id="btnFlashViewer" runat="server" OnServerClick="btnFlashViewer_Click" />
+<asp:Literal ID="DeleteLiteral" runat="server" />
+<asp:Label ID="lblCTCategory" runat="server" />
+<asp:DropDownList ID="drpCTCategory" runat="server" />
+<asp:Label ID="lblCTFileName" runat="server" />
+<asp:TextBox ID="txtCTFileName" runat="server" />
+<asp:DropDownList ID="drpCTType" runat="server" />
+<asp:Label ID="lblCTSize" runat="server" />
+<asp:DropDownList ID="drpCTSize" runat="server" />
+<asp:Label ID="lblCTDate" runat="server" />
+<asp:DropDownList ID="drpCTDateFrom" runat="server" />
+<asp:DropDownList ID="drpCTDateTo" runat="server" />
+<asp:Button ID="btnCTSearch" runat="server" OnClick="btnCTSearch_Click" />
+<asp:Button ID="btnRetrieveInformation" runat="server" OnClick="btnRetrieveInformation_Click" />
+<asp:Button ID="btnImportFiles" runat="server" OnClick="btnImportFiles_Click" />
+<cu:FilePaginator ID="pagCTList" runat="server" />
+<asp:Repeater ID="repCTList" runat="server"><HeaderTemplate><asp:LinkButton ID="lnkFileName" runat="server" OnClick="CTListSort_Click" /> <asp:LinkButton ID="lnkDate" runat="server" OnClick="CTListSort_Click" /> <asp:LinkButton ID="lnkSize" runat="server" OnClick="CTListSort_Click" /> <asp:LinkButton ID="lnkStatus" runat="server" OnClick="CTListSort_Click" /></HeaderTemplate><ItemTemplate><table><tr><td id="tdFileName" runat="server"><asp:Literal ID="ltrFileName" runat="server" /> <asp:Literal ID="ltrDate" runat="server" /> <asp:Literal ID="ltrSize" runat="server" /> <a id="lnkDownLoad" runat="server"></a> <asp:Literal ID="ltrStatus" runat="server" /></td></tr></table><asp:ImageButton ID="SelectButton" runat="server" OnClick="SelectFile_Click" /></ItemTemplate></asp:Repeater>
+<asp:UpdatePanel ID="updChangeView" runat="server" UpdateMode="Conditional"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
+<span id="ChangeFieldset" runat="server"></span>
+<span id="ChangeLegend" runat="server"></span>
+<asp:Literal ID="ChosenFilename" runat="server" />
+<asp:Literal ID="ChosenSize" runat="server" />
+<span id="MussTagsListAll" runat="server"></span>
+<asp:Label ID="MussTagsTitle" runat="server" />
+<span id="MussTagsList" runat="server"></span>
+<asp:Repeater ID="MussRepeater" runat="server"><ItemTemplate><asp:Label ID="CatLabel" runat="server" /><asp:CheckBox ID="CatBox" runat="server" AutoPostBack="true" OnCheckedChanged="CategoryChanged" /><asp:HiddenField ID="hiddenId" runat="server" /></ItemTemplate></asp:Repeater>
+<span id="TagsListAll" runat="server"></span>
+<asp:Label ID="TagsTitle" runat="server" />
+<span id="TagsList" runat="server"></span>
+<asp:Repeater ID="TagsRepeater" runat="server" />
+<span id="newTag" runat="server" Visible="false"></span>
+<asp:TextBox ID="NewTagBox" runat="server" />
+<asp:Button ID="NewTagButton" runat="server" OnClick="NewTagButton_Click" />
+<div id="LastTagRemovedPopUp" runat="server" Visible="false"></div>
+<div id="LastTagPopUpTitle" runat="server"></div>
+<asp:ImageButton ID="btnLastTagPopUpTitle" runat="server" OnClick="btnLastTagPopUpTitle_Click" />
+<span id="LastTagQuestion" runat="server"></span>
+<asp:Button ID="LastTagOKButton" runat="server" OnClick="LastTagOKButton_Click" />
+<asp:UpdatePanel ID="updDeleteView" runat="server" UpdateMode="Conditional"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
+<asp:Label ID="lblDelCategory" runat="server" />
+<asp:DropDownList ID="drpDelCategory" runat="server" />
+<asp:Label ID="lblDelFileName" runat="server" />
+<asp:TextBox ID="txtDelFileName" runat="server" />
+<asp:DropDownList ID="drpDelType" runat="server" />
+<asp:Label ID="lblDelSize" runat="server" />
+<asp:DropDownList ID="drpDelSize" runat="server" />
+<asp:Label ID="lblDelDate" runat="server" />
+<asp:DropDownList ID="drpDelFromDate" runat="server" />
+<asp:DropDownList ID="drpDelToDate" runat="server" />
+<asp:Button ID="btnDelSearch" runat="server" OnClick="btnDelSearch_Click" />
+<cu:FilePaginator ID="pagDelete" runat="server" />
+<asp:Repeater ID="repDelList" runat="server"><HeaderTemplate><asp:LinkButton ID="lnkFileName" runat="server" OnClick="DelListSort_Click" /> <asp:LinkButton ID="lnkDate" runat="server" OnClick="DelListSort_Click" /> <asp:LinkButton ID="lnkSize" runat="server" OnClick="DelListSort_Click" /></HeaderTemplate><ItemTemplate><asp:Literal ID="ltrFileName" runat="server" /> <asp:Literal ID="ltrDate" runat="server" /> <asp:Literal ID="ltrSize" runat="server" /> <a id="lnkDownLoad" runat="server"></a> <asp:LinkButton ID="lnkDeleteFile" runat="server" OnClick="lnkDeleteFile_Click" /></ItemTemplate></asp:Repeater>
+<div id="DeleteDiv" runat="server" Visible="false"></div>
+<a id="DeletePopUpClose" runat="server" OnServerClick="DeletePopUpClose_Click"></a>
+<span id="DeleteLabel" runat="server"></span>
+<asp:Literal ID="DeleteQuestionLabel" runat="server" />
+<asp:Button ID="DeleteOKButton" runat="server" />
+<asp:Button ID="CancelDeleteButton" runat="server" />
+<asp:HiddenField ID="hdSelectedFileNameInDeleteTab" runat="server" />
+<span id="ResultInfo" runat="server"></span>
+<asp:Literal ID="ResultTextLiteral" runat="server" />
+<asp:Literal ID="ResultValueLiteral" runat="server" />
+<asp:GridView ID="DocumentGrid" runat="server" />
+<asp:UpdatePanel ID="updDisableView" runat="server" UpdateMode="Conditional"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
+<asp:Label ID="lblDisCategory" runat="server" />
+<asp:DropDownList ID="drpDisCategory" runat="server" />
+<asp:Label ID="lblDisFileName" runat="server" />
+<asp:TextBox ID="txtDisFileName" runat="server" />
+<asp:DropDownList ID="drpDisType" runat="server" />
+<asp:Label ID="lblDisSize" runat="server" />
+<asp:DropDownList ID="drpDisSize" runat="server" />
+<asp:Label ID="lblDisDate" runat="server" />
+<asp:DropDownList ID="drpDisFromDate" runat="server" />
+<asp:DropDownList ID="drpDisToDate" runat="server" />
+<asp:Button ID="btnDisSearch" runat="server" OnClick="btnDisSearch_Click" />
+<cu:FilePaginator ID="pagDisable" runat="server" />
+<asp:Repeater ID="repDisList" runat="server"><HeaderTemplate><asp:LinkButton ID="lnkFileName" runat="server" OnClick="DisListSort_Click" /> <asp:LinkButton ID="lnkDate" runat="server" OnClick="DisListSort_Click" /> <asp:LinkButton ID="lnkSize" runat="server" OnClick="DisListSort_Click" /> <asp:LinkButton ID="lnkStatus" runat="server" OnClick="DisListSort_Click" /></HeaderTemplate><ItemTemplate><asp:Literal ID="ltrFileName" runat="server" /> <asp:Literal ID="ltrDate" runat="server" /> <asp:Literal ID="ltrSize" runat="server" /> <a id="lnkDownLoad" runat="server"></a> <a id="lnkDetail" runat="server"></a> <asp:LinkButton ID="lnkStatus" runat="server" OnClick="lnkStatus_Click" /></ItemTemplate></asp:Repeater>
+<asp:HiddenField ID="hdSelectedFileNameInDisableTab" runat="server" />
+<span id="ResultInfoDisable" runat="server"></span>
+<asp:Literal ID="ResultTextLiteralDisable" runat="server" />
+<asp:Literal ID="ResultValueLiteralDisable" runat="server" />
+<asp:GridView ID="DocumentGridDisable" runat="server" />
+<div id="EnableDisableDiv" runat="server" Visible="false"></div>
+<a id="EnableDisablePopUpClose" runat="server" OnServerClick="EnableDisablePopUpClose_Click"></a>
+<span id="EnableDisableLabel" runat="server"></span>
+<asp:Literal ID="EnableDisableQuestionLabel" runat="server" />
+<asp:Button ID="EnableDisableOKButton" runat="server" />
+<asp:Button ID="CancelEnableDisableButton" runat="server" />
+<asp:Panel ID="PopUpClose" runat="server" />
+<span id="OverwriteLabel" runat="server"></span>
+<asp:Label ID="OverwriteQuestionLabel" runat="server" />
+<asp:Button ID="OverwriteButton" runat="server" />
+<asp:Button ID="NewNameButton" runat="server" />
+<input type="button" id="CancelButton" runat="server" />
+<input type="hidden" id="IsErrorFileLink" runat="server" />
+<asp:Literal ID="LegendLiteral" runat="server" />
+</form>
+</body>
+</html>

@@ -1,0 +1,109 @@
+Imports System.Data.SqlClient
+Imports System.Net
+Imports System.Net.Http
+Imports System.Text.RegularExpressions
+
+''' <summary>
+''' 013: the CU back end's central page screens over HTTP with the cookie of a real login (admin / admin): the
+''' page editor page.aspx (class PageEditor) opens a page and saves its caption through the page-properties
+''' postback, NewObject.aspx creates a page under the web; the database is the started stand-in's (CU_DSN).
+''' </summary>
+Public Class Part_013_Pages_Tests
+
+    Private Const Tool As String = "ContentUpdate/tool/"
+
+    Private Shared Function Send(client As HttpClient, page As String, Optional form As Dictionary(Of String, String) = Nothing) As HttpResponseMessage
+        If form Is Nothing Then Return client.GetAsync(Tool & page).Result
+        Return client.PostAsync(Tool & page, New FormUrlEncodedContent(form)).Result
+    End Function
+
+    Private Shared Function Html(response As HttpResponseMessage) As String
+        Assert.Equal(HttpStatusCode.OK, response.StatusCode)
+        Return response.Content.ReadAsStringAsync().Result
+    End Function
+
+    ''' <summary>What a browser posts back: its inputs (checked boxes only, no buttons), the selected options, with changes.</summary>
+    Private Shared Function Form(page As String, ParamArray changes() As String) As Dictionary(Of String, String)
+        Dim fields As New Dictionary(Of String, String)
+        For Each m As Match In Regex.Matches(page, "<input([^>]*)>")
+            Dim name = Regex.Match(m.Groups(1).Value, "name=""([^""]+)""")
+            Dim value = Regex.Match(m.Groups(1).Value, "value=""([^""]*)""")
+            Dim type = Regex.Match(m.Groups(1).Value, "type=""([^""]+)""").Groups(1).Value
+            If Not name.Success OrElse type = "submit" OrElse type = "button" OrElse ((type = "checkbox" OrElse type = "radio") AndAlso Not m.Value.Contains("checked")) Then Continue For
+            fields(name.Groups(1).Value) = WebUtility.HtmlDecode(value.Groups(1).Value)
+        Next
+        For Each m As Match In Regex.Matches(page, "<select[^>]*name=""([^""]+)""[^>]*>(.*?)</select>", RegexOptions.Singleline)
+            Dim selected = Regex.Match(m.Groups(2).Value, "<option (?:selected=""selected"" value=""([^""]*)""|value=""([^""]*)"" selected=""selected"")")
+            Dim first = Regex.Match(m.Groups(2).Value, "<option value=""([^""]*)""")
+            If selected.Success Then fields(m.Groups(1).Value) = WebUtility.HtmlDecode(selected.Groups(1).Value & selected.Groups(2).Value) Else If first.Success Then fields(m.Groups(1).Value) = WebUtility.HtmlDecode(first.Groups(1).Value)
+        Next
+        For i = 0 To changes.Length - 2 Step 2
+            fields(changes(i)) = changes(i + 1)
+        Next
+        Return fields
+    End Function
+
+    ''' <summary>A client with the cookies of the administrator's login.</summary>
+    Private Shared Function Admin() As HttpClient
+        Dim cookies As New CookieContainer
+        Dim client = Site.Client(cookies:=cookies)
+        Dim login = Send(client, "Login.aspx", Form(Html(Send(client, "Login.aspx")),
+                         "Login1$UserName", "admin", "Login1$Password", "admin", "Login1$LoginButton", "Login"))
+        Assert.Equal(HttpStatusCode.Redirect, login.StatusCode)
+        Return client
+    End Function
+
+    ''' <summary>A deletable page under the web (2) in German, with the given caption.</summary>
+    Private Shared Function NewPage(caption As String) As Integer
+        Dim pageId = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('pages013', 3, @c)", New SqlParameter("@c", caption))
+        Dim o As New SqlParameter("@o", pageId)
+        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2, @o, 1, 3, 9)", o)
+        Scalar("INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (@o, 0)", New SqlParameter("@o", pageId))
+        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 2, 0, @c)", New SqlParameter("@o", pageId), New SqlParameter("@c", caption))
+        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) SELECT @o, obj_prop_field_id, 0, '1' FROM OBJ_PROP_FIELD WHERE propertyname = 'Deletable'", New SqlParameter("@o", pageId))
+        Return pageId
+    End Function
+
+    <Fact>
+    Public Sub Page_editor_opens_a_page_and_saves_its_caption_through_the_page_properties()
+        Dim client = Admin()
+        Dim pageId = NewPage("Vorher013")
+        Dim url = "page.aspx?page_id=" & pageId & "&parent_id=2&WebID=2&Lang=0"
+        Dim editor = Html(Send(client, url))
+        Assert.Contains("btnPageProperties", editor)
+        Assert.DoesNotContain("PageCaptionBox", editor)
+
+        Dim properties = Html(Send(client, url, Form(editor, "btnPageProperties", "x")))
+        Assert.Matches("value=""Vorher013"" name=""PageCaptionBox""", properties)
+        Html(Send(client, url, Form(properties, "PageCaptionBox", "Nachher013", "btnSavePageProperies", "x")))
+        Assert.Equal("Nachher013", Caption(pageId))
+    End Sub
+
+    <Fact>
+    Public Sub Page_editor_sends_an_unknown_page_to_the_start_page()
+        Dim response = Send(Admin(), "page.aspx?page_id=987654&parent_id=2&WebID=2&Lang=0")
+        Assert.Equal(HttpStatusCode.Redirect, response.StatusCode)
+        Assert.Equal("Start.aspx", response.Headers.Location.OriginalString.Split("/"c).Last())
+    End Sub
+
+    <Fact>
+    Public Sub NewObject_creates_a_page_under_the_web_and_ignores_an_empty_name()
+        Dim client = Admin()
+        Dim url = "NewObject.aspx?obj_id=2&WebID=2&Lang=0"
+        Dim page = Html(Send(client, url))
+        Assert.Contains("<option value=""3"">Page</option>", page)
+        Dim name = "neu" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim child = "SELECT o.obj_id FROM OBJ_RELATIONS r JOIN OBJ o ON o.obj_id = r.child_obj_id WHERE r.parent_obj_id = 2 AND o.objname = @n"
+
+        Dim children = "SELECT COUNT(*) FROM OBJ_RELATIONS WHERE parent_obj_id = 2"
+        Dim before = CInt(Scalar(children))
+        Html(Send(client, url, Form(page, "ClassDropDown", "3", "NameTextBox", "", "NewObjectButton", "OK")))
+        Assert.Equal(before, CInt(Scalar(children)))
+
+        Dim created = Send(client, url, Form(page, "ClassDropDown", "3", "NameTextBox", name, "NewObjectButton", "OK"))
+        Assert.Equal(HttpStatusCode.Redirect, created.StatusCode)
+        Dim newId = CInt(Scalar(child, New SqlParameter("@n", name)))
+        Assert.Equal(3, CInt(Scalar("SELECT obj_class_id FROM OBJ WHERE obj_id = @o", New SqlParameter("@o", newId))))
+        Assert.StartsWith("properties.aspx?parent_id=2&obj_id=" & newId & "&", created.Headers.Location.OriginalString.Split("/"c).Last())
+    End Sub
+End Class
