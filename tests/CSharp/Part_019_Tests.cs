@@ -1,6 +1,10 @@
 using System;
 using System.Collections.Generic;
+using System.Configuration;
+using System.IO;
+using System.Linq;
 using System.Net;
+using System.Net.Configuration;
 using System.Net.Http;
 using System.Text.RegularExpressions;
 using Xunit;
@@ -163,6 +167,38 @@ namespace Tests
                 Assert.Equal("image/gif", image.Content.Headers.ContentType.MediaType);
             }
             Assert.Equal(1, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM NL_DELIVERY_OPEN WHERE fk_deliverycontact_id = @value", deliveryContact)));
+        }
+
+        // the confirmation mail a registration sends (label object nl_registration_E_<form>: Sender, Subject, Text): the
+        // file in the pickup folder of the site's run (the test's config names the same one), and its archived body
+        static string MailTo(string email)
+        {
+            var smtp = (SmtpSection)ConfigurationManager.GetSection("system.net/mailSettings/smtp");
+            string pickup = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, smtp.SpecifiedPickupDirectory.PickupDirectoryLocation);
+            return Directory.GetFiles(pickup, "*.eml").Select(File.ReadAllText).SingleOrDefault(m => m.Contains("To: " + email + "\r\n"));
+        }
+
+        [Fact]
+        public void RegistrationSendsItsConfirmationMailToTheRegisteredAddress()
+        {
+            string email = Unique("mail");
+            using (var client = Site.Client()) Assert.Equal(HttpStatusCode.Found, Register(client, 1, "Mia", email, "1").StatusCode);
+            string mail = MailTo(email);
+            Assert.NotNull(mail);
+            Assert.Contains("Subject: Ihre Newsletter-Anmeldung\r\n", mail);
+            Assert.Contains("<newsletter@example.com>", mail);
+        }
+
+        [Fact]
+        public void DoubleOptInMailHoldsTheConfirmationLink()
+        {
+            string email = Unique("doimail");
+            using (var client = Site.Client()) Assert.Equal(HttpStatusCode.Found, Register(client, 2, "Dino", email, "2").StatusCode);
+            string id = Convert.ToString(Scalar("SELECT contact_id FROM NL_CONTACT WHERE email = @value", email));
+            string code = Convert.ToString(Scalar("SELECT code FROM NL_CONTACT WHERE email = @value", email));
+            Assert.NotNull(MailTo(email));
+            string body = Convert.ToString(Scalar("SELECT body FROM FORM_SENT_MESSAGES WHERE recipient = @value", email));
+            Assert.EndsWith("/doi.aspx?co=" + code + "&ci=" + id + "&fi=2", body);
         }
     }
 }
