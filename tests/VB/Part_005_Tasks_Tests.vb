@@ -42,7 +42,7 @@ Public Class Part_005_Tasks_Tests
         Scalar("INSERT INTO OBJ_WORKFLOW_TASK (obj_workflow_id, workflow_task_id, data) VALUES (@ow, @s, @d)",
                New SqlParameter("@ow", objWorkflowId), New SqlParameter("@s", taskStep), New SqlParameter("@d", data))
         If viaScheduler Then
-            Assert.Contains("objid:" & objId & " ", AdminClient().GetStringAsync("ContentUpdate/tool/Scheduler.aspx?hourly=1").Result)
+            Assert.Contains("objid:" & objId & " ", Admin().GetStringAsync("ContentUpdate/tool/Scheduler.aspx?hourly=1").Result)
             Return
         End If
         Dim found As Boolean = False
@@ -54,19 +54,6 @@ Public Class Part_005_Tasks_Tests
         Next
         Assert.True(found, "the scheduler did not list the object's workflow")
     End Sub
-
-    ''' <summary>A client with the cookies of the administrator's login to the CU back end (013's Login.aspx).</summary>
-    Private Shared Function AdminClient() As Net.Http.HttpClient
-        Dim client = Site.Client(cookies:=New Net.CookieContainer)
-        Dim page = client.GetStringAsync("ContentUpdate/tool/Login.aspx").Result
-        Dim fields As New Dictionary(Of String, String)
-        For Each m As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(page, "<input type=""hidden"" name=""([^""]+)"" id=""[^""]*"" value=""([^""]*)""")
-            fields(m.Groups(1).Value) = Net.WebUtility.HtmlDecode(m.Groups(2).Value)
-        Next
-        fields("Login1$UserName") = "admin" : fields("Login1$Password") = "admin" : fields("Login1$LoginButton") = "Login"
-        Assert.Equal(Net.HttpStatusCode.Redirect, client.PostAsync("ContentUpdate/tool/Login.aspx", New Net.Http.FormUrlEncodedContent(fields)).Result.StatusCode)
-        Return client
-    End Function
 
     Private Shared Function Prop(objId As Integer, name As String) As Object
         Return Scalar("SELECT v.[value] FROM OBJ_PROP_VALUE v INNER JOIN OBJ_PROP_FIELD f ON f.obj_prop_field_id = v.obj_prop_field_id WHERE v.obj_id = @o AND f.propertyname = @n",

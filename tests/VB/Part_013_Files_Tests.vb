@@ -12,30 +12,6 @@ Imports System.Text.RegularExpressions
 ''' </summary>
 Public Class Part_013_Files_Tests
 
-    Private Const Tool As String = "ContentUpdate/tool/"
-
-    Private Shared Function Html(response As HttpResponseMessage) As String
-        Assert.Equal(HttpStatusCode.OK, response.StatusCode)
-        Return response.Content.ReadAsStringAsync().Result
-    End Function
-
-    ''' <summary>What a browser posts back from the page: its inputs (checked boxes only, no buttons), with changes.</summary>
-    Private Shared Function Form(page As String, ParamArray changes() As String) As Dictionary(Of String, String)
-        Dim fields As New Dictionary(Of String, String)
-        For Each m As Match In Regex.Matches(page, "<input([^>]*)>")
-            Dim name = Regex.Match(m.Groups(1).Value, "name=""([^""]+)""")
-            Dim value = Regex.Match(m.Groups(1).Value, "value=""([^""]*)""")
-            Dim type = Regex.Match(m.Groups(1).Value, "type=""([^""]+)""").Groups(1).Value
-            If Not name.Success OrElse {"submit", "button", "image", "file"}.Contains(type) OrElse
-               ((type = "checkbox" OrElse type = "radio") AndAlso Not m.Value.Contains("checked")) Then Continue For
-            fields(name.Groups(1).Value) = WebUtility.HtmlDecode(value.Groups(1).Value)
-        Next
-        For i = 0 To changes.Length - 2 Step 2
-            fields(changes(i)) = changes(i + 1)
-        Next
-        Return fields
-    End Function
-
     Private Shared Function Post(client As HttpClient, page As String, fields As Dictionary(Of String, String)) As String
         Return Html(client.PostAsync(Tool & page, New FormUrlEncodedContent(fields)).Result)
     End Function
@@ -48,16 +24,6 @@ Public Class Part_013_Files_Tests
         Next
         body.Add(New ByteArrayContent(content), fileField, fileName)
         Return Html(client.PostAsync(Tool & page, body).Result)
-    End Function
-
-    ''' <summary>A client with the cookies of the administrator's login.</summary>
-    Private Shared Function Admin() As HttpClient
-        Dim cookies As New CookieContainer
-        Dim client = Site.Client(cookies:=cookies)
-        Dim login = client.PostAsync(Tool & "Login.aspx", New FormUrlEncodedContent(Form(Html(client.GetAsync(Tool & "Login.aspx").Result),
-                    "Login1$UserName", "admin", "Login1$Password", "admin", "Login1$LoginButton", "Login"))).Result
-        Assert.Equal(HttpStatusCode.Redirect, login.StatusCode)
-        Return client
     End Function
 
     ''' <summary>A new object of the class on the start page (3) whose template path is a new folder of the CU

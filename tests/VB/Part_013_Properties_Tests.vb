@@ -11,47 +11,6 @@ Imports System.Text.RegularExpressions
 ''' </summary>
 Public Class Part_013_Properties_Tests
 
-    Private Const Tool As String = "ContentUpdate/tool/"
-
-    Private Shared Function Send(client As HttpClient, page As String, Optional form As Dictionary(Of String, String) = Nothing) As HttpResponseMessage
-        If form Is Nothing Then Return client.GetAsync(Tool & page).Result
-        Return client.PostAsync(Tool & page, New FormUrlEncodedContent(form)).Result
-    End Function
-
-    Private Shared Function Html(response As HttpResponseMessage) As String
-        Assert.Equal(HttpStatusCode.OK, response.StatusCode)
-        Return response.Content.ReadAsStringAsync().Result
-    End Function
-
-    ''' <summary>What a browser posts back: its text and hidden inputs and the selected options, with changes.</summary>
-    Private Shared Function Form(page As String, ParamArray changes() As String) As Dictionary(Of String, String)
-        Dim fields As New Dictionary(Of String, String)
-        For Each m As Match In Regex.Matches(page, "<input([^>]*)>")
-            Dim name = Regex.Match(m.Groups(1).Value, "name=""([^""]+)""")
-            Dim value = Regex.Match(m.Groups(1).Value, "value=""([^""]*)""")
-            Dim type = Regex.Match(m.Groups(1).Value, "type=""([^""]+)""").Groups(1).Value
-            If Not name.Success OrElse type = "submit" OrElse type = "button" OrElse ((type = "checkbox" OrElse type = "radio") AndAlso Not m.Value.Contains("checked")) Then Continue For
-            fields(name.Groups(1).Value) = WebUtility.HtmlDecode(value.Groups(1).Value)
-        Next
-        For Each m As Match In Regex.Matches(page, "<select[^>]*name=""([^""]+)""[^>]*>(.*?)</select>", RegexOptions.Singleline)
-            Dim selected = Regex.Match(m.Groups(2).Value, "<option (?:selected=""selected"" value=""([^""]*)""|value=""([^""]*)"" selected=""selected"")")
-            Dim first = Regex.Match(m.Groups(2).Value, "<option value=""([^""]*)""")
-            If selected.Success Then fields(m.Groups(1).Value) = WebUtility.HtmlDecode(selected.Groups(1).Value & selected.Groups(2).Value) Else If first.Success Then fields(m.Groups(1).Value) = WebUtility.HtmlDecode(first.Groups(1).Value)
-        Next
-        For i = 0 To changes.Length - 2 Step 2
-            fields(changes(i)) = changes(i + 1)
-        Next
-        Return fields
-    End Function
-
-    Private Shared Function Admin() As HttpClient
-        Dim client = Site.Client(cookies:=New CookieContainer())
-        Dim login = Send(client, "Login.aspx", Form(Html(Send(client, "Login.aspx")),
-                         "Login1$UserName", "admin", "Login1$Password", "admin", "Login1$LoginButton", "Login"))
-        Assert.Equal(HttpStatusCode.Redirect, login.StatusCode)
-        Return client
-    End Function
-
     ''' <summary>Creates a page under the web through NewObject.aspx and gives the properties.aspx address it sends to.</summary>
     Private Shared Function NewPage(client As HttpClient, name As String) As String
         Dim url = "NewObject.aspx?obj_id=2&WebID=2&Lang=0"

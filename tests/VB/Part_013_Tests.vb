@@ -10,44 +10,10 @@ Imports System.Text.RegularExpressions
 ''' </summary>
 Public Class Part_013_Tests
 
-    Private Const Tool As String = "ContentUpdate/tool/"
-
-    Private Shared Function Send(client As HttpClient, page As String, Optional form As Dictionary(Of String, String) = Nothing) As HttpResponseMessage
-        If form Is Nothing Then Return client.GetAsync(Tool & page).Result
-        Return client.PostAsync(Tool & page, New FormUrlEncodedContent(form)).Result
-    End Function
-
-    Private Shared Function Html(response As HttpResponseMessage) As String
-        Return response.Content.ReadAsStringAsync().Result
-    End Function
-
-    ''' <summary>What a browser posts back from the page: its inputs (checked boxes only, no buttons), with changes.</summary>
-    Private Shared Function Form(page As String, ParamArray changes() As String) As Dictionary(Of String, String)
-        Dim fields As New Dictionary(Of String, String)
-        For Each m As Match In Regex.Matches(page, "<input([^>]*)>")
-            Dim name = Regex.Match(m.Groups(1).Value, "name=""([^""]+)""")
-            Dim value = Regex.Match(m.Groups(1).Value, "value=""([^""]*)""")
-            Dim type = Regex.Match(m.Groups(1).Value, "type=""([^""]+)""").Groups(1).Value
-            If Not name.Success OrElse type = "submit" OrElse ((type = "checkbox" OrElse type = "radio") AndAlso Not m.Value.Contains("checked")) Then Continue For
-            fields(name.Groups(1).Value) = WebUtility.HtmlDecode(value.Groups(1).Value)
-        Next
-        For i = 0 To changes.Length - 2 Step 2
-            fields(changes(i)) = changes(i + 1)
-        Next
-        Return fields
-    End Function
-
     Private Shared Function Login(cookies As CookieContainer, user As String, password As String) As HttpResponseMessage
         Dim client = Site.Client(cookies:=cookies)
         Return Send(client, "Login.aspx", Form(Html(Send(client, "Login.aspx")),
                     "Login1$UserName", user, "Login1$Password", password, "Login1$LoginButton", "Login"))
-    End Function
-
-    ''' <summary>A client with the cookies of the administrator's login.</summary>
-    Private Shared Function Admin() As HttpClient
-        Dim cookies As New CookieContainer
-        Assert.Equal(HttpStatusCode.Redirect, Login(cookies, "admin", "admin").StatusCode)
-        Return Site.Client(cookies:=cookies)
     End Function
 
     <Fact>
