@@ -16,7 +16,7 @@
   <div id="DateToLb" runat="server"></div>
   <asp:TextBox ID="DateToTxtBox" runat="server" />
   <asp:RangeValidator ID="DateToValidator" runat="server" ControlToValidate="DateToTxtBox" Type="Date" MinimumValue="01.01.1900" MaximumValue="31.12.2999" />
-  <asp:CompareValidator ID="CompareDateValidator" runat="server" ControlToValidate="DateToTxtBox" ControlToCompare="" Operator="LessThanEqual" Type="Date" />
+  <asp:CompareValidator ID="CompareDateValidator" runat="server" ControlToValidate="DateFromTxtBox" ControlToCompare="DateToTxtBox" Operator="LessThanEqual" Type="Date" />
   <div id="PathLabel" runat="server"></div>
   <asp:DropDownList ID="NLKatDropDownList" runat="server" OnSelectedIndexChanged="NLKatDropDownList_SelectedIndexChanged" AutoPostBack="true" />
   <asp:GridView ID="CompareGrid" runat="server" OnSorting="CompareGrid_Sorting" OnPageIndexChanging="CompareGrid_PageIndexChanging" OnRowDataBound="CompareGrid_RowDataBound" OnRowCreated="CompareGrid_RowCreated" AutoGenerateColumns="false" AllowPaging="true" AllowSorting="true">

@@ -18,7 +18,8 @@ CREATE TABLE IF NOT EXISTS SUB_PROJECT (
 );
 CREATE TABLE IF NOT EXISTS SERVICE_TYPE (
     service_type_id INTEGER PRIMARY KEY AUTOINCREMENT,
-    service_name NVARCHAR(255), active BIT DEFAULT 1
+    service_name NVARCHAR(255), description NVARCHAR(50), active BIT DEFAULT 1,
+    created DATETIME DEFAULT CURRENT_TIMESTAMP, created_uid INT, modified DATETIME, modified_uid INT
 );
 -- A project's services: the rate of a service type in a project (REPORT.fk_service_type_id holds hourly_rate_id).
 CREATE TABLE IF NOT EXISTS HOURLY_RATE (

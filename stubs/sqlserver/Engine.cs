@@ -99,6 +99,8 @@ namespace SqlServerStandIn
         {
             var msg = ex is SqliteException se ? se.Message : ex.Message;
             int number = ex is SqlError e ? e.Number : msg.Contains("UNIQUE constraint failed") ? 2627 : 50000;
+            // what db/ lacks (a procedure, function, table or column) shows in the stand-in's log
+            if (number == 2812 || msg.Contains("no such ") || msg.Contains("has no column")) Console.Error.WriteLine("missing: " + msg);
             w.Error(number, msg); w.Done(done, 0x02, 0, 0);
         }
 

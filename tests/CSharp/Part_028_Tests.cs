@@ -70,5 +70,16 @@ namespace Tests
             Assert.Contains("showreport.aspx?report=re_employee_report&", b.Last.Headers.Location.OriginalString);
             Assert.Contains("&von=01.01.2026&bis=31.12.2026&", b.Last.Headers.Location.OriginalString);
         }
+
+        [Fact]
+        public void Newsletter_send_report_opens_and_passes_the_period_on()
+        {
+            var b = new Part_033_Tests.Browser();
+            string url = Reports + "newsletter_send.aspx";
+            b.Get(url);
+            Assert.Equal(HttpStatusCode.OK, b.Last.StatusCode);
+            b.Post(url, "FromCheckBox", "on", "DateFromTxtBox", "01.01.2026", "ToCheckBox", "on", "DateToTxtBox", "31.12.2026", "GenerateButton", "x");
+            Assert.Contains("showreport.aspx?report=nl_delivery_volume&obj_id=0&archiv_id=0&from=01.01.2026&to=31.12.2026", b.Last.Headers.Location.OriginalString);
+        }
     }
 }

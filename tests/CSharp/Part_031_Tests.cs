@@ -16,14 +16,14 @@ namespace Tests
     /// its exception filter, on the database at CU_DSN (the seed's survey 1 "Kundenzufriedenheit").</summary>
     public class Part_031_Tests
     {
+        /// <summary>/Survey runs as the user logged in at /ContentUpdate (the applications share the login cookie).</summary>
+        static readonly HttpClient Browser = Site.Admin();
+
         static HttpResponseMessage Send(HttpMethod method, string path, string json = null)
         {
-            using (var client = Site.Client())
-            {
-                var request = new HttpRequestMessage(method, "Survey/" + path);
-                if (json != null) request.Content = new StringContent(json, Encoding.UTF8, "application/json");
-                return client.SendAsync(request).Result;
-            }
+            var request = new HttpRequestMessage(method, "Survey/" + path);
+            if (json != null) request.Content = new StringContent(json, Encoding.UTF8, "application/json");
+            return Browser.SendAsync(request).Result;
         }
 
         static object Json(HttpResponseMessage response)
@@ -47,6 +47,8 @@ namespace Tests
         public void Surveys_AreCreatedRenamedAndDeleted_PerLanguage()
         {
             int id = NewId(Send(HttpMethod.Post, "api/Surveys/InsertSurvey?languageId=0", "{\"SurveyName\":\"Umfrage031\",\"TemplatePath\":\"Survey.cshtml\"}"));
+            Assert.Equal(Scalar("SELECT contact_id FROM CU_CONTACT WHERE username = 'admin'"),
+                Scalar("SELECT UserID_Created FROM SURVEY_Base_Survey WHERE SURVEY_Base_Survey_id = @id", "@id", id));
             Assert.Contains(List("api/Surveys/LoadSurvey?languageId=0"), s => Convert.ToInt32(s["Id"]) == id && (string)s["SurveyName"] == "Umfrage031");
 
             Assert.Equal(HttpStatusCode.NoContent, Send(HttpMethod.Post, "api/Surveys/UpdateSurvey?id=" + id + "&languageId=3", "{\"SurveyName\":\"Survey031\"}").StatusCode);
@@ -91,8 +93,7 @@ namespace Tests
             form.Add(new StringContent("1"), "structureId");
             form.Add(new ByteArrayContent(gif), "file", file);
             HttpResponseMessage response;
-            using (var client = Site.Client())
-                response = client.PostAsync("Survey/api/SurveyStructures/UploadStructureImage?languageId=0", form).Result;
+            response = Browser.PostAsync("Survey/api/SurveyStructures/UploadStructureImage?languageId=0", form).Result;
             var created = (Dictionary<string, object>)Json(response);
             Assert.Equal("/Survey/SurveyImages/survey1/0/" + file, created["Url"]);
 
@@ -193,6 +194,17 @@ namespace Tests
             Assert.Contains("data-language-id=\"3\"", page);
             var states = List("SurveyGeneral/GetListProgressState?langId=3");
             Assert.Equal(new[] { "Started", "Finished" }, states.Select(s => (string)s["ProgressStateName"]).ToArray());
+        }
+
+        [Fact]
+        public void NotLoggedIn_IsSentToTheBackEndsLogin()
+        {
+            using (var client = Site.Client())
+            {
+                var response = client.GetAsync("Survey/SurveyManagement/Surveys").Result;
+                Assert.Equal(HttpStatusCode.Found, response.StatusCode);
+                Assert.StartsWith("/ContentUpdate/tool/Login.aspx?ReturnUrl=", response.Headers.Location.OriginalString);
+            }
         }
 
         [Fact]

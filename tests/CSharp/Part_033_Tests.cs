@@ -202,6 +202,23 @@ namespace Tests
         }
 
         [Fact]
+        public void Service_types_are_saved_with_their_description_and_listed()
+        {
+            string name = "Dienst " + Guid.NewGuid().ToString("N").Substring(0, 6);
+            var b = new Browser();
+            b.Get("tool/Reporting/ProjectManagement.aspx");
+            b.Async("tool/Reporting/ProjectManagement.aspx", "scriptmanager1", "TabPanel", "ServiceTypeLink");
+            foreach (string kind in new[] { " Beratung", " Schulung" })
+                b.Async("tool/Reporting/ProjectManagement.aspx", "scriptmanager1", "leftContent", "ServiceForm1$SaveButton",
+                    "ServiceForm1$DLBox", name + kind, "ServiceForm1$DescriptionBox", "Stundenansatz" + kind);
+            Assert.Equal("Stundenansatz Schulung", ScalarP("SELECT description FROM SERVICE_TYPE WHERE service_name = @p0", name + " Schulung"));
+            b.Get("tool/Reporting/ProjectManagement.aspx");
+            b.Async("tool/Reporting/ProjectManagement.aspx", "scriptmanager1", "TabPanel", "ServiceTypeLink");
+            Assert.Contains("<td>" + name + " Beratung</td>", b.Page);
+            Assert.Contains("<td>" + name + " Schulung</td>", b.Page);
+        }
+
+        [Fact]
         public void Accounting_sets_the_customers_entries_to_the_chosen_state_and_opens_the_accounting_report()
         {
             string name = "Verbuchen " + Guid.NewGuid().ToString("N").Substring(0, 6);
