@@ -583,9 +583,76 @@ INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, langua
     (2405, 2405, 1, 0, 'LongText'), (2406, 2406, 1, 0, 'LongText'), (2407, 2407, 1, 0, 'LongText');
 INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES
     (2402, 'Ihre Bestellung'),
-    (2403, '<p>[BodyIntro]</p><p>[OrderNumberLabel]: [OrderNumberValue]</p><table>[ProductsList]</table><p>[TotalOrderValue]</p>[ShippingAddress]'),
+    (2403, '<p>[BodyIntro]</p><p>[OrderNumberLabel]: [OrderNumberValue]</p><table>[ProductsList][OrderFees][OrderTaxes]</table><p>[TotalOrderValueLabel]: [TotalOrderValue]</p>[ShippingAddress]'),
     (2404, 'Vielen Dank für Ihre Bestellung.'), (2405, 'shop@example.com'),
     (2406, '<tr><td>[ProductName]</td><td>[Quantity]</td><td>[YourAmount]</td></tr>'), (2407, 'Bestellnummer');
+-- The labels the confirmation mail reads beside it: the shopping cart's, the order form's and the order summary's
+-- containers (German), the tax, fee and address templates of the mail; the container "part_ordersummary" whose
+-- links the card payment's return leads to; the order document's PDF template (the order as the public start page
+-- renders it, saved to the run's data folder) and the card provider's return addresses (start.sh puts in this
+-- machine's port and run folder for @HTTP_PORT@ and @RUN@).
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (2410, 'shoppingcartlabel', 4, 'Warenkorb'), (2411, 'cart_product', 5, 'cart_product'),
+    (2412, 'cart_quantity', 5, 'cart_quantity'), (2413, 'cart_yourprice', 5, 'cart_yourprice'),
+    (2414, 'cart_amount', 5, 'cart_amount'), (2415, 'cart_vat', 5, 'cart_vat'),
+    (2416, 'cart_totalproductvalue', 5, 'cart_totalproductvalue'),
+    (2417, 'cart_smallordersurcharge', 5, 'cart_smallordersurcharge'),
+    (2418, 'cart_shippingcosts', 5, 'cart_shippingcosts'), (2419, 'cart_taxes', 5, 'cart_taxes'),
+    (2420, 'cart_totalordervalue', 5, 'cart_totalordervalue'),
+    (2421, 'cart_NotFinalPriceInformation', 5, 'cart_NotFinalPriceInformation'),
+    (2430, 'orderformlabel', 4, 'Bestellformular'), (2431, 'form_billingtitle', 5, 'form_billingtitle'),
+    (2432, 'form_shippingtitle', 5, 'form_shippingtitle'), (2433, 'form_salutation', 5, 'form_salutation'),
+    (2434, 'form_firstname', 5, 'form_firstname'), (2435, 'form_lastname', 5, 'form_lastname'),
+    (2436, 'form_companyname', 5, 'form_companyname'), (2437, 'form_department', 5, 'form_department'),
+    (2438, 'form_street', 5, 'form_street'), (2439, 'form_postbox', 5, 'form_postbox'),
+    (2440, 'form_postalcode', 5, 'form_postalcode'), (2441, 'form_city', 5, 'form_city'),
+    (2442, 'form_country', 5, 'form_country'), (2443, 'form_phone', 5, 'form_phone'),
+    (2444, 'form_email', 5, 'form_email'), (2445, 'form_customercard', 5, 'form_customercard'),
+    (2450, 'ordersummarylabel', 4, 'Bestellübersicht'), (2451, 'summary_paymenttitle', 5, 'summary_paymenttitle'),
+    (2452, 'summary_error_payment', 5, 'summary_error_payment'), (2408, 'email_taxtemplate', 5, 'email_taxtemplate'),
+    (2409, 'email_feetemplate', 5, 'email_feetemplate'), (2470, 'email_addresstemplate', 5, 'email_addresstemplate'),
+    (2471, 'email_addressitemtemplate', 5, 'email_addressitemtemplate'),
+    (2472, 'email_orderdatetime', 5, 'email_orderdatetime'), (2460, 'part_ordersummary', 4, 'Bestellabschluss'),
+    (2461, 'redirect_doorder_success', 12, 'Bestellt'), (2462, 'redirect_doorder_fail', 12, 'Fehlgeschlagen');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (2, 2410, 1, 3, 10), (2410, 2411, 1, 3, 1), (2410, 2412, 1, 3, 2), (2410, 2413, 1, 3, 3), (2410, 2414, 1, 3, 4),
+    (2410, 2415, 1, 3, 5), (2410, 2416, 1, 3, 6), (2410, 2417, 1, 3, 7), (2410, 2418, 1, 3, 8), (2410, 2419, 1, 3, 9),
+    (2410, 2420, 1, 3, 10), (2410, 2421, 1, 3, 11), (2, 2430, 1, 3, 30), (2430, 2431, 1, 3, 1), (2430, 2432, 1, 3, 2),
+    (2430, 2433, 1, 3, 3), (2430, 2434, 1, 3, 4), (2430, 2435, 1, 3, 5), (2430, 2436, 1, 3, 6), (2430, 2437, 1, 3, 7),
+    (2430, 2438, 1, 3, 8), (2430, 2439, 1, 3, 9), (2430, 2440, 1, 3, 10), (2430, 2441, 1, 3, 11),
+    (2430, 2442, 1, 3, 12), (2430, 2443, 1, 3, 13), (2430, 2444, 1, 3, 14), (2430, 2445, 1, 3, 15),
+    (2, 2450, 1, 3, 50), (2450, 2451, 1, 3, 1), (2450, 2452, 1, 3, 2), (2401, 2408, 1, 3, 7), (2401, 2409, 1, 3, 8),
+    (2401, 2470, 1, 3, 9), (2401, 2471, 1, 3, 10), (2401, 2472, 1, 3, 11), (2, 2460, 1, 3, 60), (2460, 2461, 1, 3, 1),
+    (2460, 2462, 1, 3, 2);
+INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (2411, 2411, 1, 0, 'LongText'), (2412, 2412, 1, 0, 'LongText'), (2413, 2413, 1, 0, 'LongText'),
+    (2414, 2414, 1, 0, 'LongText'), (2415, 2415, 1, 0, 'LongText'), (2416, 2416, 1, 0, 'LongText'),
+    (2417, 2417, 1, 0, 'LongText'), (2418, 2418, 1, 0, 'LongText'), (2419, 2419, 1, 0, 'LongText'),
+    (2420, 2420, 1, 0, 'LongText'), (2421, 2421, 1, 0, 'LongText'), (2431, 2431, 1, 0, 'LongText'),
+    (2432, 2432, 1, 0, 'LongText'), (2433, 2433, 1, 0, 'LongText'), (2434, 2434, 1, 0, 'LongText'),
+    (2435, 2435, 1, 0, 'LongText'), (2436, 2436, 1, 0, 'LongText'), (2437, 2437, 1, 0, 'LongText'),
+    (2438, 2438, 1, 0, 'LongText'), (2439, 2439, 1, 0, 'LongText'), (2440, 2440, 1, 0, 'LongText'),
+    (2441, 2441, 1, 0, 'LongText'), (2442, 2442, 1, 0, 'LongText'), (2443, 2443, 1, 0, 'LongText'),
+    (2444, 2444, 1, 0, 'LongText'), (2445, 2445, 1, 0, 'LongText'), (2451, 2451, 1, 0, 'LongText'),
+    (2452, 2452, 1, 0, 'LongText'), (2408, 2408, 1, 0, 'LongText'), (2409, 2409, 1, 0, 'LongText'),
+    (2470, 2470, 1, 0, 'LongText'), (2471, 2471, 1, 0, 'LongText'), (2472, 2472, 1, 0, 'LongText');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (2461, 1, 0, '/templates/start.aspx'), (2462, 1, 0, '/templates/start.aspx');
+INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES
+    (2411, 'Produkt'), (2412, 'Menge'), (2413, 'Ihr Preis'), (2414, 'Betrag'), (2415, 'MwSt.'),
+    (2416, 'Total Produkte'), (2417, 'Mindermengenzuschlag'), (2418, 'Versandkosten'), (2419, 'MwSt.'),
+    (2420, 'Total'), (2421, 'Preis auf Anfrage'), (2431, 'Rechnungsadresse'), (2432, 'Lieferadresse'),
+    (2433, 'Anrede'), (2434, 'Vorname'), (2435, 'Nachname'), (2436, 'Firma'), (2437, 'Abteilung'), (2438, 'Strasse'),
+    (2439, 'Postfach'), (2440, 'PLZ'), (2441, 'Ort'), (2442, 'Land'), (2443, 'Telefon'), (2444, 'E-Mail'),
+    (2445, 'Kundenkarte'), (2451, 'Zahlungsart'), (2452, 'Die Zahlung ist fehlgeschlagen.'),
+    (2408, '<tr><td>[Taxes] [TaxVAT]%</td><td>[TaxValue]</td></tr>'),
+    (2409, '<tr><td>[Label]</td><td>[Value]</td></tr>'), (2470, '<h4>[Title]</h4><table>[Items]</table>'),
+    (2471, '<tr><td>[Label]</td><td>[Value]</td></tr>'), (2472, 'Bestelldatum');
+INSERT INTO Template_PDF (Name, DocumentPath, SaveFolder, SaveFilename, UsableInOrdersOverview, UsableInContactOrders) VALUES
+    ('Bestellung', 'http://127.0.0.1:@HTTP_PORT@/templates/start.aspx', '@RUN@/data', 'Bestellung-{{OrderNr}}', 1, 1);
+INSERT INTO SHOP_SETTINGS (shop_setting_key, shop_setting_value) VALUES
+    ('postfinance_accept_url', 'http://127.0.0.1:@HTTP_PORT@/WebServices/Public/Shop/SaveOrderHandler.ashx?paymentSuccess=1'),
+    ('postfinance_decline_url', 'http://127.0.0.1:@HTTP_PORT@/WebServices/Public/Shop/SaveOrderHandler.ashx?paymentSuccess=0');
 -- end 024
 
 -- 029 Renmenex.ContentProperty.Web (with its library 002): the application runs as the CU back end, not as the
@@ -930,6 +997,17 @@ INSERT INTO SURVEY_Data_SurveyResult (fk_SURVEY_Data_SurveyResultSummary_id, fk_
 -- 045 Shop admin (/ContentUpdate/tool/ShopAdmin/): the contact's shop orders tab that 001's address screens offer
 -- (SHOP_ContactShopOrders, 025) opens OrdersPerUser.
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('SHOP_PathToOrdersPerUser', '~/tool/ShopAdmin/OrdersPerUser.aspx');
+-- The lists (ObjectSet, under the web) whose entries CreateNewProductImage and CreateNewProductFile add (settings
+-- ShopImageList, ShopFileList): each copies its master container (relation type 2), the image list's with its image
+-- "Image", the file list's with its file "File" and the field "productID".
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (4501, 'shopimages', 7, 'Shop-Bilder'), (4502, 'shopimage', 4, 'Shop-Bild'), (4503, 'Image', 6, 'Bild'),
+    (4504, 'shopfiles', 7, 'Shop-Dateien'), (4505, 'shopfile', 4, 'Shop-Datei'), (4506, 'File', 9, 'Datei'),
+    (4507, 'productID', 5, 'Produkt');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (2, 4501, 1, 3, 45), (4501, 4502, 2, 3, 1), (4502, 4503, 1, 3, 1),
+    (2, 4504, 1, 3, 46), (4504, 4505, 2, 3, 1), (4505, 4506, 1, 3, 1), (4505, 4507, 1, 3, 2);
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('ShopImageList', '4501'), ('ShopFileList', '4504');
 -- end 045
 -- 017 Renmenex.StatisticUI (Tools/STAT): the condition fields of selection criteria (90 a date, 91 category topics,
 -- 1 a plain value), the output file type (SpreadsheetML .xls) and the labels of the statistics screens
@@ -1050,7 +1128,43 @@ INSERT INTO PROD_code_ImageLangSetting_Name (fk_PROD_code_ImageLangSetting_id, f
 INSERT INTO PROD_base_Article (PROD_base_Article_id, fk_PROD_base_Product_id, article_nr, position) VALUES (1, 1, 'P-100-230', 1);
 INSERT INTO PROD_base_Article_Name (fk_PROD_base_Article_id, fk_language_id, article_name, description) VALUES
     (1, 0, 'Kreiselpumpe 230 V', '<p>Mit Netzkabel</p>'), (1, 3, 'Centrifugal pump 230 V', '<p>With mains cable</p>');
+-- a data sheet (download type 1) of product 1 (its CU link object is made by the admin's download tab for new
+-- downloads), product 1's configuration "Spannung" with two values, its short description
+INSERT INTO PROD_base_Download (PROD_base_Download_id, fk_PROD_code_Download_Type_id, file, icon, size) VALUES
+    (1, 1, '/files/product/p-100.pdf', 'pdf', 0);
+INSERT INTO PROD_base_Download_Name (fk_PROD_base_Download_id, fk_language_id, Name) VALUES
+    (1, 0, 'Datenblatt Kreiselpumpe'), (1, 3, 'Data sheet centrifugal pump');
+INSERT INTO PROD_base_Product_Download (fk_PROD_base_Product_id, fk_PROD_base_download_id, position) VALUES (1, 1, 1);
+INSERT INTO PROD_base_Product_Configuration (PROD_base_Product_Configuration_id, fk_PROD_base_Product_id, position) VALUES (1, 1, 1);
+INSERT INTO PROD_base_Product_Configuration_Name (fk_PROD_base_Product_Configuration_id, fk_language_id, Name) VALUES
+    (1, 0, 'Spannung'), (1, 3, 'Voltage');
+INSERT INTO PROD_base_Product_Configuration_Detail (PROD_base_Product_Configuration_Detail_id, fk_PROD_base_Product_Configuration_id, position) VALUES
+    (1, 1, 1), (2, 1, 2);
+INSERT INTO PROD_base_Product_Configuration_Detail_Name (fk_PROD_base_Product_Configuration_Detail_id, fk_language_id, ConfigurationDetailValue) VALUES
+    (1, 0, '230 V'), (1, 3, '230 V'), (2, 0, '400 V'), (2, 3, '400 V');
+UPDATE PROD_base_Product_Name SET ShortDescription = 'Für Wasser bis 90 °C' WHERE fk_PROD_base_Product_id = 1 AND fk_language_id = 0;
+UPDATE PROD_base_Product_Name SET ShortDescription = 'For water up to 90 °C' WHERE fk_PROD_base_Product_id = 1 AND fk_language_id = 3;
 -- end 034
+-- 027 Renmenex.ProductControls: the public site's product pages (template /templates/products.aspx): "produkte"
+-- under the web, whose container "productcategory" shows the categories pumps and valves (filters off), and under
+-- it a page per product, each naming its product in a product object (class 71, property Value).
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (71, 1, 1, 1);
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (2701, 'produkte', 3, 'Produkte'), (2702, 'productcategory', 4, 'Produktkategorie'),
+    (2703, 'showproducttypefilter', 5, 'Filter Produkttyp'), (2704, 'showproductbrandfilter', 5, 'Filter Marke'),
+    (2705, 'kreiselpumpe', 3, 'Kreiselpumpe'), (2706, 'product', 71, 'Produkt'),
+    (2707, 'kugelventil', 3, 'Kugelventil'), (2708, 'product', 71, 'Produkt');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (2, 2701, 1, 3, 27), (2701, 2702, 1, 3, 1), (2702, 2703, 1, 3, 1), (2702, 2704, 1, 3, 2),
+    (2701, 2705, 1, 3, 2), (2705, 2706, 1, 3, 1), (2701, 2707, 1, 3, 3), (2707, 2708, 1, 3, 1);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (2701, 4401, 0, '/templates/products.aspx'), (2705, 4401, 0, '/templates/products.aspx'), (2707, 4401, 0, '/templates/products.aspx'),
+    (2701, 2, 0, 'Produkte'), (2701, 2, 3, 'Products'), (2705, 2, 0, 'Kreiselpumpe'), (2705, 2, 3, 'Centrifugal pump'),
+    (2707, 2, 0, 'Kugelventil'), (2707, 2, 3, 'Ball valve'),
+    (2703, 1, 0, '0'), (2704, 1, 0, '0'), (2706, 1, 0, '1'), (2708, 1, 0, '2');
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (2701, 0), (2701, 3), (2705, 0), (2705, 3), (2707, 0), (2707, 3);
+INSERT INTO PROD_Base_Object_Category (fk_obj_id, fk_PROD_base_Category_id) VALUES (2702, 3), (2702, 4);
+-- end 027
 -- 023 Renmenex.ProductAdmin: the UILabelling texts (German 0, English 3) of the product admin screens.
 INSERT INTO UILabelling (label_key, fk_language_id, label_value) VALUES
     ('PROD_Accessories', 0, 'Zubehör'), ('PROD_Accessories', 3, 'Accessories'),

@@ -120,3 +120,67 @@ CREATE TABLE IF NOT EXISTS PROD_base_Article_Name (
     PROD_base_Article_Name_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Article_id INT NOT NULL, fk_language_id INT NOT NULL,
     article_name NVARCHAR(200) COLLATE NOCASE, description NTEXT
 );
+-- a download (a file of a download type, its name per language) and the products it belongs to; link_obj_id is the
+-- CU link object (023's ActsDownload) that stands for it
+CREATE TABLE IF NOT EXISTS PROD_base_Download (
+    PROD_base_Download_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_code_Download_Type_id INT DEFAULT 0,
+    fk_PROD_code_DownloadLangSetting_id INT DEFAULT 0, file NVARCHAR(100), icon NVARCHAR(4), position INT DEFAULT 0,
+    size INT DEFAULT 0, link_obj_id INT DEFAULT 0,
+    date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_base_Download_Name (
+    PROD_base_Download_Name_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Download_id INT NOT NULL,
+    fk_language_id INT NOT NULL, Name NVARCHAR(100) COLLATE NOCASE
+);
+CREATE TABLE IF NOT EXISTS PROD_base_Product_Download (
+    PROD_base_Product_Download_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Product_id INT NOT NULL,
+    fk_PROD_base_download_id INT NOT NULL, position INT DEFAULT 0, active BIT DEFAULT 1,
+    date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
+);
+-- what 004's catalogue (the public site's product controls of 027) reads beside: a product's type, unit and variant
+-- (the main product of a variant), its short description, packaging, design type and availability per language,
+-- the CU objects (a page's container, 013's product_categories) that show a category, a product's package products, and its configurations
+-- (options with their values)
+ALTER TABLE PROD_base_Product ADD COLUMN fk_PROD_code_product_type_id INT DEFAULT 0;
+ALTER TABLE PROD_base_Product ADD COLUMN product_unit NVARCHAR(50);
+ALTER TABLE PROD_base_Product ADD COLUMN fk_PROD_Base_ProductVariant_Type_id INT DEFAULT 0;
+ALTER TABLE PROD_base_Product ADD COLUMN fk_PROD_Base_Product_id_MainProduct_byVariant INT DEFAULT 0;
+ALTER TABLE PROD_base_Product_Name ADD COLUMN ShortDescription NTEXT;
+ALTER TABLE PROD_base_Product_Name ADD COLUMN product_packaging NVARCHAR(200);
+ALTER TABLE PROD_base_Product_Name ADD COLUMN product_design_type NVARCHAR(200);
+ALTER TABLE PROD_base_Product_Name ADD COLUMN AvailabilityName NVARCHAR(100);
+CREATE TABLE IF NOT EXISTS PROD_Base_Object_Category (
+    PROD_Base_Object_Category_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_obj_id INT NOT NULL, fk_PROD_base_Category_id INT NOT NULL,
+    button_reference INT DEFAULT 0, date_created DATETIME DEFAULT CURRENT_TIMESTAMP, fk_contact_id_created INT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_base_Product_Package (
+    PROD_base_Product_Package_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Product_id INT NOT NULL,
+    fk_PROD_base_Product_id_Package INT NOT NULL, position INT DEFAULT 0, hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_base_Product_Configuration (
+    PROD_base_Product_Configuration_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Product_id INT NOT NULL,
+    position INT DEFAULT 0, hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_base_Product_Configuration_Name (
+    fk_PROD_base_Product_Configuration_id INT NOT NULL, fk_language_id INT NOT NULL, Name NVARCHAR(200) COLLATE NOCASE
+);
+CREATE TABLE IF NOT EXISTS PROD_base_Product_Configuration_Detail (
+    PROD_base_Product_Configuration_Detail_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Product_Configuration_id INT NOT NULL,
+    FreeDefinition BIT DEFAULT 0, OnStock BIT DEFAULT 1, ImageName NVARCHAR(200), position INT DEFAULT 0, hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_base_Product_Configuration_Detail_Name (
+    fk_PROD_base_Product_Configuration_Detail_id INT NOT NULL, fk_language_id INT NOT NULL,
+    ConfigurationDetailValue NVARCHAR(200) COLLATE NOCASE, ImageDescription NVARCHAR(500)
+);
+-- the main types that group specification types
+CREATE TABLE IF NOT EXISTS PROD_code_Specification_Main_Type (
+    PROD_code_Specification_Main_Type_id INTEGER PRIMARY KEY AUTOINCREMENT, active BIT DEFAULT 1,
+    date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_code_Specification_Main_Type_Name (
+    PROD_code_Specification_Main_Type_Name_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_code_Specification_Main_Type_id INT NOT NULL,
+    fk_language_id INT NOT NULL, specificationMainTypeName NVARCHAR(50) COLLATE NOCASE
+);

@@ -397,6 +397,34 @@ namespace SqlServerStandIn
             return j;
         }
 
+        /// <summary>"UPDATE T SET .. FROM T [AS] a [INNER] JOIN x ON c [WHERE w]": SQL Server updates each row of T through
+        /// its alias a; SQLite would join T with a second copy of it (every row getting the same value), so it becomes
+        /// "UPDATE T AS a SET .. FROM x WHERE (c) [AND (w)]".</summary>
+        static List<Tok> UpdateFromSelf(List<Tok> t)
+        {
+            if (t.Count < 8 || !t[0].Is("UPDATE")) return t;
+            int from = 2, d = 0;
+            for (; from < t.Count; from++) { d += t[from].S == "(" ? 1 : t[from].S == ")" ? -1 : 0; if (d == 0 && t[from].Is("FROM")) break; }
+            if (from + 3 >= t.Count || !t[from + 1].S.Trim('[', ']').Equals(t[1].S.Trim('[', ']'), StringComparison.OrdinalIgnoreCase)) return t;
+            int k = from + 2 + (t[from + 2].Is("AS") ? 1 : 0); var alias = t[k];
+            if (alias.Kind != K.Word || NotAlias.IsMatch(alias.S)) return t;
+            k += k + 1 < t.Count && t[k + 1].Is("INNER") ? 2 : 1;
+            if (k >= t.Count || !t[k].Is("JOIN")) return t;
+            int on = k + 1;
+            for (d = 0; on < t.Count; on++) { d += t[on].S == "(" ? 1 : t[on].S == ")" ? -1 : 0; if (d == 0 && t[on].Is("ON")) break; }
+            if (on >= t.Count) return t;
+            int end = OnEnd(t, on + 1);
+            bool where = end < t.Count && t[end].Is("WHERE");
+            if (end < t.Count && !where) return t;
+            var o = new List<Tok> { t[0], t[1], new Tok(K.Word, "AS"), alias };
+            o.AddRange(t.GetRange(2, from - 2)); o.Add(t[from]); o.AddRange(t.GetRange(k + 1, on - k - 1));
+            o.Add(new Tok(K.Word, "WHERE")); o.Add(new Tok(K.Op, "(")); o.AddRange(t.GetRange(on + 1, end - on - 1)); o.Add(new Tok(K.Op, ")"));
+            if (where) { o.Add(new Tok(K.Word, "AND")); o.Add(new Tok(K.Op, "(")); }
+            o.AddRange(t.GetRange(where ? end + 1 : end, t.Count - (where ? end + 1 : end)));
+            if (where) o.Add(new Tok(K.Op, ")"));
+            return o;
+        }
+
         static readonly Regex NotAlias = new Regex(@"^(WHERE|ON|INNER|LEFT|RIGHT|FULL|CROSS|OUTER|JOIN|ORDER|GROUP|HAVING|UNION|EXCEPT|INTERSECT)$", RegexOptions.IgnoreCase);
 
         /// <summary>A call name(args) of a db/functions function: its SELECT with each @parameter replaced by the
@@ -553,7 +581,7 @@ namespace SqlServerStandIn
 
         QR Query(List<Tok> raw)
         {
-            var t = Translate(raw);
+            var t = Translate(UpdateFromSelf(raw));
             using (var c = Db.CreateCommand())
             {
                 c.CommandText = Render(t);
