@@ -608,6 +608,36 @@ INSERT INTO UNDA_Code_PropertyDetail_Lang (fk_UNDA_Code_PropertyDetail_id, fk_CO
 INSERT INTO UNDA_Code_PropertyDetail_Lang (fk_UNDA_Code_PropertyDetail_id, fk_CORE_Code_Language_id, FieldLabel) VALUES (1, 3, 'Name');
 INSERT INTO UNDA_Code_PropertyDetail_Lang (fk_UNDA_Code_PropertyDetail_id, fk_CORE_Code_Language_id, FieldLabel) VALUES (2, 0, 'Datum');
 INSERT INTO UNDA_Code_PropertyDetail_Lang (fk_UNDA_Code_PropertyDetail_id, fk_CORE_Code_Language_id, FieldLabel) VALUES (2, 3, 'Date');
+-- The intranet that the data exchange notifies and asks for the directory: the stand-in stubs/Intranet on this machine
+-- (start.sh's default port; a run on another port points the setting at its own).
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('Intranet_WS_Root', 'http://127.0.0.1:8080/Intranet/Directory.ashx');
+-- A content list "news" (2901) of the web with two news pages (2902, 2903) shown through the template
+-- /templates/contentproperty.aspx (011's property controls), their saved properties (name, date, a shared theme)
+-- and their entries in the list's publish list.
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (2901, 'news', 3, 'News'), (2902, 'first-news', 3, 'Erste Meldung'), (2903, 'second-news', 3, 'Zweite Meldung');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (2, 2901, 1, 3, 9), (2901, 2902, 1, 3, 1), (2901, 2903, 1, 3, 2);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (2901, 4401, 0, '/templates/start.aspx'), (2902, 4401, 0, '/templates/contentproperty.aspx'), (2903, 4401, 0, '/templates/contentproperty.aspx'),
+    (2901, 2, 0, 'News'), (2902, 2, 0, 'Erste Meldung'), (2902, 2, 3, 'First news'), (2903, 2, 0, 'Zweite Meldung'), (2903, 2, 3, 'Second news'),
+    (2905, 4, 0, 'jahresbericht.pdf');
+-- The news list's document list (object set 2904) with the annual report (2905) as an upload enters it.
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (2904, 'documents', 7, 'Dokumente'), (2905, 'report', 9, 'Jahresbericht');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2901, 2904, 1, 3, 3), (2904, 2905, 1, 3, 1);
+INSERT INTO UNDA_Data_Publish_ListDocument (UNDA_Data_Publish_ListDocument_Id, fk_CORE_Base_Client_id, fk_UNDA_Data_Obj_id_List, fk_UNDA_Data_Obj_Id_Document, UploadOrigin, Version, FileType, FileSize, FileDate)
+    VALUES (2901, 0, 2904, 2905, 1, 1, 'pdf', 120400, '2026-03-01 00:00:00');
+INSERT INTO UNDA_Data_Publish_ListDocument_Lang (fk_UNDA_Data_Publish_ListDocument_Id, fk_CORE_Code_Language_id, FileName, FilePath, Legend)
+    VALUES (2901, 0, 'jahresbericht.pdf', '/files/', 'Jahresbericht 2025');
+INSERT INTO UNDA_Base_ContentThemes (UNDA_Base_ContentThemes_id, fk_CORE_Base_Client_id, fk_UNDA_Data_Obj_id_Web, Active, isPublic, Hide) VALUES (2901, 0, 2, 1, 1, 0);
+INSERT INTO UNDA_Base_ContentThemes_Lang (fk_UNDA_Base_ContentThemes_id, fk_CORE_Code_Language_id, Theme, Hide) VALUES (2901, 0, 'Forschung', 0), (2901, 3, 'Research', 0);
+INSERT INTO UNDA_Data_ObjContent_Properties (UNDA_Data_ObjContent_Properties_id, fk_CORE_Base_Client_id, fk_UNDA_Data_Obj_id, isSelectionDefinition, Date_Content, Date_PropCreate, Hide) VALUES
+    (2902, 0, 2902, 0, '2026-03-02 00:00:00', '2026-03-02 09:00:00', 0), (2903, 0, 2903, 0, '2026-03-05 00:00:00', '2026-03-05 09:00:00', 0);
+INSERT INTO UNDA_Data_ObjContent_Properties_Lang (fk_UNDA_Data_ObjContent_Properties_id, fk_CORE_Code_Language_id, ContentName, Hide) VALUES
+    (2902, 0, 'Erste Meldung', 0), (2902, 3, 'First news', 0), (2903, 0, 'Zweite Meldung', 0), (2903, 3, 'Second news', 0);
+INSERT INTO UNDA_Data_ObjContent_Themes (fk_CORE_Base_Client_id, fk_UNDA_Data_ObjContent_Properties_id, fk_UNDA_Base_ContentThemes_id, Hide) VALUES (0, 2902, 2901, 0), (0, 2903, 2901, 0);
+INSERT INTO UNDA_Data_Publish_ListPage (fk_CORE_Base_Client_id, fk_UNDA_Data_Obj_id_List, fk_UNDA_Data_Obj_id_Page, fk_CORE_Code_Language_id, Date_Content, Title, IsNew, Hide) VALUES
+    (0, 2901, 2902, 0, '2026-03-02 00:00:00', 'Erste Meldung', 1, 0), (0, 2901, 2903, 0, '2026-03-05 00:00:00', 'Zweite Meldung', 1, 0);
 -- end 029
 
 -- 019 Renmenex.PublicForms.UI: the lookup lists of the public forms' address fields start with an empty choice

@@ -36,6 +36,7 @@ namespace SqlServerStandIn
         // The project's own SQL functions, db/functions/<name>.sql: one SELECT, the first line naming the parameters.
         readonly Dictionary<string, (List<string> Params, List<Tok> Body)> funcs = new Dictionary<string, (List<string>, List<Tok>)>(StringComparer.OrdinalIgnoreCase);
         Dictionary<string, object> vars = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
+        readonly HashSet<string> tableVars = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
         W w; bool inProc, noCount, fmtOnly; int tranCount; long tranId, rowCount; string bulkTable;
         static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
 
@@ -499,6 +500,14 @@ namespace SqlServerStandIn
             switch (u)
             {
                 case "DECLARE":
+                    // DECLARE @t [AS] TABLE (...): a temporary table named as the variable, which later statements name.
+                    if (at(2).Is("TABLE") || at(3).Is("TABLE"))
+                    {
+                        tableVars.Add(t[1].S);
+                        Raw("DROP TABLE IF EXISTS temp.\"" + t[1].S + "\"");
+                        Raw("CREATE TEMP TABLE \"" + t[1].S + "\" " + Render(t.Skip(at(2).Is("TABLE") ? 3 : 4).ToList()));
+                        return;
+                    }
                     foreach (var part in SplitTop(t.Skip(1).ToList(), ","))
                     {
                         int eq = part.FindIndex(x => x.S == "=");
@@ -553,7 +562,7 @@ namespace SqlServerStandIn
 
         QR Query(List<Tok> raw)
         {
-            var t = Translate(raw);
+            var t = Translate(raw).Select(x => x.Kind == K.Var && tableVars.Contains(x.S) ? new Tok(K.Word, "temp.\"" + x.S + "\"") : x).ToList();
             using (var c = Db.CreateCommand())
             {
                 c.CommandText = Render(t);

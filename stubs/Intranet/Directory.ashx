@@ -1,0 +1,45 @@
+<%@ WebHandler Language="C#" Class="IntranetStandIn" %>
+// Stand-in for the intranet's external command service that 029's DataController posts to (CU setting
+// Intranet_WS_Root + /ExternalCommand/Ldap and /Notify): the real intranet and its directory (AD) can't be had here.
+// "get AD data" answers the domain, groups and users of the data file directory.js; "update" fetches the exports
+// of the data id from /ContentProperty as the intranet does and reports the status back (Data/PublishResult).
+using System;
+using System.Net;
+using System.Web;
+
+public class IntranetStandIn : IHttpHandler
+{
+    public bool IsReusable { get { return false; } }
+
+    public void ProcessRequest(HttpContext context)
+    {
+        var command = context.Request.Form["CommandName"];
+        context.Response.ContentType = "application/json";
+        if (command == "get AD data")
+        {
+            context.Response.Write(System.IO.File.ReadAllText(context.Server.MapPath("directory.js")));
+        }
+        else if (command == "update")
+        {
+            var param = Newtonsoft.Json.Linq.JObject.Parse(context.Request.Form["Params"]);
+            var cu = string.Format("http://{0}/ContentProperty/Data/", context.Request.Url.Authority);
+            var status = 3; // CommandStatus.Finished
+            try
+            {
+                var client = new WebClient();
+                foreach (var type in (string)param["DataType"] == "contact" ? new[] { "contact" } : new[] { "code", "base" })
+                    Newtonsoft.Json.Linq.JArray.Parse(client.DownloadString(cu + "Export?dataType=" + type));
+            }
+            catch (Exception)
+            {
+                status = 4; // CommandStatus.Error
+            }
+            new WebClient().DownloadString(string.Format("{0}PublishResult?dataId={1}&statusId={2}", cu, (int)param["DataId"], status));
+            context.Response.Write("{\"IsSuccess\":" + (status == 3 ? "true" : "false") + "}");
+        }
+        else
+        {
+            context.Response.StatusCode = 400;
+        }
+    }
+}
