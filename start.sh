@@ -27,6 +27,11 @@ for app in root ContentUpdate ContentProperty Survey; do
   cp artifacts/bin/*.dll $d/bin/ 2>/dev/null
   sed -i "s/127\.0\.0\.1,1433/127.0.0.1,$SQL_PORT/g; s|@RUN@|$RUN|g" $d/web.config
 done
+# the back end's uploads under the template path /ContentUpdate/files/ are the public site's /files/ (its Server.MapPath
+# maps no path of another application)
+mkdir -p $RUN/sites/ContentUpdate/files && ln -s ../ContentUpdate/files $RUN/sites/root/files
+# the web's image folder (CU setting ImageFolder) and the folder of the FTP uploads (FileFtpPath, set below)
+mkdir -p $RUN/sites/root/templates/images $RUN/ftp
 # each MVC application keeps its own controllers: the other's would be scanned by its area and controller registration
 rm -f $RUN/sites/Survey/bin/RenmenexContentPropertyWeb.dll $RUN/sites/ContentProperty/bin/RenmenexSurveyManagementUI.dll
 set -f
@@ -46,6 +51,7 @@ SQLS="mono artifacts/sqlserver/SqlServerStandIn.exe --db $ROOT/db --database $RU
 $SQLS --init > $RUN/logs/dbinit.log 2>&1 || { cat $RUN/logs/dbinit.log; exit 1; }
 # the CU setting webpath: the public site's folder of this checkout
 python3 -c "import sqlite3,sys;c=sqlite3.connect(sys.argv[1]);c.execute(\"UPDATE CU_SETTINGS SET cu_value=? WHERE cu_key='webpath'\",(sys.argv[2],));c.commit()" $RUN/data/cu.sqlite $RUN/sites/root
+python3 -c "import sqlite3,sys;c=sqlite3.connect(sys.argv[1]);c.execute(\"UPDATE CU_SETTINGS SET cu_value=? WHERE cu_key='FileFtpPath'\",(sys.argv[2],));c.commit()" $RUN/data/cu.sqlite $RUN/ftp/
 $SQLS --port $SQL_PORT > $RUN/logs/sqlserver.log 2>&1 &
 echo $! > $RUN/sqlserver.pid
 

@@ -505,6 +505,22 @@ INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUE
     ('Status3', 0, 'Publiziert'), ('Status3', 3, 'Published'),
     ('PageStatus0', 0, 'Aktiv'), ('PageStatus0', 3, 'Active'),
     ('PageStatus1', 0, 'Inaktiv'), ('PageStatus1', 3, 'Inactive');
+-- 013 secure downloads (SecureFileAccess.ashx): one service whose files the public site serves under /files/, and the
+-- mail that sends a requested download link ([download-link] in its body).
+INSERT INTO SERV_ServiceDefinition (ServiceDefinitionId, Name, FileRoot, Active) VALUES (1, 'Downloads', '/files/', 1);
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (13101, 'downloadlink_mail', 4, 'Mail Download-Link'), (13102, 'sender', 5, 'Absender'), (13103, 'subject', 5, 'Betreff'),
+    (13104, 'body', 5, 'Text');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (2, 13101, 1, 3, 10), (13101, 13102, 1, 3, 1), (13101, 13103, 1, 3, 2), (13101, 13104, 1, 3, 3);
+INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (13101, 13102, 1, 0, 'LongText'), (13102, 13103, 1, 0, 'LongText'), (13103, 13104, 1, 0, 'LongText');
+INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES
+    (13101, 'noreply@example.com'), (13102, 'Ihr Download'), (13103, 'Ihr Download-Link: [download-link]');
+-- 013 image categories and the FTP import (FileCategoriesForm.aspx): the images of a web lie in the folder ImageFolder of
+-- its template path; FTP uploads land in FileFtpPath (start.sh sets this machine's folder), a folder per user, which
+-- the FTP server at FileFtpUrl serves.
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('ImageFolder', 'images'), ('FileFtpPath', '');
 -- end 013
 -- 037 Renmenex.Reporting: the states of a time entry (reporting = 1: offered when time is entered), its
 -- profitability types, as 033's time entry lists them, the states of a project (1 active), and the

@@ -119,8 +119,8 @@ Partial Class FileExplorer
     End Sub
 
     Private Shared Function IsInsideFolder(ByVal baseFolder As String, ByVal target As String) As Boolean
-        Dim fullBase As String = Global.System.IO.Path.GetFullPath(baseFolder).TrimEnd("\"c) & "\"
-        Dim fullTarget As String = Global.System.IO.Path.GetFullPath(target).TrimEnd("\"c) & "\"
+        Dim fullBase As String = Global.System.IO.Path.GetFullPath(baseFolder).TrimEnd(Global.System.IO.Path.DirectorySeparatorChar) & Global.System.IO.Path.DirectorySeparatorChar
+        Dim fullTarget As String = Global.System.IO.Path.GetFullPath(target).TrimEnd(Global.System.IO.Path.DirectorySeparatorChar) & Global.System.IO.Path.DirectorySeparatorChar
         Return fullTarget.StartsWith(fullBase, StringComparison.OrdinalIgnoreCase)
     End Function
     Private Sub Labelling()

@@ -205,7 +205,7 @@ Public Class FileManager
                 strList &= "</div>"
 
                 strList &= "<div style='width:50px; float:left; text-align:right;'>"
-                    strList &= "<a href='DownloadFile.aspx?encode=1&filename=" & Utility.Base64Encode(oFile2.FullName) & "'><img align='bottom' src='img/file-download.gif' border=0 alt='" & strDownload & "' title='" & strDownload & "'/></a>"
+                    strList &= "<a href='DownloadFile.aspx?encode=1&filename=" & Server.UrlEncode(Utility.Base64Encode(oFile2.FullName)) & "'><img align='bottom' src='img/file-download.gif' border=0 alt='" & strDownload & "' title='" & strDownload & "'/></a>"
                 strList &= "</div>"
             strList &= "</div>" & vbCr
             odd += 1

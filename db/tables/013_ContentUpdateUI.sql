@@ -60,3 +60,46 @@ CREATE VIEW IF NOT EXISTS udvw_GetParentObjectIdByChildObjectIdObjectClassId AS
     FROM OBJ_RELATIONS r JOIN OBJ o ON o.obj_id = r.parent_obj_id LEFT JOIN OBJ_PROP_VALUE v ON v.obj_id = r.parent_obj_id;
 -- Which classes an object of a class may hold (005's Obj.Classes through ListClasses).
 CREATE TABLE IF NOT EXISTS CLASS_RELATION (parent_class_id INT NOT NULL, child_class_id INT NOT NULL, PRIMARY KEY (parent_class_id, child_class_id));
+-- The secure download service of SecureFileAccess.ashx: a service definition names where its files are served
+-- (FileRoot); each request by mail gets a hash, which the download later answers with the file's address.
+CREATE TABLE IF NOT EXISTS SERV_ServiceDefinition (
+    ServiceDefinitionId INTEGER PRIMARY KEY AUTOINCREMENT,
+    Name NVARCHAR(255),
+    FileRoot NVARCHAR(500),
+    Active BIT NOT NULL DEFAULT 1
+);
+CREATE TABLE IF NOT EXISTS SERV_DownloadRequest (
+    DownloadRequestId INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_ServiceDefinitionId INT NOT NULL,
+    BaseClientId NVARCHAR(50),
+    Hash NVARCHAR(64),
+    FileName NVARCHAR(500),
+    Email NVARCHAR(255),
+    URL NVARCHAR(500),
+    IpAddress NVARCHAR(50),
+    UserId INT DEFAULT 0,
+    Created DATETIME DEFAULT CURRENT_TIMESTAMP,
+    Downloads INT NOT NULL DEFAULT 0
+);
+-- 005's FileCategory/FileCategories: the categories of files and images (the category admin FileCategoriesForm, the
+-- image category manager, the FTP import) and which file path (template path and file name) has which.
+CREATE TABLE IF NOT EXISTS FILECATEGORIES (
+    category_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    category_name NVARCHAR(50) COLLATE NOCASE,
+    status INT NOT NULL DEFAULT 1,
+    type INT DEFAULT 1,
+    mandatory INT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS FILECATEGORIES_CATEGORIES (
+    fk_category_id INT NOT NULL,
+    path NVARCHAR(500) COLLATE NOCASE
+);
+-- The product categories (034's PROD_base_Category) that a CU object has under a button (product_categories.aspx).
+CREATE TABLE IF NOT EXISTS PROD_Base_Object_Category (
+    PROD_Base_Object_Category_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_obj_id INT NOT NULL,
+    button_reference INT NOT NULL DEFAULT 1,
+    fk_PROD_base_Category_id INT NOT NULL,
+    date_created DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_contact_id_created INT DEFAULT 0
+);

@@ -1,0 +1,2 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.JavaUpload" %>
+<form id="form1" runat="server"></form>
