@@ -27,6 +27,11 @@ for app in root ContentUpdate ContentProperty Survey; do
   cp artifacts/bin/*.dll $d/bin/ 2>/dev/null
   sed -i "s/127\.0\.0\.1,1433/127.0.0.1,$SQL_PORT/g; s|@RUN@|$RUN|g" $d/web.config
 done
+# the back end's uploads under the template path /ContentUpdate/files/ are the public site's /files/ (its Server.MapPath
+# maps no path of another application)
+mkdir -p $RUN/sites/ContentUpdate/files && ln -s ../ContentUpdate/files $RUN/sites/root/files
+# the web's image folder (CU setting ImageFolder) and the folder of the FTP uploads (FileFtpPath, set below)
+mkdir -p $RUN/sites/root/templates/images $RUN/ftp
 # each MVC application keeps its own controllers: the other's would be scanned by its area and controller registration
 rm -f $RUN/sites/Survey/bin/RenmenexContentPropertyWeb.dll $RUN/sites/ContentProperty/bin/RenmenexSurveyManagementUI.dll
 set -f
@@ -48,6 +53,7 @@ $SQLS --init > $RUN/logs/dbinit.log 2>&1 || { cat $RUN/logs/dbinit.log; exit 1; 
 python3 -c "import sqlite3,sys;c=sqlite3.connect(sys.argv[1]);c.execute(\"UPDATE CU_SETTINGS SET cu_value=? WHERE cu_key='webpath'\",(sys.argv[2],));c.commit()" $RUN/data/cu.sqlite $RUN/sites/root
 # the seed's addresses of this machine (024's PDF template and card payment return): its port and run folder
 python3 -c "import sqlite3,sys;c=sqlite3.connect(sys.argv[1]);[c.execute('UPDATE %s SET %s=replace(replace(%s,\'@HTTP_PORT@\',?),\'@RUN@\',?)'%(t,k,k),sys.argv[2:]) for t,k in (('Template_PDF','DocumentPath'),('Template_PDF','SaveFolder'),('SHOP_SETTINGS','shop_setting_value'))];c.commit()" $RUN/data/cu.sqlite $HTTP_PORT $RUN
+python3 -c "import sqlite3,sys;c=sqlite3.connect(sys.argv[1]);c.execute(\"UPDATE CU_SETTINGS SET cu_value=? WHERE cu_key='FileFtpPath'\",(sys.argv[2],));c.commit()" $RUN/data/cu.sqlite $RUN/ftp/
 $SQLS --port $SQL_PORT > $RUN/logs/sqlserver.log 2>&1 &
 echo $! > $RUN/sqlserver.pid
 

@@ -151,10 +151,6 @@ ALTER TABLE PROD_base_Product_Name ADD COLUMN ShortDescription NTEXT;
 ALTER TABLE PROD_base_Product_Name ADD COLUMN product_packaging NVARCHAR(200);
 ALTER TABLE PROD_base_Product_Name ADD COLUMN product_design_type NVARCHAR(200);
 ALTER TABLE PROD_base_Product_Name ADD COLUMN AvailabilityName NVARCHAR(100);
-CREATE TABLE IF NOT EXISTS PROD_Base_Object_Category (
-    PROD_Base_Object_Category_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_obj_id INT NOT NULL, fk_PROD_base_Category_id INT NOT NULL,
-    button_reference INT DEFAULT 0, date_created DATETIME DEFAULT CURRENT_TIMESTAMP, fk_contact_id_created INT DEFAULT 0
-);
 CREATE TABLE IF NOT EXISTS PROD_base_Product_Package (
     PROD_base_Product_Package_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Product_id INT NOT NULL,
     fk_PROD_base_Product_id_Package INT NOT NULL, position INT DEFAULT 0, hide BIT DEFAULT 0
