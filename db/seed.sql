@@ -505,6 +505,39 @@ INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUE
     ('Status3', 0, 'Publiziert'), ('Status3', 3, 'Published'),
     ('PageStatus0', 0, 'Aktiv'), ('PageStatus0', 3, 'Active'),
     ('PageStatus1', 0, 'Inaktiv'), ('PageStatus1', 3, 'Inactive');
+-- 013 object tabs (relations, security, languages, workflow) and workflow control: their labels.
+INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUES
+    ('AddButton', 0, 'Hinzufügen'), ('AddButton', 3, 'Add'),
+    ('AddGroupsButton', 0, 'Gruppen hinzufügen'), ('AddGroupsButton', 3, 'Add groups'),
+    ('AssignedGroupsLabel', 0, 'Zugewiesene Gruppen'), ('AssignedGroupsLabel', 3, 'Assigned groups'),
+    ('GroupsLabel', 0, 'Gruppen'), ('GroupsLabel', 3, 'Groups'),
+    ('AssignedLanguagesLabel', 0, 'Zugewiesene Sprachen'), ('AssignedLanguagesLabel', 3, 'Assigned languages'),
+    ('AddLanguagesButton', 0, 'Sprachen hinzufügen'), ('AddLanguagesButton', 3, 'Add languages'),
+    ('LanguagesLabel', 0, 'Sprachen'), ('LanguagesLabel', 3, 'Languages'),
+    ('ParentRelationsLabel', 0, 'Übergeordnete Beziehungen'), ('ParentRelationsLabel', 3, 'Parent relations'),
+    ('ChildRelationsLabel', 0, 'Untergeordnete Beziehungen'), ('ChildRelationsLabel', 3, 'Child relations'),
+    ('InheritingParentRelationsLabel', 0, 'Erbt von'), ('InheritingParentRelationsLabel', 3, 'Inherits from'),
+    ('BequeathingChildRelationsLabel', 0, 'Vererbt an'), ('BequeathingChildRelationsLabel', 3, 'Bequeaths to'),
+    ('ClassLabel', 0, 'Klasse'), ('ClassLabel', 3, 'Class'),
+    ('TypeLabel', 0, 'Typ'), ('TypeLabel', 3, 'Type'),
+    ('InheritWorkflow', 0, 'Workflow an Unterobjekte vererben {0}'), ('InheritWorkflow', 3, 'Pass the workflow on to child objects {0}'),
+    ('WorkflowManagementLabel', 0, 'Workflow-Verwaltung'), ('WorkflowManagementLabel', 3, 'Workflow management'),
+    ('WorkflowControlLabel', 0, 'Workflow-Kontrolle'), ('WorkflowControlLabel', 3, 'Workflow control'),
+    ('WorkflowInformationLabel', 0, 'Workflow-Informationen'), ('WorkflowInformationLabel', 3, 'Workflow information'),
+    ('DetailsLabel', 0, 'Details'), ('DetailsLabel', 3, 'Details'),
+    ('SearchLabel', 0, 'Suchen'), ('SearchLabel', 3, 'Search'),
+    ('UserLabel', 0, 'Benutzer'), ('UserLabel', 3, 'User'),
+    ('StartDateLabel', 0, 'Start'), ('StartDateLabel', 3, 'Start'),
+    ('EndDateLabel', 0, 'Ende'), ('EndDateLabel', 3, 'End'),
+    ('RunningLabel', 0, 'Läuft'), ('RunningLabel', 3, 'Running'),
+    ('SelectLabel', 0, 'Auswählen'), ('SelectLabel', 3, 'Select'),
+    ('RefreshLabel', 0, 'Aktualisieren'), ('RefreshLabel', 3, 'Refresh'),
+    ('ExecutableLabel', 0, 'Ausführbar'), ('ExecutableLabel', 3, 'Executable'),
+    ('AbortWorkflowLabel', 0, 'Workflow abbrechen'), ('AbortWorkflowLabel', 3, 'Abort workflow'),
+    ('ConfirmAbortWorkflowLabel', 0, 'Diesen Workflow abbrechen?'), ('ConfirmAbortWorkflowLabel', 3, 'Abort this workflow?');
+-- 013 the administrators' group (user 1, admin) may write (mode 2) the web and its start page: the workflow
+-- control (WorkflowControl.aspx?page_id=) opens only for a page its user may write.
+INSERT INTO OBJ_USER (user_id, obj_id, mode) VALUES (1, 2, 2), (1, 3, 2);
 -- end 013
 -- 037 Renmenex.Reporting: the states of a time entry (reporting = 1: offered when time is entered), its
 -- profitability types, as 033's time entry lists them, the states of a project (1 active), and the

@@ -1,5 +1,5 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.NewObject" %>
-<%@ Register TagPrefix="uc" TagName="ObjectInfo" Src="SecurityObjectInfo.ascx" %>
+<%@ Register TagPrefix="uc" TagName="ObjectInfo" Src="controls/SecurityObjectInfo.ascx" %>
 <html>
 <head id="Head1" runat="server"><title></title></head>
 <body>

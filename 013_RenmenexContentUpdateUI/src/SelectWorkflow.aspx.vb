@@ -140,7 +140,8 @@ Public Class SelectWorkflow
         If e.Item.ItemType = ListItemType.EditItem Then
 
             ' Role id and name stay read-only while the row is edited.
-            e.Item.Cells(1).Text = (DirectCast(e.Item.Cells(1).Controls(0), TextBox)).Text
+            ' Mono's DataGrid generates the DataKeyField column (RoleID) read-only: its cell holds the text already.
+            If e.Item.Cells(1).HasControls() Then e.Item.Cells(1).Text = (DirectCast(e.Item.Cells(1).Controls(0), TextBox)).Text
             e.Item.Cells(2).Text = (DirectCast(e.Item.Cells(2).Controls(0), TextBox)).Text
 
             Dim col As Integer = 3
@@ -187,7 +188,8 @@ Public Class SelectWorkflow
                     .Items.Add(New ListItem("", "0"))
                     ' The cell text must equal a workflow name or be empty; FindByText returns
                     ' Nothing otherwise.
-                    .Items.FindByText(DirectCast(e.Item.Cells(j).Controls(0), TextBox).Text).Selected = True
+                    ' Mono's BoundColumn puts "&nbsp;" into the edit box of an empty value.
+                    .Items.FindByText(DirectCast(e.Item.Cells(j).Controls(0), TextBox).Text.Replace("&nbsp;", "")).Selected = True
                 End With
                 e.Item.Cells(j).Controls.RemoveAt(0)
                 e.Item.Cells(j).Controls.Add(ddlist)

@@ -12,6 +12,12 @@ namespace Renmenex.Reporting.UI
 
         }
 
+        protected void Application_AuthenticateRequest(object sender, EventArgs e)
+        {
+            // the groups of the back end's login ticket, which the objects' rights (Identity.IsInRole) ask for
+            Renmenex.ContentUpdate.Security.CreatePrincipal();
+        }
+
         protected void Application_End(object sender, EventArgs e)
         {
 

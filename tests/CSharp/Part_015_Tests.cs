@@ -41,7 +41,7 @@ namespace Tests
         static int PageWithTask(int parent, string taskName, string value1)
         {
             int page = NewObj("wf015", 3, parent);
-            int wf = NewId("INSERT INTO WORKFLOW (name, hourly, active) VALUES ('Hotels015', 1, 1)");
+            int wf = NewId("INSERT INTO WORKFLOW (name, hourly, active) VALUES ('Hotels015' || (SELECT COUNT(*) FROM WORKFLOW), 1, 1)");
             int end = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr, caption, connector0) VALUES (@w, 99, 3, 'End', 0)", "@w", wf);
             int task = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr, caption, connector0, Param1value) " +
                              "SELECT @w, task_id, 2, @t, @n, @v FROM TASK WHERE taskname = @t", "@w", wf, "@t", taskName, "@n", end, "@v", value1);

@@ -42,7 +42,7 @@ namespace Tests
         {
             int page = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('wf026', 3, 'Export')");
             Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status) VALUES (3, @o, 1, 1)", "@o", page);
-            int wf = NewId("INSERT INTO WORKFLOW (name, hourly, active) VALUES ('Export026', 1, 1)");
+            int wf = NewId("INSERT INTO WORKFLOW (name, hourly, active) VALUES ('Export026' || (SELECT COUNT(*) FROM WORKFLOW), 1, 1)");
             int end = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr, caption, connector0) VALUES (@w, 99, 3, 'End', 0)", "@w", wf);
             int export = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr, caption, connector0, Param1value, Param2value) " +
                                "SELECT @w, task_id, 2, 'Export', @n, @p1, @p2 FROM TASK WHERE taskname = 'ExportExcel'",

@@ -125,7 +125,7 @@ namespace Tests
             Scalar("INSERT INTO FILIALE_ADRESSE (Name, Plz, Ort, fk_FilialeType4) VALUES (@n, 1201, 'Genève', 1)", "@n", name);
             int obj = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('wf042', 3, 'wf042')");
             Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status) VALUES (3, @o, 1, 1)", "@o", obj);
-            int wf = NewId("INSERT INTO WORKFLOW (name, hourly, active) VALUES ('MapSearch042', 1, 1)");
+            int wf = NewId("INSERT INTO WORKFLOW (name, hourly, active) VALUES ('MapSearch042' || (SELECT COUNT(*) FROM WORKFLOW), 1, 1)");
             int end = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr, caption, connector0) VALUES (@w, 99, 3, 'End', 0)", "@w", wf);
             string file = Unique("filialen") + ".js";
             int json = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr, caption, connector0, Param1value, Param2value) " +

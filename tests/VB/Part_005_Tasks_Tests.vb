@@ -30,7 +30,7 @@ Public Class Part_005_Tasks_Tests
     Private Shared Sub RunTask(objId As Integer, taskId As Integer, Optional data As String = "<task/>",
                                Optional value1 As String = Nothing, Optional value2 As String = Nothing, Optional viaScheduler As Boolean = False,
                                Optional checkbox As Boolean = False)
-        Dim wfId = NewId("INSERT INTO WORKFLOW (name, hourly, active) VALUES ('Task', 1, 1)")
+        Dim wfId = NewId("INSERT INTO WORKFLOW (name, hourly, active) VALUES (@n, 1, 1)", New SqlParameter("@n", "Task" & Guid.NewGuid().ToString("N")))
         Dim endStep = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr, caption, connector0) VALUES (@w, 99, 3, 'End', 0)", New SqlParameter("@w", wfId))
         Dim taskStep = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr, caption, connector0, Param1value, Param2value, checkbox) VALUES (@w, @t, 2, 'Task', @n, @v1, @v2, @c)",
                              New SqlParameter("@c", checkbox), New SqlParameter("@w", wfId), New SqlParameter("@t", taskId), New SqlParameter("@n", endStep),

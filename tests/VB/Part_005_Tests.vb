@@ -21,7 +21,7 @@ Public Class Part_005_Tests
         Dim objId = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('wf', 3, 'Before')")
         Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 2, 0, 'Before')", New SqlParameter("@o", objId))
         Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status) VALUES (3, @o, 1, 1)", New SqlParameter("@o", objId))
-        Dim wfId = NewId("INSERT INTO WORKFLOW (name, hourly, active) VALUES ('Caption', 1, 1)")
+        Dim wfId = NewId("INSERT INTO WORKFLOW (name, hourly, active) VALUES (@n, 1, 1)", New SqlParameter("@n", "Caption" & Guid.NewGuid().ToString("N")))
         Dim wf As New SqlParameter("@w", wfId)
         Dim endStep = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr, caption, connector0) VALUES (@w, 99, 3, 'End', 0)", wf)
         Dim captionStep = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr, caption, connector0) VALUES (@w, @t, 2, 'Caption', @n)",

@@ -1,0 +1,9 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.LanguagesObjectInfo" %>
+<%@ Register TagPrefix="cu" Namespace="Renmenex.ContentUpdate.UI.EditorControls" Assembly="RenmenexContentUpdateUIEditorCon" %>
+    <asp:Image ID="ClassImage" runat="server" />
+    <asp:Label ID="NameLabel" runat="server" />
+    <asp:Label ID="IdLabel" runat="server" />
+    <asp:Label ID="LanguageLabel" runat="server" />
+    <input type="button" id="btnPreview" runat="server" />
+    <input type="button" id="btnPublish" runat="server" />
+    <cu:TabBar ID="TabBar1" runat="server" />

@@ -1,0 +1,95 @@
+Imports System.Data.SqlClient
+Imports System.Net
+Imports System.Net.Http
+Imports System.Text.RegularExpressions
+Imports Renmenex.ContentUpdate
+
+''' <summary>
+''' 013: the workflow screens over HTTP with the administrator's login: WorkflowEditor.aspx builds a workflow (its
+''' drag and drop sends the query strings used here), connect.aspx draws its connector lines, workflow.aspx binds it
+''' to a page's Save event, the engine runs it, WorkflowControl.aspx lists, aborts and frees the run, and WorkflowDetail.aspx
+''' shows it.
+''' </summary>
+Public Class Part_013_Workflow_Tests
+
+    Public Sub New()
+        Utility.ConnString = Site.Dsn
+        DevLog.ConnString = Site.Dsn
+    End Sub
+
+    Private Shared Function TaskStep(workflowId As Integer, taskId As Integer) As Integer
+        Return CInt(Scalar("SELECT MAX(workflow_task_id) FROM WORKFLOW_TASK WHERE workflow_id = @w AND task_id = @t",
+                           New SqlParameter("@w", workflowId), New SqlParameter("@t", taskId)))
+    End Function
+
+    <Fact>
+    Public Sub Editor_builds_a_workflow_that_the_engine_runs_and_the_control_screens_show()
+        Dim client = Admin()
+        Dim name = "wf" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Html(Send(client, "WorkflowEditor.aspx", Form(Html(Send(client, "WorkflowEditor.aspx")), "CreateWorkflowBox", name, "CreateWorkflowButton", "OK")))
+        Dim wf = CInt(Scalar("SELECT workflow_id FROM WORKFLOW WHERE name = @n", New SqlParameter("@n", name)))
+        Dim start = TaskStep(wf, 0)
+        ' a task dropped on the canvas, then dragged onto Start's connector; End dropped onto the Lock task
+        Html(Send(client, "WorkflowEditor.aspx?workflow=" & wf & "&source=1&taskid=14&top=100px&left=50px"))
+        Dim lock = TaskStep(wf, 14)
+        Html(Send(client, "WorkflowEditor.aspx?workflow=" & wf & "&source=1&wftaskid=" & lock & "&droptask=" & start & "&connector=connector0"))
+        Dim page = Html(Send(client, "WorkflowEditor.aspx?workflow=" & wf & "&source=1&taskid=99&droptask=" & lock & "&connector=connector0"))
+        Dim [end] = TaskStep(wf, 99)
+        Assert.Equal(lock, CInt(Scalar("SELECT connector0 FROM WORKFLOW_TASK WHERE workflow_task_id = @s", New SqlParameter("@s", start))))
+        Assert.Equal([end], CInt(Scalar("SELECT connector0 FROM WORKFLOW_TASK WHERE workflow_task_id = @s", New SqlParameter("@s", lock))))
+        Dim line = Regex.Match(page, "src=""(connect\.aspx\?[^""]+)""[^>]*taskid=""" & lock & """").Groups(1).Value
+        Dim png = client.GetAsync(Tool & WebUtility.HtmlDecode(line)).Result
+        Assert.Equal("image/png", png.Content.Headers.ContentType.MediaType)
+        Assert.Equal(&H89, png.Content.ReadAsByteArrayAsync().Result(0))
+
+        ' bound to a new page's Save event on its workflow tab, then run through the engine as a save starts it
+        Dim url = "NewObject.aspx?obj_id=2&WebID=2&Lang=0"
+        Dim created = Send(client, url, Form(Html(Send(client, url)), "ClassDropDown", "3", "NameTextBox", name, "NewObjectButton", "OK"))
+        Dim objId = CInt(Regex.Match(created.Headers.Location.OriginalString, "obj_id=(\d+)").Groups(1).Value)
+        Dim tab = "workflow.aspx?parent_id=2&obj_id=" & objId & "&WebID=2&Lang=0"
+        Dim edit = Send(client, tab, Form(Html(Send(client, tab)), "__EVENTTARGET", "EventRoleGrid$ctl02$ctl00", "__EVENTARGUMENT", ""))
+        Html(Send(client, tab, Form(Html(edit), "__EVENTTARGET", "EventRoleGrid$ctl02$ctl00", "__EVENTARGUMENT", "", "EventRoleGrid$ctl02$wf3", CStr(wf))))
+        Dim saved As New Obj
+        saved.Load(objId)
+        Dim ev = saved.Events("Save")
+        ev.RoleId = -1
+        Assert.Equal(wf, ev.Workflow.Id)
+        ev.Workflow.Start()
+        Assert.Equal("1", CStr(Scalar("SELECT v.[value] FROM OBJ_PROP_VALUE v JOIN OBJ_PROP_FIELD f ON f.obj_prop_field_id = v.obj_prop_field_id WHERE v.obj_id = @o AND f.propertyname = 'locked'",
+                                      New SqlParameter("@o", objId))))
+        Dim run = CInt(Scalar("SELECT workflowInfo_id FROM WORKFLOWINFO WHERE obj_id = @o AND workflow_id = @w", New SqlParameter("@o", objId), New SqlParameter("@w", wf)))
+
+        ' the workflow control lists the run; its administrator aborts it (the object's workflow stops) and sets it executable again
+        Const control = "WorkflowControl.aspx?tb=0&page_id=3"
+        Dim list = Html(Send(client, control, Form(Html(Send(client, control)), "wfControl$txtObjectID", CStr(objId), "wfControl$btnSearch", "x")))
+        Assert.Contains("ShowInfo('" & run & "', '0', '" & Utility.Base64Encode(name) & "')", WebUtility.HtmlDecode(list))
+        Assert.Contains("ShowInfo('" & run & "', '0', ", WebUtility.HtmlDecode(Html(Send(client, "WorkflowControl.aspx?tb=1&page_id=3"))))
+        Dim ask = Html(Send(client, control, Form(list, "__EVENTTARGET", "wfControl$repWorkFlow$ctl01$lnkCancel", "__EVENTARGUMENT", "")))
+        list = Html(Send(client, control, Form(ask, "wfControl$txtInformation", "stop013", "wfControl$btnAbort", "x")))
+        Const executable = "SELECT Executable FROM OBJ_WORKFLOW WHERE obj_id = @o AND workflow_id = @w"
+        Assert.False(CBool(Scalar(executable, New SqlParameter("@o", objId), New SqlParameter("@w", wf))))
+        Html(Send(client, control, Form(list, "__EVENTTARGET", "wfControl$repWorkFlow$ctl01$lnkExecutable", "__EVENTARGUMENT", "")))
+        Assert.True(CBool(Scalar(executable, New SqlParameter("@o", objId), New SqlParameter("@w", wf))))
+
+        Dim detail = Html(Send(client, "WorkflowDetail.aspx?workflowInfo_id=" & run & "&lang_id=0&name=" & WebUtility.UrlEncode(Utility.Base64Encode(name))))
+        Assert.Contains("<span id=""lblObjID"">" & objId & "</span>", detail)
+        Assert.Contains("<span id=""lblWorkflow"">" & name & "</span>", detail)
+        Assert.Contains("Execute Workflow", detail)
+        Assert.Contains("Aborted (1): stop013", detail)
+    End Sub
+
+    ''' <summary>An empty name makes no workflow; the control screen without a page sends to the start page; an
+    ''' unknown run shows nothing.</summary>
+    <Fact>
+    Public Sub Workflow_screens_refuse_an_empty_name_a_missing_page_and_an_unknown_run()
+        Dim client = Admin()
+        Dim count = CInt(Scalar("SELECT COUNT(*) FROM WORKFLOW"))
+        Html(Send(client, "WorkflowEditor.aspx", Form(Html(Send(client, "WorkflowEditor.aspx")), "CreateWorkflowBox", "", "CreateWorkflowButton", "OK")))
+        Assert.Equal(count, CInt(Scalar("SELECT COUNT(*) FROM WORKFLOW")))
+
+        Dim control = Send(client, "WorkflowControl.aspx?tb=0")
+        Assert.Equal(HttpStatusCode.Redirect, control.StatusCode)
+        Assert.EndsWith("start.aspx", control.Headers.Location.OriginalString)
+        Assert.Contains("<span id=""lblObjID""></span>", Html(Send(client, "WorkflowDetail.aspx?workflowInfo_id=987654")))
+    End Sub
+End Class
