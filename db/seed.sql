@@ -554,6 +554,34 @@ INSERT INTO SHOP_ORDER (order_id, contact_id, status, created, orderDate) VALUES
     (101, 101, 1, '2024-03-01 10:00:00', '2024-03-01 10:00:00');
 INSERT INTO SHOP_ORDER_PRODUCT (order_id, product_id, quantity, price, total, serial, licence) VALUES
     (101, 0, 1, 0, 0, 'SN-4711', 'LIC-0815');
+-- SendSMS: the topic "Messen" takes SMS recipients; Sami has a mobile number and subscribed to it (topic 2 of
+-- category 2), so an SMS to it is queued for him; the info code the SMS replies carry.
+UPDATE NL_TOPICS SET smsrecipient = 1 WHERE topics_id = 2;
+INSERT INTO NL_CONTACT (contact_id, fk_salutation_id, firstname, surname, email, fk_language_id, mobile, city,
+    fk_contactstatus_id, fk_contacttype_id, fk_mailformat_id) VALUES
+    (102, 1, 'Sami', 'Simser', 'sami.simser@example.com', 0, '+41 79 555 01 02', 'Bern', 3, 1, 1);
+INSERT INTO NL_CONTACT_CATEGORIES_TOPICS (fk_contact_id, fk_categories_topics_id, checked, fk_form_id) VALUES (102, 2, 1, 1);
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('smsinfo', 'INFO');
+-- the states a contact's login can be given (SecureAreaLogin)
+INSERT INTO CONT_Code_ActiveState (CONT_Code_ActiveState_id, ActiveState, Hide) VALUES
+    (0, 'Nicht aktiviert', 0), (1, 'Aktiv', 0), (2, 'Gesperrt', 0);
+-- login form 1, whose password rule 048 seeds (FORM_Base_PasswordRule), as FormManagement lists it
+INSERT INTO FORM_Data_FormDefinition (form_data_formdefinition_id, password_length_int, password_length_max, password_history_check,
+    password_expire, password_incl_character, password_incl_number, password_incl_specialcharacter, password_incl_upperlowercase,
+    password_failed_try, password_expire_notify) VALUES (1, 8, 20, 3, 0, 1, 1, 0, 0, 3, 0);
+INSERT INTO FORM_Data_FormDefinition_Lang (fk_form_data_formdefinition_id, fk_language_id, FormName) VALUES
+    (1, 0, 'Extranet'), (1, 3, 'Extranet');
+-- the form fields in their panels and places as ChangePosition shows them, with their captions
+UPDATE NL_FORMFIELD SET description = formfield;
+UPDATE NL_FORM_FORMFIELD SET panelposition = position,
+    panel = (SELECT fk_panel_id FROM NL_FORMFIELD WHERE formfield_id = NL_FORM_FORMFIELD.fk_formfield_id);
+-- the contact's activity screen (activity.aspx) shows its activity, offer and product (order) tabs
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('Activity', '1'), ('Products', '1');
+-- the installation's own company (setting CompanyID), whose staff with a CU login (Anna, the administrator's contact)
+-- the activities and offers are given to as responsible
+INSERT INTO NL_CONTACT (contact_id, company, email, fk_language_id, city, fk_contactstatus_id, fk_contacttype_id, fk_mailformat_id)
+    VALUES (103, 'Eigenfirma AG', 'info@eigenfirma.example.com', 0, 'Bern', 3, 2, 1);
+INSERT INTO NL_RELATION (parent_contact_id, child_contact_id) VALUES (103, 1);
 -- end 001
 
 
@@ -1257,8 +1285,8 @@ INSERT INTO TASK (task_id, taskname, processname, param1caption, param2caption)
 -- reports (the report server of this machine, its folder) and what it hands them (the database's owner and server).
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES
     ('ReportServer', 'http://localhost/ReportServer'), ('ReportFolder', 'Reports'), ('DBOwner', 'dbo'), ('dbserver', 'localhost');
--- the contact id of the installation's own company, whose staff the activity and offer statistics list (none yet)
-INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('CompanyID', '0');
+-- the contact id of the installation's own company, whose staff the activity and offer statistics list (001 seeds it)
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('CompanyID', '103');
 -- end 028
 
 -- 015 Renmenex.ContentUpdate (hotel directory): the workflow tasks, loaded from their assembly as Task.loadProcess

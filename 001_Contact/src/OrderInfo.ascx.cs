@@ -66,7 +66,7 @@ public partial class Activity_infocontrols_OrderInfo : System.Web.UI.UserControl
 
         if (e.Row.DataItemIndex > -1)
         {
-            e.Row.Cells[2].Text = System.Convert.ToDateTime(Contact.Orders[index].OrderDate).ToShortDateString();
+            e.Row.Cells[2].Text = DateTime.ParseExact(Contact.Orders[index].OrderDate, Renmenex.Shop.Order.OrderDateFormat, System.Globalization.CultureInfo.InvariantCulture).ToShortDateString();
             e.Row.Cells[3].Text = Contact.Orders[index].GrandTotalInclTax.ToString("###,###,###.00");
         }
     }

@@ -129,7 +129,7 @@ public partial class Activity_infocontrols_ProductInfo : System.Web.UI.UserContr
                 else
                     CommentImage.Visible = false;
 
-                e.Row.Cells[4].Text = Convert.ToDateTime(Contact.OrderProducts[index].GetOrder().OrderDate).ToShortDateString();
+                e.Row.Cells[4].Text = DateTime.ParseExact(Contact.OrderProducts[index].GetOrder().OrderDate, Renmenex.Shop.Order.OrderDateFormat, System.Globalization.CultureInfo.InvariantCulture).ToShortDateString();
                 ///Status des Produktes (noch nichts gemacht, in Arbeit, geliefert etc.)
                 if (Contact.OrderProducts[index].Status != 3)
                 {

@@ -4,3 +4,37 @@ CREATE TABLE IF NOT EXISTS NL_POSTALCODE (
     postalcode_id INTEGER PRIMARY KEY AUTOINCREMENT,
     postal_code NVARCHAR(20) NOT NULL, city NVARCHAR(100) NOT NULL, fk_Country_Id INT DEFAULT 0
 );
+-- SendSMS (UI.SMS): a text to the subscribers of topics; one row per recipient number, queued for the SMS
+-- gateway (another host) with status 0, sent 1, received 9.
+CREATE TABLE IF NOT EXISTS SMS_Delivery (
+    sms_id INTEGER PRIMARY KEY AUTOINCREMENT, text NVARCHAR(160), status INT DEFAULT 0, created DATETIME, changed DATETIME, sender INT
+);
+CREATE TABLE IF NOT EXISTS SMS_Delivery_Topics (topics_id INT NOT NULL, sms_id INT NOT NULL);
+CREATE TABLE IF NOT EXISTS SMS_Delivery_Contact (
+    contact_id INT NOT NULL, sms_id INT NOT NULL, status INT DEFAULT 0, created DATETIME, changed DATETIME, number NVARCHAR(50)
+);
+-- The login forms (FormManagement): a secure area's password rule, and per language its name and messages;
+-- a contact's login (SecureAreaLogin, CONT_Data_ContactLogin) belongs to one of them.
+CREATE TABLE IF NOT EXISTS FORM_Data_FormDefinition (
+    form_data_formdefinition_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_form_data_Form_id INT,
+    password_length_int INT, password_length_max INT, password_history_check INT, password_expire INT,
+    password_incl_character BIT NOT NULL DEFAULT 0, password_incl_number BIT NOT NULL DEFAULT 0,
+    password_incl_specialcharacter BIT NOT NULL DEFAULT 0, password_incl_upperlowercase BIT NOT NULL DEFAULT 0,
+    password_failed_try INT, password_expire_notify INT
+);
+CREATE TABLE IF NOT EXISTS FORM_Data_FormDefinition_Lang (
+    FORM_Data_FormDefinition_Lang_ID INTEGER PRIMARY KEY AUTOINCREMENT, fk_form_data_formdefinition_id INT NOT NULL,
+    fk_language_id INT NOT NULL, FormName NVARCHAR(200), ErrorMessage NVARCHAR(1000), AccountLockMessage NVARCHAR(1000),
+    PasswordExpiredMessage NVARCHAR(1000)
+);
+-- The states of a contact's login (SecureAreaLogin's list): 0 waiting for activation, 1 active, 2 locked.
+CREATE TABLE IF NOT EXISTS CONT_Code_ActiveState (
+    CONT_Code_ActiveState_id INT NOT NULL PRIMARY KEY, ActiveState NVARCHAR(100), Hide BIT NOT NULL DEFAULT 0
+);
+-- The IPs or IP ranges a form takes its visitors from (FormIPRestriction), each valid from/to, disabled, or hidden
+-- once deleted.
+CREATE TABLE IF NOT EXISTS FORM_Base_FormIPRestriction (
+    FORM_Base_FormIPRestriction_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_FORM_Base_Form_id INT NOT NULL,
+    Ip NVARCHAR(50), IPFrom NVARCHAR(50), IPTo NVARCHAR(50), ValidFrom DATETIME, ValidTo DATETIME,
+    Disabled BIT NOT NULL DEFAULT 0, Hide BIT NOT NULL DEFAULT 0, CreatedBy INT, Created DATETIME, ChangedBy INT, Changed DATETIME
+);

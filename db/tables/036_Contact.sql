@@ -171,18 +171,19 @@ CREATE TABLE IF NOT EXISTS NL_FORM (
     status INT DEFAULT 1, publicForm BIT DEFAULT 1, enabled BIT DEFAULT 1, password BIT DEFAULT 0, passwordCreate BIT DEFAULT 0,
     passwordGenerate BIT DEFAULT 0, passwordLength INT DEFAULT 8, ActiveHashValue BIT DEFAULT 0, LimitNumberEmailSend INT DEFAULT 0,
     MaxNumberUnsuccessfullyLogin INT DEFAULT 0, BlockingUnsuccessfullyLoginMessage NVARCHAR(1000), DifferentPasswordInForm BIT DEFAULT 0,
-    formPosition INT DEFAULT 0, OptInCat INT DEFAULT 0, compareForm INT DEFAULT 0
+    formPosition INT DEFAULT 0, OptInCat INT DEFAULT 0, compareForm INT DEFAULT 0,
+    IPRestriction BIT DEFAULT 0
 );
 -- The contact fields a form shows (Formfield: NL_FORMFIELD names the field as the form's controls do, txb<formfield>;
 -- NL_FORM_FORMFIELD says per form whether it is visible, mandatory, hidden and on which panel).
 CREATE TABLE IF NOT EXISTS NL_FORMFIELD (
     formfield_id INTEGER PRIMARY KEY, formfield NVARCHAR(100) NOT NULL, short_name NVARCHAR(50), param_type NVARCHAR(50),
-    fk_panel_id INT DEFAULT 1, position INT DEFAULT 0
+    fk_panel_id INT DEFAULT 1, position INT DEFAULT 0, description NVARCHAR(255)
 );
 CREATE TABLE IF NOT EXISTS NL_FORM_FORMFIELD (
     fk_form_id INT NOT NULL, fk_formfield_id INT NOT NULL, visible BIT NOT NULL DEFAULT 1, obligatory BIT NOT NULL DEFAULT 0,
     hidden BIT NOT NULL DEFAULT 0, enabled BIT NOT NULL DEFAULT 1, overwrite BIT NOT NULL DEFAULT 1, position INT DEFAULT 0,
-    mandatory_area BIT NOT NULL DEFAULT 0,
+    mandatory_area BIT NOT NULL DEFAULT 0, panel INT DEFAULT 1, panelposition INT DEFAULT 0,
     PRIMARY KEY (fk_form_id, fk_formfield_id)
 );
 -- The form masks' own label texts per language (Labelling: GetString(key), LoadCategory by label_cat).
@@ -327,3 +328,6 @@ CREATE TABLE IF NOT EXISTS NL_WEBLOG (
     version NVARCHAR(50), os NVARCHAR(50), passed BIT, email NVARCHAR(50), pw NVARCHAR(50), userAgent NVARCHAR(50),
     created DATETIME DEFAULT CURRENT_TIMESTAMP
 );
+-- 001's test persons (testpersonen): a subscription's test recipient flag, and the topics kept per language.
+ALTER TABLE NL_CONTACT_CATEGORIES_TOPICS ADD COLUMN test_recipient BIT NOT NULL DEFAULT 0;
+ALTER TABLE NL_TOPICS ADD COLUMN individualLanguage BIT DEFAULT 0;

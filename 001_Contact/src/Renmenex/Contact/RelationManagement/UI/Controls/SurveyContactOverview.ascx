@@ -1,0 +1,7 @@
+<%@ Control Language="C#" AutoEventWireup="true" Inherits="Renmenex.Contact.RelationManagement.UI.Controls.SurveyContactOverview" %>
+<h3><a id="TitleLink" runat="server"></a></h3>
+<asp:Repeater ID="repSurveys" runat="server">
+    <HeaderTemplate><table><tr><th><asp:Label ID="lblSurveyNameHeader" runat="server" /></th><th><asp:Label ID="lblParticipationDateHeader" runat="server" /></th><th></th></tr></HeaderTemplate>
+    <ItemTemplate><tr><td><asp:Label ID="lblSurveyName" runat="server" /></td><td><asp:Label ID="lblParticipationDate" runat="server" /></td><td><a id="lnkDetail" runat="server"></a></td></tr></ItemTemplate>
+    <FooterTemplate></table></FooterTemplate>
+</asp:Repeater>
