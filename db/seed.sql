@@ -554,6 +554,44 @@ INSERT INTO SHOP_ORDER (order_id, contact_id, status, created, orderDate) VALUES
     (101, 101, 1, '2024-03-01 10:00:00', '2024-03-01 10:00:00');
 INSERT INTO SHOP_ORDER_PRODUCT (order_id, product_id, quantity, price, total, serial, licence) VALUES
     (101, 0, 1, 0, 0, 'SN-4711', 'LIC-0815');
+-- 001 contact screens (ContactCategories offers persons the topics of object 2 and companies those of object 3,
+-- which 019 and 036 seed): the panels and descriptions of the address form's (1) fields, whose labels
+-- AddressLabelling edits, with their labels; Carla as a back-end user (login carla / Carla2024), whose own profile
+-- ChangePassword edits.
+UPDATE NL_FORM_FORMFIELD SET panel = (SELECT fk_panel_id FROM NL_FORMFIELD WHERE formfield_id = fk_formfield_id),
+    panelposition = position WHERE fk_form_id = 1;
+UPDATE NL_FORMFIELD SET description = formfield;
+INSERT OR IGNORE INTO MASK_LABELLING (label_key, fk_language_id, label_value) VALUES
+    ('Salutation', 0, 'Anrede'), ('Salutation', 3, 'Salutation'), ('FirstName', 0, 'Vorname'), ('FirstName', 3, 'First name'),
+    ('SurName', 0, 'Nachname'), ('SurName', 3, 'Last name'), ('Email', 0, 'E-Mail'), ('Email', 3, 'E-mail'),
+    ('Company', 0, 'Firma'), ('Company', 3, 'Company'), ('City', 0, 'Ort'), ('City', 3, 'City');
+INSERT INTO CU_CONTACT (contact_id, username, password, role_id, UILanguage_id, ContentLanguage_id, Status, Active)
+    VALUES (101, 'carla', 'Carla2024', 2, 0, 0, 1, 1);
+INSERT INTO CU_CONTACT_USER (contact_id, user_id, status) VALUES (101, 1, 1);
+-- their texts (Renmenex.Labelling; a key another part seeds first stays as it is)
+INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUES
+    ('CategorieLabel', 0, 'Kategorien'), ('CategorieLabel', 3, 'Categories'),
+    ('DimensionsLabel', 0, 'Dimensionen'), ('DimensionsLabel', 3, 'Dimensions'),
+    ('AddressLabellingLabel', 0, 'Beschriftung der Adressfelder'), ('AddressLabellingLabel', 3, 'Address field labels'),
+    ('DeleteErrorMessage', 0, 'Der Eintrag konnte nicht gelöscht werden.'), ('DeleteErrorMessage', 3, 'The entry could not be deleted.'),
+    ('NewPasswordSavedLabel', 0, 'Das neue Passwort wurde gespeichert.'), ('NewPasswordSavedLabel', 3, 'The new password has been saved.'),
+    ('PasswordsNotMatchLabel', 0, 'Die Passwörter stimmen nicht überein.'), ('PasswordsNotMatchLabel', 3, 'The passwords do not match.'),
+    ('MinPasswordLengthLabel', 0, 'Mindestlänge des Passworts:'), ('MinPasswordLengthLabel', 3, 'Minimum password length:'),
+    ('AcceptChangeSuccess', 0, 'Die Änderung wurde übernommen.'), ('AcceptChangeSuccess', 3, 'The change has been accepted.'),
+    ('DenyChangeSuccess', 0, 'Die Änderung wurde abgelehnt.'), ('DenyChangeSuccess', 3, 'The change has been denied.'),
+    ('NoPendingChanges', 0, 'Keine Änderungen zu prüfen.'), ('NoPendingChanges', 3, 'No changes to approve.');
+-- a shop category under "Kurse" (025) that a contact's product categories (ContactProductCategories) can take
+INSERT INTO SHOP_CATEGORY (category_id, language_id, name, text) VALUES (4, 0, 'Online-Kurse', ''), (4, 3, 'Online courses', '');
+INSERT INTO SHOP_CATEGORYRELATION (category_id, childcategory_id, level, status, position) VALUES (3, 4, 2, 1, 1);
+-- the categories whose topics the search wizards make from a contact search (ContactCategoriesSearch: 101, type 11)
+-- and a product search (ProductCategoriesSearch: 102, type 12), in the back end's default language
+INSERT INTO NL_CATEGORIES (categories_id, fk_language_id, categories, type, position) VALUES
+    (101, 0, 'Kontaktkriterien', 11, 101), (102, 0, 'Produktkriterien', 12, 102);
+-- a contact's change or registration made on a form that asks for approval (its container field
+-- UseChangeRequestApproval) waits in the back end's approval queues (PendingContactChanges, PendingNewContacts);
+-- Carla's profile link code
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('EnablePendingContactChanges', '1'), ('EnablePendingNewContacts', '1');
+UPDATE NL_CONTACT SET code = 'c4rl4k0d3x' WHERE contact_id = 101;
 -- end 001
 
 

@@ -57,15 +57,18 @@ CREATE TABLE IF NOT EXISTS _CUB_log_NL_CONTACT (
 -- (categories_topics_id is the "cattop" id the forms post as CatTopicID).
 CREATE TABLE IF NOT EXISTS NL_CATEGORIES (
     categories_id INT NOT NULL, fk_language_id INT NOT NULL, categories NVARCHAR(100), description NVARCHAR(1000),
-    type INT DEFAULT 1, status INT DEFAULT 1, position INT DEFAULT 0, PRIMARY KEY (categories_id, fk_language_id)
+    type INT DEFAULT 1, status INT DEFAULT 1, position INT DEFAULT 0,
+    edittext BIT DEFAULT 0, showstatus BIT DEFAULT 0, showexpiration BIT DEFAULT 0, showrights BIT DEFAULT 0,
+    PRIMARY KEY (categories_id, fk_language_id)
 );
 CREATE TABLE IF NOT EXISTS NL_TOPICS (
     topics_id INT NOT NULL, fk_language_id INT NOT NULL, topics NVARCHAR(100), smsrecipient BIT DEFAULT 0,
-    status INT DEFAULT 1, position INT DEFAULT 0, PRIMARY KEY (topics_id, fk_language_id)
+    status INT DEFAULT 1, position INT DEFAULT 0, text NTEXT, showtext BIT DEFAULT 0, PRIMARY KEY (topics_id, fk_language_id)
 );
 CREATE TABLE IF NOT EXISTS NL_CATEGORIES_TOPICS (
     categories_topics_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_categories_id INT NOT NULL, fk_topics_id INT,
-    fk_parent_topics_id INT DEFAULT 0, status INT DEFAULT 1, position INT DEFAULT 0, visible BIT NOT NULL DEFAULT 1
+    fk_parent_topics_id INT DEFAULT 0, status INT DEFAULT 1, position INT DEFAULT 0, visible BIT NOT NULL DEFAULT 1,
+    type INT DEFAULT 0, fk_search_id INT
 );
 -- The category topics a page or form object offers (Categories.Save*ObjCategory, CategoriesTopics): checked is
 -- preselected, visible shown, mandatory must be kept, the other flags as the CU editor sets them.
@@ -78,6 +81,7 @@ CREATE TABLE IF NOT EXISTS NL_OBJ_CATEGORIES_TOPICS (
 CREATE TABLE IF NOT EXISTS NL_CONTACT_CATEGORIES_TOPICS (
     fk_contact_id INT NOT NULL, fk_categories_topics_id INT NOT NULL, checked BIT NOT NULL DEFAULT 1,
     fk_form_id INT, fk_obj_id INT, enrolment_date DATETIME DEFAULT CURRENT_TIMESTAMP, modified DATETIME,
+    fk_subscribeStatus_id INT, valid_from DATETIME, valid_to DATETIME,
     PRIMARY KEY (fk_contact_id, fk_categories_topics_id)
 );
 
@@ -177,12 +181,12 @@ CREATE TABLE IF NOT EXISTS NL_FORM (
 -- NL_FORM_FORMFIELD says per form whether it is visible, mandatory, hidden and on which panel).
 CREATE TABLE IF NOT EXISTS NL_FORMFIELD (
     formfield_id INTEGER PRIMARY KEY, formfield NVARCHAR(100) NOT NULL, short_name NVARCHAR(50), param_type NVARCHAR(50),
-    fk_panel_id INT DEFAULT 1, position INT DEFAULT 0
+    fk_panel_id INT DEFAULT 1, position INT DEFAULT 0, description NVARCHAR(255)
 );
 CREATE TABLE IF NOT EXISTS NL_FORM_FORMFIELD (
     fk_form_id INT NOT NULL, fk_formfield_id INT NOT NULL, visible BIT NOT NULL DEFAULT 1, obligatory BIT NOT NULL DEFAULT 0,
     hidden BIT NOT NULL DEFAULT 0, enabled BIT NOT NULL DEFAULT 1, overwrite BIT NOT NULL DEFAULT 1, position INT DEFAULT 0,
-    mandatory_area BIT NOT NULL DEFAULT 0,
+    mandatory_area BIT NOT NULL DEFAULT 0, panel INT DEFAULT 1, panelposition INT DEFAULT 0,
     PRIMARY KEY (fk_form_id, fk_formfield_id)
 );
 -- The form masks' own label texts per language (Labelling: GetString(key), LoadCategory by label_cat).

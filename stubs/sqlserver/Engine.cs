@@ -88,7 +88,7 @@ namespace SqlServerStandIn
             if (m.Success) { bulkTable = Render(Translate(Lex(m.Groups[1].Value))); w.Done(0xFD, 0, 0, 0); return; }
             var toks = Lex(sql);
             // A batch may begin with a procedure call without EXEC ("[objectproperties] 1, 2, 3, 'x'").
-            var first = string.Concat(toks.TakeWhile(x => x.Kind == K.Word || x.S == ".").Select(x => x.S));
+            var first = string.Concat(toks.TakeWhile((x, i) => i % 2 == 0 ? x.Kind == K.Word : x.S == ".").Select(x => x.S));
             if (first.Length > 0 && !Starts.Contains(first) && ProcFile(ProcName(first)) != null) toks.Insert(0, new Tok(K.Word, "EXEC"));
             try { Run(Parse(toks)); w.Done(0xFD, 0, 0, 0); }
             catch (ReturnSignal) { w.Done(0xFD, 0, 0, 0); }
@@ -136,7 +136,7 @@ namespace SqlServerStandIn
                     foreach (var p in ps.Skip(2)) vars[p.Name] = Conv.ToDb(p.Value);
                     var toks = Lex(ps[0].Value.ToString());
                     // a parameterized text that starts with a procedure name runs that procedure (EF's SqlQuery sends it so)
-                    var first = string.Concat(toks.TakeWhile(x => x.Kind == K.Word || x.S == ".").Select(x => x.S));
+                    var first = string.Concat(toks.TakeWhile((x, i) => i % 2 == 0 ? x.Kind == K.Word : x.S == ".").Select(x => x.S));
                     if (first.Length > 0 && !Starts.Contains(first) && ProcFile(ProcName(first)) != null) toks.Insert(0, new Tok(K.Word, "EXEC"));
                     RunBody(Parse(toks));
                 }
@@ -633,7 +633,7 @@ namespace SqlServerStandIn
             int k = 1; string retVar = null;
             if (t.Count > 2 && t[1].Kind == K.Var && t[2].S == "=") { retVar = t[1].S; k = 3; }
             var name = new StringBuilder();
-            for (; k < t.Count && (t[k].Kind == K.Word || t[k].S == "."); k++) name.Append(t[k].S);
+            for (int n = k; k < t.Count && ((k - n) % 2 == 0 ? t[k].Kind == K.Word : t[k].S == "."); k++) name.Append(t[k].S);
             var proc = ProcName(name.ToString());
             var args = k < t.Count ? SplitTop(t.Skip(k).ToList(), ",") : new List<List<Tok>>();
             if (proc.Equals("sp_tablecollations_100", StringComparison.OrdinalIgnoreCase))
@@ -650,7 +650,8 @@ namespace SqlServerStandIn
                 var arg = args[a]; string pn = a < names.Count ? names[a] : "@p" + (a + 1);
                 if (arg.Count > 1 && arg[0].Kind == K.Var && arg[1].S == "=") { pn = arg[0].S; arg = arg.Skip(2).ToList(); }
                 if (arg.Count > 1 && (arg.Last().Is("OUTPUT") || arg.Last().Is("OUT"))) { arg = arg.Take(arg.Count - 1).ToList(); outs.Add((pn, arg[0].S)); }
-                callee[pn] = Eval(Sel("", arg, ""));
+                // as T-SQL takes it, a bare word as an argument is a string ("EXEC p NLCategories, 0")
+                callee[pn] = arg.Count == 1 && arg[0].Kind == K.Word && !arg[0].Is("NULL") ? arg[0].S : Eval(Sel("", arg, ""));
             }
             var saved = vars; vars = callee; bool wasInProc = inProc, nc = noCount; inProc = true;
             try { RunProc(proc); }

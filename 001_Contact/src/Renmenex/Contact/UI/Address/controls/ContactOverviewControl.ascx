@@ -1,0 +1,289 @@
+<%@ Control Language="C#" AutoEventWireup="true" Inherits="Renmenex.Contact.UI.Address.controls.ContactOverviewControl" %>
+<asp:HyperLink ID="bag_interests" runat="server" />
+<asp:ImageButton ID="ImageButton1" runat="server" />
+<div id="tblPerson" runat="server"></div>
+<div id="tblEmployee" runat="server"></div>
+<div id="addrowComment" runat="server"></div>
+<li id="rowadrSupplementID5" runat="server">
+</li>
+<select id="plzselect" runat="server"></select>
+<div id="pnlPersonal" runat="server"></div>
+<div id="tlPersonal" runat="server"></div>
+<div id="lstPersonal" runat="server"></div>
+<li id="rowCompany" runat="server">
+<asp:Literal ID="lblCompany" runat="server" />
+</li>
+<asp:Label ID="txbCompany" runat="server" />
+<li id="rowSalutationID" runat="server">
+<asp:Literal ID="lblSalutationID" runat="server" />
+<asp:DropDownList ID="ddlSalutationID" runat="server" />
+</li>
+<li id="rowSalutationLongID" runat="server">
+<asp:Literal ID="lblSalutationLongID" runat="server" />
+<asp:DropDownList ID="ddlSalutationLongID" runat="server" />
+</li>
+<li id="rowTitleID" runat="server">
+<asp:Literal ID="lblTitleID" runat="server" />
+<asp:DropDownList ID="ddlTitleID" runat="server" />
+</li>
+<li id="rowSurName" runat="server">
+<asp:Literal ID="lblSurName" runat="server" />
+</li>
+<asp:Label ID="txbSurName" runat="server" />
+<li id="rowFirstName" runat="server">
+<asp:Literal ID="lblFirstName" runat="server" />
+</li>
+<asp:Label ID="txbFirstName" runat="server" />
+<li id="rowadrMiddleName" runat="server">
+<asp:Literal ID="lbladrMiddleName" runat="server" />
+</li>
+<asp:Label ID="txbadrMiddleName" runat="server" />
+<li id="rowPositionID" runat="server">
+<asp:Literal ID="lblPositionID" runat="server" />
+<asp:DropDownList ID="ddlPositionID" runat="server" />
+</li>
+<li id="rowadrJob_position" runat="server">
+<asp:Literal ID="lbladrJob_position" runat="server" />
+</li>
+<asp:Label ID="txbadrJob_position" runat="server" />
+<li id="rowJobID" runat="server">
+<asp:Literal ID="lbljobID" runat="server" />
+<asp:DropDownList ID="ddlJobID" runat="server" />
+</li>
+<li id="rowadrJob" runat="server">
+<asp:Literal ID="lbladrJob" runat="server" />
+</li>
+<asp:Label ID="txbadrJob" runat="server" />
+<li id="rowBranchID" runat="server">
+<asp:Literal ID="lblBranchID" runat="server" />
+<asp:DropDownList ID="ddlBranchID" runat="server" />
+</li>
+<li id="rowadrBranch" runat="server">
+<asp:Literal ID="lbladrBranch" runat="server" />
+</li>
+<asp:Label ID="txbadrBranch" runat="server" />
+<li id="rowEmployeeID" runat="server">
+<asp:Literal ID="lblEmployeeID" runat="server" />
+<asp:DropDownList ID="ddlEmployeeID" runat="server" />
+</li>
+<li id="rowadrEmployee" runat="server">
+<asp:Literal ID="lbladrEmployee" runat="server" />
+</li>
+<asp:Label ID="txbadrEmployee" runat="server" />
+<li id="rowDepartementID" runat="server">
+<asp:Literal ID="lblDepartementID" runat="server" />
+<asp:DropDownList ID="ddlDepartementID" runat="server" />
+</li>
+<li id="rowadrDepartement" runat="server">
+<asp:Literal ID="lbladrDepartement" runat="server" />
+</li>
+<asp:Label ID="txbadrDepartement" runat="server" />
+<li id="rowDateOfBirth" runat="server">
+<asp:Literal ID="lblDateOfBirth" runat="server" />
+</li>
+<asp:Label ID="txbDateOfBirth" runat="server" />
+<li id="rowCompanyFormation" runat="server">
+<asp:Literal ID="lblCompanyFormation" runat="server" />
+</li>
+<asp:Label ID="txbCompanyFormation" runat="server" />
+<li id="rowSexID" runat="server">
+<asp:Literal ID="lblSexID" runat="server" />
+<asp:DropDownList ID="ddlSexID" runat="server" />
+</li>
+<li id="rowMaritalStatusID" runat="server">
+<asp:Literal ID="lblMaritalStatusID" runat="server" />
+<asp:DropDownList ID="ddlMaritalStatusID" runat="server" />
+</li>
+<li id="rowInvestorTypeID" runat="server">
+<asp:Literal ID="lblInvestorTypeID" runat="server" />
+<asp:DropDownList ID="ddlInvestorType" runat="server" />
+</li>
+<li id="rowadrInvestorType" runat="server">
+<asp:Literal ID="lbladrInvestorType" runat="server" />
+</li>
+<asp:Label ID="txbadrInvestorType" runat="server" />
+<div id="pnlAddress" runat="server"></div>
+<div id="tlAddress" runat="server"></div>
+<div id="lstAddress" runat="server"></div>
+<li id="rowAddress1" runat="server">
+<asp:Literal ID="lblAddress1" runat="server" />
+</li>
+<asp:Label ID="txbAddress1" runat="server" />
+<li id="rowAddress2" runat="server">
+<asp:Literal ID="lblAddress2" runat="server" />
+</li>
+<asp:Label ID="txbAddress2" runat="server" />
+<li id="rowPostBox" runat="server">
+<asp:Literal ID="lblPostBox" runat="server" />
+</li>
+<asp:Label ID="txbPostBox" runat="server" />
+<li id="rowCountryCode" runat="server">
+<asp:Literal ID="lblCountryCode" runat="server" />
+<asp:DropDownList ID="ddlCountryCode" runat="server" />
+</li>
+<li id="rowPostalCode" runat="server">
+<asp:Literal ID="lblPostalCode" runat="server" />
+</li>
+<asp:Label ID="txbPostalCode" runat="server" />
+<li id="rowCity" runat="server">
+<asp:Literal ID="lblCity" runat="server" />
+</li>
+<asp:Label ID="txbCity" runat="server" />
+<li id="rowRegion" runat="server">
+<asp:Literal ID="lblRegion" runat="server" />
+</li>
+<asp:Label ID="txbRegion" runat="server" />
+<li id="rowadrRegionID" runat="server">
+<asp:Literal ID="lbladrRegionID" runat="server" />
+<asp:DropDownList ID="ddladrRegionID" runat="server" />
+</li>
+<li id="rowadrDistrict" runat="server">
+<asp:Literal ID="lbladrDistrict" runat="server" />
+</li>
+<asp:Label ID="txbadrDistrict" runat="server" />
+<li id="rowadrDistrictID" runat="server">
+<asp:Literal ID="lbladrDistrictID" runat="server" />
+<asp:DropDownList ID="ddladrDistrictID" runat="server" />
+</li>
+<div id="pnlContact" runat="server"></div>
+<div id="tlContact" runat="server"></div>
+<div id="lstContact" runat="server"></div>
+<li id="rowPhone" runat="server">
+<asp:Literal ID="lblPhone" runat="server" />
+</li>
+<asp:Label ID="txbPhone" runat="server" />
+<li id="rowPhoneCompany" runat="server">
+<asp:Literal ID="lblPhoneCompany" runat="server" />
+</li>
+<asp:Label ID="txbPhoneCompany" runat="server" />
+<li id="rowadrPhone3" runat="server">
+<asp:Literal ID="lbladrPhone3" runat="server" />
+</li>
+<asp:Label ID="txbadrPhone3" runat="server" />
+<li id="rowadrPhone4" runat="server">
+<asp:Literal ID="lbladrPhone4" runat="server" />
+</li>
+<asp:Label ID="txbadrPhone4" runat="server" />
+<li id="rowadrPhone5" runat="server">
+<asp:Literal ID="lbladrPhone5" runat="server" />
+</li>
+<asp:Label ID="txbadrPhone5" runat="server" />
+<li id="rowMobile" runat="server">
+<asp:Literal ID="lblMobile" runat="server" />
+</li>
+<asp:Label ID="txbMobile" runat="server" />
+<li id="rowFax" runat="server">
+<asp:Literal ID="lblFax" runat="server" />
+</li>
+<asp:Label ID="txbFax" runat="server" />
+<li id="rowEmail" runat="server">
+<asp:Literal ID="lblEmail" runat="server" />
+</li>
+<asp:Label ID="txbEmail" runat="server" />
+<li id="rowadrEmail2" runat="server">
+<asp:Literal ID="lbladrEmail2" runat="server" />
+</li>
+<asp:Label ID="txbadrEmail2" runat="server" />
+<li id="rowWeb" runat="server">
+<asp:Literal ID="lblWeb" runat="server" />
+</li>
+<asp:Label ID="txbWeb" runat="server" />
+<li id="rowadrWeb2" runat="server">
+<asp:Literal ID="lbladrWeb2" runat="server" />
+</li>
+<asp:Label ID="txbadrWeb2" runat="server" />
+<div id="pnlInfo" runat="server"></div>
+<div id="tlInfo" runat="server"></div>
+<div id="lstInfo" runat="server"></div>
+<li id="rowContactID" runat="server">
+<asp:Literal ID="lblContactID" runat="server" />
+</li>
+<asp:Label ID="addlblContactID" runat="server" />
+<li id="rowPassword" runat="server">
+<asp:Literal ID="lblPassword" runat="server" />
+</li>
+<asp:Label ID="txbPassword" runat="server" />
+<li id="rowUsername" runat="server">
+<asp:Literal ID="lblUsername" runat="server" />
+</li>
+<asp:Label ID="txbUsername" runat="server" />
+<li id="rowLanguageID" runat="server">
+<asp:Literal ID="lblLanguageID" runat="server" />
+<asp:DropDownList ID="ddlLanguageID" runat="server" />
+</li>
+<li id="rowMailFormatID" runat="server">
+<asp:Literal ID="lblMailFormatID" runat="server" />
+<asp:DropDownList ID="ddlMailFormatID" runat="server" />
+</li>
+<li id="rowContactStatus" runat="server">
+<asp:Literal ID="lblContactStatus" runat="server" />
+<asp:DropDownList ID="ddlContactStatus" runat="server" />
+</li>
+<li id="rowBounceCounter" runat="server">
+<asp:Literal ID="lblBounceCounter" runat="server" />
+</li>
+<asp:Label ID="addlblBounceCounter" runat="server" />
+<li id="rowLastUserID" runat="server">
+<asp:Literal ID="lblLastUserID" runat="server" />
+</li>
+<asp:Label ID="addlblLastUserID" runat="server" />
+<li id="rowSubscriberDate" runat="server">
+<asp:Literal ID="lblSubscriberDate" runat="server" />
+</li>
+<asp:Label ID="addlblSubscriberDate" runat="server" />
+<li id="rowLastUserDate" runat="server">
+<asp:Literal ID="lblLastUserDate" runat="server" />
+</li>
+<asp:Label ID="addlblLastUserDate" runat="server" />
+<li id="rowSource" runat="server">
+<asp:Literal ID="lblSource" runat="server" />
+</li>
+<asp:Label ID="addlblSource" runat="server" />
+<li id="rowTestRecipient" runat="server">
+<asp:Literal ID="lblTestRecipient" runat="server" />
+<asp:CheckBox ID="ckbTestRecipient" runat="server" />
+</li>
+<li id="rowPartner" runat="server">
+<asp:Literal ID="lblPartner" runat="server" />
+<asp:CheckBox ID="chbPartner" runat="server" />
+</li>
+<li id="rowadrSupplement1" runat="server">
+<asp:Literal ID="lbladrSupplement1" runat="server" />
+</li>
+<asp:Label ID="txbadrSupplement1" runat="server" />
+<li id="rowadrSupplement2" runat="server">
+<asp:Literal ID="lbladrSupplement2" runat="server" />
+</li>
+<asp:Label ID="txbadrSupplement2" runat="server" />
+<li id="rowadrSupplement3" runat="server">
+<asp:Literal ID="lbladrSupplement3" runat="server" />
+</li>
+<asp:Label ID="txbadrSupplement3" runat="server" />
+<li id="rowadrSupplement4" runat="server">
+<asp:Literal ID="lbladrSupplement4" runat="server" />
+</li>
+<asp:Label ID="txbadrSupplement4" runat="server" />
+<li id="rowadrSupplement5" runat="server">
+<asp:Literal ID="lbladrSupplement5" runat="server" />
+</li>
+<asp:Label ID="txbadrSupplement5" runat="server" />
+<li id="rowadrSupplementID1" runat="server">
+<asp:Literal ID="lbladrSupplementID1" runat="server" />
+<asp:DropDownList ID="ddladrSupplementID1" runat="server" />
+</li>
+<li id="rowadrSupplementID2" runat="server">
+<asp:Literal ID="lbladrSupplementID2" runat="server" />
+<asp:DropDownList ID="ddladrSupplementID2" runat="server" />
+</li>
+<li id="rowadrSupplementID3" runat="server">
+<asp:Literal ID="lbladrSupplementID3" runat="server" />
+<asp:DropDownList ID="ddladrSupplementID3" runat="server" />
+</li>
+<li id="rowadrSupplementID4" runat="server">
+<asp:Literal ID="lbladrSupplementID4" runat="server" />
+<asp:DropDownList ID="ddladrSupplementID4" runat="server" />
+</li>
+<li id="rowComment" runat="server">
+<asp:Literal ID="lblComment" runat="server" />
+</li>
+<asp:Label ID="txbComment" runat="server" />
