@@ -37,4 +37,19 @@ CREATE TABLE IF NOT EXISTS FORM_Base_FormIPRestriction (
     FORM_Base_FormIPRestriction_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_FORM_Base_Form_id INT NOT NULL,
     Ip NVARCHAR(50), IPFrom NVARCHAR(50), IPTo NVARCHAR(50), ValidFrom DATETIME, ValidTo DATETIME,
     Disabled BIT NOT NULL DEFAULT 0, Hide BIT NOT NULL DEFAULT 0, CreatedBy INT, Created DATETIME, ChangedBy INT, Changed DATETIME
+-- A contact's topic subscriptions and unsubscriptions as the back end's ContactCategories logs them (form type 40),
+-- with the subscription status and validity a category may show (NL_SUBSCRIBESTATUS, per language).
+CREATE TABLE IF NOT EXISTS NL_CATEGORIES_TOPICS_SUBSCRIBE (
+    id INTEGER PRIMARY KEY AUTOINCREMENT, fk_categories_topics_id INT, fk_contact_id INT, fk_delivery_id INT, status INT,
+    fk_form_id INT, fk_form_type_id INT, fk_subscribeStatus_id INT, valid_from DATETIME, valid_to DATETIME,
+    created DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+CREATE TABLE IF NOT EXISTS NL_CATEGORIES_TOPICS_UNSUBSCRIBE (
+    id INTEGER PRIMARY KEY AUTOINCREMENT, fk_categories_topics_id INT, fk_contact_id INT, fk_delivery_id INT, status INT,
+    fk_form_id INT, fk_form_type_id INT, fk_subscribeStatus_id INT, valid_from DATETIME, valid_to DATETIME,
+    created DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+CREATE TABLE IF NOT EXISTS NL_SUBSCRIBESTATUS (
+    subscribestatus_id INT NOT NULL, fk_language_id INT NOT NULL, subscribestatus NVARCHAR(100), status INT DEFAULT 1,
+    PRIMARY KEY (subscribestatus_id, fk_language_id)
 );
