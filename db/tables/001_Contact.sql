@@ -37,6 +37,7 @@ CREATE TABLE IF NOT EXISTS FORM_Base_FormIPRestriction (
     FORM_Base_FormIPRestriction_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_FORM_Base_Form_id INT NOT NULL,
     Ip NVARCHAR(50), IPFrom NVARCHAR(50), IPTo NVARCHAR(50), ValidFrom DATETIME, ValidTo DATETIME,
     Disabled BIT NOT NULL DEFAULT 0, Hide BIT NOT NULL DEFAULT 0, CreatedBy INT, Created DATETIME, ChangedBy INT, Changed DATETIME
+);
 -- A contact's topic subscriptions and unsubscriptions as the back end's ContactCategories logs them (form type 40),
 -- with the subscription status and validity a category may show (NL_SUBSCRIBESTATUS, per language).
 CREATE TABLE IF NOT EXISTS NL_CATEGORIES_TOPICS_SUBSCRIBE (
