@@ -358,6 +358,10 @@ INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) 
     (4401, 4406, 1, 3, 5), (4406, 4407, 1, 3, 1), (4406, 4408, 1, 3, 2), (4407, 4409, 1, 3, 1), (4408, 4410, 1, 3, 1),
     (3, 4411, 1, 3, 2), (4411, 4412, 1, 3, 1), (4412, 4413, 1, 3, 1),
     (2, 4414, 1, 3, 2), (2, 4415, 1, 3, 3), (4415, 4401, 1, 3, 1);
+-- The page's objects stand in German (0) and English (3), as ObjAdmin.InsertLanguage gives a page's objects in the
+-- back end (the page editor shows a part only in a language it stands in).
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id)
+    SELECT o.obj_id, l.id FROM OBJ o, (SELECT 0 AS id UNION ALL SELECT 3) l WHERE o.obj_id BETWEEN 4401 AND 4415;
 -- end 044
 -- 013 Renmenex.ContentUpdate.UI: the property "locked" of pages, which the workflow tasks Lock and Unlock set and
 -- clear and the locked-pages screen (LockedObjects.aspx) lists (one value for all languages).
@@ -505,6 +509,44 @@ INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUE
     ('Status3', 0, 'Publiziert'), ('Status3', 3, 'Published'),
     ('PageStatus0', 0, 'Aktiv'), ('PageStatus0', 3, 'Active'),
     ('PageStatus1', 0, 'Inaktiv'), ('PageStatus1', 3, 'Inactive');
+-- 013 new pages (SelectPage.aspx, from the page editor's "add subpage"): a page names its template folder in
+-- PageLibraryID; the start page's is the rubric "Vorlagen" (1351) with the template page "Artikel" (1352: a container
+-- "content" with a field "title" and a link "partner"), standing in German and English as the templates offered must.
+INSERT INTO OBJ_PROP_FIELD (propertyname) VALUES ('PageLibraryID');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 3, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'PageLibraryID';
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (1351, 'Vorlagen', 2, 'Vorlagen'), (1352, 'artikel', 3, 'Artikel'), (1353, 'content', 4, 'Inhalt'), (1354, 'title', 5, 'Titel');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (1, 1351, 1, 3, 2), (1351, 1352, 1, 3, 1), (1352, 1353, 1, 3, 1), (1353, 1354, 1, 3, 1);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (1351, 2, 0, 'Vorlagen'), (1352, 2, 0, 'Artikel'), (1352, 2, 3, 'Article'), (1352, 4401, 0, '/templates/start.aspx');
+INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (1351, 1354, 1, 0, 'LongText'), (1352, 1354, 1, 3, 'LongText');
+INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (1351, 'Neuer Artikel'), (1352, 'New article');
+-- A link (SelectLink.aspx) is internal (Intern 'True': its Value is a page id) or not, and opens in its Target.
+INSERT INTO OBJ_PROP_FIELD (propertyname) VALUES ('Intern'), ('Target');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 12, obj_prop_field_id, 0, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('Intern', 'Target');
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (1357, 'partner', 12, 'Partner');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (1353, 1357, 1, 3, 2);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (1357, 1, 0, 'http://www.example.com/'), (1357, 1, 3, 'http://www.example.com/'), (1357, 2, 0, 'Mehr'), (1357, 2, 3, 'More');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
+    SELECT 3, obj_prop_field_id, 0, '1351' FROM OBJ_PROP_FIELD WHERE propertyname = 'PageLibraryID';
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id)
+    SELECT o.obj_id, l.id FROM OBJ o, (SELECT 0 AS id UNION ALL SELECT 3) l WHERE o.obj_id BETWEEN 1351 AND 1357;
+-- The administrator's user (1) may read and write (mode 2, Obj.WritePermission) the seeded web, its pages and parts and
+-- the page templates, so that the editors open them for editing.
+INSERT INTO OBJ_USER (user_id, obj_id, mode)
+    SELECT 1, obj_id, 2 FROM OBJ WHERE obj_id IN (1, 2, 3) OR obj_id BETWEEN 4401 AND 4415 OR obj_id BETWEEN 1351 AND 1357;
+-- The list "news" (4406) has its master entry (relation type 2: what ObjAdmin.AddEntry copies for a new entry, as the list
+-- import does for each row): a container with the field "headline".
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (1355, 'entry', 4, 'Eintrag'), (1356, 'headline', 5, 'Schlagzeile');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (4406, 1355, 2, 3, 0), (1355, 1356, 1, 3, 1);
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (1355, 0), (1355, 3), (1356, 0), (1356, 3);
+INSERT INTO OBJ_USER (user_id, obj_id, mode) VALUES (1, 1355, 2), (1, 1356, 2);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (1356, 2, 0, 'Schlagzeile'), (1356, 2, 3, 'Headline');
 -- end 013
 -- 037 Renmenex.Reporting: the states of a time entry (reporting = 1: offered when time is entered), its
 -- profitability types, as 033's time entry lists them, the states of a project (1 active), and the

@@ -26,7 +26,7 @@ Public Class ObjectSetEditorAsync : Implements IHttpHandler, IReadOnlySessionSta
         End With
 
         r.ParentContainerUI.Container = New Container With {.LanguageCode = LangId}
-        r.ObjectSets.Add("objectsetName", context.Request.Params("ObjectSetId"))
+        r.ObjectSets.Add("objectsetName", CInt(context.Request.Params("ObjectSetId")))
         For Each o As ObjectSet In r.ObjectSets
             o.LanguageCode = LangId
         Next

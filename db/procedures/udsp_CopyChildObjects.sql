@@ -1,6 +1,6 @@
 -- udsp_CopyChildObjects(@new_parent_obj_Id, @sourceId, @reference): 005 ObjAdmin.copyChildObjects (AddEntry, Copy):
 -- copies the objects under @sourceId (relations of type 1 and 2, all levels; a child in mode 9, a part from the
--- library, is not copied but hung on the copy as it is) with their property values under @new_parent_obj_Id, the
+-- library, is not copied but hung on the copy as it is) with their property values, languages and users under @new_parent_obj_Id, the
 -- relations between them as they are; with @reference each copy inherits from its source (type 3). One row per
 -- copy: new_obj_id, src_obj_id, obj_class_id.
 DECLARE @base INT;
@@ -26,6 +26,18 @@ map AS (SELECT child AS src, @base + ROW_NUMBER() OVER (ORDER BY child) AS new F
     INNER JOIN OBJ_PROP_VALUE o ON o.obj_id = map.src
     INNER JOIN LONGTEXT lt ON lt.obj_prop_value_id = o.obj_prop_value_id
     INNER JOIN OBJ_PROP_VALUE n ON n.obj_id = map.new AND n.obj_prop_field_id = o.obj_prop_field_id AND n.language_id = o.language_id;
+INSERT INTO OBJ_LANGUAGE (obj_id, language_id)
+WITH RECURSIVE sub(child) AS (
+    SELECT child_obj_id FROM OBJ_RELATIONS WHERE parent_obj_id = @sourceId AND type < 3 AND mode <> 9
+    UNION SELECT r.child_obj_id FROM OBJ_RELATIONS r INNER JOIN sub ON r.parent_obj_id = sub.child WHERE r.type < 3 AND r.mode <> 9),
+map AS (SELECT child AS src, @base + ROW_NUMBER() OVER (ORDER BY child) AS new FROM sub)
+    SELECT map.new, l.language_id FROM map INNER JOIN OBJ_LANGUAGE l ON l.obj_id = map.src;
+INSERT INTO OBJ_USER (user_id, obj_id, mode)
+WITH RECURSIVE sub(child) AS (
+    SELECT child_obj_id FROM OBJ_RELATIONS WHERE parent_obj_id = @sourceId AND type < 3 AND mode <> 9
+    UNION SELECT r.child_obj_id FROM OBJ_RELATIONS r INNER JOIN sub ON r.parent_obj_id = sub.child WHERE r.type < 3 AND r.mode <> 9),
+map AS (SELECT child AS src, @base + ROW_NUMBER() OVER (ORDER BY child) AS new FROM sub)
+    SELECT u.user_id, map.new, u.mode FROM map INNER JOIN OBJ_USER u ON u.obj_id = map.src;
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, mode, status, position)
 WITH RECURSIVE sub(child) AS (
     SELECT child_obj_id FROM OBJ_RELATIONS WHERE parent_obj_id = @sourceId AND type < 3 AND mode <> 9

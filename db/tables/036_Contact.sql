@@ -327,3 +327,7 @@ CREATE TABLE IF NOT EXISTS NL_WEBLOG (
     version NVARCHAR(50), os NVARCHAR(50), passed BIT, email NVARCHAR(50), pw NVARCHAR(50), userAgent NVARCHAR(50),
     created DATETIME DEFAULT CURRENT_TIMESTAMP
 );
+
+-- Whether a page's category topic is OR-combined with the others (005 ObjAdmin's CopyCategories and
+-- BequeathCategories copy it with the topics when a part or page is copied; 001's address screens read it).
+ALTER TABLE NL_OBJ_CATEGORIES_TOPICS ADD COLUMN OrCondition BIT NOT NULL DEFAULT 0;

@@ -473,6 +473,7 @@ namespace SqlServerStandIn
                                  || u == "IF" && (prev.Is("TABLE") || prev.Is("INDEX") || prev.Is("VIEW") || prev.Is("TRIGGER"))
                                  || u == "REPLACE" && (prev.Is("OR") || prev.S == "(" || prev.S == ",")
                                  || (u == "WITH" || u == "SET" || u == "DELETE" || u == "INSERT") && first == "CREATE"
+                                 || (u == "DELETE" || u == "INSERT") && first == "WITH" && !sawSelect && !toks.Any(k => k.Is("DELETE") || k.Is("INSERT"))
                                  || first == "BEGIN" && (u == "TRAN" || u == "TRANSACTION")
                                  || u == "WITH" && first != "WITH" || u == "CREATE" && first == "CREATE" || u == "DROP" && prev.Is("ON");
                         if (!cont) break;
@@ -499,6 +500,13 @@ namespace SqlServerStandIn
             switch (u)
             {
                 case "DECLARE":
+                    if (at(2).Is("TABLE") || at(3).Is("TABLE"))
+                    {
+                        // DECLARE @t [AS] TABLE (...): a temporary table of this connection, named tv_t.
+                        Raw("DROP TABLE IF EXISTS temp." + TableVarName(t[1].S));
+                        Raw("CREATE TEMP TABLE " + TableVarName(t[1].S) + " " + Render(Translate(t.Skip(at(2).Is("TABLE") ? 3 : 4).ToList())));
+                        vars[t[1].S] = TableVar; return;
+                    }
                     foreach (var part in SplitTop(t.Skip(1).ToList(), ","))
                     {
                         int eq = part.FindIndex(x => x.S == "=");
@@ -551,8 +559,12 @@ namespace SqlServerStandIn
 
         class QR { public List<string> Names, Decl; public List<object[]> Rows; public int Affected; }
 
+        static readonly object TableVar = new object();
+        static string TableVarName(string v) => "tv_" + v.TrimStart('@');
+
         QR Query(List<Tok> raw)
         {
+            raw = raw.Select(x => x.Kind == K.Var && vars.TryGetValue(x.S, out var tv) && tv == TableVar ? new Tok(K.Word, TableVarName(x.S)) : x).ToList();
             var t = Translate(raw);
             using (var c = Db.CreateCommand())
             {
@@ -643,6 +655,8 @@ namespace SqlServerStandIn
                 q.Decl = new List<string> { "int", "nvarchar", "varbinary", "nvarchar" };
                 Result(q, null); return;
             }
+            // EXEC sp_executesql @sql in a batch or procedure: the text runs with the variables in scope.
+            if (proc.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase)) { Run(Parse(Lex(Conv.ToStr(Eval(Sel("", args[0], "")))))); return; }
             var names = ProcParams(ProcFile(proc)).Select(p => p.Name).ToList();
             var callee = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase); var outs = new List<(string Callee, string Caller)>();
             for (int a = 0; a < args.Count; a++)

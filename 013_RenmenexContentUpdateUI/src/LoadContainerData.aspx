@@ -1,0 +1,15 @@
+<%@ Page AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.LoadContainerData" %>
+<%@ Register TagPrefix="cub" Namespace="Renmenex.ContentUpdate" Assembly="RenmenexContentUpdate" %>
+<%@ Register TagPrefix="cu" Namespace="Renmenex.ContentUpdate.UI.EditorControls" Assembly="RenmenexContentUpdateUIEditorCon" %>
+<html>
+<head id="Head1" runat="server"><title></title></head>
+<body>
+<form id="form1" runat="server">
+    <cu:TabBar ID="MaskTabbar1" runat="server" />
+    <asp:Label ID="lblMessage" runat="server" />
+    <cub:ExGridView ID="grdData" runat="server" />
+    <asp:Button ID="btnLoad" runat="server" />
+    <asp:Button ID="btnSearch" runat="server" />
+</form>
+</body>
+</html>

@@ -1,0 +1,1 @@
+<%@ WebHandler Class="Renmenex.ContentUpdate.UI.MovePage" %>
