@@ -335,3 +335,7 @@ CREATE TABLE IF NOT EXISTS NL_WEBLOG (
 -- 001's test persons (testpersonen): a subscription's test recipient flag, and the topics kept per language.
 ALTER TABLE NL_CONTACT_CATEGORIES_TOPICS ADD COLUMN test_recipient BIT NOT NULL DEFAULT 0;
 ALTER TABLE NL_TOPICS ADD COLUMN individualLanguage BIT DEFAULT 0;
+
+-- Whether a page's category topic is OR-combined with the others (005 ObjAdmin's CopyCategories and
+-- BequeathCategories copy it with the topics when a part or page is copied; 001's address screens read it).
+ALTER TABLE NL_OBJ_CATEGORIES_TOPICS ADD COLUMN OrCondition BIT NOT NULL DEFAULT 0;

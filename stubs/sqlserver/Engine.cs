@@ -504,6 +504,7 @@ namespace SqlServerStandIn
                                  || u == "IF" && (prev.Is("TABLE") || prev.Is("INDEX") || prev.Is("VIEW") || prev.Is("TRIGGER"))
                                  || u == "REPLACE" && (prev.Is("OR") || prev.S == "(" || prev.S == ",")
                                  || (u == "WITH" || u == "SET" || u == "DELETE" || u == "INSERT") && first == "CREATE"
+                                 || (u == "DELETE" || u == "INSERT") && first == "WITH" && !sawSelect && !toks.Any(k => k.Is("DELETE") || k.Is("INSERT"))
                                  || first == "BEGIN" && (u == "TRAN" || u == "TRANSACTION")
                                  || u == "WITH" && first != "WITH" || u == "CREATE" && first == "CREATE" || u == "DROP" && prev.Is("ON");
                         if (!cont) break;
@@ -682,6 +683,8 @@ namespace SqlServerStandIn
                 q.Decl = new List<string> { "int", "nvarchar", "varbinary", "nvarchar" };
                 Result(q, null); return;
             }
+            // EXEC sp_executesql @sql in a batch or procedure: the text runs with the variables in scope.
+            if (proc.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase)) { Run(Parse(Lex(Conv.ToStr(Eval(Sel("", args[0], "")))))); return; }
             var names = ProcParams(ProcFile(proc)).Select(p => p.Name).ToList();
             var callee = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase); var outs = new List<(string Callee, string Caller)>();
             for (int a = 0; a < args.Count; a++)
