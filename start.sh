@@ -21,7 +21,8 @@ stop
 [ "${NO_BUILD:-}" = 1 ] || ./build.sh || exit 1
 
 # the applications
-rm -rf $RUN/sites; mkdir -p $RUN/sites $RUN/logs $RUN/data $RUN/mail $RUN/sites/ContentUpdate/support_files
+rm -rf $RUN/sites; mkdir -p $RUN/sites $RUN/logs $RUN/data $RUN/mail $RUN/sites/ContentUpdate/support_files $RUN/sites/ContentUpdate/XML
+ln -s XML $RUN/sites/ContentUpdate/xml  # 013's XML exchange writes /XML/ and lists /xml/: one folder, as on Windows
 for app in root ContentUpdate ContentProperty Survey; do
   d=$RUN/sites/$app; mkdir -p $d/bin; cp -r web/$app/. $d/
   cp artifacts/bin/*.dll $d/bin/ 2>/dev/null

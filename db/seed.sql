@@ -505,6 +505,100 @@ INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUE
     ('Status3', 0, 'Publiziert'), ('Status3', 3, 'Published'),
     ('PageStatus0', 0, 'Aktiv'), ('PageStatus0', 3, 'Active'),
     ('PageStatus1', 0, 'Inaktiv'), ('PageStatus1', 3, 'Inactive');
+-- 013 users, RSS: the role that CUContact gives a CU user it makes (role 0), the rights that EditCUContact shows (columns of CU_CONTACT; "internal" only to an internal login);
+-- the properties of an RSS feed (class 40) that RSSAdmin edits and 005 RSS writes.
+INSERT INTO ROLE (role_id, rolename, status) VALUES (0, 'Benutzer', 1);
+INSERT INTO CU_PERMISSION (permission_name, position, internal) VALUES
+    ('partadmin', 1, 0), ('imageadmin', 2, 0), ('pictureDisable', 3, 0), ('fileadmin', 4, 0), ('fileDisable', 5, 0),
+    ('setExecutable', 6, 0), ('CopyNewsletter', 7, 0), ('NewsletterStatistic', 8, 0), ('NewsletterTestPersonSetting', 9, 0),
+    ('DragNDropNavigation', 10, 0), ('ExtranetUserAdmin', 11, 0), ('internal', 12, 1);
+INSERT INTO OBJ_PROP_FIELD (propertyname)
+    SELECT n FROM (SELECT 'Link' AS n UNION ALL SELECT 'Copyright' UNION ALL SELECT 'ImageURL' UNION ALL SELECT 'ItemTitle'
+        UNION ALL SELECT 'ItemLink' UNION ALL SELECT 'ItemDate' UNION ALL SELECT 'ItemAuthor' UNION ALL SELECT 'ItemCategory'
+        UNION ALL SELECT 'ItemDescription' UNION ALL SELECT 'ItemOutputCategory' UNION ALL SELECT 'Author')
+    WHERE n NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 40, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('Link', 'Copyright', 'Author', 'ImageURL',
+        'Filename', 'Template', 'ItemTitle', 'ItemLink', 'ItemDate', 'ItemAuthor', 'ItemCategory', 'ItemDescription',
+        'ItemOutputCategory');
+-- the texts of the user, group, newsletter, RSS and XML screens (German 0, English 3).
+INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUES
+    ('AccessRightLabel', 0, 'Zugriffsrechte'), ('AccessRightLabel', 3, 'Access rights'),
+    ('AddButton', 0, 'Hinzufügen'), ('AddButton', 3, 'Add'),
+    ('AddressLabel', 0, 'Adresse'), ('AddressLabel', 3, 'Address'),
+    ('AuthorLabel', 0, 'Autor'), ('AuthorLabel', 3, 'Author'),
+    ('CityLabel', 0, 'Ort'), ('CityLabel', 3, 'City'),
+    ('ConfirmPasswordLabel', 0, 'Passwort bestätigen'), ('ConfirmPasswordLabel', 3, 'Confirm password'),
+    ('ContactInformationLabel', 0, 'Kontaktangaben'), ('ContactInformationLabel', 3, 'Contact information'),
+    ('ContentLanguageLabel', 0, 'Inhaltssprache'), ('ContentLanguageLabel', 3, 'Content language'),
+    ('DeleteUserLabel', 0, 'Benutzer löschen'), ('DeleteUserLabel', 3, 'Delete user'),
+    ('DescriptionLabel', 0, 'Beschreibung'), ('DescriptionLabel', 3, 'Description'),
+    ('EditGroupLabel', 0, 'Gruppe bearbeiten'), ('EditGroupLabel', 3, 'Edit group'),
+    ('EmailLabel', 0, 'E-Mail'), ('EmailLabel', 3, 'E-mail'),
+    ('ExportButton', 0, 'Exportieren'), ('ExportButton', 3, 'Export'),
+    ('FilesRenamedLabel', 0, 'Umbenannte Dateien:'), ('FilesRenamedLabel', 3, 'Renamed files:'),
+    ('FirstNameLabel', 0, 'Vorname'), ('FirstNameLabel', 3, 'First name'),
+    ('FolderLabel', 0, 'Ordner'), ('FolderLabel', 3, 'Folder'),
+    ('ForwardAnswersButton', 0, 'Antworten weiterleiten'), ('ForwardAnswersButton', 3, 'Forward replies'),
+    ('GroupDeleteMessage', 0, 'Die Gruppe hat noch Benutzer.'), ('GroupDeleteMessage', 3, 'The group still has users.'),
+    ('GroupDeleteSuccessLabel', 0, 'Die Gruppe wurde gelöscht.'), ('GroupDeleteSuccessLabel', 3, 'The group was deleted.'),
+    ('GroupSaveMessage', 0, 'Diese Gruppe gibt es schon.'), ('GroupSaveMessage', 3, 'This group exists already.'),
+    ('GroupSaveSuccessLabel', 0, 'Die Gruppe wurde gespeichert.'), ('GroupSaveSuccessLabel', 3, 'The group was saved.'),
+    ('GroupsLabel', 0, 'Gruppen'), ('GroupsLabel', 3, 'Groups'),
+    ('ImageURLLabel', 0, 'Bild-URL'), ('ImageURLLabel', 3, 'Image URL'),
+    ('ImportNewVersionMessage', 0, 'Die Datei stammt aus einer neueren Version.'), ('ImportNewVersionMessage', 3, 'The file comes from a newer version.'),
+    ('ImportOKMessage', 0, 'Der Import ist abgeschlossen.'), ('ImportOKMessage', 3, 'The import is done.'),
+    ('ImportOldVersionMessage', 0, 'Die Datei stammt aus einer älteren Version.'), ('ImportOldVersionMessage', 3, 'The file comes from an older version.'),
+    ('ItemPropertiesLabel', 0, 'Einträge'), ('ItemPropertiesLabel', 3, 'Items'),
+    ('LastNameLabel', 0, 'Nachname'), ('LastNameLabel', 3, 'Last name'),
+    ('MailforwardConfirmationMessage', 0, 'Die Antworten werden weitergeleitet.'), ('MailforwardConfirmationMessage', 3, 'The replies are being forwarded.'),
+    ('MinPasswordLengthLabel', 0, 'Mindestlänge des Passworts:'), ('MinPasswordLengthLabel', 3, 'Minimum password length:'),
+    ('MinUsernameLengthLabel', 0, 'Mindestlänge des Benutzernamens:'), ('MinUsernameLengthLabel', 3, 'Minimum user name length:'),
+    ('NewGroupLabel', 0, 'Neue Gruppe'), ('NewGroupLabel', 3, 'New group'),
+    ('NoReplyLabel', 0, 'Automatische Antwort'), ('NoReplyLabel', 3, 'Automatic reply'),
+    ('NoReplyMessageLabel', 0, 'Text'), ('NoReplyMessageLabel', 3, 'Text'),
+    ('NoReplySenderAliasLabel', 0, 'Absendername'), ('NoReplySenderAliasLabel', 3, 'Sender name'),
+    ('NoReplySubjectLabel', 0, 'Betreff'), ('NoReplySubjectLabel', 3, 'Subject'),
+    ('NormalUserLabel', 0, 'Für alle Benutzer'), ('NormalUserLabel', 3, 'For all users'),
+    ('PasswordLabel', 0, 'Passwort'), ('PasswordLabel', 3, 'Password'),
+    ('PasswordsNotMatchLabel', 0, 'Die Passwörter stimmen nicht überein.'), ('PasswordsNotMatchLabel', 3, 'The passwords do not match.'),
+    ('PermissionLabel', 0, 'Rechte'), ('PermissionLabel', 3, 'Rights'),
+    ('ProgramLanguageLabel', 0, 'Programmsprache'), ('ProgramLanguageLabel', 3, 'Program language'),
+    ('ProjectLibraryLabel', 0, 'Projekt'), ('ProjectLibraryLabel', 3, 'Project'),
+    ('ModuleStandardLibraryLabel', 0, 'Standardmodule'), ('ModuleStandardLibraryLabel', 3, 'Standard modules'),
+    ('ModuleExtendedLibraryLabel', 0, 'Erweiterte Module'), ('ModuleExtendedLibraryLabel', 3, 'Extended modules'),
+    ('RSSPropertiesLabel', 0, 'RSS-Feed'), ('RSSPropertiesLabel', 3, 'RSS feed'),
+    ('ReturnMailForwardingLabel', 0, 'Weiterleitung der Rückläufer'), ('ReturnMailForwardingLabel', 3, 'Return mail forwarding'),
+    ('RoleLabel', 0, 'Rolle'), ('RoleLabel', 3, 'Role'),
+    ('SearchContactLabel', 0, 'Kontakt suchen'), ('SearchContactLabel', 3, 'Find contact'),
+    ('SelectionLabel', 0, 'Auswahl'), ('SelectionLabel', 3, 'Selection'),
+    ('SelectTitleLabel', 0, 'Titelfeld'), ('SelectTitleLabel', 3, 'Title field'),
+    ('SelectLinkLabel', 0, 'Linkfeld'), ('SelectLinkLabel', 3, 'Link field'),
+    ('SelectDateLabel', 0, 'Datumsfeld'), ('SelectDateLabel', 3, 'Date field'),
+    ('SelectAuthorLabel', 0, 'Autorfeld'), ('SelectAuthorLabel', 3, 'Author field'),
+    ('SelectCategoryLabel', 0, 'Kategoriefeld'), ('SelectCategoryLabel', 3, 'Category field'),
+    ('SendAsAttachmentLabel', 0, 'Als Anhang senden'), ('SendAsAttachmentLabel', 3, 'Send as attachment'),
+    ('UpdateButton', 0, 'Aktualisieren'), ('UpdateButton', 3, 'Update'),
+    ('UserDataLabel', 0, 'Benutzerdaten'), ('UserDataLabel', 3, 'User data'),
+    ('UserDetailLabel', 0, 'Benutzerdetails'), ('UserDetailLabel', 3, 'User details'),
+    ('UserLoeschenMessage', 0, 'Soll dieser Benutzer gelöscht werden?'), ('UserLoeschenMessage', 3, 'Delete this user?'),
+    ('UserManagementLabel', 0, 'Benutzerverwaltung'), ('UserManagementLabel', 3, 'User management'),
+    ('UsernameExistedLabel', 0, 'Diesen Benutzernamen gibt es schon.'), ('UsernameExistedLabel', 3, 'This user name exists already.'),
+    ('UsernameLabel', 0, 'Benutzername'), ('UsernameLabel', 3, 'User name'),
+    ('XMLLibraryLabel', 0, 'XML-Bibliothek'), ('XMLLibraryLabel', 3, 'XML library'),
+    ('XMLLibraryTabLabel', 0, 'Bibliothek'), ('XMLLibraryTabLabel', 3, 'Library'),
+    ('automaticLabel', 0, 'Sofort weiterleiten'), ('automaticLabel', 3, 'Forward at once'),
+    ('partadminLabel', 0, 'Teile verwalten'), ('partadminLabel', 3, 'Manage parts'),
+    ('imageadminLabel', 0, 'Bilder verwalten'), ('imageadminLabel', 3, 'Manage images'),
+    ('ImageDisableLabel', 0, 'Bilder gesperrt'), ('ImageDisableLabel', 3, 'Images locked'),
+    ('fileadminLabel', 0, 'Dateien verwalten'), ('fileadminLabel', 3, 'Manage files'),
+    ('fileDisableLabel', 0, 'Dateien gesperrt'), ('fileDisableLabel', 3, 'Files locked'),
+    ('setExecutableLabel', 0, 'Freigeben'), ('setExecutableLabel', 3, 'Release'),
+    ('NewsletterStatisticLabel', 0, 'Newsletter-Statistik'), ('NewsletterStatisticLabel', 3, 'Newsletter statistics'),
+    ('NewsletterTestPersonSettingLabel', 0, 'Testpersonen'), ('NewsletterTestPersonSettingLabel', 3, 'Test persons'),
+    ('DragNDropNavigationLabel', 0, 'Navigation verschieben'), ('DragNDropNavigationLabel', 3, 'Drag and drop navigation'),
+    ('ExtranetUserAdminLabel', 0, 'Extranet-Benutzer verwalten'), ('ExtranetUserAdminLabel', 3, 'Manage extranet users'),
+    ('internalLabel', 0, 'Intern'), ('internalLabel', 3, 'Internal');
 -- end 013
 -- 037 Renmenex.Reporting: the states of a time entry (reporting = 1: offered when time is entered), its
 -- profitability types, as 033's time entry lists them, the states of a project (1 active), and the

@@ -501,7 +501,7 @@ Public Class CUContact
 
     Public Shared Sub InitCUContactTabs(ByVal tabBar As Renmenex.ContentUpdate.UI.EditorControls.TabBar, ByVal CULabelling As Renmenex.Labelling.Labelling, ByVal contactID As String, ByVal tab As Integer, ByVal loggedUserID As String)
         Dim CU_User As New User()
-        CU_User.Load(loggedUserID)
+        CU_User.Load(CInt(loggedUserID))
 
         Dim id As Integer = 0
         Dim ok As Integer = 0

@@ -74,12 +74,12 @@ Public Class XMLLibrary
         For Each f As FileInfo In folder.GetFiles()
             fileModule = New XmlModule(f)
             Result &= ("<tr><td rowspan=4 width=30 align=center class=CULibrarySign nowrap >" _
-                        & "<a href='XMLimport.aspx?Obj_id=" & CUObj.Id & "&filename=" & fileModule.Path & "'>" & _
+                        & "<a href='XMLimporter.aspx?Obj_id=" & CUObj.Id & "&filename=" & fileModule.Path & "'>" & _
                             fileModule.Image & _
                         "</a></td>" & _
                         "<td rowspan=4 width=8 >&nbsp; </td>" & _
                         "<td ><b>" & _
-                            "<a href='XMLimport.aspx?Obj_id=" & CUObj.Id & "&filename=" & fileModule.Path & "' class='actionbarlink'>" & _
+                            "<a href='XMLimporter.aspx?Obj_id=" & CUObj.Id & "&filename=" & fileModule.Path & "' class='actionbarlink'>" & _
                                 fileModule.Name & _
                             "</a>" & _
                           "</b></td>" & _

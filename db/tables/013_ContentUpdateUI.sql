@@ -60,3 +60,49 @@ CREATE VIEW IF NOT EXISTS udvw_GetParentObjectIdByChildObjectIdObjectClassId AS
     FROM OBJ_RELATIONS r JOIN OBJ o ON o.obj_id = r.parent_obj_id LEFT JOIN OBJ_PROP_VALUE v ON v.obj_id = r.parent_obj_id;
 -- Which classes an object of a class may hold (005's Obj.Classes through ListClasses).
 CREATE TABLE IF NOT EXISTS CLASS_RELATION (parent_class_id INT NOT NULL, child_class_id INT NOT NULL, PRIMARY KEY (parent_class_id, child_class_id));
+-- The rights of a CU user that EditCUContact shows and saves: each permission_name is a column of CU_CONTACT;
+-- internal ones only for an internal login.
+CREATE TABLE IF NOT EXISTS CU_PERMISSION (
+    permission_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    permission_name NVARCHAR(100) NOT NULL,
+    position INT NOT NULL DEFAULT 0,
+    internal BIT NOT NULL DEFAULT 0
+);
+-- Where the return mails of a newsletter delivery go (NewsletterForwarding, on LabellingDSN; 043 CUManager writes the
+-- rows): one row per installation (DBID = CU setting serialnr) and forwarding id.
+CREATE TABLE IF NOT EXISTS ForwardingReturnMails (
+    forward_id INT NOT NULL,
+    DBID NVARCHAR(50) NOT NULL,
+    forwardingmailimmediatly BIT, forwardingAsAttachment BIT, forwardMails BIT,
+    forwardFolders NVARCHAR(500), senderDomain NVARCHAR(200), forwardingMail NVARCHAR(500), mailservice NVARCHAR(200),
+    forwardingMailLanguage SMALLINT, EnableNoReply BIT, NoReplySenderAlias NVARCHAR(200), NoReplySubject NVARCHAR(500),
+    NoReplyMessage NVARCHAR(4000),
+    PRIMARY KEY (forward_id, DBID)
+);
+-- The positions that an editor gives the products of a product overview part (WebProductOverview.ashx; 005
+-- WebProductOverviewDto reads them): one row per web, part and product.
+CREATE TABLE IF NOT EXISTS PROD_Data_WebProductOverview (
+    WebProductOverviewId INTEGER PRIMARY KEY AUTOINCREMENT,
+    ObjWebId INT NOT NULL, ObjPartId INT NOT NULL, ProductId INT NOT NULL, Position INT,
+    modified_by INT, modified DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+-- 005 User writes its yes/no rights as the text 'True'/'False' (EditCUContact, CUContact), which SQL Server turns into
+-- the bit 1/0 that Security.Validate (Active = 1) and the lists compare; SQLite keeps the text, so this does it.
+CREATE TRIGGER IF NOT EXISTS CU_CONTACT_bits AFTER UPDATE ON CU_CONTACT
+WHEN typeof(NEW.Active) = 'text' OR typeof(NEW.internal) = 'text' OR typeof(NEW.partadmin) = 'text' OR typeof(NEW.imageadmin) = 'text' OR typeof(NEW.pictureDisable) = 'text' OR typeof(NEW.fileadmin) = 'text' OR typeof(NEW.fileDisable) = 'text' OR typeof(NEW.setExecutable) = 'text' OR typeof(NEW.CopyNewsletter) = 'text' OR typeof(NEW.NewsletterStatistic) = 'text' OR typeof(NEW.NewsletterTestPersonSetting) = 'text' OR typeof(NEW.DragNDropNavigation) = 'text' OR typeof(NEW.ExtranetUserAdmin) = 'text'
+BEGIN
+    UPDATE CU_CONTACT SET Active = CASE LOWER(NEW.Active) WHEN 'true' THEN 1 WHEN 'false' THEN 0 ELSE NEW.Active END,
+        internal = CASE LOWER(NEW.internal) WHEN 'true' THEN 1 WHEN 'false' THEN 0 ELSE NEW.internal END,
+        partadmin = CASE LOWER(NEW.partadmin) WHEN 'true' THEN 1 WHEN 'false' THEN 0 ELSE NEW.partadmin END,
+        imageadmin = CASE LOWER(NEW.imageadmin) WHEN 'true' THEN 1 WHEN 'false' THEN 0 ELSE NEW.imageadmin END,
+        pictureDisable = CASE LOWER(NEW.pictureDisable) WHEN 'true' THEN 1 WHEN 'false' THEN 0 ELSE NEW.pictureDisable END,
+        fileadmin = CASE LOWER(NEW.fileadmin) WHEN 'true' THEN 1 WHEN 'false' THEN 0 ELSE NEW.fileadmin END,
+        fileDisable = CASE LOWER(NEW.fileDisable) WHEN 'true' THEN 1 WHEN 'false' THEN 0 ELSE NEW.fileDisable END,
+        setExecutable = CASE LOWER(NEW.setExecutable) WHEN 'true' THEN 1 WHEN 'false' THEN 0 ELSE NEW.setExecutable END,
+        CopyNewsletter = CASE LOWER(NEW.CopyNewsletter) WHEN 'true' THEN 1 WHEN 'false' THEN 0 ELSE NEW.CopyNewsletter END,
+        NewsletterStatistic = CASE LOWER(NEW.NewsletterStatistic) WHEN 'true' THEN 1 WHEN 'false' THEN 0 ELSE NEW.NewsletterStatistic END,
+        NewsletterTestPersonSetting = CASE LOWER(NEW.NewsletterTestPersonSetting) WHEN 'true' THEN 1 WHEN 'false' THEN 0 ELSE NEW.NewsletterTestPersonSetting END,
+        DragNDropNavigation = CASE LOWER(NEW.DragNDropNavigation) WHEN 'true' THEN 1 WHEN 'false' THEN 0 ELSE NEW.DragNDropNavigation END,
+        ExtranetUserAdmin = CASE LOWER(NEW.ExtranetUserAdmin) WHEN 'true' THEN 1 WHEN 'false' THEN 0 ELSE NEW.ExtranetUserAdmin END
+    WHERE contact_id = NEW.contact_id;
+END;

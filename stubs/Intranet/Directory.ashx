@@ -3,6 +3,8 @@
 // Intranet_WS_Root + /ExternalCommand/Ldap and /Notify): the real intranet and its directory (AD) can't be had here.
 // "get AD data" answers the domain, groups and users of the data file directory.js; "update" fetches the exports
 // of the data id from /ContentProperty as the intranet does and reports the status back (Data/PublishResult).
+// TrackingSync/StartSyncUserAccess (013 Sync.ashx, path after Directory.ashx): the intranet's own tracking can't be had,
+// so the sync finishes at once for a list of object ids and fails for anything else.
 using System;
 using System.Net;
 using System.Web;
@@ -15,6 +17,13 @@ public class IntranetStandIn : IHttpHandler
     {
         var command = context.Request.Form["CommandName"];
         context.Response.ContentType = "application/json";
+        if (context.Request.PathInfo == "/TrackingSync/StartSyncUserAccess")
+        {
+            int id;
+            var ids = (context.Request.QueryString["objIds"] ?? "").Split(',');
+            context.Response.Write("{\"Finish\":" + (Array.TrueForAll(ids, i => int.TryParse(i, out id) && id > 0) ? "true" : "false") + "}");
+            return;
+        }
         if (command == "get AD data")
         {
             context.Response.Write(System.IO.File.ReadAllText(context.Server.MapPath("directory.js")));

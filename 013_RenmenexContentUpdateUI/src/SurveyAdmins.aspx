@@ -1,0 +1,14 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.SurveyAdmins" %>
+<html>
+<head><title></title></head>
+<body>
+<form id="Form1" runat="server">
+    <asp:Literal ID="CaptionLiteral" runat="server" /> <asp:TextBox ID="CaptionTextBox" runat="server" Enabled="false" /><br />
+    <asp:TextBox ID="EndUrlTextBox" runat="server" Enabled="false" /><br />
+    <asp:Label ID="CampaignLabel" runat="server" /> <asp:DropDownList ID="CampaignDropDown" runat="server" /><br />
+    <asp:CheckBoxList ID="VisibleCheckBoxList" runat="server" />
+    <asp:Literal ID="PageOrderLiteral" runat="server" />
+    <asp:Button ID="Button1" runat="server" Text="OK" />
+</form>
+</body>
+</html>
