@@ -122,12 +122,16 @@ namespace Tests
                 // the topic "Seminare" (3) offered and preselected on a new newsletter, as 013's NewsletterCategories tab frames it
                 int page = NewObj(Unique("Newsletter"), 23, 2);
                 string url = Address + "objcategoriesadminform.aspx?type=1&obj_id=" + page;
-                var f = Fields(Page(client, url));
+                string form = Page(client, url);
+                var f = Fields(form);
                 f["save"] = "true";
-                f["catcontrol1$Category$ctl01$TopicGrid$ctl02$CatTopicID"] = "3";
-                f["catcontrol1$Category$ctl01$TopicGrid$ctl02$CatTopicVisibleID"] = "3";
-                f["catcontrol1$Category$ctl00$TopicGrid$ctl01$CatTopicVisibleID"] = "1";
-                f["catcontrol1$Category$ctl00$TopicGrid$ctl01$CatTopicMandatory"] = "1";
+                // a topic's box, found by its value (the topic id): other tests add categories and topics before it
+                Func<string, string, string> box = (name, topic) =>
+                    Regex.Match(form, "name=\"([^\"]*\\$" + name + ")\"(?: checked=\"checked\")? value=\"" + topic + "\"").Groups[1].Value;
+                f[box("CatTopicID", "3")] = "3";
+                f[box("CatTopicVisibleID", "3")] = "3";
+                f[box("CatTopicVisibleID", "1")] = "1";
+                f[box("CatTopicMandatory", "1")] = "1";
                 Assert.Equal(HttpStatusCode.OK, Post(client, url, f).StatusCode);
                 Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT checked FROM NL_OBJ_CATEGORIES_TOPICS WHERE fk_obj_id = @o AND fk_categories_topics_id = 3", "@o", page)));
                 Assert.Equal(2L, Convert.ToInt64(Scalar("SELECT checked + 2 * mandatory FROM NL_OBJ_CATEGORIES_TOPICS WHERE fk_obj_id = @o AND fk_categories_topics_id = 1", "@o", page)));
