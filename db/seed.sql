@@ -158,6 +158,29 @@ INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, in
     (1, 11, 1, 1), (1, 12, 1, 1), (3, 4, 1, 1);
 -- Archiving (task Archive): an entry of a list names its archive list in Archive, as a page does.
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (4, 9, 1, 1);
+-- Task ArchiveByDate reads the date of an entry's date field (class 14) from its Value.
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (14, 1, 1, 1);
+-- A newsletter (class 23, tasks SendNewsletter, ArchiveNewsletterPdf): its template (044's property Template), sender,
+-- subject per language, and whether its news are matched by category (Categories 1).
+INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT n FROM (SELECT 'Sender' AS n UNION ALL SELECT 'Subject' UNION ALL SELECT 'Categories')
+    WHERE n NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 23, obj_prop_field_id, CASE propertyname WHEN 'Subject' THEN 0 ELSE 1 END, 1 FROM OBJ_PROP_FIELD
+    WHERE propertyname IN ('Sender', 'Subject', 'Categories')
+    UNION ALL SELECT 23, 4401, 1, 1;
+-- Tasks XmlExport and XmlImport: the node a list, entry or field is written to and read from, and how it refers to others.
+INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT n FROM (SELECT 'XMLOutNode' AS n UNION ALL SELECT 'XMLInNode'
+    UNION ALL SELECT 'XMLObjRef' UNION ALL SELECT 'XMLOutReference') WHERE n NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT c.id, f.obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD f, (SELECT 4 AS id UNION ALL SELECT 5 UNION ALL SELECT 7) c
+    WHERE f.propertyname IN ('XMLOutNode', 'XMLInNode', 'XMLObjRef', 'XMLOutReference');
+-- Task PageDelete: the folder of the back end where it keeps a gzipped copy of each file it takes off a web.
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('PageDeleteArchivePath', '/PageDeleteArchive');
+-- Task ShadowCopy: a field of a central list's master entry names in ShadowCopyReference the field of the original
+-- entry whose value its shadow copy takes.
+INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'ShadowCopyReference' WHERE 'ShadowCopyReference' NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 5, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'ShadowCopyReference';
 -- end 005
 
 -- 036 Renmenex.Contact: salutations and a title (German 0, English 3; salutation_id 0 is the greeting of contacts
@@ -1288,3 +1311,15 @@ INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lan
 INSERT INTO TASK (task_id, taskname, processname, param1caption, param2caption)
     SELECT MAX(task_id) + 1, 'ExportExcel', 'RenmenexContentUpdate026.dll;Renmenex.ContentUpdate.ExportExcel', 'Procedure', 'List' FROM TASK;
 -- end 026
+
+-- 012 Renmenex.ContentUpdate: the workflow task ImportData (Value1 the CU page with the import's settings: the file to
+-- download, its folders, the table it goes into, the mails), loaded from its assembly as Task.loadProcess takes "file;type".
+INSERT INTO TASK (task_id, taskname, processname, param1caption, param2caption)
+    SELECT MAX(task_id) + 1, 'ImportData', 'RenmenexContentUpdate012.dll;Renmenex.ContentUpdate.ImportData', 'Settings page', NULL FROM TASK;
+-- end 012
+
+-- 030 Renmenex.ContentUpdate: the workflow task SchedulerTask (Value1 the page with the weekly timetable, Value2 the
+-- workflow step it plans), task id 41 as 005's SchedulerTaskUpdater looks for it.
+INSERT INTO TASK (task_id, taskname, processname, param1caption, param2caption)
+    VALUES (41, 'SchedulerTask', 'RenmenexContentUpdate030.dll;Renmenex.ContentUpdate.SchedulerTask', 'Timetable page', 'Step');
+-- end 030

@@ -24,9 +24,9 @@ Public Class ArchiveByDate
                     Dim cultureInfo As New System.Globalization.CultureInfo("de-ch")
                     Dim value As DateTime
                     ' "00Z" is cut so a UTC-suffixed value fits the pattern. A "Z" after other
-                    ' seconds digits fails to parse. The provider is Nothing, so the current
-                    ' culture applies. An unparsable date leaves the entry untouched.
-                    If DateTime.TryParseExact(BaseObj.DateFields(valueA).Value.Replace("00Z", "00"),
+                    ' seconds digits fails to parse. The stored value is read, as DateField.Value
+                    ' gives the short date of the current culture. An unparsable date leaves the entry untouched.
+                    If DateTime.TryParseExact(BaseObj.DateFields(valueA).Properties("Value").Value.Replace("00Z", "00"),
                         "yyyy-MM-dd HH:mm:ss",
                         Nothing,
                         System.Globalization.DateTimeStyles.None,

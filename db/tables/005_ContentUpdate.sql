@@ -238,3 +238,39 @@ CREATE TABLE IF NOT EXISTS OBJ_USER (
     obj_id INT NOT NULL,
     mode INT NOT NULL DEFAULT 0
 );
+
+-- The files of an object (task DeleteObjFiles hides them: Hide = 1; the rows stay).
+CREATE TABLE IF NOT EXISTS OBJ_Files (
+    OBJ_Files_Id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_Obj_Id INT NOT NULL, fk_Obj_Id_File INT, fk_DocumentStore_Id INT, fk_Supplier_Id INT, fk_Language_Id INT,
+    Title NVARCHAR(200), Description NTEXT, Author NVARCHAR(200), Author_Email NVARCHAR(200),
+    Hide BIT NOT NULL DEFAULT 0
+);
+-- What Publish put on a web (udsp_CU_Save_Log_PublishedPages), one row per file and language; ToDelete marks what
+-- task PageDelete takes off the web again (Deleted and Status, LogStatus: 1 normal, 2 failed, 3 deleted).
+CREATE TABLE IF NOT EXISTS _CUB_log_PublishedPages (
+    _CUB_log_PublishedPages_Id INTEGER PRIMARY KEY AUTOINCREMENT,
+    ClassId INT NOT NULL DEFAULT 0, fk_Object_Id INT NOT NULL, fk_Object_Id_Web INT NOT NULL, fk_Language_Id SMALLINT NOT NULL DEFAULT 0,
+    FileName NVARCHAR(500) NOT NULL DEFAULT '', FilePath NVARCHAR(1000) NOT NULL DEFAULT '', TemplatePath NVARCHAR(1000) NOT NULL DEFAULT '',
+    LanguagePath NVARCHAR(500) NOT NULL DEFAULT '', UrlPath NVARCHAR(1000) NOT NULL DEFAULT '', FTPPath NVARCHAR(1000) NOT NULL DEFAULT '',
+    SourcePath NVARCHAR(1000) NOT NULL DEFAULT '', TargetPath NVARCHAR(1000) NOT NULL DEFAULT '',
+    Published BIT NOT NULL DEFAULT 1, ToDelete BIT NOT NULL DEFAULT 0, Deleted BIT NOT NULL DEFAULT 0,
+    Status TINYINT NOT NULL DEFAULT 1, UserId INT,
+    Date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, Date_Modified DATETIME
+);
+-- The deliveries a preview (Delivery type -1: 028's newsletter_preview) calculates, as NL_DELIVERY and
+-- NL_DELIVERY_CONTACT hold the real ones; emptied by Delivery.DeletePreviewDelivery.
+CREATE TABLE IF NOT EXISTS NL_DELIVERY_PREVIEW (
+    delivery_id INTEGER PRIMARY KEY AUTOINCREMENT, newsletterdelivery_id INT, newsletter_id INT, fk_obj_id INT, obj_type INT DEFAULT 23,
+    fk_language_id INT DEFAULT 0, status INT DEFAULT 0, titel NVARCHAR(250), user_id INT, test INT DEFAULT 0,
+    created DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+CREATE TABLE IF NOT EXISTS NL_DELIVERY_CONTACT_PREVIEW (
+    delivery_contact_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_delivery_id INT NOT NULL, fk_contact_id INT NOT NULL, status INT DEFAULT 0,
+    created DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+-- The delivery of each lesson (a mail under a course, 005 LessonDelivery: task CreateLessonLetters) per language.
+CREATE TABLE IF NOT EXISTS NL_COURSE_LESSON (
+    course_lesson_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_course_id INT NOT NULL, fk_lesson_id INT NOT NULL, fk_language_id INT NOT NULL DEFAULT 0,
+    fk_delivery_id INT, status INT DEFAULT 0, created DATETIME DEFAULT CURRENT_TIMESTAMP
+);

@@ -69,3 +69,9 @@ CREATE TABLE IF NOT EXISTS CP_CONTACT_TICKET (
     contact_ticket_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_contact_id INT NOT NULL, fk_survey_id INT NOT NULL, ticket NVARCHAR(100),
     created DATETIME DEFAULT CURRENT_TIMESTAMP
 );
+-- 005 Delivery (task SendNewsletter): a delivery's title, sender and who made it (NL_InsertDelivery, UpdateField), which
+-- task ArchiveNewsletterPdf puts on its PDFs.
+ALTER TABLE NL_DELIVERY ADD COLUMN titel NVARCHAR(250);
+ALTER TABLE NL_DELIVERY ADD COLUMN sender NVARCHAR(255);
+ALTER TABLE NL_DELIVERY ADD COLUMN user_id INT;
+ALTER TABLE NL_DELIVERY ADD COLUMN processid INT DEFAULT 0;

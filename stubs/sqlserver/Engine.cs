@@ -133,7 +133,8 @@ namespace SqlServerStandIn
                 var proc = ProcName(name);
                 if (proc.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase))
                 {
-                    foreach (var p in ps.Skip(2)) vars[p.Name] = Conv.ToDb(p.Value);
+                    // SQL Server compares names without trailing blanks ("@LessonID " is @LessonID)
+                    foreach (var p in ps.Skip(2)) vars[p.Name.TrimEnd()] = Conv.ToDb(p.Value);
                     var toks = Lex(ps[0].Value.ToString());
                     // a parameterized text that starts with a procedure name runs that procedure (EF's SqlQuery sends it so)
                     var first = string.Concat(toks.TakeWhile(x => x.Kind == K.Word || x.S == ".").Select(x => x.S));
@@ -142,7 +143,7 @@ namespace SqlServerStandIn
                 }
                 else
                 {
-                    foreach (var p in ps) vars[p.Name] = Conv.ToDb(p.Value);
+                    foreach (var p in ps) vars[p.Name.TrimEnd()] = Conv.ToDb(p.Value);
                     RunProc(proc);
                 }
                 w.U8(0x79); w.I32(vars.TryGetValue("@RETURN_VALUE", out var rv) && !(rv is DBNull) ? (int)Conv.ToLong(rv) : 0);
@@ -153,7 +154,7 @@ namespace SqlServerStandIn
                     if (!p.Out) continue;
                     var t = p.Type.Returned();
                     w.U8(0xAC); w.U16(ordinal - 1); w.BVarChar(p.Name); w.U8(1); w.I32(0); w.U16(1); t.WriteInfo(w);
-                    t.WriteValue(w, vars.TryGetValue(p.Name, out var v) ? v : DBNull.Value);
+                    t.WriteValue(w, vars.TryGetValue(p.Name.TrimEnd(), out var v) ? v : DBNull.Value);
                 }
                 w.Done(0xFE, more, 0, 0);
             }
@@ -339,6 +340,7 @@ namespace SqlServerStandIn
                     limits.Push((depth, lim)); continue;
                 }
                 if (x.Is("DELETE") && o.Count == 0 && next != null && !next.Is("FROM")) { o.Add(x); o.Add(new Tok(K.Word, "FROM")); continue; }
+                if (x.Is("TRUNCATE") && o.Count == 0 && next != null && next.Is("TABLE")) { o.Add(new Tok(K.Word, "DELETE")); o.Add(new Tok(K.Word, "FROM")); i++; continue; }
                 if (x.S == "(") depth++;
                 if (x.S == ")")
                 {

@@ -38,7 +38,7 @@ namespace Tests
         }
 
         /// <summary>A page under parent whose hourly workflow runs Start, the task and End, waiting at Start.</summary>
-        static int PageWithTask(int parent, string taskName, string value1)
+        internal static int PageWithTask(int parent, string taskName, string value1)
         {
             int page = NewObj("wf015", 3, parent);
             int wf = NewId("INSERT INTO WORKFLOW (name, hourly, active) VALUES ('Hotels015', 1, 1)");
@@ -51,14 +51,14 @@ namespace Tests
             return page;
         }
 
-        static string RunScheduler(int page)
+        internal static string RunScheduler(int page)
         {
             string run = Html(Admin().GetAsync(Part_017_Tests.Tool + "Scheduler.aspx?hourly=1").Result);
             Assert.Contains("objid:" + page + " ", run);
             return Convert.ToString(Scalar("SELECT group_concat(d.info, '|') FROM WORKFLOWINFO i INNER JOIN WORKFLOWINFO_DETAIL d ON d.fk_workflowInfo_id = i.workflowInfo_id WHERE i.obj_id = @o", "@o", page));
         }
 
-        static string AppFolder(string name)
+        internal static string AppFolder(string name)
         {
             return Path.Combine(Environment.GetEnvironmentVariable("CU_RUN") ?? "run", "sites", "ContentUpdate", name);
         }

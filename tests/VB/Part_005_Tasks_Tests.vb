@@ -15,7 +15,7 @@ Public Class Part_005_Tasks_Tests
     End Sub
 
     ''' <summary>A new page "wf" (caption "Before") under the web's start page (3).</summary>
-    Private Shared Function NewPage(Optional parentId As Integer = 3) As Integer
+    Friend Shared Function NewPage(Optional parentId As Integer = 3) As Integer
         Dim objId = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('wf', 3, 'Before')")
         Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 2, 0, 'Before')", New SqlParameter("@o", objId))
         Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status) VALUES (@p, @o, 1, 1)", New SqlParameter("@p", parentId), New SqlParameter("@o", objId))
@@ -24,23 +24,25 @@ Public Class Part_005_Tasks_Tests
 
     ''' <summary>
     ''' Gives the object an hourly workflow Start → the registered task kind taskId (with the task data, the
-    ''' parameters value1/value2 and, with checkbox, a check box left unchecked) → End, waiting at Start; then runs
+    ''' parameters value1/value2, or the four values, and, with checkbox, a check box left unchecked unless checked) → End, waiting at Start; then runs
     ''' it as the hourly scheduler does: in process, or viaScheduler through Scheduler.aspx?hourly=1 itself.
     ''' </summary>
-    Private Shared Sub RunTask(objId As Integer, taskId As Integer, Optional data As String = "<task/>",
+    Friend Shared Sub RunTask(objId As Integer, taskId As Integer, Optional data As String = "<task/>",
                                Optional value1 As String = Nothing, Optional value2 As String = Nothing, Optional viaScheduler As Boolean = False,
-                               Optional checkbox As Boolean = False)
+                               Optional checkbox As Boolean = False, Optional checked As Boolean = False, Optional values As String() = Nothing)
         Dim wfId = NewId("INSERT INTO WORKFLOW (name, hourly, active) VALUES ('Task', 1, 1)")
         Dim endStep = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr, caption, connector0) VALUES (@w, 99, 3, 'End', 0)", New SqlParameter("@w", wfId))
-        Dim taskStep = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr, caption, connector0, Param1value, Param2value, checkbox) VALUES (@w, @t, 2, 'Task', @n, @v1, @v2, @c)",
+        values = If(values, {value1, value2, Nothing, Nothing})
+        Dim taskStep = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr, caption, connector0, Param1value, Param2value, Param3value, Param4value, checkbox) VALUES (@w, @t, 2, 'Task', @n, @v1, @v2, @v3, @v4, @c)",
                              New SqlParameter("@c", checkbox), New SqlParameter("@w", wfId), New SqlParameter("@t", taskId), New SqlParameter("@n", endStep),
-                             New SqlParameter("@v1", If(value1, CObj(DBNull.Value))), New SqlParameter("@v2", If(value2, CObj(DBNull.Value))))
+                             New SqlParameter("@v1", If(values(0), CObj(DBNull.Value))), New SqlParameter("@v2", If(values(1), CObj(DBNull.Value))),
+                             New SqlParameter("@v3", If(values(2), CObj(DBNull.Value))), New SqlParameter("@v4", If(values(3), CObj(DBNull.Value))))
         Dim startStep = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr, caption, connector0) VALUES (@w, 0, 1, 'Start', @n)",
                               New SqlParameter("@w", wfId), New SqlParameter("@n", taskStep))
         Dim objWorkflowId = NewId("INSERT INTO OBJ_WORKFLOW (obj_id, workflow_id, event_id, role_id, language_id, active, nexttaskid, Executable) VALUES (@o, @w, 1, -1, 0, 1, @s, 1)",
                                   New SqlParameter("@o", objId), New SqlParameter("@w", wfId), New SqlParameter("@s", startStep))
-        Scalar("INSERT INTO OBJ_WORKFLOW_TASK (obj_workflow_id, workflow_task_id, data) VALUES (@ow, @s, @d)",
-               New SqlParameter("@ow", objWorkflowId), New SqlParameter("@s", taskStep), New SqlParameter("@d", data))
+        Scalar("INSERT INTO OBJ_WORKFLOW_TASK (obj_workflow_id, workflow_task_id, data, checked) VALUES (@ow, @s, @d, @k)",
+               New SqlParameter("@ow", objWorkflowId), New SqlParameter("@s", taskStep), New SqlParameter("@d", data), New SqlParameter("@k", checked))
         If viaScheduler Then
             Assert.Contains("objid:" & objId & " ", Admin().GetStringAsync("ContentUpdate/tool/Scheduler.aspx?hourly=1").Result)
             Return
@@ -55,7 +57,7 @@ Public Class Part_005_Tasks_Tests
         Assert.True(found, "the scheduler did not list the object's workflow")
     End Sub
 
-    Private Shared Function Prop(objId As Integer, name As String) As Object
+    Friend Shared Function Prop(objId As Integer, name As String) As Object
         Return Scalar("SELECT v.[value] FROM OBJ_PROP_VALUE v INNER JOIN OBJ_PROP_FIELD f ON f.obj_prop_field_id = v.obj_prop_field_id WHERE v.obj_id = @o AND f.propertyname = @n",
                       New SqlParameter("@o", objId), New SqlParameter("@n", name))
     End Function
@@ -167,7 +169,7 @@ Public Class Part_005_Tasks_Tests
         Assert.Contains("To: lead@example.com", Assert.Single(NewMails(before)))
     End Sub
 
-    Private Shared Function Relations(objId As Integer) As String
+    Friend Shared Function Relations(objId As Integer) As String
         Return Convert.ToString(Scalar("SELECT group_concat(parent_obj_id || ':' || status, ' ') FROM OBJ_RELATIONS WHERE child_obj_id = @o", New SqlParameter("@o", objId)))
     End Function
 
@@ -217,7 +219,7 @@ Public Class Part_005_Tasks_Tests
         Assert.Equal(listId & ":3", Relations(other))
     End Sub
 
-    Private Shared Sub SetProp(objId As Integer, name As String, value As String)
+    Friend Shared Sub SetProp(objId As Integer, name As String, value As String)
         Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) SELECT @o, obj_prop_field_id, 0, @v FROM OBJ_PROP_FIELD WHERE propertyname = @n",
                New SqlParameter("@o", objId), New SqlParameter("@n", name), New SqlParameter("@v", value))
     End Sub
