@@ -1419,6 +1419,34 @@ INSERT INTO PROD_base_Product_Configuration_Detail_Name (fk_PROD_base_Product_Co
     (1, 0, '230 V'), (1, 3, '230 V'), (2, 0, '400 V'), (2, 3, '400 V');
 UPDATE PROD_base_Product_Name SET ShortDescription = 'Für Wasser bis 90 °C' WHERE fk_PROD_base_Product_id = 1 AND fk_language_id = 0;
 UPDATE PROD_base_Product_Name SET ShortDescription = 'For water up to 90 °C' WHERE fk_PROD_base_Product_id = 1 AND fk_language_id = 3;
+-- a training (product 4, variant type 1: durations 1 and 2 days, 1-5 or 6-10 participants) with its variants 5 and
+-- 6 (a duration each), their prices in the basic price list 1, and its order information
+INSERT INTO PROD_code_Specification_Type (PROD_code_Specification_Type_id, position, active) VALUES (27, 27, 1), (28, 28, 1);
+INSERT INTO PROD_code_Specification_Type_Name (fk_PROD_code_Specification_Type_id, fk_language_id, specificationTypeName) VALUES
+    (27, 0, 'Teilnehmer'), (27, 3, 'Participants'), (28, 0, 'Dauer'), (28, 3, 'Duration');
+INSERT INTO PROD_code_Specification (PROD_code_Specification_id, fk_PROD_code_Specification_Type_id, active) VALUES
+    (271, 27, 1), (272, 27, 1), (281, 28, 1), (282, 28, 1);
+INSERT INTO PROD_code_Specification_Name (fk_PROD_code_Specification_id, fk_language_id, specificationName) VALUES
+    (271, 0, '1-5 Personen'), (271, 3, '1-5 persons'), (272, 0, '6-10 Personen'), (272, 3, '6-10 persons'),
+    (281, 0, '1 Tag'), (281, 3, '1 day'), (282, 0, '2 Tage'), (282, 3, '2 days');
+INSERT INTO PROD_Base_ProductVariant_Specification (fk_PROD_Base_ProductVariant_Type_id, fk_PROD_code_Specification_id, position) VALUES
+    (1, 281, 1), (1, 282, 2), (1, 271, 3), (1, 272, 4);
+INSERT INTO PROD_base_Product (PROD_base_Product_id, product_nr, product_switch, active, position, fk_PROD_Base_ProductVariant_Type_id,
+    fk_PROD_Base_Product_id_MainProduct_byVariant) VALUES (4, 'S-300', 1, 1, 4, 1, 0), (5, 'S-300-1', 1, 1, 1, 1, 4), (6, 'S-300-2', 1, 1, 2, 1, 4);
+INSERT INTO PROD_base_Product_Name (fk_PROD_base_Product_id, fk_language_id, product_name) VALUES
+    (4, 0, 'Pumpenschulung'), (4, 3, 'Pump training'), (5, 0, 'Pumpenschulung 1 Tag'), (5, 3, 'Pump training 1 day'),
+    (6, 0, 'Pumpenschulung 2 Tage'), (6, 3, 'Pump training 2 days');
+INSERT INTO PROD_base_Product_Specification (fk_PROD_base_Product_id, fk_PROD_code_Specification_id, position) VALUES
+    (5, 281, 1), (5, 271, 2), (6, 282, 1), (6, 271, 2);
+INSERT INTO PROD_code_Currency (PROD_code_Currency_id, Currency) VALUES (1, 'CHF'), (2, 'EUR');
+INSERT INTO PROD_code_PricePeriod_Name (fk_PROD_code_PricePeriod_id, fk_language_id, PricePeriod) VALUES (1, 0, 'pro Person'), (1, 3, 'per person');
+INSERT INTO PROD_code_PriceText_Name (fk_PROD_code_PriceText_id, fk_language_id, PriceText) VALUES
+    (1, 0, 'Preis auf Anfrage'), (1, 3, 'Price on request'), (2, 0, 'ab'), (2, 3, 'from');
+INSERT INTO PROD_base_Product_PriceDefinition (fk_PROD_base_Product_id, fk_PROD_base_Pricelist_id, fk_PROD_code_Currency_id,
+    fk_PROD_code_PricePeriod_id, Price, VAT) VALUES (5, 1, 1, 1, 450, 8.1), (6, 1, 1, 1, 800, 8.1);
+INSERT INTO PROD_base_Product_OrderInformation (PROD_base_Product_OrderInformation_id, fk_PROD_base_Product_id, position) VALUES (1, 4, 1);
+INSERT INTO PROD_base_Product_OrderInformation_Name (fk_PROD_base_Product_OrderInformation_id, fk_language_id, Name, Description) VALUES
+    (1, 0, 'Anmeldung', 'bis 10 Tage vor Kursbeginn'), (1, 3, 'Registration', 'up to 10 days before the course');
 -- end 034
 -- 027 Renmenex.ProductControls: the public site's product pages (template /templates/products.aspx): "produkte"
 -- under the web, whose container "productcategory" shows the categories pumps and valves (filters off), and under
@@ -1439,6 +1467,12 @@ INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VAL
     (2703, 1, 0, '0'), (2704, 1, 0, '0'), (2706, 1, 0, '1'), (2708, 1, 0, '2');
 INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (2701, 0), (2701, 3), (2705, 0), (2705, 3), (2707, 0), (2707, 3);
 INSERT INTO PROD_Base_Object_Category (fk_obj_id, fk_PROD_base_Category_id) VALUES (2702, 3), (2702, 4);
+-- the product page of the training (product 4) with its variants
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (2709, 'pumpenschulung', 3, 'Pumpenschulung'), (2710, 'product', 71, 'Produkt');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2701, 2709, 1, 3, 4), (2709, 2710, 1, 3, 1);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (2709, 4401, 0, '/templates/products.aspx'), (2709, 2, 0, 'Pumpenschulung'), (2709, 2, 3, 'Pump training'), (2710, 1, 0, '4');
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (2709, 0), (2709, 3);
 -- end 027
 -- 023 Renmenex.ProductAdmin: the UILabelling texts (German 0, English 3) of the product admin screens.
 INSERT INTO UILabelling (label_key, fk_language_id, label_value) VALUES

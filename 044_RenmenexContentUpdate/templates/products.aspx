@@ -2,7 +2,8 @@
 <%@ Register TagPrefix="prod" Namespace="Renmenex.ProductControls" Assembly="RenmenexProductControls" %>
 <%-- The public site's product page template (page "produkte" of the seed's web and its product pages): the product
      pages under the page, the products of the categories its container "productcategory" shows, the data sheets
-     (download type 1), and on a product page (one holding a product object, class 71) that product's detail. --%>
+     (download type 1), and on a product page (one holding a product object, class 71) that product's detail with its
+     order information and its variants (each with its duration, participants and prices). --%>
 <script runat="server">
     protected override void OnLoad(EventArgs e)
     {
@@ -18,6 +19,13 @@
         }
         Category.Visible = Category.ContainerId != 0;
         Detail.Visible = Detail.ProductId != 0;
+    }
+    // the name of the variant's value (its DurationKey or ParticipatorKey) among those its variant type offers
+    protected static string Choice(object variant, string list, string key)
+    {
+        foreach (Renmenex.ProductManagement.Core.Models.ProductVariantSpecificationItem s in (System.Collections.IEnumerable)DataBinder.Eval(variant, list))
+            if (s.ProductVariant_SpecificationValueId.ToString() == (string)DataBinder.Eval(variant, key)) return s.Specification;
+        return "";
     }
 </script>
 <!DOCTYPE html>
@@ -57,6 +65,12 @@
     </asp:Repeater>
     <asp:Repeater ID="BindCertificate" runat="server"><ItemTemplate><p class="certificate"><%# Eval("CertificateName") %></p></ItemTemplate></asp:Repeater>
     <asp:Repeater ID="BindArticle" runat="server"><ItemTemplate><p class="article"><%# Eval("Nr") %> <%# Eval("Name") %></p></ItemTemplate></asp:Repeater>
+    <asp:Repeater ID="BindOrderInformation" runat="server"><ItemTemplate><p class="orderinformation"><%# Eval("Name") %>: <%# Eval("Description") %></p></ItemTemplate></asp:Repeater>
+    <asp:Repeater ID="BindProductVariants" runat="server">
+      <ItemTemplate><p class="variant"><%# Eval("ProductNr") %> <%# Eval("Name") %>, <%# Choice(Container.DataItem, "Durations", "DurationKey") %>,
+        <%# Choice(Container.DataItem, "Participators", "ParticipatorKey") %>:<asp:Repeater ID="Prices" runat="server" DataSource='<%# Eval("Prices") %>'>
+        <ItemTemplate> <%# Eval("Currency") %> <%# Eval("Price", "{0:0.00}") %> <%# Eval("PricePeriod") %></ItemTemplate></asp:Repeater></p></ItemTemplate>
+    </asp:Repeater>
   </prod:CUProductDetail>
   <prod:CUProductDownload ID="Downloads" runat="server" DownloadTypeId="1">
     <asp:Repeater ID="BindDocuments" runat="server">

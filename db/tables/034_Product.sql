@@ -180,3 +180,27 @@ CREATE TABLE IF NOT EXISTS PROD_code_Specification_Main_Type_Name (
     PROD_code_Specification_Main_Type_Name_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_code_Specification_Main_Type_id INT NOT NULL,
     fk_language_id INT NOT NULL, specificationMainTypeName NVARCHAR(50) COLLATE NOCASE
 );
+-- what 004's product detail reads beside: a product's order information (texts per language), the specification
+-- values a product variant type offers (004's Product.Durations: specification type 28, Participators: 27; a
+-- variant names its own values in PROD_base_Product_Specification), and a product's prices per price list (1 the
+-- basic one) with currency, period ("per person") and price text (1 on request, 2 "from")
+CREATE TABLE IF NOT EXISTS PROD_base_Product_OrderInformation (
+    PROD_base_Product_OrderInformation_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Product_id INT NOT NULL,
+    active BIT DEFAULT 1, position INT DEFAULT 0, hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_base_Product_OrderInformation_Name (
+    fk_PROD_base_Product_OrderInformation_id INT NOT NULL, fk_language_id INT NOT NULL, Name NVARCHAR(200), Description NTEXT
+);
+CREATE TABLE IF NOT EXISTS PROD_Base_ProductVariant_Specification (
+    PROD_Base_ProductVariant_Specification_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_Base_ProductVariant_Type_id INT NOT NULL,
+    fk_PROD_code_Specification_id INT NOT NULL, position INT DEFAULT 0, hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_base_Product_PriceDefinition (
+    PROD_base_Product_PriceDefinition_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Product_id INT NOT NULL,
+    fk_PROD_base_Pricelist_id INT DEFAULT 1, fk_PROD_code_PriceType_id INT DEFAULT 1, fk_PROD_code_Currency_id INT DEFAULT 1,
+    fk_PROD_code_PricePeriod_id INT DEFAULT 0, fk_PROD_code_PriceText_id INT DEFAULT 0, Price FLOAT DEFAULT 0, VAT FLOAT DEFAULT 0,
+    hide BIT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS PROD_code_Currency (PROD_code_Currency_id INTEGER PRIMARY KEY AUTOINCREMENT, Currency NVARCHAR(3));
+CREATE TABLE IF NOT EXISTS PROD_code_PricePeriod_Name (fk_PROD_code_PricePeriod_id INT NOT NULL, fk_language_id INT NOT NULL, PricePeriod NVARCHAR(50));
+CREATE TABLE IF NOT EXISTS PROD_code_PriceText_Name (fk_PROD_code_PriceText_id INT NOT NULL, fk_language_id INT NOT NULL, PriceText NVARCHAR(100));

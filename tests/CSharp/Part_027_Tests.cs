@@ -7,7 +7,8 @@ namespace Tests
     /// <summary>027's product controls on the public site's product template (templates/products.aspx) with 004's
     /// catalogue, in the CU's preview (the pages are not published, so their links lead to the template): the seed's
     /// page "produkte" (2701: its product pages, the categories Pumpen and Ventile of its container, the data sheets)
-    /// and the product pages 2705 (product 1 Kreiselpumpe) and 2707 (product 2 Kugelventil).</summary>
+    /// and the product pages 2705 (product 1 Kreiselpumpe), 2707 (product 2 Kugelventil) and 2709 (product 4 Pumpenschulung with its
+    /// variants 5 and 6).</summary>
     public class Part_027_Tests
     {
         static string Page(int pageId, int lang = 0)
@@ -34,6 +35,23 @@ namespace Tests
             Assert.Contains("CE-Konformität", detail);
             Assert.Contains("P-100-230 Kreiselpumpe 230 V", detail);
             Assert.Contains("<h1>Centrifugal pump</h1>", Page(2705, 3));
+        }
+
+        [Fact]
+        public void ATrainingsPageShowsItsOrderInformationAndItsVariantsWithDurationParticipantsAndPrice()
+        {
+            string detail = Page(2709);
+            Assert.Contains("<p class=\"orderinformation\">Anmeldung: bis 10 Tage vor Kursbeginn</p>", detail);
+            Assert.Matches("S-300-1 Pumpenschulung 1 Tag, 1 Tag,\\s*1-5 Personen:\\s*CHF 450.00 pro Person</p>", detail);
+            Assert.Matches("S-300-2 Pumpenschulung 2 Tage, 2 Tage,\\s*1-5 Personen:\\s*CHF 800.00 pro Person</p>", detail);
+            Assert.Matches("2 days,\\s*1-5 persons:\\s*CHF 800.00 per person", Page(2709, 3));
+
+            // a page naming a variant itself shows it without variants: only a main product lists them
+            int page = NewObj(Unique("variante"), 3, 2701);
+            SetProperty(NewObj("product", 71, page), "Value", "5");
+            detail = Page(page);
+            Assert.Contains("<h1>Pumpenschulung 1 Tag</h1>", detail);
+            Assert.DoesNotContain("class=\"variant\"", detail);
         }
 
         [Fact]
