@@ -158,6 +158,8 @@ INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, in
     (1, 11, 1, 1), (1, 12, 1, 1), (3, 4, 1, 1);
 -- Archiving (task Archive): an entry of a list names its archive list in Archive, as a page does.
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (4, 9, 1, 1);
+-- The installation's client (Utility.GetClientIdFromCuSetting).
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('client_id', '0');
 -- end 005
 
 -- 036 Renmenex.Contact: salutations and a title (German 0, English 3; salutation_id 0 is the greeting of contacts
@@ -950,6 +952,19 @@ INSERT INTO UNDA_Data_ObjContent_Properties_Lang (fk_UNDA_Data_ObjContent_Proper
 INSERT INTO UNDA_Data_ObjContent_Themes (fk_CORE_Base_Client_id, fk_UNDA_Data_ObjContent_Properties_id, fk_UNDA_Base_ContentThemes_id, Hide) VALUES (0, 2902, 2901, 0), (0, 2903, 2901, 0);
 INSERT INTO UNDA_Data_Publish_ListPage (fk_CORE_Base_Client_id, fk_UNDA_Data_Obj_id_List, fk_UNDA_Data_Obj_id_Page, fk_CORE_Code_Language_id, Date_Content, Title, IsNew, Hide) VALUES
     (0, 2901, 2902, 0, '2026-03-02 00:00:00', 'Erste Meldung', 1, 0), (0, 2901, 2903, 0, '2026-03-05 00:00:00', 'Zweite Meldung', 1, 0);
+-- The news pages' property set (their object property ContentPropertyID: the set 1 whose labels 011's CUPropFieldLabel shows).
+INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (150, 'ContentPropertyID');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (2902, 150, 0, '1'), (2903, 150, 0, '1');
+-- The list's selection definition (a page's object property ContentPropertySelectionDefID names it): its settings
+-- page size and order, which 011's CUPageContentList takes over the markup's.
+INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (370, 'ContentPropertySelectionDefID');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (3, 370, 1, 1);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (2901, 370, 0, '2901');
+INSERT INTO UNDA_Data_ObjContent_Properties (UNDA_Data_ObjContent_Properties_id, fk_CORE_Base_Client_id, fk_UNDA_Data_Obj_id, isSelectionDefinition, Date_Content, Version, Hide)
+    VALUES (2901, 0, 2901, 1, '2026-03-01 00:00:00', 1, 0);
+INSERT INTO UNDA_Data_ObjContent_Properties_Lang (fk_UNDA_Data_ObjContent_Properties_id, fk_CORE_Code_Language_id, ContentName, ContentTitle, Hide) VALUES (2901, 0, 'News', 'News', 0);
+INSERT INTO UNDA_Data_ObjContent_Settings (fk_CORE_Base_Client_id, fk_UNDA_Data_ObjContent_Properties_id, ContentPropFieldKey, Value)
+    VALUES (0, 2901, 'CoFi_Settings_PageSize', '10'), (0, 2901, 'CoFi_Settings_SortBy', 'Date desc');
 -- end 029
 
 -- 019 Renmenex.PublicForms.UI: the lookup lists of the public forms' address fields start with an empty choice

@@ -1,4 +1,4 @@
--- udsp_UNDA_Data_GetContent_Properties_Render(@ClientId, @ContactId, @ObjId, @LanguageId, @ObjParentId, @IsSelectionDefinition): the saved property record of a page with its texts in the language, for rendering (038 GetContentProperties; 029 PageContentList).
+-- udsp_UNDA_Data_GetContent_Properties_Render(@ClientId, @ContactId, @ObjId, @LanguageId, @ObjParentId, @ObjWebId, @PropertyBasicId, @IsSelectionDefinition): the saved property record (or, @IsSelectionDefinition 1, a list's selection definition) of a page with its texts in the language, for rendering, with the page's property set (its object property ContentPropertyID) (038 GetContentProperties; 029 PageContentList; 005 ContentPropertiesUtility, by position, 0 for the 6th and 7th).
 SELECT p.UNDA_Data_ObjContent_Properties_id AS Id, p.fk_UNDA_Data_Obj_id AS ObjId,
        COALESCE(p.fk_MEDIA_Data_Files_id, 0) AS FilesId, COALESCE(p.fk_MEDIA_Data_Images_id, 0) AS ImagesId,
        COALESCE(p.fk_UNDA_Code_ContentStatus_id, 0) AS ContentStatusId, COALESCE(p.fk_UNDA_Code_EditorContentStatus_id, 0) AS EditorContentStatusId,
@@ -13,7 +13,9 @@ SELECT p.UNDA_Data_ObjContent_Properties_id AS Id, p.fk_UNDA_Data_Obj_id AS ObjI
        COALESCE(p.Version, 0) AS Version, COALESCE(p.fk_CONT_Data_ContactLogin_id_Author, 0) AS ContactLoginIdAuthor,
        p.FreeMeetingPlace, l.ContentName, l.ContentTitle, l.ContentIntroduction,
        COALESCE(l.fk_UNDA_Data_Image_id_Introduction, 0) AS ImageIdIntroduction, COALESCE(p.DeleteExpired, 0) AS DeleteExpired,
-       @LanguageId AS LanguageId, COALESCE(@ObjParentId, 0) AS ObjParentId, CAST(o.Status_Obj AS TEXT) AS PageStatus
+       @LanguageId AS LanguageId, COALESCE(@ObjParentId, 0) AS ObjParentId, CAST(o.Status_Obj AS TEXT) AS PageStatus,
+       COALESCE((SELECT CAST(v.[value] AS INT) FROM OBJ_PROP_VALUE v JOIN OBJ_PROP_FIELD f ON f.obj_prop_field_id = v.obj_prop_field_id
+                 WHERE v.obj_id = p.fk_UNDA_Data_Obj_id AND f.propertyname = 'ContentPropertyID'), 0) AS ContentBasicId
 FROM UNDA_Data_ObjContent_Properties p
 LEFT JOIN OBJ o ON o.obj_id = p.fk_UNDA_Data_Obj_id
 LEFT JOIN UNDA_Data_ObjContent_Properties_Lang l ON l.fk_UNDA_Data_ObjContent_Properties_id = p.UNDA_Data_ObjContent_Properties_id AND l.fk_CORE_Code_Language_id = @LanguageId

@@ -113,7 +113,7 @@ namespace Tests
 
             Assert.Contains("\"IsSuccess\":true", Get("Content/CopyFrontendProperties?sourceId=2903&destinationId=" + id + "&parentId=2901"));
             Assert.Contains("<fk_UNDA_Data_Obj_id>" + id + "</fk_UNDA_Data_Obj_id>", Get("Xml/2901-" + id + ".xml"));
-            Assert.Contains("\"NewPageId\":0", Post("Data/CreateContentPage", "TemplatePageId", "999999", "ParentContentListId", "2901"));
+            Assert.Contains("\"IsSuccess\":false", Post("Data/CreateContentPage", "TemplatePageId", "999999", "ParentContentListId", "2901"));
         }
 
         [Fact]

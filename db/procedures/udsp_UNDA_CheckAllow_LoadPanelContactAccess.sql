@@ -1,0 +1,2 @@
+-- udsp_UNDA_CheckAllow_LoadPanelContactAccess(@objId, @clientId): how many contacts the page's access rows name; above zero the property screen loads its contact panel (002 AllowLoadPanelContacts, 029 Home/Index).
+SELECT COUNT(*) FROM UNDA_Data_Obj_Access WHERE fk_UNDA_Data_Obj_id = @objId AND fk_CORE_Base_Client_id = COALESCE(@clientId, 0) AND COALESCE(Hide, 0) = 0 AND fk_CONT_Data_Contact_id > 0;
