@@ -72,6 +72,21 @@ namespace Tests
         }
 
         [Fact]
+        public void Newsletter_preview_computes_the_recipients_of_the_newsletter_and_opens_its_report()
+        {
+            int newsletter = NewObj(Unique("Vorschau"), 23, 2);
+            Scalar("INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (@o, 0)", "@o", newsletter);
+            Scalar("INSERT INTO NL_OBJ_CATEGORIES_TOPICS (fk_obj_id, fk_categories_topics_id) VALUES (@o, 1)", "@o", newsletter);
+            var b = new Part_033_Tests.Browser();
+            string url = Reports + "newsletter_preview.aspx?obj_id=" + newsletter;
+            b.Get(url);
+            b.Post(url, "SelectRadioButtonList", "0", "GenerateButton", "x");
+            Assert.Contains("showreport.aspx?report=nl_delivery_preview&obj_id=" + newsletter, b.Last.Headers.Location.OriginalString);
+            Assert.True(Convert.ToInt64(Scalar("SELECT COUNT(*) FROM NL_DELIVERY_CONTACT_PREVIEW c JOIN NL_DELIVERY_PREVIEW d ON d.delivery_id = c.fk_delivery_id " +
+                "WHERE d.newsletter_id = @o", "@o", newsletter)) > 0);
+        }
+
+        [Fact]
         public void Newsletter_send_report_opens_and_passes_the_period_on()
         {
             var b = new Part_033_Tests.Browser();

@@ -23,7 +23,7 @@ namespace Tests
         static int[] ScheduledPage(int timetable)
         {
             int page = NewObj(Unique("wf030"), 3, 3);
-            int wf = NewId("INSERT INTO WORKFLOW (name, hourly, active) VALUES ('Timetable', 1, 1)");
+            int wf = NewId("INSERT INTO WORKFLOW (name, hourly, active) VALUES (@n, 1, 1)", "@n", Unique("Timetable"));
             int end = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr, caption, connector0) VALUES (@w, 99, 3, 'End', 0)", "@w", wf);
             int step = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr, caption, connector0, Param1value) VALUES (@w, 41, 2, 'Plan', @n, @p)",
                              "@w", wf, "@n", end, "@p", timetable.ToString());
