@@ -25,7 +25,7 @@ rm -rf $RUN/sites; mkdir -p $RUN/sites $RUN/logs $RUN/data $RUN/mail $RUN/sites/
 for app in root ContentUpdate ContentProperty Survey; do
   d=$RUN/sites/$app; mkdir -p $d/bin; cp -r web/$app/. $d/
   cp artifacts/bin/*.dll $d/bin/ 2>/dev/null
-  sed -i "s/127\.0\.0\.1,1433/127.0.0.1,$SQL_PORT/g; s|@RUN@|$RUN|g" $d/web.config
+  sed -i "s/127\.0\.0\.1,1433/127.0.0.1,$SQL_PORT/g; s|@RUN@|$RUN|g; s|@HTTP_PORT@|$HTTP_PORT|g" $d/web.config
 done
 # each MVC application keeps its own controllers: the other's would be scanned by its area and controller registration
 rm -f $RUN/sites/Survey/bin/RenmenexContentPropertyWeb.dll $RUN/sites/ContentProperty/bin/RenmenexSurveyManagementUI.dll
@@ -46,8 +46,9 @@ SQLS="mono artifacts/sqlserver/SqlServerStandIn.exe --db $ROOT/db --database $RU
 $SQLS --init > $RUN/logs/dbinit.log 2>&1 || { cat $RUN/logs/dbinit.log; exit 1; }
 # the CU setting webpath: the public site's folder of this checkout
 python3 -c "import sqlite3,sys;c=sqlite3.connect(sys.argv[1]);c.execute(\"UPDATE CU_SETTINGS SET cu_value=? WHERE cu_key='webpath'\",(sys.argv[2],));c.commit()" $RUN/data/cu.sqlite $RUN/sites/root
-# the seed's addresses of this machine (024's PDF template and card payment return): its port and run folder
-python3 -c "import sqlite3,sys;c=sqlite3.connect(sys.argv[1]);[c.execute('UPDATE %s SET %s=replace(replace(%s,\'@HTTP_PORT@\',?),\'@RUN@\',?)'%(t,k,k),sys.argv[2:]) for t,k in (('Template_PDF','DocumentPath'),('Template_PDF','SaveFolder'),('SHOP_SETTINGS','shop_setting_value'))];c.commit()" $RUN/data/cu.sqlite $HTTP_PORT $RUN
+# the seed's addresses of this machine (024's PDF template and card payment return, 019's archive folders): its port and
+# run folder
+python3 -c "import sqlite3,sys;c=sqlite3.connect(sys.argv[1]);[c.execute('UPDATE %s SET %s=replace(replace(%s,\'@HTTP_PORT@\',?),\'@RUN@\',?)'%(t,k,k),sys.argv[2:]) for t,k in (('Template_PDF','DocumentPath'),('Template_PDF','SaveFolder'),('SHOP_SETTINGS','shop_setting_value'),('CU_SETTINGS','cu_value'))];c.commit()" $RUN/data/cu.sqlite $HTTP_PORT $RUN
 $SQLS --port $SQL_PORT > $RUN/logs/sqlserver.log 2>&1 &
 echo $! > $RUN/sqlserver.pid
 

@@ -358,6 +358,16 @@ INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) 
     (4401, 4406, 1, 3, 5), (4406, 4407, 1, 3, 1), (4406, 4408, 1, 3, 2), (4407, 4409, 1, 3, 1), (4408, 4410, 1, 3, 1),
     (3, 4411, 1, 3, 2), (4411, 4412, 1, 3, 1), (4412, 4413, 1, 3, 1),
     (2, 4414, 1, 3, 2), (2, 4415, 1, 3, 3), (4415, 4401, 1, 3, 1);
+-- Pages of the web (issue 21) whose templates host controls no other page does: "extranet" 009's secure-pages login
+-- (LoginForm.ascx), "loginbox" 009's small login box (Login_Net.ascx, with its own form), "library" 044's page and part
+-- libraries for arranging (?arrange=true) beside the placeholder "main".
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (4490, 'extranet', 3, 'Extranet'), (4491, 'loginbox', 3, 'Login'), (4492, 'library', 3, 'Bibliothek');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (4490, 4401, 0, '/templates/extranet.aspx'), (4491, 4401, 0, '/templates/loginbox.aspx'),
+    (4492, 4401, 0, '/templates/library.aspx');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (2, 4490, 1, 3, 90), (2, 4491, 1, 3, 91), (2, 4492, 1, 3, 92), (4492, 4411, 1, 3, 1);
 -- end 044
 -- 013 Renmenex.ContentUpdate.UI: the property "locked" of pages, which the workflow tasks Lock and Unlock set and
 -- clear and the locked-pages screen (LockedObjects.aspx) lists (one value for all languages).
@@ -943,6 +953,158 @@ INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES
     (19197, 'Ihre Anmeldung ist bestätigt.'), (19198, 'Your registration is confirmed.'),
     (19199, 'Sie sind angemeldet.'), (19200, 'You are registered.'), (19201, 'Ihre Anmeldung ist gelöscht.'),
     (19202, 'Your registration has been deleted.');
+-- 019 (issue 21): the labels of the error page (user_error, nl_Password_C_), the thanks page nltnk.aspx (user_thanks_A_1),
+-- the one-click unsubscription (nl_discharge_H_1: Activate, UnsubscribeOpt 1 the whole newsletter; its mail
+-- nl_notification_D_1), the profile's topics (nl_categories_B_1), the profile link and password reminder
+-- (nl_ProfilLink_B_1, nl_PasswordForgotten_B_1) and their mails (nl_notification_B_1, _C_1), the front-end login
+-- (LoginContainerPublic), the forward of a newsletter (nl_forward_A_1, _B_1, its mail nl_forward_mail_A_1, the copy's
+-- texts nl_forward_mail_B_1, fm.aspx's and cp.aspx's user_forward_mail_A/_B), the customer advisor's internal
+-- registration and pending contacts (customeradvisor_k_1, _k_2); each row a container under the web, a field and its
+-- text in German and English, made into OBJ, OBJ_RELATIONS, OBJ_PROP_VALUE and LONGTEXT as above.
+CREATE TEMP TABLE lbl19 (c INT, cname TEXT, f INT, fname TEXT, de TEXT, en TEXT);
+INSERT INTO lbl19 VALUES
+    (19601, 'user_error', 19602, 'TitleLabel', 'Fehler', 'Error'),
+    (19601, 'user_error', 19603, 'IntroLabel', 'Die Seite kann nicht angezeigt werden.', 'The page cannot be shown.'),
+    (19601, 'user_error', 19604, 'TextLabel', 'Der Link ist ungültig oder abgelaufen.', 'The link is not valid or has expired.'),
+    (19601, 'user_error', 19605, 'FooterLabel', 'Renmenex Newsletter', 'Renmenex newsletter'),
+    (19606, 'nl_Password_C_1', 19607, 'ContactHashWrong', 'Der Link zu Ihrem Profil ist nicht mehr gültig.', 'The link to your profile is no longer valid.'),
+    (19608, 'user_thanks_A_1', 19609, 'TitleLabel', 'Vielen Dank', 'Thank you'),
+    (19608, 'user_thanks_A_1', 19610, 'IntroLabel', 'Sie sind vom Newsletter abgemeldet.', 'You have been unsubscribed from the newsletter.'),
+    (19608, 'user_thanks_A_1', 19611, 'FooterLabel', 'Renmenex Newsletter', 'Renmenex newsletter'),
+    (19612, 'nl_discharge_H_1', 19613, 'Activate', '1', '1'),
+    (19612, 'nl_discharge_H_1', 19614, 'UnsubscribeOpt', '1', '1'),
+    (19612, 'nl_discharge_H_1', 19615, 'introduction', 'Sie sind abgemeldet.', 'You have been unsubscribed.'),
+    (19612, 'nl_discharge_H_1', 19616, 'text', 'Sie erhalten keinen Newsletter mehr.', 'You will receive no more newsletters.'),
+    (19612, 'nl_discharge_H_1', 19617, 'ErrorLabel', 'Die Abmeldung ist fehlgeschlagen.', 'The unsubscription failed.'),
+    (19612, 'nl_discharge_H_1', 19618, 'FurtherLinkType', '1', '1'),
+    (19619, 'nl_categories_B_1', 19620, 'TextLabel', 'Ihre Themen', 'Your topics'),
+    (19619, 'nl_categories_B_1', 19621, 'SaveButton', 'Speichern', 'Save'),
+    (19619, 'nl_categories_B_1', 19622, 'CancelButton', 'Abbrechen', 'Cancel'),
+    (19619, 'nl_categories_B_1', 19623, 'InformationCheckInLabel', 'Angemeldet:', 'Subscribed:'),
+    (19619, 'nl_categories_B_1', 19624, 'InformationCheckOutLabel', 'Abgemeldet:', 'Unsubscribed:'),
+    (19625, 'nl_ProfilLink_B_1', 19626, 'InputEmail', 'E-Mail', 'E-mail'),
+    (19625, 'nl_ProfilLink_B_1', 19627, 'SaveButton', 'Senden', 'Send'),
+    (19625, 'nl_ProfilLink_B_1', 19628, 'CancelButton', 'Abbrechen', 'Cancel'),
+    (19625, 'nl_ProfilLink_B_1', 19629, 'InformationEmailExistent', 'Wir haben Ihnen den Link zu Ihrem Profil gesandt.', 'We have sent you the link to your profile.'),
+    (19625, 'nl_ProfilLink_B_1', 19630, 'TextFieldInput', 'Diese E-Mail-Adresse ist nicht angemeldet.', 'This e-mail address is not registered.'),
+    (19625, 'nl_ProfilLink_B_1', 19631, 'ActivateCaptcha', '0', '0'),
+    (19632, 'nl_notification_B_1', 19633, 'Sender', 'newsletter@example.com', 'newsletter@example.com'),
+    (19632, 'nl_notification_B_1', 19634, 'Alias', 'Renmenex Newsletter', 'Renmenex newsletter'),
+    (19632, 'nl_notification_B_1', 19635, 'Subject', 'Ihr Profil-Link', 'Your profile link'),
+    (19632, 'nl_notification_B_1', 19636, 'Text', '[Particulars], Ihr Profil: [NLProfilURL]', '[Particulars], your profile: [NLProfilURL]'),
+    (19637, 'nl_PasswordForgotten_B_1', 19638, 'InputEmail', 'E-Mail', 'E-mail'),
+    (19637, 'nl_PasswordForgotten_B_1', 19639, 'SaveButton', 'Senden', 'Send'),
+    (19637, 'nl_PasswordForgotten_B_1', 19640, 'CancelButton', 'Abbrechen', 'Cancel'),
+    (19637, 'nl_PasswordForgotten_B_1', 19641, 'InformationEmailExistent', 'Falls die Adresse angemeldet ist, erhalten Sie eine E-Mail.', 'If the address is registered, you will receive an e-mail.'),
+    (19637, 'nl_PasswordForgotten_B_1', 19642, 'ActivateCaptcha', '0', '0'),
+    (19643, 'nl_notification_C_1', 19644, 'Sender', 'newsletter@example.com', 'newsletter@example.com'),
+    (19643, 'nl_notification_C_1', 19645, 'Alias', 'Renmenex Newsletter', 'Renmenex newsletter'),
+    (19643, 'nl_notification_C_1', 19646, 'Subject', 'Ihr Passwort', 'Your password'),
+    (19643, 'nl_notification_C_1', 19647, 'Text', '[Particulars], Ihr Passwort: [Password]', '[Particulars], your password: [Password]'),
+    (19648, 'LoginContainerPublic', 19649, 'headlineRightColumn', 'Anmelden', 'Login'),
+    (19648, 'LoginContainerPublic', 19650, 'username', 'Benutzername', 'User name'),
+    (19648, 'LoginContainerPublic', 19651, 'password', 'Passwort', 'Password'),
+    (19648, 'LoginContainerPublic', 19652, 'LoginFailed', 'Die Anmeldung ist fehlgeschlagen.', 'The login failed.'),
+    (19648, 'LoginContainerPublic', 19653, 'button', 'Anmelden', 'Login'),
+    (19648, 'LoginContainerPublic', 19654, 'UsernameRequired', 'Bitte geben Sie den Benutzernamen ein.', 'Please enter the user name.'),
+    (19648, 'LoginContainerPublic', 19655, 'PasswordRequired', 'Bitte geben Sie das Passwort ein.', 'Please enter the password.'),
+    (19709, 'nl_forward_A_1', 19710, 'TitleLabel', 'Weiterempfehlen', 'Forward'),
+    (19709, 'nl_forward_A_1', 19711, 'TextLabel', 'Empfehlen Sie unseren Newsletter weiter.', 'Recommend our newsletter.'),
+    (19712, 'nl_forward_B_1', 19713, 'RecipientLabel', 'E-Mail des Empfängers', 'Recipients e-mail'),
+    (19712, 'nl_forward_B_1', 19714, 'SubjectLabel', 'Betreff', 'Subject'),
+    (19712, 'nl_forward_B_1', 19715, 'CommentLabel', 'Kommentar', 'Comment'),
+    (19712, 'nl_forward_B_1', 19716, 'SendButton', 'Senden', 'Send'),
+    (19712, 'nl_forward_B_1', 19717, 'InformationSentLabel', 'Der Newsletter ist weitergeleitet.', 'The newsletter has been forwarded.'),
+    (19712, 'nl_forward_B_1', 19718, 'AdviceHeaderLabel', 'Bitte prüfen Sie Ihre Eingaben:', 'Please check your entries:'),
+    (19712, 'nl_forward_B_1', 19719, 'SubjectTextBox', 'Ein Newsletter für Sie', 'A newsletter for you'),
+    (19720, 'nl_forward_mail_A_1', 19721, 'SenderLabel', 'newsletter@example.com', 'newsletter@example.com'),
+    (19720, 'nl_forward_mail_A_1', 19722, 'AliasLabel', 'Renmenex Newsletter', 'Renmenex newsletter'),
+    (19720, 'nl_forward_mail_A_1', 19723, 'BodyLabel', 'Der Newsletter: [ForwardURL]', 'The newsletter: [ForwardURL]'),
+    (19724, 'nl_forward_mail_B_1', 19725, 'SubscribeIntro', 'Dieser Newsletter wurde Ihnen empfohlen.', 'This newsletter was recommended to you.'),
+    (19724, 'nl_forward_mail_B_1', 19726, 'SubscribeURL', 'nlreg.aspx?fi=1', 'nlreg.aspx?fi=1'),
+    (19724, 'nl_forward_mail_B_1', 19727, 'SubscribeLabel', 'Anmelden', 'Subscribe'),
+    (19724, 'nl_forward_mail_B_1', 19728, 'AttachementLabel', 'Newsletter', 'Newsletter'),
+    (19724, 'nl_forward_mail_B_1', 19729, 'EncodingLabel', 'utf-8', 'utf-8'),
+    (19724, 'nl_forward_mail_B_1', 19730, 'SendAttachement', '0', '0'),
+    (19731, 'user_forward_mail_B', 19732, 'SubscribeIntro', 'Dieser Newsletter wurde Ihnen empfohlen.', 'This newsletter was recommended to you.'),
+    (19731, 'user_forward_mail_B', 19733, 'SubscribeURL', 'nlreg.aspx?fi=1', 'nlreg.aspx?fi=1'),
+    (19731, 'user_forward_mail_B', 19734, 'SubscribeLabel', 'Anmelden', 'Subscribe'),
+    (19731, 'user_forward_mail_B', 19735, 'AttachementLabel', 'Newsletter', 'Newsletter'),
+    (19736, 'user_forward_mail_A', 19737, 'SenderLabel', 'newsletter@example.com', 'newsletter@example.com'),
+    (19736, 'user_forward_mail_A', 19738, 'AliasLabel', 'Renmenex Newsletter', 'Renmenex newsletter'),
+    (19736, 'user_forward_mail_A', 19739, 'FooterLabel', 'Der Newsletter: [ForwardURL]', 'The newsletter: [ForwardURL]'),
+    (19770, 'customeradvisor_k_1', 19771, 'advisor_formtitle', 'Anmeldung durch den Kundenberater', 'Registration by the customer advisor'),
+    (19770, 'customeradvisor_k_1', 19772, 'advisor_iprestrictedalternativetext', 'Diese Seite ist nur im internen Netz erreichbar.', 'This page is open to the internal network only.'),
+    (19770, 'customeradvisor_k_1', 19773, 'advisor_pendingcontacttitle', 'Offene Anmeldungen', 'Pending registrations'),
+    (19770, 'customeradvisor_k_1', 19774, 'advisor_noPendingContacts', 'Es gibt keine offenen Anmeldungen.', 'There are no pending registrations.'),
+    (19770, 'customeradvisor_k_1', 19775, 'advisor_pendingcontactfirstnamelabel', 'Vorname', 'First name'),
+    (19770, 'customeradvisor_k_1', 19776, 'advisor_pendingcontactsurnamelabel', 'Name', 'Surname'),
+    (19770, 'customeradvisor_k_1', 19777, 'advisor_pendingcontactemaillabel', 'E-Mail', 'E-mail'),
+    (19780, 'customeradvisor_k_2', 19781, 'advisor_formtitle', 'Anmeldung durch den Kundenberater', 'Registration by the customer advisor'),
+    (19780, 'customeradvisor_k_2', 19782, 'advisor_iprestrictedalternativetext', 'Diese Seite ist nur im internen Netz erreichbar.', 'This page is open to the internal network only.'),
+    (19780, 'customeradvisor_k_2', 19783, 'advisor_pendingcontacttitle', 'Offene Anmeldungen', 'Pending registrations'),
+    (19780, 'customeradvisor_k_2', 19784, 'advisor_noPendingContacts', 'Es gibt keine offenen Anmeldungen.', 'There are no pending registrations.'),
+    (19780, 'customeradvisor_k_2', 19785, 'advisor_pendingcontactfirstnamelabel', 'Vorname', 'First name'),
+    (19780, 'customeradvisor_k_2', 19786, 'advisor_pendingcontactsurnamelabel', 'Name', 'Surname'),
+    (19780, 'customeradvisor_k_2', 19787, 'advisor_pendingcontactemaillabel', 'E-Mail', 'E-mail'),
+    (19790, 'nl_notification_D_1', 19791, 'active', '1', '1'),
+    (19790, 'nl_notification_D_1', 19792, 'Sender', 'newsletter@example.com', 'newsletter@example.com'),
+    (19790, 'nl_notification_D_1', 19793, 'Alias', 'Renmenex Newsletter', 'Renmenex newsletter'),
+    (19790, 'nl_notification_D_1', 19794, 'Subject', 'Ihre Abmeldung', 'Your unsubscription'),
+    (19790, 'nl_notification_D_1', 19795, 'Text', '[Particulars], Sie sind vom Newsletter abgemeldet.', '[Particulars], you have been unsubscribed from the newsletter.');
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) SELECT DISTINCT c, cname, 4, cname FROM lbl19 UNION ALL SELECT f, fname, 5, fname FROM lbl19;
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position)
+    SELECT DISTINCT 2, c, 1, 3, c - 19550 FROM lbl19 UNION ALL SELECT c, f, 1, 3, f - c FROM lbl19;
+INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value])
+    SELECT f * 10, f, 1, 0, 'LongText' FROM lbl19 UNION ALL SELECT f * 10 + 3, f, 1, 3, 'LongText' FROM lbl19;
+INSERT INTO LONGTEXT (obj_prop_value_id, [value]) SELECT f * 10, de FROM lbl19 UNION ALL SELECT f * 10 + 3, en FROM lbl19;
+DROP TABLE lbl19;
+-- The internal registration (nlregInternal.aspx?fi=1) may be opened from this machine; the folders of the archived
+-- deliveries and their forwarded copies, in the public site (start.sh puts the run folder for @RUN@).
+INSERT INTO NL_FORM_ALLOWED_IPADDRESS (fk_form_id, ip_address) VALUES (1, '127.0.0.1');
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('NLArchivPath', '@RUN@/sites/root/mail/archive/'),
+    ('NLAttachementPath', '@RUN@/sites/root/mail/attachement/');
+-- A newsletter (mail 19690, property FormID: its recipients' form 1) and one delivery of it (19001), whose archived
+-- body web/root/mail/archive/19001.html holds (forward nlpro.aspx?p=5&nd=19001, fm.aspx, cp.aspx?ni=19001).
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (1901, 'FormID');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (23, 1901, 1, 1);
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (19690, 'newsletter', 23, 'Newsletter');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2, 19690, 1, 3, 60);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19690, 1901, 0, '1');
+INSERT INTO NL_DELIVERY (delivery_id, newsletterdelivery_id, newsletter_id, fk_obj_id, obj_type, fk_language_id, status)
+    VALUES (19001, 19001, 19690, 19690, 23, 0, 1);
+-- A survey (19750, class 43; SurveyPage.aspx?si=19750) of one step: its placeholder container "SurveyPlaceholder"
+-- (ContainerType 1) holds the part "schritt1" (template /surveyquestion.ascx), whose list "SurveyQuestionList" has one
+-- page with the question 19755 and its answers 19756 "gut" and 19757 "schlecht" (a ticked answer is a CP_SCORE row);
+-- SurveyType 0 (044 CUSurvey writes the visitor's ticket through CP_InsertSurveyEntry).
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (1902, 'SurveyType');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (43, 1902, 1, 1);
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (19750, 'umfrage', 43, 'Umfrage'), (19751, 'SurveyPlaceholder', 4, 'SurveyPlaceholder'), (19752, 'schritt1', 4, 'Schritt 1'),
+    (19753, 'SurveyQuestionList', 7, 'Fragen'), (19754, 'seite1', 4, 'Seite 1'), (19755, 'frage1', 44, 'Frage 1'),
+    (19756, 'gut', 45, 'gut'), (19757, 'schlecht', 45, 'schlecht');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (2, 19750, 1, 3, 61), (19750, 19751, 1, 3, 1), (19751, 19752, 1, 3, 1), (19752, 19753, 1, 3, 1), (19753, 19754, 1, 3, 1),
+    (19754, 19755, 1, 3, 1), (19755, 19756, 1, 3, 1), (19755, 19757, 1, 3, 2);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (19750, 1902, 0, '0'), (19751, 8, 0, '1'), (19752, 4401, 0, '/surveyquestion.ascx'),
+    (19756, 1, 0, 'gut'), (19756, 2, 0, 'gut'), (19757, 1, 0, 'schlecht'), (19757, 2, 0, 'schlecht');
+INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES (197550, 19755, 1, 0, 'LongText');
+INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (197550, 'Wie gefällt Ihnen der Newsletter?');
+-- A course (19760, class 25, form 1; cr.aspx?p=1-0-0-19760 books it) of two lessons, the mails 19761 and 19762
+-- (cn.aspx?p=<contact>-<code>-19761 asks for the lesson after 19761; DeliveryArchivePage.aspx with the same p shows
+-- the first).
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (25, 1901, 1, 1);
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (19760, 'kurs', 25, 'Newsletter-Kurs'), (19761, 'lektion1', 23, 'Lektion 1'), (19762, 'lektion2', 23, 'Lektion 2');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (2, 19760, 1, 3, 62), (19760, 19761, 1, 3, 1), (19760, 19762, 1, 3, 2);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19760, 1901, 0, '1');
+INSERT INTO NL_COURSE (course_id, fk_interval_id, fk_hour_id, status) VALUES (19760, 1, 1, 3);
+-- The first lesson's delivery (19002; its archived body web/root/mail/archive/19002.html, DeliveryArchivePage.aspx).
+INSERT INTO NL_DELIVERY (delivery_id, newsletterdelivery_id, newsletter_id, fk_obj_id, obj_type, fk_language_id, status)
+    VALUES (19002, 19002, 19760, 19761, 23, 0, 1);
+INSERT INTO NL_COURSE_LESSON (fk_course_id, fk_lesson_id, fk_language_id, fk_delivery_id) VALUES (19760, 19761, 0, 19002);
 -- end 019
 
 -- 031 Renmenex.SurveyManagement: the survey editor's codes (settings 1..9 as SurveySettings numbers them, question

@@ -242,7 +242,7 @@
   <asp:Label ID="LanguageIDLabel" runat="server"></asp:Label>
   <asp:Literal ID="lblLanguageID" runat="server"></asp:Literal>
   <asp:RangeValidator ID="rvaLanguageID" runat="server" ControlToValidate="ddlLanguageID" Type="Integer" MinimumValue="1" MaximumValue="2147483647" Display="Dynamic"></asp:RangeValidator>
-  <asp:DropDownList ID="ddlLanguageID" runat="server"></asp:DropDownList>
+  <asp:DropDownList ID="ddlLanguageID" runat="server" DataValueField="Id" DataTextField="Name"></asp:DropDownList>
 </div>
 <div id="rowadrSupplement1" runat="server" Visible="false"></div>
 <asp:Label ID="Supplement1Label" runat="server"></asp:Label>

@@ -4,10 +4,10 @@
 <div id="MessageLabel" runat="server"></div>
 <div id="IntervalUL" runat="server"></div>
 <asp:Label ID="IntervalLabel" runat="server"></asp:Label>
-<asp:DropDownList ID="IntervalDropDown" runat="server"></asp:DropDownList>
+<asp:DropDownList ID="IntervalDropDown" runat="server" DataValueField="ID" DataTextField="Description"></asp:DropDownList>
 <div id="HourLi" runat="server"></div>
 <asp:Label ID="HourLabel" runat="server"></asp:Label>
-<asp:DropDownList ID="HourDropDown" runat="server"></asp:DropDownList>
+<asp:DropDownList ID="HourDropDown" runat="server" DataValueField="ID" DataTextField="Description"></asp:DropDownList>
 <asp:Button ID="SaveButton" runat="server" OnClick="SaveButton_Click"></asp:Button>
 <asp:Button ID="DeleteButton" runat="server" OnClick="DeleteButton_Click"></asp:Button>
 <asp:Panel ID="DischargePanel" runat="server" Visible="false"></asp:Panel>

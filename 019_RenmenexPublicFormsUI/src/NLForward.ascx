@@ -1,7 +1,6 @@
 <%@ Control Language="C#" AutoEventWireup="true" Inherits="Renmenex.PublicForms.UI.NLForward" %>
 <div id="TextLabel" runat="server"></div>
-<div id="MessageInfo" runat="server" Visible="false"></div>
-<div id="MessageLabel" runat="server"></div>
+<div id="MessageInfo" runat="server" Visible="false"><div id="MessageLabel" runat="server"></div></div>
 <asp:ValidationSummary ID="ValidationSummary1" runat="server" Visible="false"></asp:ValidationSummary>
 <asp:Label ID="Recipient1Label" runat="server"></asp:Label>
 <asp:Literal ID="RecipientLabel" runat="server"></asp:Literal>
@@ -15,4 +14,4 @@
 <asp:Label ID="Comment1Label" runat="server"></asp:Label>
 <asp:Literal ID="CommentLabel" runat="server"></asp:Literal>
 <asp:TextBox ID="CommentTextBox" runat="server"></asp:TextBox>
-<asp:Button ID="butSend" runat="server"></asp:Button>
+<asp:Button ID="butSend" runat="server" OnClick="SendButton_Click"></asp:Button>

@@ -11,7 +11,7 @@
   <asp:Literal ID="lblCaptcha" runat="server"></asp:Literal>
   <asp:RequiredFieldValidator ID="rfvCaptcha" runat="server" ControlToValidate="txbCaptcha" Enabled="false" Display="Dynamic"></asp:RequiredFieldValidator>
   <asp:TextBox ID="txbCaptcha" runat="server"></asp:TextBox>
-  <div id="lblText" runat="server"></div>
-  <asp:Button ID="butSave" runat="server" OnClick="butSave_Click"></asp:Button>
-  <asp:Button ID="butClear" runat="server" OnClick="butClear_Click"></asp:Button>
 </div>
+<div id="lblText" runat="server"></div>
+<asp:Button ID="butSave" runat="server" OnClick="butSave_Click"></asp:Button>
+<asp:Button ID="butClear" runat="server" OnClick="butClear_Click"></asp:Button>

@@ -1,11 +1,2 @@
 <%@ Page Language="C#" AutoEventWireup="true" Inherits="Renmenex.PublicForms.UI.NewsletterArchivePage" %>
-<!DOCTYPE html>
-<html>
-<head runat="server">
-</head>
-<body>
-<form id="form1" runat="server">
-
-</form>
-</body>
-</html>
+<%= HTMLOutput %>

@@ -8,11 +8,12 @@
 <input id="SurveyID" runat="server" type="hidden" />
 <input id="ContainerID" runat="server" type="hidden" />
 <input id="Ticket" runat="server" type="hidden" />
-<input id="ContactID" runat="server" type="hidden" />
+<input id="ContactID" runat="server" type="hidden" value="0" />
 <input id="CurrentControl" runat="server" type="hidden" />
 <input id="CurrentPosition" runat="server" type="hidden" />
 <input id="NextStep" runat="server" type="hidden" />
 <div id="SurveyTitle" runat="server"></div>
+<cu:CUPlaceholder ID="SurveyPlaceholder" runat="server" />
 <a id="RenderedURL" runat="server"></a>
 </form>
 </body>

@@ -175,9 +175,12 @@ namespace Renmenex.PublicForms.UI
             return path;
         }
 
-        /// <summary>Public URL of the forwarded copies' folder (GetDeliveryArPhysical under the site).</summary>
+        /// <summary>Public URL of the forwarded copies' folder (GetDeliveryArPhysical under the site); the request's port
+        /// stays with its host.</summary>
         public static string GetDeliveryPublicArUrl(string protocol, string host, string deliveryId)
         {
+            Uri url = HttpContext.Current.Request.Url;
+            if (host == url.Host && !url.IsDefaultPort) host += ":" + url.Port;
             return protocol + "://" + host + VirtualPathUtility.ToAbsolute("~/mail/attachement/");
         }
 

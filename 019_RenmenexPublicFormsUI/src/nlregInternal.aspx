@@ -7,8 +7,8 @@
 <link id="FormStyle" runat="server" rel="stylesheet" type="text/css" />
 </head>
 <body>
-<form id="form1" runat="server">
 <asp:Literal ID="IpRestricted" runat="server" Visible="false"></asp:Literal>
+<form id="form1" runat="server">
 <div id="TitleH1" runat="server"></div>
 <div id="IntroH2" runat="server"></div>
 <uc:NLRegistration ID="NLRegistration1" runat="server" Visible="false" />

@@ -69,3 +69,14 @@ CREATE TABLE IF NOT EXISTS CP_CONTACT_TICKET (
     contact_ticket_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_contact_id INT NOT NULL, fk_survey_id INT NOT NULL, ticket NVARCHAR(100),
     created DATETIME DEFAULT CURRENT_TIMESTAMP
 );
+-- The addresses from which a form's internal registration (nlregInternal.aspx) may be opened.
+CREATE TABLE IF NOT EXISTS NL_FORM_ALLOWED_IPADDRESS (fk_form_id INT NOT NULL, ip_address NVARCHAR(50) NOT NULL, PRIMARY KEY (fk_form_id, ip_address));
+-- The individual contents of a delivery (005 UtilCommon.udsp_UpdateIndividualContent: per object, language and
+-- placeholder) and the recipients each is meant for.
+CREATE TABLE IF NOT EXISTS NL_DELIVERY_IndividualContent (
+    NL_DELIVERY_IndividualContent_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_delivery_id INT, fk_obj_id INT, fk_language_id INT DEFAULT 0,
+    PlaceHolder NVARCHAR(100), position INT DEFAULT 0, PlainText NTEXT, HTMLText NTEXT
+);
+CREATE TABLE IF NOT EXISTS NL_DELIVERY_IndividualContent_Contact (
+    NL_DELIVERY_IndividualContent_Contact_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_NL_DELIVERY_IndividualContent_id INT NOT NULL, fk_contact_id INT NOT NULL
+);

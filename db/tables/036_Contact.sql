@@ -327,3 +327,5 @@ CREATE TABLE IF NOT EXISTS NL_WEBLOG (
     version NVARCHAR(50), os NVARCHAR(50), passed BIT, email NVARCHAR(50), pw NVARCHAR(50), userAgent NVARCHAR(50),
     created DATETIME DEFAULT CURRENT_TIMESTAMP
 );
+-- (issue 21) A course subscriber who asks for the next lesson at once (019 NextLessonPage, cn.aspx).
+ALTER TABLE NL_COURSE_CONTACT ADD COLUMN sendImmediately BIT NOT NULL DEFAULT 0;

@@ -1,0 +1,217 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Net.Http;
+using Xunit;
+
+namespace Tests
+{
+    /// <summary>019's profile (nlpro.aspx) beyond the address: its topics (p=2), the one-click unsubscription (p=98), the
+    /// profile link (p=11), the password reminder (p=9) and the forward of a newsletter (p=5, the seeded delivery 19001);
+    /// the double opt-in confirmation of DoubleOptInPage2.aspx, the front-end login (login.aspx), the seeded course 19760
+    /// (cr.aspx, DeliveryArchivePage.aspx, cn.aspx) and the advisor's nlregInternal.aspx (form 1 open to 127.0.0.1).
+    /// Labels, delivery and course: db/seed.sql, block 019.</summary>
+    public class Part_019_Profile_Tests
+    {
+        // a contact registered through form fi with the topics; returns "ci=..&co=.."
+        static string Register(HttpClient client, int fi, string email, params string[] topics)
+        {
+            var f = Site.Fields(Site.Html(client.GetAsync("nlreg.aspx?fi=" + fi).Result));
+            f["NLRegistration1$txbFirstName"] = "Pia"; f["NLRegistration1$txbSurName"] = "Tester";
+            f["NLRegistration1$txbEmail"] = email; f["NLRegistration1$butSave"] = "Speichern";
+            f.Remove("CatTopicID");
+            Assert.Equal(HttpStatusCode.Found, client.PostAsync("nlreg.aspx?fi=" + fi, new FormUrlEncodedContent(WithTopics(f, topics))).Result.StatusCode);
+            return "ci=" + Contact(email, "contact_id") + "&co=" + Contact(email, "code");
+        }
+
+        static List<KeyValuePair<string, string>> WithTopics(Dictionary<string, string> f, params string[] topics)
+        {
+            var list = f.ToList();
+            foreach (string t in topics) list.Add(new KeyValuePair<string, string>("CatTopicID", t));
+            return list;
+        }
+
+        static string Contact(string email, string column) { return Convert.ToString(Site.Scalar("SELECT " + column + " FROM NL_CONTACT WHERE email = @e", "@e", email)); }
+
+        static string Topics(string email)
+        {
+            return Convert.ToString(Site.Scalar("SELECT group_concat(fk_categories_topics_id || ':' || checked) FROM (SELECT t.* FROM NL_CONTACT_CATEGORIES_TOPICS t " +
+                "INNER JOIN NL_CONTACT c ON c.contact_id = t.fk_contact_id WHERE c.email = @e ORDER BY t.fk_categories_topics_id)", "@e", email));
+        }
+
+        static string Mail(string to, string subject)
+        {
+            string pickup = Path.Combine(Environment.GetEnvironmentVariable("CU_RUN") ?? "run", "mail");
+            return Directory.GetFiles(pickup, "*.eml").Select(File.ReadAllText)
+                .SingleOrDefault(m => m.Contains("To: " + to + "\r\n") && m.Contains("Subject: " + subject + "\r\n"));
+        }
+
+        [Fact]
+        public void ProfileTopicsAreChangedAndUnchosenOnesUnsubscribed()
+        {
+            string email = Site.Unique("topics") + "@example.com";
+            using (var client = Site.Client())
+            {
+                string url = "nlpro.aspx?" + Register(client, 1, email, "1", "3") + "&fi=1&p=2";
+                var f = Site.Fields(Site.Html(client.GetAsync(url).Result));
+                f.Remove("CatTopicID"); f["NLCategories1$SaveButton"] = "Speichern";
+                Assert.Equal(HttpStatusCode.OK, client.PostAsync(url, new FormUrlEncodedContent(WithTopics(f, "1", "2"))).Result.StatusCode);
+            }
+            Assert.Equal("1:1,2:1,3:0", Topics(email));
+        }
+
+        [Fact]
+        public void OneClickUnsubscribeEndsTheSubscriptionAndAWrongCodeChangesNothing()
+        {
+            string email = Site.Unique("oneclick") + "@example.com";
+            using (var client = Site.Client())
+            {
+                string contact = Register(client, 1, email, "1", "2");
+                var wrong = client.GetAsync("nlpro.aspx?ci=" + Contact(email, "contact_id") + "&co=wrong&fi=1&p=98").Result;
+                Assert.Contains("er.aspx", wrong.Headers.Location.OriginalString);
+                Assert.Contains("Der Link zu Ihrem Profil ist nicht mehr gültig.", Site.Html(client.GetAsync(wrong.Headers.Location.OriginalString.TrimStart('/')).Result));
+                Assert.Equal("3", Contact(email, "fk_contactstatus_id"));
+
+                Assert.Contains("Sie sind abgemeldet.", Site.Html(client.GetAsync("nlpro.aspx?" + contact + "&fi=1&p=98").Result));
+            }
+            Assert.Equal("9", Contact(email, "fk_contactstatus_id"));
+            Assert.Equal("1:0,2:0", Topics(email));
+            Assert.NotNull(Mail(email, "Ihre Abmeldung"));
+        }
+
+        [Fact]
+        public void ProfileLinkIsMailedToARegisteredAddressOnly()
+        {
+            string email = Site.Unique("link") + "@example.com", unknown = Site.Unique("nobody") + "@example.com";
+            using (var client = Site.Client())
+            {
+                Register(client, 1, email, "1");
+                string sent = Site.Html(Site.PostBack(client, "nlpro.aspx?fi=1&p=11", "NLProfilLink1$txbEmail", email, "NLProfilLink1$butSave", "Senden"));
+                Assert.Contains("Wir haben Ihnen den Link zu Ihrem Profil gesandt.", sent);
+                Assert.Contains("nlpro.aspx?co=" + Contact(email, "code") + "&ci=" + Contact(email, "contact_id") + "&fi=1",
+                    Mail(email, "Ihr Profil-Link").Replace("=\r\n", "").Replace("=3D", "="));
+
+                string refused = Site.Html(Site.PostBack(client, "nlpro.aspx?fi=1&p=11", "NLProfilLink1$txbEmail", unknown, "NLProfilLink1$butSave", "Senden"));
+                Assert.Contains("Diese E-Mail-Adresse ist nicht angemeldet.", refused);
+            }
+            Assert.Null(Mail(unknown, "Ihr Profil-Link"));
+        }
+
+        [Fact]
+        public void PasswordReminderIsMailedAndAnEmptyAddressIsRefused()
+        {
+            string email = Site.Unique("pwd") + "@example.com";
+            using (var client = Site.Client())
+            {
+                Register(client, 1, email, "1");
+                string sent = Site.Html(Site.PostBack(client, "nlpro.aspx?fi=1&p=9", "NLPasswordForgotten1$txbEmail", email, "NLPasswordForgotten1$butSave", "Senden"));
+                Assert.Contains("Falls die Adresse angemeldet ist", sent);
+                Assert.NotNull(Mail(email, "Ihr Passwort"));
+
+                string empty = Site.Html(Site.PostBack(client, "nlpro.aspx?fi=1&p=9", "NLPasswordForgotten1$txbEmail", "", "NLPasswordForgotten1$butSave", "Senden"));
+                Assert.DoesNotContain("Falls die Adresse angemeldet ist", empty);
+            }
+        }
+
+        [Fact]
+        public void NewsletterIsForwardedWithALinkToItsCopy()
+        {
+            string email = Site.Unique("fwd") + "@example.com", friend = Site.Unique("friend") + "@example.com";
+            using (var client = Site.Client())
+            {
+                string contact = Register(client, 1, email, "1"), url = "nlpro.aspx?" + contact + "&fi=1&p=5&nd=19001";
+                Assert.Contains("die Neuheiten des Monats.", Site.Html(client.GetAsync("NewsletterArchivePage.aspx?nd=19001&" + contact).Result));
+                string sent = Site.Html(Site.PostBack(client, url, "NLForward1$RecipientTextBox", friend, "NLForward1$SubjectTextBox", "Empfehlung",
+                    "NLForward1$butSend", "Senden"));
+                Assert.Contains("Der Newsletter ist weitergeleitet.", sent);
+                // the older forward page of the same delivery (fm.aspx, NewsletterForward)
+                Site.PostBack(client, "fm.aspx?nd=19001&" + contact, "NewsletterForward1$RecipientTextBox", friend,
+                    "NewsletterForward1$SubjectTextBox", "Tipp", "NewsletterForward1$butSend", "Senden");
+            }
+            Assert.NotNull(Mail(friend, "Tipp (" + email + ")"));
+            using (var client = Site.Client())
+                Assert.Equal(new Uri(Site.BaseUrl + "/mail/attachement/Newsletter_19001.html"), client.GetAsync("cp.aspx?ni=19001").Result.Headers.Location);
+            string mail = Mail(friend, "Empfehlung");
+            Assert.NotNull(mail);
+            Assert.Contains("/mail/attachement/Newsletter_19001.html", mail.Replace("=\r\n", ""));
+            string copy = Path.Combine(Environment.GetEnvironmentVariable("CU_RUN") ?? "run", "sites", "root", "mail", "attachement", "Newsletter_19001.html");
+            Assert.Contains("Dieser Newsletter wurde Ihnen empfohlen.", File.ReadAllText(copy));
+        }
+
+        [Fact]
+        public void DoubleOptInPageConfirmsThePendingTopics()
+        {
+            string email = Site.Unique("doi2") + "@example.com";
+            using (var client = Site.Client())
+            {
+                string contact = Register(client, 2, email, "2");
+                Assert.Equal("2:0", Topics(email));
+                Assert.Equal(HttpStatusCode.OK, client.GetAsync("DoubleOptInPage2.aspx?" + contact + "&fi=2").Result.StatusCode);
+            }
+            Assert.Equal("3", Contact(email, "fk_contactstatus_id"));
+            Assert.Equal("2:1", Topics(email));
+        }
+
+        [Fact]
+        public void LoginPageLandsOnTheStartPageAndAWrongPasswordStays()
+        {
+            using (var client = Site.Client())
+            {
+                var wrong = Site.PostBack(client, "login.aspx", "WebLogin1$UserTextBox", "extranet", "WebLogin1$PasswordTextBox", "falsch",
+                    "WebLogin1$LoginButton", "Login");
+                Assert.Equal(HttpStatusCode.OK, wrong.StatusCode);
+                var done = Site.PostBack(client, "login.aspx", "WebLogin1$UserTextBox", "extranet", "WebLogin1$PasswordTextBox", "Extranet2024",
+                    "WebLogin1$LoginButton", "Login");
+                Assert.Equal(HttpStatusCode.Found, done.StatusCode);
+                var start = client.GetAsync(done.Headers.Location.OriginalString.TrimStart('/')).Result;
+                Assert.Contains("templates/start.aspx", start.Headers.Location.OriginalString);
+            }
+        }
+
+        [Fact]
+        public void CourseIsBookedItsLessonArchivedAndTheNextLessonAskedFor()
+        {
+            string email = Site.Unique("course") + "@example.com";
+            using (var client = Site.Client())
+            {
+                var booked = Site.PostBack(client, "cr.aspx?p=1-0-0-19760", "CourseRegistration1$txbEmail", email,
+                    "CourseRegistration1$txbSurName", "Kurs", "CourseRegistration1$txbFirstName", "Karl", "CourseRegistration1$butSave", "x");
+                Assert.EndsWith("cr.aspx?p=2-0-0-19760", booked.Headers.Location.OriginalString);
+                string p = Contact(email, "contact_id") + "-" + Contact(email, "code") + "-19761";
+                Assert.False(Convert.ToBoolean(Site.Scalar("SELECT sendImmediately FROM NL_COURSE_CONTACT WHERE fk_course_id = 19760 AND fk_contact_id = @c", "@c", Contact(email, "contact_id"))));
+
+                Assert.Contains("willkommen zum Newsletter-Kurs.", Site.Html(client.GetAsync("DeliveryArchivePage.aspx?p=" + p).Result));
+                Assert.Equal(HttpStatusCode.OK, client.GetAsync("cn.aspx?p=" + p).Result.StatusCode);
+                Assert.Contains("er.aspx", client.GetAsync("cn.aspx?p=" + p.Replace("-19761", "x-19761")).Result.Headers.Location.OriginalString);
+            }
+            Assert.True(Convert.ToBoolean(Site.Scalar("SELECT sendImmediately FROM NL_COURSE_CONTACT WHERE fk_course_id = 19760 AND fk_contact_id = @c", "@c", Contact(email, "contact_id"))));
+        }
+
+        [Fact]
+        public void OlderRegistrationAndAddressPagesShowTheirTopicsAndFields()
+        {
+            using (var client = Site.Client())
+            {
+                string contact = Register(client, 1, Site.Unique("old") + "@example.com", "1");
+                Assert.Contains("name=\"CatTopicID\"", Site.Html(client.GetAsync("RegistrationPage.aspx?fi=1").Result));
+                Assert.Contains("NewsletterAddress1$txbEmail", Site.Html(client.GetAsync("ua.aspx?" + contact).Result));
+            }
+        }
+
+        [Fact]
+        public void InternalRegistrationOpensOnlyFromAnAllowedAddress()
+        {
+            using (var client = Site.Client())
+            {
+                string allowed = Site.Html(client.GetAsync("nlregInternal.aspx?fi=1").Result);
+                Assert.Contains("Anmeldung durch den Kundenberater", allowed);
+                Assert.Contains("NLRegistration1$txbEmail", allowed);
+                string refused = Site.Html(client.GetAsync("nlregInternal.aspx?fi=2").Result);
+                Assert.Contains("Diese Seite ist nur im internen Netz erreichbar.", refused);
+                Assert.DoesNotContain("NLRegistration1$txbEmail", refused);
+            }
+        }
+    }
+}
