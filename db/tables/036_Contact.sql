@@ -339,3 +339,5 @@ ALTER TABLE NL_TOPICS ADD COLUMN individualLanguage BIT DEFAULT 0;
 -- Whether a page's category topic is OR-combined with the others (005 ObjAdmin's CopyCategories and
 -- BequeathCategories copy it with the topics when a part or page is copied; 001's address screens read it).
 ALTER TABLE NL_OBJ_CATEGORIES_TOPICS ADD COLUMN OrCondition BIT NOT NULL DEFAULT 0;
+-- A course subscriber who asks for the next lesson at once (019 NextLessonPage, cn.aspx).
+ALTER TABLE NL_COURSE_CONTACT ADD COLUMN sendImmediately BIT NOT NULL DEFAULT 0;
