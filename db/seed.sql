@@ -86,7 +86,7 @@ INSERT INTO UILabelling (label_key, fk_language_id, label_value) VALUES
 -- Workflow.StartTask finds it, 23 the newsletter delivery as Task.IsNewsletterDeliveryTask knows it; taskname
 -- names the class Renmenex.ContentUpdate.<Taskname> unless processname names the type) and a default workflow.
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES
-    ('DefaultLanguage', '0'), ('UsingDevLog', '1'), ('UsingObjHistory', '0'), ('NewsletterStartControl', '0'),
+    ('DefaultLanguage', '0'), ('UsingDevLog', '1'), ('UsingObjHistory', '1'), ('ShowPartHistory', '1'), ('NewsletterStartControl', '0'),
     ('DisableWorkflowMonitoring', '1'), ('ObjectEvents', 'true'), ('webpath', '/'), ('FileStore', '0');
 INSERT INTO OBJ_CLASS (obj_class_id, classname) VALUES
     (0, 'Root'), (1, 'Web'), (2, 'Rubric'), (3, 'Page'), (4, 'Container'), (5, 'Field'), (6, 'Image'),
@@ -687,6 +687,60 @@ INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUE
     ('DragNDropNavigationLabel', 0, 'Navigation verschieben'), ('DragNDropNavigationLabel', 3, 'Drag and drop navigation'),
     ('ExtranetUserAdminLabel', 0, 'Extranet-Benutzer verwalten'), ('ExtranetUserAdminLabel', 3, 'Manage extranet users'),
     ('internalLabel', 0, 'Intern'), ('internalLabel', 3, 'Internal');
+-- 013 newsletters (PlainText.aspx, ArchiveNewsletter.aspx): a delivery (1360, class 21) under the web, whose
+-- TemplateServer (this machine's public site; start.sh fills in the port) renders its newsletters, with one
+-- newsletter (1361, class 23) whose PlainTextTemplate is the start page's template.
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (21, 11, 1, 1);
+INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'PlainTextTemplate' WHERE 'PlainTextTemplate' NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 23, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'PlainTextTemplate';
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (1360, 'Versand', 21, 'Versand'), (1361, 'Newsletter1', 23, 'Newsletter 1');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2, 1360, 1, 1, 90), (1360, 1361, 1, 1, 1);
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (1360, 0), (1360, 3), (1361, 0), (1361, 3);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (1360, 2, 0, 'Versand'), (1360, 11, 0, '127.0.0.1:@HTTP_PORT@'), (1361, 2, 0, 'Newsletter 1');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
+    SELECT 1361, obj_prop_field_id, 0, '/templates/start.aspx' FROM OBJ_PROP_FIELD WHERE propertyname = 'PlainTextTemplate';
+-- 013 blog (BlogOverview.aspx): a blog (1362, class 90) under the web names its library of blog page templates
+-- (BlogPageLibraryId: the folder 1363 with the template "Blogbeitrag", 1364) and the folder its entries go to
+-- (BlogFolderId: 1365); BlogOverview's "new entry" copies a template there.
+INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT n FROM (SELECT 'BlogPageLibraryId' AS n UNION ALL SELECT 'BlogFolderId')
+    WHERE n NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 90, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('BlogPageLibraryId', 'BlogFolderId');
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (1362, 'Blog', 90, 'Blog'), (1363, 'Blogvorlagen', 2, 'Blogvorlagen'),
+    (1364, 'Blogbeitrag', 91, 'Blogbeitrag'), (1365, 'Beitraege', 2, 'Beiträge');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (2, 1362, 1, 1, 91), (1362, 1363, 1, 1, 1), (1363, 1364, 1, 1, 1), (1362, 1365, 1, 1, 2);
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES
+    (1362, 0), (1362, 3), (1363, 0), (1363, 3), (1364, 0), (1364, 3), (1365, 0), (1365, 3);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (1362, 2, 0, 'Blog'), (1363, 2, 0, 'Blogvorlagen'), (1364, 2, 0, 'Blogbeitrag'), (1365, 2, 0, 'Beiträge');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
+    SELECT 1362, obj_prop_field_id, 0, CASE propertyname WHEN 'BlogPageLibraryId' THEN '1363' ELSE '1365' END
+    FROM OBJ_PROP_FIELD WHERE propertyname IN ('BlogPageLibraryId', 'BlogFolderId');
+-- 013 labels of the part history (PartHistory.aspx), the newsletter text and archive, the directory pages and the
+-- blog overview.
+INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUES
+    ('ChangeTimestampButton', 0, 'Zeitpunkt wählen'), ('ChangeTimestampButton', 3, 'Choose a time'),
+    ('BackToLatestLabel', 0, 'Zur aktuellen Fassung'), ('BackToLatestLabel', 3, 'Back to the latest version'),
+    ('OfLabel', 0, 'vom'), ('OfLabel', 3, 'of'), ('ChangedByLabel', 0, 'geändert von'), ('ChangedByLabel', 3, 'changed by'),
+    ('ElementWasChangedTitle', 0, 'Geändert'), ('ElementWasChangedTitle', 3, 'Changed'),
+    ('ElementWasCreatedTitle', 0, 'Erstellt'), ('ElementWasCreatedTitle', 3, 'Created'),
+    ('ElementWasDeletedTitle', 0, 'Gelöscht'), ('ElementWasDeletedTitle', 3, 'Deleted'),
+    ('DateTimeLabel', 0, 'Datum'), ('DateTimeLabel', 3, 'Date'),
+    ('RenmenexDeliveryLabel', 0, 'Newsletter-Archiv'), ('RenmenexDeliveryLabel', 3, 'Newsletter archive'),
+    ('NewsletterLabel', 0, 'Newsletter'), ('NewsletterLabel', 3, 'Newsletter'),
+    ('ResultGridLabel', 0, 'Gefunden:'), ('ResultGridLabel', 3, 'Found:'),
+    ('SelectFolderLabel', 0, 'Alle Ordner'), ('SelectFolderLabel', 3, 'All folders'),
+    ('CreatedLabel', 0, 'Erstellt'), ('CreatedLabel', 3, 'Created'), ('PreviewLabel', 0, 'Vorschau'), ('PreviewLabel', 3, 'Preview'),
+    ('LastUserLabel', 0, 'Zuletzt bearbeitet von'), ('LastUserLabel', 3, 'Last edited by'),
+    ('DateLabel', 0, 'Datum'), ('DateLabel', 3, 'Date'), ('FromLabel', 0, 'von'), ('FromLabel', 3, 'from'),
+    ('ToLabel', 0, 'bis'), ('ToLabel', 3, 'to'), ('namelabel', 0, 'Name'), ('namelabel', 3, 'Name'),
+    ('filetemplatepath', 0, 'Vorlagenpfad'), ('filetemplatepath', 3, 'Template path'), ('pathlabel', 0, 'Pfad'), ('pathlabel', 3, 'Path'),
+    ('lblIsGuestHeader', 0, 'Gastautor'), ('lblIsGuestHeader', 3, 'Guest author'),
+    ('lblBlogDateTime', 0, 'Datum'), ('lblBlogDateTime', 3, 'Date'),
+    ('ThemeLabel', 0, 'Thema'), ('ThemeLabel', 3, 'Theme'), ('TagLabel', 0, 'Schlagwort'), ('TagLabel', 3, 'Tag');
 -- end 013
 -- 037 Renmenex.Reporting: the states of a time entry (reporting = 1: offered when time is entered), its
 -- profitability types, as 033's time entry lists them, the states of a project (1 active), and the

@@ -29,7 +29,25 @@
     <asp:HiddenField ID="hfSortDirection" runat="server" />
     <asp:HiddenField ID="hfLanguageId" runat="server" />
     <asp:HiddenField ID="hfIsFirstPageLoad" runat="server" />
-    <asp:Repeater ID="RptOverviews" runat="server"><ItemTemplate></ItemTemplate></asp:Repeater>
+    <table>
+    <asp:Repeater ID="RptOverviews" runat="server">
+        <HeaderTemplate><tr>
+            <th><asp:LinkButton ID="lkPHeader" runat="server" CommandName="sort" CommandArgument="1" /></th>
+            <th><asp:LinkButton ID="lkBlogDateHeader" runat="server" CommandName="sort" CommandArgument="0" /></th>
+            <th><asp:LinkButton ID="lkTitleHeader" runat="server" CommandName="sort" CommandArgument="2" /></th>
+            <th><asp:LinkButton ID="lkAuthorHeader" runat="server" CommandName="sort" CommandArgument="3" /></th>
+            <th><asp:LinkButton ID="lkThemeHeader" runat="server" CommandName="sort" CommandArgument="4" /></th>
+            <th><asp:LinkButton ID="lkTagHeader" runat="server" CommandName="sort" CommandArgument="5" /></th>
+            <th><asp:LinkButton ID="lkLanguageHeader" runat="server" CommandName="sort" CommandArgument="6" /></th>
+        </tr></HeaderTemplate>
+        <ItemTemplate><tr><td id="blogRow" runat="server">
+            <%# ShowIsGuestString(Convert.ToBoolean(Eval("IsGuestAuthor"))) %></td>
+            <td><%# ParseBlogDateOnList(Convert.ToString(Eval("BlogDateTime"))) %></td>
+            <td><%# Eval("BlogTitle") %></td><td><%# Eval("Author") %></td><td><%# Eval("Theme") %></td>
+            <td><%# Eval("Tag") %></td><td><%# Eval("Language") %></td>
+        </tr></ItemTemplate>
+    </asp:Repeater>
+    </table>
     <asp:Button ID="btnDisplayMore" runat="server" />
     <label id="myModalLabel" runat="server"></label>
     <div id="lblCaption" runat="server"></div>

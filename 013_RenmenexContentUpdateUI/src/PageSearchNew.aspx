@@ -1,4 +1,4 @@
-<%@ Page AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.PageSearch" %>
+<%@ Page AutoEventWireup="false" EnableEventValidation="false" Inherits="Renmenex.ContentUpdate.UI.PageSearch" %>
 <%@ Register TagPrefix="cu" Namespace="Renmenex.ContentUpdate.UI.EditorControls" Assembly="RenmenexContentUpdateUIEditorCon" %>
 <html>
 <head id="Head1" runat="server"><title></title></head>
@@ -9,13 +9,22 @@
     <asp:TextBox ID="txtDirectory" runat="server" />
     <asp:RadioButton ID="radFile" runat="server" GroupName="SearchIn" />
     <asp:Label ID="radFileLabel" runat="server" />
-    <asp:RadioButton ID="radDir" runat="server" GroupName="SearchIn" />
+    <asp:RadioButton ID="radDir" runat="server" GroupName="SearchIn" Checked="true" />
     <asp:Label ID="radDirLabel" runat="server" />
     <asp:Button ID="btnSearchDirectory" runat="server" />
     <asp:Button ID="btnNewDirectory" runat="server" />
     <asp:Button ID="btnDeleteDirectory" runat="server" />
     <input type="button" id="btnReplace" runat="server" />
-    <asp:GridView ID="grdPageSearch" runat="server" />
+    <asp:GridView ID="grdPageSearch" runat="server" AutoGenerateColumns="false" AllowPaging="true" PageSize="50">
+        <Columns>
+            <asp:TemplateField><ItemTemplate><asp:LinkButton ID="butAdd" runat="server" CommandName="Edit" Text="+" /> <asp:LinkButton ID="butDelete" runat="server" CommandName="Delete" Text="x" /></ItemTemplate></asp:TemplateField>
+            <asp:TemplateField><ItemTemplate><asp:LinkButton ID="butReplace" runat="server" CommandName="replace" CommandArgument='<%# Eval("obj_id") %>' Text="..." /></ItemTemplate></asp:TemplateField>
+            <asp:TemplateField><HeaderTemplate><asp:LinkButton ID="lnkID" runat="server" OnClick="Sort_Click" /></HeaderTemplate><ItemTemplate><asp:Label ID="ID" runat="server" Text='<%# Eval("obj_id") %>' /></ItemTemplate></asp:TemplateField>
+            <asp:TemplateField><HeaderTemplate><asp:LinkButton ID="lnkCaption" runat="server" OnClick="Sort_Click" /></HeaderTemplate><ItemTemplate><asp:Label ID="caption" runat="server" Text='<%# Eval("caption") %>' /></ItemTemplate></asp:TemplateField>
+            <asp:TemplateField><HeaderTemplate><asp:LinkButton ID="lnktemplatepath" runat="server" OnClick="Sort_Click" /></HeaderTemplate><ItemTemplate><asp:Label ID="templatepath" runat="server" Text='<%# Eval("templatepath") %>' /></ItemTemplate></asp:TemplateField>
+            <asp:TemplateField><HeaderTemplate><asp:LinkButton ID="lnkpath" runat="server" OnClick="Sort_Click" /></HeaderTemplate><ItemTemplate><asp:Label ID="DirectoryPath" runat="server" /></ItemTemplate></asp:TemplateField>
+        </Columns>
+    </asp:GridView>
     <asp:Panel ID="pnlDelete" runat="server"></asp:Panel>
     <div id="lblDeleteSetting" runat="server"></div>
     <asp:Label ID="lblIDLabel" runat="server" />

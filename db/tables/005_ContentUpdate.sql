@@ -72,7 +72,7 @@ CREATE TABLE IF NOT EXISTS OBJ_PROP_VALUE_HIST (
     obj_prop_value_hist_id INTEGER PRIMARY KEY AUTOINCREMENT,
     obj_prop_value_id INT, obj_id INT, obj_prop_field_id INT, language_id INT, [value] NVARCHAR(500),
     parent_container_id INT, activity_history INT, fk_contact_id_history INT,
-    date_history DATETIME DEFAULT CURRENT_TIMESTAMP
+    date_history DATETIME DEFAULT CURRENT_TIMESTAMP, fk_obj_hist_timestamp_id INT
 );
 CREATE TABLE IF NOT EXISTS OBJ_WORKFLOW_HIST (
     obj_workflow_hist_id INTEGER PRIMARY KEY AUTOINCREMENT,
@@ -237,4 +237,56 @@ CREATE TABLE IF NOT EXISTS OBJ_USER (
     user_id INT NOT NULL,
     obj_id INT NOT NULL,
     mode INT NOT NULL DEFAULT 0
+);
+
+-- The versions of a container (UtilHistory: PartHistory's list, udsp_Hist_GetTimestampList): each history write makes
+-- one, and the *_HIST rows carry its id; a version's state is the newest row of each thing at or before that id.
+CREATE TABLE IF NOT EXISTS OBJ_HIST_TIMESTAMP (
+    obj_hist_timestamp_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    parent_container_id INT, fk_contact_id INT, [timestamp] DATETIME
+);
+CREATE TABLE IF NOT EXISTS OBJ_HIST (
+    obj_hist_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    obj_id INT, objname NVARCHAR(255), obj_class_id INT, caption NVARCHAR(500), created DATETIME, modified DATETIME,
+    last_user INT, Status_Obj INT, parent_container_id INT, activity_history INT, fk_contact_id_history INT,
+    date_history DATETIME, fk_obj_hist_timestamp_id INT
+);
+CREATE TABLE IF NOT EXISTS LONGTEXT_HIST (
+    longtext_hist_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    obj_prop_value_id INT, [value] NTEXT, activity_history INT, fk_contact_id_history INT,
+    date_history DATETIME, fk_obj_hist_timestamp_id INT
+);
+CREATE TABLE IF NOT EXISTS OBJ_RELATIONS_HIST (
+    obj_relations_hist_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    obj_relations_id INT, parent_obj_id INT, child_obj_id INT, type INT, mode INT, status INT, position INT,
+    activity_history INT, fk_contact_id_history INT, date_history DATETIME, fk_obj_hist_timestamp_id INT
+);
+CREATE TABLE IF NOT EXISTS OBJ_LANGUAGE_HIST (
+    obj_id INT, language_id INT, activity_history INT, fk_contact_id_history INT, date_history DATETIME,
+    fk_obj_hist_timestamp_id INT
+);
+CREATE TABLE IF NOT EXISTS OBJ_USER_HIST (
+    user_id INT, obj_id INT, mode INT, activity_history INT, fk_contact_id_history INT, date_history DATETIME,
+    fk_obj_hist_timestamp_id INT
+);
+CREATE TABLE IF NOT EXISTS NL_OBJ_CATEGORIES_TOPICS_HIST (
+    fk_obj_id INT, fk_categories_topics_id INT, checked BIT, visible BIT, mandatory BIT, activity_history INT,
+    fk_contact_id_history INT, date_history DATETIME, fk_obj_hist_timestamp_id INT
+);
+CREATE TABLE IF NOT EXISTS OBJ_WORKFLOW_TASK_HIST (
+    obj_workflow_task_hist_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    obj_Workflow_task_id INT, obj_Workflow_id INT, Workflow_task_id INT, plannedDate DATETIME,
+    plannedDate_History DATETIME, checked BIT, checked_History BIT, selected NVARCHAR(255), done DATETIME,
+    result NVARCHAR(4000), [data] NTEXT, activity_history INT, fk_contact_id_history INT, date_history DATETIME
+);
+
+-- Blog entries, one per blog page and language (005 BlogUtil: udsp_BLOG_SaveBlogEntries, GetBlogEntry; 013 BlogOverview).
+CREATE TABLE IF NOT EXISTS BLOG_Data_BlogEntry (
+    BlogEntryId INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_object_id_Blog INT, fk_object_id_BlogPage INT, LanguageId INT NOT NULL DEFAULT 0, BlogDateTime DATETIME,
+    AuthorId INT, IsGuestAuthor BIT NOT NULL DEFAULT 0, GuestAuthorSurname NVARCHAR(255), GuestAuthorFirstname NVARCHAR(255),
+    GuestAuthorImageSmall NVARCHAR(500), GuestAuthorImageBig NVARCHAR(500), GuestAuthorFunction NVARCHAR(255),
+    GuestAuthorDescription NVARCHAR(4000), BlogTitle NVARCHAR(500), BlogIntroduction NTEXT, OverviewImage NVARCHAR(500),
+    TagIds NVARCHAR(1000), ThemeIds NVARCHAR(1000), IsPublished BIT NOT NULL DEFAULT 0, IsSaved BIT NOT NULL DEFAULT 0,
+    Hide BIT NOT NULL DEFAULT 0, fk_contact_id INT, modified DATETIME
 );

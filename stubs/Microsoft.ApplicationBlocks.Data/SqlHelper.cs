@@ -191,6 +191,13 @@ namespace Microsoft.ApplicationBlocks.Data
 
         // ---- ExecuteReader --------------------------------------------------------------------
 
+        // An output parameter gets its value when the reader is closed: the parameters stay attached then.
+        private static void ClearInputParameters(SqlCommand cmd)
+        {
+            foreach (SqlParameter p in cmd.Parameters) if (p.Direction != ParameterDirection.Input) return;
+            cmd.Parameters.Clear();
+        }
+
         public static SqlDataReader ExecuteReader(string connectionString, CommandType commandType, string commandText)
         {
             return ExecuteReader(connectionString, commandType, commandText, (SqlParameter[])null);
@@ -207,7 +214,7 @@ namespace Microsoft.ApplicationBlocks.Data
                 bool mustClose;
                 SqlCommand cmd = PrepareCommand(connection, commandType, commandText, commandParameters, out mustClose);
                 SqlDataReader reader = cmd.ExecuteReader(CommandBehavior.CloseConnection);
-                cmd.Parameters.Clear();
+                ClearInputParameters(cmd);
                 return reader;
             }
             catch
@@ -235,7 +242,7 @@ namespace Microsoft.ApplicationBlocks.Data
             try
             {
                 SqlDataReader reader = mustClose ? cmd.ExecuteReader(CommandBehavior.CloseConnection) : cmd.ExecuteReader();
-                cmd.Parameters.Clear();
+                ClearInputParameters(cmd);
                 return reader;
             }
             catch
