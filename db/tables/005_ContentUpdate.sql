@@ -273,6 +273,7 @@ CREATE TABLE IF NOT EXISTS NL_DELIVERY_CONTACT_PREVIEW (
 CREATE TABLE IF NOT EXISTS NL_COURSE_LESSON (
     course_lesson_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_course_id INT NOT NULL, fk_lesson_id INT NOT NULL, fk_language_id INT NOT NULL DEFAULT 0,
     fk_delivery_id INT, status INT DEFAULT 0, created DATETIME DEFAULT CURRENT_TIMESTAMP
+);
 -- The versions of a container (UtilHistory: PartHistory's list, udsp_Hist_GetTimestampList): each history write makes
 -- one, and the *_HIST rows carry its id; a version's state is the newest row of each thing at or before that id.
 CREATE TABLE IF NOT EXISTS OBJ_HIST_TIMESTAMP (
