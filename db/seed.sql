@@ -624,13 +624,44 @@ INSERT INTO FORM_Data_FormDefinition_Lang (fk_form_data_formdefinition_id, fk_la
 UPDATE NL_FORMFIELD SET description = formfield;
 UPDATE NL_FORM_FORMFIELD SET panelposition = position,
     panel = (SELECT fk_panel_id FROM NL_FORMFIELD WHERE formfield_id = NL_FORM_FORMFIELD.fk_formfield_id);
--- the contact's activity screen (activity.aspx) shows its activity, offer and product (order) tabs
-INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('Activity', '1'), ('Products', '1');
+-- the contact's activity screen (activity.aspx) shows its activity, offer, product (order) and newsletter tabs
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('Activity', '1'), ('Products', '1'), ('Newsletter', '1');
 -- the installation's own company (setting CompanyID), whose staff with a CU login (Anna, the administrator's contact)
 -- the activities and offers are given to as responsible
 INSERT INTO NL_CONTACT (contact_id, company, email, fk_language_id, city, fk_contactstatus_id, fk_contacttype_id, fk_mailformat_id)
     VALUES (103, 'Eigenfirma AG', 'info@eigenfirma.example.com', 0, 'Bern', 3, 2, 1);
 INSERT INTO NL_RELATION (parent_contact_id, child_contact_id) VALUES (103, 1);
+-- the fields and functions of recipient selections: address fields of NL_CONTACT (a text type), equals and contains
+INSERT INTO _CUB_sys_ConditionFieldType (_CUB_sys_ConditionFieldType_id, TypeName) VALUES (1, 'Text');
+INSERT INTO _CUB_sys_ConditionField (_CUB_sys_ConditionField_id, fk_CUB_sys_ConditionFieldType_id, fieldName, position) VALUES
+    (1, 1, 'firstname', 1), (2, 1, 'company', 2), (3, 1, 'postalcode', 3), (4, 1, 'city', 4);
+INSERT INTO _CUB_sys_ConditionField_Name (fk_CUB_sys_ConditionField_id, fk_CUB_Languages_id, name) VALUES
+    (1, 0, 'Vorname'), (1, 3, 'First name'), (2, 0, 'Firma'), (2, 3, 'Company'), (3, 0, 'PLZ'), (3, 3, 'Postal code'),
+    (4, 0, 'Ort'), (4, 3, 'City');
+INSERT INTO _CUB_sys_ConditionFunction (_CUB_sys_ConditionFunction_id, operator) VALUES (1, '='), (2, 'LIKE');
+INSERT INTO _CUB_sys_ConditionFunction_Name (fk_CUB_sys_ConditionFunction_id, fk_CUB_Languages_id, FunctionName) VALUES
+    (1, 0, 'ist gleich'), (1, 3, 'equals'), (2, 0, 'enthält'), (2, 3, 'contains');
+INSERT INTO _CUB_sys_ConditionFieldFunctionRelation (fk_CUB_sys_ConditionFieldType_id, fk_CUB_sys_ConditionFunction_id) VALUES (1, 1), (1, 2);
+-- the contact's Info tab (Info.aspx, shown where a page "ContactInfo" exists): its placeholders Left (activities, offers)
+-- and Right (orders, categories) with the info controls as the parts' templates
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('ContactInfoShowTab', '1');
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (10171, 'ContactInfo', 3, 'Kontaktinfo'),
+    (10172, 'Left', 4, 'Links'), (10173, 'Right', 4, 'Rechts'), (10174, 'activities', 4, 'Aktivitäten'),
+    (10175, 'categories', 4, 'Kategorien'), (10176, 'orders', 4, 'Bestellungen'),
+    (10177, 'offers', 4, 'Angebote');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (10172, 8, 0, '1'), (10173, 8, 0, '1'),
+    (10174, 4401, 0, '~/tool/address/infocontrols/activityinfo.ascx'),
+    (10175, 4401, 0, '~/tool/address/infocontrols/activitycategoriesinfo.ascx'),
+    (10176, 4401, 0, '~/tool/address/infocontrols/OrderInfo.ascx'), (10177, 4401, 0, '~/tool/address/infocontrols/OffertInfo.ascx');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (10171, 10172, 1, 3, 1), (10171, 10173, 1, 3, 2), (10172, 10174, 1, 3, 1), (10173, 10176, 1, 3, 1), (10173, 10175, 1, 3, 2),
+    (10172, 10177, 1, 3, 2);
+-- newsletters (class 23) name their selection definition in the property SelectDefReference; the additional selection
+-- (criteria) is on, and the administrator may define selections and change criteria (AdditionalSelection 2)
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (390, 'SelectDefReference');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (23, 390, 1, 1);
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('NLAdditionalSelection', '1');
+UPDATE CU_CONTACT SET SelectionDefinition = '1', AdditionalSelection = '2' WHERE contact_id = 1;
 -- end 001
 
 

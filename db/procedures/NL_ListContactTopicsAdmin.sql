@@ -6,4 +6,4 @@ SELECT ct.categories_topics_id, ct.fk_categories_id, ct.fk_topics_id, t.topics A
 FROM NL_CATEGORIES_TOPICS ct
     INNER JOIN NL_TOPICS t ON t.topics_id = ct.fk_topics_id AND t.fk_language_id = @language_id
     LEFT JOIN NL_CONTACT_CATEGORIES_TOPICS cct ON cct.fk_categories_topics_id = ct.categories_topics_id AND cct.fk_contact_id = @contact_id
-WHERE ct.status = 1 AND t.status = 1 ORDER BY ct.fk_categories_id, ct.position;
+WHERE ct.status = 1 ORDER BY ct.fk_categories_id, ct.position;

@@ -38,3 +38,62 @@ CREATE TABLE IF NOT EXISTS FORM_Base_FormIPRestriction (
     Ip NVARCHAR(50), IPFrom NVARCHAR(50), IPTo NVARCHAR(50), ValidFrom DATETIME, ValidTo DATETIME,
     Disabled BIT NOT NULL DEFAULT 0, Hide BIT NOT NULL DEFAULT 0, CreatedBy INT, Created DATETIME, ChangedBy INT, Changed DATETIME
 );
+-- Recipient selections: a selection definition (named per language) offers address fields (selectionfield_type 1,
+-- a condition field), categories and topics (2) and outbox templates (3) to the criteria of a newsletter.
+CREATE TABLE IF NOT EXISTS NL_SELECTION_DEFINITION (
+    nl_selection_definition_id INTEGER PRIMARY KEY AUTOINCREMENT, status BIT NOT NULL DEFAULT 1, hide BIT NOT NULL DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS NL_SELECTION_DEFINITION_NAME (
+    fk_nl_selection_definition_id INT NOT NULL, fk_CUB_Language_id INT NOT NULL, definition_name NVARCHAR(50),
+    PRIMARY KEY (fk_nl_selection_definition_id, fk_CUB_Language_id)
+);
+CREATE TABLE IF NOT EXISTS NL_SELECTION_DEFINITION_DETAIL (
+    nl_selection_definition_detail_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_nl_selection_definition_id INT NOT NULL,
+    selectionfield_type INT NOT NULL, fk_CUB_sys_ConditionField_id INT, fk_categories_id INT, fk_categories_topics_id INT,
+    fk_newsletterTemplate_id INT, status BIT NOT NULL DEFAULT 1, hide BIT NOT NULL DEFAULT 0
+);
+-- The fields a criterion tests (fieldName: the NL_CONTACT column of an address field), their types, and the
+-- functions (operator) each type offers; names per language.
+CREATE TABLE IF NOT EXISTS _CUB_sys_ConditionFieldType (_CUB_sys_ConditionFieldType_id INT NOT NULL PRIMARY KEY, TypeName NVARCHAR(50));
+CREATE TABLE IF NOT EXISTS _CUB_sys_ConditionField (
+    _CUB_sys_ConditionField_id INT NOT NULL PRIMARY KEY, fk_CUB_sys_ConditionFieldType_id INT NOT NULL, fieldName NVARCHAR(100),
+    tableName_DropdownValue NVARCHAR(100), status BIT NOT NULL DEFAULT 1, position INT DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS _CUB_sys_ConditionField_Name (
+    fk_CUB_sys_ConditionField_id INT NOT NULL, fk_CUB_Languages_id INT NOT NULL, name NVARCHAR(100),
+    PRIMARY KEY (fk_CUB_sys_ConditionField_id, fk_CUB_Languages_id)
+);
+CREATE TABLE IF NOT EXISTS _CUB_sys_ConditionFunction (
+    _CUB_sys_ConditionFunction_id INT NOT NULL PRIMARY KEY, operator NVARCHAR(20), status BIT NOT NULL DEFAULT 1
+);
+CREATE TABLE IF NOT EXISTS _CUB_sys_ConditionFunction_Name (
+    fk_CUB_sys_ConditionFunction_id INT NOT NULL, fk_CUB_Languages_id INT NOT NULL, FunctionName NVARCHAR(100),
+    PRIMARY KEY (fk_CUB_sys_ConditionFunction_id, fk_CUB_Languages_id)
+);
+CREATE TABLE IF NOT EXISTS _CUB_sys_ConditionFieldFunctionRelation (
+    fk_CUB_sys_ConditionFieldType_id INT NOT NULL, fk_CUB_sys_ConditionFunction_id INT NOT NULL, status BIT NOT NULL DEFAULT 1
+);
+-- A newsletter's criteria (NewsletterDefinitionSelection's rows, saved by NL_SelectionDefinition.saveFromJson):
+-- each row one condition in a panel (group) with its inner and outer AND (0) / OR (1); hidden rows are replaced ones.
+CREATE TABLE IF NOT EXISTS NL_OBJ_SelectionDefinition (
+    nl_OBJ_SelectionDefinition_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_obj_id_Newsletter INT, fk_NL_SELECTION_DEFINITION_id INT,
+    Position_Id INT, Hide BIT NOT NULL DEFAULT 0, ConditionInPanel INT, ConditionOutPanel INT, fk_categories_id INT,
+    fk_categories_topics_id INT, fk_CUB_sys_ConditionField_id INT, fk_CUB_sys_ConditionFunction_id INT,
+    fk_obj_id_NewsletterOutbox INT, fk_obj_id_NewsletterTemplate INT, Panel_Id INT, Panel_Id_Parent INT,
+    searchValue_number FLOAT, searchValue_Text NVARCHAR(500), searchValue_Date DATETIME, Selectionfield_type INT,
+    fk_newsletter_id INT, fk_obj_link_id INT
+);
+-- The AND (1) / OR (0) between a newsletter's categories (ObjCategories' dimension relation).
+CREATE TABLE IF NOT EXISTS NL_OBJ_CATEGORIES (
+    fk_obj_id INT NOT NULL, fk_categories_id INT NOT NULL, AndCondition INT NOT NULL DEFAULT 0, PRIMARY KEY (fk_obj_id, fk_categories_id)
+);
+-- The subscribe and unsubscribe records of a contact's topics (who, when, through which form or delivery; the
+-- contact's and the object's category screens write them, their topics' dates are shown from them).
+CREATE TABLE IF NOT EXISTS NL_CATEGORIES_TOPICS_SUBSCRIBE (
+    fk_categories_topics_id INT, fk_contact_id INT, fk_delivery_id INT, created DATETIME DEFAULT CURRENT_TIMESTAMP, status INT,
+    fk_form_id INT, fk_form_type_id INT, fk_subscribeStatus_id INT, valid_from DATETIME, valid_to DATETIME
+);
+CREATE TABLE IF NOT EXISTS NL_CATEGORIES_TOPICS_UNSUBSCRIBE (
+    fk_categories_topics_id INT, fk_contact_id INT, fk_delivery_id INT, created DATETIME DEFAULT CURRENT_TIMESTAMP, status INT,
+    fk_form_id INT, fk_form_type_id INT, fk_subscribeStatus_id INT, valid_from DATETIME, valid_to DATETIME
+);

@@ -57,11 +57,11 @@ CREATE TABLE IF NOT EXISTS _CUB_log_NL_CONTACT (
 -- (categories_topics_id is the "cattop" id the forms post as CatTopicID).
 CREATE TABLE IF NOT EXISTS NL_CATEGORIES (
     categories_id INT NOT NULL, fk_language_id INT NOT NULL, categories NVARCHAR(100), description NVARCHAR(1000),
-    type INT DEFAULT 1, status INT DEFAULT 1, position INT DEFAULT 0, PRIMARY KEY (categories_id, fk_language_id)
+    type INT DEFAULT 1, status INT DEFAULT 1, position INT DEFAULT 0, ToConfirm BIT DEFAULT 0, PRIMARY KEY (categories_id, fk_language_id)
 );
 CREATE TABLE IF NOT EXISTS NL_TOPICS (
     topics_id INT NOT NULL, fk_language_id INT NOT NULL, topics NVARCHAR(100), smsrecipient BIT DEFAULT 0,
-    status INT DEFAULT 1, position INT DEFAULT 0, PRIMARY KEY (topics_id, fk_language_id)
+    position INT DEFAULT 0, text NVARCHAR(4000), PRIMARY KEY (topics_id, fk_language_id)
 );
 CREATE TABLE IF NOT EXISTS NL_CATEGORIES_TOPICS (
     categories_topics_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_categories_id INT NOT NULL, fk_topics_id INT,
@@ -72,7 +72,7 @@ CREATE TABLE IF NOT EXISTS NL_CATEGORIES_TOPICS (
 CREATE TABLE IF NOT EXISTS NL_OBJ_CATEGORIES_TOPICS (
     fk_obj_id INT NOT NULL, fk_categories_topics_id INT NOT NULL, checked BIT NOT NULL DEFAULT 1, visible BIT NOT NULL DEFAULT 1,
     mandatory BIT NOT NULL DEFAULT 0, LockVisibleForEditor BIT NOT NULL DEFAULT 0, PasswordCheck BIT NOT NULL DEFAULT 0,
-    LoginCheck BIT NOT NULL DEFAULT 0, PRIMARY KEY (fk_obj_id, fk_categories_topics_id)
+    LoginCheck BIT NOT NULL DEFAULT 0, OrCondition BIT NOT NULL DEFAULT 0, PRIMARY KEY (fk_obj_id, fk_categories_topics_id)
 );
 -- A contact's subscriptions: checked 1 subscribed, 0 unsubscribed or waiting for the double opt-in.
 CREATE TABLE IF NOT EXISTS NL_CONTACT_CATEGORIES_TOPICS (
@@ -93,9 +93,11 @@ CREATE TABLE IF NOT EXISTS NL_RELATION (
     PRIMARY KEY (parent_contact_id, child_contact_id)
 );
 
--- Public access hash of a contact (ContactHashUtility.Generate, udsp_CONT_Get_By_HashIP).
+-- Public access hash of a contact (ContactHashUtility.Generate, udsp_CONT_Get_By_HashIP), and the form it came through
+-- (Contact.GetFormIdByHash: the public ContactOverview shows that form's fields).
 CREATE TABLE IF NOT EXISTS CONT_Data_ContactPublicAccessHash (
-    fk_contact_id INT NOT NULL PRIMARY KEY, Hash NVARCHAR(64) NOT NULL, created DATETIME DEFAULT CURRENT_TIMESTAMP
+    fk_CONT_Data_Contact_id INT NOT NULL PRIMARY KEY, Hash NVARCHAR(64) NOT NULL, created DATETIME DEFAULT CURRENT_TIMESTAMP,
+    fk_FORM_Base_Form_id INT, Hide BIT NOT NULL DEFAULT 0
 );
 
 -- The lookup lists of the contact forms' drop-downs, one row per id and language (LoadableList reads them with
@@ -108,7 +110,8 @@ CREATE TABLE IF NOT EXISTS NL_SALUTATION (
 );
 CREATE TABLE IF NOT EXISTS NL_SALUTATIONLONG (
     salutationLong_id INT NOT NULL, fk_language_id INT NOT NULL, salutationLong NVARCHAR(100), salutationLongX NVARCHAR(100),
-    salutationLong_text NVARCHAR(200), fk_sex_id INT DEFAULT 0, status INT DEFAULT 1, PRIMARY KEY (salutationLong_id, fk_language_id)
+    salutationLong_text NVARCHAR(200), fk_sex_id INT DEFAULT 0, status INT DEFAULT 1, salutationLongName BIT DEFAULT 0,
+    PRIMARY KEY (salutationLong_id, fk_language_id)
 );
 CREATE TABLE IF NOT EXISTS NL_TITLE (
     title_id INT NOT NULL, fk_language_id INT NOT NULL, title NVARCHAR(50), status INT DEFAULT 1,

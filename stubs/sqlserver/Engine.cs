@@ -308,9 +308,29 @@ namespace SqlServerStandIn
         static readonly HashSet<string> ChainBreak = new HashSet<string>(StringComparer.OrdinalIgnoreCase)
             { ",", "AS", "FROM", "WHERE", "AND", "OR", "THEN", "ELSE", "WHEN", "END", "SELECT", "SET", "VALUES", "ON", "ORDER", "GROUP", "=", "<", ">", "<>", "<=", ">=", "!=", ";", "LIKE", "IN", "BY", "CASE", "HAVING", "UNION" };
 
+        /// <summary>SQL Server orders by a select-list column's name before the tables' columns ("SELECT a.id ... JOIN b ...
+        /// ORDER BY id"); SQLite finds such a name ambiguous: an unaliased "x.name" of a select list is given "AS name".</summary>
+        static List<Tok> SelectAliases(List<Tok> t)
+        {
+            if (!t.Any(x => x.Is("ORDER"))) return t;
+            var o = new List<Tok>(); var inList = new Stack<bool>(); bool list = false;
+            for (int i = 0; i < t.Count; i++)
+            {
+                var x = t[i]; o.Add(x);
+                if (x.S == "(") { inList.Push(list); list = false; continue; }
+                if (x.S == ")") { list = inList.Count > 0 && inList.Pop(); continue; }
+                if (x.Is("SELECT")) list = true; else if (x.Is("FROM") || x.Is("INTO")) list = false;
+                if (list && x.Kind == K.Word && i + 3 < t.Count && t[i + 1].S == "." && t[i + 2].Kind == K.Word && (t[i + 3].S == "," || t[i + 3].Is("FROM"))
+                    && i > 0 && (t[i - 1].S == "," || t[i - 1].Is("SELECT") || t[i - 1].Is("DISTINCT")))
+                { o.Add(t[i + 1]); o.Add(t[i + 2]); o.Add(new Tok(K.Word, "AS")); o.Add(t[i + 2]); i += 2; }
+            }
+            return o;
+        }
+
         /// <summary>TOP n to LIMIT n, dbo. dropped, + beside a string literal to ||, T-SQL calls to SQLite functions, @@ variables.</summary>
         List<Tok> Translate(List<Tok> t)
         {
+            t = SelectAliases(t);
             var o = new List<Tok>(); var limits = new Stack<(int Depth, List<Tok> Limit)>();
             var plus = new Dictionary<int, (List<int> At, bool Concat)>(); int depth = 0;
             void Flush(int d) { if (plus.TryGetValue(d, out var p)) { if (p.Concat) foreach (var k in p.At) o[k] = new Tok(K.Op, "||"); plus.Remove(d); } }
@@ -362,6 +382,7 @@ namespace SqlServerStandIn
                     if (funcs.TryGetValue(x.S.Trim('[', ']'), out var fn)) { i = Inline(t, i, fn, o); continue; }
                     if (up == "ISNULL") x = new Tok(K.Word, "IFNULL");
                     else if (up == "SCOPE_IDENTITY") x = new Tok(K.Word, "last_insert_rowid");
+                    else if (up == "LEFT" || up == "RIGHT") x = new Tok(K.Word, "T_" + up);
                     else if ((up == "DATEADD" || up == "DATEDIFF" || up == "DATEPART" || up == "DATENAME") && i + 2 < t.Count && t[i + 2].Kind == K.Word)
                     { o.Add(x); o.Add(next); o.Add(new Tok(K.Str, "'" + t[i + 2].S.Trim('[', ']') + "'")); i += 2; depth++; continue; }
                     else if (up == "CONVERT")

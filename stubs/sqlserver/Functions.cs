@@ -27,6 +27,9 @@ namespace SqlServerStandIn
             c.CreateFunction("DATEPART", (string p, object d) => Null(d) ? null : (object)Part(p, Conv.ToDate(d)));
             c.CreateFunction("DATEADD", (string p, object n, object d) => Null(n) || Null(d) ? null : Date(Add(p, Conv.ToDate(d), Conv.ToLong(n))));
             c.CreateFunction("DATEDIFF", (string p, object a, object b) => Null(a) || Null(b) ? null : (object)Diff(p, Conv.ToDate(a), Conv.ToDate(b)));
+            // LEFT(s, n) and RIGHT(s, n) (SQLite reads LEFT and RIGHT as join words: the batch names them T_LEFT, T_RIGHT)
+            c.CreateFunction("T_LEFT", (object s, object n) => Null(s) || Null(n) ? null : (object)Conv.ToStr(s).Substring(0, (int)Math.Min(Conv.ToStr(s).Length, Math.Max(0, Conv.ToLong(n)))));
+            c.CreateFunction("T_RIGHT", (object s, object n) => Null(s) || Null(n) ? null : (object)Conv.ToStr(s).Substring(Conv.ToStr(s).Length - (int)Math.Min(Conv.ToStr(s).Length, Math.Max(0, Conv.ToLong(n)))));
             c.CreateFunction("CONVERT", (object[] a) => Convert((string)a[0], a[1], a.Length > 2 && !Null(a[2]) ? (int)Conv.ToLong(a[2]) : 0));
         }
 
@@ -88,7 +91,7 @@ namespace SqlServerStandIn
 
         static readonly Dictionary<int, string> Styles = new Dictionary<int, string> {
             { 101, "MM/dd/yyyy" }, { 103, "dd/MM/yyyy" }, { 104, "dd.MM.yyyy" }, { 105, "dd-MM-yyyy" }, { 108, "HH:mm:ss" },
-            { 112, "yyyyMMdd" }, { 120, "yyyy-MM-dd HH:mm:ss" }, { 126, "yyyy-MM-ddTHH:mm:ss.fff" } };
+            { 13, "dd MMM yyyy HH:mm:ss:fff" }, { 112, "yyyyMMdd" }, { 120, "yyyy-MM-dd HH:mm:ss" }, { 126, "yyyy-MM-ddTHH:mm:ss.fff" } };
 
         /// <summary>CONVERT(type, value[, style]) for the types and date styles the SQL uses.</summary>
         static object Convert(string type, object v, int style)

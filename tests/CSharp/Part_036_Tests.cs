@@ -80,7 +80,7 @@ namespace Tests
             Assert.NotEqual("", loaded.Code);
 
             // the public hash made on save finds the contact again (Contact.SearchByHashValue, ::1 counts as 127.0.0.1)
-            string hash = Convert.ToString(Scalar("SELECT Hash FROM CONT_Data_ContactPublicAccessHash WHERE fk_contact_id = @id", new SqlParameter("@id", int.Parse(id))));
+            string hash = Convert.ToString(Scalar("SELECT Hash FROM CONT_Data_ContactPublicAccessHash WHERE fk_CONT_Data_Contact_id = @id", new SqlParameter("@id", int.Parse(id))));
             var byHash = new Contact();
             byHash.SearchByHashValue(hash, "::1");
             Assert.Equal(id, byHash.ContactID);

@@ -1,0 +1,56 @@
+-- udsp_NL_GetTotalContacts(@Obj_id, @nl_selection_definition_id, @language_id, @RoleId) (001 ObjCategories' recipient
+-- numbers): the contacts of the language subscribed to a topic the object offers (to one of each of its categories
+-- where NL_OBJ_CATEGORIES says AND) that meet its criteria (NL_OBJ_SelectionDefinition): an address field
+-- (selectionfield type 1) equal to / containing the value, a topic or category subscribed (2); within a panel the rows
+-- joined by its ConditionInPanel, the panels by ConditionOutPanel (0 AND, 1 OR): with OR one panel must hold, with AND
+-- none may fail.
+SELECT COUNT(*) FROM NL_CONTACT c
+WHERE c.fk_language_id = @language_id
+  AND EXISTS (SELECT 1 FROM NL_CONTACT_CATEGORIES_TOPICS cct INNER JOIN NL_OBJ_CATEGORIES_TOPICS o
+        ON o.fk_categories_topics_id = cct.fk_categories_topics_id AND o.fk_obj_id = @Obj_id AND o.checked = 1
+      WHERE cct.fk_contact_id = c.contact_id AND cct.checked = 1)
+  AND NOT EXISTS (SELECT 1 FROM NL_OBJ_CATEGORIES oc INNER JOIN NL_CATEGORIES_TOPICS ct ON ct.fk_categories_id = oc.fk_categories_id
+        INNER JOIN NL_OBJ_CATEGORIES_TOPICS o ON o.fk_categories_topics_id = ct.categories_topics_id AND o.fk_obj_id = @Obj_id AND o.checked = 1
+      WHERE oc.fk_obj_id = @Obj_id AND oc.AndCondition = 1 AND NOT EXISTS (SELECT 1 FROM NL_CONTACT_CATEGORIES_TOPICS cct
+        INNER JOIN NL_CATEGORIES_TOPICS ct2 ON ct2.categories_topics_id = cct.fk_categories_topics_id
+        INNER JOIN NL_OBJ_CATEGORIES_TOPICS o2 ON o2.fk_categories_topics_id = ct2.categories_topics_id AND o2.fk_obj_id = @Obj_id AND o2.checked = 1
+        WHERE cct.fk_contact_id = c.contact_id AND cct.checked = 1 AND ct2.fk_categories_id = oc.fk_categories_id))
+  AND CASE WHEN (SELECT MAX(COALESCE(ConditionOutPanel, 0)) FROM NL_OBJ_SelectionDefinition WHERE fk_obj_id_Newsletter = @Obj_id AND Hide = 0) = 1
+    THEN EXISTS (SELECT 1 FROM NL_OBJ_SelectionDefinition s
+        LEFT JOIN _CUB_sys_ConditionField f ON f._CUB_sys_ConditionField_id = s.fk_CUB_sys_ConditionField_id
+        LEFT JOIN _CUB_sys_ConditionFunction fn ON fn._CUB_sys_ConditionFunction_id = s.fk_CUB_sys_ConditionFunction_id
+        WHERE s.fk_obj_id_Newsletter = @Obj_id AND s.Hide = 0 GROUP BY s.Panel_Id
+        HAVING SUM((CASE s.Selectionfield_type
+            WHEN 1 THEN COALESCE(CASE f.fieldName WHEN 'firstname' THEN c.firstname WHEN 'surname' THEN c.surname WHEN 'company' THEN c.company
+                WHEN 'postalcode' THEN c.postalcode WHEN 'city' THEN c.city WHEN 'email' THEN c.email END, '')
+                LIKE (CASE WHEN fn.operator = 'LIKE' THEN '%' || s.searchValue_Text || '%' ELSE s.searchValue_Text END)
+            WHEN 2 THEN EXISTS (SELECT 1 FROM NL_CONTACT_CATEGORIES_TOPICS cct INNER JOIN NL_CATEGORIES_TOPICS ct ON ct.categories_topics_id = cct.fk_categories_topics_id
+                WHERE cct.fk_contact_id = c.contact_id AND cct.checked = 1 AND (ct.categories_topics_id = s.fk_categories_topics_id
+                OR (COALESCE(s.fk_categories_topics_id, 0) = 0 AND ct.fk_categories_id = s.fk_categories_id)))
+            ELSE 0 END)) > 0 AND (MAX(COALESCE(s.ConditionInPanel, 0)) = 1 OR SUM((CASE s.Selectionfield_type
+            WHEN 1 THEN COALESCE(CASE f.fieldName WHEN 'firstname' THEN c.firstname WHEN 'surname' THEN c.surname WHEN 'company' THEN c.company
+                WHEN 'postalcode' THEN c.postalcode WHEN 'city' THEN c.city WHEN 'email' THEN c.email END, '')
+                LIKE (CASE WHEN fn.operator = 'LIKE' THEN '%' || s.searchValue_Text || '%' ELSE s.searchValue_Text END)
+            WHEN 2 THEN EXISTS (SELECT 1 FROM NL_CONTACT_CATEGORIES_TOPICS cct INNER JOIN NL_CATEGORIES_TOPICS ct ON ct.categories_topics_id = cct.fk_categories_topics_id
+                WHERE cct.fk_contact_id = c.contact_id AND cct.checked = 1 AND (ct.categories_topics_id = s.fk_categories_topics_id
+                OR (COALESCE(s.fk_categories_topics_id, 0) = 0 AND ct.fk_categories_id = s.fk_categories_id)))
+            ELSE 0 END)) = COUNT(*)))
+    ELSE NOT EXISTS (SELECT 1 FROM NL_OBJ_SelectionDefinition s
+        LEFT JOIN _CUB_sys_ConditionField f ON f._CUB_sys_ConditionField_id = s.fk_CUB_sys_ConditionField_id
+        LEFT JOIN _CUB_sys_ConditionFunction fn ON fn._CUB_sys_ConditionFunction_id = s.fk_CUB_sys_ConditionFunction_id
+        WHERE s.fk_obj_id_Newsletter = @Obj_id AND s.Hide = 0 GROUP BY s.Panel_Id
+        HAVING NOT (SUM((CASE s.Selectionfield_type
+            WHEN 1 THEN COALESCE(CASE f.fieldName WHEN 'firstname' THEN c.firstname WHEN 'surname' THEN c.surname WHEN 'company' THEN c.company
+                WHEN 'postalcode' THEN c.postalcode WHEN 'city' THEN c.city WHEN 'email' THEN c.email END, '')
+                LIKE (CASE WHEN fn.operator = 'LIKE' THEN '%' || s.searchValue_Text || '%' ELSE s.searchValue_Text END)
+            WHEN 2 THEN EXISTS (SELECT 1 FROM NL_CONTACT_CATEGORIES_TOPICS cct INNER JOIN NL_CATEGORIES_TOPICS ct ON ct.categories_topics_id = cct.fk_categories_topics_id
+                WHERE cct.fk_contact_id = c.contact_id AND cct.checked = 1 AND (ct.categories_topics_id = s.fk_categories_topics_id
+                OR (COALESCE(s.fk_categories_topics_id, 0) = 0 AND ct.fk_categories_id = s.fk_categories_id)))
+            ELSE 0 END)) > 0 AND (MAX(COALESCE(s.ConditionInPanel, 0)) = 1 OR SUM((CASE s.Selectionfield_type
+            WHEN 1 THEN COALESCE(CASE f.fieldName WHEN 'firstname' THEN c.firstname WHEN 'surname' THEN c.surname WHEN 'company' THEN c.company
+                WHEN 'postalcode' THEN c.postalcode WHEN 'city' THEN c.city WHEN 'email' THEN c.email END, '')
+                LIKE (CASE WHEN fn.operator = 'LIKE' THEN '%' || s.searchValue_Text || '%' ELSE s.searchValue_Text END)
+            WHEN 2 THEN EXISTS (SELECT 1 FROM NL_CONTACT_CATEGORIES_TOPICS cct INNER JOIN NL_CATEGORIES_TOPICS ct ON ct.categories_topics_id = cct.fk_categories_topics_id
+                WHERE cct.fk_contact_id = c.contact_id AND cct.checked = 1 AND (ct.categories_topics_id = s.fk_categories_topics_id
+                OR (COALESCE(s.fk_categories_topics_id, 0) = 0 AND ct.fk_categories_id = s.fk_categories_id)))
+            ELSE 0 END)) = COUNT(*)))) END;

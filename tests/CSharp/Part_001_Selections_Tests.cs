@@ -1,0 +1,155 @@
+using System;
+using System.Collections.Generic;
+using System.Net;
+using System.Net.Http;
+using System.Text;
+using Xunit;
+using static Tests.Site;
+
+namespace Tests
+{
+    /// <summary>001 Contact: a selection basis (SelectionFieldDefinition with SelectionBasisControl, the list SelectionDefinition),
+    /// a newsletter's categories and criteria (ObjCategories with NewsletterCategories and NewsletterDefinitionSelection), the
+    /// contact's Info and newsletter tabs and a form's mandatory categories, as the administrator under /ContentUpdate/tool/address/.
+    /// Seed (db/seed.sql, 001, 036): the address fields Vorname, Firma, PLZ, Ort; Anna (German) reads Produkte, Ben (English) Messen.</summary>
+    public class Part_001_Selections_Tests
+    {
+        const string Address = "ContentUpdate/tool/address/";
+        const string NewDefinition = Address + "SelectionFieldDefinition.aspx?lang=0&definitionID=0&isAdminMode=0";
+
+        // one criterion as the newsletter's selection script posts it: a base64 JSON row, "status":"new" for a new one
+        static string Criterion(int newsletter, int definition, string field, string text)
+        {
+            string json = "{\"nl_OBJ_SelectionDefinition_id\":\"null\",\"fk_obj_id_Newsletter\":\"" + newsletter + "\",\"fk_NL_SELECTION_DEFINITION_id\":\"" +
+                definition + "\",\"Position_Id\":\"1\",\"Hide\":\"0\",\"ConditionInPanel\":\"0\",\"ConditionOutPanel\":\"0\",\"fk_categories_id\":\"null\"," +
+                "\"fk_categories_topics_id\":\"null\",\"fk_CUB_sys_ConditionField_id\":\"" + field + "\",\"fk_CUB_sys_ConditionFunction_id\":\"1\"," +
+                "\"fk_obj_id_NewsletterOutbox\":\"null\",\"fk_obj_id_NewsletterTemplate\":\"null\",\"Panel_Id\":\"1\",\"Panel_Id_Parent\":\"0\"," +
+                "\"searchValue_number\":\"null\",\"searchValue_Text\":\"" + text + "\",\"searchValue_Date\":\"null\",\"Selectionfield_type\":\"1\"," +
+                "\"fk_newsletter_id\":\"null\",\"fk_obj_link_id\":\"null\",\"status\":\"new\"}";
+            return Convert.ToBase64String(Encoding.UTF8.GetBytes(json)) + "##";
+        }
+
+        [Fact]
+        public void SelectionWithCriteriaPicksTheRightContacts()
+        {
+            string name = Unique("Sel");
+            using (var client = Admin())
+            {
+                // a selection basis offering the first address field (Vorname) and the topic Produkte (1|1); a blank name is refused
+                Assert.Equal(HttpStatusCode.OK, PostBack(client, NewDefinition, "AddressControl1$txtDefinitionName", " ", "AddressControl1$btnSave", "x").StatusCode);
+                var saved = PostBack(client, NewDefinition, "AddressControl1$txtDefinitionName", name, "AddressControl1$chkStatus", "on",
+                    "AddressControl1$repAddressField$ctl00$chkField", "on", "AddressControl1$repCategories$ctl01$chkId", "on", "AddressControl1$btnSave", "x");
+                Assert.Equal(HttpStatusCode.Found, saved.StatusCode);
+                int definition = Convert.ToInt32(Scalar("SELECT fk_nl_selection_definition_id FROM NL_SELECTION_DEFINITION_NAME WHERE definition_name = @n", "@n", name));
+                Assert.Equal(2L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM NL_SELECTION_DEFINITION_DETAIL WHERE fk_nl_selection_definition_id = @d AND status = 1 " +
+                    "AND (selectionfield_type = 1 AND fk_CUB_sys_ConditionField_id = 1 OR selectionfield_type = 2 AND fk_categories_topics_id = 1)", "@d", definition)));
+                Assert.Contains(name, Html(client.GetAsync(Address + "SelectionDefinition.aspx?lang=0").Result));
+
+                // a German and English newsletter on that basis, offering the topics Produkte and Messen
+                int newsletter = NewObj(Unique("Newsletter"), 23, 2);
+                Scalar("INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (@o, 0), (@o, 3)", "@o", newsletter);
+                SetProperty(newsletter, "SelectDefReference", definition.ToString());
+                string admin = Address + "objcategoriesadminform.aspx?type=1&obj_id=" + newsletter, url = "ContentUpdate/tool/Address/ObjCategories.aspx?obj_id=" + newsletter;
+                var f = Fields(Html(client.GetAsync(admin).Result));
+                f["save"] = "true";
+                f["catcontrol1$Category$ctl00$TopicGrid$ctl01$CatTopicVisibleID"] = "1";
+                f["catcontrol1$Category$ctl01$TopicGrid$ctl01$CatTopicVisibleID"] = "2";
+                Assert.Equal(HttpStatusCode.OK, client.PostAsync(admin, new FormUrlEncodedContent(f)).Result.StatusCode);
+
+                // the criterion's dialog (a new one in group 1): "Vorname ist gleich Anna" handed back to the script; no value is refused
+                string dialog = Address + "SelectionCriteria.aspx?isnew=true&values=0|0|null|null|null|null|" + definition + "|" + newsletter +
+                    "|null|null|0|null|1|0|1|null||null|1|null|null|";
+                Assert.DoesNotContain("values.searchValue_Text", Html(PostBack(client, dialog, "txtAddressValue", "", "btnSave", "x")));
+                string back = Html(PostBack(client, dialog, "txtAddressValue", "Anna", "btnSave", "x"));
+                Assert.Contains("values.fk_CUB_sys_ConditionField_id= \"1\"; \nvalues.fk_CUB_sys_ConditionFunction_id= \"1\"", back);
+                Assert.Contains("values.searchValue_Text= \"Anna\"", back);
+                // both topics chosen with that criterion, and one with no field, which is not saved
+                Assert.Equal(HttpStatusCode.OK, PostBack(client, url, "save", "true", "CatTopicID", "1,2",
+                    "newsletterDefinition$criteriaValues", Criterion(newsletter, definition, "1", "Anna") + Criterion(newsletter, definition, "null", ""), "SaveButton", "x").StatusCode);
+                Assert.Equal("Anna", Scalar("SELECT searchValue_Text FROM NL_OBJ_SelectionDefinition WHERE fk_obj_id_Newsletter = @o AND Hide = 0 " +
+                    "AND fk_CUB_sys_ConditionField_id = 1 AND fk_NL_SELECTION_DEFINITION_id = @d", "@o", newsletter, "@d", definition));
+                Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM NL_OBJ_SelectionDefinition WHERE fk_obj_id_Newsletter = @o", "@o", newsletter)));
+                Assert.Equal(2L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM NL_OBJ_CATEGORIES_TOPICS WHERE fk_obj_id = @o AND checked = 1 " +
+                    "AND fk_categories_topics_id IN (1, 2)", "@o", newsletter)));
+                string page = Html(client.GetAsync(url).Result);
+                // the numbers of recipients: the German and the English subscribers of Produkte or Messen called Anna (the seed's Anna
+                // and those other tests register), not Ben (Messen) nor the other German subscribers
+                foreach (var lang in new[] { "DEU", "ENG" })
+                {
+                    long annas = Convert.ToInt64(Scalar("SELECT COUNT(*) FROM NL_CONTACT c WHERE c.firstname = 'Anna' AND c.fk_language_id = @l AND EXISTS (SELECT 1 " +
+                        "FROM NL_CONTACT_CATEGORIES_TOPICS t WHERE t.fk_contact_id = c.contact_id AND t.checked = 1 AND t.fk_categories_topics_id IN (1, 2))", "@l", lang == "DEU" ? 0 : 3));
+                    Assert.Matches("\\(" + lang + "\\)</span> <span class='number'>&nbsp;" + annas + "&nbsp;", page);
+                }
+                Assert.Matches("\\(DEU\\)</span> <span class='number'>&nbsp;[1-9]", page);
+                Assert.Contains("\"searchValue_Text\":\"Anna\"", page);
+            }
+        }
+
+        // the Info page after the "new" image button of its part (ctl01 activities, ctl02 offers) is pressed
+        static Dictionary<string, string> New(HttpClient client, string url, string part)
+        {
+            var f = Fields(Html(client.GetAsync(url).Result));
+            f[part + "$NewImageButton.x"] = "1";
+            f[part + "$NewImageButton.y"] = "1";
+            return Fields(Html(client.PostAsync(url, new FormUrlEncodedContent(f)).Result));
+        }
+
+        [Fact]
+        public void ActivityAndOfferEnteredOnTheInfoTabShowThereWithOrdersAndTopics()
+        {
+            // the seeded CU page "ContactInfo" (10171): activities and offers left, orders and topics right; Carla (101) has order 101
+            string url = Address + "Info.aspx?ContactID=101&page_ID=10171", notice = Unique("Anruf "), offer = Unique("Angebot ");
+            using (var client = Admin())
+            {
+                var f = New(client, url, "ctl01");
+                f["ctl01$ActivityGrid$ctl02$NoticeTextBox"] = notice;
+                f["ctl01$ActivityGrid$ctl02$ActivityTypeDropDown"] = "1";
+                f["ctl01$ActivityGrid$ctl02$UpdateButton"] = "Speichern";
+                Assert.Contains("<td>" + notice + "</td>", Html(client.PostAsync(url, new FormUrlEncodedContent(f)).Result));
+                Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT fk_activitytype_id FROM CR_ACTIVITY WHERE notice = @n AND fk_contact_id = 101", "@n", notice)));
+
+                f = New(client, url, "ctl02");
+                f["ctl02$NoticeTextBox"] = offer;
+                f["ctl02$Expenses1TextBox"] = "900";
+                f["ctl02$SaveButton"] = "Speichern";
+                Assert.Equal(HttpStatusCode.OK, client.PostAsync(url, new FormUrlEncodedContent(f)).Result.StatusCode);
+                Assert.Equal(900L, Convert.ToInt64(Scalar("SELECT licencefee FROM CR_OFFER WHERE notice = @n AND fk_contact_id = 101", "@n", offer)));
+
+                string info = Html(client.GetAsync(url).Result);
+                Assert.Contains("<td>" + notice + "</td>", info);
+                Assert.Contains(offer, info);
+                Assert.Contains("id=\"ctl03_OrderGrid\"", info);
+                Assert.Contains("<td>101</td>", info);
+                // another contact's Info tab shows neither
+                Assert.DoesNotContain(notice, Html(client.GetAsync(Address + "Info.aspx?ContactID=1&page_ID=10171").Result));
+            }
+        }
+
+        [Fact]
+        public void NewsletterTabListsTheDeliveriesSentToTheContactByType()
+        {
+            // a newsletter delivery sent to Carla (101) and opened (the send task's and the tracking's rows)
+            string title = Unique("Herbst ");
+            int newsletter = NewObj(Unique("Newsletter"), 23, 2);
+            int delivery = NewId("INSERT INTO NL_DELIVERY (newsletterdelivery_id, newsletter_id, fk_language_id, obj_type, Titel) VALUES (@o, @o, 0, 23, @t)",
+                "@o", newsletter, "@t", title);
+            Scalar("INSERT INTO NL_DELIVERY_CONTACT (fk_delivery_id, fk_contact_id, status) VALUES (@d, 101, 1); " +
+                "INSERT INTO NL_DELIVERY_OPEN (fk_newsletterdelivery_id, fk_contact_id) VALUES (@o, 101)", "@d", delivery, "@o", newsletter);
+            string url = Address + "activity.aspx?ContactID=101&tb=3";
+            using (var client = Admin())
+            {
+                Assert.Contains(">" + title + "</span>", Html(PostBack(client, url, "NewsletterOverview1$ddl_type", "1", "__EVENTTARGET", "NewsletterOverview1$ddl_type")));
+                Assert.DoesNotContain(title, Html(PostBack(client, url, "NewsletterOverview1$ddl_type", "0", "__EVENTTARGET", "NewsletterOverview1$ddl_type")));
+            }
+        }
+
+        [Fact]
+        public void MandatoryCategoriesOfAFormAreListed()
+        {
+            // topic "Seminare" (3) made mandatory on form 2 when its fields 2 and 3 are filled; the list names it
+            Scalar("INSERT INTO NL_CATEGORIES_MANDATORY_FORMFIELD (fk_categories_topics_id, fk_form_id, formfield_ids) VALUES (3, 2, '2,3')");
+            using (var client = Admin())
+                Assert.Contains("Seminare", Html(client.GetAsync(Address + "FormCategoriesMandatory.aspx?form=2").Result));
+        }
+    }
+}
