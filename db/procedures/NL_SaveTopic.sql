@@ -2,13 +2,13 @@
 -- 001's TopicAdmin: a topic's name, text and state in a language, and its place in the category (under a parent topic).
 IF EXISTS (SELECT 1 FROM NL_TOPICS WHERE topics_id = @topics_id AND fk_language_id = @fk_language_id)
 BEGIN
-    UPDATE NL_TOPICS SET topics = @name, status = @status, text = @text, showtext = IFNULL(@ShowText, 0), position = IFNULL(@position, 0)
+    UPDATE NL_TOPICS SET topics = @name, text = @text, showtext = IFNULL(@ShowText, 0), position = IFNULL(@position, 0)
     WHERE topics_id = @topics_id AND fk_language_id = @fk_language_id;
 END
 ELSE
 BEGIN
-    INSERT INTO NL_TOPICS (topics_id, fk_language_id, topics, status, text, showtext, position)
-    VALUES (@topics_id, @fk_language_id, @name, @status, @text, IFNULL(@ShowText, 0), IFNULL(@position, 0));
+    INSERT INTO NL_TOPICS (topics_id, fk_language_id, topics, text, showtext, position)
+    VALUES (@topics_id, @fk_language_id, @name, @text, IFNULL(@ShowText, 0), IFNULL(@position, 0));
 END
 IF EXISTS (SELECT 1 FROM NL_CATEGORIES_TOPICS WHERE fk_categories_id = @categories_id AND fk_topics_id = @topics_id)
 BEGIN
