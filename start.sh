@@ -31,8 +31,9 @@ done
 # the back end's uploads under the template path /ContentUpdate/files/ are the public site's /files/ (its Server.MapPath
 # maps no path of another application)
 mkdir -p $RUN/sites/ContentUpdate/files && ln -s ../ContentUpdate/files $RUN/sites/root/files
-# the web's image folder (CU setting ImageFolder) and the folder of the FTP uploads (FileFtpPath)
-mkdir -p $RUN/sites/root/templates/images $RUN/ftp
+# the web's image folder (CU setting ImageFolder), the folder of the FTP uploads (FileFtpPath) and the newsletters'
+# attachments (NLAttachementPath)
+mkdir -p $RUN/sites/root/templates/images $RUN/ftp $RUN/sites/root/mail/attachement
 # each MVC application keeps its own controllers: the other's would be scanned by its area and controller registration
 rm -f $RUN/sites/Survey/bin/RenmenexContentPropertyWeb.dll $RUN/sites/ContentProperty/bin/RenmenexSurveyManagementUI.dll
 set -f

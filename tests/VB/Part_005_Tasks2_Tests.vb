@@ -254,7 +254,7 @@ Public Class Part_005_Tasks2_Tests
             Assert.Equal("Neuigkeiten news@example.com 0|(TEST) Neuigkeiten news@example.com 1", Scalar("SELECT group_concat(titel || ' ' || sender || ' ' || test, '|') " & deliveries, New SqlParameter("@o", newsletters(0))))
             Assert.Equal("1 3", Scalar("SELECT group_concat(fk_contact_id, ' ') FROM NL_DELIVERY_CONTACT WHERE fk_contact_id IN (1, 2, 3) AND fk_delivery_id = (SELECT MIN(delivery_id) " & deliveries & ")", New SqlParameter("@o", newsletters(0))))
             Dim delivery = Count("SELECT MIN(delivery_id) " & deliveries, newsletters(0))
-            Assert.Contains("<title>Start</title>", IO.File.ReadAllText(IO.Path.Combine(Environment.GetEnvironmentVariable("CU_RUN"), "sites", "ContentUpdate", "mail", "archive", delivery & ".html")))
+            Assert.Contains("<title>Start</title>", IO.File.ReadAllText(IO.Path.Combine(Environment.GetEnvironmentVariable("CU_RUN"), "sites", "root", "mail", "archive", delivery & ".html")))
             Assert.Equal(0L, Count("SELECT COUNT(*) " & deliveries, newsletters(1)))
         Finally
             Scalar("DELETE FROM OBJ_RELATIONS WHERE parent_obj_id = 1 AND child_obj_id = @w", New SqlParameter("@w", web))
