@@ -232,7 +232,8 @@ namespace SqlServerStandIn
     {
         public const string DateFormat = "yyyy-MM-dd HH:mm:ss.fff";
         static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
-        public static long ToLong(object v) => v is string s ? (bool.TryParse(s, out var f) ? (f ? 1 : 0) : (long)decimal.Parse(s, Inv)) : v is bool b ? (b ? 1 : 0) : Convert.ToInt64(v, Inv);
+        // an empty string in an integer column is 0, as SQL Server stores '' given for an int
+        public static long ToLong(object v) => v is string s ? (bool.TryParse(s, out var f) ? (f ? 1 : 0) : s.Trim() == "" ? 0 : (long)decimal.Parse(s, Inv)) : v is bool b ? (b ? 1 : 0) : Convert.ToInt64(v, Inv);
         public static double ToDouble(object v) => Convert.ToDouble(v, Inv);
         public static decimal ToDecimal(object v) => v is double d ? (decimal)d : Convert.ToDecimal(v, Inv);
         public static Guid ToGuid(object v) => v is byte[] b ? new Guid(b) : Guid.Parse(v.ToString());

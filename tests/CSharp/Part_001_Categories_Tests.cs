@@ -63,7 +63,7 @@ namespace Tests
                     control + "$butSave", ""))).Result);
                 Assert.Contains("<td>" + name + "</td>", page);
                 Assert.Equal(1, Number("SELECT COUNT(*) FROM NL_TOPICS t INNER JOIN NL_CATEGORIES_TOPICS ct ON ct.fk_topics_id = t.topics_id " +
-                    "WHERE t.topics = @n AND t.fk_language_id = 0 AND t.status = 1 AND ct.fk_categories_id = 2", "@n", name));
+                    "WHERE t.topics = @n AND t.fk_language_id = 0 AND ct.status = 1 AND ct.fk_categories_id = 2", "@n", name));
             }
         }
 
