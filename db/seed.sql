@@ -211,7 +211,8 @@ INSERT INTO CONT_Data_ContactNotificationRule (CONT_Data_ContactNotificationRule
 INSERT INTO CONT_Data_ContactNotificationRuleCategoriesTopics (fk_ContactNotificationRule_id, fk_categories_topics_id,
     fk_RuleAction_id) VALUES (1, 2, 1), (1, 3, 1);
 -- CRM lookup lists: one business unit, activity types (super type 0 activities, 1 offers' follow-ups), states,
--- a project type, offer types and a document type (the contact's files, object set "Dokumente").
+-- a project type, offer types and a document type (the contact's files, object set "Dokumente"; showfields: how many
+-- fields and dates of its master container DocumentInfo shows as columns).
 INSERT INTO CR_BUSINESSUNIT (businessunit_id, fk_language_id, unitname) VALUES (1, 0, 'Allgemein'), (1, 3, 'General');
 INSERT INTO CR_ACTIVITYTYPE (activitytype_id, fk_language_id, activitytype, super_type) VALUES
     (1, 0, 'Telefonat', 0), (1, 3, 'Phone call', 0), (2, 0, 'Besuch', 0), (2, 3, 'Visit', 0);
@@ -220,7 +221,7 @@ INSERT INTO CR_ACTIVITYSTATUS (activitystatus_id, fk_language_id, statusname, co
 INSERT INTO CR_PROJECTTYPE (projecttype_id, businessunit_id, projecttype) VALUES (1, 1, 'Beratung');
 INSERT INTO CR_OFFERTTYPE (offerttype_id, fk_language_id, typename) VALUES (1, 0, 'Angebot'), (1, 3, 'Quotation');
 INSERT INTO CR_DOCUMENTTYPE (ID, fk_language_id, caption, objectsetname, showfields) VALUES
-    (1, 0, 'Dokumente', 'Dokumente', 'title'), (1, 3, 'Documents', 'Dokumente', 'title');
+    (1, 0, 'Dokumente', 'Dokumente', '3'), (1, 3, 'Documents', 'Dokumente', '3');
 -- the send intervals and hours a course subscriber chooses from
 INSERT INTO NL_COURSE_INTERVAL (interval_id, fk_language_id, description, days) VALUES
     (1, 0, 'täglich', 1), (1, 3, 'daily', 1), (2, 0, 'wöchentlich', 7), (2, 3, 'weekly', 7);
@@ -799,6 +800,20 @@ INSERT INTO NL_CATEGORIES (categories_id, fk_language_id, categories, type, posi
 -- Carla's profile link code
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('EnablePendingContactChanges', '1'), ('EnablePendingNewContacts', '1');
 UPDATE NL_CONTACT SET code = 'c4rl4k0d3x' WHERE contact_id = 101;
+-- the long salutations the contact overview (ContactOverviewControl) lists and selects, 0 for contacts without one
+INSERT OR IGNORE INTO NL_SALUTATIONLONG (salutationLong_id, fk_language_id, salutationLong, salutationLongX, salutationLong_text, fk_sex_id) VALUES
+    (0, 0, '', '', '', 0), (0, 3, '', '', '', 0),
+    (1, 0, 'Sehr geehrter Herr', 'Sehr geehrte Herren', 'Sehr geehrter Herr', 1), (1, 3, 'Dear Mr', 'Dear Sirs', 'Dear Mr', 1),
+    (2, 0, 'Sehr geehrte Frau', 'Sehr geehrte Frauen', 'Sehr geehrte Frau', 2), (2, 3, 'Dear Ms', 'Dear Madams', 'Dear Ms', 2);
+-- the languages a topic can be offered in when topics have individual languages (setting individualTopicLanguage)
+INSERT INTO _CUB_LANGUAGES_NAME (fk_CUB_Languages_Id, fk_Language_Id, name) VALUES
+    (1, 0, 'Deutsch'), (1, 3, 'German'), (2, 0, 'Englisch'), (2, 3, 'English'), (3, 0, 'Französisch'), (3, 3, 'French');
+-- the texts of a contact's newsletter overview (NewsletterOverview, on ContactOverview and activity.aspx)
+INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUES
+    ('AllLabel', 0, 'Alle'), ('AllLabel', 3, 'All'), ('NewsletterLabel', 0, 'Newsletter'), ('NewsletterLabel', 3, 'Newsletter'),
+    ('AutoresponderLabel', 0, 'Autoresponder'), ('AutoresponderLabel', 3, 'Autoresponder'), ('TestLabel', 0, 'Test'), ('TestLabel', 3, 'Test'),
+    ('TitleLabel', 0, 'Titel'), ('TitleLabel', 3, 'Title'), ('DateOpen', 0, 'Geöffnet'), ('DateOpen', 3, 'Opened'),
+    ('ClickLabel', 0, 'Klicks'), ('ClickLabel', 3, 'Clicks'), ('ErrormessageLabel', 0, 'Fehlermeldung'), ('ErrormessageLabel', 3, 'Error message');
 -- end 001
 
 

@@ -340,7 +340,7 @@
   <asp:Literal ID="lblLanguageID" runat="server"></asp:Literal>
   <asp:RequiredFieldValidator ID="rfvLanguageID" runat="server" ControlToValidate="ddlLanguageID" Enabled="false" Display="Dynamic"></asp:RequiredFieldValidator>
   <asp:RangeValidator ID="rvaLanguageID" runat="server" ControlToValidate="ddlLanguageID" Enabled="false" Type="Integer" MinimumValue="1" MaximumValue="2147483647" Display="Dynamic"></asp:RangeValidator>
-  <asp:DropDownList ID="ddlLanguageID" runat="server"></asp:DropDownList>
+  <asp:DropDownList ID="ddlLanguageID" runat="server" DataValueField="Id" DataTextField="Name"></asp:DropDownList>
 </div>
 <div id="rowadrSupplement1" runat="server" Visible="false">
   <asp:Label ID="Supplement1Label" runat="server"></asp:Label>

@@ -54,3 +54,29 @@ CREATE TABLE IF NOT EXISTS NL_SUBSCRIBESTATUS (
     subscribestatus_id INT NOT NULL, fk_language_id INT NOT NULL, subscribestatus NVARCHAR(100), status INT DEFAULT 1,
     PRIMARY KEY (subscribestatus_id, fk_language_id)
 );
+
+-- A contact's subscriptions and unsubscriptions of a topic in one of its individual languages (036 CategoriesTopics:
+-- the language rows beside those of NL_CATEGORIES_TOPICS_SUBSCRIBE).
+CREATE TABLE IF NOT EXISTS NL_CATEGORIES_TOPICS_LANGUAGES_SUBSCRIBE (
+    id INTEGER PRIMARY KEY AUTOINCREMENT, fk_categories_topics_id INT, fk_contact_id INT, fk_delivery_id INT, status INT,
+    fk_form_id INT, fk_CUB_Languages_Id INT, created DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+CREATE TABLE IF NOT EXISTS NL_CATEGORIES_TOPICS_LANGUAGES_UNSUBSCRIBE (
+    id INTEGER PRIMARY KEY AUTOINCREMENT, fk_categories_topics_id INT, fk_contact_id INT, fk_delivery_id INT, status INT,
+    fk_form_id INT, fk_CUB_Languages_Id INT, created DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+
+-- Topics in individual languages (setting individualTopicLanguage, 001 TopicAdminMultiLang): the languages a topic can
+-- be subscribed in, named in each UI language (_CUB_LANGUAGES_NAME), and those each topic offers (_CUB_TOPICS_LANGUAGES).
+CREATE TABLE IF NOT EXISTS _CUB_LANGUAGES_NAME (
+    fk_CUB_Languages_Id INT NOT NULL, fk_Language_Id INT NOT NULL, name NVARCHAR(100), PRIMARY KEY (fk_CUB_Languages_Id, fk_Language_Id)
+);
+CREATE TABLE IF NOT EXISTS _CUB_TOPICS_LANGUAGES (
+    fk_NL_topics_id INT NOT NULL, fk_CUB_LANGUAGES_ID INT NOT NULL, status BIT NOT NULL DEFAULT 1,
+    PRIMARY KEY (fk_NL_topics_id, fk_CUB_LANGUAGES_ID)
+);
+CREATE VIEW IF NOT EXISTS udvw_CategoryLanguages AS
+    SELECT fk_CUB_Languages_Id AS _CUB_LANGUAGES_ID, name, fk_Language_Id AS fk_language_id FROM _CUB_LANGUAGES_NAME;
+CREATE VIEW IF NOT EXISTS udvw_CategoryLanguages_Status AS
+    SELECT t.fk_NL_topics_id AS topics_id, v._CUB_LANGUAGES_ID, v.name, v.fk_language_id, t.status
+    FROM _CUB_TOPICS_LANGUAGES t INNER JOIN udvw_CategoryLanguages v ON v._CUB_LANGUAGES_ID = t.fk_CUB_LANGUAGES_ID;

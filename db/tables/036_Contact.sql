@@ -339,3 +339,12 @@ ALTER TABLE NL_TOPICS ADD COLUMN individualLanguage BIT DEFAULT 0;
 -- Whether a page's category topic is OR-combined with the others (005 ObjAdmin's CopyCategories and
 -- BequeathCategories copy it with the topics when a part or page is copied; 001's address screens read it).
 ALTER TABLE NL_OBJ_CATEGORIES_TOPICS ADD COLUMN OrCondition BIT NOT NULL DEFAULT 0;
+
+-- A registration that waits for approval (001 PendingNewContacts) keeps its form and topics on its history entry
+-- (Contact.UpdateLatestAddedHistoryEntryWithCategoriesByEmail; ContactLogDataAccess splits the topic list).
+ALTER TABLE _CUB_log_NL_CONTACT ADD COLUMN FormIDForContactAddingOnApproval INT;
+ALTER TABLE _CUB_log_NL_CONTACT ADD COLUMN CategoriesToAddOnApproval NVARCHAR(4000);
+-- A topic's parent topic and SMS sender and code, as 001's TopicAdminMultiLang keeps them with the topic.
+ALTER TABLE NL_TOPICS ADD COLUMN parent_topics_id INT DEFAULT 0;
+ALTER TABLE NL_TOPICS ADD COLUMN smssender BIT DEFAULT 0;
+ALTER TABLE NL_TOPICS ADD COLUMN smscode NVARCHAR(4);

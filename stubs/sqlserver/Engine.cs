@@ -330,6 +330,17 @@ namespace SqlServerStandIn
                     if (more) onCont.Add(e); else onClose.Add(e);
                     continue;
                 }
+                // CROSS APPLY of a one-column db/functions function: SQLite has no lateral join, but its table-valued
+                // json_each takes the left tables' columns, so "JOIN json_each((SELECT json_group_array(value) FROM (f)))".
+                if (x.Is("CROSS") && next != null && next.Is("APPLY"))
+                {
+                    int k = i + 2 + (i + 3 < t.Count && (t[i + 2].Is("dbo") || t[i + 2].Is("[dbo]")) && t[i + 3].S == "." ? 2 : 0);
+                    if (k + 1 < t.Count && t[k + 1].S == "(" && funcs.TryGetValue(t[k].S.Trim('[', ']'), out var tf))
+                    {
+                        o.AddRange(Lex("JOIN json_each ( ( SELECT json_group_array ( value ) FROM"));
+                        i = Inline(t, k, tf, o); o.AddRange(Lex(") )")); continue;
+                    }
+                }
                 if ((x.Is("dbo") || x.Is("[dbo]")) && next != null && next.S == ".") { i++; continue; }
                 // VARCHAR(MAX) and the like: SQLite's types take no MAX
                 if (x.S == "(" && next != null && next.Is("MAX") && i + 2 < t.Count && t[i + 2].S == ")") { i += 2; continue; }

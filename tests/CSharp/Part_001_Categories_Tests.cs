@@ -59,8 +59,9 @@ namespace Tests
                 string page = Text(client.GetAsync(url).Result);
                 string control = Regex.Match(page, "name=\"(\\w+)\\$txt_name\"").Groups[1].Value;
                 string name = Unique("Thema");
+                // placed after the category's seeded topics, whose order other tests' forms rely on
                 page = Text(client.PostAsync(url, new FormUrlEncodedContent(Form(page, control + "$txt_name", name, control + "$ddl_status", "1",
-                    control + "$butSave", ""))).Result);
+                    control + "$txtPosition", "9", control + "$butSave", ""))).Result);
                 Assert.Contains("<td>" + name + "</td>", page);
                 Assert.Equal(1, Number("SELECT COUNT(*) FROM NL_TOPICS t INNER JOIN NL_CATEGORIES_TOPICS ct ON ct.fk_topics_id = t.topics_id " +
                     "WHERE t.topics = @n AND t.fk_language_id = 0 AND t.status = 1 AND ct.fk_categories_id = 2", "@n", name));

@@ -4,17 +4,17 @@
 <asp:GridView ID="dgdDelivery" runat="server" AutoGenerateColumns="false" AllowPaging="false">
     <Columns>
         <asp:TemplateField><ItemTemplate><span id="spnChildDelivery" runat="server"></span></ItemTemplate></asp:TemplateField>
-        <asp:TemplateField><ItemTemplate><span id="spnDelivery" runat="server"></span></ItemTemplate></asp:TemplateField>
-        <asp:TemplateField><ItemTemplate><span id="spnNewsletter" runat="server"></span></ItemTemplate></asp:TemplateField>
-        <asp:TemplateField><ItemTemplate><span id="spnOutbox" runat="server"></span></ItemTemplate></asp:TemplateField>
-        <asp:TemplateField><ItemTemplate><span id="spnTitle" runat="server"></span></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><HeaderTemplate><asp:LinkButton ID="lnkDelivery" runat="server" OnClick="Sort_Click" /></HeaderTemplate><ItemTemplate><span id="spnDelivery" runat="server"></span></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><HeaderTemplate><asp:LinkButton ID="lnkNewsletter" runat="server" OnClick="Sort_Click" /></HeaderTemplate><ItemTemplate><span id="spnNewsletter" runat="server"></span></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><HeaderTemplate><asp:LinkButton ID="lnkOutbox" runat="server" OnClick="Sort_Click" /></HeaderTemplate><ItemTemplate><span id="spnOutbox" runat="server"></span></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><HeaderTemplate><asp:LinkButton ID="lnkTitle" runat="server" OnClick="Sort_Click" /></HeaderTemplate><ItemTemplate><span id="spnTitle" runat="server"></span></ItemTemplate></asp:TemplateField>
         <asp:TemplateField><ItemTemplate><span id="spnPreview" runat="server"></span></ItemTemplate></asp:TemplateField>
         <asp:TemplateField><ItemTemplate><span id="spnStatistic" runat="server"></span></ItemTemplate></asp:TemplateField>
-        <asp:TemplateField><ItemTemplate><span id="spnDate" runat="server"></span></ItemTemplate></asp:TemplateField>
-        <asp:TemplateField><ItemTemplate><span id="spnDateOpen" runat="server"></span></ItemTemplate></asp:TemplateField>
-        <asp:TemplateField><ItemTemplate><span id="spnStatus" runat="server"></span></ItemTemplate></asp:TemplateField>
-        <asp:TemplateField><ItemTemplate><span id="spnClick" runat="server"></span></ItemTemplate></asp:TemplateField>
-        <asp:TemplateField><ItemTemplate><span id="spnErrormessage" runat="server"></span></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><HeaderTemplate><asp:LinkButton ID="lnkDate" runat="server" OnClick="Sort_Click" /></HeaderTemplate><ItemTemplate><span id="spnDate" runat="server"></span></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><HeaderTemplate><asp:LinkButton ID="lnkDateOpen" runat="server" OnClick="Sort_Click" /></HeaderTemplate><ItemTemplate><span id="spnDateOpen" runat="server"></span></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><HeaderTemplate><asp:LinkButton ID="lnkStatus" runat="server" OnClick="Sort_Click" /></HeaderTemplate><ItemTemplate><span id="spnStatus" runat="server"></span></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><HeaderTemplate><asp:LinkButton ID="lnkClick" runat="server" OnClick="Sort_Click" /></HeaderTemplate><ItemTemplate><span id="spnClick" runat="server"></span></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><HeaderTemplate><asp:LinkButton ID="lnkErrormessage" runat="server" OnClick="Sort_Click" /></HeaderTemplate><ItemTemplate><span id="spnErrormessage" runat="server"></span></ItemTemplate></asp:TemplateField>
         <asp:TemplateField><ItemTemplate></ItemTemplate></asp:TemplateField>
     </Columns>
 </asp:GridView>

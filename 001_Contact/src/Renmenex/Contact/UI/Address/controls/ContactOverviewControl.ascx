@@ -16,15 +16,15 @@
 <asp:Label ID="txbCompany" runat="server" />
 <li id="rowSalutationID" runat="server">
 <asp:Literal ID="lblSalutationID" runat="server" />
-<asp:DropDownList ID="ddlSalutationID" runat="server" />
+<asp:DropDownList ID="ddlSalutationID" runat="server" DataTextField="SalutationSingular" DataValueField="ID" />
 </li>
 <li id="rowSalutationLongID" runat="server">
 <asp:Literal ID="lblSalutationLongID" runat="server" />
-<asp:DropDownList ID="ddlSalutationLongID" runat="server" />
+<asp:DropDownList ID="ddlSalutationLongID" runat="server" DataTextField="SalutationLongSingular" DataValueField="ID" />
 </li>
 <li id="rowTitleID" runat="server">
 <asp:Literal ID="lblTitleID" runat="server" />
-<asp:DropDownList ID="ddlTitleID" runat="server" />
+<asp:DropDownList ID="ddlTitleID" runat="server" DataTextField="Titlename" DataValueField="ID" />
 </li>
 <li id="rowSurName" runat="server">
 <asp:Literal ID="lblSurName" runat="server" />
@@ -40,7 +40,7 @@
 <asp:Label ID="txbadrMiddleName" runat="server" />
 <li id="rowPositionID" runat="server">
 <asp:Literal ID="lblPositionID" runat="server" />
-<asp:DropDownList ID="ddlPositionID" runat="server" />
+<asp:DropDownList ID="ddlPositionID" runat="server" DataTextField="Positionname" DataValueField="ID" />
 </li>
 <li id="rowadrJob_position" runat="server">
 <asp:Literal ID="lbladrJob_position" runat="server" />
@@ -48,7 +48,7 @@
 <asp:Label ID="txbadrJob_position" runat="server" />
 <li id="rowJobID" runat="server">
 <asp:Literal ID="lbljobID" runat="server" />
-<asp:DropDownList ID="ddlJobID" runat="server" />
+<asp:DropDownList ID="ddlJobID" runat="server" DataTextField="Jobname" DataValueField="ID" />
 </li>
 <li id="rowadrJob" runat="server">
 <asp:Literal ID="lbladrJob" runat="server" />
@@ -56,7 +56,7 @@
 <asp:Label ID="txbadrJob" runat="server" />
 <li id="rowBranchID" runat="server">
 <asp:Literal ID="lblBranchID" runat="server" />
-<asp:DropDownList ID="ddlBranchID" runat="server" />
+<asp:DropDownList ID="ddlBranchID" runat="server" DataTextField="Branchname" DataValueField="ID" />
 </li>
 <li id="rowadrBranch" runat="server">
 <asp:Literal ID="lbladrBranch" runat="server" />
@@ -64,7 +64,7 @@
 <asp:Label ID="txbadrBranch" runat="server" />
 <li id="rowEmployeeID" runat="server">
 <asp:Literal ID="lblEmployeeID" runat="server" />
-<asp:DropDownList ID="ddlEmployeeID" runat="server" />
+<asp:DropDownList ID="ddlEmployeeID" runat="server" DataTextField="Employees" DataValueField="ID" />
 </li>
 <li id="rowadrEmployee" runat="server">
 <asp:Literal ID="lbladrEmployee" runat="server" />
@@ -72,7 +72,7 @@
 <asp:Label ID="txbadrEmployee" runat="server" />
 <li id="rowDepartementID" runat="server">
 <asp:Literal ID="lblDepartementID" runat="server" />
-<asp:DropDownList ID="ddlDepartementID" runat="server" />
+<asp:DropDownList ID="ddlDepartementID" runat="server" DataTextField="DepartmentName" DataValueField="ID" />
 </li>
 <li id="rowadrDepartement" runat="server">
 <asp:Literal ID="lbladrDepartement" runat="server" />
@@ -88,11 +88,11 @@
 <asp:Label ID="txbCompanyFormation" runat="server" />
 <li id="rowSexID" runat="server">
 <asp:Literal ID="lblSexID" runat="server" />
-<asp:DropDownList ID="ddlSexID" runat="server" />
+<asp:DropDownList ID="ddlSexID" runat="server" DataTextField="SexName" DataValueField="ID" />
 </li>
 <li id="rowMaritalStatusID" runat="server">
 <asp:Literal ID="lblMaritalStatusID" runat="server" />
-<asp:DropDownList ID="ddlMaritalStatusID" runat="server" />
+<asp:DropDownList ID="ddlMaritalStatusID" runat="server" DataTextField="MaritalStatusName" DataValueField="ID" />
 </li>
 <li id="rowInvestorTypeID" runat="server">
 <asp:Literal ID="lblInvestorTypeID" runat="server" />
@@ -119,7 +119,7 @@
 <asp:Label ID="txbPostBox" runat="server" />
 <li id="rowCountryCode" runat="server">
 <asp:Literal ID="lblCountryCode" runat="server" />
-<asp:DropDownList ID="ddlCountryCode" runat="server" />
+<asp:DropDownList ID="ddlCountryCode" runat="server" DataTextField="CountryName" DataValueField="ID" />
 </li>
 <li id="rowPostalCode" runat="server">
 <asp:Literal ID="lblPostalCode" runat="server" />
@@ -135,7 +135,7 @@
 <asp:Label ID="txbRegion" runat="server" />
 <li id="rowadrRegionID" runat="server">
 <asp:Literal ID="lbladrRegionID" runat="server" />
-<asp:DropDownList ID="ddladrRegionID" runat="server" />
+<asp:DropDownList ID="ddladrRegionID" runat="server" DataTextField="RegionName" DataValueField="ID" />
 </li>
 <li id="rowadrDistrict" runat="server">
 <asp:Literal ID="lbladrDistrict" runat="server" />
@@ -143,7 +143,7 @@
 <asp:Label ID="txbadrDistrict" runat="server" />
 <li id="rowadrDistrictID" runat="server">
 <asp:Literal ID="lbladrDistrictID" runat="server" />
-<asp:DropDownList ID="ddladrDistrictID" runat="server" />
+<asp:DropDownList ID="ddladrDistrictID" runat="server" DataTextField="DistrictName" DataValueField="ID" />
 </li>
 <div id="pnlContact" runat="server"></div>
 <div id="tlContact" runat="server"></div>
@@ -209,15 +209,15 @@
 <asp:Label ID="txbUsername" runat="server" />
 <li id="rowLanguageID" runat="server">
 <asp:Literal ID="lblLanguageID" runat="server" />
-<asp:DropDownList ID="ddlLanguageID" runat="server" />
+<asp:DropDownList ID="ddlLanguageID" runat="server" DataTextField="Name" DataValueField="Id" />
 </li>
 <li id="rowMailFormatID" runat="server">
 <asp:Literal ID="lblMailFormatID" runat="server" />
-<asp:DropDownList ID="ddlMailFormatID" runat="server" />
+<asp:DropDownList ID="ddlMailFormatID" runat="server" DataTextField="MailFormatName" DataValueField="ID" />
 </li>
 <li id="rowContactStatus" runat="server">
 <asp:Literal ID="lblContactStatus" runat="server" />
-<asp:DropDownList ID="ddlContactStatus" runat="server" />
+<asp:DropDownList ID="ddlContactStatus" runat="server" DataTextField="ContactStatusName" DataValueField="ID" />
 </li>
 <li id="rowBounceCounter" runat="server">
 <asp:Literal ID="lblBounceCounter" runat="server" />
@@ -269,19 +269,19 @@
 <asp:Label ID="txbadrSupplement5" runat="server" />
 <li id="rowadrSupplementID1" runat="server">
 <asp:Literal ID="lbladrSupplementID1" runat="server" />
-<asp:DropDownList ID="ddladrSupplementID1" runat="server" />
+<asp:DropDownList ID="ddladrSupplementID1" runat="server" DataTextField="SupplementName" DataValueField="ID" />
 </li>
 <li id="rowadrSupplementID2" runat="server">
 <asp:Literal ID="lbladrSupplementID2" runat="server" />
-<asp:DropDownList ID="ddladrSupplementID2" runat="server" />
+<asp:DropDownList ID="ddladrSupplementID2" runat="server" DataTextField="SupplementName" DataValueField="ID" />
 </li>
 <li id="rowadrSupplementID3" runat="server">
 <asp:Literal ID="lbladrSupplementID3" runat="server" />
-<asp:DropDownList ID="ddladrSupplementID3" runat="server" />
+<asp:DropDownList ID="ddladrSupplementID3" runat="server" DataTextField="SupplementName" DataValueField="ID" />
 </li>
 <li id="rowadrSupplementID4" runat="server">
 <asp:Literal ID="lbladrSupplementID4" runat="server" />
-<asp:DropDownList ID="ddladrSupplementID4" runat="server" />
+<asp:DropDownList ID="ddladrSupplementID4" runat="server" DataTextField="SupplementName" DataValueField="ID" />
 </li>
 <li id="rowComment" runat="server">
 <asp:Literal ID="lblComment" runat="server" />
