@@ -340,3 +340,11 @@ ALTER TABLE NL_CONTACT_CATEGORIES_TOPICS ADD COLUMN test_recipient BIT NOT NULL 
 ALTER TABLE NL_TOPICS ADD COLUMN individualLanguage BIT DEFAULT 0;
 -- A course subscriber who asks for the next lesson at once (019 NextLessonPage, cn.aspx).
 ALTER TABLE NL_COURSE_CONTACT ADD COLUMN sendImmediately BIT NOT NULL DEFAULT 0;
+-- A registration that waits for approval (001 PendingNewContacts) keeps its form and topics on its history entry
+-- (Contact.UpdateLatestAddedHistoryEntryWithCategoriesByEmail; ContactLogDataAccess splits the topic list).
+ALTER TABLE _CUB_log_NL_CONTACT ADD COLUMN FormIDForContactAddingOnApproval INT;
+ALTER TABLE _CUB_log_NL_CONTACT ADD COLUMN CategoriesToAddOnApproval NVARCHAR(4000);
+-- A topic's parent topic and SMS sender and code, as 001's TopicAdminMultiLang keeps them with the topic.
+ALTER TABLE NL_TOPICS ADD COLUMN parent_topics_id INT DEFAULT 0;
+ALTER TABLE NL_TOPICS ADD COLUMN smssender BIT DEFAULT 0;
+ALTER TABLE NL_TOPICS ADD COLUMN smscode NVARCHAR(4);
