@@ -183,6 +183,33 @@ INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lan
     SELECT 5, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'ShadowCopyReference';
 -- The installation's client (Utility.GetClientIdFromCuSetting).
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('client_id', '0');
+-- Task ExpirationMailer (trial accounts): its settings objects, loaded by name: "trialfrom_expiredaylist" holds one
+-- reminder per day count (a mail 7 days before a login topic's valid_to), "TRIALForm_eMail_ExpireInfo" the sender and
+-- the default subject and text, "productlist" the product (article name) of each login topic; the subscription status
+-- of a trial in the languages 0 and 3 (the mailer reads English, 3).
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (5801, 'trialfrom_expiredaylist', 4, 'trialfrom_expiredaylist'), (5802, 'expire7', 4, 'expire7'),
+    (5803, 'TRIALForm_DayBeforeExpire', 5, 'TRIALForm_DayBeforeExpire'), (5804, 'EMail_Subject', 5, 'EMail_Subject'),
+    (5805, 'EMail_Text', 5, 'EMail_Text'), (5806, 'TRIALForm_eMail_ExpireInfo', 4, 'TRIALForm_eMail_ExpireInfo'),
+    (5807, 'EMail_Alias', 5, 'EMail_Alias'), (5808, 'EMail_Sender', 5, 'EMail_Sender'),
+    (5809, 'EMail_Subject', 5, 'EMail_Subject'), (5810, 'EMail_Text', 5, 'EMail_Text'),
+    (5811, 'productlist', 4, 'productlist'), (5812, 'product1', 4, 'product1'),
+    (5813, 'product_CatTopicId', 5, 'product_CatTopicId'), (5814, 'product_articlename', 5, 'product_articlename');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (2, 5801, 1, 3, 90), (5801, 5802, 1, 3, 1), (5802, 5803, 1, 3, 1), (5802, 5804, 1, 3, 2), (5802, 5805, 1, 3, 3),
+    (2, 5806, 1, 3, 91), (5806, 5807, 1, 3, 1), (5806, 5808, 1, 3, 2), (5806, 5809, 1, 3, 3), (5806, 5810, 1, 3, 4),
+    (2, 5811, 1, 3, 92), (5811, 5812, 1, 3, 1), (5812, 5813, 1, 3, 1), (5812, 5814, 1, 3, 2);
+INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (5801, 5803, 1, 0, '7'), (5802, 5804, 1, 0, 'LongText'), (5803, 5805, 1, 0, 'LongText'), (5804, 5807, 1, 0, 'LongText'),
+    (5805, 5808, 1, 0, 'LongText'), (5806, 5809, 1, 0, 'LongText'), (5807, 5810, 1, 0, 'LongText'), (5808, 5813, 1, 0, '1'),
+    (5809, 5814, 1, 0, 'LongText');
+INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES
+    (5802, 'Ihr Testzugang läuft bald ab'),
+    (5803, 'Guten Tag [AccountUserName]
+Ihr Testzugang [ShortAccountTypeInformation] ([AccountStatus]) vom [AccountValidityFrom] gilt bis [AccountValidityTo].'),
+    (5804, 'Renmenex'), (5805, 'noreply@example.com'), (5806, 'Ihr Testzugang'),
+    (5807, 'Ihr Testzugang läuft in [DaysUntilExpire] Tagen ab.'), (5809, 'Newsletter Test');
+INSERT INTO NL_SUBSCRIBESTATUS (subscribestatus_id, fk_language_id, subscribestatus) VALUES (1, 0, 'Test'), (1, 3, 'Trial');
 -- end 005
 
 -- 036 Renmenex.Contact: salutations and a title (German 0, English 3; salutation_id 0 is the greeting of contacts
@@ -1742,6 +1769,11 @@ INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lan
     SELECT 5, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('wysiwyg', 'Options')
     UNION ALL SELECT 1, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('DataResourceLocalPath',
         'DataResourcePath', 'TransferProtocol', 'FTPServer', 'FTPUser', 'FTPPassword', 'ftpnectionMode', 'FtpEncryptionMode');
+-- HotelJsonImport: a field of the list's master entry that marks the hotel's id (XmlInReference; XmlInNode names the
+-- hotel's property the field takes).
+INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'XmlInReference' WHERE 'XmlInReference' NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 5, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'XmlInReference';
 -- end 015
 
 -- 026 Renmenex.ContentUpdate: the workflow task ExportExcel (Value1 the stored procedure, Value2 the CU list that

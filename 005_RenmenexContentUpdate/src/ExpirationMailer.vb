@@ -115,8 +115,8 @@ Public Class ExpirationMailer
         message.SenderAlias = vo.SenderAlias
         message.Sender = vo.SenderEmailAddress
         message.Recipient = vo.Email
-        message.Subject = IIf(vo.Subject.Trim().Length = 0, vo.DefaultSubject, vo.Subject)
-        message.Body = IIf(vo.MailText.Trim().Length = 0, vo.DefaultEmailText, vo.MailText)
+        message.Subject = If(vo.Subject.Trim().Length = 0, vo.DefaultSubject, vo.Subject)
+        message.Body = If(vo.MailText.Trim().Length = 0, vo.DefaultEmailText, vo.MailText)
         message.HTML = False
 
         message.Send()

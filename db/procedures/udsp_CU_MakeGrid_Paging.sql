@@ -1,6 +1,6 @@
 -- udsp_CU_MakeGrid_Paging(@ListId, @langId, @PageIndex, @PageSize, @SortField, @SortDirection, @RowAffected OUTPUT, @searchFields): 005 ObjectSet.GetGridData (039 ObjectSetEditor's grid, 005 ContentImporter's export, Objects' sorting): the entries of the list @ListId as a grid.
 -- Seven columns first: row (-1 in the header row, else the entry's row number in the chosen order), ID (the entry), status (of its relation),
--- Pos (its position; '0' in the header row), obj_relations_id, created, modified; then one column a part of the entries: Field<name> (fields,
+-- Pos (its position; '0' in the header row), obj_relations_id, created, modified; then one column a part of the entries or of the master entry: Field<name> (fields,
 -- their Value in @langId), Image<name> (images, their Filename), datetime_<name> (date fields), holding the part's caption in the header row.
 -- Ordered by @SortField (position, or a column's name after its prefix) in @SortDirection; @PageSize rows of page @PageIndex (0: all);
 -- @RowAffected is the number of entries.
@@ -16,14 +16,14 @@ SET @cols = (SELECT group_concat(', (SELECT COALESCE(lt.[value], v.[value]) FROM
                  MIN(fr.position) AS pos
           FROM OBJ_RELATIONS er INNER JOIN OBJ_RELATIONS fr ON fr.parent_obj_id = er.child_obj_id AND fr.status <> 9 AND fr.type = 1
           INNER JOIN OBJ f ON f.obj_id = fr.child_obj_id AND f.obj_class_id IN (5, 6, 14)
-          WHERE er.parent_obj_id = @ListId AND er.type = 1 GROUP BY f.objname, f.obj_class_id ORDER BY MIN(fr.position), f.objname) c);
+          WHERE er.parent_obj_id = @ListId AND er.type IN (1, 2) GROUP BY f.objname, f.obj_class_id ORDER BY MIN(fr.position), f.objname) c);
 SET @heads = (SELECT group_concat(', ''' || REPLACE(c.caption, '''', '''''') || ''' AS [' || c.prefix || REPLACE(c.name, ']', '') || ']', '')
     FROM (SELECT COALESCE(MAX(cv.[value]), MAX(f.caption), f.objname) AS caption, f.objname AS name,
                  CASE f.obj_class_id WHEN 6 THEN 'Image' WHEN 14 THEN 'datetime_' ELSE 'Field' END AS prefix
           FROM OBJ_RELATIONS er INNER JOIN OBJ_RELATIONS fr ON fr.parent_obj_id = er.child_obj_id AND fr.status <> 9 AND fr.type = 1
           INNER JOIN OBJ f ON f.obj_id = fr.child_obj_id AND f.obj_class_id IN (5, 6, 14)
           LEFT JOIN OBJ_PROP_VALUE cv ON cv.obj_id = f.obj_id AND cv.obj_prop_field_id = 2 AND cv.language_id = @langId
-          WHERE er.parent_obj_id = @ListId AND er.type = 1 GROUP BY f.objname, f.obj_class_id ORDER BY MIN(fr.position), f.objname) c);
+          WHERE er.parent_obj_id = @ListId AND er.type IN (1, 2) GROUP BY f.objname, f.obj_class_id ORDER BY MIN(fr.position), f.objname) c);
 SET @order = CASE WHEN COALESCE(@SortField, '') IN ('', 'position', 'Pos') THEN 'CAST(d.Pos AS INTEGER)'
                   ELSE 'd.[Field' || REPLACE(@SortField, ']', '') || ']' END
              || CASE WHEN UPPER(COALESCE(@SortDirection, '')) = 'DESC' THEN ' DESC' ELSE ' ASC' END;

@@ -274,3 +274,17 @@ CREATE TABLE IF NOT EXISTS NL_COURSE_LESSON (
     course_lesson_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_course_id INT NOT NULL, fk_lesson_id INT NOT NULL, fk_language_id INT NOT NULL DEFAULT 0,
     fk_delivery_id INT, status INT DEFAULT 0, created DATETIME DEFAULT CURRENT_TIMESTAMP
 );
+-- The login topics of the contacts (005 ExpirationMailer): each subscribed topic of a contact with its subscription
+-- status and validity, the contact's e-mail address and login name.
+CREATE VIEW IF NOT EXISTS _udvw_HandleLogin_GetContactCategoriesTopics AS
+    SELECT c.contact_id, c.email, c.username, ct.fk_categories_topics_id, ct.fk_subscribeStatus_id, ct.valid_from, ct.valid_to
+    FROM NL_CONTACT_CATEGORIES_TOPICS ct INNER JOIN NL_CONTACT c ON c.contact_id = ct.fk_contact_id
+    WHERE ct.checked = 1;
+-- The data exchange's log (005 DataExchange.SaveActionLog: tasks DataExchange and Publish): a row per object and action
+-- (Status as ExchangeActionStatus: 1 new, 2 modified, 3 deleted, 4 published) with its place on the live server and
+-- its dates; Date_Publish of a deletion is set once the deletion went to the live server.
+CREATE TABLE IF NOT EXISTS UNDA_Track_DataExchangeContent (
+    UNDA_Track_DataExchangeContent_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_CORE_Base_Client_id INT NOT NULL DEFAULT 0,
+    fk_UNDA_Data_Obj_id_Web INT, fk_UNDA_Data_Obj_id INT, LiveUrl NVARCHAR(400), LivePath NVARCHAR(400), FileExtention NVARCHAR(20),
+    Status INT, Date_Generation DATETIME, Date_Publish DATETIME, Date_Delete DATETIME, Date_Created DATETIME DEFAULT CURRENT_TIMESTAMP
+);

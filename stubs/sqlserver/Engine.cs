@@ -52,8 +52,13 @@ namespace SqlServerStandIn
                     funcs[Path.GetFileNameWithoutExtension(f)] = (ProcParams(f).Select(p => p.Name).ToList(), Lex(File.ReadAllText(f)).Where(x => x.S != ";").ToList());
             // INFORMATION_SCHEMA.PARAMETERS, which the SqlHelper stand-in asks for a procedure's parameters, from the procedure files.
             Raw("ATTACH DATABASE ':memory:' AS INFORMATION_SCHEMA; CREATE TABLE INFORMATION_SCHEMA.PARAMETERS (SPECIFIC_NAME nvarchar, ORDINAL_POSITION int, PARAMETER_NAME nvarchar, PARAMETER_MODE nvarchar)");
-            // The catalog views that the given SQL asks for (005 UtilCommon: sys.objects, INFORMATION_SCHEMA.COLUMNS, OBJECT_ID).
-            Raw("ATTACH DATABASE ':memory:' AS sys; CREATE TABLE sys.objects (object_id int, name nvarchar, type nvarchar); CREATE TABLE INFORMATION_SCHEMA.COLUMNS (TABLE_NAME nvarchar, COLUMN_NAME nvarchar, DATA_TYPE nvarchar); INSERT INTO INFORMATION_SCHEMA.COLUMNS SELECT m.name, p.name, p.type FROM main.sqlite_master m, pragma_table_info(m.name) p WHERE m.type = 'table'");
+            // The catalog views that the given SQL asks for (005 UtilCommon: sys.objects, INFORMATION_SCHEMA.COLUMNS, OBJECT_ID;
+            // 012 DatabaseManager: sys.columns, the columns' type and length), over the tables of the database as they are now.
+            const string cols = "SELECT t.name AS TABLE_NAME, p.name AS COLUMN_NAME, lower(trim(substr(p.type, 1, instr(p.type || '(', '(') - 1))) AS DATA_TYPE, "
+                + "CASE WHEN instr(p.type, '(') > 0 THEN CAST(substr(p.type, instr(p.type, '(') + 1) AS INTEGER) END AS CHARACTER_MAXIMUM_LENGTH, p.pk AS is_identity "
+                + "FROM pragma_table_list t, pragma_table_info(t.name, t.schema) p WHERE t.schema = 'main' AND t.type = 'table'";
+            Raw("ATTACH DATABASE ':memory:' AS sys; CREATE TABLE sys.objects (object_id int, name nvarchar, type nvarchar); "
+                + "CREATE VIEW INFORMATION_SCHEMA.COLUMNS AS " + cols + "; CREATE VIEW sys.columns AS SELECT NULL AS object_id, COLUMN_NAME AS name, is_identity FROM (" + cols + ")");
             Db.CreateFunction("OBJECT_ID", (object n) => (object)null);
             if (!Directory.Exists(procDir)) return;
             using (var c = Db.CreateCommand())

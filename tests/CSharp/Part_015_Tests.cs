@@ -13,13 +13,13 @@ namespace Tests
     public class Part_015_Tests
     {
         /// <summary>A text field: its Value holds the text in LONGTEXT, as a saved field's does.</summary>
-        static void Field(int container, string name, string value)
+        internal static void Field(int container, string name, string value)
         {
             SetProperty(NewObj(name, 5, container), "Value", "LongText");
             Scalar("INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES ((SELECT MAX(obj_prop_value_id) FROM OBJ_PROP_VALUE), @v)", "@v", value);
         }
 
-        static void CheckBox(int container, string name, bool isChecked)
+        internal static void CheckBox(int container, string name, bool isChecked)
         {
             int field = NewObj(name, 5, container);
             SetProperty(field, "wysiwyg", "2");
