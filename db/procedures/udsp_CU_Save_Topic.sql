@@ -3,14 +3,14 @@
 -- language, and its place in the category (under a parent topic).
 IF EXISTS (SELECT 1 FROM NL_TOPICS WHERE topics_id = @topics_id AND fk_language_id = @fk_language_id)
 BEGIN
-    UPDATE NL_TOPICS SET topics = @name, status = @status, text = @text, parent_topics_id = @parent_topics_id,
+    UPDATE NL_TOPICS SET topics = @name, text = @text, parent_topics_id = @parent_topics_id,
         individualLanguage = IFNULL(@individualLanguage, 0), showtext = IFNULL(@ShowText, 0), position = IFNULL(@position, 0)
     WHERE topics_id = @topics_id AND fk_language_id = @fk_language_id;
 END
 ELSE
 BEGIN
-    INSERT INTO NL_TOPICS (topics_id, fk_language_id, topics, status, text, parent_topics_id, individualLanguage, showtext, position)
-    VALUES (@topics_id, @fk_language_id, @name, @status, @text, @parent_topics_id, IFNULL(@individualLanguage, 0), IFNULL(@ShowText, 0), IFNULL(@position, 0));
+    INSERT INTO NL_TOPICS (topics_id, fk_language_id, topics, text, parent_topics_id, individualLanguage, showtext, position)
+    VALUES (@topics_id, @fk_language_id, @name, @text, @parent_topics_id, IFNULL(@individualLanguage, 0), IFNULL(@ShowText, 0), IFNULL(@position, 0));
 END
 IF EXISTS (SELECT 1 FROM NL_CATEGORIES_TOPICS WHERE fk_categories_id = @categories_id AND fk_topics_id = @topics_id)
 BEGIN

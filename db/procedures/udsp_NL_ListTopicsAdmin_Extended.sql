@@ -4,7 +4,7 @@
 SELECT t.topics_id AS ID, t.topics AS name, IFNULL(t.individualLanguage, 0) AS individualLanguage,
     (SELECT group_concat(s.name, ', ') FROM udvw_CategoryLanguages_Status s
      WHERE s.topics_id = t.topics_id AND s.fk_language_id = @fk_language_id AND s.status = 1) AS languages,
-    t.status, ct.fk_parent_topics_id AS parent_topics_id, ct.categories_topics_id AS CatTopicID, p.topics AS parent,
+    ct.status, ct.fk_parent_topics_id AS parent_topics_id, ct.categories_topics_id AS CatTopicID, p.topics AS parent,
     t.smssender, t.smsrecipient, t.smscode, c.categories AS category, t.showtext, t.position
 FROM NL_CATEGORIES_TOPICS ct
     INNER JOIN NL_TOPICS t ON t.topics_id = ct.fk_topics_id AND t.fk_language_id = @fk_language_id
