@@ -87,7 +87,7 @@ INSERT INTO UILabelling (label_key, fk_language_id, label_value) VALUES
 -- names the class Renmenex.ContentUpdate.<Taskname> unless processname names the type) and a default workflow.
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES
     ('DefaultLanguage', '0'), ('UsingDevLog', '1'), ('UsingObjHistory', '1'), ('ShowPartHistory', '1'), ('NewsletterStartControl', '0'),
-    ('DisableWorkflowMonitoring', '1'), ('ObjectEvents', 'true'), ('webpath', '/'), ('FileStore', '0');
+    ('DisableWorkflowMonitoring', '1'), ('ObjectEvents', 'true'), ('webpath', '@RUN@/sites/root'), ('FileStore', '0');
 INSERT INTO OBJ_CLASS (obj_class_id, classname) VALUES
     (0, 'Root'), (1, 'Web'), (2, 'Rubric'), (3, 'Page'), (4, 'Container'), (5, 'Field'), (6, 'Image'),
     (7, 'ObjectSet'), (8, 'Trash'), (9, 'File'), (10, 'Thread'), (11, 'Entry'), (12, 'Link'), (14, 'DateField'),

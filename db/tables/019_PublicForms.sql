@@ -5,7 +5,8 @@
 CREATE TABLE IF NOT EXISTS NL_DELIVERY (
     delivery_id INTEGER PRIMARY KEY AUTOINCREMENT, newsletterdelivery_id INT, newsletter_id INT, fk_obj_id INT, obj_type INT DEFAULT 23,
     fk_language_id INT DEFAULT 0, status INT DEFAULT 0, HTMLMail NTEXT, Text NTEXT, PlainText NTEXT, test INT DEFAULT 0,
-    created DATETIME DEFAULT CURRENT_TIMESTAMP
+    created DATETIME DEFAULT CURRENT_TIMESTAMP,
+    titel NVARCHAR(250), sender NVARCHAR(255), user_id INT, processid INT DEFAULT 0
 );
 CREATE TABLE IF NOT EXISTS NL_DELIVERY_CONTACT (
     delivery_contact_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_delivery_id INT NOT NULL, fk_contact_id INT NOT NULL, status INT DEFAULT 0,
@@ -69,12 +70,6 @@ CREATE TABLE IF NOT EXISTS CP_CONTACT_TICKET (
     contact_ticket_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_contact_id INT NOT NULL, fk_survey_id INT NOT NULL, ticket NVARCHAR(100),
     created DATETIME DEFAULT CURRENT_TIMESTAMP
 );
--- 005 Delivery (task SendNewsletter): a delivery's title, sender and who made it (NL_InsertDelivery, UpdateField), which
--- task ArchiveNewsletterPdf puts on its PDFs.
-ALTER TABLE NL_DELIVERY ADD COLUMN titel NVARCHAR(250);
-ALTER TABLE NL_DELIVERY ADD COLUMN sender NVARCHAR(255);
-ALTER TABLE NL_DELIVERY ADD COLUMN user_id INT;
-ALTER TABLE NL_DELIVERY ADD COLUMN processid INT DEFAULT 0;
 -- The addresses from which a form's internal registration (nlregInternal.aspx) may be opened.
 CREATE TABLE IF NOT EXISTS NL_FORM_ALLOWED_IPADDRESS (fk_form_id INT NOT NULL, ip_address NVARCHAR(50) NOT NULL, PRIMARY KEY (fk_form_id, ip_address));
 -- The individual contents of a delivery (005 UtilCommon.udsp_UpdateIndividualContent: per object, language and

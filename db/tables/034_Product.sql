@@ -7,11 +7,16 @@ CREATE TABLE IF NOT EXISTS PROD_base_Product (
     PROD_base_Product_id INTEGER PRIMARY KEY AUTOINCREMENT, product_nr NVARCHAR(50) COLLATE NOCASE, weight INT DEFAULT 0,
     product_switch BIT DEFAULT 0, accessories_switch BIT DEFAULT 0, active BIT DEFAULT 0, position INT DEFAULT 0,
     date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
-    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
+    fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0,
+    -- 004's catalogue (027's product controls): the product's type, unit and variant (the main product of a variant)
+    fk_PROD_code_product_type_id INT DEFAULT 0, product_unit NVARCHAR(50), fk_PROD_Base_ProductVariant_Type_id INT DEFAULT 0,
+    fk_PROD_Base_Product_id_MainProduct_byVariant INT DEFAULT 0
 );
 CREATE TABLE IF NOT EXISTS PROD_base_Product_Name (
     PROD_base_Product_Name_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Product_id INT NOT NULL, fk_language_id INT NOT NULL,
-    product_name NVARCHAR(200) COLLATE NOCASE, usage NTEXT, advantages NTEXT, description NTEXT, technicalDescription NTEXT
+    product_name NVARCHAR(200) COLLATE NOCASE, usage NTEXT, advantages NTEXT, description NTEXT, technicalDescription NTEXT,
+    -- 004's catalogue: short description, packaging, design type and availability per language
+    ShortDescription NTEXT, product_packaging NVARCHAR(200), product_design_type NVARCHAR(200), AvailabilityName NVARCHAR(100)
 );
 CREATE TABLE IF NOT EXISTS PROD_base_Category (
     PROD_base_Category_id INTEGER PRIMARY KEY AUTOINCREMENT, category_product BIT DEFAULT 0, category_accessories BIT DEFAULT 0,
@@ -139,18 +144,8 @@ CREATE TABLE IF NOT EXISTS PROD_base_Product_Download (
     date_Created DATETIME DEFAULT CURRENT_TIMESTAMP, date_Modified DATETIME DEFAULT CURRENT_TIMESTAMP,
     fk_Contact_Id_Created INT DEFAULT 0, fk_Contact_Id_Modified INT DEFAULT 0, hide BIT DEFAULT 0
 );
--- what 004's catalogue (the public site's product controls of 027) reads beside: a product's type, unit and variant
--- (the main product of a variant), its short description, packaging, design type and availability per language,
--- the CU objects (a page's container, 013's product_categories) that show a category, a product's package products, and its configurations
--- (options with their values)
-ALTER TABLE PROD_base_Product ADD COLUMN fk_PROD_code_product_type_id INT DEFAULT 0;
-ALTER TABLE PROD_base_Product ADD COLUMN product_unit NVARCHAR(50);
-ALTER TABLE PROD_base_Product ADD COLUMN fk_PROD_Base_ProductVariant_Type_id INT DEFAULT 0;
-ALTER TABLE PROD_base_Product ADD COLUMN fk_PROD_Base_Product_id_MainProduct_byVariant INT DEFAULT 0;
-ALTER TABLE PROD_base_Product_Name ADD COLUMN ShortDescription NTEXT;
-ALTER TABLE PROD_base_Product_Name ADD COLUMN product_packaging NVARCHAR(200);
-ALTER TABLE PROD_base_Product_Name ADD COLUMN product_design_type NVARCHAR(200);
-ALTER TABLE PROD_base_Product_Name ADD COLUMN AvailabilityName NVARCHAR(100);
+-- what 004's catalogue (the public site's product controls of 027) reads beside: a product's package products and its
+-- configurations (options with their values)
 CREATE TABLE IF NOT EXISTS PROD_base_Product_Package (
     PROD_base_Product_Package_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_PROD_base_Product_id INT NOT NULL,
     fk_PROD_base_Product_id_Package INT NOT NULL, position INT DEFAULT 0, hide BIT DEFAULT 0

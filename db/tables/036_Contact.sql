@@ -50,7 +50,8 @@ CREATE TABLE IF NOT EXISTS _CUB_log_NL_CONTACT (
     supplement1 NVARCHAR(100), supplement2 NVARCHAR(100), supplement3 NVARCHAR(100), supplement4 NVARCHAR(100),
     supplement5 NVARCHAR(100), fk_supplement1_id INT, fk_supplement2_id INT, fk_supplement3_id INT,
     fk_supplement4_id INT, fk_InvestorType_Id INT, InvestorType NVARCHAR(100), IP NVARCHAR(50),
-    subscriber_date DATETIME, status_change_date DATETIME
+    subscriber_date DATETIME, status_change_date DATETIME,
+    FormIDForContactAddingOnApproval INT, CategoriesToAddOnApproval NVARCHAR(4000)
 );
 
 -- Newsletter categories and topics, one row per language under the same id; NL_CATEGORIES_TOPICS joins them
@@ -63,7 +64,9 @@ CREATE TABLE IF NOT EXISTS NL_CATEGORIES (
 );
 CREATE TABLE IF NOT EXISTS NL_TOPICS (
     topics_id INT NOT NULL, fk_language_id INT NOT NULL, topics NVARCHAR(100), smsrecipient BIT DEFAULT 0,
-    position INT DEFAULT 0, text NTEXT, showtext BIT DEFAULT 0, PRIMARY KEY (topics_id, fk_language_id)
+    position INT DEFAULT 0, text NTEXT, showtext BIT DEFAULT 0,
+    individualLanguage BIT DEFAULT 0, parent_topics_id INT DEFAULT 0, smssender BIT DEFAULT 0, smscode NVARCHAR(4),
+    PRIMARY KEY (topics_id, fk_language_id)
 );
 CREATE TABLE IF NOT EXISTS NL_CATEGORIES_TOPICS (
     categories_topics_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_categories_id INT NOT NULL, fk_topics_id INT,
@@ -81,7 +84,7 @@ CREATE TABLE IF NOT EXISTS NL_OBJ_CATEGORIES_TOPICS (
 CREATE TABLE IF NOT EXISTS NL_CONTACT_CATEGORIES_TOPICS (
     fk_contact_id INT NOT NULL, fk_categories_topics_id INT NOT NULL, checked BIT NOT NULL DEFAULT 1,
     fk_form_id INT, fk_obj_id INT, enrolment_date DATETIME DEFAULT CURRENT_TIMESTAMP, modified DATETIME,
-    fk_subscribeStatus_id INT, valid_from DATETIME, valid_to DATETIME,
+    fk_subscribeStatus_id INT, valid_from DATETIME, valid_to DATETIME, test_recipient BIT NOT NULL DEFAULT 0,
     PRIMARY KEY (fk_contact_id, fk_categories_topics_id)
 );
 
@@ -296,7 +299,8 @@ CREATE TABLE IF NOT EXISTS NL_COURSE (
 CREATE TABLE IF NOT EXISTS NL_COURSE_CONTACT (
     course_contact_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_course_id INT NOT NULL, fk_contact_id INT NOT NULL,
     last_fk_obj_id INT DEFAULT 0, last_send DATETIME DEFAULT CURRENT_TIMESTAMP, lesson_interval INT DEFAULT 1, lesson_hour INT DEFAULT 1,
-    status INT NOT NULL DEFAULT 3, created DATETIME DEFAULT CURRENT_TIMESTAMP
+    status INT NOT NULL DEFAULT 3, created DATETIME DEFAULT CURRENT_TIMESTAMP,
+    sendImmediately BIT NOT NULL DEFAULT 0
 );
 CREATE TABLE IF NOT EXISTS NL_ABSENCE (
     absence_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_contact_id INT NOT NULL, startdate DATETIME, enddate DATETIME,
@@ -335,16 +339,3 @@ CREATE TABLE IF NOT EXISTS NL_WEBLOG (
     version NVARCHAR(50), os NVARCHAR(50), passed BIT, email NVARCHAR(50), pw NVARCHAR(50), userAgent NVARCHAR(50),
     created DATETIME DEFAULT CURRENT_TIMESTAMP
 );
--- 001's test persons (testpersonen): a subscription's test recipient flag, and the topics kept per language.
-ALTER TABLE NL_CONTACT_CATEGORIES_TOPICS ADD COLUMN test_recipient BIT NOT NULL DEFAULT 0;
-ALTER TABLE NL_TOPICS ADD COLUMN individualLanguage BIT DEFAULT 0;
--- A course subscriber who asks for the next lesson at once (019 NextLessonPage, cn.aspx).
-ALTER TABLE NL_COURSE_CONTACT ADD COLUMN sendImmediately BIT NOT NULL DEFAULT 0;
--- A registration that waits for approval (001 PendingNewContacts) keeps its form and topics on its history entry
--- (Contact.UpdateLatestAddedHistoryEntryWithCategoriesByEmail; ContactLogDataAccess splits the topic list).
-ALTER TABLE _CUB_log_NL_CONTACT ADD COLUMN FormIDForContactAddingOnApproval INT;
-ALTER TABLE _CUB_log_NL_CONTACT ADD COLUMN CategoriesToAddOnApproval NVARCHAR(4000);
--- A topic's parent topic and SMS sender and code, as 001's TopicAdminMultiLang keeps them with the topic.
-ALTER TABLE NL_TOPICS ADD COLUMN parent_topics_id INT DEFAULT 0;
-ALTER TABLE NL_TOPICS ADD COLUMN smssender BIT DEFAULT 0;
-ALTER TABLE NL_TOPICS ADD COLUMN smscode NVARCHAR(4);

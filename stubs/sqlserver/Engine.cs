@@ -93,12 +93,18 @@ namespace SqlServerStandIn
             var m = Regex.Match(sql, @"^\s*insert\s+bulk\s+(\S+)", RegexOptions.IgnoreCase);
             if (m.Success) { bulkTable = Render(Translate(Lex(m.Groups[1].Value))); w.Done(0xFD, 0, 0, 0); return; }
             var toks = Lex(sql);
-            // A batch may begin with a procedure call without EXEC ("[objectproperties] 1, 2, 3, 'x'").
-            var first = string.Concat(toks.TakeWhile((x, i) => i % 2 == 0 ? x.Kind == K.Word : x.S == ".").Select(x => x.S));
-            if (first.Length > 0 && !Starts.Contains(first) && ProcFile(ProcName(first)) != null) toks.Insert(0, new Tok(K.Word, "EXEC"));
-            try { Run(Parse(toks)); w.Done(0xFD, 0, 0, 0); }
+            try { Run(Parse(ExecIfProcedure(toks))); w.Done(0xFD, 0, 0, 0); }
             catch (ReturnSignal) { w.Done(0xFD, 0, 0, 0); }
             catch (Exception ex) { Fail(ex, 0xFD); }
+        }
+
+        /// <summary>A text that begins with a procedure's (dotted) name without EXEC ("[objectproperties] 1, 2, 3, 'x'")
+        /// calls that procedure.</summary>
+        List<Tok> ExecIfProcedure(List<Tok> toks)
+        {
+            var first = string.Concat(toks.TakeWhile((x, i) => i % 2 == 0 ? x.Kind == K.Word : x.S == ".").Select(x => x.S));
+            if (first.Length > 0 && !Starts.Contains(first) && ProcFile(ProcName(first)) != null) toks.Insert(0, new Tok(K.Word, "EXEC"));
+            return toks;
         }
 
         void Fail(Exception ex, byte done)
@@ -145,9 +151,7 @@ namespace SqlServerStandIn
                     foreach (var p in ps.Skip(2)) vars[p.Name.TrimEnd()] = Conv.ToDb(p.Value);
                     var toks = Lex(ps[0].Value.ToString());
                     // a parameterized text that starts with a procedure name runs that procedure (EF's SqlQuery sends it so)
-                    var first = string.Concat(toks.TakeWhile((x, i) => i % 2 == 0 ? x.Kind == K.Word : x.S == ".").Select(x => x.S));
-                    if (first.Length > 0 && !Starts.Contains(first) && ProcFile(ProcName(first)) != null) toks.Insert(0, new Tok(K.Word, "EXEC"));
-                    RunBody(Parse(toks));
+                    RunBody(Parse(ExecIfProcedure(toks)));
                 }
                 else
                 {

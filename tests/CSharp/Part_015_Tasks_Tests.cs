@@ -70,9 +70,7 @@ namespace Tests
         {
             string tag = Guid.NewGuid().ToString("N").Substring(0, 6);
             string data = AppFolder("data015" + tag), root = Path.Combine(AppFolder("ftp015" + tag));
-            Directory.CreateDirectory(data);
             Directory.CreateDirectory(Path.Combine(root, "json"));
-            System.IO.File.WriteAllText(Path.Combine(data, "hotels.json"), "[]");
             var listener = new TcpListener(IPAddress.Loopback, 0);
             listener.Start();
             int port = ((IPEndPoint)listener.LocalEndpoint).Port;
@@ -82,15 +80,9 @@ namespace Tests
                 try
                 {
                     System.Threading.Thread.Sleep(2000);
-                    int web = NewObj("web015" + tag, 1, 1);
-                    SetProperty(web, "DataResourceLocalPath", "/data015" + tag);
-                    SetProperty(web, "DataResourcePath", "json");
-                    SetProperty(web, "FTPServer", "127.0.0.1:" + port);
-                    SetProperty(web, "FTPUser", "cu");
-                    SetProperty(web, "FTPPassword", "cu");
-                    int list = NewObj("hotels", 7, web);
+                    int[] web = TransferWeb(tag, port);
 
-                    string log = RunScheduler(PageWithTask(web, "HotelJsonTransfer", list.ToString()));
+                    string log = RunScheduler(PageWithTask(web[0], "HotelJsonTransfer", web[1].ToString()));
 
                     Assert.Contains("Ftp success file web015" + tag + "_", log);
                     Assert.Single(Directory.GetFiles(Path.Combine(root, "json"), "web015" + tag + "_*.zip"));

@@ -88,6 +88,22 @@ namespace Tests
             Assert.False(System.IO.File.Exists(Path.Combine(AppFolder("HotelExchange"), city + ".json")));
         }
 
+        /// <summary>A web "web015tag" whose JSON data folder data015tag holds hotels.json and whose FTP server is this
+        /// machine's port (user cu): the web and its hotel list.</summary>
+        internal static int[] TransferWeb(string tag, int port)
+        {
+            string data = AppFolder("data015" + tag);
+            Directory.CreateDirectory(data);
+            System.IO.File.WriteAllText(Path.Combine(data, "hotels.json"), "[]");
+            int web = NewObj("web015" + tag, 1, 1);
+            SetProperty(web, "DataResourceLocalPath", "/data015" + tag);
+            SetProperty(web, "DataResourcePath", "json");
+            SetProperty(web, "FTPServer", "127.0.0.1:" + port);
+            SetProperty(web, "FTPUser", "cu");
+            SetProperty(web, "FTPPassword", "cu");
+            return new[] { web, NewObj("hotels", 7, web) };
+        }
+
         /// <summary>HotelJsonTransfer zips the web's JSON data files and uploads the zip by FTP; the server does not
         /// answer, so the upload fails, the import service is not called and the zip is deleted again.</summary>
         [Fact]
@@ -95,17 +111,9 @@ namespace Tests
         {
             string tag = Guid.NewGuid().ToString("N").Substring(0, 6);
             string data = AppFolder("data015" + tag);
-            Directory.CreateDirectory(data);
-            System.IO.File.WriteAllText(Path.Combine(data, "hotels.json"), "[]");
-            int port = ClosedPort();
-            int web = NewObj("web015" + tag, 1, 1);
-            SetProperty(web, "DataResourceLocalPath", "/data015" + tag);
-            SetProperty(web, "DataResourcePath", "json");
-            SetProperty(web, "FTPServer", "127.0.0.1:" + port);
-            SetProperty(web, "FTPUser", "cu");
-            SetProperty(web, "FTPPassword", "cu");
-            int list = NewObj("hotels", 7, web);
-            int page = PageWithTask(web, "HotelJsonTransfer", list.ToString());
+            int[] web = TransferWeb(tag, ClosedPort());
+            int list = web[1];
+            int page = PageWithTask(web[0], "HotelJsonTransfer", list.ToString());
 
             string log = RunScheduler(page);
 
