@@ -1082,9 +1082,9 @@ INSERT INTO UNDA_Code_PropertyDetail_Lang (fk_UNDA_Code_PropertyDetail_id, fk_CO
 INSERT INTO UNDA_Code_PropertyDetail_Lang (fk_UNDA_Code_PropertyDetail_id, fk_CORE_Code_Language_id, FieldLabel) VALUES (1, 3, 'Name');
 INSERT INTO UNDA_Code_PropertyDetail_Lang (fk_UNDA_Code_PropertyDetail_id, fk_CORE_Code_Language_id, FieldLabel) VALUES (2, 0, 'Datum');
 INSERT INTO UNDA_Code_PropertyDetail_Lang (fk_UNDA_Code_PropertyDetail_id, fk_CORE_Code_Language_id, FieldLabel) VALUES (2, 3, 'Date');
--- The intranet that the data exchange notifies and asks for the directory: the stand-in stubs/Intranet on this machine
--- (start.sh's default port; a run on another port points the setting at its own).
-INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('Intranet_WS_Root', 'http://127.0.0.1:8080/Intranet/Directory.ashx');
+-- The intranet that the data exchange notifies and asks for the directory, 013's Sync.ashx and CleanUpIntranetFiles call:
+-- the stand-in stubs/Intranet of the public site on this run's port.
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('Intranet_WS_Root', 'http://127.0.0.1:@HTTP_PORT@/Intranet/Directory.ashx');
 -- A content list "news" (2901) of the web with two news pages (2902, 2903) shown through the template
 -- /templates/contentproperty.aspx (011's property controls), their saved properties (name, date, a shared theme)
 -- and their entries in the list's publish list.

@@ -54,7 +54,7 @@ namespace SqlServerStandIn
             Raw("ATTACH DATABASE ':memory:' AS INFORMATION_SCHEMA; CREATE TABLE INFORMATION_SCHEMA.PARAMETERS (SPECIFIC_NAME nvarchar, ORDINAL_POSITION int, PARAMETER_NAME nvarchar, PARAMETER_MODE nvarchar)");
             // The catalog views that the given SQL asks for (005 UtilCommon: sys.objects, INFORMATION_SCHEMA.COLUMNS, OBJECT_ID;
             // 012 DatabaseManager: sys.columns, the columns' type and length), over the tables of the database as they are now.
-            const string cols = "SELECT t.name AS TABLE_NAME, p.name AS COLUMN_NAME, lower(trim(substr(p.type, 1, instr(p.type || '(', '(') - 1))) AS DATA_TYPE, "
+            const string cols = "SELECT t.name AS TABLE_NAME, p.name AS COLUMN_NAME, replace(lower(trim(substr(p.type, 1, instr(p.type || '(', '(') - 1))), 'integer', 'int') AS DATA_TYPE, "
                 + "CASE WHEN instr(p.type, '(') > 0 THEN CAST(substr(p.type, instr(p.type, '(') + 1) AS INTEGER) END AS CHARACTER_MAXIMUM_LENGTH, p.pk AS is_identity "
                 + "FROM pragma_table_list t, pragma_table_info(t.name, t.schema) p WHERE t.schema = 'main' AND t.type = 'table'";
             Raw("ATTACH DATABASE ':memory:' AS sys; CREATE TABLE sys.objects (object_id int, name nvarchar, type nvarchar); "
@@ -344,11 +344,20 @@ namespace SqlServerStandIn
             var o = new List<Tok>(); var limits = new Stack<(int Depth, List<Tok> Limit)>();
             var plus = new Dictionary<int, (List<int> At, bool Concat)>(); int depth = 0;
             void Flush(int d) { if (plus.TryGetValue(d, out var p)) { if (p.Concat) foreach (var k in p.At) o[k] = new Tok(K.Op, "||"); plus.Remove(d); } }
-            var onCont = new HashSet<int>(); var onClose = new HashSet<int>();
+            var onCont = new HashSet<int>(); var onClose = new HashSet<int>(); bool create = t.Count > 1 && t[0].Is("CREATE") && t[1].Is("TABLE");
             for (int i = 0; i < t.Count; i++)
             {
                 var x = t[i]; Tok next = i + 1 < t.Count ? t[i + 1] : null;
                 if (onClose.Remove(i)) o.Add(new Tok(K.Op, ")"));
+                // CREATE TABLE as SQL Server writes it (012 ImportData): the IDENTITY column is INTEGER, so that its PRIMARY KEY
+                // makes it the rowid; CLUSTERED, the key's WITH (...) and ON [PRIMARY] go.
+                if (create && (x.Is("IDENTITY") || x.Is("WITH")) && next != null && next.S == "(")
+                {
+                    if (x.Is("IDENTITY") && o.Count > 0 && o[o.Count - 1].Kind == K.Word) o[o.Count - 1] = new Tok(K.Word, "INTEGER");
+                    int d = 0; do d += t[++i].S == "(" ? 1 : t[i].S == ")" ? -1 : 0; while (d > 0); continue;
+                }
+                if (create && (x.Is("CLUSTERED") || x.Is("NONCLUSTERED"))) continue;
+                if (create && x.Is("ON") && next != null && next.Is("[PRIMARY]")) { i++; continue; }
                 // Nested joins "A JOIN B JOIN C ON c1 ON c2" (SQLite has no deferred ON): the inner joins' conditions
                 // are joined into one, "JOIN C ON (c1) AND (c2)".
                 if (x.Is("ON"))
@@ -396,7 +405,7 @@ namespace SqlServerStandIn
                 {
                     if (!plus.ContainsKey(depth)) plus[depth] = (new List<int>(), false);
                     var p = plus[depth]; p.At.Add(o.Count);
-                    plus[depth] = (p.At, p.Concat || o.Count > 0 && o[o.Count - 1].Kind == K.Str || next != null && next.Kind == K.Str);
+                    plus[depth] = (p.At, p.Concat || o.Count > 0 && o[o.Count - 1].Kind == K.Str || next != null && next.Kind == K.Str || CastToText(o));
                 }
                 else if (next != null && next.S == "(" && x.Kind == K.Word)
                 {
@@ -426,6 +435,16 @@ namespace SqlServerStandIn
             Flush(0);
             while (limits.Count > 0) o.AddRange(limits.Pop().Limit);
             return o;
+        }
+
+        static readonly Regex TextType = new Regex(@"^\[?N?(VAR)?CHAR\]?$|^\[?N?TEXT\]?$", RegexOptions.IgnoreCase);
+
+        /// <summary>o ends with "CAST(.. AS [N]VARCHAR[(n)])" or another text type: a string, which + joins (DevLog.Append).</summary>
+        static bool CastToText(List<Tok> o)
+        {
+            int k = o.Count - 2;
+            if (k >= 2 && o[k].S == ")" && o[k - 2].S == "(") k -= 3;
+            return k >= 1 && o[o.Count - 1].S == ")" && o[k].Kind == K.Word && TextType.IsMatch(o[k].S) && o[k - 1].Is("AS");
         }
 
         static readonly Regex OnStop = new Regex(@"^(ON|JOIN|INNER|LEFT|RIGHT|FULL|CROSS|WHERE|GROUP|ORDER|HAVING|UNION|EXCEPT|INTERSECT|;)$", RegexOptions.IgnoreCase);

@@ -10,15 +10,9 @@ namespace Tests
     [Collection("Intranet")]
     public class Part_002_Tests
     {
-        static void PointIntranetHere()
-        {
-            Scalar("UPDATE CU_SETTINGS SET cu_value = @v WHERE cu_key = 'Intranet_WS_Root'", "@v", BaseUrl + "/Intranet/Directory.ashx");
-        }
-
         [Fact]
         public void SyncAd_SavesGroupsUsersAndMemberships_AndHidesWhatTheDirectoryNoLongerHolds()
         {
-            PointIntranetHere();
             Assert.Contains("\"IsSuccess\":true", Post("Data/SyncAd"));
             int domain = Convert.ToInt32(Scalar("SELECT CONT_Data_ADDomain_id FROM CONT_Data_ADDomain WHERE Name = 'INTRANET'"));
             Scalar("INSERT INTO CONT_Data_ADUsers (fk_CORE_Base_Client_id, fk_CONT_Data_ADDomain_id, sAMAccountName, name, Hide) VALUES (0, @d, 'gone', 'Gone User', 0)", "@d", domain);
@@ -35,7 +29,6 @@ namespace Tests
         [Fact]
         public void PublishFullProp_SendsTheSyncsThatWait_AndTheIntranetReportsOnTheNewest()
         {
-            PointIntranetHere();
             int waiting = NewId("INSERT INTO UNDA_Log_SyncBase (fk_CONT_Data_Contact_id, Status, Date_Created) VALUES (1, 0, GETDATE())");
             Get("Data/PublishFullProp?objId=2903");
             Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT Status FROM UNDA_Log_SyncBase WHERE UNDA_Log_SyncBase_id = @d", "@d", waiting)));

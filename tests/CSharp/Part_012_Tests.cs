@@ -24,8 +24,8 @@ namespace Tests
         }
 
         /// <summary>ImportData downloads the XML file (a file of the public site) into its folder, archives it, creates
-        /// the table of its columns, inserts a row per record and deletes the downloaded file; a record whose number
-        /// is no number is not imported. Its mails are switched off.</summary>
+        /// the table of its columns (its key column numbered by the database), inserts a row per record and deletes the
+        /// downloaded file; a record whose number is no number is not imported. Its mails are switched off.</summary>
         [Fact]
         public void ImportData_imports_the_downloaded_xml_file_into_a_new_table()
         {
@@ -45,7 +45,7 @@ namespace Tests
             int data = Child(settings, 4, 3);
             Child(data, 5, 1, "Import_Database_FileName", table);
             int columns = Child(data, 7, 2, "cuList");
-            string[][] desc = { new[] { "Nr", "Nr", "int", "", "1", "0" }, new[] { "Name", "Name", "nvarchar(50)", "", "0", "0" } };
+            string[][] desc = { new[] { "Nr", "Nr", "int", "", "1", "0" }, new[] { "Name", "Name", "nvarchar(50)", "", "0", "0" }, new[] { "", "Id", "int", "", "0", "1" } };
             for (int c = 0; c < desc.Length; c++)
             {
                 int entry = Child(columns, 4, c + 1);
@@ -57,7 +57,7 @@ namespace Tests
             Assert.Contains("Database ok: " + table, log);
             Assert.Contains("Failed to import record: 2", log);
             Assert.Contains("Send mail disabled. (Type: Confirmation)", log);
-            Assert.Equal("1 Anna|2 O'Brien", Scalar("SELECT group_concat(Nr || ' ' || Name, '|') FROM (SELECT * FROM " + table + " ORDER BY Nr)"));
+            Assert.Equal("1 Anna 1|2 O'Brien 2", Scalar("SELECT group_concat(Nr || ' ' || Name || ' ' || Id, '|') FROM (SELECT * FROM " + table + " ORDER BY Nr)"));
             Assert.Single(Directory.GetFiles(folder, "*_" + tag + ".xml"));
             Assert.False(System.IO.File.Exists(Path.Combine(folder, tag + ".xml")));
         }

@@ -81,7 +81,6 @@ namespace Tests
         [Fact]
         public void Sync_SendsTheData_AndTheIntranetReportsItFinished()
         {
-            Scalar("UPDATE CU_SETTINGS SET cu_value = @v WHERE cu_key = 'Intranet_WS_Root'", "@v", BaseUrl + "/Intranet/Directory.ashx");
             Assert.Contains("\"IsSuccess\":true", Post("Data/Sync", "syncDate", "2026-12-01 10:00", "dataType", "both"));
             int dataId = Convert.ToInt32(Scalar("SELECT MAX(UNDA_Log_SyncBase_id) FROM UNDA_Log_SyncBase"));
             Assert.Equal(3L, Convert.ToInt64(Scalar("SELECT Status FROM UNDA_Log_SyncBase WHERE UNDA_Log_SyncBase_id = @d", "@d", dataId)));

@@ -344,41 +344,25 @@ Public Class Part_005_Tasks2_Tests
     End Sub
 
     ''' <summary>
-    ''' CleanUpIntranetFiles asks the intranet web service (setting Intranet_WS_Root: the stand-in of stubs/, started
-    ''' here) for the files under the path Value1 and has it delete those that no published page uses; without a
-    ''' path it asks nothing.
+    ''' CleanUpIntranetFiles asks the intranet web service (setting Intranet_WS_Root: the stand-in of stubs/ in the public
+    ''' site, whose folder stands for the intranet's documents) for the files under the path Value1 and has it delete those
+    ''' that no published page uses; without a path it asks nothing.
     ''' </summary>
     <Fact>
     Public Sub CleanUpIntranetFiles_deletes_the_intranet_files_nothing_uses()
-        Dim run = Environment.GetEnvironmentVariable("CU_RUN")
-        Dim root = IO.Path.Combine(run, "data", "intranet" & Now.Ticks)
-        IO.Directory.CreateDirectory(IO.Path.Combine(root, "docs", "a"))
+        Dim folder = "intranet" & Now.Ticks
+        Dim docs = IO.Path.Combine(Environment.GetEnvironmentVariable("CU_RUN"), "sites", "root", folder, "a")
+        IO.Directory.CreateDirectory(docs)
         For Each name In {"used.pdf", "unused.pdf"}
-            IO.File.WriteAllText(IO.Path.Combine(root, "docs", "a", name), name)
+            IO.File.WriteAllText(IO.Path.Combine(docs, name), name)
         Next
-        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
-        listener.Stop()
-        Dim service = IO.Path.Combine(run, "..", "..", "stubs", "IntranetWebService", "intranet_ws.py")
-        Using ws = Process.Start(New ProcessStartInfo("python3", service & " " & port & " " & root) With {.UseShellExecute = False})
-            Try
-                Threading.Thread.Sleep(1500)
-                Dim client = Admin()
-                Scalar("DELETE FROM CU_SETTINGS WHERE cu_key = 'Intranet_WS_Root'")
-                Dim settings = Html(Send(client, "CUSettings.aspx", Form(Html(Send(client, "CUSettings.aspx")), "btnInsertEntry", "x")))
-                Send(client, "CUSettings.aspx", Form(settings, "txtInsID", CStr(Scalar("SELECT MAX(cu_settings_id) + 1 FROM CU_SETTINGS")), "txtInsKey", "Intranet_WS_Root",
-                                                     "txtInsValue", "http://127.0.0.1:" & port, "btnSave", "x"))
-                Scalar("INSERT INTO _CUB_log_PublishedPages (ClassId, fk_Object_Id, fk_Object_Id_Web, FileName, FilePath) VALUES (9, 3, 2, 'used.pdf', '/docs/a/')")
+        Scalar("INSERT INTO _CUB_log_PublishedPages (ClassId, fk_Object_Id, fk_Object_Id_Web, FileName, FilePath) VALUES (9, 3, 2, 'used.pdf', @p)",
+               New SqlParameter("@p", "/" & folder & "/a/"))
 
-                T.RunTask(T.NewPage(), 29, value1:="", viaScheduler:=True)
-                Assert.Equal(2, IO.Directory.GetFiles(IO.Path.Combine(root, "docs", "a")).Length)
-                T.RunTask(T.NewPage(), 29, value1:="docs", viaScheduler:=True)
-                Assert.Equal("used.pdf", IO.Path.GetFileName(Assert.Single(IO.Directory.GetFiles(IO.Path.Combine(root, "docs", "a")))))
-            Finally
-                ws.Kill()
-            End Try
-        End Using
+        T.RunTask(T.NewPage(), 29, value1:="", viaScheduler:=True)
+        Assert.Equal(2, IO.Directory.GetFiles(docs).Length)
+        T.RunTask(T.NewPage(), 29, value1:=folder, viaScheduler:=True)
+        Assert.Equal("used.pdf", IO.Path.GetFileName(Assert.Single(IO.Directory.GetFiles(docs))))
     End Sub
 
 End Class

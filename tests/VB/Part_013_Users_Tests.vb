@@ -172,16 +172,12 @@ Public Class Part_013_Users_Tests
         Assert.Equal("Hallo015", Scalar("SELECT v.[value] FROM OBJ_PROP_VALUE v WHERE v.obj_prop_field_id = 1 AND v.obj_id = (" & copy & ")", P("@p", boxCopy), P("@n", "text")))
     End Sub
 
-    ''' <summary>Sync.ashx has the intranet (its CU setting, here the stand-in) sync an object's user access, and does
+    ''' <summary>Sync.ashx has the intranet (its CU setting: the stand-in of stubs/ on this run's port) sync an object's user access, and does
     ''' not ask it for no object; WebProductOverview.ashx stores the positions of a part's products, and answers false
     ''' to an empty list.</summary>
     <Fact>
     Public Sub Sync_asks_the_intranet_and_WebProductOverview_stores_positions()
         Dim client = Admin()
-        Scalar("UPDATE CU_SETTINGS SET cu_value = @v WHERE cu_key = 'Intranet_WS_Root'", P("@v", BaseUrl & "/Intranet/Directory.ashx"))
-        ' A setting saved in CUSettings.aspx makes the back end read its settings again.
-        Dim settings = Html(Send(client, "CUSettings.aspx", Form(Html(Send(client, "CUSettings.aspx")), "btnInsertEntry", "x")))
-        Html(Send(client, "CUSettings.aspx", Form(settings, "txtInsID", CStr(Scalar("SELECT MAX(cu_settings_id) + 1 FROM CU_SETTINGS")), "txtInsKey", "Sync" & Guid.NewGuid().ToString("N"), "txtInsValue", "1", "btnSave", "x")))
         Assert.Equal("true", Html(Send(client, "Sync.ashx?action=SyncUserAccess&objId=3")))
         Assert.Equal("false", Html(Send(client, "Sync.ashx?action=SyncUserAccess&objId=0")))
 
