@@ -98,19 +98,25 @@ INSERT INTO OBJ_CLASS (obj_class_id, classname) VALUES
     (76, 'ProdImage'), (80, 'SearchIndex'), (90, 'Blog'), (91, 'BlogPage'), (92, 'Author'), (93, 'Theme'),
     (94, 'BlogTag'), (95, 'ContentPageList'), (96, 'EventList'), (101, 'ContentField'), (102, 'AttribText'),
     (103, 'Label'), (300, 'Area');
+-- A property field has the id that the code's SQL and 003's PropHelper give it (the first, where a name stands twice);
+-- the fields the code names only by name are numbered from 1001 on.
 INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES
-    (1, 'Value'), (2, 'Caption'), (3, 'Description'), (4, 'Filename'), (5, 'Path'), (6, 'TemplatePath'),
-    (7, 'UrlRewrite'), (8, 'ContainerType'), (9, 'Archive'), (10, 'Points');
+    (0, 'Caption'), (1, 'Value'), (34, 'Description'), (20, 'Filename'), (4, 'Path'), (25, 'TemplatePath'),
+    (46, 'ContainerType'), (17, 'Archive'), (84, 'Points');
+UPDATE sqlite_sequence SET seq = 1000 WHERE name = 'OBJ_PROP_FIELD';
+INSERT INTO OBJ_PROP_FIELD (propertyname) VALUES ('UrlRewrite');
 -- Caption and Description per language for every class; the others one value for all languages.
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
-    SELECT obj_class_id, 2, 0, 1 FROM OBJ_CLASS UNION ALL SELECT obj_class_id, 3, 0, 1 FROM OBJ_CLASS;
+    SELECT obj_class_id, 0, 0, 1 FROM OBJ_CLASS UNION ALL SELECT obj_class_id, 34, 0, 1 FROM OBJ_CLASS;
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES
-    (5, 1, 0, 1), (44, 1, 0, 1), (45, 1, 0, 1), (45, 10, 1, 1), (6, 4, 1, 1), (9, 4, 1, 1),
-    (1, 5, 1, 1), (1, 6, 1, 1), (1, 7, 1, 1), (3, 5, 1, 1), (3, 6, 1, 1), (3, 7, 1, 1), (3, 9, 1, 1), (4, 8, 1, 1);
+    (5, 1, 0, 1), (44, 1, 0, 1), (45, 1, 0, 1), (45, 84, 1, 1), (6, 20, 1, 1), (9, 20, 1, 1),
+    (1, 4, 1, 1), (1, 25, 1, 1), (3, 4, 1, 1), (3, 25, 1, 1), (3, 17, 1, 1), (4, 46, 1, 1);
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT c.id, f.obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD f, (SELECT 1 AS id UNION ALL SELECT 3) c WHERE f.propertyname = 'UrlRewrite';
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
     (1, 'Root', 0, 'Root'), (2, 'Web', 1, 'Web'), (3, 'index', 3, 'Startseite');
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
-    (1, 2, 0, 'Root'), (2, 2, 0, 'Web'), (2, 5, 0, '/'), (3, 2, 0, 'Startseite'), (3, 2, 3, 'Home');
+    (1, 0, 0, 'Root'), (2, 0, 0, 'Web'), (2, 4, 0, '/'), (3, 0, 0, 'Startseite'), (3, 0, 3, 'Home');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (1, 2, 1, 3, 1), (2, 3, 1, 3, 1);
 INSERT INTO EVENT (event_id, eventname, class_id) VALUES
     (1, 'Save', 3), (2, 'Publish', 3), (3, 'Create', 3), (4, 'Delete', 3),
@@ -150,27 +156,26 @@ INSERT INTO WORKFLOW (workflow_id, name, hourly, active) VALUES (1, 'Standard', 
 INSERT INTO WORKFLOW_TASK (workflow_task_id, workflow_id, task_id, stepnr, caption, connector0) VALUES
     (1, 1, 0, 1, 'Start', 2), (2, 1, 99, 2, 'End', 0);
 -- The web's template folder (Web.TemplatePath: export, import and publishing of its pages).
-INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (2, 6, 0, '/templates/');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (2, 25, 0, '/templates/');
 -- Publishing (task Publish): a web's TemplateServer (the site that renders its pages' templates) and
 -- TransferProtocol (FTP, SMB: into the folder of its Path, WS), a page's Filename.
-INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (11, 'TemplateServer'), (12, 'TransferProtocol');
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (11, 'TemplateServer'), (6, 'TransferProtocol');
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES
-    (1, 11, 1, 1), (1, 12, 1, 1), (3, 4, 1, 1);
+    (1, 11, 1, 1), (1, 6, 1, 1), (3, 20, 1, 1);
 -- Archiving (task Archive): an entry of a list names its archive list in Archive, as a page does.
-INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (4, 9, 1, 1);
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (4, 17, 1, 1);
 -- Task ArchiveByDate reads the date of an entry's date field (class 14) from its Value.
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (14, 1, 1, 1);
 -- A newsletter (class 23, tasks SendNewsletter, ArchiveNewsletterPdf): its template (044's property Template), sender,
 -- subject per language, and whether its news are matched by category (Categories 1).
-INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT n FROM (SELECT 'Sender' AS n UNION ALL SELECT 'Subject' UNION ALL SELECT 'Categories')
-    WHERE n NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (74, 'Sender'), (60, 'Subject'), (72, 'Categories');
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 23, obj_prop_field_id, CASE propertyname WHEN 'Subject' THEN 0 ELSE 1 END, 1 FROM OBJ_PROP_FIELD
     WHERE propertyname IN ('Sender', 'Subject', 'Categories')
-    UNION ALL SELECT 23, 4401, 1, 1;
+    UNION ALL SELECT 23, 14, 1, 1;
 -- Tasks XmlExport and XmlImport: the node a list, entry or field is written to and read from, and how it refers to others.
-INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT n FROM (SELECT 'XMLOutNode' AS n UNION ALL SELECT 'XMLInNode'
-    UNION ALL SELECT 'XMLObjRef' UNION ALL SELECT 'XMLOutReference') WHERE n NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES
+    (253, 'XMLOutNode'), (250, 'XMLInNode'), (258, 'XMLObjRef'), (254, 'XMLOutReference');
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT c.id, f.obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD f, (SELECT 4 AS id UNION ALL SELECT 5 UNION ALL SELECT 7) c
     WHERE f.propertyname IN ('XMLOutNode', 'XMLInNode', 'XMLObjRef', 'XMLOutReference');
@@ -178,7 +183,7 @@ INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lan
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('PageDeleteArchivePath', '/PageDeleteArchive');
 -- Task ShadowCopy: a field of a central list's master entry names in ShadowCopyReference the field of the original
 -- entry whose value its shadow copy takes.
-INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'ShadowCopyReference' WHERE 'ShadowCopyReference' NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (103, 'ShadowCopyReference');
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 5, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'ShadowCopyReference';
 -- The installation's client (Utility.GetClientIdFromCuSetting).
@@ -353,12 +358,10 @@ INSERT INTO NL_CONTACT_CATEGORIES_TOPICS_RIGHTS (fk_contact_id, fk_categories_to
 -- size, type, date, author, legend, PDF browser; DocumentManager_FieldToDisplay: the field lists, and the Rows
 -- of a container's field), and the captions of the file properties the document manager shows.
 INSERT OR IGNORE INTO NL_RIGHTS (rights_id, name, status) VALUES (1, 'Download', 1), (2, 'Upload', 1), (3, 'Modify', 1), (4, 'Delete', 1);
-INSERT INTO OBJ_PROP_FIELD (propertyname)
-    SELECT n FROM (SELECT 'FileStore' AS n UNION ALL SELECT 'Size' UNION ALL SELECT 'Filetype' UNION ALL SELECT 'Date'
-        UNION ALL SELECT 'Author' UNION ALL SELECT 'Legend' UNION ALL SELECT 'UsePDFBrowser'
-        UNION ALL SELECT 'FieldsToDisplayOnDocumentManagerTable' UNION ALL SELECT 'FieldsToEditInDocumentManager'
-        UNION ALL SELECT 'FieldToDisplayOnInformation' UNION ALL SELECT 'Rows')
-    WHERE n NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES
+    (336, 'FileStore'), (29, 'Size'), (31, 'Filetype'), (61, 'Date'), (69, 'Author'), (44, 'Legend'), (399, 'UsePDFBrowser'),
+    (395, 'FieldsToDisplayOnDocumentManagerTable'), (396, 'FieldsToEditInDocumentManager'),
+    (674, 'FieldToDisplayOnInformation'), (2, 'Rows');
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 9, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('Path', 'TemplatePath', 'FileStore',
         'Size', 'Filetype', 'Date', 'Author', 'Legend', 'UsePDFBrowser', 'FieldsToDisplayOnDocumentManagerTable',
@@ -380,9 +383,9 @@ INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUE
 -- a list "news" of two entries; placeholder container "main" (ContainerType 1) with the part "teaser" (template
 -- /templates/teaser.ascx: a field and a file, which CUFile resolves at Init, when only a part already holds its
 -- container); a second page "about" for the navigation; the newsletter landing page "landing".
-INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (4401, 'Template');
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (14, 'Template');
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES
-    (3, 4401, 1, 1), (4, 4401, 1, 1), (12, 1, 0, 1);
+    (3, 14, 1, 1), (4, 14, 1, 1), (12, 1, 0, 1);
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
     (4401, 'content', 4, 'Inhalt'), (4402, 'title', 5, 'Titel'), (4403, 'logo', 6, 'Logo'),
     (4404, 'partner', 12, 'Partner'), (4405, 'brochure', 9, 'Broschüre'), (4406, 'news', 7, 'News'),
@@ -390,13 +393,13 @@ INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
     (4410, 'headline', 5, 'Schlagzeile'), (4411, 'main', 4, 'Hauptbereich'), (4412, 'teaser', 4, 'Teaser'),
     (4413, 'text', 5, 'Text'), (4414, 'about', 3, 'Über uns'), (4415, 'landing', 3, 'Aktion');
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
-    (3, 4401, 0, '/templates/start.aspx'), (4414, 4401, 0, '/templates/start.aspx'),
-    (4415, 4401, 0, '/templates/landing.aspx'),
-    (4414, 2, 0, 'Über uns'), (4414, 2, 3, 'About us'), (4415, 2, 0, 'Aktion'), (4415, 2, 3, 'Campaign'),
-    (4403, 4, 0, 'logo.png'), (4405, 4, 0, 'broschuere.pdf'),
+    (3, 14, 0, '/templates/start.aspx'), (4414, 14, 0, '/templates/start.aspx'),
+    (4415, 14, 0, '/templates/landing.aspx'),
+    (4414, 0, 0, 'Über uns'), (4414, 0, 3, 'About us'), (4415, 0, 0, 'Aktion'), (4415, 0, 3, 'Campaign'),
+    (4403, 20, 0, 'logo.png'), (4405, 20, 0, 'broschuere.pdf'),
     (4404, 1, 0, 'http://www.example.com/partner'), (4404, 1, 3, 'http://www.example.com/partner'),
-    (4404, 2, 0, 'Unser Partner'), (4404, 2, 3, 'Our partner'),
-    (4411, 8, 0, '1'), (4412, 4401, 0, '/templates/teaser.ascx');
+    (4404, 0, 0, 'Unser Partner'), (4404, 0, 3, 'Our partner'),
+    (4411, 46, 0, '1'), (4412, 14, 0, '/templates/teaser.ascx');
 -- A field's text (property Value) lives in LONGTEXT, its value row holding the marker 'LongText'.
 INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES
     (4401, 4402, 1, 0, 'LongText'), (4402, 4402, 1, 3, 'LongText'), (4403, 4409, 1, 0, 'LongText'),
@@ -421,21 +424,21 @@ INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id)
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
     (4490, 'extranet', 3, 'Extranet'), (4491, 'loginbox', 3, 'Login'), (4492, 'library', 3, 'Bibliothek');
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
-    (4490, 4401, 0, '/templates/extranet.aspx'), (4491, 4401, 0, '/templates/loginbox.aspx'),
-    (4492, 4401, 0, '/templates/library.aspx');
+    (4490, 14, 0, '/templates/extranet.aspx'), (4491, 14, 0, '/templates/loginbox.aspx'),
+    (4492, 14, 0, '/templates/library.aspx');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
     (2, 4490, 1, 3, 90), (2, 4491, 1, 3, 91), (2, 4492, 1, 3, 92), (4492, 4411, 1, 3, 1);
 -- end 044
 -- 013 Renmenex.ContentUpdate.UI: the property "locked" of pages, which the workflow tasks Lock and Unlock set and
 -- clear and the locked-pages screen (LockedObjects.aspx) lists (one value for all languages).
-INSERT INTO OBJ_PROP_FIELD (propertyname) VALUES ('locked');
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (41, 'locked');
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 3, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'locked';
 -- 013 pages: the web (2) and its start page (3) stand in German (0) and English (3), as the page editor
 -- (page.aspx) checks before it opens a page in a language.
 INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (2, 0), (2, 3), (3, 0), (3, 3);
 -- The start page may be deleted (property Deletable), which offers its page properties in the editor.
-INSERT INTO OBJ_PROP_FIELD (propertyname) VALUES ('Deletable');
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (53, 'Deletable');
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 3, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'Deletable';
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
@@ -621,7 +624,7 @@ INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUE
 -- 013 new pages (SelectPage.aspx, from the page editor's "add subpage"): a page names its template folder in
 -- PageLibraryID; the start page's is the rubric "Vorlagen" (1351) with the template page "Artikel" (1352: a container
 -- "content" with a field "title" and a link "partner"), standing in German and English as the templates offered must.
-INSERT INTO OBJ_PROP_FIELD (propertyname) VALUES ('PageLibraryID');
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (48, 'PageLibraryID');
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 3, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'PageLibraryID';
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
@@ -629,18 +632,18 @@ INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
     (1, 1351, 1, 3, 2), (1351, 1352, 1, 3, 1), (1352, 1353, 1, 3, 1), (1353, 1354, 1, 3, 1);
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
-    (1351, 2, 0, 'Vorlagen'), (1352, 2, 0, 'Artikel'), (1352, 2, 3, 'Article'), (1352, 4401, 0, '/templates/start.aspx');
+    (1351, 0, 0, 'Vorlagen'), (1352, 0, 0, 'Artikel'), (1352, 0, 3, 'Article'), (1352, 14, 0, '/templates/start.aspx');
 INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES
     (1351, 1354, 1, 0, 'LongText'), (1352, 1354, 1, 3, 'LongText');
 INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (1351, 'Neuer Artikel'), (1352, 'New article');
 -- A link (SelectLink.aspx) is internal (Intern 'True': its Value is a page id) or not, and opens in its Target.
-INSERT INTO OBJ_PROP_FIELD (propertyname) VALUES ('Intern'), ('Target');
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (32, 'Intern'), (22, 'Target');
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 12, obj_prop_field_id, 0, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('Intern', 'Target');
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (1357, 'partner', 12, 'Partner');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (1353, 1357, 1, 3, 2);
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
-    (1357, 1, 0, 'http://www.example.com/'), (1357, 1, 3, 'http://www.example.com/'), (1357, 2, 0, 'Mehr'), (1357, 2, 3, 'More');
+    (1357, 1, 0, 'http://www.example.com/'), (1357, 1, 3, 'http://www.example.com/'), (1357, 0, 0, 'Mehr'), (1357, 0, 3, 'More');
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
     SELECT 3, obj_prop_field_id, 0, '1351' FROM OBJ_PROP_FIELD WHERE propertyname = 'PageLibraryID';
 INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id)
@@ -655,7 +658,7 @@ INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (1355, 'entry', 
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (4406, 1355, 2, 3, 0), (1355, 1356, 1, 3, 1);
 INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (1355, 0), (1355, 3), (1356, 0), (1356, 3);
 INSERT INTO OBJ_USER (user_id, obj_id, mode) VALUES (1, 1355, 2), (1, 1356, 2);
-INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (1356, 2, 0, 'Schlagzeile'), (1356, 2, 3, 'Headline');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (1356, 0, 0, 'Schlagzeile'), (1356, 0, 3, 'Headline');
 -- 013 users, RSS: the role that CUContact gives a CU user it makes (role 0), the rights that EditCUContact shows (columns of CU_CONTACT; "internal" only to an internal login);
 -- the properties of an RSS feed (class 40) that RSSAdmin edits and 005 RSS writes.
 INSERT INTO ROLE (role_id, rolename, status) VALUES (0, 'Benutzer', 1);
@@ -663,11 +666,9 @@ INSERT INTO CU_PERMISSION (permission_name, position, internal) VALUES
     ('partadmin', 1, 0), ('imageadmin', 2, 0), ('pictureDisable', 3, 0), ('fileadmin', 4, 0), ('fileDisable', 5, 0),
     ('setExecutable', 6, 0), ('CopyNewsletter', 7, 0), ('NewsletterStatistic', 8, 0), ('NewsletterTestPersonSetting', 9, 0),
     ('DragNDropNavigation', 10, 0), ('ExtranetUserAdmin', 11, 0), ('internal', 12, 1);
-INSERT INTO OBJ_PROP_FIELD (propertyname)
-    SELECT n FROM (SELECT 'Link' AS n UNION ALL SELECT 'Copyright' UNION ALL SELECT 'ImageURL' UNION ALL SELECT 'ItemTitle'
-        UNION ALL SELECT 'ItemLink' UNION ALL SELECT 'ItemDate' UNION ALL SELECT 'ItemAuthor' UNION ALL SELECT 'ItemCategory'
-        UNION ALL SELECT 'ItemDescription' UNION ALL SELECT 'ItemOutputCategory' UNION ALL SELECT 'Author')
-    WHERE n NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES
+    (33, 'Link'), (16, 'Copyright'), (49, 'ImageURL'), (301, 'ItemTitle'), (303, 'ItemLink'), (304, 'ItemDate'), (372, 'ItemAuthor'),
+    (371, 'ItemCategory'), (302, 'ItemDescription'), (373, 'ItemOutputCategory'), (69, 'Author');
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 40, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('Link', 'Copyright', 'Author', 'ImageURL',
         'Filename', 'Template', 'ItemTitle', 'ItemLink', 'ItemDate', 'ItemAuthor', 'ItemCategory', 'ItemDescription',
@@ -754,21 +755,20 @@ INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUE
 -- TemplateServer (this machine's public site; start.sh fills in the port) renders its newsletters, with one
 -- newsletter (1361, class 23) whose PlainTextTemplate is the start page's template.
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (21, 11, 1, 1);
-INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'PlainTextTemplate' WHERE 'PlainTextTemplate' NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (71, 'PlainTextTemplate');
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 23, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'PlainTextTemplate';
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (1360, 'Versand', 21, 'Versand'), (1361, 'Newsletter1', 23, 'Newsletter 1');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2, 1360, 1, 1, 90), (1360, 1361, 1, 1, 1);
 INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (1360, 0), (1360, 3), (1361, 0), (1361, 3);
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
-    (1360, 2, 0, 'Versand'), (1360, 11, 0, '127.0.0.1:@HTTP_PORT@'), (1361, 2, 0, 'Newsletter 1');
+    (1360, 0, 0, 'Versand'), (1360, 11, 0, '127.0.0.1:@HTTP_PORT@'), (1361, 0, 0, 'Newsletter 1');
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
     SELECT 1361, obj_prop_field_id, 0, '/templates/start.aspx' FROM OBJ_PROP_FIELD WHERE propertyname = 'PlainTextTemplate';
 -- 013 blog (BlogOverview.aspx): a blog (1362, class 90) under the web names its library of blog page templates
 -- (BlogPageLibraryId: the folder 1363 with the template "Blogbeitrag", 1364) and the folder its entries go to
 -- (BlogFolderId: 1365); BlogOverview's "new entry" copies a template there.
-INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT n FROM (SELECT 'BlogPageLibraryId' AS n UNION ALL SELECT 'BlogFolderId')
-    WHERE n NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (284, 'BlogPageLibraryId'), (285, 'BlogFolderId');
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 90, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('BlogPageLibraryId', 'BlogFolderId');
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (1362, 'Blog', 90, 'Blog'), (1363, 'Blogvorlagen', 2, 'Blogvorlagen'),
@@ -778,7 +778,7 @@ INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) 
 INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES
     (1362, 0), (1362, 3), (1363, 0), (1363, 3), (1364, 0), (1364, 3), (1365, 0), (1365, 3);
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
-    (1362, 2, 0, 'Blog'), (1363, 2, 0, 'Blogvorlagen'), (1364, 2, 0, 'Blogbeitrag'), (1365, 2, 0, 'Beiträge');
+    (1362, 0, 0, 'Blog'), (1363, 0, 0, 'Blogvorlagen'), (1364, 0, 0, 'Blogbeitrag'), (1365, 0, 0, 'Beiträge');
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
     SELECT 1362, obj_prop_field_id, 0, CASE propertyname WHEN 'BlogPageLibraryId' THEN '1363' ELSE '1365' END
     FROM OBJ_PROP_FIELD WHERE propertyname IN ('BlogPageLibraryId', 'BlogFolderId');
@@ -934,10 +934,10 @@ INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (10171, 'Contact
     (10172, 'Left', 4, 'Links'), (10173, 'Right', 4, 'Rechts'), (10174, 'activities', 4, 'Aktivitäten'),
     (10175, 'categories', 4, 'Kategorien'), (10176, 'orders', 4, 'Bestellungen'),
     (10177, 'offers', 4, 'Angebote');
-INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (10172, 8, 0, '1'), (10173, 8, 0, '1'),
-    (10174, 4401, 0, '~/tool/address/infocontrols/activityinfo.ascx'),
-    (10175, 4401, 0, '~/tool/address/infocontrols/activitycategoriesinfo.ascx'),
-    (10176, 4401, 0, '~/tool/address/infocontrols/OrderInfo.ascx'), (10177, 4401, 0, '~/tool/address/infocontrols/OffertInfo.ascx');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (10172, 46, 0, '1'), (10173, 46, 0, '1'),
+    (10174, 14, 0, '~/tool/address/infocontrols/activityinfo.ascx'),
+    (10175, 14, 0, '~/tool/address/infocontrols/activitycategoriesinfo.ascx'),
+    (10176, 14, 0, '~/tool/address/infocontrols/OrderInfo.ascx'), (10177, 14, 0, '~/tool/address/infocontrols/OffertInfo.ascx');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
     (10171, 10172, 1, 3, 1), (10171, 10173, 1, 3, 2), (10172, 10174, 1, 3, 1), (10173, 10176, 1, 3, 1), (10173, 10175, 1, 3, 2),
     (10172, 10177, 1, 3, 2);
@@ -1093,9 +1093,9 @@ INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
     (2, 2901, 1, 3, 9), (2901, 2902, 1, 3, 1), (2901, 2903, 1, 3, 2);
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
-    (2901, 4401, 0, '/templates/start.aspx'), (2902, 4401, 0, '/templates/contentproperty.aspx'), (2903, 4401, 0, '/templates/contentproperty.aspx'),
-    (2901, 2, 0, 'News'), (2902, 2, 0, 'Erste Meldung'), (2902, 2, 3, 'First news'), (2903, 2, 0, 'Zweite Meldung'), (2903, 2, 3, 'Second news'),
-    (2905, 4, 0, 'jahresbericht.pdf');
+    (2901, 14, 0, '/templates/start.aspx'), (2902, 14, 0, '/templates/contentproperty.aspx'), (2903, 14, 0, '/templates/contentproperty.aspx'),
+    (2901, 0, 0, 'News'), (2902, 0, 0, 'Erste Meldung'), (2902, 0, 3, 'First news'), (2903, 0, 0, 'Zweite Meldung'), (2903, 0, 3, 'Second news'),
+    (2905, 20, 0, 'jahresbericht.pdf');
 -- The news list's document list (object set 2904) with the annual report (2905) as an upload enters it.
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (2904, 'documents', 7, 'Dokumente'), (2905, 'report', 9, 'Jahresbericht');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2901, 2904, 1, 3, 3), (2904, 2905, 1, 3, 1);
@@ -1113,8 +1113,24 @@ INSERT INTO UNDA_Data_ObjContent_Themes (fk_CORE_Base_Client_id, fk_UNDA_Data_Ob
 INSERT INTO UNDA_Data_Publish_ListPage (fk_CORE_Base_Client_id, fk_UNDA_Data_Obj_id_List, fk_UNDA_Data_Obj_id_Page, fk_CORE_Code_Language_id, Date_Content, Title, IsNew, Hide) VALUES
     (0, 2901, 2902, 0, '2026-03-02 00:00:00', 'Erste Meldung', 1, 0), (0, 2901, 2903, 0, '2026-03-05 00:00:00', 'Zweite Meldung', 1, 0);
 -- The news pages' property set (their object property ContentPropertyID: the set 1 whose labels 011's CUPropFieldLabel shows).
+-- A page has it (Obj.ContentProperties reads it: 029's Data/CreateContentPage saves a new page's title through it).
 INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (150, 'ContentPropertyID');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (3, 150, 1, 1);
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (2902, 150, 0, '1'), (2903, 150, 0, '1');
+-- Each news page's "only content" sub-page (template /templates/page_onlyContent.aspx: its container "content"), which
+-- 011's preview lists fetch for each entry.
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (2906, 'content', 3, 'Erste Meldung'), (2907, 'content', 3, 'Zweite Meldung'), (2908, 'content', 4, 'Inhalt'),
+    (2909, 'content', 4, 'Inhalt'), (2910, 'title', 5, 'Titel'), (2911, 'title', 5, 'Titel');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (2902, 2906, 1, 3, 1), (2903, 2907, 1, 3, 1), (2906, 2908, 1, 3, 1), (2907, 2909, 1, 3, 1), (2908, 2910, 1, 3, 1), (2909, 2911, 1, 3, 1);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (2906, 14, 0, '/templates/page_onlyContent.aspx'), (2907, 14, 0, '/templates/page_onlyContent.aspx');
+INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (2910, 2910, 1, 0, 'LongText'), (2911, 2911, 1, 0, 'LongText');
+INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (2910, 'Erste Meldung: Forschung'), (2911, 'Zweite Meldung: Forschung');
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id)
+    SELECT o.obj_id, l.id FROM OBJ o, (SELECT 0 AS id UNION ALL SELECT 3) l WHERE o.obj_id BETWEEN 2906 AND 2911;
 -- The list's selection definition (a page's object property ContentPropertySelectionDefID names it): its settings
 -- page size and order, which 011's CUPageContentList takes over the markup's.
 INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (370, 'ContentPropertySelectionDefID');
@@ -1506,19 +1522,19 @@ INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('NLArchivPath', '@RUN@/sites/
     ('NLAttachementPath', '@RUN@/sites/root/mail/attachement/');
 -- A newsletter (mail 19690, property FormID: its recipients' form 1) and one delivery of it (19001), whose archived
 -- body web/root/mail/archive/19001.html holds (forward nlpro.aspx?p=5&nd=19001, fm.aspx, cp.aspx?ni=19001).
-INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (1901, 'FormID');
-INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (23, 1901, 1, 1);
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (67, 'FormID');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (23, 67, 1, 1);
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (19690, 'newsletter', 23, 'Newsletter');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2, 19690, 1, 3, 60);
-INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19690, 1901, 0, '1');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19690, 67, 0, '1');
 INSERT INTO NL_DELIVERY (delivery_id, newsletterdelivery_id, newsletter_id, fk_obj_id, obj_type, fk_language_id, status)
     VALUES (19001, 19001, 19690, 19690, 23, 0, 1);
 -- A survey (19750, class 43; SurveyPage.aspx?si=19750) of one step: its placeholder container "SurveyPlaceholder"
 -- (ContainerType 1) holds the part "schritt1" (template /surveyquestion.ascx), whose list "SurveyQuestionList" has one
 -- page with the question 19755 and its answers 19756 "gut" and 19757 "schlecht" (a ticked answer is a CP_SCORE row);
 -- SurveyType 0 (044 CUSurvey writes the visitor's ticket through CP_InsertSurveyEntry).
-INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (1902, 'SurveyType');
-INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (43, 1902, 1, 1);
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (313, 'SurveyType');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (43, 313, 1, 1);
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
     (19750, 'umfrage', 43, 'Umfrage'), (19751, 'SurveyPlaceholder', 4, 'SurveyPlaceholder'), (19752, 'schritt1', 4, 'Schritt 1'),
     (19753, 'SurveyQuestionList', 7, 'Fragen'), (19754, 'seite1', 4, 'Seite 1'), (19755, 'frage1', 44, 'Frage 1'),
@@ -1527,19 +1543,19 @@ INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) 
     (2, 19750, 1, 3, 61), (19750, 19751, 1, 3, 1), (19751, 19752, 1, 3, 1), (19752, 19753, 1, 3, 1), (19753, 19754, 1, 3, 1),
     (19754, 19755, 1, 3, 1), (19755, 19756, 1, 3, 1), (19755, 19757, 1, 3, 2);
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
-    (19750, 1902, 0, '0'), (19751, 8, 0, '1'), (19752, 4401, 0, '/surveyquestion.ascx'),
-    (19756, 1, 0, 'gut'), (19756, 2, 0, 'gut'), (19757, 1, 0, 'schlecht'), (19757, 2, 0, 'schlecht');
+    (19750, 313, 0, '0'), (19751, 46, 0, '1'), (19752, 14, 0, '/surveyquestion.ascx'),
+    (19756, 1, 0, 'gut'), (19756, 0, 0, 'gut'), (19757, 1, 0, 'schlecht'), (19757, 0, 0, 'schlecht');
 INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES (197550, 19755, 1, 0, 'LongText');
 INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (197550, 'Wie gefällt Ihnen der Newsletter?');
 -- A course (19760, class 25, form 1; cr.aspx?p=1-0-0-19760 books it) of two lessons, the mails 19761 and 19762
 -- (cn.aspx?p=<contact>-<code>-19761 asks for the lesson after 19761; DeliveryArchivePage.aspx with the same p shows
 -- the first).
-INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (25, 1901, 1, 1);
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (25, 67, 1, 1);
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
     (19760, 'kurs', 25, 'Newsletter-Kurs'), (19761, 'lektion1', 23, 'Lektion 1'), (19762, 'lektion2', 23, 'Lektion 2');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
     (2, 19760, 1, 3, 62), (19760, 19761, 1, 3, 1), (19760, 19762, 1, 3, 2);
-INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19760, 1901, 0, '1');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19760, 67, 0, '1');
 INSERT INTO NL_COURSE (course_id, fk_interval_id, fk_hour_id, status) VALUES (19760, 1, 1, 3);
 -- The first lesson's delivery (19002; its archived body web/root/mail/archive/19002.html, DeliveryArchivePage.aspx).
 INSERT INTO NL_DELIVERY (delivery_id, newsletterdelivery_id, newsletter_id, fk_obj_id, obj_type, fk_language_id, status)
@@ -1788,9 +1804,9 @@ INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) 
     (2, 2701, 1, 3, 27), (2701, 2702, 1, 3, 1), (2702, 2703, 1, 3, 1), (2702, 2704, 1, 3, 2),
     (2701, 2705, 1, 3, 2), (2705, 2706, 1, 3, 1), (2701, 2707, 1, 3, 3), (2707, 2708, 1, 3, 1);
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
-    (2701, 4401, 0, '/templates/products.aspx'), (2705, 4401, 0, '/templates/products.aspx'), (2707, 4401, 0, '/templates/products.aspx'),
-    (2701, 2, 0, 'Produkte'), (2701, 2, 3, 'Products'), (2705, 2, 0, 'Kreiselpumpe'), (2705, 2, 3, 'Centrifugal pump'),
-    (2707, 2, 0, 'Kugelventil'), (2707, 2, 3, 'Ball valve'),
+    (2701, 14, 0, '/templates/products.aspx'), (2705, 14, 0, '/templates/products.aspx'), (2707, 14, 0, '/templates/products.aspx'),
+    (2701, 0, 0, 'Produkte'), (2701, 0, 3, 'Products'), (2705, 0, 0, 'Kreiselpumpe'), (2705, 0, 3, 'Centrifugal pump'),
+    (2707, 0, 0, 'Kugelventil'), (2707, 0, 3, 'Ball valve'),
     (2703, 1, 0, '0'), (2704, 1, 0, '0'), (2706, 1, 0, '1'), (2708, 1, 0, '2');
 INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (2701, 0), (2701, 3), (2705, 0), (2705, 3), (2707, 0), (2707, 3);
 INSERT INTO PROD_Base_Object_Category (fk_obj_id, fk_PROD_base_Category_id) VALUES (2702, 3), (2702, 4);
@@ -1798,7 +1814,7 @@ INSERT INTO PROD_Base_Object_Category (fk_obj_id, fk_PROD_base_Category_id) VALU
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (2709, 'pumpenschulung', 3, 'Pumpenschulung'), (2710, 'product', 71, 'Produkt');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2701, 2709, 1, 3, 4), (2709, 2710, 1, 3, 1);
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
-    (2709, 4401, 0, '/templates/products.aspx'), (2709, 2, 0, 'Pumpenschulung'), (2709, 2, 3, 'Pump training'), (2710, 1, 0, '4');
+    (2709, 14, 0, '/templates/products.aspx'), (2709, 0, 0, 'Pumpenschulung'), (2709, 0, 3, 'Pump training'), (2710, 1, 0, '4');
 INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (2709, 0), (2709, 3);
 -- end 027
 -- 023 Renmenex.ProductAdmin: the UILabelling texts (German 0, English 3) of the product admin screens.
@@ -2021,11 +2037,10 @@ INSERT INTO TASK (task_id, taskname, processname, param1caption, param2caption)
     SELECT MAX(task_id) + 1, 'HotelJsonTransfer', 'RenmenexContentUpdate015.dll;Renmenex.ContentUpdate.HotelJsonTransfer', 'List', NULL FROM TASK;
 -- The properties they read: a field's check box (wysiwyg 2: checked when Value is its Options), the web's data
 -- folders (DataResourceLocalPath in the application, DataResourcePath on the FTP server) and its FTP access.
-INSERT INTO OBJ_PROP_FIELD (propertyname)
-    SELECT n FROM (SELECT 'wysiwyg' AS n UNION ALL SELECT 'Options' UNION ALL SELECT 'DataResourceLocalPath'
-        UNION ALL SELECT 'DataResourcePath' UNION ALL SELECT 'TransferProtocol' UNION ALL SELECT 'FTPServer'
-        UNION ALL SELECT 'FTPUser' UNION ALL SELECT 'FTPPassword' UNION ALL SELECT 'ftpnectionMode'
-        UNION ALL SELECT 'FtpEncryptionMode')
+INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES
+    (5, 'wysiwyg'), (40, 'Options'), (6, 'TransferProtocol'), (8, 'FTPServer'), (9, 'FTPUser'), (10, 'FTPPassword'), (7, 'FtpEncryptionMode');
+INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT n FROM (SELECT 'DataResourceLocalPath' AS n UNION ALL SELECT 'DataResourcePath'
+        UNION ALL SELECT 'ftpnectionMode')
     WHERE n NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 5, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('wysiwyg', 'Options')
@@ -2033,7 +2048,7 @@ INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lan
         'DataResourcePath', 'TransferProtocol', 'FTPServer', 'FTPUser', 'FTPPassword', 'ftpnectionMode', 'FtpEncryptionMode');
 -- HotelJsonImport: a field of the list's master entry that marks the hotel's id (XmlInReference; XmlInNode names the
 -- hotel's property the field takes).
-INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'XmlInReference' WHERE 'XmlInReference' NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (252, 'XmlInReference');
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 5, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'XmlInReference';
 -- end 015

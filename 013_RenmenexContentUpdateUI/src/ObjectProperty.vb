@@ -1,11 +1,11 @@
 ''' <summary>
-''' Property field ids (OBJ_PROP_FIELD.obj_prop_field_id) that the property editor treats specially: the text
-''' (Value), the legend (the Caption field) and the description.
+''' Property field ids (OBJ_PROP_FIELD.obj_prop_field_id, as 003's PropHelper numbers them) that the property editor
+''' treats specially: the text (Value), the legend and the description.
 ''' </summary>
 Public Class ObjectProperty
     Public Enum PropertyId
         Text = 1
-        Legend = 2
-        Description = 3
+        Legend = 44
+        Description = 34
     End Enum
 End Class

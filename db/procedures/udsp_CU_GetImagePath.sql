@@ -1,7 +1,7 @@
 -- udsp_CU_GetImagePath(@folder, @filename): where the file @filename of the template path @folder (without its outer
 -- slashes) is used: each image object (class 6) that shows it, the caption of the page or list that holds it, and the
 -- file's path (ImageDetail's list).
-SELECT DISTINCT o.obj_id, COALESCE((SELECT pc.[value] FROM OBJ_RELATIONS r JOIN OBJ_PROP_VALUE pc ON pc.obj_id = r.parent_obj_id AND pc.obj_prop_field_id = 2
+SELECT DISTINCT o.obj_id, COALESCE((SELECT pc.[value] FROM OBJ_RELATIONS r JOIN OBJ_PROP_VALUE pc ON pc.obj_id = r.parent_obj_id AND pc.obj_prop_field_id = 0
         WHERE r.child_obj_id = o.obj_id ORDER BY pc.language_id LIMIT 1), '') AS caption,
     '/' || trim(@folder, '/') || '/' || @filename AS path
 FROM OBJ o

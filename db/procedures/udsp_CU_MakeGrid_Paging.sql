@@ -10,7 +10,7 @@ DECLARE @order NVARCHAR(400);
 DECLARE @sql NVARCHAR(4000);
 SET @cols = (SELECT group_concat(', (SELECT COALESCE(lt.[value], v.[value]) FROM OBJ_RELATIONS fr INNER JOIN OBJ f ON f.obj_id = fr.child_obj_id AND f.obj_class_id = '
         || c.cls || ' AND f.objname = ''' || REPLACE(c.name, '''', '''''') || ''' INNER JOIN OBJ_PROP_VALUE v ON v.obj_id = f.obj_id AND v.obj_prop_field_id = '
-        || CASE c.cls WHEN 6 THEN 4 ELSE 1 END || ' AND v.language_id = @langId LEFT JOIN LONGTEXT lt ON lt.obj_prop_value_id = v.obj_prop_value_id'
+        || CASE c.cls WHEN 6 THEN 20 ELSE 1 END || ' AND v.language_id = @langId LEFT JOIN LONGTEXT lt ON lt.obj_prop_value_id = v.obj_prop_value_id'
         || ' WHERE fr.parent_obj_id = e.ID AND fr.status <> 9 LIMIT 1) AS [' || c.prefix || REPLACE(c.name, ']', '') || ']', '')
     FROM (SELECT f.objname AS name, f.obj_class_id AS cls, CASE f.obj_class_id WHEN 6 THEN 'Image' WHEN 14 THEN 'datetime_' ELSE 'Field' END AS prefix,
                  MIN(fr.position) AS pos
@@ -22,7 +22,7 @@ SET @heads = (SELECT group_concat(', ''' || REPLACE(c.caption, '''', '''''') || 
                  CASE f.obj_class_id WHEN 6 THEN 'Image' WHEN 14 THEN 'datetime_' ELSE 'Field' END AS prefix
           FROM OBJ_RELATIONS er INNER JOIN OBJ_RELATIONS fr ON fr.parent_obj_id = er.child_obj_id AND fr.status <> 9 AND fr.type = 1
           INNER JOIN OBJ f ON f.obj_id = fr.child_obj_id AND f.obj_class_id IN (5, 6, 14)
-          LEFT JOIN OBJ_PROP_VALUE cv ON cv.obj_id = f.obj_id AND cv.obj_prop_field_id = 2 AND cv.language_id = @langId
+          LEFT JOIN OBJ_PROP_VALUE cv ON cv.obj_id = f.obj_id AND cv.obj_prop_field_id = 0 AND cv.language_id = @langId
           WHERE er.parent_obj_id = @ListId AND er.type IN (1, 2) GROUP BY f.objname, f.obj_class_id ORDER BY MIN(fr.position), f.objname) c);
 SET @order = CASE WHEN COALESCE(@SortField, '') IN ('', 'position', 'Pos') THEN 'CAST(d.Pos AS INTEGER)'
                   ELSE 'd.[Field' || REPLACE(@SortField, ']', '') || ']' END

@@ -10,7 +10,7 @@ WITH RECURSIVE below(obj_id, dir) AS (
 files AS (
     SELECT o.obj_id, v.[value] AS caption, b.dir AS DirectoryPath
     FROM below b JOIN OBJ o ON o.obj_id = b.obj_id AND o.obj_class_id = 9
-    JOIN OBJ_PROP_VALUE v ON v.obj_id = o.obj_id AND v.obj_prop_field_id = 4
+    JOIN OBJ_PROP_VALUE v ON v.obj_id = o.obj_id AND v.obj_prop_field_id = 20
     WHERE v.[value] LIKE '%' || replace(@KeyWordFile, '*', '%') || '%' AND b.dir LIKE @KeyWordDir
 )
 SELECT DISTINCT obj_id, caption, DirectoryPath FROM files

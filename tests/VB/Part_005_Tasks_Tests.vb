@@ -17,7 +17,7 @@ Public Class Part_005_Tasks_Tests
     ''' <summary>A new page "wf" (caption "Before") under the web's start page (3).</summary>
     Friend Shared Function NewPage(Optional parentId As Integer = 3) As Integer
         Dim objId = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('wf', 3, 'Before')")
-        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 2, 0, 'Before')", New SqlParameter("@o", objId))
+        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 0, 0, 'Before')", New SqlParameter("@o", objId))
         Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status) VALUES (@p, @o, 1, 1)", New SqlParameter("@p", parentId), New SqlParameter("@o", objId))
         Return objId
     End Function

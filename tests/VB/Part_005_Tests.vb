@@ -19,7 +19,7 @@ Public Class Part_005_Tests
     ''' </summary>
     Private Shared Function MakePageWithWorkflow(setCaptionTask As Integer, ByRef objWorkflowId As Integer) As Integer
         Dim objId = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('wf', 3, 'Before')")
-        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 2, 0, 'Before')", New SqlParameter("@o", objId))
+        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 0, 0, 'Before')", New SqlParameter("@o", objId))
         Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status) VALUES (3, @o, 1, 1)", New SqlParameter("@o", objId))
         Dim wfId = NewId("INSERT INTO WORKFLOW (name, hourly, active) VALUES (@n, 1, 1)", New SqlParameter("@n", "Caption" & Guid.NewGuid().ToString("N")))
         Dim wf As New SqlParameter("@w", wfId)

@@ -105,7 +105,7 @@ Public Class Part_013_FileManager_Tests
         ' an image object of the start page shows it: the detail page tells its size and where it is used
         Dim image = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, 6, @n)", New SqlParameter("@n", name))
         Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (3, @o, 1, 1, 1)", New SqlParameter("@o", image))
-        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 4, 0, 'photo.png'), (@o, 6, 0, @t)",
+        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 20, 0, 'photo.png'), (@o, 25, 0, @t)",
                New SqlParameter("@o", image), New SqlParameter("@t", "/ContentUpdate/" & name & "/"))
         Dim base64 = Function(value As String) WebUtility.UrlEncode(Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(value)))
         Dim detail = Html(Send(client, "ImageDetail.aspx?lang=0&folder=" & base64("ContentUpdate/" & name) & "&file=" & base64("photo.png")))
@@ -125,7 +125,7 @@ Public Class Part_013_FileManager_Tests
         Dim id = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, 9, @n)", New SqlParameter("@n", "trash" & tag))
         Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (3, @o, 1, 1, 1)", New SqlParameter("@o", id))
         Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) SELECT @o, obj_prop_field_id, 0, '1' FROM OBJ_PROP_FIELD WHERE propertyname = 'FileStore'", New SqlParameter("@o", id))
-        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 5, 0, '/files/'), (@o, 6, 0, '/ContentUpdate/files/')", New SqlParameter("@o", id))
+        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 4, 0, '/files/'), (@o, 25, 0, '/ContentUpdate/files/')", New SqlParameter("@o", id))
         For Each name In {"r" & tag & ".pdf", "d" & tag & ".pdf"}
             Dim url = "fileupload.aspx?image_id=" & id
             Upload(client, url, Form(Html(Send(client, url)), "UploadButton", "Upload"), "filefield", name, Text.Encoding.UTF8.GetBytes("%PDF " & name))
@@ -189,7 +189,7 @@ Public Class Part_013_FileManager_Tests
         Dim id = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, 9, @n)", New SqlParameter("@n", name))
         Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (1, @w, 1, 3, 5), (@w, @p, 1, 3, 1), (@p, @o, 1, 3, 1)",
                New SqlParameter("@w", web), New SqlParameter("@p", page), New SqlParameter("@o", id))
-        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@w, 6, 0, '/ContentUpdate/'), (@o, 5, 0, '/files/'), (@o, 6, 0, '/ContentUpdate/files/')",
+        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@w, 25, 0, '/ContentUpdate/'), (@o, 4, 0, '/files/'), (@o, 25, 0, '/ContentUpdate/files/')",
                New SqlParameter("@w", web), New SqlParameter("@o", id))
         Dim content = New Byte(999) {}
         Call New Random(15).NextBytes(content)
@@ -202,7 +202,7 @@ Public Class Part_013_FileManager_Tests
         Dim found = Html(Send(client, url, Form(Html(Send(client, url)), "txtFileNameSearch", name.Substring(0, 7), "btnSearch", "x")))
         Assert.Contains(">" & id & "</span>", found)
         Send(client, url, Form(found, "idColection", "|" & id, "actionSelectedIndex", "2", "txtNewName", name & "x", "btnApply", "x"))
-        Assert.Equal(name & "x.pdf", CStr(Scalar("SELECT [value] FROM OBJ_PROP_VALUE WHERE obj_id = @o AND obj_prop_field_id = 4", New SqlParameter("@o", id))))
+        Assert.Equal(name & "x.pdf", CStr(Scalar("SELECT [value] FROM OBJ_PROP_VALUE WHERE obj_id = @o AND obj_prop_field_id = 20", New SqlParameter("@o", id))))
         Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM _CUB_FILES WHERE templatepath = '/ContentUpdate/files/' AND filename = @f", New SqlParameter("@f", name & "x.pdf"))))
         Assert.Equal(content, Site.Client().GetAsync("files/" & name & "x.pdf").Result.Content.ReadAsByteArrayAsync().Result)
         Assert.False(IO.File.Exists(IO.Path.Combine(AppFolder, "files", name & ".pdf")))
@@ -307,7 +307,7 @@ Public Class Part_013_FileManager_Tests
         Dim ids = {7, 4, 9}.Select(Function(c) NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, @c, @n)", New SqlParameter("@n", tag), New SqlParameter("@c", c))).ToArray()
         Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (3, @l, 1, 3, 8), (@l, @m, 2, 3, 1), (@m, @f, 1, 3, 1)",
                New SqlParameter("@l", ids(0)), New SqlParameter("@m", ids(1)), New SqlParameter("@f", ids(2)))
-        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@f, 5, 0, '/files/'), (@f, 6, 0, '/ContentUpdate/files/')", New SqlParameter("@f", ids(2)))
+        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@f, 4, 0, '/files/'), (@f, 25, 0, '/ContentUpdate/files/')", New SqlParameter("@f", ids(2)))
 
         Dim page = Html(Send(client, "tool_FileBulkUpload.aspx?path=3-2&page_id=3&webid=2&lang=0&mode=0&listid=" & ids(0)))
         Dim handler = Regex.Match(page, "uploadUrl: ""([^""]+)""").Groups(1).Value.Replace("%26", "&")
@@ -322,7 +322,7 @@ Public Class Part_013_FileManager_Tests
         Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM _CUB_FILES WHERE templatepath = '/ContentUpdate/files/' AND filename = @f", New SqlParameter("@f", tag & ".pdf"))))
         ' the list's new entry: a copy of the master whose file object shows the file
         Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM OBJ_RELATIONS e JOIN OBJ_RELATIONS f ON f.parent_obj_id = e.child_obj_id JOIN OBJ_PROP_VALUE v ON v.obj_id = f.child_obj_id " &
-                                    "WHERE e.parent_obj_id = @l AND e.type = 1 AND v.obj_prop_field_id = 4 AND v.[value] = @f", New SqlParameter("@l", ids(0)), New SqlParameter("@f", tag & ".pdf"))))
+                                    "WHERE e.parent_obj_id = @l AND e.type = 1 AND v.obj_prop_field_id = 20 AND v.[value] = @f", New SqlParameter("@l", ids(0)), New SqlParameter("@f", tag & ".pdf"))))
     End Sub
     <Fact>
     Public Sub FileExplorer_makes_a_folder_in_the_web_root_opens_it_and_refuses_one_outside()

@@ -16,7 +16,7 @@ Public Class Part_013_Pages_Tests
         Dim o As New SqlParameter("@o", pageId)
         Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2, @o, 1, 3, 9)", o)
         Scalar("INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (@o, 0)", New SqlParameter("@o", pageId))
-        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 2, 0, @c)", New SqlParameter("@o", pageId), New SqlParameter("@c", caption))
+        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 0, 0, @c)", New SqlParameter("@o", pageId), New SqlParameter("@c", caption))
         Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) SELECT @o, obj_prop_field_id, 0, '1' FROM OBJ_PROP_FIELD WHERE propertyname = 'Deletable'", New SqlParameter("@o", pageId))
         Return pageId
     End Function

@@ -130,7 +130,7 @@ Public Class Part_013_Tests
     Private Shared Function PageWithHourlyWorkflow(ByRef captionStep As Integer) As Integer
         Dim objId = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('wf013', 3, 'Before')")
         Dim o As New SqlParameter("@o", objId)
-        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 2, 0, 'Before')", o)
+        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 0, 0, 'Before')", o)
         Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status) VALUES (3, @o, 1, 1)", New SqlParameter("@o", objId))
         Dim wfId = NewId("INSERT INTO WORKFLOW (name, hourly, active) VALUES ('Caption013' || (SELECT COUNT(*) FROM WORKFLOW), 1, 1)")
         Dim endStep = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr, caption, connector0) VALUES (@w, 99, 3, 'End', 0)", New SqlParameter("@w", wfId))

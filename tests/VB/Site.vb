@@ -43,9 +43,9 @@ Public Module Site
         Return CInt(Scalar(sql & "; SELECT @@IDENTITY", ps))
     End Function
 
-    ''' <summary>The object's caption (property field 2) in language 0.</summary>
+    ''' <summary>The object's caption (property field 0) in language 0.</summary>
     Public Function Caption(objId As Integer) As String
-        Return CStr(Scalar("SELECT [value] FROM OBJ_PROP_VALUE WHERE obj_id = @o AND obj_prop_field_id = 2 AND language_id = 0", New SqlParameter("@o", objId)))
+        Return CStr(Scalar("SELECT [value] FROM OBJ_PROP_VALUE WHERE obj_id = @o AND obj_prop_field_id = 0 AND language_id = 0", New SqlParameter("@o", objId)))
     End Function
 
     ''' <summary>The CU back end's folder, relative to BaseUrl.</summary>

@@ -48,12 +48,13 @@ namespace Renmenex.ContentProperty.Services
         }
 
         /// <summary>
-        /// Adds the rows to the table of their entity class, a column for each property.
+        /// Adds the rows to the table of their entity class, a column for each property but the table's
+        /// auto-numbered key (its name and "_id"), which the database gives.
         /// </summary>
         private void Insert<T>(List<T> rows)
         {
             if (rows == null || rows.Count == 0) return;
-            var properties = typeof(T).GetProperties();
+            var properties = typeof(T).GetProperties().Where(p => p.Name != TableOf(typeof(T)) + "_id").ToArray();
             var columns = properties.Select(p => (System.ComponentModel.DataAnnotations.Schema.ColumnAttribute)System.Attribute.GetCustomAttribute(p, typeof(System.ComponentModel.DataAnnotations.Schema.ColumnAttribute)));
             _dbConnection.Execute(string.Format("INSERT INTO [{0}] ({1}) VALUES ({2})", TableOf(typeof(T)),
                 string.Join(", ", properties.Zip(columns, (p, c) => "[" + (c == null ? p.Name : c.Name) + "]")), string.Join(", ", properties.Select(p => "@" + p.Name))), rows);
