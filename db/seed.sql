@@ -995,9 +995,9 @@ INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES
     (2406, '<tr><td>[ProductName]</td><td>[Quantity]</td><td>[YourAmount]</td></tr>'), (2407, 'Bestellnummer');
 -- The labels the confirmation mail reads beside it: the shopping cart's, the order form's and the order summary's
 -- containers (German), the tax, fee and address templates of the mail; the container "part_ordersummary" whose
--- links the card payment's return leads to; the order document's PDF template (the order as the public start page
--- renders it, saved to the run's data folder) and the card provider's return addresses (start.sh puts in this
--- machine's port and run folder for @HTTP_PORT@ and @RUN@).
+-- links the card payment's return leads to; the order document's PDF template (the page "bestellung" below, saved to
+-- the run's data folder) and the card provider's return addresses (start.sh puts in this machine's port and run folder
+-- for @HTTP_PORT@ and @RUN@).
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
     (2410, 'shoppingcartlabel', 4, 'Warenkorb'), (2411, 'cart_product', 5, 'cart_product'),
     (2412, 'cart_quantity', 5, 'cart_quantity'), (2413, 'cart_yourprice', 5, 'cart_yourprice'),
@@ -1055,8 +1055,21 @@ INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES
     (2408, '<tr><td>[Taxes] [TaxVAT]%</td><td>[TaxValue]</td></tr>'),
     (2409, '<tr><td>[Label]</td><td>[Value]</td></tr>'), (2470, '<h4>[Title]</h4><table>[Items]</table>'),
     (2471, '<tr><td>[Label]</td><td>[Value]</td></tr>'), (2472, 'Bestelldatum');
+-- The order document: the page "bestellung" of the web (landing template), whose title carries the placeholders that
+-- PDFGenerator fills in; its address ends in "&", as PDFGenerator appends "?OrderId=..." to it.
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (2480, 'bestellung', 3, 'Bestellung'), (2481, 'content', 4, 'Inhalt'), (2482, 'title', 5, 'Titel');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (2, 2480, 1, 3, 80), (2480, 2481, 1, 3, 1), (2481, 2482, 1, 3, 1);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
+    SELECT 2480, obj_prop_field_id, 0, '/templates/landing.aspx' FROM OBJ_PROP_FIELD WHERE propertyname = 'Template';
+INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value])
+    SELECT 2480 + l.id, 2482, obj_prop_field_id, l.id, 'LongText' FROM OBJ_PROP_FIELD, (SELECT 0 AS id UNION ALL SELECT 3) l
+    WHERE propertyname = 'Value';
+INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (2480, 'Bestellung {{OrderNr}}'), (2483, 'Order {{OrderNr}}');
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (2480, 0), (2480, 3);
 INSERT INTO Template_PDF (Name, DocumentPath, SaveFolder, SaveFilename, UsableInOrdersOverview, UsableInContactOrders) VALUES
-    ('Bestellung', 'http://127.0.0.1:@HTTP_PORT@/templates/start.aspx', '@RUN@/data', 'Bestellung-{{OrderNr}}', 1, 1);
+    ('Bestellung', 'http://127.0.0.1:@HTTP_PORT@/templates/landing.aspx?Page_id=2480&', '@RUN@/data', 'Bestellung-{{OrderNr}}', 1, 1);
 INSERT INTO SHOP_SETTINGS (shop_setting_key, shop_setting_value) VALUES
     ('postfinance_accept_url', 'http://127.0.0.1:@HTTP_PORT@/WebServices/Public/Shop/SaveOrderHandler.ashx?paymentSuccess=1'),
     ('postfinance_decline_url', 'http://127.0.0.1:@HTTP_PORT@/WebServices/Public/Shop/SaveOrderHandler.ashx?paymentSuccess=0');
@@ -1610,6 +1623,11 @@ INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) 
     (2, 4501, 1, 3, 45), (4501, 4502, 2, 3, 1), (4502, 4503, 1, 3, 1),
     (2, 4504, 1, 3, 46), (4504, 4505, 2, 3, 1), (4505, 4506, 1, 3, 1), (4505, 4507, 1, 3, 2);
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('ShopImageList', '4501'), ('ShopFileList', '4504');
+-- The entries' image and file are uploaded (ArticleAdmin's links open ImageDialog.aspx, fileupload.aspx) into the back
+-- end's product files, the public site's /files/product/.
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
+    SELECT o.id, f.obj_prop_field_id, 0, CASE f.propertyname WHEN 'Path' THEN '/files/product/' ELSE '/ContentUpdate/files/product/' END
+    FROM OBJ_PROP_FIELD f, (SELECT 4503 AS id UNION ALL SELECT 4506) o WHERE f.propertyname IN ('Path', 'TemplatePath');
 -- end 045
 -- 017 Renmenex.StatisticUI (Tools/STAT): the condition fields of selection criteria (90 a date, 91 category topics,
 -- 1 a plain value), the output file type (SpreadsheetML .xls) and the labels of the statistics screens
@@ -1777,8 +1795,10 @@ INSERT INTO PROD_base_Product_OrderInformation_Name (fk_PROD_base_Product_OrderI
 -- end 034
 -- 027 Renmenex.ProductControls: the public site's product pages (template /templates/products.aspx): "produkte"
 -- under the web, whose container "productcategory" shows the categories pumps and valves (filters off), and under
--- it a page per product, each naming its product in a product object (class 71, property Value).
+-- it a page per product, each naming its product in a product object (class 71, property Value), which NewObject.aspx
+-- offers under a page.
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (71, 1, 1, 1);
+INSERT OR IGNORE INTO CLASS_RELATION (parent_class_id, child_class_id) VALUES (3, 71);
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
     (2701, 'produkte', 3, 'Produkte'), (2702, 'productcategory', 4, 'Produktkategorie'),
     (2703, 'showproducttypefilter', 5, 'Filter Produkttyp'), (2704, 'showproductbrandfilter', 5, 'Filter Marke'),

@@ -150,15 +150,29 @@ namespace aspNetEmail
             if (!string.IsNullOrEmpty(ContentLocation)) mail.Headers.Add("Content-Location", ContentLocation);
 
             TransferEncoding te = GetTransferEncoding();
+            foreach (string path in attachments)
+                if (!string.IsNullOrEmpty(path)) mail.Attachments.Add(new Attachment(path));
+            // beside an attachment Mono writes the message's first view without its opening boundary (mail readers
+            // skip it as the preamble): there the message's own body carries the text
+            bool attached = mail.Attachments.Count > 0;
             if (string.IsNullOrEmpty(Body) && (!string.IsNullOrEmpty(TextBodyPart) || !string.IsNullOrEmpty(HtmlBodyPart)))
             {
                 // multipart/alternative: the text part first, then the HTML part
-                AlternateView text = AlternateView.CreateAlternateViewFromString(TextBodyPart ?? "", enc, MediaTypeNames.Text.Plain);
-                text.TransferEncoding = te;
+                if (attached) mail.Body = TextBodyPart ?? "";
+                else
+                {
+                    AlternateView text = AlternateView.CreateAlternateViewFromString(TextBodyPart ?? "", enc, MediaTypeNames.Text.Plain);
+                    text.TransferEncoding = te;
+                    mail.AlternateViews.Add(text);
+                }
                 AlternateView html = AlternateView.CreateAlternateViewFromString(HtmlBodyPart ?? "", enc, MediaTypeNames.Text.Html);
                 html.TransferEncoding = te;
-                mail.AlternateViews.Add(text);
                 mail.AlternateViews.Add(html);
+            }
+            else if (attached)
+            {
+                mail.Body = Body ?? "";
+                mail.IsBodyHtml = BodyFormat == MailFormat.Html;
             }
             else
             {
@@ -168,8 +182,6 @@ namespace aspNetEmail
                 body.TransferEncoding = te;
                 mail.AlternateViews.Add(body);
             }
-            foreach (string path in attachments)
-                if (!string.IsNullOrEmpty(path)) mail.Attachments.Add(new Attachment(path));
             return mail;
         }
     }

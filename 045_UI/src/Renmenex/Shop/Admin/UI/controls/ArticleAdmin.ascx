@@ -1,8 +1,12 @@
 <%@ Control Language="C#" AutoEventWireup="true" Inherits="Renmenex.Shop.Admin.UI.controls_ArticleAdmin" %>
 <%@ Register TagPrefix="shop" TagName="CategoryOverview" Src="CategoryOverview.ascx" %>
 <script type="text/javascript">
-function CreateProductImageWindow(prodId, linkId) { window.open('CreateNewProductImage.aspx?prod_id=' + prodId, 'productimage'); }
-function CreateProductFileWindow(prodId, linkId) { window.open('CreateNewProductFile.aspx?prod_id=' + prodId, 'productfile'); }
+function productImageWindow(imageId, lang, webId, imgId) { window.open('../ImageDialog.aspx?image_id=' + imageId + '&lang=' + lang + '&webid=' + webId, 'productimage'); }
+function productFileWindow(fileId, lang, linkId) { window.open('../fileupload.aspx?image_id=' + fileId + '&Lang=' + lang + '&filecomponent=' + linkId, 'productfile'); }
+// the list entry that the page makes for the product, its answer "id;0;webId" opened in its dialog
+function newEntry(page, prodId) { var r = new XMLHttpRequest(); r.open('GET', page + '?prod_id=' + prodId, false); r.send(); return r.responseText.replace(/\s/g, '').split(';'); }
+function CreateProductImageWindow(prodId, linkId) { var e = newEntry('CreateNewProductImage.aspx', prodId); productImageWindow(e[0], e[1], e[2], linkId); }
+function CreateProductFileWindow(prodId, linkId) { var e = newEntry('CreateNewProductFile.aspx', prodId); productFileWindow(e[0], e[1], linkId); }
 </script>
 <asp:ValidationSummary ID="FieldValidationSummary" runat="server" />
 <input type="hidden" id="ArtID" runat="server" />
