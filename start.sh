@@ -52,8 +52,8 @@ set +f
 SQLS="mono artifacts/sqlserver/SqlServerStandIn.exe --db $ROOT/db --database $RUN/data/cu.sqlite"
 $SQLS --init > $RUN/logs/dbinit.log 2>&1 || { cat $RUN/logs/dbinit.log; exit 1; }
 # the seed's addresses of this machine (the CU settings such as webpath, the public site's folder; 024's PDF template and
-# card payment return; 013's newsletter delivery): its port and run folder
-python3 -c "import sqlite3,sys;c=sqlite3.connect(sys.argv[1]);[c.execute('UPDATE %s SET %s=replace(replace(%s,\'@HTTP_PORT@\',?),\'@RUN@\',?)'%(t,k,k),sys.argv[2:]) for t,k in (('Template_PDF','DocumentPath'),('Template_PDF','SaveFolder'),('SHOP_SETTINGS','shop_setting_value'),('CU_SETTINGS','cu_value'),('OBJ_PROP_VALUE','[value]'))];c.commit()" $RUN/data/cu.sqlite $HTTP_PORT $RUN
+# card payment return; 013's newsletter delivery; 019's profile address): its port and run folder
+python3 -c "import sqlite3,sys;c=sqlite3.connect(sys.argv[1]);[c.execute('UPDATE %s SET %s=replace(replace(%s,\'@HTTP_PORT@\',?),\'@RUN@\',?)'%(t,k,k),sys.argv[2:]) for t,k in (('Template_PDF','DocumentPath'),('Template_PDF','SaveFolder'),('SHOP_SETTINGS','shop_setting_value'),('CU_SETTINGS','cu_value'),('OBJ_PROP_VALUE','[value]'),('LONGTEXT','[value]'))];c.commit()" $RUN/data/cu.sqlite $HTTP_PORT $RUN
 $SQLS --port $SQL_PORT > $RUN/logs/sqlserver.log 2>&1 &
 echo $! > $RUN/sqlserver.pid
 

@@ -1130,6 +1130,7 @@ INSERT INTO UNDA_Data_ObjContent_Settings (fk_CORE_Base_Client_id, fk_UNDA_Data_
 -- 019 Renmenex.PublicForms.UI: the lookup lists of the public forms' address fields start with an empty choice
 -- (id 0, which a form's range validator refuses where it makes the field mandatory), in German (0) and English (3).
 INSERT INTO NL_TITLE (title_id, fk_language_id, title) VALUES (0, 0, ''), (0, 3, '');
+INSERT INTO NL_SEX (sex_id, fk_language_id, sex, sex_abbr, fk_sexidentifier_id) VALUES (0, 0, '', '', 0), (0, 3, '', '', 0);
 INSERT INTO NL_POSITION (position_id, fk_language_id, position_name) VALUES (0, 0, ''), (0, 3, '');
 INSERT INTO NL_JOB (job_id, fk_language_id, job) VALUES (0, 0, ''), (0, 3, '');
 INSERT INTO NL_BRANCH (branch_id, fk_language_id, branch) VALUES (0, 0, ''), (0, 3, '');
@@ -1399,8 +1400,10 @@ INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES
 -- (nl_ProfilLink_B_1, nl_PasswordForgotten_B_1) and their mails (nl_notification_B_1, _C_1), the front-end login
 -- (LoginContainerPublic), the forward of a newsletter (nl_forward_A_1, _B_1, its mail nl_forward_mail_A_1, the copy's
 -- texts nl_forward_mail_B_1, fm.aspx's and cp.aspx's user_forward_mail_A/_B), the customer advisor's internal
--- registration and pending contacts (customeradvisor_k_1, _k_2); each row a container under the web, a field and its
--- text in German and English, made into OBJ, OBJ_RELATIONS, OBJ_PROP_VALUE and LONGTEXT as above.
+-- registration and pending contacts (customeradvisor_k_1, _k_2), ua.aspx's address (user_address_A, _B), the course
+-- booking (course_registration_A/_B/_C, course_properties_B, its mail course_mail_A, cn.aspx's course_next_A), login.aspx
+-- (web_login_b_1, its "send login data" panel web_login_c_1 and mail web_login_mail_1); each row a container under
+-- the web, a field and its text in German and English, made into OBJ, OBJ_RELATIONS, OBJ_PROP_VALUE and LONGTEXT as above.
 CREATE TEMP TABLE lbl19 (c INT, cname TEXT, f INT, fname TEXT, de TEXT, en TEXT);
 INSERT INTO lbl19 VALUES
     (19601, 'user_error', 19602, 'TitleLabel', 'Fehler', 'Error'),
@@ -1480,6 +1483,8 @@ INSERT INTO lbl19 VALUES
     (19770, 'customeradvisor_k_1', 19775, 'advisor_pendingcontactfirstnamelabel', 'Vorname', 'First name'),
     (19770, 'customeradvisor_k_1', 19776, 'advisor_pendingcontactsurnamelabel', 'Name', 'Surname'),
     (19770, 'customeradvisor_k_1', 19777, 'advisor_pendingcontactemaillabel', 'E-Mail', 'E-mail'),
+    (19770, 'customeradvisor_k_1', 19778, 'advisor_checkbuttonlabel', 'Suchen', 'Search'),
+    (19770, 'customeradvisor_k_1', 19779, 'advisor_savebuttonlabel', 'Speichern', 'Save'),
     (19780, 'customeradvisor_k_2', 19781, 'advisor_formtitle', 'Anmeldung durch den Kundenberater', 'Registration by the customer advisor'),
     (19780, 'customeradvisor_k_2', 19782, 'advisor_iprestrictedalternativetext', 'Diese Seite ist nur im internen Netz erreichbar.', 'This page is open to the internal network only.'),
     (19780, 'customeradvisor_k_2', 19783, 'advisor_pendingcontacttitle', 'Offene Anmeldungen', 'Pending registrations'),
@@ -1487,11 +1492,55 @@ INSERT INTO lbl19 VALUES
     (19780, 'customeradvisor_k_2', 19785, 'advisor_pendingcontactfirstnamelabel', 'Vorname', 'First name'),
     (19780, 'customeradvisor_k_2', 19786, 'advisor_pendingcontactsurnamelabel', 'Name', 'Surname'),
     (19780, 'customeradvisor_k_2', 19787, 'advisor_pendingcontactemaillabel', 'E-Mail', 'E-mail'),
+    (19780, 'customeradvisor_k_2', 19788, 'advisor_checkbuttonlabel', 'Suchen', 'Search'),
+    (19780, 'customeradvisor_k_2', 19789, 'advisor_savebuttonlabel', 'Speichern', 'Save'),
     (19790, 'nl_notification_D_1', 19791, 'active', '1', '1'),
     (19790, 'nl_notification_D_1', 19792, 'Sender', 'newsletter@example.com', 'newsletter@example.com'),
     (19790, 'nl_notification_D_1', 19793, 'Alias', 'Renmenex Newsletter', 'Renmenex newsletter'),
     (19790, 'nl_notification_D_1', 19794, 'Subject', 'Ihre Abmeldung', 'Your unsubscription'),
-    (19790, 'nl_notification_D_1', 19795, 'Text', '[Particulars], Sie sind vom Newsletter abgemeldet.', '[Particulars], you have been unsubscribed from the newsletter.');
+    (19790, 'nl_notification_D_1', 19795, 'Text', '[Particulars], Sie sind vom Newsletter abgemeldet.', '[Particulars], you have been unsubscribed from the newsletter.'),
+    (19800, 'user_address_A', 19801, 'TitleLabel', 'Ihre Adresse', 'Your address'),
+    (19800, 'user_address_A', 19802, 'IntroLabel', 'Hier ändern Sie Ihre Angaben.', 'Change your details here.'),
+    (19803, 'user_address_B', 19804, 'MessageLabel', 'Felder mit * sind Pflichtfelder.', 'Fields marked * are required.'),
+    (19803, 'user_address_B', 19805, 'HeaderLabel', 'Bitte prüfen Sie Ihre Eingaben:', 'Please check your entries:'),
+    (19803, 'user_address_B', 19806, 'SaveButton', 'Speichern', 'Save'),
+    (19803, 'user_address_B', 19807, 'CancelButton', 'Abbrechen', 'Cancel'),
+    (19810, 'course_registration_A', 19811, 'TitleLabel', 'Kursanmeldung', 'Course registration'),
+    (19810, 'course_registration_A', 19812, 'FooterLabel', 'Renmenex Newsletter', 'Renmenex newsletter'),
+    (19813, 'course_registration_B', 19814, 'IntroLabel', 'Melden Sie sich zum Kurs an.', 'Register for the course.'),
+    (19813, 'course_registration_B', 19815, 'TextLabel', 'Die Lektionen kommen per E-Mail.', 'The lessons come by e-mail.'),
+    (19813, 'course_registration_B', 19816, 'HeaderText', 'Bitte prüfen Sie Ihre Eingaben:', 'Please check your entries:'),
+    (19813, 'course_registration_B', 19817, 'SaveButton', 'Anmelden', 'Register'),
+    (19818, 'course_registration_C', 19819, 'IntroLabel', 'Vielen Dank für Ihre Anmeldung zum Kurs.', 'Thank you for registering for the course.'),
+    (19820, 'course_properties_B', 19821, 'IntroLabel', 'Wann möchten Sie die Lektionen erhalten?', 'When would you like to receive the lessons?'),
+    (19820, 'course_properties_B', 19822, 'IntervalLabel', 'Abstand', 'Interval'),
+    (19820, 'course_properties_B', 19823, 'HourLabel', 'Uhrzeit', 'Time'),
+    (19824, 'course_mail_A', 19825, 'Sender', 'kurs@example.com', 'kurs@example.com'),
+    (19824, 'course_mail_A', 19826, 'Alias', 'Renmenex Kurs', 'Renmenex course'),
+    (19824, 'course_mail_A', 19827, 'Subject', 'Ihre Kursanmeldung', 'Your course registration'),
+    (19824, 'course_mail_A', 19828, 'Text', '[Particulars], Sie sind zum Kurs angemeldet. Ihre Einstellungen: [CourseSettingsURL]', '[Particulars], you are registered for the course. Your settings: [CourseSettingsURL]'),
+    (19829, 'course_next_A', 19830, 'TitleLabel', 'Nächste Lektion', 'Next lesson'),
+    (19829, 'course_next_A', 19831, 'IntroLabel', 'Die nächste Lektion kommt mit dem nächsten Versand.', 'The next lesson comes with the next delivery.'),
+    (19829, 'course_next_A', 19832, 'FooterLabel', 'Renmenex Newsletter', 'Renmenex newsletter'),
+    (19840, 'web_login_b_1', 19841, 'InfoLabel', 'Melden Sie sich mit Benutzername und Passwort an.', 'Log in with your user name and password.'),
+    (19840, 'web_login_b_1', 19842, 'UserLabel', 'Benutzername', 'User name'),
+    (19840, 'web_login_b_1', 19843, 'PasswordLabel', 'Passwort', 'Password'),
+    (19840, 'web_login_b_1', 19844, 'LoginButton', 'Anmelden', 'Login'),
+    (19840, 'web_login_b_1', 19845, 'SendLinkButton', 'Anmeldedaten vergessen?', 'Forgot your login data?'),
+    (19840, 'web_login_b_1', 19846, 'FillMessage', 'Bitte füllen Sie aus:', 'Please fill in:'),
+    (19840, 'web_login_b_1', 19847, 'LoginMessage', 'Benutzername oder Passwort ist falsch.', 'The user name or password is wrong.'),
+    (19840, 'web_login_b_1', 19848, 'SendMessage', 'Wir haben Ihnen Ihre Anmeldedaten gesandt.', 'We have sent you your login data.'),
+    (19850, 'web_login_c_1', 19851, 'TitleLabel', 'Anmeldedaten senden', 'Send login data'),
+    (19850, 'web_login_c_1', 19852, 'InfoLabel', 'Geben Sie Benutzername und E-Mail-Adresse ein.', 'Enter your user name and e-mail address.'),
+    (19850, 'web_login_c_1', 19853, 'UserLabel', 'Benutzername', 'User name'),
+    (19850, 'web_login_c_1', 19854, 'EMailLabel', 'E-Mail', 'E-mail'),
+    (19850, 'web_login_c_1', 19855, 'OKButton', 'Senden', 'Send'),
+    (19850, 'web_login_c_1', 19856, 'NOKButton', 'Abbrechen', 'Cancel'),
+    (19850, 'web_login_c_1', 19857, 'SendMessageLabel', 'Benutzername und E-Mail-Adresse passen nicht zusammen.', 'The user name and e-mail address do not match.'),
+    (19860, 'web_login_mail_1', 19861, 'Sender', 'newsletter@example.com', 'newsletter@example.com'),
+    (19860, 'web_login_mail_1', 19862, 'Alias', 'Renmenex Newsletter', 'Renmenex newsletter'),
+    (19860, 'web_login_mail_1', 19863, 'Subject', 'Ihre Anmeldedaten', 'Your login data'),
+    (19860, 'web_login_mail_1', 19864, 'Text', '[Particulars], Ihr Passwort: [Password]', '[Particulars], your password: [Password]');
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) SELECT DISTINCT c, cname, 4, cname FROM lbl19 UNION ALL SELECT f, fname, 5, fname FROM lbl19;
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position)
     SELECT DISTINCT 2, c, 1, 3, c - 19550 FROM lbl19 UNION ALL SELECT c, f, 1, 3, f - c FROM lbl19;
@@ -1499,6 +1548,15 @@ INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, langua
     SELECT f * 10, f, 1, 0, 'LongText' FROM lbl19 UNION ALL SELECT f * 10 + 3, f, 1, 3, 'LongText' FROM lbl19;
 INSERT INTO LONGTEXT (obj_prop_value_id, [value]) SELECT f * 10, de FROM lbl19 UNION ALL SELECT f * 10 + 3, en FROM lbl19;
 DROP TABLE lbl19;
+-- The profile's address (nl_common_A_<form> formularurl: the link in the profile link and password mails), this machine's
+-- public site (start.sh puts the port for @HTTP_PORT@).
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (19870, 'formularurl', 5, 'formularurl'), (19871, 'formularurl', 5, 'formularurl');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (19045, 19870, 1, 3, 3), (19081, 19871, 1, 3, 3);
+INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value])
+    SELECT o.id * 10 + l.id, o.id, f.obj_prop_field_id, l.id, 'LongText' FROM OBJ_PROP_FIELD f,
+        (SELECT 19870 AS id UNION ALL SELECT 19871) o, (SELECT 0 AS id UNION ALL SELECT 3) l WHERE f.propertyname = 'Value';
+INSERT INTO LONGTEXT (obj_prop_value_id, [value]) SELECT obj_prop_value_id, 'http://127.0.0.1:@HTTP_PORT@/' FROM OBJ_PROP_VALUE
+    WHERE obj_id IN (19870, 19871);
 -- The internal registration (nlregInternal.aspx?fi=1) may be opened from this machine; the folders of the archived
 -- deliveries and their forwarded copies, in the public site (start.sh puts the run folder for @RUN@).
 INSERT INTO NL_FORM_ALLOWED_IPADDRESS (fk_form_id, ip_address) VALUES (1, '127.0.0.1');

@@ -13,18 +13,22 @@
 <asp:Panel ID="Panel2" runat="server"></asp:Panel>
 <div id="TitleH1" runat="server"></div>
 <div id="IntroH2" runat="server"></div>
-<asp:Panel ID="ActivPanel" runat="server"></asp:Panel>
+<asp:Panel ID="ActivPanel" runat="server">
 <asp:Label ID="IntroLabel" runat="server"></asp:Label>
-<div id="pnContacts" runat="server" Visible="false"></div>
-<asp:Button ID="butSend" runat="server"></asp:Button>
-<asp:Literal ID="SalutationLabel" runat="server"></asp:Literal>
-<asp:Literal ID="FirstnameLabel" runat="server"></asp:Literal>
-<asp:Literal ID="SurnameLabel" runat="server"></asp:Literal>
-<asp:Literal ID="EmailLabel" runat="server"></asp:Literal>
-<asp:Literal ID="SubscribeDateLabel" runat="server"></asp:Literal>
-<asp:Literal ID="SendingDateLabel" runat="server"></asp:Literal>
-<asp:Repeater ID="rptContacts" runat="server"><ItemTemplate></ItemTemplate></asp:Repeater>
-<asp:Button ID="butSendBottom" runat="server"></asp:Button>
+<div id="pnContacts" runat="server" Visible="false">
+<asp:Button ID="butSend" runat="server" Text="Aktivierungslink senden" OnClick="butSend_OnClick"></asp:Button>
+<table>
+<tr><th></th><th><asp:Literal ID="SalutationLabel" runat="server"></asp:Literal></th><th><asp:Literal ID="FirstnameLabel" runat="server"></asp:Literal></th>
+<th><asp:Literal ID="SurnameLabel" runat="server"></asp:Literal></th><th><asp:Literal ID="EmailLabel" runat="server"></asp:Literal></th>
+<th><asp:Literal ID="SubscribeDateLabel" runat="server"></asp:Literal></th><th><asp:Literal ID="SendingDateLabel" runat="server"></asp:Literal></th></tr>
+<asp:Repeater ID="rptContacts" runat="server"><ItemTemplate>
+<tr><td><input type="checkbox" name="contactId" value="<%# HttpUtility.HtmlEncode(Eval("contact_id")) %>" /></td><td><%# HttpUtility.HtmlEncode(Eval("salutation")) %></td><td><%# HttpUtility.HtmlEncode(Eval("firstname")) %></td>
+<td><%# HttpUtility.HtmlEncode(Eval("surname")) %></td><td><%# HttpUtility.HtmlEncode(Eval("email")) %></td><td><%# HttpUtility.HtmlEncode(Eval("subscriber_date")) %></td><td><%# HttpUtility.HtmlEncode(Eval("status_change_date")) %></td></tr>
+</ItemTemplate></asp:Repeater>
+</table>
+<asp:Button ID="butSendBottom" runat="server" Text="Aktivierungslink senden" OnClick="butSend_OnClick"></asp:Button>
+</div>
+</asp:Panel>
 </form>
 </body>
 </html>

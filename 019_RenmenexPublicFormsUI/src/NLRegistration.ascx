@@ -16,7 +16,7 @@
 <asp:Literal ID="lblEmail2" runat="server"></asp:Literal>
 <asp:TextBox ID="txtEmailSearch" runat="server"></asp:TextBox>
 <asp:HiddenField ID="hdSelectedEmail" runat="server"></asp:HiddenField>
-<asp:Button ID="butSearch" runat="server"></asp:Button>
+<asp:Button ID="butSearch" runat="server" OnClick="butSearch_OnClick"></asp:Button>
 <div id="cContentLeft" runat="server"></div>
 <div id="Text1Label" runat="server"></div>
 <asp:ValidationSummary ID="ValidationSummary1" runat="server"></asp:ValidationSummary>
@@ -27,7 +27,7 @@
 <div id="rowPendingContactHeader" runat="server" Visible="false">
   <div id="lbAdvisor_PendingContactInfoLabel" runat="server" Visible="false"></div>
   <div id="IntroH2" runat="server"></div>
-  <asp:Button ID="butSend_DoiMail_Yes" runat="server"></asp:Button>
+  <asp:Button ID="butSend_DoiMail_Yes" runat="server" OnClick="butSend_DoiMail_Yes_OnClick"></asp:Button>
   <input id="btnSendDoiMail_No" runat="server" type="button" />
 </div>
 <div id="rowPendingContactSubscriptionDate" runat="server" Visible="false">
@@ -452,5 +452,5 @@
 <div id="titleSaveUnSuccess" runat="server" Visible="false"></div>
 <asp:Literal ID="litSaveUnSuccess" runat="server"></asp:Literal>
 <input id="hidSuccess" runat="server" type="hidden" />
-<asp:Button ID="butSave2" runat="server"></asp:Button>
+<asp:Button ID="butSave2" runat="server" OnClick="butSave_Click"></asp:Button>
 <asp:Button ID="butReset" runat="server"></asp:Button>

@@ -85,11 +85,12 @@ namespace Renmenex.Contact
             return Contact.CheckEmail(email);
         }
 
-        /// <summary>Id of the active contact with this user name or e-mail and password, "0" when none.</summary>
-        public string CheckUserEMail(string user, string password)
+        /// <summary>Id of the active contact with this user name or e-mail and password (the login), or with this user name and
+        /// e-mail (the request for the login data); "0" when none.</summary>
+        public string CheckUserEMail(string user, string passwordOrEmail)
         {
-            string id = DB.ExecuteScalar("SELECT TOP 1 contact_id FROM NL_CONTACT WHERE (username = @User OR email = @User) AND password = @Password AND fk_contactstatus_id < 11",
-                new SqlParameter("@User", user), new SqlParameter("@Password", password));
+            string id = DB.ExecuteScalar("SELECT TOP 1 contact_id FROM NL_CONTACT WHERE ((username = @User OR email = @User) AND password = @Value OR username = @User AND email = @Value) AND fk_contactstatus_id < 11",
+                new SqlParameter("@User", user), new SqlParameter("@Value", passwordOrEmail));
             return id == "" ? "0" : id;
         }
 

@@ -2,6 +2,8 @@
 using System;
 using System.Collections.Generic;
 using System.Globalization;
+using System.Text;
+using System.Text.RegularExpressions;
 using Microsoft.Data.Sqlite;
 
 namespace SqlServerStandIn
@@ -31,6 +33,23 @@ namespace SqlServerStandIn
             c.CreateFunction("T_LEFT", (object s, object n) => Null(s) || Null(n) ? null : (object)Conv.ToStr(s).Substring(0, (int)Math.Min(Conv.ToStr(s).Length, Math.Max(0, Conv.ToLong(n)))));
             c.CreateFunction("T_RIGHT", (object s, object n) => Null(s) || Null(n) ? null : (object)Conv.ToStr(s).Substring(Conv.ToStr(s).Length - (int)Math.Min(Conv.ToStr(s).Length, Math.Max(0, Conv.ToLong(n)))));
             c.CreateFunction("CONVERT", (object[] a) => Convert((string)a[0], a[1], a.Length > 2 && !Null(a[2]) ? (int)Conv.ToLong(a[2]) : 0));
+            // x LIKE p (SQLite calls like(p, x)) with T-SQL's patterns: [...] is a set of characters, as "[_]" a literal "_"
+            c.CreateFunction("like", (object p, object x) => Null(p) || Null(x) ? null
+                : (object)Regex.IsMatch(Conv.ToStr(x), Like(Conv.ToStr(p)), RegexOptions.IgnoreCase | RegexOptions.Singleline | RegexOptions.CultureInvariant));
+        }
+
+        static string Like(string p)
+        {
+            var r = new StringBuilder("^");
+            for (int i = 0; i < p.Length; i++)
+            {
+                int end = p[i] == '[' && i + 2 < p.Length ? p.IndexOf(']', i + 2) : -1;
+                if (p[i] == '%') r.Append(".*");
+                else if (p[i] == '_') r.Append('.');
+                else if (end > 0) { r.Append('[').Append(p.Substring(i + 1, end - i - 1).Replace("\\", "\\\\")).Append(']'); i = end; }
+                else r.Append(Regex.Escape(p[i].ToString()));
+            }
+            return r.Append('$').ToString();
         }
 
         static string Unit(string p)

@@ -59,13 +59,12 @@ namespace Tests
             }
         }
 
-        // the box reads the session state that the site's login (CULogin) makes
+        // on a first visit: the box makes the session state that the site's login (CULogin) makes too
         [Fact]
         public void LoginBoxPageShowsThePublicLoginLabels()
         {
             using (var client = Site.Client())
             {
-                Site.Html(client.GetAsync("CULogin/_Default.aspx").Result);
                 string page = Site.Html(client.GetAsync("templates/loginbox.aspx?Page_id=4491").Result);
                 Assert.Contains("Benutzername", page);
                 Assert.Contains("name=\"LoginNet$itbLoginUserName\"", page);

@@ -107,6 +107,15 @@ namespace Renmenex.CUFrontendLogin.controls
         protected void btLogin_Click(object sender, System.EventArgs e)
         {
         }
+
+        protected void Page_Init(object sender, System.EventArgs e)
+        {
+            // Create the session state if it does not exist yet (as CULogin and LoginForm do)
+            if (Session["CUSessionState"] == null)
+            {
+                Session["CUSessionState"] = new CUSessionState();
+            }
+        }
         private void __LoadLabelLogin()
         {
             Container cLabelLogin = new Container();
