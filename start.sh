@@ -31,6 +31,9 @@ done
 # the back end's uploads under the template path /ContentUpdate/files/ are the public site's /files/ (its Server.MapPath
 # maps no path of another application)
 mkdir -p $RUN/sites/ContentUpdate/files && ln -s ../ContentUpdate/files $RUN/sites/root/files
+# the pages' templates (property Template, templates/start.aspx), which AddPart and the editor map from tool/, are the
+# public site's
+mkdir -p $RUN/sites/ContentUpdate/tool && ln -s ../../root/templates $RUN/sites/ContentUpdate/tool/templates
 # the web's image folder (CU setting ImageFolder), the folder of the FTP uploads (FileFtpPath) and the newsletters'
 # attachments (NLAttachementPath)
 mkdir -p $RUN/sites/root/templates/images $RUN/ftp $RUN/sites/root/mail/attachement

@@ -87,7 +87,7 @@ INSERT INTO UILabelling (label_key, fk_language_id, label_value) VALUES
 -- names the class Renmenex.ContentUpdate.<Taskname> unless processname names the type) and a default workflow.
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES
     ('DefaultLanguage', '0'), ('UsingDevLog', '1'), ('UsingObjHistory', '1'), ('ShowPartHistory', '1'), ('NewsletterStartControl', '0'),
-    ('DisableWorkflowMonitoring', '1'), ('ObjectEvents', 'true'), ('webpath', '@RUN@/sites/root'), ('FileStore', '0');
+    ('DisableWorkflowMonitoring', '1'), ('ObjectEvents', 'true'), ('webpath', '@RUN@/sites/root/'), ('FileStore', '0');
 INSERT INTO OBJ_CLASS (obj_class_id, classname) VALUES
     (0, 'Root'), (1, 'Web'), (2, 'Rubric'), (3, 'Page'), (4, 'Container'), (5, 'Field'), (6, 'Image'),
     (7, 'ObjectSet'), (8, 'Trash'), (9, 'File'), (10, 'Thread'), (11, 'Entry'), (12, 'Link'), (14, 'DateField'),
@@ -376,7 +376,8 @@ INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUE
 -- end 006
 
 -- 044 Renmenex.ContentUpdate (public-site controls): the start page "index" (3) of the web shows through its
--- template /templates/start.aspx (property Template): container "content" with a field, an image, a link and
+-- template templates/start.aspx (property Template; the public links add the leading slash, the back end maps it from
+-- tool/, where start.sh links the public site's templates, and the XML export joins it to webpath): container "content" with a field, an image, a link and
 -- a list "news" of two entries; placeholder container "main" (ContainerType 1) with the part "teaser" (template
 -- /templates/teaser.ascx: a field and a file, which CUFile resolves at Init, when only a part already holds its
 -- container); a second page "about" for the navigation; the newsletter landing page "landing".
@@ -390,8 +391,8 @@ INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
     (4410, 'headline', 5, 'Schlagzeile'), (4411, 'main', 4, 'Hauptbereich'), (4412, 'teaser', 4, 'Teaser'),
     (4413, 'text', 5, 'Text'), (4414, 'about', 3, 'Über uns'), (4415, 'landing', 3, 'Aktion');
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
-    (3, 4401, 0, '/templates/start.aspx'), (4414, 4401, 0, '/templates/start.aspx'),
-    (4415, 4401, 0, '/templates/landing.aspx'),
+    (3, 4401, 0, 'templates/start.aspx'), (4414, 4401, 0, 'templates/start.aspx'),
+    (4415, 4401, 0, 'templates/landing.aspx'),
     (4414, 2, 0, 'Über uns'), (4414, 2, 3, 'About us'), (4415, 2, 0, 'Aktion'), (4415, 2, 3, 'Campaign'),
     (4403, 4, 0, 'logo.png'), (4405, 4, 0, 'broschuere.pdf'),
     (4404, 1, 0, 'http://www.example.com/partner'), (4404, 1, 3, 'http://www.example.com/partner'),
@@ -421,10 +422,25 @@ INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id)
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
     (4490, 'extranet', 3, 'Extranet'), (4491, 'loginbox', 3, 'Login'), (4492, 'library', 3, 'Bibliothek');
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
-    (4490, 4401, 0, '/templates/extranet.aspx'), (4491, 4401, 0, '/templates/loginbox.aspx'),
-    (4492, 4401, 0, '/templates/library.aspx');
+    (4490, 4401, 0, 'templates/extranet.aspx'), (4491, 4401, 0, 'templates/loginbox.aspx'),
+    (4492, 4401, 0, 'templates/library.aspx');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
     (2, 4490, 1, 3, 90), (2, 4491, 1, 3, 91), (2, 4492, 1, 3, 92), (4492, 4411, 1, 3, 1);
+-- The part library (CU settings ContainerLibraryId: AddPart.aspx copies its parts into a page's placeholder, and
+-- CUPartLibraryId: 044's libraries on library.aspx offer them): the rubric "Teile" (4493) with the part "teaser" (4494,
+-- template /templates/teaser.ascx, a field "text").
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (4493, 'Teile', 2, 'Teile'), (4494, 'teaser', 4, 'Teaser'), (4495, 'text', 5, 'Text');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (1, 4493, 1, 3, 3), (4493, 4494, 1, 3, 1), (4494, 4495, 1, 3, 1);
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id)
+    SELECT o.obj_id, l.id FROM OBJ o, (SELECT 0 AS id UNION ALL SELECT 3) l WHERE o.obj_id BETWEEN 4493 AND 4495;
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (4493, 2, 0, 'Teile'), (4493, 2, 3, 'Parts'), (4494, 2, 0, 'Teaser'), (4494, 2, 3, 'Teaser'), (4494, 4401, 0, '/templates/teaser.ascx');
+INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (4493, 4495, 1, 0, 'LongText'), (4494, 4495, 1, 3, 'LongText');
+INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (4493, 'Neuer Teaser'), (4494, 'New teaser');
+INSERT INTO OBJ_USER (user_id, obj_id, mode) VALUES (1, 4493, 2), (1, 4494, 2), (1, 4495, 2);
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('ContainerLibraryId', '4493'), ('CUPartLibraryId', '4493');
 -- end 044
 -- 013 Renmenex.ContentUpdate.UI: the property "locked" of pages, which the workflow tasks Lock and Unlock set and
 -- clear and the locked-pages screen (LockedObjects.aspx) lists (one value for all languages).
@@ -434,6 +450,12 @@ INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, in
 -- 013 pages: the web (2) and its start page (3) stand in German (0) and English (3), as the page editor
 -- (page.aspx) checks before it opens a page in a language.
 INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (2, 0), (2, 3), (3, 0), (3, 3);
+-- The start page's parts may be managed (property PartManageable: the editor's "add part" opens AddPart.aspx).
+INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'PartManageable' WHERE 'PartManageable' NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 3, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'PartManageable';
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
+    SELECT 3, obj_prop_field_id, 0, '1' FROM OBJ_PROP_FIELD WHERE propertyname = 'PartManageable';
 -- The start page may be deleted (property Deletable), which offers its page properties in the editor.
 INSERT INTO OBJ_PROP_FIELD (propertyname) VALUES ('Deletable');
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
@@ -629,7 +651,7 @@ INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
     (1, 1351, 1, 3, 2), (1351, 1352, 1, 3, 1), (1352, 1353, 1, 3, 1), (1353, 1354, 1, 3, 1);
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
-    (1351, 2, 0, 'Vorlagen'), (1352, 2, 0, 'Artikel'), (1352, 2, 3, 'Article'), (1352, 4401, 0, '/templates/start.aspx');
+    (1351, 2, 0, 'Vorlagen'), (1352, 2, 0, 'Artikel'), (1352, 2, 3, 'Article'), (1352, 4401, 0, 'templates/start.aspx');
 INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES
     (1351, 1354, 1, 0, 'LongText'), (1352, 1354, 1, 3, 'LongText');
 INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (1351, 'Neuer Artikel'), (1352, 'New article');
@@ -656,6 +678,12 @@ INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) 
 INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (1355, 0), (1355, 3), (1356, 0), (1356, 3);
 INSERT INTO OBJ_USER (user_id, obj_id, mode) VALUES (1, 1355, 2), (1, 1356, 2);
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (1356, 2, 0, 'Schlagzeile'), (1356, 2, 3, 'Headline');
+-- A list's properties that 039's list editor reads: a search row over its columns (ContainerSetListSearch) and rows to
+-- load from a procedure of the installation (SelectDataStoreProcedure: LoadContainerData.aspx).
+INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT n FROM (SELECT 'ContainerSetListSearch' AS n UNION ALL SELECT 'SelectDataStoreProcedure')
+    WHERE n NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 7, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('ContainerSetListSearch', 'SelectDataStoreProcedure');
 -- 013 users, RSS: the role that CUContact gives a CU user it makes (role 0), the rights that EditCUContact shows (columns of CU_CONTACT; "internal" only to an internal login);
 -- the properties of an RSS feed (class 40) that RSSAdmin edits and 005 RSS writes.
 INSERT INTO ROLE (role_id, rolename, status) VALUES (0, 'Benutzer', 1);

@@ -1,5 +1,5 @@
 <%@ Page AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.LoadContainerData" %>
-<%@ Register TagPrefix="cub" Namespace="Renmenex.ContentUpdate" Assembly="RenmenexContentUpdate" %>
+<%@ Register TagPrefix="cub" Namespace="Renmenex.ContentUpdate" Assembly="RenmenexContentUpdate044" %>
 <%@ Register TagPrefix="cu" Namespace="Renmenex.ContentUpdate.UI.EditorControls" Assembly="RenmenexContentUpdateUIEditorCon" %>
 <html>
 <head id="Head1" runat="server"><title></title></head>
@@ -7,7 +7,9 @@
 <form id="form1" runat="server">
     <cu:TabBar ID="MaskTabbar1" runat="server" />
     <asp:Label ID="lblMessage" runat="server" />
-    <cub:ExGridView ID="grdData" runat="server" />
+    <cub:ExGridView ID="grdData" runat="server" AllowSorting="true" AllowPaging="true">
+        <Columns><asp:TemplateField><ItemTemplate><asp:CheckBox ID="chk" runat="server" /></ItemTemplate></asp:TemplateField></Columns>
+    </cub:ExGridView>
     <asp:Button ID="btnLoad" runat="server" />
     <asp:Button ID="btnSearch" runat="server" />
 </form>

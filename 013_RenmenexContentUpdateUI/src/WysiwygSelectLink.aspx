@@ -1,4 +1,4 @@
-<%@ Page AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.WysiwygSelectLink" %>
+<%@ Page AutoEventWireup="false" EnableEventValidation="false" Inherits="Renmenex.ContentUpdate.UI.WysiwygSelectLink" %>
 <html>
 <head id="Head1" runat="server"><title></title></head>
 <body>

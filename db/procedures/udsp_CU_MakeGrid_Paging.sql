@@ -3,8 +3,9 @@
 -- Pos (its position; '0' in the header row), obj_relations_id, created, modified; then one column a part of the entries or of the master entry: Field<name> (fields,
 -- their Value in @langId), Image<name> (images, their Filename), datetime_<name> (date fields), holding the part's caption in the header row.
 -- Ordered by @SortField (position, or a column's name after its prefix) in @SortDirection; @PageSize rows of page @PageIndex (0: all);
--- @RowAffected is the number of entries.
+-- @RowAffected is the number of entries. @searchFields (039's list search: "Field<name> like '%..%' AND ...") filters the entries.
 DECLARE @cols NVARCHAR(4000);
+DECLARE @entries NVARCHAR(4000);
 DECLARE @heads NVARCHAR(4000);
 DECLARE @order NVARCHAR(400);
 DECLARE @sql NVARCHAR(4000);
@@ -27,11 +28,14 @@ SET @heads = (SELECT group_concat(', ''' || REPLACE(c.caption, '''', '''''') || 
 SET @order = CASE WHEN COALESCE(@SortField, '') IN ('', 'position', 'Pos') THEN 'CAST(d.Pos AS INTEGER)'
                   ELSE 'd.[Field' || REPLACE(@SortField, ']', '') || ']' END
              || CASE WHEN UPPER(COALESCE(@SortDirection, '')) = 'DESC' THEN ' DESC' ELSE ' ASC' END;
+SET @entries = 'SELECT e.ID, e.status, e.Pos, e.obj_relations_id, e.created, e.modified' || COALESCE(@cols, '') || ' FROM (SELECT r.child_obj_id AS ID,'
+    || ' CAST(r.status AS TEXT) AS status, CAST(r.position AS TEXT) AS Pos, r.obj_relations_id, o.created, o.modified FROM OBJ_RELATIONS r'
+    || ' INNER JOIN OBJ o ON o.obj_id = r.child_obj_id WHERE r.parent_obj_id = @ListId AND r.type = 1) e) d'
+    || CASE WHEN COALESCE(@searchFields, '') <> '' THEN ' WHERE ' || @searchFields ELSE '' END;
 SET @sql = 'SELECT * FROM (SELECT -1 AS [row], 0 AS ID, '''' AS status, ''0'' AS Pos, 0 AS obj_relations_id, NULL AS created, NULL AS modified'
     || COALESCE(@heads, '') || ' UNION ALL SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY ' || @order || ', d.obj_relations_id) AS [row], d.* FROM ('
-    || 'SELECT e.ID, e.status, e.Pos, e.obj_relations_id, e.created, e.modified' || COALESCE(@cols, '') || ' FROM (SELECT r.child_obj_id AS ID,'
-    || ' CAST(r.status AS TEXT) AS status, CAST(r.position AS TEXT) AS Pos, r.obj_relations_id, o.created, o.modified FROM OBJ_RELATIONS r'
-    || ' INNER JOIN OBJ o ON o.obj_id = r.child_obj_id WHERE r.parent_obj_id = @ListId AND r.type = 1) e) d ORDER BY [row]'
+    || @entries || ' ORDER BY [row]'
     || ' LIMIT CASE WHEN COALESCE(@PageSize, 0) > 0 THEN @PageSize ELSE -1 END OFFSET CASE WHEN COALESCE(@PageSize, 0) > 0 THEN @PageIndex * @PageSize ELSE 0 END)) g ORDER BY [row]';
 EXEC sp_executesql @sql;
-SELECT COUNT(*) AS [@RowAffected] FROM OBJ_RELATIONS WHERE parent_obj_id = @ListId AND type = 1;
+SET @sql = 'SELECT COUNT(*) AS [@RowAffected] FROM (' || @entries;
+EXEC sp_executesql @sql;

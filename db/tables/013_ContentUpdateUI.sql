@@ -58,6 +58,11 @@ CREATE VIEW IF NOT EXISTS udvw_GetParentObjectIdByChildObjectIdObjectClassId AS
     SELECT r.parent_obj_id AS Parent_Obj_Id, r.child_obj_id AS Child_Obj_Id, o.obj_class_id AS Obj_Class_Id,
         v.obj_prop_field_id AS Obj_Prop_Field_Id, v.value AS Value
     FROM OBJ_RELATIONS r JOIN OBJ o ON o.obj_id = r.parent_obj_id LEFT JOIN OBJ_PROP_VALUE v ON v.obj_id = r.parent_obj_id;
+-- The text of each object's property Value per language, a long text from LONGTEXT (CorrectAllInternalLinks.aspx).
+CREATE VIEW IF NOT EXISTS udvw_OBJ_PROP_VALUE_GetTextValue AS
+    SELECT v.obj_prop_value_id, v.obj_id, v.language_id, COALESCE(lt.[value], v.[value]) AS Value
+    FROM OBJ_PROP_VALUE v INNER JOIN OBJ_PROP_FIELD f ON f.obj_prop_field_id = v.obj_prop_field_id AND f.propertyname = 'Value'
+    LEFT JOIN LONGTEXT lt ON lt.obj_prop_value_id = v.obj_prop_value_id;
 -- Which classes an object of a class may hold (005's Obj.Classes through ListClasses).
 CREATE TABLE IF NOT EXISTS CLASS_RELATION (parent_class_id INT NOT NULL, child_class_id INT NOT NULL, PRIMARY KEY (parent_class_id, child_class_id));
 -- The secure download service of SecureFileAccess.ashx: a service definition names where its files are served

@@ -18,7 +18,7 @@ Public Class Part_013_Editing_Tests
     End Sub
 
     ''' <summary>A new page under the start page (3) from the seeded template "Artikel" (1352) through SelectPage.aspx.</summary>
-    Private Shared Function NewPageFromTemplate(client As Net.Http.HttpClient, name As String) As Integer
+    Friend Shared Function NewPageFromTemplate(client As Net.Http.HttpClient, name As String) As Integer
         Dim url = "SelectPage.aspx?TempFolder=1351&Page_id=3&parent_id=2&WebID=2&Lang=0"
         Dim created = Send(client, url, Form(Html(Send(client, url)), "AddDropDown", "1352", "AddTextBox", name, "AddButton", "x"))
         Assert.Equal(HttpStatusCode.Redirect, created.StatusCode)
@@ -28,12 +28,12 @@ Public Class Part_013_Editing_Tests
     End Function
 
     ''' <summary>The child named name under parentId in the hierarchy: a page's part, a part's field.</summary>
-    Private Shared Function Part(parentId As Integer, name As String) As Integer
+    Friend Shared Function Part(parentId As Integer, name As String) As Integer
         Return CInt(Scalar("SELECT o.obj_id FROM OBJ_RELATIONS r JOIN OBJ o ON o.obj_id = r.child_obj_id WHERE r.parent_obj_id = @p AND r.type = 1 AND o.objname = @n",
                            New SqlParameter("@p", parentId), New SqlParameter("@n", name)))
     End Function
 
-    Private Shared Function FieldText(fieldId As Integer) As String
+    Friend Shared Function FieldText(fieldId As Integer) As String
         Return CStr(Scalar("SELECT COALESCE(lt.[value], v.[value]) FROM OBJ_PROP_VALUE v LEFT JOIN LONGTEXT lt ON lt.obj_prop_value_id = v.obj_prop_value_id " &
                            "WHERE v.obj_id = @f AND v.obj_prop_field_id = 1 AND v.language_id = 0", New SqlParameter("@f", fieldId)))
     End Function
