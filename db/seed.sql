@@ -444,10 +444,14 @@ INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
 -- holds rubrics and pages, a rubric rubrics and pages, a page subpages (NewObject.aspx offers them).
 INSERT OR IGNORE INTO CLASS_RELATION (parent_class_id, child_class_id) VALUES (0, 1), (1, 2), (1, 3), (2, 2), (2, 3), (3, 3);
 -- 013 file and image dialogs: the image dialog is on (else ImageDialog.aspx sends to image.aspx, which is absent),
--- and the image class has the file properties the dialog reads and writes.
+-- the image class has the file properties the dialog reads and writes; the labels of a file's download link and of a
+-- missing file (fileupload.aspx, ImageDetail.aspx).
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('ImageDialog', '1');
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 6, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('Path', 'TemplatePath', 'Size', 'Filetype', 'Legend');
+INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUES
+    ('DownloadLabel', 0, 'Herunterladen'), ('DownloadLabel', 3, 'Download'),
+    ('FileNotFoundLabel', 0, 'Datei nicht gefunden'), ('FileNotFoundLabel', 3, 'File not found');
 -- 013 labels: the UILabelling texts (German 0, English 3) that the page editor (page.aspx), NewObject.aspx and the
 -- object properties (properties.aspx, with its object header ObjectInfo.ascx) ask getString for; a key another part
 -- seeds first stays as it is.
@@ -1531,6 +1535,15 @@ INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VAL
     (19756, 1, 0, 'gut'), (19756, 2, 0, 'gut'), (19757, 1, 0, 'schlecht'), (19757, 2, 0, 'schlecht');
 INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES (197550, 19755, 1, 0, 'LongText');
 INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (197550, 'Wie gefällt Ihnen der Newsletter?');
+-- 013 SurveyAdmins.aspx?page_id=19750: the survey's caption and end URL, and its pages (class 3, which NewObject.aspx
+-- offers under a survey), each of which SurveyAdmins shows or hides (property visible).
+INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (68, 'EndURL');
+INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'visible' WHERE 'visible' NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT CASE propertyname WHEN 'EndURL' THEN 43 ELSE 3 END, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('EndURL', 'visible');
+INSERT OR IGNORE INTO CLASS_RELATION (parent_class_id, child_class_id) VALUES (43, 3);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
+    SELECT 19750, obj_prop_field_id, 0, 'Umfrage' FROM OBJ_PROP_FIELD WHERE propertyname = 'Caption';
 -- A course (19760, class 25, form 1; cr.aspx?p=1-0-0-19760 books it) of two lessons, the mails 19761 and 19762
 -- (cn.aspx?p=<contact>-<code>-19761 asks for the lesson after 19761; DeliveryArchivePage.aspx with the same p shows
 -- the first).

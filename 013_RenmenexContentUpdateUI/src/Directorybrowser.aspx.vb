@@ -160,10 +160,8 @@ Public Class DirectoryBrowser
                     dirName = row
                     Exit For
                 Next
-                Dim SiteId As String = HostingEnvironment.ApplicationHost.GetSiteID()
-
                 Dim vDirs As New List(Of DirectoryVO)
-                vDirs = UtilDirectory.GetIISStructure(Environment.MachineName, SiteId, dirName)
+                vDirs = GetVirtualDirectories(dirName)
 
                 For Each vDir As DirectoryVO In vDirs
 
@@ -234,6 +232,12 @@ Public Class DirectoryBrowser
         End Try
 
     End Sub
+
+    <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)>
+    Private Function GetVirtualDirectories(ByVal dirName As String) As List(Of DirectoryVO)
+        Dim SiteId As String = HostingEnvironment.ApplicationHost.GetSiteID()
+        Return UtilDirectory.GetIISStructure(Environment.MachineName, SiteId, dirName)
+    End Function
 
     Private Sub RenderAllDrives()
         Try

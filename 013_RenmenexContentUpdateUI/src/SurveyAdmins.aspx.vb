@@ -54,12 +54,12 @@ Public Class SurveyAdmins
             CampaignLabel.Visible = False
         End If
 
-        If Not CUPage.Caption = "" Then
+        If Not CUPage.Caption = "" AndAlso Not Me.Page.IsPostBack Then
             CaptionTextBox.Text = CUPage.Caption
             CaptionTextBox.Enabled = True
         End If
 
-        If Not CUPage.Properties("EndURL").Value = "" Then
+        If Not CUPage.Properties("EndURL").Value = "" AndAlso Not Me.Page.IsPostBack Then
             EndUrlTextBox.Text = CUPage.Properties("EndURL").Value
             EndUrlTextBox.Enabled = True
         End If

@@ -1,14 +1,27 @@
 Imports System.IO
 
 ''' <summary>
-''' One XML exchange file of the XML library (XMLLibrary.ShowFileInfo): its name, link, icon and dates.
+''' One XML exchange file of the XML library (XMLLibrary.ShowFileInfo): its name and description (those given at
+''' export, 046 XMLExport's document/info; else the file's name), link, icon and dates.
 ''' </summary>
 Public Class XmlModule
     Private mFile As FileInfo
+    Private mInfo As System.Xml.XmlNode
 
     Public Sub New(ByVal file As FileInfo)
         mFile = file
+        Try
+            Dim doc As New System.Xml.XmlDocument
+            doc.Load(file.FullName)
+            mInfo = doc.SelectSingleNode("/document/info")
+        Catch
+        End Try
     End Sub
+
+    Private Function InfoText(ByVal name As String) As String
+        If mInfo Is Nothing OrElse mInfo.SelectSingleNode(name) Is Nothing Then Return ""
+        Return mInfo.SelectSingleNode(name).InnerText
+    End Function
 
     ''' <summary>The value of XMLimporter's Filename parameter: the file's full path.</summary>
     Public ReadOnly Property Path() As String
@@ -25,13 +38,14 @@ Public Class XmlModule
 
     Public ReadOnly Property Name() As String
         Get
+            If InfoText("name") <> "" Then Return InfoText("name")
             Return System.IO.Path.GetFileNameWithoutExtension(mFile.Name)
         End Get
     End Property
 
     Public ReadOnly Property Description() As String
         Get
-            Return mFile.Length.ToString() & " Bytes"
+            Return InfoText("description")
         End Get
     End Property
 

@@ -133,7 +133,7 @@ Partial Public Class fileupload
             If File.FileStore = FileStoreStatus.database Then
                 Dim DBFile As New DBFile
                 ' create buffer to write
-                Dim mBuffer(uploadFileLength) As Byte
+                Dim mBuffer(uploadFileLength - 1) As Byte
 
                 DBFile.Filename = filename
                 DBFile.Path = CType(File.Properties.Item("templatepath").Value, String)
