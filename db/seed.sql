@@ -821,11 +821,14 @@ UPDATE CU_CONTACT SET reporting_role = 2, projectmanager = 1, reporting = 1, rep
 -- address starts as (1 person, 2 company).
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('AddressType', '1');
 -- The contact mask (class 31) at the top of the object tree, whose events say what the address editor may do
--- (add, update, delete, add employees): each allowed event has a workflow, here the standard one for all roles.
+-- (add, update, delete, add employees): each allowed event has a workflow, here the standard one for all roles. The
+-- events ConfirmContact and RejectContact offer a contact waiting for confirmation (status 2) to the workflow connected
+-- to them (contactworkflow.aspx); none is connected in a fresh install.
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (101, 'Kontakte', 31, 'Kontakte');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (1, 101, 1, 3, 2);
 INSERT INTO EVENT (event_id, eventname, class_id) VALUES
-    (101, 'Contact-AddNew', 31), (102, 'Contact-Update', 31), (103, 'Contact-Delete', 31), (104, 'Contact-AddNewEmployee', 31);
+    (101, 'Contact-AddNew', 31), (102, 'Contact-Update', 31), (103, 'Contact-Delete', 31), (104, 'Contact-AddNewEmployee', 31),
+    (105, 'ConfirmContact', 31), (106, 'RejectContact', 31);
 INSERT INTO OBJ_WORKFLOW (obj_id, workflow_id, event_id, role_id, active) VALUES
     (101, 1, 101, -1, 1), (101, 1, 102, -1, 1), (101, 1, 103, -1, 1), (101, 1, 104, -1, 1);
 -- A person to find and edit in the address screens (country 1, Switzerland, by its id as Contact saves it).
@@ -844,7 +847,9 @@ INSERT INTO UILabelling (label_key, fk_language_id, label_value) VALUES
     ('ContactSearchTitleLabel', 0, 'Kontaktsuche'), ('ContactSearchTitleLabel', 3, 'Contact search'),
     ('SearchButton', 0, 'Suchen'), ('SearchButton', 3, 'Search'),
     ('SerialLabel', 0, 'Seriennummer'), ('SerialLabel', 3, 'Serial number'),
-    ('SearchErrorMessage', 0, 'Bitte mindestens ein Suchfeld ausfüllen.'), ('SearchErrorMessage', 3, 'Please fill in at least one search field.');
+    ('SearchErrorMessage', 0, 'Bitte mindestens ein Suchfeld ausfüllen.'), ('SearchErrorMessage', 3, 'Please fill in at least one search field.'),
+    ('ConfirmContactButton', 0, 'Bestätigen'), ('ConfirmContactButton', 3, 'Confirm'),
+    ('RejectContactButton', 0, 'Ablehnen'), ('RejectContactButton', 3, 'Reject');
 -- a few Swiss postcodes for the postcode lookup
 INSERT INTO NL_POSTALCODE (postal_code, city, fk_Country_Id) VALUES
     ('3000', 'Bern', 1), ('3600', 'Thun', 1), ('3700', 'Spiez', 1), ('8000', 'Zürich', 1);
@@ -874,8 +879,10 @@ INSERT INTO FORM_Data_FormDefinition_Lang (fk_form_data_formdefinition_id, fk_la
 UPDATE NL_FORMFIELD SET description = formfield;
 UPDATE NL_FORM_FORMFIELD SET panelposition = position,
     panel = (SELECT fk_panel_id FROM NL_FORMFIELD WHERE formfield_id = NL_FORM_FORMFIELD.fk_formfield_id);
--- the contact's activity screen (activity.aspx) shows its activity, offer, product (order) and newsletter tabs
-INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('Activity', '1'), ('Products', '1'), ('Newsletter', '1');
+-- the contact's activity screen (activity.aspx) shows its activity, offer, product (order), newsletter, competition and
+-- survey tabs (tb 0 to 5)
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('Activity', '1'), ('Products', '1'), ('Newsletter', '1'), ('Wettbewerb', '1'),
+    ('Activity -> Tab-Umfrage', '1');
 -- the installation's own company (setting CompanyID), whose staff with a CU login (Anna, the administrator's contact)
 -- the activities and offers are given to as responsible
 INSERT INTO NL_CONTACT (contact_id, company, email, fk_language_id, city, fk_contactstatus_id, fk_contacttype_id, fk_mailformat_id)
@@ -941,6 +948,17 @@ INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VAL
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
     (10171, 10172, 1, 3, 1), (10171, 10173, 1, 3, 2), (10172, 10174, 1, 3, 1), (10173, 10176, 1, 3, 1), (10173, 10175, 1, 3, 2),
     (10172, 10177, 1, 3, 2);
+-- its documents (DocumentInfo, Right): the contact's documents are entries of the object set "Dokumente" under the contact
+-- mask (CR_DOCUMENTTYPE names it), each a copy of its master container with a title, a date and the file
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (10178, 'documents', 4, 'Dokumente'),
+    (10181, 'Dokumente', 7, 'Dokumente'), (10182, 'dokument', 4, 'Dokument'), (10183, 'titel', 5, 'Titel'),
+    (10184, 'datum', 14, 'Datum'), (10185, 'datei', 9, 'Datei');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
+    SELECT 10178, obj_prop_field_id, 0, '~/tool/address/infocontrols/DocumentInfo.ascx' FROM OBJ_PROP_FIELD WHERE propertyname = 'Template';
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
+    SELECT o.obj_id, f.obj_prop_field_id, 0, o.caption FROM OBJ o, OBJ_PROP_FIELD f WHERE o.obj_id BETWEEN 10182 AND 10185 AND f.propertyname = 'Caption';
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (10173, 10178, 1, 3, 3),
+    (101, 10181, 1, 3, 1), (10181, 10182, 2, 3, 0), (10182, 10183, 1, 3, 1), (10182, 10184, 1, 3, 2), (10182, 10185, 1, 3, 3);
 -- newsletters (class 23) name their selection definition in the property SelectDefReference; the additional selection
 -- (criteria) is on, and the administrator may define selections and change criteria (AdditionalSelection 2)
 INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (390, 'SelectDefReference');
@@ -1529,6 +1547,10 @@ INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) 
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
     (19750, 1902, 0, '0'), (19751, 8, 0, '1'), (19752, 4401, 0, '/surveyquestion.ascx'),
     (19756, 1, 0, 'gut'), (19756, 2, 0, 'gut'), (19757, 1, 0, 'schlecht'), (19757, 2, 0, 'schlecht');
+-- its title (the contact's survey overview lists the answered surveys by their caption)
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
+    SELECT 19750, obj_prop_field_id, l.id, l.t FROM OBJ_PROP_FIELD, (SELECT 0 AS id, 'Umfrage' AS t UNION ALL SELECT 3, 'Survey') l
+    WHERE propertyname = 'Caption';
 INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES (197550, 19755, 1, 0, 'LongText');
 INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (197550, 'Wie gefällt Ihnen der Newsletter?');
 -- A course (19760, class 25, form 1; cr.aspx?p=1-0-0-19760 books it) of two lessons, the mails 19761 and 19762

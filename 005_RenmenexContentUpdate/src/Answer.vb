@@ -61,7 +61,7 @@ Public Class Answer
 
     Private Sub SaveScore(ByVal text As String)
         SqlHelper.ExecuteNonQuery(ConnString, CommandType.Text,
-            "INSERT INTO CP_SCORE (survey_id, question_id, answer_id, ticket, points, answer_text, status) VALUES (@survey_id, @question_id, @answer_id, @ticket, @points, @answer_text, 0)",
+            "INSERT INTO CP_SCORE (survey_id, question_id, answer_id, ticket, points, answer_text) VALUES (@survey_id, @question_id, @answer_id, @ticket, @points, @answer_text)",
             New SqlClient.SqlParameter("@survey_id", SurveyId), New SqlClient.SqlParameter("@question_id", Question.Id),
             New SqlClient.SqlParameter("@answer_id", Id), New SqlClient.SqlParameter("@ticket", If(Ticket, "")),
             New SqlClient.SqlParameter("@points", Points), New SqlClient.SqlParameter("@answer_text", text))

@@ -2,7 +2,7 @@
 -- .LoadObjCategoryTopicsLevel): the visible topics the object offers on one level (@ParentID, 0 the top), in the
 -- language, of one category or of all (@CategoryID 0); TopicChecked is the object's preselection.
 SELECT ct.categories_topics_id, ct.fk_categories_id, c.categories AS Category, ct.fk_topics_id, t.topics AS Topic,
-    o.checked AS TopicChecked, ct.position AS TopicPosition, c.categories AS TopicTitle, 0 AS IndividualLanguage
+    o.checked AS TopicChecked, ct.position AS TopicPosition, c.categories AS TopicTitle, t.individualLanguage AS IndividualLanguage
 FROM NL_OBJ_CATEGORIES_TOPICS o
     INNER JOIN NL_CATEGORIES_TOPICS ct ON ct.categories_topics_id = o.fk_categories_topics_id
     INNER JOIN NL_CATEGORIES c ON c.categories_id = ct.fk_categories_id AND c.fk_language_id = @LanguageID

@@ -3,8 +3,8 @@
 -- NL_ListObjCategoryTopicsLevel, checked where the contact is subscribed (a new contact: the object's preselection).
 SELECT ct.categories_topics_id, ct.fk_categories_id, c.categories AS Category, ct.fk_topics_id, t.topics AS Topic,
     CASE WHEN COALESCE(@ContactID, 0) = 0 THEN o.checked ELSE COALESCE(cct.checked, 0) END AS TopicChecked,
-    ct.position AS TopicPosition, c.categories AS TopicTitle, 0 AS ShowText, 0 AS CategoryEditText, '' AS TopicText,
-    0 AS IndividualLanguage
+    ct.position AS TopicPosition, c.categories AS TopicTitle, t.showtext AS ShowText, c.edittext AS CategoryEditText,
+    t.text AS TopicText, t.individualLanguage AS IndividualLanguage
 FROM NL_OBJ_CATEGORIES_TOPICS o
     INNER JOIN NL_CATEGORIES_TOPICS ct ON ct.categories_topics_id = o.fk_categories_topics_id
     INNER JOIN NL_CATEGORIES c ON c.categories_id = ct.fk_categories_id AND c.fk_language_id = @LanguageID

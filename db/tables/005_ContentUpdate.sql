@@ -182,7 +182,7 @@ CREATE TABLE IF NOT EXISTS URL_REWRITE (
 CREATE TABLE IF NOT EXISTS CP_SCORE (
     score_id INTEGER PRIMARY KEY AUTOINCREMENT,
     survey_id INT, question_id INT, answer_id INT, ticket NVARCHAR(100),
-    points INT DEFAULT 0, answer_text NVARCHAR(4000), status INT DEFAULT 0
+    points INT DEFAULT 0, answer_text NVARCHAR(4000)
 );
 
 -- The events of each class whose workflow an object starts (CUEvents: Obj.Events("Save"|"Publish"|...)).

@@ -65,10 +65,11 @@ CREATE TABLE IF NOT EXISTS NL_FORM_FORMFIELD_Lang (
     fk_form_id INT NOT NULL, fk_formfield_id INT NOT NULL, fk_language_id INT NOT NULL, Message NVARCHAR(1000),
     PRIMARY KEY (fk_form_id, fk_formfield_id, fk_language_id)
 );
--- The tickets of a contact's survey answers (InfoFormPage).
+-- The tickets of a contact's survey answers (InfoFormPage, 044 CUSurvey), status the survey's type (0 a survey, 1 a
+-- competition: 001's SurveyOverview and CompetitionOverview).
 CREATE TABLE IF NOT EXISTS CP_CONTACT_TICKET (
     contact_ticket_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_contact_id INT NOT NULL, fk_survey_id INT NOT NULL, ticket NVARCHAR(100),
-    created DATETIME DEFAULT CURRENT_TIMESTAMP
+    status INT DEFAULT 0, saveTime DATETIME DEFAULT CURRENT_TIMESTAMP
 );
 -- The addresses from which a form's internal registration (nlregInternal.aspx) may be opened.
 CREATE TABLE IF NOT EXISTS NL_FORM_ALLOWED_IPADDRESS (fk_form_id INT NOT NULL, ip_address NVARCHAR(50) NOT NULL, PRIMARY KEY (fk_form_id, ip_address));

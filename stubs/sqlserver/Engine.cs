@@ -344,21 +344,23 @@ namespace SqlServerStandIn
             var o = new List<Tok>(); var limits = new Stack<(int Depth, List<Tok> Limit)>();
             var plus = new Dictionary<int, (List<int> At, bool Concat)>(); int depth = 0;
             void Flush(int d) { if (plus.TryGetValue(d, out var p)) { if (p.Concat) foreach (var k in p.At) o[k] = new Tok(K.Op, "||"); plus.Remove(d); } }
-            var onCont = new HashSet<int>(); var onClose = new HashSet<int>();
+            var joins = new List<(int Depth, int At, bool Nested)>();
             for (int i = 0; i < t.Count; i++)
             {
                 var x = t[i]; Tok next = i + 1 < t.Count ? t[i + 1] : null;
-                if (onClose.Remove(i)) o.Add(new Tok(K.Op, ")"));
-                // Nested joins "A JOIN B JOIN C ON c1 ON c2" (SQLite has no deferred ON): the inner joins' conditions
-                // are joined into one, "JOIN C ON (c1) AND (c2)".
+                // Nested joins "A JOIN B JOIN C ON c1 ON c2" (SQLite has no deferred ON): each ON belongs to the last open
+                // JOIN; one whose JOIN has a joined ON after it takes those joins in parentheses, "A JOIN (B JOIN C ON c1) ON c2".
+                if (x.Is("JOIN") && !(i > 0 && t[i - 1].Is("CROSS"))) joins.Add((depth, o.Count + 1, false));
                 if (x.Is("ON"))
                 {
-                    Flush(depth); int e = OnEnd(t, i + 1); bool more = e < t.Count && t[e].Is("ON");
-                    if (onCont.Remove(i)) { o.Add(new Tok(K.Op, ")")); o.Add(new Tok(K.Word, "AND")); o.Add(new Tok(K.Op, "(")); }
-                    else if (more) { o.Add(x); o.Add(new Tok(K.Op, "(")); }
-                    else { o.Add(x); continue; }
-                    if (more) onCont.Add(e); else onClose.Add(e);
-                    continue;
+                    Flush(depth); int k = joins.FindLastIndex(j => j.Depth == depth);
+                    if (k >= 0)
+                    {
+                        if (joins[k].Nested) { o.Insert(joins[k].At, new Tok(K.Op, "(")); o.Add(new Tok(K.Op, ")")); }
+                        joins.RemoveRange(k, joins.Count - k);
+                        if (k > 0 && joins[k - 1].Depth == depth) joins[k - 1] = (depth, joins[k - 1].At, true);
+                    }
+                    o.Add(x); continue;
                 }
                 // CROSS APPLY of a one-column db/functions function: SQLite has no lateral join, but its table-valued
                 // json_each takes the left tables' columns, so "JOIN json_each((SELECT json_group_array(value) FROM (f)))".
@@ -422,7 +424,6 @@ namespace SqlServerStandIn
                 }
                 o.Add(x);
             }
-            if (onClose.Remove(t.Count)) o.Add(new Tok(K.Op, ")"));
             Flush(0);
             while (limits.Count > 0) o.AddRange(limits.Pop().Limit);
             return o;

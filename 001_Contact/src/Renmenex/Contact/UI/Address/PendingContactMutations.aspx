@@ -51,7 +51,7 @@
             <asp:Button ID="btnCancel" runat="server" OnClick="btnCancel_Click" />
         </div>
         <asp:Panel ID="CategoriesCombinerPanel" runat="server" Visible="false">
-            <asp:Literal ID="LblActiveContactCategories" runat="server" /> <uc:CategoriesV3 ID="CategoriesBefore" runat="server" />
+            <asp:Literal ID="LblActiveContactCategories" runat="server" /> <uc:CategoriesV3 ID="CategoriesBefore" runat="server" FormId="2" />
             <asp:Literal ID="LblRequestedChangeCategories" runat="server" /> <uc:CategoriesV3 ID="CategoriesInRequest" runat="server" />
             <asp:Literal ID="LblValueToUseCategories" runat="server" /> <uc:CategoriesV3 ID="CategoriesToApply" runat="server" />
             <asp:Button ID="btnAcceptCategories" runat="server" OnClick="btnAcceptCategories_Click" />

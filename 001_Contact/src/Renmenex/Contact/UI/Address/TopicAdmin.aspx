@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="true" Inherits="Renmenex.Contact.UI.Address.TopicAdmin" %>
+<%@ Page Language="C#" AutoEventWireup="true" ValidateRequest="false" Inherits="Renmenex.Contact.UI.Address.TopicAdmin" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server"><title>TopicAdmin</title></head>

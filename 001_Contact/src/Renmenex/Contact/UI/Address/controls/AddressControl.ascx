@@ -17,6 +17,7 @@
 <asp:ImageButton ID="SearchButton" runat="server" />
 <button id="ConfirmContactButton" runat="server" type="button"></button>
 <button id="RejectContactButton" runat="server" type="button"></button>
+<script type="text/javascript">function opencontactworkflowwindow(objid, contactid, eventname) { window.open('contactworkflow.aspx?objid=' + objid + '&contactid=' + contactid + '&eventname=' + eventname, 'contactworkflow', 'width=600,height=400'); }</script>
 <asp:ImageButton ID="imbPersonTypeA" runat="server" />
 <asp:ImageButton ID="imbPersonTypeB" runat="server" />
 <asp:ImageButton ID="imbCompanyTypeB" runat="server" />

@@ -36,11 +36,11 @@
 </li>
 <li id="rowSalutationID" runat="server">
 <asp:Literal ID="lblSalutationID" runat="server" />
-<asp:DropDownList ID="ddlSalutationID" runat="server" />
+<asp:DropDownList ID="ddlSalutationID" runat="server" DataTextField="SalutationSingular" DataValueField="ID" />
 </li>
 <li id="rowTitleID" runat="server">
 <asp:Literal ID="lblTitleID" runat="server" />
-<asp:DropDownList ID="ddlTitleID" runat="server" />
+<asp:DropDownList ID="ddlTitleID" runat="server" DataTextField="Titlename" DataValueField="ID" />
 </li>
 <li id="rowSurName" runat="server">
 <asp:Literal ID="lblSurName" runat="server" />
@@ -56,7 +56,7 @@
 </li>
 <li id="rowPositionID" runat="server">
 <asp:Literal ID="lblPositionID" runat="server" />
-<asp:DropDownList ID="ddlPositionID" runat="server" />
+<asp:DropDownList ID="ddlPositionID" runat="server" DataTextField="Positionname" DataValueField="ID" />
 </li>
 <li id="rowadrJob_position" runat="server">
 <asp:Literal ID="lbladrJob_position" runat="server" />
@@ -64,7 +64,7 @@
 </li>
 <li id="rowJobID" runat="server">
 <asp:Literal ID="lbljobID" runat="server" />
-<asp:DropDownList ID="ddlJobID" runat="server" />
+<asp:DropDownList ID="ddlJobID" runat="server" DataTextField="Jobname" DataValueField="ID" />
 </li>
 <li id="rowadrJob" runat="server">
 <asp:Literal ID="lbladrJob" runat="server" />
@@ -72,7 +72,7 @@
 </li>
 <li id="rowBranchID" runat="server">
 <asp:Literal ID="lblBranchID" runat="server" />
-<asp:DropDownList ID="ddlBranchID" runat="server" />
+<asp:DropDownList ID="ddlBranchID" runat="server" DataTextField="Branchname" DataValueField="ID" />
 </li>
 <li id="rowadrBranch" runat="server">
 <asp:Literal ID="lbladrBranch" runat="server" />
@@ -80,7 +80,7 @@
 </li>
 <li id="rowEmployeeID" runat="server">
 <asp:Literal ID="lblEmployeeID" runat="server" />
-<asp:DropDownList ID="ddlEmployeeID" runat="server" />
+<asp:DropDownList ID="ddlEmployeeID" runat="server" DataTextField="Employees" DataValueField="ID" />
 </li>
 <li id="rowadrEmployee" runat="server">
 <asp:Literal ID="lbladrEmployee" runat="server" />
@@ -88,7 +88,7 @@
 </li>
 <li id="rowDepartementID" runat="server">
 <asp:Literal ID="lblDepartementID" runat="server" />
-<asp:DropDownList ID="ddlDepartementID" runat="server" />
+<asp:DropDownList ID="ddlDepartementID" runat="server" DataTextField="DepartmentName" DataValueField="ID" />
 </li>
 <li id="rowadrDepartement" runat="server">
 <asp:Literal ID="lbladrDepartement" runat="server" />
@@ -104,7 +104,7 @@
 </li>
 <li id="rowSexID" runat="server">
 <asp:Literal ID="lblSexID" runat="server" />
-<asp:DropDownList ID="ddlSexID" runat="server" />
+<asp:DropDownList ID="ddlSexID" runat="server" DataTextField="SexName" DataValueField="ID" />
 </li>
 <li id="rowMaritalStatusID" runat="server">
 <asp:Literal ID="lblMaritalStatusID" runat="server" />
@@ -127,7 +127,7 @@
 </li>
 <li id="rowCountryCode" runat="server">
 <asp:Literal ID="lblCountryCode" runat="server" />
-<asp:DropDownList ID="ddlCountryCode" runat="server" />
+<asp:DropDownList ID="ddlCountryCode" runat="server" DataTextField="CountryName" DataValueField="ID" />
 </li>
 <li id="rowPostalCode" runat="server">
 <asp:Literal ID="lblPostalCode" runat="server" />
@@ -143,7 +143,7 @@
 </li>
 <li id="rowadrRegionID" runat="server">
 <asp:Literal ID="lbladrRegionID" runat="server" />
-<asp:DropDownList ID="ddladrRegionID" runat="server" />
+<asp:DropDownList ID="ddladrRegionID" runat="server" DataTextField="RegionName" DataValueField="ID" />
 </li>
 <li id="rowadrDistrict" runat="server">
 <asp:Literal ID="lbladrDistrict" runat="server" />
@@ -151,7 +151,7 @@
 </li>
 <li id="rowadrDistrictID" runat="server">
 <asp:Literal ID="lbladrDistrictID" runat="server" />
-<asp:DropDownList ID="ddladrDistrictID" runat="server" />
+<asp:DropDownList ID="ddladrDistrictID" runat="server" DataTextField="DistrictName" DataValueField="ID" />
 </li>
 <asp:Panel ID="pnlContact" runat="server"></asp:Panel>
 <div id="ContactTitleLabel" runat="server"></div>
@@ -205,15 +205,15 @@
 <div id="tblInfo" runat="server"></div>
 <li id="rowLanguageID" runat="server">
 <asp:Literal ID="lblLanguageID" runat="server" />
-<asp:DropDownList ID="ddlLanguageID" runat="server" />
+<asp:DropDownList ID="ddlLanguageID" runat="server" DataTextField="Name" DataValueField="Id" />
 </li>
 <li id="rowMailFormatID" runat="server">
 <asp:Literal ID="lblMailFormatID" runat="server" />
-<asp:DropDownList ID="ddlMailFormatID" runat="server" />
+<asp:DropDownList ID="ddlMailFormatID" runat="server" DataTextField="MailFormatName" DataValueField="ID" />
 </li>
 <li id="rowContactStatus" runat="server">
 <asp:Literal ID="lblContactStatus" runat="server" />
-<asp:DropDownList ID="ddlContactStatus" runat="server" />
+<asp:DropDownList ID="ddlContactStatus" runat="server" DataTextField="ContactStatusName" DataValueField="ID" />
 </li>
 <li id="rowTestRecipient" runat="server">
 <asp:Literal ID="lblTestRecipient" runat="server" />
@@ -245,19 +245,19 @@
 </li>
 <li id="rowadrSupplementID1" runat="server">
 <asp:Literal ID="lbladrSupplementID1" runat="server" />
-<asp:DropDownList ID="ddladrSupplementID1" runat="server" />
+<asp:DropDownList ID="ddladrSupplementID1" runat="server" DataTextField="SupplementName" DataValueField="ID" />
 </li>
 <li id="rowadrSupplementID2" runat="server">
 <asp:Literal ID="lbladrSupplementID2" runat="server" />
-<asp:DropDownList ID="ddladrSupplementID2" runat="server" />
+<asp:DropDownList ID="ddladrSupplementID2" runat="server" DataTextField="SupplementName" DataValueField="ID" />
 </li>
 <li id="rowadrSupplementID3" runat="server">
 <asp:Literal ID="lbladrSupplementID3" runat="server" />
-<asp:DropDownList ID="ddladrSupplementID3" runat="server" />
+<asp:DropDownList ID="ddladrSupplementID3" runat="server" DataTextField="SupplementName" DataValueField="ID" />
 </li>
 <li id="rowadrSupplementID4" runat="server">
 <asp:Literal ID="lbladrSupplementID4" runat="server" />
-<asp:DropDownList ID="ddladrSupplementID4" runat="server" />
+<asp:DropDownList ID="ddladrSupplementID4" runat="server" DataTextField="SupplementName" DataValueField="ID" />
 </li>
 <li id="rowComment" runat="server">
 <asp:Literal ID="lblComment" runat="server" />
