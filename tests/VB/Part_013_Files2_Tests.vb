@@ -145,8 +145,10 @@ Public Class Part_013_Files2_Tests
         client.PostAsync(Tool & "WebProductOverview.ashx", New StringContent("[{""ObjWebId"":2,""ObjPartId"":" & part & ",""ProductId"":2,""Position"":4}]")).Wait()
         Assert.Equal("2#4", positions())
 
+        ' product 1 follows the last position; product 2 keeps its own only while it stands in category 3 too (other tests may put it there)
         Html(Send(client, url, Form(Html(Send(client, url)), "SelectedCategories", "3", "btnSave", "x")))
-        Assert.Equal("1#5", positions())
+        Dim twoInThree = CInt(Scalar("SELECT COUNT(*) FROM PROD_base_Product_Category WHERE fk_PROD_base_Category_id = 3 AND fk_PROD_base_Product_id = 2 AND hide = 0")) > 0
+        Assert.Equal(If(twoInThree, "1#5,2#4", "1#5"), positions())
         Dim none = Form(Html(Send(client, url)), "btnSave", "x")
         none.Remove("SelectedCategories")
         Html(Send(client, url, none))
