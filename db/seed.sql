@@ -764,6 +764,11 @@ INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VAL
     (1360, 2, 0, 'Versand'), (1360, 11, 0, '127.0.0.1:@HTTP_PORT@'), (1361, 2, 0, 'Newsletter 1');
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
     SELECT 1361, obj_prop_field_id, 0, '/templates/start.aspx' FROM OBJ_PROP_FIELD WHERE propertyname = 'PlainTextTemplate';
+-- 013 individual content (SelectionIndividualContent, page.aspx, 044's CUObjectSet with the setting NLIndivContent): an
+-- entry names in IndividualContent whom it is meant for (1 contacts, 2 conditions, 3 both).
+INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'IndividualContent' WHERE 'IndividualContent' NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 4, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'IndividualContent';
 -- 013 blog (BlogOverview.aspx): a blog (1362, class 90) under the web names its library of blog page templates
 -- (BlogPageLibraryId: the folder 1363 with the template "Blogbeitrag", 1364) and the folder its entries go to
 -- (BlogFolderId: 1365); BlogOverview's "new entry" copies a template there.
@@ -947,6 +952,10 @@ INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (390, 'Selec
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (23, 390, 1, 1);
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('NLAdditionalSelection', '1');
 UPDATE CU_CONTACT SET SelectionDefinition = '1', AdditionalSelection = '2' WHERE contact_id = 1;
+-- the texts of the criteria's list (NewsletterDefinitionSelection's script: its groups, their relations, a new criterion)
+INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUES
+    ('SelectionsGroupLabel', 0, 'Gruppe'), ('SelectionsGroupLabel', 3, 'Group'), ('OrLabel', 0, 'oder'), ('OrLabel', 3, 'or'),
+    ('AndLabel', 0, 'und'), ('AndLabel', 3, 'and'), ('NewSelectionLabel', 0, 'Neues Kriterium'), ('NewSelectionLabel', 3, 'New criterion');
 -- the long salutations the contact overview (ContactOverviewControl) lists and selects, 0 for contacts without one
 INSERT OR IGNORE INTO NL_SALUTATIONLONG (salutationLong_id, fk_language_id, salutationLong, salutationLongX, salutationLong_text, fk_sex_id) VALUES
     (0, 0, '', '', '', 0), (0, 3, '', '', '', 0),

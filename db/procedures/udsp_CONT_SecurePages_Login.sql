@@ -1,10 +1,12 @@
 -- udsp_CONT_SecurePages_Login(@Email, @password, @alternativepWord, @IP, @FormDefId): 048 DataService.Login: the
--- active login of the form with that username and the (encrypted) password, or the plain alternative password;
+-- active login of the form with that username, unless disabled (Hide: SecureAreaLogin's "login disabled"), and the
+-- (encrypted) password, or the plain alternative password;
 -- a success clears the failed count, a failure counts one up (what the password rule's FailedAllow locks on).
 -- LoginContactId (the contact, or 0), LoginSuccess ('True'/'False'), UserEmail (the contact's e-mail address).
 DECLARE @loginId INT;
 SELECT @loginId = IFNULL(MAX(CONT_Data_ContactLogin_id), 0) FROM CONT_Data_ContactLogin
-WHERE (Username = @Email OR Email_Alternative = @Email) AND fk_FORM_Base_FormDefinition_id = @FormDefId AND fk_CONT_Code_ActiveState_id = 1;
+WHERE (Username = @Email OR Email_Alternative = @Email) AND fk_FORM_Base_FormDefinition_id = @FormDefId AND fk_CONT_Code_ActiveState_id = 1
+    AND IFNULL(Hide, 0) = 0;
 DECLARE @ok INT;
 SELECT @ok = COUNT(*) FROM CONT_Data_ContactLogin WHERE CONT_Data_ContactLogin_id = @loginId
     AND (Password = @password OR (IFNULL(Password_Alternative, '') <> '' AND Password_Alternative = @alternativepWord));

@@ -99,6 +99,13 @@ CREATE TABLE IF NOT EXISTS NL_OBJ_SelectionDefinition (
     searchValue_number FLOAT, searchValue_Text NVARCHAR(500), searchValue_Date DATETIME, Selectionfield_type INT,
     fk_newsletter_id INT, fk_obj_link_id INT
 );
+-- The criteria a delivery went out with (005 Delivery, udsp_Insert_NL_DELIVERY_SelectionDefinition): the newsletter's rows
+-- as they were when it was made.
+CREATE TABLE IF NOT EXISTS NL_DELIVERY_SelectionDefinition (
+    NL_DELIVERY_SelectionDefinition_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_delivery_id INT NOT NULL, fk_nl_OBJ_SelectionDefinition_id INT,
+    Panel_Id INT, ConditionInPanel INT, ConditionOutPanel INT, Selectionfield_type INT, fk_categories_id INT, fk_categories_topics_id INT,
+    fk_CUB_sys_ConditionField_id INT, fk_CUB_sys_ConditionFunction_id INT, searchValue_Text NVARCHAR(500)
+);
 -- The AND (1) / OR (0) between a newsletter's categories (ObjCategories' dimension relation).
 CREATE TABLE IF NOT EXISTS NL_OBJ_CATEGORIES (
     fk_obj_id INT NOT NULL, fk_categories_id INT NOT NULL, AndCondition INT NOT NULL DEFAULT 0, PRIMARY KEY (fk_obj_id, fk_categories_id)

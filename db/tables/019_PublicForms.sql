@@ -81,3 +81,11 @@ CREATE TABLE IF NOT EXISTS NL_DELIVERY_IndividualContent (
 CREATE TABLE IF NOT EXISTS NL_DELIVERY_IndividualContent_Contact (
     NL_DELIVERY_IndividualContent_Contact_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_NL_DELIVERY_IndividualContent_id INT NOT NULL, fk_contact_id INT NOT NULL
 );
+-- Who a part (an entry with the property IndividualContent) is meant for (013 SelectionIndividualContent,
+-- DoSelectionIndividualContent.ashx): a contact each, or conditions on the contact's fields (field, function, value) in
+-- groups (groupNumber: the rows of a group all hold, one group is enough).
+CREATE TABLE IF NOT EXISTS OBJ_Allocation (
+    OBJ_Allocation_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_obj_id INT NOT NULL, fk_contact_id INT,
+    fk_CUB_sys_ConditionField_id INT, fk_CUB_sys_ConditionFunction_id INT, ConditionValue NVARCHAR(500),
+    position INT DEFAULT 0, groupNumber INT, fk_contact_id_LastUser INT, modified DATETIME DEFAULT CURRENT_TIMESTAMP
+);

@@ -380,6 +380,13 @@ namespace SqlServerStandIn
                     if (next.S == "(") { int d = 0; do { lim.Add(t[++i]); d += t[i].S == "(" ? 1 : t[i].S == ")" ? -1 : 0; } while (d > 0); }
                     else lim.Add(t[++i]);
                     if (i + 1 < t.Count && t[i + 1].Is("PERCENT")) i++;
+                    // TOP of one member of a UNION: SQLite limits only the whole compound, so the member becomes
+                    // "SELECT * FROM (member LIMIT n)"
+                    int sel = o[o.Count - 1].Is("SELECT") ? o.Count - 1 : o.Count - 2;
+                    bool member = sel > 0 && (o[sel - 1].Is("UNION") || o[sel - 1].Is("ALL"));
+                    for (int j = i + 1, d = 0; !member && j < t.Count && d >= 0 && t[j].S != ";"; j++)
+                    { d += t[j].S == "(" ? 1 : t[j].S == ")" ? -1 : 0; member = d == 0 && t[j].Is("UNION"); }
+                    if (member) { o.InsertRange(sel, Lex("SELECT * FROM (")); lim.Add(new Tok(K.Op, ")")); }
                     limits.Push((depth, lim)); continue;
                 }
                 if (x.Is("DELETE") && o.Count == 0 && next != null && !next.Is("FROM")) { o.Add(x); o.Add(new Tok(K.Word, "FROM")); continue; }
@@ -392,6 +399,7 @@ namespace SqlServerStandIn
                     depth--; o.Add(x); continue;
                 }
                 if (ChainBreak.Contains(x.S)) Flush(depth);
+                if (x.Is("UNION")) while (limits.Count > 0 && limits.Peek().Depth == depth) o.AddRange(limits.Pop().Limit);
                 if (x.S == "+")
                 {
                     if (!plus.ContainsKey(depth)) plus[depth] = (new List<int>(), false);

@@ -5,7 +5,19 @@
      values back to the script (JavascriptCode). --%>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>Kriterium</title></head>
+<head id="Head1" runat="server"><title>Kriterium</title>
+<script type="text/javascript">
+// the newsletter's selection (NewsletterDefinitionSelection's def) is in the window that opened the dialog; sid names its
+// row; the save fills values (JavascriptCode)
+var values = {};
+var util = {
+    getWin: function () { return window.opener || window.parent; },
+    queryString: function (name) { var m = new RegExp('[?&]' + name + '=([^&]*)').exec(location.search); return m ? decodeURIComponent(m[1]) : null; }
+};
+var Base64 = { encode: function (s) { return btoa(unescape(encodeURIComponent(s))); } };
+function Delete_Callback() { util.getWin().def.deleteSelection(util.queryString('sid')); window.close(); }
+function Cancel_Callback() { window.close(); }
+</script></head>
 <body>
     <form id="form1" runat="server">
         <cu:TabBar ID="MaskTabbar1" runat="server" />

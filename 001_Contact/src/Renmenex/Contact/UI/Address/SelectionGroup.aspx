@@ -5,7 +5,17 @@
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server"><title>Gruppe</title>
-<script type="text/javascript"><%= isFirstGroup %> <%= persitanceOutter %></script></head>
+<script type="text/javascript"><%= isFirstGroup %> <%= persitanceOutter %>
+// hands the relations back to the newsletter's selection (def) in the window that opened the dialog; sid names the group
+var sid = (/[?&]sid=(-?\d+)/.exec(location.search) || [0, -1])[1];
+function Save_Callback() {
+    var outter = document.getElementById('GroupRelationOr'), inner = document.getElementById('FieldRelationOr');
+    window.opener.def.setGroupValue(sid, outter ? (outter.checked ? 1 : 0) : persitanceOutter, inner && inner.checked ? 1 : 0);
+    window.close();
+}
+function Delete_Callback() { window.opener.def.deleteGroup(sid); window.close(); }
+function Cancel_Callback() { window.close(); }
+</script></head>
 <body>
     <form id="form1" runat="server">
         <cu:TabBar ID="MaskTabbar1" runat="server" />
@@ -22,7 +32,7 @@
                 <input type="radio" id="FieldRelationAnd" name="FieldRelation" runat="server" /><asp:Label ID="FieldRelationAndLabel" runat="server" />
             </div>
         </div>
-        <input type="button" id="btnSave" runat="server" /> <input type="button" id="btnDelete" runat="server" /> <input type="button" id="btnCancel" runat="server" />
+        <input type="button" id="btnSave" runat="server" onclick="Save_Callback();" /> <input type="button" id="btnDelete" runat="server" /> <input type="button" id="btnCancel" runat="server" />
     </form>
 </body>
 </html>
