@@ -192,10 +192,10 @@ INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUE
     ('DeleteNewsletterBasisQuestionLabel', 0, 'Soll diese Selektionsbasis gelöscht werden?'),
     ('DenyDeleteNewsletterBasisLabel', 0, 'Die Selektionsbasis wird noch verwendet und kann nicht gelöscht werden.'),
     ('EditLabel', 0, 'Bearbeiten'), ('NewsletterBasisSelectionsLabel', 0, 'Selektionsbasis'),
-    ('SelectionNameLabel', 0, 'Name der Selektion'), ('AndLabel', 0, 'und'), ('OrLabel', 0, 'oder'),
+    ('SelectionNameLabel', 0, 'Name der Selektion'),
     ('RelationInnerLabel', 0, 'Verknüpfung der Felder'), ('RelationOutterLabel', 0, 'Verknüpfung der Gruppen'),
     ('RelationsBetweenGroupsLabel', 0, 'Verknüpfung zwischen den Gruppen'),
-    ('RelationsSelectionLabel', 0, 'Verknüpfung der Selektionen'), ('SelectionsGroupLabel', 0, 'Selektionsgruppe'),
+    ('RelationsSelectionLabel', 0, 'Verknüpfung der Selektionen'),
     ('SubSelectionGroupLabel', 0, 'Untergruppe'),
     ('ConfirmDeleteFormatMessage', 0, 'Soll dieser Eintrag gelöscht werden?'),
     ('CopyCutMessageLabel', 0, 'Der Eintrag wurde zum Einfügen vorgemerkt.'),
@@ -244,7 +244,7 @@ INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUE
     ('InvestorTypeLabel', 0, 'Anlegertyp'), ('JobLabel', 0, 'Beruf'), ('MaritalStatusLabel', 0, 'Zivilstand'),
     ('NumberRequiredLabel', 0, 'Bitte eine Nummer eingeben.'), ('PositionIDLabel', 0, 'Position'),
     ('RegionLabel', 0, 'Region'), ('SexLabel', 0, 'Geschlecht'),
-    ('ConfirmDeleteItemLabel', 0, '{0} wirklich löschen?'), ('NewSelectionLabel', 0, 'Neue Selektion'),
+    ('ConfirmDeleteItemLabel', 0, '{0} wirklich löschen?'),
     ('NewSubGroupLabel', 0, 'Neue Untergruppe'), ('AddressFieldDefinitionLabel', 0, 'Adressfelder'),
     ('BaseSchemaDefinitionsNewsletterSelectionsLabel', 0, 'Definition der Selektionsbasis'),
     ('CategoryFieldDefinitionLabel', 0, 'Kategoriefelder'),
@@ -1264,8 +1264,10 @@ INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VAL
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
     SELECT 1361, obj_prop_field_id, 0, '/templates/start.aspx' FROM OBJ_PROP_FIELD WHERE propertyname = 'PlainTextTemplate';
 -- 013 individual content (SelectionIndividualContent, page.aspx, 044's CUObjectSet with the setting NLIndivContent): an
--- entry names in IndividualContent whom it is meant for (1 contacts, 2 conditions, 3 both).
+-- entry names in IndividualContent whom it is meant for (1 contacts, 2 conditions, 3 both); the setting is on in a fresh
+-- install (each application caches the settings: one added later reaches the public site's mails only after its restart).
 INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (668, 'IndividualContent');
+INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('NLIndivContent', '1');
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 4, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'IndividualContent';
 -- 013 blog (BlogOverview.aspx): a blog (1362, class 90) under the web names its library of blog page templates

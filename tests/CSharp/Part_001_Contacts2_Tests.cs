@@ -108,7 +108,8 @@ namespace Tests
             using (var client = Admin())
             {
                 const string p = "ContactCategoriesSearchControl1$";
-                string page = Text(PostBack(client, Address + "ContactCategoriesSearch.aspx", p + "ViewPart1NextButton", "weiter"));
+                // a new search category (none of those other tests made is chosen)
+                string page = Text(PostBack(client, Address + "ContactCategoriesSearch.aspx", p + "CategoriesRadioButtonList", null, p + "ViewPart1NextButton", "weiter"));
                 Assert.Contains("<option value=\"2\">Frau</option>", Regex.Match(page, "name=\"" + Regex.Escape(p) + "ddlSalutationID\".*?</select>", RegexOptions.Singleline).Value);
                 Assert.Contains("<option value=\"3\">English</option>", Regex.Match(page, "name=\"" + Regex.Escape(p) + "ddlLanguageID\".*?</select>", RegexOptions.Singleline).Value);
                 Assert.Contains(">Aktiv</option>", Regex.Match(page, "name=\"" + Regex.Escape(p) + "ddlContactStatus\".*?</select>", RegexOptions.Singleline).Value);

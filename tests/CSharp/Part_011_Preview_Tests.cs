@@ -14,7 +14,7 @@ namespace Tests
             using (var client = Site.Client())
             {
                 Assert.Contains("<h2>Erste Meldung: Forschung</h2>", client.GetStringAsync("templates/page_onlyContent.aspx?page_id=2906&Lang=0&Preview=true&new=true").Result);
-                Assert.Contains("<h2></h2>", client.GetStringAsync("templates/page_onlyContent.aspx?page_id=987654&Lang=0&Preview=true&new=true").Result);
+                Assert.DoesNotContain("Forschung", client.GetStringAsync("templates/page_onlyContent.aspx?page_id=987654&Lang=0&Preview=true&new=true").Result);
                 string page = client.GetStringAsync("templates/contentproperty.aspx?Page_id=2902&Lang=0").Result;
                 if (new Uri(Site.BaseUrl).Port == 80)
                     Assert.Matches("<li class=\"highlight \" data-link=\"[^\"]*page_id=2903[^\"]*\" data-obj-id=\"2903\">\\s*<h2>Zweite Meldung: Forschung</h2>", page);

@@ -4,7 +4,7 @@ Imports Renmenex.ContentUpdate
 Imports T = Tests.Part_005_Tasks_Tests
 
 ''' <summary>
-''' 013 individual content (CU setting NLIndivContent, which CUSettings.aspx adds): an entry of a newsletter's list given
+''' 013 individual content (CU setting NLIndivContent, on in a fresh install): an entry of a newsletter's list given
 ''' to one contact (property IndividualContent 1 on properties.aspx, the contact through DoSelectionIndividualContent.ashx
 ''' as SelectionIndividualContent's script posts it) is offered in page.aspx's preview and, once the task SendNewsletter
 ''' has made the delivery, shown in the recipient's mail (019's nl_preview.aspx) to him only. Seed: Anna (1) and Erich
@@ -37,11 +37,6 @@ Public Class Part_013_IndividualContent_Tests
     Public Sub Part_given_to_one_contact_is_shown_to_him_only()
         Dim client = Admin()
         Assert.Contains("btnPreviewNewsletter", Html(Send(client, "page.aspx?parent_id=1360&page_id=1361&lang=0&WebID=2")))
-        If Scalar("SELECT cu_value FROM CU_SETTINGS WHERE cu_key = 'NLIndivContent'") Is Nothing Then
-            Dim settings = Html(Send(client, "CUSettings.aspx", Form(Html(Send(client, "CUSettings.aspx")), "btnInsertEntry", "x")))
-            Send(client, "CUSettings.aspx", Form(settings, "txtInsID", CStr(Scalar("SELECT MAX(cu_settings_id) + 1 FROM CU_SETTINGS")),
-                                                  "txtInsKey", "NLIndivContent", "txtInsValue", "1", "btnSave", "x"))
-        End If
         Dim web = NewObj("nlweb", 1, 1)
         Try
             T.SetProp(web, "TemplateServer", Site.BaseUrl)
