@@ -94,11 +94,11 @@
 <span id="MussTagsListAll" runat="server"></span>
 <asp:Label ID="MussTagsTitle" runat="server" />
 <span id="MussTagsList" runat="server"></span>
-<asp:Repeater ID="MussRepeater" runat="server"><ItemTemplate><asp:Label ID="CatLabel" runat="server" /><asp:CheckBox ID="CatBox" runat="server" AutoPostBack="true" OnCheckedChanged="CategoryChanged" /><asp:HiddenField ID="hiddenId" runat="server" /></ItemTemplate></asp:Repeater>
+<asp:Repeater ID="MussRepeater" runat="server" OnItemDataBound="MussRepeater_ItemDataBound"><ItemTemplate><asp:Label ID="CatLabel" runat="server" /><asp:CheckBox ID="CatBox" runat="server" AutoPostBack="true" OnCheckedChanged="CategoryChanged" /><asp:HiddenField ID="hiddenId" runat="server" /></ItemTemplate></asp:Repeater>
 <span id="TagsListAll" runat="server"></span>
 <asp:Label ID="TagsTitle" runat="server" />
 <span id="TagsList" runat="server"></span>
-<asp:Repeater ID="TagsRepeater" runat="server" />
+<asp:Repeater ID="TagsRepeater" runat="server" OnItemDataBound="MussRepeater_ItemDataBound"><ItemTemplate><asp:Label ID="CatLabel" runat="server" /><asp:CheckBox ID="CatBox" runat="server" AutoPostBack="true" OnCheckedChanged="TagChanged" /><asp:HiddenField ID="hiddenId" runat="server" /></ItemTemplate></asp:Repeater>
 <span id="newTag" runat="server" Visible="false"></span>
 <asp:TextBox ID="NewTagBox" runat="server" />
 <asp:Button ID="NewTagButton" runat="server" OnClick="NewTagButton_Click" />
@@ -151,7 +151,7 @@
 <asp:DropDownList ID="drpDisToDate" runat="server" />
 <asp:Button ID="btnDisSearch" runat="server" OnClick="btnDisSearch_Click" />
 <cu:Paginator ID="pagDisable" runat="server" />
-<asp:Repeater ID="repDisableImage" runat="server"><HeaderTemplate><asp:LinkButton ID="lnkDisableImagenameHeader" runat="server" OnClick="SortDisableRepeater_Click" /> <asp:LinkButton ID="lnkDisableDateHeader" runat="server" OnClick="SortDisableRepeater_Click" /> <asp:LinkButton ID="lnkDisableSizeHeader" runat="server" OnClick="SortDisableRepeater_Click" /> <asp:LinkButton ID="lnkDisableStatus" runat="server" OnClick="SortDisableRepeater_Click" /> <asp:Literal ID="ltrDisableDetail" runat="server" /></HeaderTemplate><ItemTemplate><table><tr><td id="tdImgDisCol" runat="server"><asp:Literal ID="ltrDisableFileName" runat="server" /> <asp:Literal ID="ltrDisableDate" runat="server" /> <asp:Literal ID="ltrDisableSize" runat="server" /></td></tr></table> <asp:LinkButton ID="lnkEnableDisable" runat="server" /> <a id="lnkDetail" runat="server"></a></ItemTemplate></asp:Repeater>
+<asp:Repeater ID="repDisableImage" runat="server" OnItemDataBound="repDisableImage_ItemDataBound"><HeaderTemplate><asp:LinkButton ID="lnkDisableImagenameHeader" runat="server" OnClick="SortDisableRepeater_Click" /> <asp:LinkButton ID="lnkDisableDateHeader" runat="server" OnClick="SortDisableRepeater_Click" /> <asp:LinkButton ID="lnkDisableSizeHeader" runat="server" OnClick="SortDisableRepeater_Click" /> <asp:LinkButton ID="lnkDisableStatus" runat="server" OnClick="SortDisableRepeater_Click" /> <asp:Literal ID="ltrDisableDetail" runat="server" /></HeaderTemplate><ItemTemplate><table><tr><td id="tdImgDisCol" runat="server"><asp:Literal ID="ltrDisableFileName" runat="server" /> <asp:Literal ID="ltrDisableDate" runat="server" /> <asp:Literal ID="ltrDisableSize" runat="server" /></td></tr></table> <asp:LinkButton ID="lnkEnableDisable" runat="server" /> <a id="lnkDetail" runat="server"></a></ItemTemplate></asp:Repeater>
 <asp:UpdatePanel ID="DisablePreviewPopup" runat="server" UpdateMode="Conditional"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
 <div id="DisablePreviewPopupPanel" runat="server" Visible="false"></div>
 <asp:LinkButton ID="btnDisableClose" runat="server" OnClick="btnDisableClose_Click" />

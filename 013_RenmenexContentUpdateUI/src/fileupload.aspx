@@ -75,11 +75,11 @@
 <span id="MussTagsListAll" runat="server"></span>
 <asp:Label ID="MussTagsTitle" runat="server" />
 <span id="MussTagsList" runat="server"></span>
-<asp:Repeater ID="MussRepeater" runat="server"><ItemTemplate><asp:Label ID="CatLabel" runat="server" /><asp:CheckBox ID="CatBox" runat="server" AutoPostBack="true" OnCheckedChanged="CategoryChanged" /><asp:HiddenField ID="hiddenId" runat="server" /></ItemTemplate></asp:Repeater>
+<asp:Repeater ID="MussRepeater" runat="server" OnItemDataBound="MussRepeater_ItemDataBound"><ItemTemplate><asp:Label ID="CatLabel" runat="server" /><asp:CheckBox ID="CatBox" runat="server" AutoPostBack="true" OnCheckedChanged="CategoryChanged" /><asp:HiddenField ID="hiddenId" runat="server" /></ItemTemplate></asp:Repeater>
 <span id="TagsListAll" runat="server"></span>
 <asp:Label ID="TagsTitle" runat="server" />
 <span id="TagsList" runat="server"></span>
-<asp:Repeater ID="TagsRepeater" runat="server" />
+<asp:Repeater ID="TagsRepeater" runat="server" OnItemDataBound="MussRepeater_ItemDataBound"><ItemTemplate><asp:Label ID="CatLabel" runat="server" /><asp:CheckBox ID="CatBox" runat="server" AutoPostBack="true" OnCheckedChanged="TagChanged" /><asp:HiddenField ID="hiddenId" runat="server" /></ItemTemplate></asp:Repeater>
 <span id="newTag" runat="server" Visible="false"></span>
 <asp:TextBox ID="NewTagBox" runat="server" />
 <asp:Button ID="NewTagButton" runat="server" OnClick="NewTagButton_Click" />

@@ -1,7 +1,7 @@
 -- 013 Renmenex.ContentUpdate.UI (the CU back end's file and image dialogs) reads these through 005's
 -- CubFileCategory; names as the code spells them.
 
--- The file categories (CubFileCategory.ReadRecord's columns): type 1 major, 2 minor; status 1 active.
+-- The file categories (CubFileCategory.ReadRecord's columns): Mandatory 1 a mandatory (major) category, 0 a tag (minor); status 1 active.
 CREATE TABLE IF NOT EXISTS _CUB_FILES_CATEGORIES (
     _CUB_FILES_CATEGORIES_Id INTEGER PRIMARY KEY AUTOINCREMENT,
     category_name NVARCHAR(255) COLLATE NOCASE,
