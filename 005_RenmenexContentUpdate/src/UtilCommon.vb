@@ -2692,7 +2692,7 @@ Public NotInheritable Class UtilCommon
             ' reset to Normal.
             If Not isDeleteAbsolutelyFilesWhenDeleteObject Then
                 'Cap nhat lai trang thai unpublished cung da delete thanh cong
-                Call UpdatePublishedPages(dto.RealDeletedObjIds, False, LogStatus.Normal)
+                Call UpdatePublishedPages(GetDeletePhysicalFiles(dto.RealDeletedObjIds).Select(Function(r) r.PublishedPageId).ToList(), False, LogStatus.Normal)
             Else
                 'Xoa file tren server
                 If dto.AllResourcesPublishedToDelete.Any() Then

@@ -573,7 +573,7 @@ namespace SqlServerStandIn
                                  || u == "SET" && first == "UPDATE" && !sawSet
                                  || (u == "DELETE" || u == "UPDATE") && (prev.Is("ON") || prev.Is("FOR") || prev.Is("OF"))
                                  || u == "IF" && (prev.Is("TABLE") || prev.Is("INDEX") || prev.Is("VIEW") || prev.Is("TRIGGER"))
-                                 || u == "REPLACE" && (prev.Is("OR") || prev.S == "(" || prev.S == ",")
+                                 || u == "REPLACE" && (prev.Is("OR") || prev.S == "(" || prev.S == "," || i + 1 < t.Count && t[i + 1].S == "(")
                                  || (u == "WITH" || u == "SET" || u == "DELETE" || u == "INSERT") && first == "CREATE"
                                  || (u == "DELETE" || u == "INSERT") && first == "WITH" && !sawSelect && !toks.Any(k => k.Is("DELETE") || k.Is("INSERT"))
                                  || first == "BEGIN" && (u == "TRAN" || u == "TRANSACTION")
