@@ -893,7 +893,7 @@ INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
     (4490, 'extranet', 3, 'Extranet'), (4491, 'loginbox', 3, 'Login'), (4492, 'library', 3, 'Bibliothek');
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
     (4490, 14, 0, 'templates/extranet.aspx'), (4491, 14, 0, 'templates/loginbox.aspx'),
-    (4492, 14, 0, 'templates/library.aspx');
+    (4492, 14, 0, 'templates/library.aspx'), (4490, 0, 0, 'Extranet'), (4491, 0, 0, 'Login'), (4492, 0, 0, 'Bibliothek');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
     (2, 4490, 1, 3, 90), (2, 4491, 1, 3, 91), (2, 4492, 1, 3, 92), (4492, 4411, 1, 3, 1);
 -- The part library (CU settings ContainerLibraryId: AddPart.aspx copies its parts into a page's placeholder, and
@@ -926,6 +926,10 @@ INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lan
     SELECT 3, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'PartManageable';
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
     SELECT 3, obj_prop_field_id, 0, '1' FROM OBJ_PROP_FIELD WHERE propertyname = 'PartManageable';
+-- A part (container, class 4) may have its own languages in the page editor's part properties (container property
+-- EnablePartProperty, set in properties.aspx; CU setting EnablePartProperty).
+INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (367, 'EnablePartProperty');
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (4, 367, 1, 1);
 -- The start page may be deleted (property Deletable), which offers its page properties in the editor.
 INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (53, 'Deletable');
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
@@ -1590,6 +1594,7 @@ INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) 
     (2, 2480, 1, 3, 80), (2480, 2481, 1, 3, 1), (2481, 2482, 1, 3, 1);
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
     SELECT 2480, obj_prop_field_id, 0, '/templates/landing.aspx' FROM OBJ_PROP_FIELD WHERE propertyname = 'Template';
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (2480, 0, 0, 'Bestellung');
 INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value])
     SELECT 2480 + l.id, 2482, obj_prop_field_id, l.id, 'LongText' FROM OBJ_PROP_FIELD, (SELECT 0 AS id UNION ALL SELECT 3) l
     WHERE propertyname = 'Value';

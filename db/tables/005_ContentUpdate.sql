@@ -62,9 +62,12 @@ CREATE TABLE IF NOT EXISTS OBJ_RELATIONS (
     position INT NOT NULL DEFAULT 0
 );
 CREATE TABLE IF NOT EXISTS OBJ_LANGUAGE (
+    Obj_Language_Id INTEGER PRIMARY KEY AUTOINCREMENT,
     obj_id INT NOT NULL,
     language_id INT NOT NULL,
-    PRIMARY KEY (obj_id, language_id)
+    Publish BIT NOT NULL DEFAULT 1,
+    PublishAsChild BIT NOT NULL DEFAULT 1,
+    UNIQUE (obj_id, language_id)
 );
 
 -- History rows the udsp_Hist_* procedures write when the setting UsingObjHistory is on.

@@ -48,7 +48,7 @@ namespace SqlServerStandIn
     /// <summary>A TDS type: a result column, an RPC parameter or a bulk-load column.</summary>
     class T
     {
-        public byte Type; public int Len; public byte Prec, Scale; public bool Plp, Long, Fixed; public string Name = ""; public int Flags = 1;
+        public byte Type; public int Len; public byte Prec, Scale; public bool Plp, Long, Fixed; public string Name = ""; public int Flags = 0x09; // nullable, updatable "unknown" (bits 2-3), as SQL Server sends a plain result column
         public static readonly byte[] Collation = { 0x09, 0x04, 0xD0, 0x00, 0x34 }; // Latin1_General_CI_AS, code page 1252
         static readonly Encoding Ansi = GetAnsi();
         static Encoding GetAnsi() { try { return Encoding.GetEncoding(1252); } catch { return Encoding.GetEncoding(28591); } }

@@ -1,0 +1,45 @@
+Imports System.Text.RegularExpressions
+
+''' <summary>
+''' 044's lists and navigation on a site author's template under the public templates/ (written into the started site):
+''' the first active entry of the page's news list (CUObjectSet MaxRows 1, ForceActiveEntryCheck), the web's navigation
+''' with each item's sub-pages (a CUNavigation in the ItemTemplate of an open CUNavigation).
+''' </summary>
+Public Class Part_044_Lists_Tests
+
+    Private Const Markup As String = "<%@ Page AutoEventWireup=""false"" Inherits=""Renmenex.ContentUpdate.CUPage"" %>
+<html><body><form runat=""server"">
+<cu:CUNavigation runat=""server"" RootObjectId=""2"" Open=""true""><ItemTemplate><li><cu:CUPageLink runat=""server"" Name=""navi"" />
+<ul><cu:CUNavigation runat=""server""><ItemTemplate><li class=""sub""><cu:CUPageLink runat=""server"" Name=""navi"" /></li></ItemTemplate></cu:CUNavigation></ul></li></ItemTemplate></cu:CUNavigation>
+<cu:CUContainer runat=""server"" Name=""content""><cu:CUObjectSet runat=""server"" Name=""news"" MaxRows=""1"" ForceActiveEntryCheck=""true"">
+<ItemTemplate><p class=""entry""><cu:CUField runat=""server"" Name=""headline"" /></p></ItemTemplate></cu:CUObjectSet></cu:CUContainer>
+</form></body></html>"
+
+    ''' <summary>The page through the template lists044.aspx.</summary>
+    Friend Shared Function Render(pageId As Integer) As String
+        Dim file = IO.Path.Combine(Environment.GetEnvironmentVariable("CU_RUN"), "sites", "root", "templates", "lists044.aspx")
+        If Not IO.File.Exists(file) Then IO.File.WriteAllText(file, Markup)
+        Using c = Site.Client()
+            Return Html(c.GetAsync("templates/lists044.aspx?Page_id=" & pageId & "&Lang=0").Result)
+        End Using
+    End Function
+
+    ''' <summary>The texts of the page's entries in the limited list.</summary>
+    Friend Shared Function Entries(html As String) As String()
+        Return Regex.Matches(html, "<p class=""entry"">([^<]*)</p>").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub Limited_list_shows_the_first_active_entry_alone()
+        Assert.Equal({"Neue Produkte im Herbst"}, Entries(Render(3)))
+    End Sub
+
+    ''' <summary>The seeded pages that had no caption in German show theirs in the start page's navigation.</summary>
+    <Fact>
+    Public Sub Start_page_navigation_shows_the_captions_of_the_seeded_pages()
+        Dim html = Site.Html(Site.Client(followRedirects:=True).GetAsync("").Result)
+        For Each name In {"Bestellung", "Extranet", "Login", "Bibliothek"}
+            Assert.Contains("title=""" & name & """>" & name & "</a>", html)
+        Next
+    End Sub
+End Class
