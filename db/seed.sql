@@ -807,13 +807,13 @@ INSERT INTO SHOP_QUANTITYPRICING (product_id, quantity, price, type) VALUES (2, 
 -- three failed logins in a row.
 INSERT INTO NL_CONTACT (fk_salutation_id, firstname, surname, email, fk_language_id, username, password, code,
     company, city, postalcode, countrycode, fk_contactstatus_id, fk_contacttype_id, fk_mailformat_id) VALUES
-    (1, 'Erich', 'Extra', 'extranet@example.com', 0, 'extranet', 'Extranet2024', 'e4x7t2r9n1', 'Muster AG', 'Bern', '3000', 'CH', 3, 1, 1);
+    (1, 'Erich', 'Extra', 'extranet@example.com', 0, 'extranet', 'Extranet2024', 'e4x7t2r9n1', 'Muster AG', 'Bern', '3000', '1', 3, 1, 1);
 INSERT INTO NL_FORM (form_id, formName, optIn, status, publicForm, MaxNumberUnsuccessfullyLogin, BlockingUnsuccessfullyLoginMessage) VALUES
     (47, 'Extranet-Login', 1, 1, 0, 3, 'Ihr Zugang ist nach zu vielen Fehlversuchen gesperrt.');
 INSERT INTO NL_CONTACT_CATEGORIES_TOPICS (fk_contact_id, fk_categories_topics_id, checked, fk_form_id)
     SELECT contact_id, 1, 1, 47 FROM NL_CONTACT WHERE username = 'extranet'
     UNION ALL SELECT contact_id, 3, 1, 47 FROM NL_CONTACT WHERE username = 'extranet';
-INSERT INTO NL_RIGHTS (rights_id, name, status) VALUES (1, 'Download', 1), (2, 'Upload', 1);
+INSERT INTO NL_RIGHTS (rights_id, rights, status) VALUES (1, 'Download', 1), (2, 'Upload', 1);
 INSERT INTO NL_CONTACT_CATEGORIES_TOPICS_RIGHTS (fk_contact_id, fk_categories_topics_id, fk_rights_id)
     SELECT contact_id, 1, 1 FROM NL_CONTACT WHERE username = 'extranet'
     UNION ALL SELECT contact_id, 1, 2 FROM NL_CONTACT WHERE username = 'extranet'
@@ -824,7 +824,7 @@ INSERT INTO NL_CONTACT_CATEGORIES_TOPICS_RIGHTS (fk_contact_id, fk_categories_to
 -- the file object's properties that the upload and the document manager read (FileUpload: template path, store,
 -- size, type, date, author, legend, PDF browser; DocumentManager_FieldToDisplay: the field lists, and the Rows
 -- of a container's field), and the captions of the file properties the document manager shows.
-INSERT OR IGNORE INTO NL_RIGHTS (rights_id, name, status) VALUES (1, 'Download', 1), (2, 'Upload', 1), (3, 'Modify', 1), (4, 'Delete', 1);
+INSERT OR IGNORE INTO NL_RIGHTS (rights_id, rights, status) VALUES (1, 'Download', 1), (2, 'Upload', 1), (3, 'Modify', 1), (4, 'Delete', 1);
 INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES
     (336, 'FileStore'), (29, 'Size'), (31, 'Filetype'), (61, 'Date'), (69, 'Author'), (44, 'Legend'), (399, 'UsePDFBrowser'),
     (395, 'FieldsToDisplayOnDocumentManagerTable'), (396, 'FieldsToEditInDocumentManager'),
@@ -2432,6 +2432,15 @@ INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) 
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
     (2709, 14, 0, '/templates/products.aspx'), (2709, 0, 0, 'Pumpenschulung'), (2709, 0, 3, 'Pump training'), (2710, 1, 0, '4');
 INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (2709, 0), (2709, 3);
+-- the container's product list (class 74): the page editor lists its products with their positions on the web
+INSERT INTO OBJ_PROP_FIELD (propertyname) VALUES ('DisplayList'), ('SortDefinition'), ('AllowPositionSetting');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 74, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('DisplayList', 'SortDefinition', 'AllowPositionSetting');
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (2711, 'produktliste', 74, 'Produktliste');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2702, 2711, 1, 3, 3);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
+    SELECT 2711, obj_prop_field_id, 0, '1' FROM OBJ_PROP_FIELD WHERE propertyname IN ('DisplayList', 'AllowPositionSetting')
+    UNION ALL SELECT 2711, 0, 0, 'Produktliste';
 -- end 027
 -- 023 Renmenex.ProductAdmin: the UILabelling texts (German 0, English 3) of the product admin screens.
 INSERT INTO UILabelling (label_key, fk_language_id, label_value) VALUES

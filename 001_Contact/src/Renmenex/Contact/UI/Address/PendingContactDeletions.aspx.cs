@@ -300,7 +300,7 @@ namespace Renmenex.Contact.UI.Address
         protected void loadDataToCompare(int contactId, int contactLogId)
         {
             SelectedContactId = contactId;
-            DisplayedPCC = new PendingContactChange(contactId) { CurrentContactHistoryId = contactLogId };
+            DisplayedPCC = new PendingContactChange(contactId, contactLogId);
         }
 
         protected void DisplayComparision()
