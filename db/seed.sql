@@ -1287,6 +1287,29 @@ INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VAL
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
     SELECT 1362, obj_prop_field_id, 0, CASE propertyname WHEN 'BlogPageLibraryId' THEN '1363' ELSE '1365' END
     FROM OBJ_PROP_FIELD WHERE propertyname IN ('BlogPageLibraryId', 'BlogFolderId');
+-- The blog page template "Blogbeitrag" (1364) holds the entry's content (1367, ContainerType 2: the blog editor's parts, saved
+-- together) with its text part (1368: the title field, BlogContentType 1), its settings part (1370, ContainerType 3: author,
+-- theme and tags, classes 92-94, which save into Value) and the page that Publish writes under the entry's title (1366, file
+-- name [BlogTitle].html); the blog's authors and themes.
+INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (280, 'BlogContentType');
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES
+    (92, 1, 1, 1), (93, 1, 1, 1), (94, 1, 0, 1), (5, 280, 1, 1);
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (1366, 'beitrag', 3, 'Beitrag'), (1367, 'inhalt', 4, 'Inhalt'),
+    (1368, 'text', 4, 'Text'), (1369, 'titel', 5, 'Titel'), (1370, 'einstellungen', 4, 'Einstellungen'), (1371, 'autor', 92, 'Autor'),
+    (1372, 'thema', 93, 'Thema'), (1373, 'schlagworte', 94, 'Schlagwörter');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (1364, 1367, 1, 1, 1), (1367, 1368, 1, 1, 1),
+    (1368, 1369, 1, 1, 1), (1364, 1370, 1, 1, 2), (1370, 1371, 1, 1, 1), (1370, 1372, 1, 1, 2), (1370, 1373, 1, 1, 3), (1364, 1366, 1, 1, 3);
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) SELECT o.obj_id, l.id FROM OBJ o, (SELECT 0 AS id UNION ALL SELECT 3) l
+    WHERE o.obj_id BETWEEN 1366 AND 1373;
+INSERT INTO OBJ_USER (user_id, obj_id, mode) SELECT 1, obj_id, 2 FROM OBJ WHERE obj_id = 1364 OR obj_id BETWEEN 1366 AND 1373;
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (1366, 0, 0, 'Beitrag'), (1366, 14, 0, '/templates/start.aspx'), (1366, 20, 0, '[BlogTitle].html'), (1367, 0, 0, 'Inhalt'),
+    (1367, 46, 0, '2'), (1368, 0, 0, 'Text'), (1369, 0, 0, 'Titel'), (1369, 280, 0, '1'), (1370, 0, 0, 'Einstellungen'),
+    (1370, 46, 0, '3'), (1371, 0, 0, 'Autor'), (1372, 0, 0, 'Thema'), (1373, 0, 0, 'Schlagwörter');
+INSERT INTO BLOG_Base_Author (BLOG_Base_Author_Id, fk_contact_id, Firstname, Surname) VALUES (1, 1, 'Ada', 'Admin'), (2, NULL, 'Gerd', 'Gast');
+INSERT INTO BLOG_Base_Theme (BLOG_Base_Theme_Id, ParentThemeId, Position) VALUES (1, 0, 1), (2, 1, 1), (3, 0, 2);
+INSERT INTO BLOG_Base_Theme_Lang (fk_BLOG_Base_Theme_Id, LanguageId, Theme) VALUES (1, 0, 'Forschung'), (1, 3, 'Research'),
+    (2, 0, 'Technik'), (2, 3, 'Technology'), (3, 0, 'Veranstaltungen'), (3, 3, 'Events');
 -- 013 labels of the part history (PartHistory.aspx), the newsletter text and archive, the directory pages and the
 -- blog overview.
 INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUES
@@ -2686,3 +2709,7 @@ INSERT INTO TASK (task_id, taskname, processname, param1caption, param2caption)
 INSERT INTO TASK (task_id, taskname, processname, param1caption, param2caption)
     VALUES (41, 'SchedulerTask', 'RenmenexContentUpdate030.dll;Renmenex.ContentUpdate.SchedulerTask', 'Timetable page', 'Step');
 -- end 030
+-- 013 a page's IsInclude (a page that only includes a content list: 005 Utility's detail and child pages), numbered after the others.
+INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'IsInclude' WHERE 'IsInclude' NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 3, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'IsInclude';

@@ -20,6 +20,7 @@ End Class
 
 Namespace CU.Bo
     Public Enum ObjectType
-        Entry = CUClass.Entry
+        ''' <summary>A list's entries are containers (ObjAdmin.AddEntry returns one).</summary>
+        Entry = CUClass.Container
     End Enum
 End Namespace

@@ -6,7 +6,8 @@
 WITH e AS (
     SELECT b.BlogEntryId, b.fk_object_id_BlogPage AS ObjectBlogPageId, b.BlogDateTime, b.IsGuestAuthor, b.BlogTitle,
            CASE WHEN b.IsGuestAuthor = 1 THEN TRIM(COALESCE(b.GuestAuthorFirstname, '') || ' ' || COALESCE(b.GuestAuthorSurname, ''))
-                ELSE COALESCE(getPropertyByName(b.AuthorId, 'Caption', b.LanguageId), '') END AS Author,
+                ELSE COALESCE((SELECT TRIM(COALESCE(a.Firstname, '') || ' ' || COALESCE(a.Surname, '')) FROM BLOG_Base_Author a
+                               WHERE a.BLOG_Base_Author_Id = b.AuthorId), '') END AS Author,
            COALESCE(b.ThemeIds, '') AS Theme, COALESCE(b.TagIds, '') AS Tag, COALESCE(l.name, '') AS [Language],
            b.LanguageId, b.IsPublished
     FROM BLOG_Data_BlogEntry b LEFT JOIN [LANGUAGE] l ON l.language_id = b.LanguageId

@@ -221,7 +221,7 @@ CREATE TABLE IF NOT EXISTS CU_CONTACT (
     Status INT NOT NULL DEFAULT 1,
     Active BIT NOT NULL DEFAULT 1,
     partadmin BIT, imageadmin BIT, pictureDisable BIT, fileadmin BIT, fileDisable BIT, setExecutable BIT,
-    internal BIT, deletePage BIT, CopyNewsletter BIT, DeleteNewsLetter BIT, NewsletterStatistic BIT,
+    internal BIT, deletePage INT, CopyNewsletter BIT, DeleteNewsLetter BIT, NewsletterStatistic BIT,
     NewsletterTestPersonSetting BIT, AdditionalSelection NVARCHAR(4000), SelectionDefinition NVARCHAR(4000),
     DragNDropNavigation BIT, ExtranetUserAdmin BIT, ObjectStatus INT, AddNewCategories BIT
 );
@@ -324,6 +324,29 @@ CREATE TABLE IF NOT EXISTS BLOG_Data_BlogEntry (
     GuestAuthorDescription NVARCHAR(4000), BlogTitle NVARCHAR(500), BlogIntroduction NTEXT, OverviewImage NVARCHAR(500),
     TagIds NVARCHAR(1000), ThemeIds NVARCHAR(1000), IsPublished BIT NOT NULL DEFAULT 0, IsSaved BIT NOT NULL DEFAULT 0,
     Hide BIT NOT NULL DEFAULT 0, fk_contact_id INT, modified DATETIME
+);
+-- The blog's authors (005 Author: udsp_BLOG_GetAuthors, the current contact's author), themes (a tree, named per
+-- language: 005 Theme, udsp_BLOG_GetThemes), tags (per language: 005 BlogTag, udsp_BLOG_InsertBulkTag) and the published
+-- entries' addresses (005 BlogUtil.SaveEntryUrl: udsp_BLOG_InsertEntryUrl).
+CREATE TABLE IF NOT EXISTS BLOG_Base_Author (
+    BLOG_Base_Author_Id INTEGER PRIMARY KEY AUTOINCREMENT, fk_contact_id INT, Firstname NVARCHAR(255), Surname NVARCHAR(255),
+    hide BIT NOT NULL DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS BLOG_Base_Theme (
+    BLOG_Base_Theme_Id INTEGER PRIMARY KEY AUTOINCREMENT, ParentThemeId INT NOT NULL DEFAULT 0, Position INT NOT NULL DEFAULT 0,
+    Hide BIT NOT NULL DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS BLOG_Base_Theme_Lang (
+    fk_BLOG_Base_Theme_Id INT NOT NULL, LanguageId INT NOT NULL, Theme NVARCHAR(255) NOT NULL, PRIMARY KEY (fk_BLOG_Base_Theme_Id, LanguageId)
+);
+CREATE TABLE IF NOT EXISTS BLOG_Base_Tag (
+    BLOG_Base_Tag_Id INTEGER PRIMARY KEY AUTOINCREMENT, LanguageId INT NOT NULL DEFAULT 0, Tag NVARCHAR(255) COLLATE NOCASE NOT NULL,
+    Hide BIT NOT NULL DEFAULT 0, UserId INT, created DATETIME DEFAULT CURRENT_TIMESTAMP
+);
+CREATE TABLE IF NOT EXISTS BLOG_Data_EntryURL (
+    BLOG_Data_EntryURL_Id INTEGER PRIMARY KEY AUTOINCREMENT, fk_BlogEntryId INT, PageObjId INT, WebPublishId INT, LanguageId INT,
+    Name NVARCHAR(500), LivePath NVARCHAR(1000), BlogUrlCompany NVARCHAR(500), BlogUrlName NVARCHAR(500), UserId INT,
+    modified DATETIME DEFAULT CURRENT_TIMESTAMP
 );
 -- The login topics of the contacts (005 ExpirationMailer): each subscribed topic of a contact with its subscription
 -- status and validity, the contact's e-mail address and login name.

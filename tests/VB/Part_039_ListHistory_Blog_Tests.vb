@@ -1,0 +1,66 @@
+Imports System.Data.SqlClient
+Imports System.Net
+Imports System.Text.RegularExpressions
+
+''' <summary>
+''' 039's editors in 013's screens over HTTP with the cookie of a real login (admin / admin): the list of a part as a version
+''' of the part history held it (ObjectSetEditorHistory in PartHistory.aspx) and a blog entry's settings part (author, theme
+''' and tags elements of ContainerEditor); the database is the started stand-in's (CU_DSN).
+''' </summary>
+Public Class Part_039_ListHistory_Blog_Tests
+
+    Private Shared ReadOnly EntryRequest As New Dictionary(Of String, String) From {{"Event", "AddEntry"}, {"ObjectSetId", "4406"}, {"ActiveObjectSet", "4406"}}
+
+    ''' <summary>Saves the headline of the entry of the list news (4406) through the page editor.</summary>
+    Private Shared Sub SaveHeadline(client As Net.Http.HttpClient, entry As Integer, value As String)
+        Dim field = "CT" & entry & "XId" & Part_013_Editing_Tests.Part(entry, "headline")
+        Dim url = "page.aspx?page_id=3&parent_id=2&WebID=2&Lang=0&Path=3-4401-4406-" & entry
+        Html(Send(client, url, Form(Html(Send(client, url)), "Event", "Save", "ActiveContainer", entry.ToString(), "SaveContainerId", entry.ToString(), field, value)))
+    End Sub
+
+    <Fact>
+    Public Sub Part_history_shows_the_list_as_it_was_with_the_entries_deleted_since()
+        Dim client = Admin()
+        Dim kept = CInt(Html(Send(client, "ObjectSetEditorAsync.ashx?lang=0&OpenPath=3-4401-4406", EntryRequest)))
+        Dim gone = CInt(Html(Send(client, "ObjectSetEditorAsync.ashx?lang=0&OpenPath=3-4401-4406", EntryRequest)))
+        SaveHeadline(client, kept, "Alt39")
+        SaveHeadline(client, gone, "Weg39")
+        Dim version = CInt(Scalar("SELECT MAX(obj_hist_timestamp_id) FROM OBJ_HIST_TIMESTAMP"))
+        SaveHeadline(client, kept, "Neu39")
+        Assert.Equal("deleted", Html(Send(client, "ContainerEditorAsync.ashx?ContainerId=" & gone & "&lang=0&OpenPath=3-4401-4406-" & gone,
+                                          New Dictionary(Of String, String) From {{"Event", "Delete"}, {"isDelete", "true"}, {"ActiveContainer", gone.ToString()}})))
+
+        Dim history = "PartHistory.aspx?page_id=3&previous=eA==&lang=0&Path=4401&timestampId="
+        Dim grid = "<table class=""table"" id=""List4406"">.*?</table>"
+        Dim past = Regex.Match(Html(Send(client, history & version)), grid, RegexOptions.Singleline).Value
+        Assert.Contains(">Alt39</td>", past)
+        Assert.Contains(">Weg39</td>", past)
+        Dim latest = Regex.Match(Html(Send(client, history & Integer.MaxValue)), grid, RegexOptions.Singleline).Value
+        Assert.Contains(">Neu39</td>", latest)
+        Assert.DoesNotContain("Weg39", latest)
+    End Sub
+
+    <Fact>
+    Public Sub Blog_entrys_settings_part_offers_authors_themes_and_tags_and_saves_them()
+        Dim client = Admin(), url = "BlogOverview.aspx?obj_id=1362&Lang=0&Mode=0"
+        Dim copied = Send(client, url, Form(Html(Send(client, url)), "ddlBlogPage", "1364", "btnCopy", "x"))
+        Dim blogPage = CInt(Regex.Match(copied.Headers.Location.OriginalString, "page_id=(\d+)").Groups(1).Value)
+        Dim settings = Part_013_Editing_Tests.Part(blogPage, "einstellungen")
+        Dim field = Function(name As String) "CT" & settings & "XId" & Part_013_Editing_Tests.Part(settings, name)
+        Dim partUrl = "page.aspx?parent_id=1365&page_id=" & blogPage & "&WebID=1362&Lang=0&Path=" & blogPage & "-" & settings
+
+        Dim editor = Html(Send(client, partUrl))
+        Assert.Matches("<select name=""" & field("autor") & """ >\s*<option value=""""></option>\s*<option value=""1"" >Ada Admin</option>", editor)
+        Assert.Contains(">Technik<", editor)
+        Assert.Contains("name='" & field("schlagworte") & "'", editor)
+        Html(Send(client, partUrl, Form(editor, "Event", "Save", "ActiveContainer", settings.ToString(), "SaveContainerId", settings.ToString(),
+                                        field("autor"), "2", field("thema"), "1,2", field("schlagworte"), "Tag39a, Tag39b")))
+
+        Dim entry = "SELECT {0} FROM BLOG_Data_BlogEntry WHERE fk_object_id_BlogPage = @p AND LanguageId = 0"
+        Assert.Equal(2, CInt(Scalar(String.Format(entry, "AuthorId"), New SqlParameter("@p", blogPage))))
+        Assert.Equal("1,2", Scalar(String.Format(entry, "ThemeIds"), New SqlParameter("@p", blogPage)))
+        Assert.Equal(Scalar("SELECT group_concat(BLOG_Base_Tag_Id, ',') FROM BLOG_Base_Tag WHERE Tag IN ('Tag39a', 'Tag39b')"),
+                     Scalar(String.Format(entry, "TagIds"), New SqlParameter("@p", blogPage)))
+        Assert.Contains("""Tag39a"",""Tag39b""", Html(Send(client, partUrl)))
+    End Sub
+End Class
