@@ -554,7 +554,7 @@ INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUE
 -- names the class Renmenex.ContentUpdate.<Taskname> unless processname names the type) and a default workflow.
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES
     ('DefaultLanguage', '0'), ('UsingDevLog', '1'), ('UsingObjHistory', '1'), ('ShowPartHistory', '1'), ('NewsletterStartControl', '0'),
-    ('DisableWorkflowMonitoring', '1'), ('ObjectEvents', 'true'), ('webpath', '@RUN@/sites/root/'), ('FileStore', '0');
+    ('ObjectEvents', 'true'), ('webpath', '@RUN@/sites/root/'), ('FileStore', '0');
 INSERT INTO OBJ_CLASS (obj_class_id, classname) VALUES
     (0, 'Root'), (1, 'Web'), (2, 'Rubric'), (3, 'Page'), (4, 'Container'), (5, 'Field'), (6, 'Image'),
     (7, 'ObjectSet'), (8, 'Trash'), (9, 'File'), (10, 'Thread'), (11, 'Entry'), (12, 'Link'), (14, 'DateField'),
@@ -682,6 +682,8 @@ Ihr Testzugang [ShortAccountTypeInformation] ([AccountStatus]) vom [AccountValid
     (5804, 'Renmenex'), (5805, 'noreply@example.com'), (5806, 'Ihr Testzugang'),
     (5807, 'Ihr Testzugang läuft in [DaysUntilExpire] Tagen ab.'), (5809, 'Newsletter Test');
 INSERT INTO NL_SUBSCRIBESTATUS (subscribestatus_id, fk_language_id, subscribestatus) VALUES (1, 0, 'Test'), (1, 3, 'Trial');
+-- The workflow monitor's default escalation of a Start step without minutes.
+INSERT INTO WFMon_Setting (Setting_Key, Setting_Value) VALUES ('DefaultEscalationMinutes', '60');
 -- end 005
 
 -- 036 Renmenex.Contact: salutations and a title (German 0, English 3; salutation_id 0 is the greeting of contacts

@@ -171,6 +171,15 @@ CREATE TABLE IF NOT EXISTS WORKFLOWINFO_DETAIL (
     infoType BIT NOT NULL DEFAULT 0,
     created DATETIME DEFAULT CURRENT_TIMESTAMP
 );
+-- The workflow monitor in the statistics database (LabellingDSN): a run's start from its Start task
+-- (udsp_Insert_WFMon_WorkflowState, Status 0), its end from WorkflowInfo.SetEnd (Status 1, End_DateTime), and the
+-- monitor's settings (Utility.DefaultEscalationMinutes).
+CREATE TABLE IF NOT EXISTS WFMon_WorkflowState (
+    WFMon_WorkflowState_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    DBID INT, WorkflowName NVARCHAR(255), WorkflowInfo_id INT, Obj_id INT,
+    Start_DateTime DATETIME, End_DateTime DATETIME, Escalation_Minutes INT, Status INT NOT NULL DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS WFMon_Setting (Setting_Key NVARCHAR(100) COLLATE NOCASE PRIMARY KEY, Setting_Value NVARCHAR(255));
 
 -- Speaking URLs of pages per language (UrlRewriteUtils): saved by the editors, recorded with the live path by
 -- publishing; is_forward marks a row whose old live path forwards to the speaking URL.
