@@ -374,17 +374,3 @@ CREATE TABLE IF NOT EXISTS UNDA_Track_DataExchangeContent (
     fk_UNDA_Data_Obj_id_Web INT, fk_UNDA_Data_Obj_id INT, LiveUrl NVARCHAR(400), LivePath NVARCHAR(400), FileExtention NVARCHAR(20),
     Status INT, Date_Generation DATETIME, Date_Publish DATETIME, Date_Delete DATETIME, Date_Created DATETIME DEFAULT CURRENT_TIMESTAMP
 );
--- The deliveries sent to each contact (NL_ContactNewsletterOverview, udsp_NL_ContactNewsletterOverview): the outbox, the
--- first open, the clicks; type 1 newsletters, 2 the other deliveries (autoresponders), 0 tests.
-CREATE VIEW IF NOT EXISTS udvw_NL_ContactNewsletterOverview AS
-SELECT dc.fk_contact_id AS contact_id, d.delivery_id, d.newsletter_id, d.fk_language_id AS language_id, d.delivery_id AS groupNum,
-    COALESCE(d.Titel, n.caption, n.objname, '') AS titel, COALESCE(ob.caption, ob.objname, '') AS outbox, dc.created,
-    op.created AS open_date, dc.status, '' AS errormessage, CASE WHEN d.test = 1 THEN 0 WHEN d.obj_type = 23 THEN 1 ELSE 2 END AS type,
-    (SELECT COUNT(*) FROM NL_DELIVERY_CLICKACTION k WHERE k.fk_newsletterdelivery_id = d.newsletterdelivery_id AND k.fk_contact_id = dc.fk_contact_id) AS click
-FROM NL_DELIVERY_CONTACT dc
-    INNER JOIN NL_DELIVERY d ON d.delivery_id = dc.fk_delivery_id
-    LEFT JOIN OBJ n ON n.obj_id = d.newsletter_id
-    LEFT JOIN OBJ ob ON ob.obj_id = (SELECT r.parent_obj_id FROM OBJ_RELATIONS r INNER JOIN OBJ p ON p.obj_id = r.parent_obj_id AND p.obj_class_id = 22
-        WHERE r.child_obj_id = d.newsletter_id LIMIT 1)
-    LEFT JOIN NL_DELIVERY_OPEN op ON op.open_id = (SELECT MIN(o.open_id) FROM NL_DELIVERY_OPEN o
-        WHERE o.fk_newsletterdelivery_id = d.newsletterdelivery_id AND o.fk_contact_id = dc.fk_contact_id);
