@@ -29,8 +29,8 @@ for app in root ContentUpdate ContentProperty Survey; do
   sed -i "s/127\.0\.0\.1,1433/127.0.0.1,$SQL_PORT/g; s|@RUN@|$RUN|g; s|@HTTP_PORT@|$HTTP_PORT|g" $d/web.config
 done
 # the back end's uploads under the template path /ContentUpdate/files/ are the public site's /files/ (its Server.MapPath
-# maps no path of another application)
-mkdir -p $RUN/sites/ContentUpdate/files && ln -s ../ContentUpdate/files $RUN/sites/root/files
+# maps no path of another application); the back end's folder stands under the public web root (webpath), as deployed
+mkdir -p $RUN/sites/ContentUpdate/files && ln -s ../ContentUpdate/files $RUN/sites/root/files && ln -s ../ContentUpdate $RUN/sites/root/
 # the pages' templates (property Template, templates/start.aspx), which AddPart and the editor map from tool/, are the
 # public site's
 mkdir -p $RUN/sites/ContentUpdate/tool && ln -s ../../root/templates $RUN/sites/ContentUpdate/tool/templates

@@ -829,11 +829,11 @@ INSERT INTO NL_CONTACT_CATEGORIES_TOPICS_RIGHTS (fk_contact_id, fk_categories_to
 INSERT OR IGNORE INTO NL_RIGHTS (rights_id, rights, status) VALUES (1, 'Download', 1), (2, 'Upload', 1), (3, 'Modify', 1), (4, 'Delete', 1);
 INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES
     (336, 'FileStore'), (29, 'Size'), (31, 'Filetype'), (61, 'Date'), (69, 'Author'), (44, 'Legend'), (399, 'UsePDFBrowser'),
-    (395, 'FieldsToDisplayOnDocumentManagerTable'), (396, 'FieldsToEditInDocumentManager'),
+    (402, 'PDFAllowDownload'), (403, 'PDFAllowPrint'), (395, 'FieldsToDisplayOnDocumentManagerTable'), (396, 'FieldsToEditInDocumentManager'),
     (674, 'FieldToDisplayOnInformation'), (2, 'Rows');
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 9, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('Path', 'TemplatePath', 'FileStore',
-        'Size', 'Filetype', 'Date', 'Author', 'Legend', 'UsePDFBrowser', 'FieldsToDisplayOnDocumentManagerTable',
+        'Size', 'Filetype', 'Date', 'Author', 'Legend', 'UsePDFBrowser', 'PDFAllowDownload', 'PDFAllowPrint', 'FieldsToDisplayOnDocumentManagerTable',
         'FieldsToEditInDocumentManager', 'FieldToDisplayOnInformation')
     UNION ALL SELECT 5, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'Rows';
 INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUES

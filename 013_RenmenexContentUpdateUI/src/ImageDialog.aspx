@@ -124,7 +124,7 @@
 <asp:DropDownList ID="drpDelToDate" runat="server" />
 <asp:Button ID="btnDelSearch" runat="server" OnClick="btnDelSearch_Click" />
 <cu:Paginator ID="pagDelete" runat="server" />
-<asp:Repeater ID="DeleteableImageRepeater" runat="server"><HeaderTemplate><asp:LinkButton ID="ImagenameHeader" runat="server" OnClick="SortDeleteRepeater_Click" /> <asp:LinkButton ID="DateHeader" runat="server" OnClick="SortDeleteRepeater_Click" /> <asp:LinkButton ID="SizeHeader" runat="server" OnClick="SortDeleteRepeater_Click" /></HeaderTemplate><ItemTemplate><table><tr id="imagerow" runat="server"><td id="tdImgDelCol" runat="server"><asp:Literal ID="ImagenameLiteral" runat="server" /> <asp:Literal ID="DateLiteral" runat="server" /> <asp:Literal ID="SizeLiteral" runat="server" /></td></tr></table><asp:ImageButton ID="SelectButton" runat="server" OnClick="DeleteImage_Preview" /></ItemTemplate></asp:Repeater>
+<asp:Repeater ID="DeleteableImageRepeater" runat="server" OnItemDataBound="DeleteableImageRepeater_ItemDataBound"><HeaderTemplate><asp:LinkButton ID="ImagenameHeader" runat="server" OnClick="SortDeleteRepeater_Click" /> <asp:LinkButton ID="DateHeader" runat="server" OnClick="SortDeleteRepeater_Click" /> <asp:LinkButton ID="SizeHeader" runat="server" OnClick="SortDeleteRepeater_Click" /></HeaderTemplate><ItemTemplate><table><tr id="imagerow" runat="server"><td id="tdImgDelCol" runat="server"><asp:Literal ID="ImagenameLiteral" runat="server" /> <asp:Literal ID="DateLiteral" runat="server" /> <asp:Literal ID="SizeLiteral" runat="server" /></td></tr></table><asp:ImageButton ID="SelectButton" runat="server" OnClick="DeleteImage_Preview" /></ItemTemplate></asp:Repeater>
 <asp:UpdatePanel ID="MyPreviewPopup" runat="server" UpdateMode="Conditional"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
 <div id="MyPreviewPopuppanel" runat="server" Visible="false"></div>
 <asp:LinkButton ID="btnDeleteClose" runat="server" />
@@ -136,7 +136,7 @@
 <asp:Literal ID="DeletePreviewSize" runat="server" />
 <asp:Literal ID="DeletePreviewResolution" runat="server" />
 <asp:Literal ID="DeletePreviewDPI" runat="server" />
-<asp:LinkButton ID="DeleteConfirmed" runat="server" OnClick="DeleteConfirmed_Click" Visible="false" />
+<asp:LinkButton ID="DeleteConfirmed" runat="server" OnClick="DeleteConfirmed_Click" />
 <asp:Button ID="btnDeleteCancel" runat="server" OnClick="btnDeleteCancel_click" />
 <asp:UpdatePanel ID="updDisable" runat="server" UpdateMode="Conditional"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
 <asp:Label ID="lblDisCategory" runat="server" />

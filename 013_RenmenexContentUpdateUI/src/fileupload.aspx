@@ -37,15 +37,9 @@
 <asp:Literal ID="FiletypeLiteral" runat="server" />
 <span id="DescriptionLabel" runat="server"></span>
 <asp:TextBox ID="Legend" runat="server" />
-<span id="liPDFbrowser" runat="server"></span>
-<asp:Label ID="lblPDFBrowser" runat="server" />
-<asp:CheckBox ID="cbkPDFBrowser" runat="server" OnCheckedChanged="cbkPDFBrowser_OnCheckedChanged" />
-<span id="liPDFdownload" runat="server"></span>
-<asp:Label ID="lblPDFDownload" runat="server" />
-<asp:CheckBox ID="cbkPDFDownload" runat="server" />
-<span id="liPDFPrint" runat="server"></span>
-<asp:Label ID="lblPDFPrint" runat="server" />
-<asp:CheckBox ID="cbkPDFPrint" runat="server" />
+<span id="liPDFbrowser" runat="server"><asp:Label ID="lblPDFBrowser" runat="server" /><asp:CheckBox ID="cbkPDFBrowser" runat="server" AutoPostBack="true" OnCheckedChanged="cbkPDFBrowser_OnCheckedChanged" /></span>
+<span id="liPDFdownload" runat="server"><asp:Label ID="lblPDFDownload" runat="server" /><asp:CheckBox ID="cbkPDFDownload" runat="server" /></span>
+<span id="liPDFPrint" runat="server"><asp:Label ID="lblPDFPrint" runat="server" /><asp:CheckBox ID="cbkPDFPrint" runat="server" /></span>
 <asp:Button ID="btnSaveClose" runat="server" />
 <asp:Button ID="SaveButton" runat="server" />
 <input type="button" id="DeleteButton" runat="server" />

@@ -238,10 +238,11 @@ CREATE TABLE IF NOT EXISTS CU_CONTACT (
     DragNDropNavigation BIT, ExtranetUserAdmin BIT, ObjectStatus INT, AddNewCategories BIT
 );
 CREATE TABLE IF NOT EXISTS CU_CONTACT_USER (
+    contact_user_id INTEGER PRIMARY KEY AUTOINCREMENT,
     contact_id INT NOT NULL,
     user_id INT NOT NULL,
     status INT NOT NULL DEFAULT 1,
-    PRIMARY KEY (contact_id, user_id)
+    UNIQUE (contact_id, user_id)
 );
 
 -- The users and groups with rights on an object (OBJ_USER.mode as 039's editors read it).

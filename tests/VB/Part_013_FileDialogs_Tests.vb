@@ -95,6 +95,32 @@ Public Class Part_013_FileDialogs_Tests
         Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM _CUB_FILES WHERE templatepath = @t AND filename = 'renamed.pdf' AND fk_DocumentStore_id > 0", P("@t", file.Item2))))
     End Sub
 
+    ''' <summary>With the CU setting PDFBrowser 1 a PDF's browser box, once ticked, offers download and print: all three are
+    ''' stored and shown ticked again; a file that is no PDF gets no boxes, nor does any file without the setting.</summary>
+    <Fact>
+    Public Sub With_PDFBrowser_1_the_PDF_options_are_stored_and_shown_again()
+        Dim client = Admin()
+        Dim file = NewObject(9)
+        Dim url = "fileupload.aspx?image_id=" & file.Item1
+        Dim boxes = Function(page As String) String.Join(",", Regex.Matches(page, "<input id=""cbkPDF(\w+)""([^>]*)>").Cast(Of Match)().
+                        Select(Function(m) m.Groups(1).Value & If(m.Groups(2).Value.Contains("checked=""checked"""), " checked", "")))
+        Setting("PDFBrowser", "1")
+        Try
+            Upload(client, url, Form(Html(Send(client, url)), "UploadButton", "Upload"), "filefield", "liste.txt", Text.Encoding.UTF8.GetBytes("keine PDF"))
+            Assert.Equal("", boxes(Html(Send(client, url))))
+            Dim page = Upload(client, url, Form(Html(Send(client, url)), "UploadButton", "Upload"), "filefield", "plan.pdf", Text.Encoding.UTF8.GetBytes("%PDF plan"))
+            Assert.Equal("Browser", boxes(page))
+            page = Html(Send(client, url, Form(page, "__EVENTTARGET", "cbkPDFBrowser", "cbkPDFBrowser", "on")))
+            Assert.Equal("Browser checked,Download,Print", boxes(page))
+            Html(Send(client, url, Form(page, "cbkPDFBrowser", "on", "cbkPDFDownload", "on", "cbkPDFPrint", "on", "SaveButton", "x")))
+            Assert.Equal("true|1|1", Prop(file.Item1, "UsePDFBrowser") & "|" & Prop(file.Item1, "PDFAllowDownload") & "|" & Prop(file.Item1, "PDFAllowPrint"))
+            Assert.Equal("Browser checked,Download checked,Print checked", boxes(Html(Send(client, url))))
+        Finally
+            Setting("PDFBrowser", "0")
+        End Try
+        Assert.Equal("", boxes(Html(Send(client, url))))
+    End Sub
+
     ''' <summary>With FileCategories 1 the Ändern tab offers the tags beside the mandatory categories: a new one is
     ''' linked to the file and shown ticked.</summary>
     <Fact>
@@ -179,6 +205,26 @@ Public Class Part_013_FileDialogs_Tests
         Finally
             Setting("ImageCategories", "0")
         End Try
+    End Sub
+
+    ''' <summary>The Delete tab of the image dialog lists by name the image its object left, not the one it shows; its preview
+    ''' asks, and OK deletes the image.</summary>
+    <Fact>
+    Public Sub The_delete_tab_lists_an_unused_image_by_name_and_deletes_it()
+        Dim client = Admin()
+        Dim image = NewImage(client)
+        Upload(client, image.Item4, Form(Html(Send(client, image.Item4)), "EventBox", "upload", "HiddenUploadButton", "x"), "FileUpload", "neu.png", Png())
+        Dim page = Html(Send(client, image.Item4, Form(Html(Send(client, image.Item4)), "__EVENTTARGET", "DeleteTabLink")))
+        Assert.Equal({"photo.png"}, Regex.Matches(page, "<td id=""DeleteableImageRepeater_ctl\d+_tdImgDelCol[^>]*>([^ <]*)").Cast(Of Match)().Select(Function(m) m.Groups(1).Value))
+        Dim button = Regex.Match(page, "name=""(DeleteableImageRepeater\$ctl\d+\$SelectButton)""").Groups(1).Value
+        page = Html(Send(client, image.Item4, Form(page, button & ".x", "5", button & ".y", "5")))
+        Assert.Matches("id=""MyDeleteConfirmQuestion"">[^<]+</span>\s*<img id=""DeletePreviewImg""[^>]*>\s*photo\.png", page)
+        Html(Send(client, image.Item4, Form(page, "__EVENTTARGET", "DeleteConfirmed")))
+        Dim webpath = CStr(Scalar("SELECT cu_value FROM CU_SETTINGS WHERE cu_key = 'webpath'")).TrimEnd("/"c)
+        Dim folder = IO.Path.Combine(IO.Path.GetDirectoryName(webpath), "ContentUpdate", "fd_" & image.Item3)
+        Assert.False(IO.File.Exists(IO.Path.Combine(folder, "photo.png")))
+        Assert.True(IO.File.Exists(IO.Path.Combine(folder, "neu.png")))
+        Assert.True(CBool(Scalar("SELECT Hide FROM _CUB_IMAGES WHERE templatepath = @t AND filename = 'photo.png'", P("@t", image.Item2))))
     End Sub
 
     ''' <summary>The disable list of the image dialog disables the image (after its question) and enables it again.</summary>

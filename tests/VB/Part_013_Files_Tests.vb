@@ -74,6 +74,35 @@ Public Class Part_013_Files_Tests
         Assert.Equal("report.pdf", Prop(file.Item1, "Filename"))
     End Sub
 
+    ''' <summary>A file replaced in its object is no longer in use: the Choose tab takes it back, and the Delete tab offers
+    ''' the file the object left, not its current one, and deletes it.</summary>
+    <Fact>
+    Public Sub A_replaced_file_is_chosen_again_and_the_file_left_is_deleted()
+        Dim client = Admin()
+        Dim file = NewObject(9)
+        Dim url = "fileupload.aspx?image_id=" & file.Item1
+        For Each name In {"first.pdf", "second.pdf"}
+            Upload(client, url, Form(Html(client.GetAsync(Tool & url).Result), "UploadButton", "Upload"), "filefield", name, Text.Encoding.UTF8.GetBytes("%PDF " & name))
+        Next
+        Dim inused = Function(name As String) CBool(Scalar("SELECT inused FROM _CUB_FILES WHERE templatepath = @t AND filename = @n", New SqlParameter("@t", file.Item2), New SqlParameter("@n", name)))
+        Assert.False(inused("first.pdf"))
+
+        Dim page = Html(client.GetAsync(Tool & url).Result)
+        Dim choose = Regex.Match(page, "__doPostBack\(&#39;(repCTList\$ctl\d+\$SelectButton)&#39;,&#39;click&#39;\)"">first\.pdf ").Groups(1).Value
+        Post(client, url, Form(page, choose & ".x", "5", choose & ".y", "5"))
+        Assert.Equal("first.pdf", Prop(file.Item1, "Filename"))
+        Assert.False(inused("second.pdf"))
+
+        page = Post(client, url, Form(Html(client.GetAsync(Tool & url).Result), "__EVENTTARGET", "DeleteTabLink"))
+        Dim offered = Regex.Matches(page, "([\w.]+\.pdf) [^<]*<a id=""repDelList_ctl\d+_lnkDownLoad").Cast(Of Match)().Select(Function(m) m.Groups(1).Value)
+        Assert.Equal({"second.pdf"}, offered)
+        page = Post(client, url, Form(page, "__EVENTTARGET", Regex.Match(page, "__doPostBack\(&#39;(repDelList\$ctl\d+\$lnkDeleteFile)&#39;").Groups(1).Value))
+        Post(client, url, Form(page, "DeleteOKButton", "x"))
+        Assert.False(IO.File.Exists(IO.Path.Combine(file.Item3, "second.pdf")))
+        Assert.True(IO.File.Exists(IO.Path.Combine(file.Item3, "first.pdf")))
+        Assert.True(CBool(Scalar("SELECT Hide FROM _CUB_FILES WHERE templatepath = @t AND filename = 'second.pdf'", New SqlParameter("@t", file.Item2))))
+    End Sub
+
     <Fact>
     Public Sub ImageDialog_uploads_an_image_and_another_image_object_chooses_it_from_the_list()
         Dim client = Admin()

@@ -45,7 +45,8 @@ Public Class Part_013_Users_Tests
     ''' <summary>
     ''' A group is made and renamed in AdminGroups; a newsletter contact becomes a CU user through CUContact's search
     ''' and import; EditCUContact keeps it unsaved with an empty user name, then gives it name, password, the group and a
-    ''' right, and the user logs in at the back end.
+    ''' right, and the user logs in at the back end; AdminGroups does not delete the group while it has the user, and deletes one
+    ''' without users.
     ''' </summary>
     <Fact>
     Public Sub A_contact_becomes_a_CU_user_with_a_group_and_rights_and_logs_in()
@@ -82,6 +83,14 @@ Public Class Part_013_Users_Tests
         Dim login = Site.Client(cookies:=New CookieContainer())
         Dim answer = Send(login, "Login.aspx", Form(Html(Send(login, "Login.aspx")), "Login1$UserName", user, "Login1$Password", "geheim015", "Login1$LoginButton", "Login"))
         Assert.Equal(HttpStatusCode.Redirect, answer.StatusCode)
+
+        Dim delete = Function(page As String, name As String) PostBack(page, "__doPostBack\(&#39;(GroupGrid\$ctl\d+\$lnkDelete)&#39;,&#39;&#39;\)"">X</a></td><td>" & name & "<")
+        groups = Html(Send(client, "AdminGroups.aspx?ContactID=1"))
+        Assert.Contains("Die Gruppe hat noch Benutzer.", Html(Send(client, "AdminGroups.aspx?ContactID=1", delete(groups, "Redaktion" & tag))))
+        Assert.Equal("Redaktion" & tag, Scalar("SELECT username FROM [USER] WHERE user_id = @g", P("@g", groupId)))
+        groups = Html(Send(client, "AdminGroups.aspx?ContactID=1", Form(groups, "NameTextBox", "Leer" & tag, "addButton", "x")))
+        Assert.Contains("Die Gruppe wurde gel", Html(Send(client, "AdminGroups.aspx?ContactID=1", delete(groups, "Leer" & tag))))
+        Assert.Null(Scalar("SELECT user_id FROM [USER] WHERE username = @n", P("@n", "Leer" & tag)))
     End Sub
 
     ''' <summary>SearchContact finds a newsletter contact by the start of its surname; CorrectContact sets the names
