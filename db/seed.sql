@@ -2244,6 +2244,23 @@ INSERT INTO SURVEY_Base_QuestionContactField (fk_SURVEY_Base_Question_id, fk_SUR
  (3, 4, 0, 'Lastname', 1, 0), (3, 5, 0, 'Firstname', 0, 0), (3, 11, 0, 'Email', 1, 0);
 INSERT INTO SURVEY_Base_SurveyOnline (SURVEY_Base_SurveyOnline_id, fk_SURVEY_Base_Survey_id, Publication_Date, TemplatePath, UserID_Created) VALUES (1, 1, '2024-02-01 08:00:00', '~/Views/SurveyTemplates/Survey.cshtml', 1);
 INSERT INTO SURVEY_Base_SurveyOnline_Lang (fk_SURVEY_Base_SurveyOnline_id, fk_Language_id, SurveyName) VALUES (1, 0, 'Kundenzufriedenheit'), (1, 3, 'Customer satisfaction');
+-- what the published version shows, as udsp_SURVEY_GenerateSurveyOnline copies it (here under the ids of the rows copied from)
+INSERT INTO SURVEY_Base_StructureOnline (SURVEY_Base_StructureOnline_id, fk_SURVEY_Base_SurveyOnline_id, fk_SURVEY_Base_Structure_id, Position, TemplatePath, ImageFolderPath)
+SELECT SURVEY_Base_Structure_id, 1, SURVEY_Base_Structure_id, Position, TemplatePath, ImageFolderPath FROM SURVEY_Base_Structure WHERE fk_SURVEY_Base_Survey_id = 1;
+INSERT INTO SURVEY_Base_QuestionOnline (SURVEY_Base_QuestionOnline_id, fk_SURVEY_Base_SurveyOnline_id, fk_SURVEY_Base_Question_id, fk_SURVEY_Base_StructureOnline_id,
+ fk_SURVEY_Code_QuestionType_id, Position, CalculateAnswerAverage, IsContactInfo)
+SELECT SURVEY_Base_Question_id, 1, SURVEY_Base_Question_id, fk_SURVEY_Base_Structure_id, fk_SURVEY_Code_QuestionType_id, Position, CalculateAnswerAverage, IsContactInfo
+FROM SURVEY_Base_Question WHERE fk_SURVEY_Base_Structure_id = 1;
+INSERT INTO SURVEY_Base_AnswerOnline (SURVEY_Base_AnswerOnline_id, fk_SURVEY_Base_SurveyOnline_id, fk_SURVEY_Base_Answer_id, fk_SURVEY_Code_AnswerType_id)
+SELECT SURVEY_Base_Answer_id, 1, SURVEY_Base_Answer_id, fk_SURVEY_Code_AnswerType_id FROM SURVEY_Base_Answer WHERE fk_SURVEY_Base_Survey_id = 1;
+INSERT INTO SURVEY_Base_QuestionAnswerOnline (fk_SURVEY_Base_QuestionOnline_id, fk_SURVEY_Base_AnswerOnline_id, Position)
+SELECT fk_SURVEY_Base_Question_id, fk_SURVEY_Base_Answer_id, Position FROM SURVEY_Base_QuestionAnswer WHERE fk_SURVEY_Base_Question_id IN (1, 2, 3);
+INSERT INTO SURVEY_Base_AnswerValueOnline (SURVEY_Base_AnswerValueOnline_id, fk_SURVEY_Base_AnswerOnline_id, fk_SURVEY_Base_AnswerValue_id, Position)
+SELECT SURVEY_Base_AnswerValue_id, fk_SURVEY_Base_Answer_id, SURVEY_Base_AnswerValue_id, Position FROM SURVEY_Base_AnswerValue WHERE fk_SURVEY_Base_Answer_id = 1;
+INSERT INTO SURVEY_Base_Text_Lang (Kind, fk_id, fk_Language_id, Name, Comment, Header, Value)
+SELECT Kind || 'O', fk_id, fk_Language_id, Name, Comment, Header, Value FROM SURVEY_Base_Text_Lang WHERE Kind IN ('S', 'Q', 'A', 'V');
+INSERT INTO SURVEY_Base_QuestionContactFieldOnline (fk_SURVEY_Base_QuestionOnline_id, fk_SURVEY_Base_AnswerOnline_id, fk_Language_id, ContactFieldName, IsMandatory, FieldType)
+SELECT fk_SURVEY_Base_Question_id, fk_SURVEY_Base_Answer_id, fk_Language_id, ContactFieldName, IsMandatory, FieldType FROM SURVEY_Base_QuestionContactField WHERE fk_SURVEY_Base_Question_id = 3;
 INSERT INTO SURVEY_Data_SurveyResultSummary (SURVEY_Data_SurveyResultSummary_id, fk_SURVEY_Base_SurveyOnline_id, fk_SURVEY_Base_Survey_id, fk_SURVEY_Code_SurveyProgressState_id,
  fk_Language_id, fk_Contact_id, Started_Date, Finished_Date, Adr_Firstname, Adr_Lastname, Adr_Email) VALUES
  (1, 1, 1, 2, 0, NULL, '2024-02-03 10:00:00', '2024-02-03 10:05:00', 'Anna', 'Muster', 'anna@example.com');

@@ -1,8 +1,8 @@
 -- udsp_SURVEY_GetRootQuestionOnlineByStructureOnline(@structureOnlineId, @languageId): the top questions of a published page in order. (031/022 survey editor)
-SELECT q.SURVEY_Base_Question_id AS Id, q.Position, t.Name AS QuestionName, t.Comment, t.Header, q.CalculateAnswerAverage, q.IsContactInfo,
-       q.fk_SURVEY_Code_QuestionType_id AS QuestionTypeId, qt.TemplatePath, q.SURVEY_Base_Question_id AS OriginalQuestionId
-FROM SURVEY_Base_Question q
-LEFT JOIN SURVEY_Base_Text_Lang t ON t.Kind = 'Q' AND t.fk_id = q.SURVEY_Base_Question_id AND t.fk_Language_id = @languageId
+SELECT q.SURVEY_Base_QuestionOnline_id AS Id, q.Position, t.Name AS QuestionName, t.Comment, t.Header, q.CalculateAnswerAverage, q.IsContactInfo,
+       q.fk_SURVEY_Code_QuestionType_id AS QuestionTypeId, qt.TemplatePath, q.fk_SURVEY_Base_Question_id AS OriginalQuestionId
+FROM SURVEY_Base_QuestionOnline q
+LEFT JOIN SURVEY_Base_Text_Lang t ON t.Kind = 'QO' AND t.fk_id = q.SURVEY_Base_QuestionOnline_id AND t.fk_Language_id = @languageId
 LEFT JOIN SURVEY_Code_QuestionType qt ON qt.SURVEY_Code_QuestionType_id = q.fk_SURVEY_Code_QuestionType_id
-WHERE q.fk_SURVEY_Base_Structure_id = @structureOnlineId AND q.fk_SURVEY_Base_Question_id_Parent IS NULL
-ORDER BY q.Position, q.SURVEY_Base_Question_id;
+WHERE q.fk_SURVEY_Base_StructureOnline_id = @structureOnlineId AND q.fk_SURVEY_Base_QuestionOnline_id_Parent IS NULL
+ORDER BY q.Position, q.SURVEY_Base_QuestionOnline_id;

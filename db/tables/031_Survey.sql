@@ -100,6 +100,57 @@ CREATE TABLE IF NOT EXISTS SURVEY_Base_SurveyOnline_Lang (
     fk_SURVEY_Base_SurveyOnline_id INTEGER NOT NULL, fk_Language_id INTEGER NOT NULL, SurveyName TEXT,
     PRIMARY KEY (fk_SURVEY_Base_SurveyOnline_id, fk_Language_id)
 );
+-- what a published version shows, copied at publishing (udsp_SURVEY_GenerateSurveyOnline), each row with the id it was
+-- copied from; their texts stand in SURVEY_Base_Text_Lang under the kinds 'SO', 'QO', 'AO' and 'VO'
+CREATE TABLE IF NOT EXISTS SURVEY_Base_StructureOnline (
+    SURVEY_Base_StructureOnline_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_SURVEY_Base_SurveyOnline_id INTEGER NOT NULL, fk_SURVEY_Base_Structure_id INTEGER NOT NULL,
+    Position INTEGER, TemplatePath TEXT, ImageFolderPath TEXT
+);
+CREATE TABLE IF NOT EXISTS SURVEY_Base_StructureTextOnline (
+    SURVEY_Base_StructureTextOnline_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_SURVEY_Base_StructureOnline_id INTEGER NOT NULL, fk_Language_id INTEGER NOT NULL, Name TEXT COLLATE NOCASE, Value TEXT
+);
+CREATE TABLE IF NOT EXISTS SURVEY_Base_StructureImageOnline (
+    SURVEY_Base_StructureImageOnline_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_SURVEY_Base_StructureOnline_id INTEGER NOT NULL, fk_Language_id INTEGER NOT NULL,
+    Name TEXT COLLATE NOCASE, Description TEXT, FileName TEXT
+);
+CREATE TABLE IF NOT EXISTS SURVEY_Base_QuestionOnline (
+    SURVEY_Base_QuestionOnline_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_SURVEY_Base_SurveyOnline_id INTEGER NOT NULL, fk_SURVEY_Base_Question_id INTEGER NOT NULL,
+    fk_SURVEY_Base_StructureOnline_id INTEGER, fk_SURVEY_Base_QuestionOnline_id_Parent INTEGER,
+    fk_SURVEY_Code_QuestionType_id INTEGER, Position INTEGER,
+    CalculateAnswerAverage BIT NOT NULL DEFAULT 0, IsContactInfo BIT NOT NULL DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS SURVEY_Base_AnswerOnline (
+    SURVEY_Base_AnswerOnline_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_SURVEY_Base_SurveyOnline_id INTEGER NOT NULL, fk_SURVEY_Base_Answer_id INTEGER NOT NULL, fk_SURVEY_Code_AnswerType_id INTEGER
+);
+CREATE TABLE IF NOT EXISTS SURVEY_Base_QuestionAnswerOnline (
+    SURVEY_Base_QuestionAnswerOnline_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_SURVEY_Base_QuestionOnline_id INTEGER NOT NULL, fk_SURVEY_Base_AnswerOnline_id INTEGER NOT NULL, Position INTEGER
+);
+CREATE TABLE IF NOT EXISTS SURVEY_Base_AnswerValueOnline (
+    SURVEY_Base_AnswerValueOnline_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_SURVEY_Base_AnswerOnline_id INTEGER NOT NULL, fk_SURVEY_Base_AnswerValue_id INTEGER NOT NULL, Position INTEGER
+);
+CREATE TABLE IF NOT EXISTS SURVEY_Base_DependencyGroupOnline (
+    SURVEY_Base_DependencyGroupOnline_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_SURVEY_Base_SurveyOnline_id INTEGER NOT NULL, fk_SURVEY_Base_DependencyGroup_id INTEGER NOT NULL,
+    fk_Parent_id INTEGER, IsStructure BIT, fk_SURVEY_Base_DependencyGroupOnline_id_Parent INTEGER, fk_SURVEY_Code_GroupType_id INTEGER
+);
+CREATE TABLE IF NOT EXISTS SURVEY_Base_DependencyOnline (
+    SURVEY_Base_DependencyOnline_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    fk_SURVEY_Base_DependencyGroupOnline_id INTEGER NOT NULL,
+    fk_SURVEY_Base_QuestionOnline_id INTEGER, fk_SURVEY_Base_AnswerOnline_id INTEGER
+);
+CREATE TABLE IF NOT EXISTS SURVEY_Base_QuestionContactFieldOnline (
+    fk_SURVEY_Base_QuestionOnline_id INTEGER NOT NULL, fk_SURVEY_Base_AnswerOnline_id INTEGER NOT NULL DEFAULT 0,
+    fk_Language_id INTEGER NOT NULL,
+    ContactFieldName TEXT, IsMandatory BIT NOT NULL DEFAULT 0, FieldType INTEGER NOT NULL DEFAULT 0, ValidationMessage TEXT,
+    PRIMARY KEY (fk_SURVEY_Base_QuestionOnline_id, fk_SURVEY_Base_AnswerOnline_id, fk_Language_id)
+);
 -- filled-in surveys
 CREATE TABLE IF NOT EXISTS SURVEY_Code_SurveyProgressState (
     SURVEY_Code_SurveyProgressState_id INTEGER PRIMARY KEY
@@ -117,7 +168,8 @@ CREATE TABLE IF NOT EXISTS SURVEY_Data_SurveyResultSummary (
     Adr_City TEXT, Adr_Phone TEXT, Adr_Email TEXT, Adr_Info TEXT, Adr_Product TEXT, Adr_Headquarter TEXT,
     Adr_Website TEXT, Adr_ContactPerson TEXT
 );
--- the answers of a filled-in survey: the answer chosen for a question, with its value or text
+-- the answers of a filled-in survey: the answer chosen for a question, with its value or text (the ids of the base
+-- question and answer, which the published copies name as their original)
 CREATE TABLE IF NOT EXISTS SURVEY_Data_SurveyResult (
     SURVEY_Data_SurveyResult_id INTEGER PRIMARY KEY AUTOINCREMENT,
     fk_SURVEY_Data_SurveyResultSummary_id INTEGER NOT NULL,

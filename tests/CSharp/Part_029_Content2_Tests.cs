@@ -13,10 +13,16 @@ namespace Tests
         [Fact]
         public void CreateContentPage_SavesTheTitle_ShownInTheListAndOnThePage()
         {
-            var created = Json(Post("Data/CreateContentPage", "TemplatePageId", "2902", "ParentContentListId", "2901", "Title", "Meldung",
+            int list = NewObj(Unique("news"), 3, 2);   // a list of its own: the news list's publish list stays as the seed has it
+            var created = Json(Post("Data/CreateContentPage", "TemplatePageId", "2902", "ParentContentListId", list.ToString(), "Title", "Meldung",
                 "LanguageId", "0", "ClientId", "0", "ContactId", "1", "ContentPropertyId", "1"));
             int id = created["NewPageId"];
-            Assert.Contains("<td>" + id + "</td><td>Meldung</td>", Get("PageContentList/Index?Id=2901&webId=2&langId=0&caption=News"));
+            Assert.Contains("<td>" + id + "</td><td>Meldung</td>", Get("PageContentList/Index?Id=" + list + "&webId=2&langId=0&caption=News"));
+            // in the publish list (its properties saved, the title left empty as CreateContentPage stores it) it keeps its name
+            Post("Content/SaveProperties", "ClientId", "0", "ObjWebId", "2", "ObjId", id.ToString(), "ObjPageId", id.ToString(), "ClassId", "3", "LanguageId", "0",
+                "Fields[0].FieldKey", "CoFi_ContentName", "Fields[0].FieldType", "Textbox", "Fields[0].StringValue", "Meldung");
+            Assert.Equal("Meldung", Scalar("SELECT Title FROM UNDA_Data_Publish_ListPage WHERE fk_UNDA_Data_Obj_id_List = @l AND fk_UNDA_Data_Obj_id_Page = @p", "@l", list, "@p", id));
+            Assert.Contains("<td>" + id + "</td><td>Meldung</td>", Get("PageContentList/Index?Id=" + list + "&webId=2&langId=0&caption=News"));
             using (var client = Client())
                 Assert.Contains("<h1 class=\"name\">Meldung</h1>", client.GetStringAsync("templates/contentproperty.aspx?Page_id=" + id + "&Lang=0").Result);
             Assert.Contains("\"IsSuccess\":false", Post("Data/CreateContentPage", "TemplatePageId", "999999", "ParentContentListId", "2901", "Title", "Meldung"));

@@ -167,14 +167,43 @@ namespace Tests
         }
 
         [Fact]
-        public void Publish_WritesTheSurveyPage_AndANewPublishedVersion()
+        public void Publish_WritesTheSurveyPage_AndANewPublishedVersion_WhichKeepsWhatWasPublished()
         {
+            string name = "Weiss nicht " + Guid.NewGuid().ToString("N").Substring(0, 6);
+            int answerId = NewId(Send(HttpMethod.Post, "api/Answers/InsertAnswer?languageId=0&surveyId=1", "{\"AnswerName\":\"" + name + "\",\"AnswerTypeId\":1}"));
+            Assert.True(Send(HttpMethod.Post, "api/Questions/AssignAnswers?questionId=2", "[" + answerId + "]").IsSuccessStatusCode);
             long versions = Convert.ToInt64(Scalar("SELECT COUNT(*) FROM SURVEY_Base_SurveyOnline WHERE fk_SURVEY_Base_Survey_id = 1"));
             Assert.Equal(HttpStatusCode.OK, Send(HttpMethod.Get, "SurveyGeneral/PublishSurvey?surveyId=1").StatusCode);
             Assert.Equal(versions + 1, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM SURVEY_Base_SurveyOnline WHERE fk_SURVEY_Base_Survey_id = 1")));
             string page = Send(HttpMethod.Get, "SurveyOnline/survey.html").Content.ReadAsStringAsync().Result;
             Assert.Contains("<h1>Kundenzufriedenheit</h1>", page);
             Assert.Contains("value=\"3\" /> sehr", page);
+            Assert.Contains(name, page);
+            long a = Convert.ToInt64(Scalar("SELECT MAX(SURVEY_Base_SurveyOnline_id) FROM SURVEY_Base_SurveyOnline"));
+
+            // version B: the question renamed, the answer deleted; A keeps both, and a result given to A is reported under A
+            Assert.Equal(HttpStatusCode.NoContent, Send(HttpMethod.Post, "api/Questions/UpdateQuestion?id=2&languageId=0", "{\"QuestionName\":\"Was fehlt Ihnen?\",\"QuestionTypeId\":3}").StatusCode);
+            Assert.True(Send(HttpMethod.Post, "api/Answers/DeleteAnswers", "[" + answerId + "]").IsSuccessStatusCode);
+            Assert.Equal(HttpStatusCode.OK, Send(HttpMethod.Get, "SurveyGeneral/PublishSurvey?surveyId=1").StatusCode);
+            long b = Convert.ToInt64(Scalar("SELECT MAX(SURVEY_Base_SurveyOnline_id) FROM SURVEY_Base_SurveyOnline"));
+            page = Send(HttpMethod.Get, "SurveyOnline/survey.html").Content.ReadAsStringAsync().Result;
+            Assert.Contains("Was fehlt Ihnen?", page);
+            Assert.DoesNotContain(name, page);
+            page = Send(HttpMethod.Get, "SurveyGeneral/GenerateSurveyOnline?id=" + a + "&languageId=0&surveyId=1&resultSummary=false").Content.ReadAsStringAsync().Result;
+            Assert.Contains("Was können wir besser machen?", page.Replace("&#246;", "ö"));
+            Assert.Contains(name, page);
+
+            int summary = Site.NewId("INSERT INTO SURVEY_Data_SurveyResultSummary (fk_SURVEY_Base_SurveyOnline_id, fk_SURVEY_Base_Survey_id, fk_SURVEY_Code_SurveyProgressState_id, fk_Language_id, Started_Date) VALUES (@a, 1, 2, 0, GETDATE())", "@a", a);
+            Scalar("INSERT INTO SURVEY_Data_SurveyResult (fk_SURVEY_Data_SurveyResultSummary_id, fk_SURVEY_Base_Question_id, fk_SURVEY_Base_Answer_id, SurveyValue, Answered_Date) VALUES (@s, 2, @x, '1', GETDATE())", "@s", summary, "@x", answerId);
+            Func<long, Dictionary<string, object>> reported = version => List("api/SurveyReportResults/Report?surveyOnlineId=" + version + "&langId=0")
+                .SelectMany(p => ((object[])p["Children"]).Cast<Dictionary<string, object>>()).Single(q => Convert.ToInt32(q["MainQuestionId"]) == 2);
+            var question = reported(a);
+            Assert.Equal("Was können wir besser machen?", question["Name"]);
+            Assert.Equal(1, Convert.ToInt32(((object[])question["Children"]).Cast<Dictionary<string, object>>().Single(x => (string)x["Name"] == name)["Persion"]));
+            question = reported(b);
+            Assert.Equal("Was fehlt Ihnen?", question["Name"]);
+            Assert.Equal(0, Convert.ToInt32(question["TotalPersonTakePart"]));
+            Assert.DoesNotContain(((object[])question["Children"]).Cast<Dictionary<string, object>>(), x => (string)x["Name"] == name);
         }
 
         [Fact]

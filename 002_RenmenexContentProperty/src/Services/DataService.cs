@@ -155,7 +155,7 @@ namespace Renmenex.ContentProperty.Services
         /// </summary>
         public List<PageContentItem> LoadContentPageListWithAllProperties(int objId, int clientId, int objClassId, int contactId, int languageId)
         {
-            return _dbConnection.Query<PageContentItem>(@"SELECT o.obj_id AS ObjId, o.objname AS PageName, COALESCE(l.ContentTitle, l.ContentName, lp.Title) AS Title,
+            return _dbConnection.Query<PageContentItem>(@"SELECT o.obj_id AS ObjId, o.objname AS PageName, COALESCE(NULLIF(l.ContentTitle, ''), NULLIF(l.ContentName, ''), lp.Title) AS Title,
  l.ContentName, l.ContentTitle, l.ContentIntroduction, l.ContentName AS ShortDesc, l.ContentIntroduction AS [Desc],
  COALESCE(p.Date_Content, lp.Date_Content, lp.Date_Created) AS PublishDate, p.Date_Content AS DateContent,
  COALESCE(p.Date_ValidFrom, lp.Date_ValidFrom) AS DateValidFrom, COALESCE(p.Date_ValidTo, lp.Date_ValidTo) AS DateValidTo,
