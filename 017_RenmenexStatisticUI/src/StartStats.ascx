@@ -15,7 +15,7 @@
     <span id="NotificationLabel" runat="server"></span> <asp:CheckBox ID="cboSwitch" runat="server" />
     <asp:Literal ID="lbNoticeTo" runat="server" /> <asp:TextBox ID="txtRecipients" runat="server" /><br />
     <asp:Button ID="btnGenerate" runat="server" Text="OK" ValidationGroup="StartStats" OnClick="btnGenerate_Click" />
-    <asp:Button ID="btnClose" runat="server" Text="X" CausesValidation="false" />
+    <asp:Button ID="btnClose" runat="server" Text="X" CausesValidation="false" OnClick="btnClose_Click" />
     <asp:Button ID="btnReset" runat="server" Text="Reset" CausesValidation="false" OnClick="btnReset_Click" />
 </fieldset>
 <div id="result" runat="server" visible="false">

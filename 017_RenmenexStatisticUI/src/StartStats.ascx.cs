@@ -253,6 +253,11 @@ namespace Renmenex.StatisticUI
             Response.Redirect("StartPage.aspx");
         }
 
+        protected void btnClose_Click(object sender, EventArgs e)
+        {
+            Response.Redirect("ListStats.aspx");
+        }
+
         private void loadOutputFiletype()
         {
             string n_sql = "exec udsp_STAT_Get_OutputFileType 1, "+UtilStat.GetLanguageID();

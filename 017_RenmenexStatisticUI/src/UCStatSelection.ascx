@@ -32,7 +32,7 @@
     <span id="lbNotification" runat="server"></span> <asp:CheckBox ID="cboSwitch" runat="server" />
     <asp:Literal ID="lbNoticeTo" runat="server" /> <asp:TextBox ID="txtRecipients" runat="server" /><br />
     <asp:Button ID="btnGenerate" runat="server" OnClick="btnGenerate_Click" />
-    <asp:Button ID="btnClose" runat="server" />
+    <asp:Button ID="btnClose" runat="server" OnClick="btnClose_Click" />
     <asp:Button ID="btnReset" runat="server" OnClick="btnReset_Click" />
 </fieldset>
 <asp:Literal ID="ltOutput" runat="server" />

@@ -356,6 +356,11 @@ public class StatSelection : UserControl {
         Response.Redirect("StartPage.aspx");
     }
 
+    protected void btnClose_Click(object sender, EventArgs e)
+    {
+        Response.Redirect("ListStats.aspx");
+    }
+
     #region Page Helper
 
     private void loadOutputFiletype()

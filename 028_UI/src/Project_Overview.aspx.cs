@@ -159,6 +159,12 @@ public class Project_Overview : System.Web.UI.Page
         ClearableDropDown.Items.Insert(1, new ListItem(CULabelling.getString("ClearableLabel"), "1"));
         ClearableDropDown.Items.Insert(2, new ListItem(CULabelling.getString("NoClearableLabel"), "0"));
 
+        // Status: the report's status codes, as employee_report offers them (9 all, 0 to 2 the single statuses)
+        StatusDropDown.Items.Insert(0, new ListItem(CULabelling.getString("AllLabel"), "9"));
+        StatusDropDown.Items.Insert(1, new ListItem(CULabelling.getString("ProvisionallyLabel"), "0"));
+        StatusDropDown.Items.Insert(2, new ListItem(CULabelling.getString("DefinitelyLabel"), "1"));
+        StatusDropDown.Items.Insert(3, new ListItem(CULabelling.getString("BookedLabel"), "2"));
+
         // Employe/Mitarbeiter -------------------------------------
         Renmenex.ContentUpdate.Users Users = new Renmenex.ContentUpdate.Users(true);
 

@@ -416,6 +416,7 @@ namespace Renmenex.Reporting.UI
             // instead of overwriting the source.
             Timeform.ReportId = "0";
             Timeform.FillFields(e.ToString());
+            leftContent.Update();
         }
 
         protected void ProjectSelected(object sender, object e)
@@ -443,6 +444,7 @@ namespace Renmenex.Reporting.UI
             Report r = new Report(e.ToString());
             subp.ProjectId = r.ProjectID.ToString();
             RightPanel.Update();
+            leftContent.Update();
         }
 
         protected void ReportSaved(object sender, object e)
@@ -467,6 +469,7 @@ namespace Renmenex.Reporting.UI
             SpesenProProjekt1.KundenId = exp.CustomerId.ToString();
             Expenseform.ExpenseId = e.ToString();
             RightPanel.Update();
+            leftContent.Update();
         }
 
         protected void CopyExpense(object sender, object e)
@@ -477,6 +480,7 @@ namespace Renmenex.Reporting.UI
             SpesenProProjekt1.KundenId = exp.CustomerId.ToString();
             Expenseform.FillFields(e.ToString());
             RightPanel.Update();
+            leftContent.Update();
         }
 
         protected void SaveExpense(object sender, object e)

@@ -53,7 +53,7 @@ CREATE TABLE IF NOT EXISTS AccountingOperation (
 -- An expense of a staff member for a customer's project (Expenses); its total is quantity * amount.
 CREATE TABLE IF NOT EXISTS EXPENSE (
     expense_id INTEGER PRIMARY KEY AUTOINCREMENT,
-    fk_cu_contact_id INT, username NVARCHAR(100), expense_date DATETIME, quantity MONEY, amount MONEY,
+    fk_cu_contact_id INT, username NVARCHAR(100), expense_date DATETIME, quantity INT, amount MONEY,
     description NVARCHAR(255), fk_expense_state_type_id INT, fk_company_id INT, fk_main_project_id INT,
     fk_sub_project_id INT, fk_service_type_id INT, fk_support_id INT, fk_responsibility_typ_id INT, profitable INT,
     stamp DATETIME, created DATETIME DEFAULT CURRENT_TIMESTAMP, created_uid INT, modified DATETIME, modified_uid INT

@@ -40,8 +40,13 @@ namespace Tests
             Definition(name);
             var client = Admin();
 
-            // StartStats: search the definitions by name, pick the row, give the title, on to the selection
+            // StartStats: Close, even without a title, leaves for the list of statistics
             string page = Html(client.GetAsync(Stat + "StartPage.aspx").Result);
+            var close = Post(client, Stat + "StartPage.aspx", page, "StartStats1$txtStatTitleStart", "", "StartStats1$btnClose", "X");
+            Assert.Equal(HttpStatusCode.Found, close.StatusCode);
+            Assert.EndsWith("/STAT/ListStats.aspx", close.Headers.Location.OriginalString);
+
+            // StartStats: search the definitions by name, pick the row, give the title, on to the selection
             page = Html(Post(client, Stat + "StartPage.aspx", page, "StartStats1$txtStatsName", name, "StartStats1$searchByName.x", "1", "StartStats1$searchByName.y", "1"));
             Assert.Contains(name, page);
             page = Html(Post(client, Stat + "StartPage.aspx", page, "__EVENTTARGET", "StartStats1$gvStatsDef", "__EVENTARGUMENT", "Select$0"));
@@ -99,6 +104,10 @@ namespace Tests
             page = Html(Post(client, Stat + "StartPage.aspx?statid=" + statId, page, "StatSelection1$btnGenerate", "Erstellen"));
             Assert.Contains("popupWindow('Die Statistik läuft bereits.')", page);
             Assert.Equal(DBNull.Value, Scalar("SELECT Date_Start FROM STAT_Data_Statistic WHERE STAT_Data_Statistic_Id = @s", new SqlParameter("@s", statId)));
+            // its selection's Close leaves for the list of statistics
+            var close = Post(client, Stat + "StartPage.aspx?statid=" + statId, page, "StatSelection1$btnClose", "Schliessen");
+            Assert.Equal(HttpStatusCode.Found, close.StatusCode);
+            Assert.EndsWith("/STAT/ListStats.aspx", close.Headers.Location.OriginalString);
 
             // the running list shows it; GetUnzip finds no file for it, nor for a statid that is no number
             Assert.Contains("<td>" + statId + "</td>", Html(client.GetAsync(Stat + "ListStats.aspx").Result));

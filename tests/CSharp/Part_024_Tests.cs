@@ -145,13 +145,12 @@ namespace Tests
         public void NewsletterOrdererBecomesAContactAndIsMailedTheConfirmation()
         {
             string mail = Unique("vera") + "@example.com";
+            Func<HttpClient, object> order = client => new { LanguageId = 0, OrderNr = NewOrderNumber(client), PaymentID = 2, TotalCosts = 38.6,
+                TotalProductsValue = 29.5, differentAddress = false, TaxesByGroup = new object[0], ShippingAddress = Address(mail),
+                Products = new[] { new { ProductId = 2, Quantity = 1, Price = 29.5, Total = 29.5, ProductName = "Newsletter-Praxis" } } };
             using (var client = Site.Client())
             {
-                int number = NewOrderNumber(client);
-                var dto = new { LanguageId = 0, OrderNr = number, PaymentID = 2, TotalCosts = 38.6, TotalProductsValue = 29.5, differentAddress = false,
-                    TaxesByGroup = new object[0], ShippingAddress = Address(mail),
-                    Products = new[] { new { ProductId = 2, Quantity = 1, Price = 29.5, Total = 29.5, ProductName = "Newsletter-Praxis" } } };
-                var answer = SaveWithNewContact(client, dto);
+                var answer = SaveWithNewContact(client, order(client));
                 Assert.Equal(HttpStatusCode.OK, answer.StatusCode);
                 Assert.Equal("", answer.Content.ReadAsStringAsync().Result);
             }
@@ -161,6 +160,15 @@ namespace Tests
                 new SqlParameter("m", mail)));
             Assert.Contains("Vielen Dank", body);
             Assert.Contains("<td>Newsletter-Praxis</td><td>1</td><td>29.50</td>", body);
+
+            // a second order under that e-mail makes no contact: it is the order of the customer's login
+            using (var client = Site.Client())
+            {
+                Assert.Equal(HttpStatusCode.OK, SaveWithNewContact(client, order(client)).StatusCode);
+                Assert.StartsWith("{\"ContactId\":" + contactId + ",", Call(client, "LoginHandler.ashx", "email", mail, "password", "geheim"));
+            }
+            Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM NL_CONTACT WHERE email = @m", new SqlParameter("m", mail))));
+            Assert.Equal(2L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM SHOP_ORDER WHERE contact_id = @c", new SqlParameter("c", contactId))));
         }
 
         [Fact]

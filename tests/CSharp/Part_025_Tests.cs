@@ -198,8 +198,13 @@ namespace Tests
             Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM NL_CONTACT_CATEGORIES_TOPICS WHERE fk_contact_id = @id AND fk_categories_topics_id = 1 AND checked = 1",
                 new SqlParameter("id", id))));
 
+            // the same e-mail again is that contact, subscribed once; a deleted contact's e-mail makes a new one, not asked
             address.subscribeToNewsletter = false;
+            Assert.Equal(id, address.SaveOrderNLContact("anders", 0));
+            Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM NL_CONTACT_CATEGORIES_TOPICS WHERE fk_contact_id = @id", new SqlParameter("id", id))));
+            Scalar("UPDATE NL_CONTACT SET fk_contactstatus_id = 99 WHERE contact_id = @id", new SqlParameter("id", id));
             var other = address.SaveOrderNLContact("geheim", 0);
+            Assert.NotEqual(id, other);
             Assert.Equal(0L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM NL_CONTACT_CATEGORIES_TOPICS WHERE fk_contact_id = @id", new SqlParameter("id", other))));
         }
 

@@ -45,11 +45,13 @@ namespace Tests
             b.Post(url, "ProjekteDropDown", project.ToString(), "__EVENTTARGET", "ProjekteDropDown");
             Assert.Contains("<option value=\"" + sub + "\">Analyse</option>", b.Page);
 
-            b.Post(url, "SubProjekteDropDown", sub.ToString(), "FromCheckBox", "on", "DatumTextBox", "01.01.2026", "GenerateButton", "x");
+            // a chosen status; the duration ticked without hours is sent as 0
+            Assert.Contains("<option value=\"1\">Definitiv</option>", b.Page);
+            b.Post(url, "SubProjekteDropDown", sub.ToString(), "StatusDropDown", "1", "ProjectDurationCheckBox", "on", "FromCheckBox", "on", "DatumTextBox", "01.01.2026", "GenerateButton", "x");
             Assert.Equal(HttpStatusCode.Redirect, b.Last.StatusCode);
             string location = b.Last.Headers.Location.OriginalString;
             Assert.StartsWith("/ContentUpdate/tool/Reports/showreport.aspx?report=re_reportlist&", location);
-            Assert.Contains("&company_id=" + company + "&project=" + project + "&subproject=" + sub + "&", location);
+            Assert.Contains("&company_id=" + company + "&project=" + project + "&subproject=" + sub + "&clearable=9&status=1&duration=0&", location);
             Assert.EndsWith("&von=01.01.2026", location);
         }
 

@@ -83,6 +83,20 @@ namespace Tests
                 return delta;
             }
 
+            /// <summary>The name of the icon (EditButton, CopyButton) of the first row of a day overview that shows text.</summary>
+            public string Icon(string text, string icon)
+            {
+                foreach (Match row in Regex.Matches(Page, "<tr[^>]*>(.*?)</tr>", RegexOptions.Singleline))
+                    if (row.Value.Contains(text)) return Regex.Match(row.Value, "name=\"([^\"]+\\$" + icon + ")\"").Groups[1].Value;
+                return null;
+            }
+
+            /// <summary>A click on an image button inside an UpdatePanel: the update panel that it names answers.</summary>
+            public string Click(string url, string panel, string button)
+            {
+                return Async(url, "ScriptManager1", panel, button, button + ".x", "3", button + ".y", "3");
+            }
+
             private void Replace(string panel, string content)
             {
                 string open = "<div id=\"" + panel + "\">";
@@ -95,7 +109,7 @@ namespace Tests
                 Page = Page.Substring(0, start) + content + Page.Substring(pos - 6);
             }
 
-            /// <summary>What a browser posts from the page: its inputs and the selected options (no buttons), with changes.</summary>
+            /// <summary>What a browser posts from the page: its inputs, text areas and the selected options (no buttons), with changes.</summary>
             public Dictionary<string, string> Form(params string[] changes)
             {
                 var fields = new Dictionary<string, string>();
@@ -112,6 +126,8 @@ namespace Tests
                     if (!selected.Success) selected = Regex.Match(m.Groups[2].Value, "<option value=\"([^\"]*)\"");
                     if (selected.Success) fields[m.Groups[1].Value] = WebUtility.HtmlDecode(selected.Groups[1].Value);
                 }
+                foreach (Match m in Regex.Matches(Page ?? "", "<textarea[^>]*name=\"([^\"]+)\"[^>]*>\n?(.*?)</textarea>", RegexOptions.Singleline))
+                    fields[m.Groups[1].Value] = WebUtility.HtmlDecode(m.Groups[2].Value);
                 for (int i = 0; i + 1 < changes.Length; i += 2) fields[changes[i]] = changes[i + 1];
                 return fields;
             }
@@ -139,6 +155,21 @@ namespace Tests
             Assert.Equal((long)c[2], Convert.ToInt64(ScalarP("SELECT fk_sub_project_id FROM REPORT WHERE fk_company_id = @p0", c[0])));
             Assert.Contains("<td>08:00<br />09:30</td><td>" + name + "<br />" + name + " Projekt</td>", b.Page);
             Assert.Contains("<td>Konzept besprochen</td><td>01:30</td>", b.Page);
+
+            // its edit icon: the asynchronous answer carries the form filled; the text alone is changed and saved
+            string delta = b.Click("Leistungserfassung.aspx", "BottomPanel", b.Icon(name, "EditButton"));
+            Assert.Contains("|updatePanel|leftContent|", delta);
+            Assert.Contains("value=\"08:00\" maxlength=\"5\" name=\"Timeform$TimeFromTextBox\"", delta);
+            Assert.Contains("Konzept besprochen</textarea>", delta);
+            b.Async("Leistungserfassung.aspx", "ScriptManager1", "leftContent", "Timeform$SaveButton", "Timeform$ReportTextBox", "Konzept abgenommen");
+            Assert.Equal("1|90|" + c[1] + "|" + c[2] + "|" + c[3], ScalarP("SELECT COUNT(*) || '|' || MAX(duration) || '|' || MAX(fk_main_project_id) || '|' || MAX(fk_sub_project_id) || '|' || MAX(fk_service_type_id) " +
+                "FROM REPORT WHERE fk_company_id = @p0 AND reporttext = 'Konzept abgenommen'", c[0]));
+
+            // its copy icon: customer, project and text without the times, saved as a second entry
+            delta = b.Click("Leistungserfassung.aspx", "BottomPanel", b.Icon(name, "CopyButton"));
+            Assert.Contains("name=\"Timeform$CompanySuggestionBox$HiddenIdentity\" value=\"" + c[0] + "\"", delta);
+            b.Async("Leistungserfassung.aspx", "ScriptManager1", "leftContent", "Timeform$SaveButton", "Timeform$TimeFromTextBox", "10:00", "Timeform$TimeToTextBox", "11:00");
+            Assert.Equal(60L, Convert.ToInt64(ScalarP("SELECT duration FROM REPORT WHERE fk_company_id = @p0 AND reporttext = 'Konzept abgenommen' AND duration <> 90", c[0])));
         }
 
         [Fact]
@@ -153,10 +184,25 @@ namespace Tests
             b.Async("Leistungserfassung.aspx", "ScriptManager1", "leftContent", "Expenseform$CompanySuggestionBox$HiddenIdentity",
                 "Expenseform$CompanySuggestionBox$AutocompleteTextBox", name, "Expenseform$CompanySuggestionBox$HiddenIdentity", "provoke value");
             b.Async("Leistungserfassung.aspx", "ScriptManager1", "leftContent", "Expenseform$SaveButton",
-                "Expenseform$QuantityTextBox", "2", "Expenseform$AmountTextBox", "12.50", "Expenseform$DescriptionTextBox", "Bahnfahrt");
+                "Expenseform$QuantityTextBox", "2", "Expenseform$AmountTextBox", "12.50", "Expenseform$DescriptionTextBox", "Bahnfahrt", "Expenseform$StatusDropDown", "1");
             Assert.Equal(25.0, Convert.ToDouble(ScalarP("SELECT quantity * amount FROM EXPENSE WHERE fk_company_id = @p0 AND description = 'Bahnfahrt'", c[0])));
             Assert.Equal((long)c[1], Convert.ToInt64(ScalarP("SELECT fk_main_project_id FROM EXPENSE WHERE fk_company_id = @p0", c[0])));
             Assert.Contains("<td>" + name + "</td><td>" + name + " Projekt</td><td>Bahnfahrt</td>", b.Page);
+
+            // its edit icon: the asynchronous answer carries the form filled; the amount alone is changed and saved
+            string delta = b.Click("Leistungserfassung.aspx", "BottomPanel", b.Icon(name, "EditButton"));
+            Assert.Contains("|updatePanel|leftContent|", delta);
+            Assert.Contains("value=\"2\" name=\"Expenseform$QuantityTextBox\"", delta);
+            Assert.Contains("value=\"12.50\" name=\"Expenseform$AmountTextBox\"", delta);
+            b.Async("Leistungserfassung.aspx", "ScriptManager1", "leftContent", "Expenseform$SaveButton", "Expenseform$AmountTextBox", "14.00");
+            Assert.Equal("1|2|14|" + c[0] + "|" + c[1], ScalarP("SELECT COUNT(*) || '|' || MAX(quantity) || '|' || MAX(amount) || '|' || MAX(fk_company_id) || '|' || MAX(fk_main_project_id) " +
+                "FROM EXPENSE WHERE fk_company_id = @p0 AND description = 'Bahnfahrt'", c[0]));
+
+            // its copy icon: the values again, saved as a second expense
+            delta = b.Click("Leistungserfassung.aspx", "BottomPanel", b.Icon(name, "CopyButton"));
+            Assert.Contains("value=\"14.00\" name=\"Expenseform$AmountTextBox\"", delta);
+            b.Async("Leistungserfassung.aspx", "ScriptManager1", "leftContent", "Expenseform$SaveButton", "Expenseform$DescriptionTextBox", "Rückfahrt");
+            Assert.Equal(28.0, Convert.ToDouble(ScalarP("SELECT quantity * amount FROM EXPENSE WHERE fk_company_id = @p0 AND description = 'Rückfahrt'", c[0])));
         }
 
         [Fact]

@@ -85,6 +85,18 @@ namespace Tests
                 Assert.Equal("Testartikel " + nr, Convert.ToString(Scalar("SELECT description1 FROM SHOP_PRODUCTDESCRIPTION WHERE product_id = @id AND language_id = 0",
                     new SqlParameter("id", id))));
 
+                // the article opened, New empties the form: the next Save makes a second article and leaves it as it was
+                string opened = Shop + "ProductAdmin.aspx?prod_id=" + id + "&obj_id=2";
+                page = Html(client.GetAsync(opened).Result);
+                Assert.Contains("value=\"" + nr + "\"", page);
+                page = Post(client, opened, page, "ArticleAdminControl$NewButton", "Neu");
+                Assert.DoesNotContain("value=\"" + nr + "\"", page);
+                string second = Unique("T-", 6);
+                Post(client, opened, page, "ArticleAdminControl$ArtNrTextBox", second, "ArticleAdminControl$PriceTextBox", "7",
+                    "ArticleAdminControl$TitleTextBox", "Zweitartikel", "ArticleAdminControl$SaveButton", "Speichern");
+                Assert.Equal(nr + "|12.5", Convert.ToString(Scalar("SELECT productNr || '|' || price FROM SHOP_PRODUCT WHERE product_id = @id", new SqlParameter("id", id))));
+                Assert.NotEqual(id, Convert.ToInt32(Scalar("SELECT product_id FROM SHOP_PRODUCT WHERE productNr = @nr", new SqlParameter("nr", second))));
+
                 // an article number nobody has
                 page = Html(client.GetAsync(url).Result);
                 page = Post(client, url, page, "ArticleAdminControl$ArtNrTextBox", Unique("X-", 6),

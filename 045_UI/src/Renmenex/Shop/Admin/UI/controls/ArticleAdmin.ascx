@@ -47,7 +47,7 @@ function CreateProductFileWindow(prodId, linkId) { var e = newEntry('CreateNewPr
 <asp:Button ID="CancelButton" runat="server" OnClick="CancelButton_Click" CausesValidation="false" />
 <asp:Button ID="DeleteButton" runat="server" OnClick="DeleteButton_Click" CausesValidation="false" />
 <asp:Button ID="SearchButton" runat="server" OnClick="SearchButton_Click" CausesValidation="false" />
-<asp:Button ID="NewButton" runat="server" CausesValidation="false" />
+<asp:Button ID="NewButton" runat="server" OnClick="CancelButton_Click" CausesValidation="false" />
 <div id="CategoriesPopUp" runat="server" visible="false" class="popup">
     <asp:Literal ID="CategoriesPopupTitleLiteral" runat="server" /> <asp:ImageButton ID="CategoriesClose" runat="server" ImageUrl="~/tool/img/close.gif" OnClick="ClosePopup_Click" CausesValidation="false" />
     <shop:CategoryOverview ID="CatC" runat="server" />
