@@ -700,8 +700,12 @@ INSERT INTO NL_SEX (sex_id, fk_language_id, sex, sex_abbr, fk_sexidentifier_id) 
 INSERT INTO NL_COUNTRY (country_id, fk_language_id, country, country_code, ISOA2, ISOA3, position) VALUES
     (1, 0, 'Schweiz', 'CH', 'CH', 'CHE', 2), (1, 3, 'Switzerland', 'CH', 'CH', 'CHE', 2),
     (2, 0, 'Deutschland', 'DE', 'DE', 'DEU', 1), (2, 3, 'Germany', 'DE', 'DE', 'DEU', 1);
+-- the statuses the code sets, read in the rows' order (036 ContactStates): the address editor's default, its third
+-- entry (AddressControl SelectedIndex = 2), is the active status 3
 INSERT INTO NL_CONTACTSTATUS (contactstatus_id, fk_language_id, contactstatus) VALUES
+    (200, 0, 'Ersetzt'), (200, 3, 'Replaced'),
     (2, 0, 'Bestätigung ausstehend'), (2, 3, 'Confirmation pending'), (3, 0, 'Aktiv'), (3, 3, 'Active'),
+    (9, 0, 'Abgemeldet (vom Kontakt)'), (9, 3, 'Unsubscribed (by the contact)'),
     (10, 0, 'Abgemeldet'), (10, 3, 'Unsubscribed');
 INSERT INTO NL_MailFormat (mailformat_id, mailformat) VALUES (1, 'HTML'), (2, 'Text');
 INSERT INTO NL_MEDIA (media_id, media, position) VALUES (1, 'E-Mail', 1), (2, 'Post', 2);

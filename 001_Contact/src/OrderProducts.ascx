@@ -89,8 +89,8 @@
 <div id="SearchResultGridDiv" runat="server" visible="false">
 <asp:GridView ID="SearchResultGrid" runat="server" AutoGenerateColumns="false" AllowSorting="true" OnRowCommand="SearchResultGrid_RowCommand" OnRowDataBound="SearchResultGrid_RowDataBound" OnSorting="SearchResultGrid_Sorting">
     <Columns>
-        <asp:BoundField DataField="Nr" SortExpression="Nr" />
-        <asp:BoundField DataField="Description1" SortExpression="Description1" />
+        <asp:BoundField DataField="Nr" SortExpression="0 productNr Ascending" />
+        <asp:BoundField DataField="Description1" SortExpression="1 description1 Ascending" />
         <asp:BoundField DataField="PriceFormat" />
         <asp:TemplateField><ItemTemplate><asp:ImageButton ID="SelectButton" runat="server" CommandName="AddProduct" AlternateText="+" /></ItemTemplate></asp:TemplateField>
     </Columns>

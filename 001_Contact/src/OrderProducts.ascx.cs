@@ -742,6 +742,7 @@ public partial class OrderProductsEditor : System.Web.UI.UserControl
 
     protected void SearchResultGrid_RowCommand(object sender, GridViewCommandEventArgs e)
     {
+        if (e.CommandName != "AddProduct") return;
         SearchResultGrid.SelectedIndex  = int.Parse(e.CommandArgument.ToString());
 
         int status = 1;

@@ -7,7 +7,8 @@
     OnSelectedIndexChanged="ProductGrid_SelectedIndexChanged" OnPageIndexChanging="ProductGrid_PageIndexChanging" OnRowDeleting="ProductGrid_RowDeleting">
     <Columns>
         <asp:BoundField DataField="Nr" ReadOnly="true" />
-        <asp:BoundField DataField="Quantity" ReadOnly="true" />
+        <asp:TemplateField><ItemTemplate><%# Eval("Quantity") %></ItemTemplate>
+            <EditItemTemplate><asp:TextBox ID="QuantityTextBox" runat="server" Text='<%# Eval("Quantity") %>' /></EditItemTemplate></asp:TemplateField>
         <asp:TemplateField><ItemTemplate><%# Eval("Description1") %> <asp:Image ID="CommentImage" runat="server" /></ItemTemplate></asp:TemplateField>
         <asp:TemplateField>
             <ItemTemplate><%# Eval("Serial") %> <%# Eval("Licence") %> <%# Eval("Comment") %></ItemTemplate>

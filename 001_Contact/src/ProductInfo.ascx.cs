@@ -185,6 +185,8 @@ public partial class Activity_infocontrols_ProductInfo : System.Web.UI.UserContr
 
         OrderProduct Product = new OrderProduct();
         Product.ID = int.Parse(ProductGrid.SelectedValue.ToString());
+        Product.ProductID = Convert.ToInt32(ProductGrid.SelectedDataKey.Values[1]);
+        Product.Load();
         Product.Comment = ((TextBox)GridRow.FindControl("ProductCommentTextBox")).Text;
         Product.Serial = ((TextBox)GridRow.FindControl("ProductSerialTextBox")).Text;
         Product.Licence = ((TextBox)GridRow.FindControl("ProductLicenceTextBox")).Text;

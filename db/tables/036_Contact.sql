@@ -2,14 +2,15 @@
 -- notification queue, names as the code spells them (Contact.fillFields/fillParams, Address, Utility,
 -- CategoriesTopics, SubscriptionNotification).
 -- NL_CONTACT: fk_contactstatus_id < 11 is an active contact (3 opted in, 2 waiting for confirmation,
--- 9/10 unsubscribed, 200 replaced, 99+ deleted); partner and test_recipient are read with Convert.ToBoolean.
+-- 9/10 unsubscribed, 200 replaced, 99+ deleted); partner and test_recipient are read with Convert.ToBoolean;
+-- date_of_birth is the text the editor gives (036 sends and reads it as NVarChar).
 CREATE TABLE IF NOT EXISTS NL_CONTACT (
     contact_id INTEGER PRIMARY KEY AUTOINCREMENT,
     fk_title_id INT DEFAULT 0, firstname NVARCHAR(50), surname NVARCHAR(50), middlename NVARCHAR(50),
     fk_salutation_id INT DEFAULT 0, fk_salutationLong_id INT DEFAULT 0,
     address_1 NVARCHAR(100), address_2 NVARCHAR(100), postbox NVARCHAR(50), postalcode NVARCHAR(20), city NVARCHAR(50),
     region NVARCHAR(50), fk_region_id INT DEFAULT 0, district NVARCHAR(50), fk_district_id INT DEFAULT 0,
-    countrycode NVARCHAR(10), email NVARCHAR(100) COLLATE NOCASE, email2 NVARCHAR(100), date_of_birth DATETIME,
+    countrycode NVARCHAR(10), email NVARCHAR(100) COLLATE NOCASE, email2 NVARCHAR(100), date_of_birth NVARCHAR(50),
     fk_sex_id INT DEFAULT 0, fk_maritalstatus_id INT DEFAULT 0, fk_language_id INT DEFAULT 0,
     username NVARCHAR(100), password NVARCHAR(50), code NVARCHAR(50),
     phone NVARCHAR(50), phone_company NVARCHAR(50), phone3 NVARCHAR(50), phone4 NVARCHAR(50), phone5 NVARCHAR(50),
@@ -38,7 +39,7 @@ CREATE TABLE IF NOT EXISTS _CUB_log_NL_CONTACT (
     fk_title_id INT, firstname NVARCHAR(50), surname NVARCHAR(50), middlename NVARCHAR(50), fk_salutation_id INT,
     fk_salutationLong_id INT, address_1 NVARCHAR(100), address_2 NVARCHAR(100), postbox NVARCHAR(50),
     postalcode NVARCHAR(20), city NVARCHAR(50), region NVARCHAR(50), fk_region_id INT, district NVARCHAR(50),
-    fk_district_id INT, countrycode NVARCHAR(10), email NVARCHAR(100), email2 NVARCHAR(100), date_of_birth DATETIME,
+    fk_district_id INT, countrycode NVARCHAR(10), email NVARCHAR(100), email2 NVARCHAR(100), date_of_birth NVARCHAR(50),
     fk_sex_id INT, fk_maritalstatus_id INT, fk_language_id INT, username NVARCHAR(100), password NVARCHAR(50),
     code NVARCHAR(50), phone NVARCHAR(50), phone_company NVARCHAR(50), phone3 NVARCHAR(50), phone4 NVARCHAR(50),
     phone5 NVARCHAR(50), fax NVARCHAR(50), mobile NVARCHAR(50), web NVARCHAR(100), web2 NVARCHAR(100),

@@ -167,7 +167,7 @@ namespace Tests
         }
 
         [Fact]
-        public void DocumentIsAddedOnTheInfoTabAndACancelAddsNone()
+        public void DocumentIsAddedEditedAndDeletedOnTheInfoTabAndACancelAddsNone()
         {
             int contact = Register(1, "Dokumentiert", "1");
             string url = Address + "Info.aspx?page_ID=10171&ContactID=" + contact;
@@ -185,6 +185,23 @@ namespace Tests
                     part + "$SaveButton", "x"))).Result.StatusCode);
                 Assert.Equal(1, Number("SELECT COUNT(*) FROM CR_DOCUMENT WHERE fk_contact_id = @c", "@c", contact));
                 Assert.Contains("Mietvertrag", Regex.Match(Text(client.GetAsync(url).Result), "id=\"" + part + "_ContentGrid\".*?</table>", RegexOptions.Singleline).Value);
+
+                // edited twice: still one document, listed once; deleted, the tab still opens
+                for (int i = 2; i <= 3; i++)
+                {
+                    page = Text(client.GetAsync(url).Result);
+                    string edit = Regex.Match(page, "name=\"([^\"]+SelectButton)\"").Groups[1].Value;
+                    form = Text(client.PostAsync(url, new FormUrlEncodedContent(Form(page, edit + ".x", "1", edit + ".y", "1"))).Result);
+                    client.PostAsync(url, new FormUrlEncodedContent(Form(form, "titel", "Mietvertrag " + i, "datum", "01.02.2026", part + "$SaveButton", "x"))).Wait();
+                }
+                Assert.Equal(1, Number("SELECT COUNT(*) FROM CR_DOCUMENT WHERE fk_contact_id = @c", "@c", contact));
+                page = Text(client.GetAsync(url).Result);
+                Assert.Single(Regex.Matches(page, "Mietvertrag 3"));
+                string delete = Regex.Match(page, "name=\"([^\"]+DeleteButton)\"").Groups[1].Value;
+                string asked = Text(client.PostAsync(url, new FormUrlEncodedContent(Form(page, delete + ".x", "1", delete + ".y", "1"))).Result);
+                client.PostAsync(url, new FormUrlEncodedContent(Form(asked, part + "$DeleteDeleteButton", "OK"))).Wait();
+                Assert.Equal(0, Number("SELECT COUNT(*) FROM CR_DOCUMENT WHERE fk_contact_id = @c", "@c", contact));
+                Assert.DoesNotContain("Mietvertrag", Text(client.GetAsync(url).Result));
             }
         }
 

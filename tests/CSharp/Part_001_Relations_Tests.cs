@@ -70,7 +70,12 @@ namespace Tests
                 Assert.DoesNotContain("SelectButton", Html(client.PostAsync(Activities + "2", new FormUrlEncodedContent(f)).Result));
 
                 f[o + "ArtNrSearchTextBox"] = "";
+                f = Fields(Html(client.PostAsync(Activities + "2", new FormUrlEncodedContent(f)).Result));
+                // a click on the number's header sorts the found products the other way
+                f["__EVENTTARGET"] = o + "SearchResultGrid";
+                f["__EVENTARGUMENT"] = "Sort$0 productNr Ascending";
                 string found = Html(client.PostAsync(Activities + "2", new FormUrlEncodedContent(f)).Result);
+                Assert.Matches("<td>K-100</td><td>Redaktionskurs</td>.*<td>B-100</td>", found.Replace("\n", ""));
                 string select = Regex.Match(found, "<td>B-200</td>.*?name=\"([^\"]+SelectButton)\"").Groups[1].Value;
                 f = Fields(found);
                 f[select + ".x"] = "1";
@@ -82,7 +87,20 @@ namespace Tests
                 Assert.Equal(HttpStatusCode.Redirect, client.PostAsync(Activities + "2", new FormUrlEncodedContent(f)).Result.StatusCode);
                 Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT o.status FROM SHOP_ORDER o JOIN SHOP_ORDER_PRODUCT p ON p.order_id = o.order_id " +
                     "WHERE p.serial = @s AND o.contact_id = 101 AND p.price = 29.5", "@s", serial)));
-                Assert.Contains(serial, Html(client.GetAsync(Activities + "2").Result));
+                string listed = Html(client.GetAsync(Activities + "2").Result);
+                Assert.Contains(serial, listed);
+
+                // the product's quantity edited in the list: price and totals of the product for it
+                f = Fields(listed);
+                f["__EVENTTARGET"] = "ProductOverview1$ProductGrid";
+                f["__EVENTARGUMENT"] = Regex.Match(listed, serial + ".*?(Edit\\$\\d+)", RegexOptions.Singleline).Groups[1].Value;
+                string edited = Html(client.PostAsync(Activities + "2", new FormUrlEncodedContent(f)).Result);
+                f = Fields(edited);
+                f[Regex.Match(edited, "name=\"([^\"]+QuantityTextBox)\"").Groups[1].Value] = "3";
+                f["__EVENTTARGET"] = Regex.Match(edited, "__doPostBack\\(&#39;([^&]+)&#39;,&#39;&#39;\\)\">Update").Groups[1].Value;
+                f["__EVENTARGUMENT"] = "";
+                Html(client.PostAsync(Activities + "2", new FormUrlEncodedContent(f)).Result);
+                Assert.Equal(88.5, Convert.ToDouble(Scalar("SELECT total FROM SHOP_ORDER_PRODUCT WHERE serial = @s AND quantity = 3 AND price = 29.5", "@s", serial)));
             }
         }
 

@@ -19,8 +19,8 @@ namespace Tests
         {
             using (var client = Admin())
             {
-                var found = PostBack(client, Editor, "AddressControl1$txbSurName", "Kontaktova",
-                    "AddressControl1$ddlContactStatus", "3", "AddressControl1$butSearch", "");
+                // the editor's default status (active, 3)
+                var found = PostBack(client, Editor, "AddressControl1$txbSurName", "Kontaktova", "AddressControl1$butSearch", "");
                 Assert.Equal(HttpStatusCode.OK, found.StatusCode);
                 string list = Regex.Match(found.Content.ReadAsStringAsync().Result, "id=\"AddressControl1_PeopleGrid\".*?</table>", RegexOptions.Singleline).Value;
                 Assert.Contains("address.aspx?ContactID=101", list);
@@ -43,6 +43,29 @@ namespace Tests
                 Assert.Equal("/ContentUpdate/tool/address/address.aspx?ContactID=101", saved.Headers.Location.OriginalString);
                 Assert.Equal("Spiez", Scalar("SELECT city FROM NL_CONTACT WHERE contact_id = 101"));
                 Assert.Equal("3700", Scalar("SELECT postalcode FROM NL_CONTACT WHERE contact_id = 101"));
+
+                // the date of birth as it was entered, saved twice more
+                PostBack(client, Editor + "?ContactID=101", "AddressControl1$txbDateOfBirth", "12.03.1980", "AddressControl1$butSave", "");
+                for (int i = 0; i < 2; i++) PostBack(client, Editor + "?ContactID=101", "AddressControl1$butSave", "");
+                Assert.Matches("value=\"12.03.1980\" name=\"AddressControl1\\$txbDateOfBirth\"", client.GetAsync(Editor + "?ContactID=101").Result.Content.ReadAsStringAsync().Result);
+            }
+        }
+
+        [Fact]
+        public void CancelEmptiesTheEditorAndNewOpensItEmptyForAnActiveContact()
+        {
+            using (var client = Admin())
+            {
+                string cancelled = Html(PostBack(client, Editor + "?ContactID=101", "AddressControl1$butClear", ""));
+                Assert.Contains("name=\"AddressControl1$txbSurName\"", cancelled);
+                Assert.DoesNotContain("Kontaktova", cancelled);
+
+                var opened = PostBack(client, Editor + "?ContactID=101", "AddressControl1$butNew", "");
+                Assert.Equal("/ContentUpdate/tool/address/address.aspx?ct=1", opened.Headers.Location.OriginalString);
+                string email = Unique("neu") + "@example.com";
+                var saved = PostBack(client, Editor + "?ct=1", "AddressControl1$txbSurName", "Neumann", "AddressControl1$txbEmail", email, "AddressControl1$butSave", "");
+                Assert.Equal(HttpStatusCode.Redirect, saved.StatusCode);
+                Assert.Equal("3", System.Convert.ToString(Scalar("SELECT fk_contactstatus_id FROM NL_CONTACT WHERE email = @e", "@e", email)));
             }
         }
 
@@ -85,6 +108,26 @@ namespace Tests
                 var empty = PostBack(client, search, "SearchButton", "");
                 Assert.Equal(HttpStatusCode.OK, empty.StatusCode);
                 Assert.Contains("Bitte mindestens ein Suchfeld ausfüllen.", empty.Content.ReadAsStringAsync().Result);
+            }
+        }
+
+        [Fact]
+        public void ProductCategorySearchListsProductsByNameAndSortsThemByAHeaderClick()
+        {
+            using (var client = Admin())
+            {
+                const string url = "ContentUpdate/tool/address/ProductCategoriesSearch.aspx", p = "ProductCategoriesSearchControl1$";
+                string page = Html(PostBack(client, url, p + "ViewPart1NextButton", "weiter"));
+                var f = Fields(page);
+                f[p + "NewImageButton.x"] = "1";
+                f[p + "NewImageButton.y"] = "1";
+                f = Fields(Html(client.PostAsync(url, new FormUrlEncodedContent(f)).Result));
+                f[p + "ProductSearchButton"] = "x";
+                f = Fields(Html(client.PostAsync(url, new FormUrlEncodedContent(f)).Result));
+                f["__EVENTTARGET"] = p + "SearchResultGrid";
+                f["__EVENTARGUMENT"] = "Sort$0 productNr Ascending";
+                string sorted = Html(client.PostAsync(url, new FormUrlEncodedContent(f)).Result).Replace("\n", "");
+                Assert.Matches("<td>K-100</td><td>Redaktionskurs</td>.*<td>B-100</td><td>Handbuch Redaktion</td>", sorted);
             }
         }
     }

@@ -2659,6 +2659,11 @@ namespace Renmenex.Contact.UI.Address.controls
             clearContent();
         }
 
+        private void butNew_Click(object sender, System.EventArgs e)
+        {
+            Response.Redirect("address.aspx?ct=" + txbContactType.Text);
+        }
+
         private void pnlImgSearchClear(object sender, System.Web.UI.ImageClickEventArgs e)
         {
             SearchPanelVisible(false);
@@ -3138,6 +3143,8 @@ namespace Renmenex.Contact.UI.Address.controls
             this.imbPersonTypeB.Click += new ImageClickEventHandler(imbType_CA_Click);
             this.imbCompanyTypeB.Click += new ImageClickEventHandler(imbType_FA_Click);
             this.imbCompanyTypeA.Click += new ImageClickEventHandler(imbType_FA_Click);
+            this.butNew.Click += new EventHandler(butNew_Click);
+            this.butClear.Click += new EventHandler(SearchPanelClear);
 
             this.imbSurName.Click += new ImageClickEventHandler(imgSearch);
             this.imbFirstName.Click += new ImageClickEventHandler(imgSearch);

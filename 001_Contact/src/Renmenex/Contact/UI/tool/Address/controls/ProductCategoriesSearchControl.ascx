@@ -27,7 +27,7 @@
 <h3 id="ProductHeaderItem" runat="server"></h3>
 <div id="NewOrder" runat="server"><asp:ImageButton ID="NewImageButton" runat="server" OnClick="NewImageButton_Click" /></div>
 <div id="OrderPanel" runat="server"><div id="OrderProductPanel" runat="server">
-<asp:GridView ID="ProductGrid" runat="server" AutoGenerateColumns="false" OnRowDeleting="ProductGrid_RowDeleting"><Columns><asp:CommandField ShowDeleteButton="true" /><asp:BoundField DataField="Nr" /><asp:BoundField DataField="ManufacturerName" /><asp:BoundField DataField="PriceFormat" /></Columns></asp:GridView>
+<asp:GridView ID="ProductGrid" runat="server" AutoGenerateColumns="false" OnRowDeleting="ProductGrid_RowDeleting"><Columns><asp:CommandField ShowDeleteButton="true" /><asp:BoundField DataField="Nr" /><asp:BoundField DataField="Description1" /><asp:BoundField DataField="PriceFormat" /></Columns></asp:GridView>
 </div></div>
 <div id="ProductSearchPanel" runat="server" visible="false">
 <h4 id="ProductTitleSearchLabel" runat="server"></h4>
@@ -40,7 +40,7 @@
 <asp:Button ID="ProductSearchButton" runat="server" OnClick="ProductSearchButton_Click" />
 <asp:Button ID="ProductCancelButton" runat="server" OnClick="ProductCancelButton_Click" />
 <div id="SearchResultGridDiv" runat="server">
-<asp:GridView ID="SearchResultGrid" runat="server" OnRowDataBound="SearchResultGrid_RowDataBound" AutoGenerateColumns="false" AllowSorting="true" OnSorting="SearchResultGrid_Sorting" OnSelectedIndexChanging="SearchResultGrid_SelectedIndexChanging" OnRowCommand="SearchResultGrid_RowCommand"><Columns><asp:BoundField DataField="Nr" SortExpression="Nr" /><asp:BoundField DataField="ManufacturerName" /><asp:BoundField DataField="PriceFormat" /><asp:CommandField ShowSelectButton="true" /><asp:TemplateField><ItemTemplate><asp:ImageButton ID="SelectNotProduct" runat="server" CommandName="SelectNo" /></ItemTemplate></asp:TemplateField></Columns></asp:GridView>
+<asp:GridView ID="SearchResultGrid" runat="server" OnRowDataBound="SearchResultGrid_RowDataBound" AutoGenerateColumns="false" AllowSorting="true" OnSorting="SearchResultGrid_Sorting" OnSelectedIndexChanging="SearchResultGrid_SelectedIndexChanging" OnRowCommand="SearchResultGrid_RowCommand"><Columns><asp:BoundField DataField="Nr" SortExpression="0 productNr Ascending" /><asp:BoundField DataField="Description1" /><asp:BoundField DataField="PriceFormat" /><asp:CommandField ShowSelectButton="true" /><asp:TemplateField><ItemTemplate><asp:ImageButton ID="SelectNotProduct" runat="server" CommandName="SelectNo" /></ItemTemplate></asp:TemplateField></Columns></asp:GridView>
 </div>
 </div>
 </div>

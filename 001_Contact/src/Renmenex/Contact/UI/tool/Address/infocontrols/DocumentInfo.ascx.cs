@@ -413,6 +413,7 @@ namespace Renmenex.Contact.UI.tool.Address.infocontrols
             }
 
             Document doc = new Document();
+            doc.LoadByContainer(cont.Id);
             doc.ContactId = Convert.ToInt32(Request.QueryString["ContactID"]);
             doc.ContainerId = cont.Id;
             doc.DocumentTypeId = Convert.ToInt32(ViewState["DocumentType"].ToString());
