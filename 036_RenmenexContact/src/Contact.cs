@@ -268,6 +268,7 @@ namespace Renmenex.Contact {
         {
             get
             {
+                if (mContactStatus == "100") return mCode; // a search contact's status criterion, as set
                 try
                 {
                     mCode = DB.ExecuteScalar("Select code From NL_Contact Where contact_id = " + (String.IsNullOrEmpty(this.ContactID) ? "0" : this.ContactID)).ToString();
@@ -300,7 +301,7 @@ namespace Renmenex.Contact {
                     vCode = String.Empty;
                 }
 
-                if (String.IsNullOrEmpty(vCode))
+                if (String.IsNullOrEmpty(vCode) || mContactStatus == "100")
                 {
                     this.mCode = value;
                 }
@@ -2121,7 +2122,8 @@ namespace Renmenex.Contact {
             }
             else
             {
-                this.generateCode();
+                if (mContactStatus != "100")
+                    this.generateCode();
 
                 List<SqlParameter> sqlparams = this.fillParams();
 

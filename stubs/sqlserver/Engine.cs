@@ -651,7 +651,9 @@ namespace SqlServerStandIn
             }
             var q = Query(t);
             if (q.Names == null) { if (!noCount && (u == "INSERT" || u == "UPDATE" || u == "DELETE" || u == "REPLACE")) w.Done(inProc ? (byte)0xFF : (byte)0xFD, 0x11, u == "INSERT" ? 0xC3 : u == "DELETE" ? 0xC4 : 0xC5, q.Affected); return; }
-            if (assign != null || q.Names.All(n => n.StartsWith("@")))
+            // A bare "SELECT @a, @b" returns its row; columns aliased "@out" set the variables (output parameters).
+            bool bare = assign == null && t.Count % 2 == 0 && t.Skip(1).Select((x, k) => k % 2 == 0 ? x.Kind == K.Var : x.S == ",").All(b => b);
+            if (assign != null || !bare && q.Names.All(n => n.StartsWith("@")))
             {
                 var names = assign ?? q.Names;
                 if (q.Rows.Count > 0) for (int k = 0; k < names.Count && k < q.Names.Count; k++) vars[names[k]] = q.Rows.Last()[k];

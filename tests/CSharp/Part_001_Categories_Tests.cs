@@ -147,9 +147,27 @@ namespace Tests
                 Assert.Equal(0, Number("SELECT COUNT(*) FROM NL_CATEGORIES_TOPICS WHERE fk_categories_id = 101"));
 
                 string name = Unique("Kontakte");
-                Text(client.PostAsync(url, new FormUrlEncodedContent(Form(page, p + "CategoriesTextBox", name, p + "ViewPart3NextButton", "weiter"))).Result);
+                page = Text(client.PostAsync(url, new FormUrlEncodedContent(Form(page, p + "CategoriesTextBox", name, p + "ViewPart3NextButton", "weiter"))).Result);
                 Assert.Equal(1, Number("SELECT COUNT(*) FROM NL_CATEGORIES_TOPICS ct INNER JOIN NL_TOPICS t ON t.topics_id = ct.fk_topics_id " +
                     "INNER JOIN NL_CONTACT s ON s.contact_id = ct.fk_search_id WHERE ct.fk_categories_id = 101 AND t.topics = @n AND s.surname = 'Kontaktova'", "@n", name));
+
+                // Generate assigns the contacts found (Carla, not Ben, not the search contact); opened again, the criteria are
+                // shown and saved with a status criterion (kept in the search contact's code), which the next Generate applies
+                string topic = Scalar("SELECT ct.categories_topics_id FROM NL_CATEGORIES_TOPICS ct INNER JOIN NL_TOPICS t ON t.topics_id = ct.fk_topics_id WHERE t.topics = @n", "@n", name).ToString();
+                string members = "SELECT GROUP_CONCAT(c.contact_id) FROM NL_CONTACT_CATEGORIES_TOPICS x INNER JOIN NL_CONTACT c ON c.contact_id = x.fk_contact_id " +
+                    "WHERE x.fk_categories_topics_id = @t AND x.checked = 1 AND c.fk_contactstatus_id < 99";
+                Text(client.PostAsync(url, new FormUrlEncodedContent(Form(page, p + "CategoryContactDropDown", "0", p + "GenerateButton", "x"))).Result);
+                Assert.Equal("101", Scalar(members, "@t", topic) as string);
+                foreach (var status in new[] { "10", "3" })
+                {
+                    page = Text(PostBack(client, url, p + "CategoriesRadioButtonList", topic, p + "ViewPart1NextButton", "weiter"));
+                    Assert.Contains("value=\"Kontaktova\"", page);
+                    if (status == "3") Assert.Contains("<option selected=\"selected\" value=\"10\">", page);
+                    page = Text(client.PostAsync(url, new FormUrlEncodedContent(Form(page, p + "ddlContactStatus", status, p + "ViewPart2NextButton", "weiter"))).Result);
+                    page = Text(client.PostAsync(url, new FormUrlEncodedContent(Form(page, p + "ViewPart3NextButton", "weiter"))).Result);
+                    Text(client.PostAsync(url, new FormUrlEncodedContent(Form(page, p + "CategoryContactDropDown", "0", p + "GenerateButton", "x"))).Result);
+                    Assert.Equal(status == "3" ? "101" : null, Scalar(members, "@t", topic) as string);
+                }
             }
         }
 

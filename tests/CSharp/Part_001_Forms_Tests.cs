@@ -111,6 +111,28 @@ namespace Tests
                     "FormIPRestriction1$txtValidFrom", "2024-01-01", "FormIPRestriction1$butSave", "x"));
                 Assert.Contains("127.0.0.1", ips);
                 Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM FORM_Base_FormIPRestriction WHERE fk_FORM_Base_Form_id = 2 AND Ip = '127.0.0.1' AND Hide = 0")));
+
+                // the rule is edited from the grid ("Bearbeiten"), saved, then deleted (hidden)
+                const string grid = Address + "FormIPRestriction.aspx" + q;
+                Func<Dictionary<string, string>> edit = () =>
+                {
+                    string page = Html(client.GetAsync(grid).Result);
+                    var f = Fields(page);
+                    f["__EVENTTARGET"] = Regex.Match(page, "<td>127.0.0.1</td>.*?__doPostBack\\(&#39;([^&]+)&#39;", RegexOptions.Singleline).Groups[1].Value;
+                    return Fields(Html(client.PostAsync(grid, new FormUrlEncodedContent(f)).Result));
+                };
+                var edited = edit();
+                Assert.Equal("127.0.0.1", edited["FormIPRestriction1$txtIP"]);
+                edited["FormIPRestriction1$txtIPTo"] = "127.0.0.9";
+                edited["FormIPRestriction1$butSave"] = "x";
+                Html(client.PostAsync(grid, new FormUrlEncodedContent(edited)).Result);
+                Assert.Equal("127.0.0.9", Scalar("SELECT GROUP_CONCAT(IPTo) FROM FORM_Base_FormIPRestriction WHERE fk_FORM_Base_Form_id = 2 AND Ip = '127.0.0.1'"));
+                edited = edit();
+                edited["FormIPRestriction1$butDelete"] = "x";
+                edited = Fields(Html(client.PostAsync(grid, new FormUrlEncodedContent(edited)).Result));
+                edited["FormIPRestriction1$butYesDelete"] = "x";
+                Html(client.PostAsync(grid, new FormUrlEncodedContent(edited)).Result);
+                Assert.Equal(0L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM FORM_Base_FormIPRestriction WHERE fk_FORM_Base_Form_id = 2 AND Hide = 0")));
             }
         }
 

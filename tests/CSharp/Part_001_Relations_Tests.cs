@@ -27,6 +27,15 @@ namespace Tests
             return Fields(Html(client.PostAsync(url, new FormUrlEncodedContent(f)).Result));
         }
 
+        // the page after the "Bearbeiten" of the grid's row that shows the text
+        static Dictionary<string, string> Edit(HttpClient client, string url, string control, string text)
+        {
+            string page = Html(client.GetAsync(url).Result);
+            var f = Fields(page);
+            f["__EVENTTARGET"] = Regex.Match(page, "<td>" + text + "</td>.*?__doPostBack\\(&#39;(" + Regex.Escape(control) + "TableGrid\\$ctl\\d+\\$ctl00)", RegexOptions.Singleline).Groups[1].Value;
+            return Fields(Html(client.PostAsync(url, new FormUrlEncodedContent(f)).Result));
+        }
+
         [Fact]
         public void ActivityAndOfferAreEnteredAndListedButNotWithAWrongDate()
         {
@@ -100,6 +109,25 @@ namespace Tests
                 Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM CR_ACTIVITYSTATUS WHERE statusname = @t AND activitystatus_id > 2", "@t", state)));
                 PostBack(client, Admin_ + "3", "ExpensesLabelAdmin1$txt_expenses1", cost, "ExpensesLabelAdmin1$butSave", "x");
                 Assert.Equal(cost, Scalar("SELECT label_value FROM MASK_LABELLING WHERE label_key = 'ExpensesLabel1' AND fk_language_id = 0"));
+
+                // each grid's entry is edited ("Bearbeiten"), saved under a new name, then deleted
+                foreach (var (tab, c, box, name, table) in new[] { ("0", "ActivitytypeAdmin1$", "txt_type", type, "CR_ACTIVITYTYPE WHERE activitytype"),
+                    ("1", "ProjecttypeAdmin1$", "txt_type", project, "CR_PROJECTTYPE WHERE projecttype"), ("2", "ActivitystatusAdmin1$", "txt_statusname", state, "CR_ACTIVITYSTATUS WHERE statusname") })
+                {
+                    var f = Edit(client, Admin_ + tab, c, name);
+                    Assert.Equal(name, f[c + box]);
+                    f[c + box] = name + "b";
+                    f[c + "butSave"] = "x";
+                    Html(client.PostAsync(Admin_ + tab, new FormUrlEncodedContent(f)).Result);
+                    Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM " + table + " IN (@t, @t || 'b')", "@t", name)));
+                    f = Edit(client, Admin_ + tab, c, name + "b");
+                    Assert.Equal(name + "b", f[c + box]);
+                    f[c + "butDelete"] = "x";
+                    f = Fields(Html(client.PostAsync(Admin_ + tab, new FormUrlEncodedContent(f)).Result));
+                    f[c + "butYesDelete"] = "Ja";
+                    Html(client.PostAsync(Admin_ + tab, new FormUrlEncodedContent(f)).Result);
+                    Assert.Equal(0L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM " + table + " = @t || 'b'", "@t", name)));
+                }
 
                 // deleting with no type chosen deletes nothing
                 long types = Convert.ToInt64(Scalar("SELECT COUNT(*) FROM CR_ACTIVITYTYPE"));

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Net;
 using System.Net.Http;
 using System.Text;
+using System.Text.RegularExpressions;
 using Xunit;
 using static Tests.Site;
 
@@ -149,7 +150,23 @@ namespace Tests
             // topic "Seminare" (3) made mandatory on form 2 when its fields 2 and 3 are filled; the list names it
             Scalar("INSERT INTO NL_CATEGORIES_MANDATORY_FORMFIELD (fk_categories_topics_id, fk_form_id, formfield_ids) VALUES (3, 2, '2,3')");
             using (var client = Admin())
-                Assert.Contains("Seminare", Html(client.GetAsync(Address + "FormCategoriesMandatory.aspx?form=2").Result));
+            {
+                const string url = Address + "FormCategoriesMandatory.aspx?form=2", c = "ucCategoriesMandatory$";
+                Assert.Contains("Seminare", Html(client.GetAsync(url).Result));
+
+                // a rule for "Produkte" (1): field ids not separated by single commas are refused; saved, then edited and saved again
+                Assert.Contains("Formularfeld-IDs mit Komma", Html(PostBack(client, url, c + "drpCategoriesTopics", "1", c + "txtFromIDs", "3,,4", c + "btnSave", "x")));
+                string page = Html(PostBack(client, url, c + "drpCategoriesTopics", "1", c + "txtFromIDs", "2,3", c + "btnSave", "x"));
+                var f = Fields(page);
+                string edit = Regex.Match(page, "<td>Produkte</td>.*?name=\"([^\"]+imgUpdate)\"", RegexOptions.Singleline).Groups[1].Value;
+                f[edit + ".x"] = f[edit + ".y"] = "1";
+                f = Fields(Html(client.PostAsync(url, new FormUrlEncodedContent(f)).Result));
+                Assert.Equal("2,3", f[c + "txtFromIDs"]);
+                f[c + "txtFromIDs"] = "2,3,4";
+                f[c + "btnSave"] = "x";
+                Assert.Contains("gespeichert", Html(client.PostAsync(url, new FormUrlEncodedContent(f)).Result));
+                Assert.Equal("2,3,4", Scalar("SELECT GROUP_CONCAT(formfield_ids) FROM NL_CATEGORIES_MANDATORY_FORMFIELD WHERE fk_form_id = 2 AND fk_categories_topics_id = 1"));
+            }
         }
     }
 }

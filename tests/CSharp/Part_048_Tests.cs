@@ -88,6 +88,15 @@ namespace Tests
             Assert.Equal(user, login["email"]);
             Assert.True((int)login["loginContactId"] > 0);
             Assert.Equal(false, Login(user, "falsch123")["result"]);
+
+            // the new contact has a code as 036 makes it: its profile link opens, one with another code does not
+            string contact = Scalar("SELECT contact_id FROM NL_CONTACT WHERE email = @u", user).ToString(), code = (string)Scalar("SELECT code FROM NL_CONTACT WHERE email = @u", user);
+            Assert.Matches("^[a-z0-9]{10,13}$", code);
+            using (var client = Site.Client())
+            {
+                Assert.Contains("value=\"" + user + "\"", Site.Html(client.GetAsync("nlpro.aspx?fi=2&ci=" + contact + "&co=" + code).Result));
+                Assert.Contains("er.aspx?msg=hash", client.GetAsync("nlpro.aspx?fi=2&ci=" + contact + "&co=x" + code).Result.Headers.Location.ToString());
+            }
         }
 
         [Fact]
@@ -141,10 +150,10 @@ namespace Tests
         {
             string user = ActiveUser("geheim123");
             int contactId = Convert.ToInt32(Scalar("SELECT contact_id FROM NL_CONTACT WHERE email = @u", user));
-            Scalar("UPDATE NL_CONTACT SET code = 'c' || contact_id WHERE email = @u", user);
-            var args = new { contactId, formDefId = 1, password = "direkt999", contactCode = "c" + contactId, passwordOld = "falsch123" };
+            string code = (string)Scalar("SELECT code FROM NL_CONTACT WHERE email = @u", user);
+            var args = new { contactId, formDefId = 1, password = "direkt999", contactCode = code, passwordOld = "falsch123" };
             Assert.Equal(false, Call("SavePasswordDirect", args)["result"]);
-            Assert.Equal(true, Call("SavePasswordDirect", new { contactId, formDefId = 1, password = "direkt999", contactCode = "c" + contactId, passwordOld = "geheim123" })["result"]);
+            Assert.Equal(true, Call("SavePasswordDirect", new { contactId, formDefId = 1, password = "direkt999", contactCode = code, passwordOld = "geheim123" })["result"]);
             Assert.Equal(true, Login(user, "direkt999")["result"]);
         }
 

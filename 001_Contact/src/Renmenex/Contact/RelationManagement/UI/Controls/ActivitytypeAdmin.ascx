@@ -14,7 +14,7 @@
         <asp:BoundColumn DataField="activitytype" />
         <asp:BoundColumn DataField="name" />
         <asp:BoundColumn DataField="fk_language_id" />
-        <asp:ButtonColumn CommandName="Edit" ButtonType="PushButton" Text="Bearbeiten" />
+        <asp:ButtonColumn CommandName="Edit" ButtonType="LinkButton" Text="Bearbeiten" />
     </Columns>
 </asp:DataGrid>
 <asp:Panel ID="Question" runat="server" Visible="false">

@@ -14,7 +14,7 @@
         <asp:BoundColumn DataField="statusname" />
         <asp:BoundColumn DataField="fk_language_id" />
         <asp:BoundColumn DataField="name" />
-        <asp:ButtonColumn CommandName="Edit" ButtonType="PushButton" Text="Bearbeiten" />
+        <asp:ButtonColumn CommandName="Edit" ButtonType="LinkButton" Text="Bearbeiten" />
     </Columns>
 </asp:DataGrid>
 <asp:Panel ID="Question" runat="server" Visible="false">

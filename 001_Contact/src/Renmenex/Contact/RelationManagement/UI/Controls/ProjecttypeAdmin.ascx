@@ -14,7 +14,7 @@
         <asp:BoundColumn DataField="projecttype" />
         <asp:BoundColumn DataField="unitname" />
         <asp:BoundColumn DataField="businessunit_id" />
-        <asp:ButtonColumn CommandName="Edit" ButtonType="PushButton" Text="Bearbeiten" />
+        <asp:ButtonColumn CommandName="Edit" ButtonType="LinkButton" Text="Bearbeiten" />
     </Columns>
 </asp:DataGrid>
 <asp:Panel ID="Question" runat="server" Visible="false">

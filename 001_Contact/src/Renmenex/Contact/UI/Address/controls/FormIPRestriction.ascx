@@ -22,7 +22,7 @@
         <asp:BoundColumn DataField="ValidFrom" />
         <asp:BoundColumn DataField="ValidTo" />
         <asp:BoundColumn DataField="Disabled" />
-        <asp:ButtonColumn CommandName="Edit" ButtonType="PushButton" Text="Bearbeiten" />
+        <asp:ButtonColumn CommandName="Edit" ButtonType="LinkButton" Text="Bearbeiten" />
     </Columns>
 </asp:DataGrid>
 <asp:Panel ID="Question" runat="server" Visible="false">
