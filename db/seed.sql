@@ -1988,7 +1988,10 @@ INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES
 -- texts nl_forward_mail_B_1, fm.aspx's and cp.aspx's user_forward_mail_A/_B), the customer advisor's internal
 -- registration and pending contacts (customeradvisor_k_1, _k_2), ua.aspx's address (user_address_A, _B), the course
 -- booking (course_registration_A/_B/_C, course_properties_B, its mail course_mail_A, cn.aspx's course_next_A), login.aspx
--- (web_login_b_1, its "send login data" panel web_login_c_1 and mail web_login_mail_1); each row a container under
+-- (web_login_b_1, its "send login data" panel web_login_c_1 and mail web_login_mail_1), the profile's password form
+-- (nl_password_A_1 to _D_1: its messages in nl_password_C_1, as the form spells it; the error page reads nl_Password_C_1),
+-- cs.aspx's title, links and parts (course_common_A/_B, course_address_A/_B, course_absence_A/_B, course_list_A/_B; visible 1
+-- shows a part), uu.aspx's and uc.aspx's buttons (user_discharge_B/_C, user_categories_A/_B); each row a container under
 -- the web, a field and its text in German and English, made into OBJ, OBJ_RELATIONS, OBJ_PROP_VALUE and LONGTEXT as above.
 CREATE TEMP TABLE lbl19 (c INT, cname TEXT, f INT, fname TEXT, de TEXT, en TEXT);
 INSERT INTO lbl19 VALUES
@@ -1997,6 +2000,22 @@ INSERT INTO lbl19 VALUES
     (19601, 'user_error', 19604, 'TextLabel', 'Der Link ist ungültig oder abgelaufen.', 'The link is not valid or has expired.'),
     (19601, 'user_error', 19605, 'FooterLabel', 'Renmenex Newsletter', 'Renmenex newsletter'),
     (19606, 'nl_Password_C_1', 19607, 'ContactHashWrong', 'Der Link zu Ihrem Profil ist nicht mehr gültig.', 'The link to your profile is no longer valid.'),
+    (19480, 'nl_password_A_1', 19481, 'TitleLabel', 'Passwort ändern', 'Change password'),
+    (19480, 'nl_password_A_1', 19482, 'IntroLabel', 'Hier ändern Sie Ihr Passwort.', 'Change your password here.'),
+    (19483, 'nl_password_B_1', 19484, 'SaveButton', 'Speichern', 'Save'),
+    (19483, 'nl_password_B_1', 19485, 'CancelButton', 'Abbrechen', 'Cancel'),
+    (19483, 'nl_password_B_1', 19486, 'AdviceHeaderText', 'Bitte prüfen Sie Ihre Eingaben:', 'Please check your entries:'),
+    (19483, 'nl_password_B_1', 19487, 'AdviceToolTipLabel', 'Pflichtfeld', 'Required'),
+    (19483, 'nl_password_B_1', 19488, 'ActivateCaptcha', '0', '0'),
+    (19483, 'nl_password_B_1', 19489, 'AdvicePasswordOldLabel', 'Bitte geben Sie Ihr bisheriges Passwort ein.', 'Please enter your current password.'),
+    (19483, 'nl_password_B_1', 19490, 'AdvicePasswordNewLabel', 'Bitte geben Sie ein neues Passwort ein.', 'Please enter a new password.'),
+    (19483, 'nl_password_B_1', 19491, 'AdvicePasswordControlLabel', 'Bitte bestätigen Sie das neue Passwort.', 'Please confirm the new password.'),
+    (19483, 'nl_password_B_1', 19492, 'AdviceCaptchaLabel', 'Bitte geben Sie den Code ein.', 'Please enter the code.'),
+    (19493, 'nl_password_C_1', 19494, 'PasswordOldWrong', 'Das bisherige Passwort ist falsch.', 'The current password is wrong.'),
+    (19493, 'nl_password_C_1', 19495, 'PasswordInvalid', 'Das neue Passwort muss 6 bis 50 Zeichen lang sein.', 'The new password must be 6 to 50 characters long.'),
+    (19493, 'nl_password_C_1', 19496, 'PasswordUnlike', 'Die beiden Passwörter stimmen nicht überein.', 'The two passwords do not match.'),
+    (19493, 'nl_password_C_1', 19497, 'PasswordSave', 'Ihr Passwort ist gespeichert.', 'Your password has been saved.'),
+    (19498, 'nl_password_D_1', 19499, 'IntroLabel', 'Legen Sie Ihr neues Passwort fest.', 'Set your new password.'),
     (19608, 'user_thanks_A_1', 19609, 'TitleLabel', 'Vielen Dank', 'Thank you'),
     (19608, 'user_thanks_A_1', 19610, 'IntroLabel', 'Sie sind vom Newsletter abgemeldet.', 'You have been unsubscribed from the newsletter.'),
     (19608, 'user_thanks_A_1', 19611, 'FooterLabel', 'Renmenex Newsletter', 'Renmenex newsletter'),
@@ -2087,10 +2106,23 @@ INSERT INTO lbl19 VALUES
     (19790, 'nl_notification_D_1', 19795, 'Text', '[Particulars], Sie sind vom Newsletter abgemeldet.', '[Particulars], you have been unsubscribed from the newsletter.'),
     (19800, 'user_address_A', 19801, 'TitleLabel', 'Ihre Adresse', 'Your address'),
     (19800, 'user_address_A', 19802, 'IntroLabel', 'Hier ändern Sie Ihre Angaben.', 'Change your details here.'),
-    (19803, 'user_address_B', 19804, 'MessageLabel', 'Felder mit * sind Pflichtfelder.', 'Fields marked * are required.'),
+    (19803, 'user_address_B', 19804, 'MessageLabel', 'Ihre Angaben sind gespeichert.', 'Your details have been saved.'),
     (19803, 'user_address_B', 19805, 'HeaderLabel', 'Bitte prüfen Sie Ihre Eingaben:', 'Please check your entries:'),
     (19803, 'user_address_B', 19806, 'SaveButton', 'Speichern', 'Save'),
     (19803, 'user_address_B', 19807, 'CancelButton', 'Abbrechen', 'Cancel'),
+    (19540, 'user_discharge_B', 19541, 'CategoriesInfoLabel', 'Sie möchten nur einzelne Themen abbestellen?', 'You only want to unsubscribe from some topics?'),
+    (19540, 'user_discharge_B', 19542, 'NewsletterInfoLabel', 'Sie möchten keinen Newsletter mehr erhalten?', 'You no longer want to receive the newsletter?'),
+    (19540, 'user_discharge_B', 19543, 'CategoriesButton', 'Themen ändern', 'Change topics'),
+    (19540, 'user_discharge_B', 19544, 'NewsletterButton', 'Newsletter abbestellen', 'Unsubscribe'),
+    (19545, 'user_discharge_C', 19546, 'visible', '1', '1'),
+    (19545, 'user_discharge_C', 19547, 'DischargeTitleLabel', 'Abmelden', 'Unsubscribe'),
+    (19545, 'user_discharge_C', 19548, 'DischargeQuestionLabel', 'Möchten Sie sich wirklich abmelden?', 'Do you really want to unsubscribe?'),
+    (19545, 'user_discharge_C', 19549, 'DischargeOKButton', 'Abmelden', 'Unsubscribe'),
+    (19545, 'user_discharge_C', 19550, 'DischargeNOKButton', 'Abbrechen', 'Cancel'),
+    (19545, 'user_discharge_C', 19551, 'ThanksURL', 'nltnk.aspx?fi=1', 'nltnk.aspx?fi=1'),
+    (19552, 'user_categories_A', 19553, 'visible', '1', '1'),
+    (19554, 'user_categories_B', 19555, 'MessageLabel', 'Ihre Themen sind gespeichert.', 'Your topics have been saved.'),
+    (19554, 'user_categories_B', 19556, 'SaveButton', 'Speichern', 'Save'),
     (19810, 'course_registration_A', 19811, 'TitleLabel', 'Kursanmeldung', 'Course registration'),
     (19810, 'course_registration_A', 19812, 'FooterLabel', 'Renmenex Newsletter', 'Renmenex newsletter'),
     (19813, 'course_registration_B', 19814, 'IntroLabel', 'Melden Sie sich zum Kurs an.', 'Register for the course.'),
@@ -2108,6 +2140,34 @@ INSERT INTO lbl19 VALUES
     (19829, 'course_next_A', 19830, 'TitleLabel', 'Nächste Lektion', 'Next lesson'),
     (19829, 'course_next_A', 19831, 'IntroLabel', 'Die nächste Lektion kommt mit dem nächsten Versand.', 'The next lesson comes with the next delivery.'),
     (19829, 'course_next_A', 19832, 'FooterLabel', 'Renmenex Newsletter', 'Renmenex newsletter'),
+    (19500, 'course_common_A', 19501, 'TitleLabel', 'Newsletter-Kurs', 'Newsletter course'),
+    (19500, 'course_common_A', 19502, 'FooterLabel', 'Renmenex Newsletter', 'Renmenex newsletter'),
+    (19503, 'course_common_B', 19504, 'Info1Label', 'Ihr Kurs', 'Your course'),
+    (19503, 'course_common_B', 19505, 'Info2Label', 'Ihre Einstellungen', 'Your settings'),
+    (19503, 'course_common_B', 19506, 'CourseAddress', 'Adresse', 'Address'),
+    (19503, 'course_common_B', 19507, 'CourseAbsence', 'Abwesenheit', 'Absence'),
+    (19503, 'course_common_B', 19508, 'CourseSettings', 'Kurseinstellungen', 'Course settings'),
+    (19503, 'course_common_B', 19509, 'CourseList', 'Besuchte Kurse', 'Courses attended'),
+    (19503, 'course_common_B', 19510, 'CourseForward', 'Weiterempfehlen', 'Forward'),
+    (19511, 'course_absence_A', 19512, 'visible', '1', '1'),
+    (19511, 'course_absence_A', 19513, 'IntroLabel', 'Ihre Abwesenheit', 'Your absence'),
+    (19514, 'course_absence_B', 19515, 'IntroLabel', 'Während Ihrer Abwesenheit erhalten Sie keine Lektionen. Status: ', 'You receive no lessons while you are away. Status: '),
+    (19514, 'course_absence_B', 19516, 'FromLabel', 'Von', 'From'),
+    (19514, 'course_absence_B', 19517, 'ToLabel', 'Bis', 'To'),
+    (19514, 'course_absence_B', 19518, 'MessageLabel', 'Ihre Abwesenheit ist gespeichert.', 'Your absence has been saved.'),
+    (19514, 'course_absence_B', 19519, 'SaveButton', 'Speichern', 'Save'),
+    (19514, 'course_absence_B', 19520, 'DeleteButton', 'Löschen', 'Delete'),
+    (19514, 'course_absence_B', 19521, 'ActivLabel', 'aktiv', 'active'),
+    (19514, 'course_absence_B', 19522, 'PassivLabel', 'keine', 'none'),
+    (19523, 'course_list_A', 19524, 'visible', '1', '1'),
+    (19523, 'course_list_A', 19525, 'IntroLabel', 'Ihre Kurse', 'Your courses'),
+    (19526, 'course_list_B', 19527, 'IntroLabel', 'Diese Kurse haben Sie besucht:', 'You have attended these courses:'),
+    (19528, 'course_address_A', 19529, 'IntroLabel', 'Ihre Adresse', 'Your address'),
+    (19530, 'course_address_B', 19531, 'IntroLabel', 'Hier ändern Sie Ihre Angaben.', 'Change your details here.'),
+    (19530, 'course_address_B', 19532, 'MessageLabel', 'Ihre Angaben sind gespeichert.', 'Your details have been saved.'),
+    (19530, 'course_address_B', 19533, 'HeaderLabel', 'Bitte prüfen Sie Ihre Eingaben:', 'Please check your entries:'),
+    (19530, 'course_address_B', 19534, 'SaveButton', 'Speichern', 'Save'),
+    (19530, 'course_address_B', 19535, 'CancelButton', 'Abbrechen', 'Cancel'),
     (19840, 'web_login_b_1', 19841, 'InfoLabel', 'Melden Sie sich mit Benutzername und Passwort an.', 'Log in with your user name and password.'),
     (19840, 'web_login_b_1', 19842, 'UserLabel', 'Benutzername', 'User name'),
     (19840, 'web_login_b_1', 19843, 'PasswordLabel', 'Passwort', 'Password'),
@@ -2134,6 +2194,11 @@ INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, langua
     SELECT f * 10, f, 1, 0, 'LongText' FROM lbl19 UNION ALL SELECT f * 10 + 3, f, 1, 3, 'LongText' FROM lbl19;
 INSERT INTO LONGTEXT (obj_prop_value_id, [value]) SELECT f * 10, de FROM lbl19 UNION ALL SELECT f * 10 + 3, en FROM lbl19;
 DROP TABLE lbl19;
+-- the password form's field captions (Renmenex.Contact.Labelling)
+INSERT OR IGNORE INTO MASK_LABELLING (label_key, fk_language_id, label_value) VALUES
+    ('PasswordOldLabel', 0, 'Bisheriges Passwort'), ('PasswordOldLabel', 3, 'Current password'),
+    ('PasswordNewLabel', 0, 'Neues Passwort'), ('PasswordNewLabel', 3, 'New password'),
+    ('PasswordControlLabel', 0, 'Neues Passwort bestätigen'), ('PasswordControlLabel', 3, 'Confirm the new password');
 -- The profile's address (nl_common_A_<form> formularurl: the link in the profile link and password mails), this machine's
 -- public site (start.sh puts the port for @HTTP_PORT@).
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (19870, 'formularurl', 5, 'formularurl'), (19871, 'formularurl', 5, 'formularurl');

@@ -1,7 +1,6 @@
 <%@ Control Language="C#" AutoEventWireup="true" Inherits="Renmenex.PublicForms.UI.CourseAbsence" %>
 <div id="IntroLabel" runat="server"></div>
-<div id="MessageInfo" runat="server" Visible="false"></div>
-<div id="MessageLabel" runat="server"></div>
+<div id="MessageInfo" runat="server" Visible="false"><div id="MessageLabel" runat="server"></div></div>
 <asp:Label ID="FromLabel" runat="server"></asp:Label>
 <asp:TextBox ID="FromTextBox" runat="server"></asp:TextBox>
 <asp:CustomValidator ID="cusvDateFrom" runat="server" Enabled="false" Display="Dynamic"></asp:CustomValidator>

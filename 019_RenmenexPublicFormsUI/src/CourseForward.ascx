@@ -2,8 +2,7 @@
 <%@ Register TagPrefix="sys" Namespace="System.Web.UI" Assembly="System.Web" %>
 <sys:UserControl ID="ClickCounter" runat="server" />
 <div id="IntroLabel" runat="server"></div>
-<div id="MessageInfo" runat="server" Visible="false"></div>
-<div id="MessageLabel" runat="server"></div>
+<div id="MessageInfo" runat="server" Visible="false"><div id="MessageLabel" runat="server"></div></div>
 <asp:ValidationSummary ID="ValidationSummary1" runat="server"></asp:ValidationSummary>
 <asp:Label ID="Recipient1Label" runat="server"></asp:Label>
 <asp:Literal ID="RecipientLabel" runat="server"></asp:Literal>

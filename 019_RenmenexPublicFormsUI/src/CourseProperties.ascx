@@ -1,7 +1,6 @@
 <%@ Control Language="C#" AutoEventWireup="true" Inherits="Renmenex.PublicForms.UI.CourseProperties" %>
 <div id="IntroLabel" runat="server"></div>
-<div id="MessageInfo" runat="server"></div>
-<div id="MessageLabel" runat="server"></div>
+<div id="MessageInfo" runat="server"><div id="MessageLabel" runat="server"></div></div>
 <div id="IntervalUL" runat="server"></div>
 <asp:Label ID="IntervalLabel" runat="server"></asp:Label>
 <asp:DropDownList ID="IntervalDropDown" runat="server" DataValueField="ID" DataTextField="Description"></asp:DropDownList>

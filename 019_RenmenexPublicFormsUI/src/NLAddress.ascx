@@ -2,8 +2,7 @@
 <%@ Register TagPrefix="pf" Namespace="Renmenex.PublicForms.UI" Assembly="RenmenexPublicFormsUI" %>
 <asp:RangeValidator ID="rvaSalutationID" runat="server" ControlToValidate="ddlSalutationID" Enabled="false" Type="Integer" MinimumValue="1" MaximumValue="2147483647" Display="Dynamic"></asp:RangeValidator>
 <div id="TextLabel" runat="server"></div>
-<div id="MessageInfo" runat="server" Visible="false"></div>
-<div id="MessageLabel" runat="server"></div>
+<div id="MessageInfo" runat="server" Visible="false"><div id="MessageLabel" runat="server"></div></div>
 <asp:ValidationSummary ID="ValidationSummary1" runat="server"></asp:ValidationSummary>
 <asp:PlaceHolder ID="phForValidator" runat="server"></asp:PlaceHolder>
 <pf:OrderedChildren ID="orderedContainer" runat="server" Order="UserDefined">

@@ -1,8 +1,7 @@
 <%@ Control Language="C#" AutoEventWireup="true" Inherits="Renmenex.PublicForms.UI.NewsletterAddress" %>
 <asp:RangeValidator ID="rvaSalutationID" runat="server" ControlToValidate="ddlSalutationID" Enabled="false" Type="Integer" MinimumValue="1" MaximumValue="2147483647" Display="Dynamic"></asp:RangeValidator>
 <table id="tblPerson" runat="server"></table>
-<div id="MessageInfo" runat="server" Visible="false"></div>
-<div id="MessageLabel" runat="server"></div>
+<div id="MessageInfo" runat="server" Visible="false"><div id="MessageLabel" runat="server"></div></div>
 <asp:ValidationSummary ID="ValidationSummary1" runat="server"></asp:ValidationSummary>
 <div id="rowEmail" runat="server" Visible="false">
   <asp:Label ID="EmailLabel" runat="server"></asp:Label>

@@ -1,6 +1,5 @@
 <%@ Control Language="C#" AutoEventWireup="true" Inherits="Renmenex.PublicForms.UI.NewsletterLogin" %>
-<div id="MessageInfo" runat="server" Visible="false"></div>
-<div id="MessageLabel" runat="server"></div>
+<div id="MessageInfo" runat="server" Visible="false"><div id="MessageLabel" runat="server"></div></div>
 <asp:ValidationSummary ID="ValidationSummary1" runat="server"></asp:ValidationSummary>
 <asp:Literal ID="InfoLabel" runat="server"></asp:Literal>
 <div id="EMailLabel" runat="server"></div>

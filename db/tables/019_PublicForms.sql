@@ -41,9 +41,12 @@ CREATE TABLE IF NOT EXISTS NOTIFY_Data_NotificationDeliveryContactOpen (
     DeviceManufacturer NVARCHAR(100), Crawler BIT DEFAULT 0, OpenDate DATETIME
 );
 
--- A form field's values from outside (posted by another site) and the contact value each stands for (field_id: NL_FORMULARFIELDS).
+-- A form field's values from outside (posted by another site) and the contact value each stands for (field_id: NL_FORMULARFIELDS);
+-- a contact's own value of a form field (fk_formularfield_id: NL_FORMULARFIELDS.formularfield_id), which 019's
+-- Utility.GetContactData lists in the notification mails.
 CREATE TABLE IF NOT EXISTS NL_FORMULARFILEDSVALUE (
-    formularfiledsvalue_id INTEGER PRIMARY KEY AUTOINCREMENT, field_id INT NOT NULL, value_extern NVARCHAR(255), value_intern NVARCHAR(255)
+    formularfiledsvalue_id INTEGER PRIMARY KEY AUTOINCREMENT, field_id INT NOT NULL, value_extern NVARCHAR(255), value_intern NVARCHAR(255),
+    fk_formularfield_id INT, fk_contact_id INT, [value] NVARCHAR(4000)
 );
 -- Per category topic of a form, the form fields (comma-separated ids) that become mandatory when it is chosen.
 CREATE TABLE IF NOT EXISTS NL_CATEGORIES_MANDATORY_FORMFIELD (

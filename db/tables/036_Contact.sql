@@ -80,11 +80,13 @@ CREATE TABLE IF NOT EXISTS NL_OBJ_CATEGORIES_TOPICS (
     mandatory BIT NOT NULL DEFAULT 0, LockVisibleForEditor BIT NOT NULL DEFAULT 0, PasswordCheck BIT NOT NULL DEFAULT 0,
     LoginCheck BIT NOT NULL DEFAULT 0, OrCondition BIT NOT NULL DEFAULT 0, PRIMARY KEY (fk_obj_id, fk_categories_topics_id)
 );
--- A contact's subscriptions: checked 1 subscribed, 0 unsubscribed or waiting for the double opt-in.
+-- A contact's subscriptions: checked 1 subscribed, 0 unsubscribed or waiting for the double opt-in; [status] 1 (nothing
+-- writes another) for the subscribed topics a registration of a known contact reads (019 NLRegistration).
 CREATE TABLE IF NOT EXISTS NL_CONTACT_CATEGORIES_TOPICS (
     fk_contact_id INT NOT NULL, fk_categories_topics_id INT NOT NULL, checked BIT NOT NULL DEFAULT 1,
     fk_form_id INT, fk_obj_id INT, enrolment_date DATETIME DEFAULT CURRENT_TIMESTAMP, modified DATETIME,
     fk_subscribeStatus_id INT, valid_from DATETIME, valid_to DATETIME, test_recipient BIT NOT NULL DEFAULT 0,
+    [status] INT NOT NULL DEFAULT 1,
     PRIMARY KEY (fk_contact_id, fk_categories_topics_id)
 );
 
@@ -203,7 +205,7 @@ CREATE TABLE IF NOT EXISTS MASK_LABELLING (
 );
 CREATE TABLE IF NOT EXISTS NL_FORMULARFIELDS (
     formularfields_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_formularID INT NOT NULL, formularCompany NVARCHAR(100),
-    formularNewsletterPro NVARCHAR(100), fk_field_id INT DEFAULT 0
+    formularNewsletterPro NVARCHAR(100), fk_field_id INT DEFAULT 0, fieldname NVARCHAR(100), formularfield_id INT
 );
 
 -- The notification rule of a form (udsp_CONT_GetContactNotificationRule): which template, sender and subject the

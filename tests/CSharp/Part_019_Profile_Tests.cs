@@ -116,6 +116,34 @@ namespace Tests
         }
 
         [Fact]
+        public void PasswordIsChangedWithTheRightOldPasswordOnly()
+        {
+            string email = Site.Unique("pwchange") + "@example.com";
+            using (var client = Site.Client())
+            {
+                string url = "nlpro.aspx?" + Register(client, 1, email, "1") + "&fi=1&p=8";
+                string page = Site.Html(client.GetAsync(url).Result);
+                Assert.Contains("Bisheriges Passwort", page);
+                Assert.Contains("value=\"Speichern\"", page);
+                // the profile's link with the contact's hash sets a password without the old one
+                string hash = string.Concat(System.Security.Cryptography.MD5.Create().ComputeHash(System.Text.Encoding.UTF8.GetBytes(
+                    "CI" + Contact(email, "contact_id") + "CO" + Contact(email, "code"))).Select(b => b.ToString("x2")));
+                Site.Html(Site.PostBack(client, url + "&ch=" + hash, "NLPassword1$txbPasswordNew", "Erstes2024",
+                    "NLPassword1$txbPasswordControl", "Erstes2024", "NLPassword1$butSave", "Speichern"));
+                Assert.Equal("Erstes2024", Contact(email, "password"));
+
+                string wrong = Site.Html(Site.PostBack(client, url, "NLPassword1$txbPasswordOld", "falsch", "NLPassword1$txbPasswordNew", "Zweites2024",
+                    "NLPassword1$txbPasswordControl", "Zweites2024", "NLPassword1$butSave", "Speichern"));
+                Assert.Contains("Das bisherige Passwort ist falsch.", wrong);
+                Assert.Equal("Erstes2024", Contact(email, "password"));
+                string saved = Site.Html(Site.PostBack(client, url, "NLPassword1$txbPasswordOld", "Erstes2024", "NLPassword1$txbPasswordNew", "Zweites2024",
+                    "NLPassword1$txbPasswordControl", "Zweites2024", "NLPassword1$butSave", "Speichern"));
+                Assert.Contains("Ihr Passwort ist gespeichert.", saved);
+            }
+            Assert.Equal("Zweites2024", Contact(email, "password"));
+        }
+
+        [Fact]
         public void NewsletterIsForwardedWithALinkToItsCopy()
         {
             string email = Site.Unique("fwd") + "@example.com", friend = Site.Unique("friend") + "@example.com";
@@ -190,6 +218,32 @@ namespace Tests
         }
 
         [Fact]
+        public void CoursePagesShowTheirPartsAndSaveTheAddress()
+        {
+            string email = Site.Unique("kursadr") + "@example.com";
+            using (var client = Site.Client())
+            {
+                Site.PostBack(client, "cr.aspx?p=1-0-0-19760", "CourseRegistration1$txbEmail", email,
+                    "CourseRegistration1$txbSurName", "Kurs", "CourseRegistration1$txbFirstName", "Kira", "CourseRegistration1$butSave", "x");
+                string p = "-" + Contact(email, "contact_id") + "-" + Contact(email, "code") + "-19760";
+                Assert.Contains("CourseAbsence1_FromTextBox", Site.Html(client.GetAsync("cs.aspx?p=2" + p).Result));
+                string list = Site.Html(client.GetAsync("cs.aspx?p=4" + p).Result);
+                Assert.Contains("Diese Kurse haben Sie besucht:", list);
+                Assert.Matches("<title>\\s*Newsletter-Kurs\\s*</title>", list);
+
+                // an empty mandatory field is refused with its caption; the address is saved and shown again
+                string refused = Site.Html(Site.PostBack(client, "cs.aspx?p=1" + p, "CourseAddress1$txbSurName", "", "CourseAddress1$txbCity", "Thun",
+                    "CourseAddress1$butSave", "Speichern"));
+                Assert.Contains("<li>Nachname</li>", refused);
+                Assert.Equal("", Contact(email, "city"));
+                string saved = Site.Html(Site.PostBack(client, "cs.aspx?p=1" + p, "CourseAddress1$txbCity", "Thun", "CourseAddress1$butSave", "Speichern"));
+                Assert.Contains("Ihre Angaben sind gespeichert.", saved);
+                Assert.Equal("Thun", Contact(email, "city"));
+                Assert.Contains("value=\"Thun\"", Site.Html(client.GetAsync("cs.aspx?p=1" + p).Result));
+            }
+        }
+
+        [Fact]
         public void OlderRegistrationAndAddressPagesShowTheirTopicsAndFields()
         {
             using (var client = Site.Client())
@@ -197,6 +251,7 @@ namespace Tests
                 string contact = Register(client, 1, Site.Unique("old") + "@example.com", "1");
                 Assert.Contains("name=\"CatTopicID\"", Site.Html(client.GetAsync("RegistrationPage.aspx?fi=1").Result));
                 Assert.Contains("NewsletterAddress1$txbEmail", Site.Html(client.GetAsync("ua.aspx?" + contact).Result));
+                Assert.Contains("value=\"Newsletter abbestellen\"", Site.Html(client.GetAsync("uu.aspx?" + contact).Result));
             }
         }
 

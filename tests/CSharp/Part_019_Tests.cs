@@ -127,9 +127,16 @@ namespace Tests
                 string code = Convert.ToString(Scalar("SELECT code FROM NL_CONTACT WHERE email = @value", email));
                 string profile = "nlpro.aspx?ci=" + id + "&co=" + code + "&fi=1";
 
+                // the saved message shows after a save only, not on the page nor after a refused save
+                const string savedMessage = "Ihre Angaben sind gespeichert.";
+                Assert.DoesNotContain(savedMessage, client.GetAsync(profile).Result.Content.ReadAsStringAsync().Result);
+                var refused = Postback(client, profile, "NLAddress1$txbFirstName", "Paulina", "NLAddress1$txbSurName", "",
+                    "NLAddress1$txbEmail", email, "NLAddress1$butSave", "Speichern");
+                Assert.DoesNotContain(savedMessage, refused.Content.ReadAsStringAsync().Result);
                 var saved = Postback(client, profile, "NLAddress1$txbFirstName", "Paulina", "NLAddress1$txbSurName", "Tester",
                     "NLAddress1$txbEmail", email, "NLAddress1$butSave", "Speichern");
                 Assert.Equal(HttpStatusCode.OK, saved.StatusCode);
+                Assert.Contains(savedMessage, saved.Content.ReadAsStringAsync().Result);
                 Assert.Equal("Paulina", Scalar("SELECT firstname FROM NL_CONTACT WHERE email = @value", email));
 
                 var unsubscribed = Postback(client, profile + "&p=3", "NLDischarge1$DischargeOKButton", "Abmelden");
@@ -187,6 +194,54 @@ namespace Tests
             Assert.NotNull(mail);
             Assert.Contains("Subject: Ihre Newsletter-Anmeldung\r\n", mail);
             Assert.Contains("<newsletter@example.com>", mail);
+        }
+
+        // a CU label object under the web (fields of class 5 with their text in language 0); returns its id
+        static int Label(string name, int classId, int parent, params string[] fieldValues)
+        {
+            int id = Site.NewObj(name, classId, parent, 3);
+            for (int i = 0; i < fieldValues.Length; i += 2)
+            {
+                int value = Site.NewId("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 1, 0, 'LongText')",
+                    "@o", Site.NewObj(fieldValues[i], 5, id, 3));
+                Site.Scalar("INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (@v, @t)", "@v", value, "@t", fieldValues[i + 1]);
+            }
+            return id;
+        }
+
+        static int MailCount(string to)
+        {
+            var smtp = (SmtpSection)ConfigurationManager.GetSection("system.net/mailSettings/smtp");
+            string pickup = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, smtp.SpecifiedPickupDirectory.PickupDirectoryLocation);
+            return Directory.GetFiles(pickup, "*.eml").Count(f => File.ReadAllText(f).Contains("To: " + to + "\r\n"));
+        }
+
+        [Fact]
+        public void PerTopicNotificationOfAKnownContactReportsItsNewTopicOnly()
+        {
+            // form 1's notification per topic (label nl_registration_I_1, its list category_notification): a receiver for
+            // "Newsletter-Produkte" (1) and one for "Veranstaltungen-Seminare" (3)
+            string products = Unique("produkte"), seminars = Unique("seminare"), email = Unique("pertopic");
+            int notification = Label("nl_registration_I_1", 4, 2, "active", "1", "sender", "newsletter@example.com", "alias", "Newsletter");
+            try
+            {
+                int list = Label("category_notification", 7, notification);
+                Label("produkte", 4, list, "active", "1", "dimension", "Newsletter", "category", "Produkte", "receiver", products,
+                    "subject", "Neu: Produkte", "text", "[InputData]");
+                Label("seminare", 4, list, "active", "1", "dimension", "Veranstaltungen", "category", "Seminare", "receiver", seminars,
+                    "subject", "Neu: Seminare", "text", "[InputData]");
+                using (var client = Site.Client())
+                {
+                    Assert.Equal(HttpStatusCode.Found, Register(client, 1, "Nora", email, "1").StatusCode);
+                    Assert.Equal(1, MailCount(products));
+                    Assert.Equal(0, MailCount(seminars));
+                    // registered again with one more topic: only that topic is reported
+                    Assert.Equal(HttpStatusCode.Found, Register(client, 1, "Nora", email, "1", "3").StatusCode);
+                }
+                Assert.Equal(1, MailCount(products));
+                Assert.Equal(1, MailCount(seminars));
+            }
+            finally { Site.Scalar("DELETE FROM OBJ WHERE obj_id = @o", "@o", notification); }
         }
 
         [Fact]
