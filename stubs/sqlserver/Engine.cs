@@ -634,15 +634,20 @@ namespace SqlServerStandIn
                 case "EXEC": case "EXECUTE": Exec(t); return;
                 case "WHILE": throw new SqlError("WHILE is not supported by the SQL Server stand-in.");
             }
-            // SELECT @v = expr, ... : the values of the last row go into the variables.
-            List<string> assign = null;
+            // SELECT @v = expr, ... : the values of the last row go into the variables; "@v = @v + expr" adds up every row's.
+            List<string> assign = null; var adds = new HashSet<int>();
             if (u == "SELECT")
             {
                 var rest = new List<Tok> { t[0] }; int d = 0; bool itemStart = true;
                 for (int k = 1; k < t.Count; k++)
                 {
                     var x = t[k];
-                    if (d == 0 && itemStart && x.Kind == K.Var && at(k + 1).S == "=") { (assign ?? (assign = new List<string>())).Add(x.S); k++; itemStart = false; continue; }
+                    if (d == 0 && itemStart && x.Kind == K.Var && at(k + 1).S == "=")
+                    {
+                        (assign ?? (assign = new List<string>())).Add(x.S); k++; itemStart = false;
+                        if (at(k + 1).S == x.S && at(k + 2).S == "+") { adds.Add(assign.Count - 1); k += 2; }
+                        continue;
+                    }
                     d += x.S == "(" ? 1 : x.S == ")" ? -1 : 0;
                     itemStart = d == 0 && (x.S == "," || x.Is("TOP") || x.Is("DISTINCT") || rest.Last().Is("TOP") && x.Kind == K.Num);
                     rest.Add(x);
@@ -656,10 +661,19 @@ namespace SqlServerStandIn
             if (assign != null || !bare && q.Names.All(n => n.StartsWith("@")))
             {
                 var names = assign ?? q.Names;
-                if (q.Rows.Count > 0) for (int k = 0; k < names.Count && k < q.Names.Count; k++) vars[names[k]] = q.Rows.Last()[k];
+                foreach (var row in adds.Count > 0 ? q.Rows : q.Rows.Skip(q.Rows.Count - 1))
+                    for (int k = 0; k < names.Count && k < q.Names.Count; k++) vars[names[k]] = adds.Contains(k) ? Add(vars.TryGetValue(names[k], out var a) ? a : null, row[k]) : row[k];
                 return;
             }
             Result(q, fmtOnly ? IdentityColumns(t) : null);
+        }
+
+        // T-SQL's "+" of a variable and a row's value: NULL stays NULL, a string joins, numbers add up.
+        static object Add(object a, object b)
+        {
+            if (a == null || a is DBNull || b == null || b is DBNull) return null;
+            if (a is string || b is string) return Convert.ToString(a, CultureInfo.InvariantCulture) + Convert.ToString(b, CultureInfo.InvariantCulture);
+            return a is double || b is double ? (object)(Convert.ToDouble(a) + Convert.ToDouble(b)) : Convert.ToInt64(a) + Convert.ToInt64(b);
         }
 
         class QR { public List<string> Names, Decl; public List<object[]> Rows; public int Affected; }

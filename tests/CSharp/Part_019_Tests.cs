@@ -237,6 +237,10 @@ namespace Tests
                     Assert.Equal(0, MailCount(seminars));
                     // registered again with one more topic: only that topic is reported
                     Assert.Equal(HttpStatusCode.Found, Register(client, 1, "Nora", email, "1", "3").StatusCode);
+                    Assert.Equal(1, MailCount(products));
+                    Assert.Equal(1, MailCount(seminars));
+                    // again with both: neither is new (all the topics she has are read, not the last one alone)
+                    Assert.Equal(HttpStatusCode.Found, Register(client, 1, "Nora", email, "3", "1").StatusCode);
                 }
                 Assert.Equal(1, MailCount(products));
                 Assert.Equal(1, MailCount(seminars));
