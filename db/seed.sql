@@ -589,9 +589,10 @@ INSERT INTO EVENT (event_id, eventname, class_id) VALUES
     (1, 'Save', 3), (2, 'Publish', 3), (3, 'Create', 3), (4, 'Delete', 3),
     (5, 'Save', 4), (6, 'Publish', 4), (7, 'Create', 4), (8, 'Delete', 4),
     (9, 'Save', 23), (10, 'Publish', 23);
+-- 'switch' as the workflow editor spells it (a step with Yes and No connectors); its class Switch is found by the name.
 INSERT INTO TASK (task_id, taskname, processname, param1caption, param2caption) VALUES
     (0, 'Start', NULL, 'Escalation (minutes)', NULL), (99, 'End', NULL, NULL, NULL),
-    (1, 'Switch', NULL, NULL, NULL), (2, 'Pause', NULL, 'Days', 'Hours'), (3, 'DataCheck', NULL, 'Procedure', NULL),
+    (1, 'switch', NULL, NULL, NULL), (2, 'Pause', NULL, 'Days', 'Hours'), (3, 'DataCheck', NULL, 'Procedure', NULL),
     (4, 'StartWorkflow', NULL, 'Object', 'Event'), (5, 'Active', NULL, NULL, NULL), (6, 'AddRelation', NULL, 'Parent', NULL),
     (7, 'RemoveAllRelations', NULL, NULL, NULL), (8, 'NewsletterArchive', NULL, NULL, NULL),
     (9, 'Archive', 'Renmenex.ContentUpdate.Archive', NULL, NULL), (10, 'ArchiveByDate', NULL, NULL, NULL),
@@ -2190,6 +2191,11 @@ INSERT OR IGNORE INTO CLASS_RELATION (parent_class_id, child_class_id) VALUES (4
 -- (cn.aspx?p=<contact>-<code>-19761 asks for the lesson after 19761; DeliveryArchivePage.aspx with the same p shows
 -- the first).
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (25, 67, 1, 1);
+-- a course's, newsletter's and landing page's public URL (013 Course.aspx; 005 Delivery, Mail, 019's course list, 028's reports)
+INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'PublicURL' WHERE 'PublicURL' NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT c.id, f.obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD f, (SELECT 3 AS id UNION ALL SELECT 23 UNION ALL SELECT 25) c
+    WHERE f.propertyname = 'PublicURL';
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
     (19760, 'kurs', 25, 'Newsletter-Kurs'), (19761, 'lektion1', 23, 'Lektion 1'), (19762, 'lektion2', 23, 'Lektion 2');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES

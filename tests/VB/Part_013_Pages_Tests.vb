@@ -6,7 +6,7 @@ Imports System.Text.RegularExpressions
 ''' <summary>
 ''' 013: the CU back end's central page screens over HTTP with the cookie of a real login (admin / admin): the
 ''' page editor page.aspx (class PageEditor) opens a page and saves its caption through the page-properties
-''' postback, NewObject.aspx creates a page under the web; the database is the started stand-in's (CU_DSN).
+''' postback, NewObject.aspx creates a page under the web, Course.aspx keeps a course's public URL; the database is the started stand-in's (CU_DSN).
 ''' </summary>
 Public Class Part_013_Pages_Tests
 
@@ -62,5 +62,16 @@ Public Class Part_013_Pages_Tests
         Dim newId = CInt(Scalar(child, New SqlParameter("@n", name)))
         Assert.Equal(3, CInt(Scalar("SELECT obj_class_id FROM OBJ WHERE obj_id = @o", New SqlParameter("@o", newId))))
         Assert.StartsWith("properties.aspx?parent_id=2&obj_id=" & newId & "&", created.Headers.Location.OriginalString.Split("/"c).Last())
+    End Sub
+
+    <Fact>
+    Public Sub Course_stores_its_public_URL_and_shows_it_again()
+        Dim client = Admin()
+        Dim course = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('kurs013', 25, 'Kurs013')")
+        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2, @o, 1, 3, 9)", New SqlParameter("@o", course))
+        Scalar("INSERT INTO NL_COURSE (course_id, fk_interval_id, fk_hour_id, status) VALUES (@o, 1, 1, 3)", New SqlParameter("@o", course))
+        Dim url = "Course.aspx?page_id=" & course & "&lang=0&WebID=2"
+        Html(Send(client, url, Form(Html(Send(client, url)), "PublicURLTextBox", "http://127.0.0.1/kurs013", "SaveButton", "x")))
+        Assert.Equal("http://127.0.0.1/kurs013", Form(Html(Send(client, url)))("PublicURLTextBox"))
     End Sub
 End Class

@@ -168,6 +168,17 @@ Public Class Part_013_Tests
         Assert.Contains("window.close()", saved)
         Assert.Equal("Renamed", Scalar("SELECT caption FROM WORKFLOW_TASK WHERE workflow_task_id = @t", New SqlParameter("@t", captionStep)))
         Assert.Equal("one", Scalar("SELECT Param1value FROM WORKFLOW_TASK WHERE workflow_task_id = @t", New SqlParameter("@t", captionStep)))
+
+        ' a GeneratePdf step saved with its file name and schedule, then again with its folder changed and an empty caption
+        Dim wf = NewId("INSERT INTO WORKFLOW (name, hourly, active) VALUES ('Pdf013' || (SELECT COUNT(*) FROM WORKFLOW), 0, 1)")
+        Dim pdfStep = NewId("INSERT INTO WORKFLOW_TASK (workflow_id, task_id, stepnr) VALUES (@w, @t, 1)", New SqlParameter("@w", wf),
+                            New SqlParameter("@t", Scalar("SELECT task_id FROM TASK WHERE taskname = 'GeneratePdf'")))
+        Dim url = "TaskInfo.aspx?workflow_task_id=" & pdfStep
+        Html(Send(client, url, Form(Html(Send(client, url)), "value3", "report013.pdf", "autoschedule", "on", "basedate", CStr(captionStep), "adddays", "2", "Button", "Save")))
+        Html(Send(client, url, Form(Html(Send(client, url)), "value2", "pdf013", "caption", "", "Button", "Save")))
+        Assert.Equal("|pdf013|report013.pdf|1|" & captionStep & "|2", Scalar("SELECT caption || '|' || Param2value || '|' || Param3value || '|' || autoschedule || '|' || basedate || '|' || addDays FROM WORKFLOW_TASK WHERE workflow_task_id = @t",
+                                                                             New SqlParameter("@t", pdfStep)))
+        Assert.Contains("name=""caption"" value=""GeneratePdf""", Html(Send(client, url)))
     End Sub
 
     <Fact>

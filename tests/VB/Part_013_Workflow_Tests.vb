@@ -41,6 +41,19 @@ Public Class Part_013_Workflow_Tests
         Dim png = client.GetAsync(Tool & WebUtility.HtmlDecode(line)).Result
         Assert.Equal("image/png", png.Content.Headers.ContentType.MediaType)
         Assert.Equal(&H89, png.Content.ReadAsByteArrayAsync().Result(0))
+        ' as a browser gets it: the functions that the rendered calls name, on the script libraries that the page loads
+        For Each f In {"function TaskDrop(drag, drop)", "function revresult(el)", "function taskprop(id)"}
+            Assert.Contains(f, page)
+        Next
+        For Each src As Match In Regex.Matches(page, "<script [^>]*src=""([^""?]+)")
+            Assert.Contains("Prototype", Html(Send(client, src.Groups(1).Value)))
+        Next
+        Assert.Contains("var Droppables = {", Html(Send(client, "js/src/dragdrop.js")))
+        ' a switch (placed off the chain) gets its No and Yes connectors, and its check box for the step before
+        page = Html(Send(client, "WorkflowEditor.aspx?workflow=" & wf & "&source=1&taskid=1&top=300px&left=50px"))
+        Dim switchStep = TaskStep(wf, 1)
+        Assert.Matches("Droppables.add\('\w+_con0(_\d+)?'.*\n.*Droppables.add\('\w+_con1(_\d+)?'", page)
+        Assert.True(CBool(Scalar("SELECT checkbox FROM WORKFLOW_TASK WHERE workflow_task_id = @s", New SqlParameter("@s", switchStep))))
 
         ' bound to a new page's Save event on its workflow tab, then run through the engine as a save starts it
         Dim url = "NewObject.aspx?obj_id=2&WebID=2&Lang=0"

@@ -18,19 +18,22 @@ Public Class Part_039_ListHistory_Blog_Tests
         Html(Send(client, url, Form(Html(Send(client, url)), "Event", "Save", "ActiveContainer", entry.ToString(), "SaveContainerId", entry.ToString(), field, value)))
     End Sub
 
-    <Fact(Skip:="Fails now and then in the full suite: the version's list grid is missing from PartHistory.aspx; passes alone and on the suite's final state, cause not found yet")>
+    <Fact>
     Public Sub Part_history_shows_the_list_as_it_was_with_the_entries_deleted_since()
         Dim client = Admin()
         Dim kept = CInt(Html(Send(client, "ObjectSetEditorAsync.ashx?lang=0&OpenPath=3-4401-4406", EntryRequest)))
         Dim gone = CInt(Html(Send(client, "ObjectSetEditorAsync.ashx?lang=0&OpenPath=3-4401-4406", EntryRequest)))
         SaveHeadline(client, kept, "Alt39")
         SaveHeadline(client, gone, "Weg39")
-        Dim version = CInt(Scalar("SELECT MAX(obj_hist_timestamp_id) FROM OBJ_HIST_TIMESTAMP"))
+        ' the path begins with the page, as the page editor sends it: a part alone is read as the page's path, and the
+        ' editor then shows the page's first part (which other tests' parts on the page may precede); the version is
+        ' the newest that the part's own list offers
+        Dim history = "PartHistory.aspx?page_id=3&previous=eA==&lang=0&Path=3-4401&timestampId="
+        Dim version = Regex.Match(Html(Send(client, history & Integer.MaxValue)), "<option[^>]*value=""(\d+)""").Groups(1).Value
         SaveHeadline(client, kept, "Neu39")
         Assert.Equal("deleted", Html(Send(client, "ContainerEditorAsync.ashx?ContainerId=" & gone & "&lang=0&OpenPath=3-4401-4406-" & gone,
                                           New Dictionary(Of String, String) From {{"Event", "Delete"}, {"isDelete", "true"}, {"ActiveContainer", gone.ToString()}})))
 
-        Dim history = "PartHistory.aspx?page_id=3&previous=eA==&lang=0&Path=4401&timestampId="
         Dim grid = "<table class=""table"" id=""List4406"">.*?</table>"
         Dim past = Regex.Match(Html(Send(client, history & version)), grid, RegexOptions.Singleline).Value
         Assert.Contains(">Alt39</td>", past)
