@@ -130,7 +130,8 @@ Public Class TaskInfo
         End If
 
         If Request.Form("Button") = "Delete" Then
-            workflow.RemoveTask(task.Id)
+            If workflow Is Nothing Then workflow = New Workflow
+            workflow.RemoveTask(task.WorkflowTaskId)
             closeNload = True
         End If
 

@@ -179,6 +179,9 @@ Public Class Part_013_Tests
         Assert.Equal("|pdf013|report013.pdf|1|" & captionStep & "|2", Scalar("SELECT caption || '|' || Param2value || '|' || Param3value || '|' || autoschedule || '|' || basedate || '|' || addDays FROM WORKFLOW_TASK WHERE workflow_task_id = @t",
                                                                              New SqlParameter("@t", pdfStep)))
         Assert.Contains("name=""caption"" value=""GeneratePdf""", Html(Send(client, url)))
+        ' Delete removes the step itself, not the task of that kind
+        Assert.Contains("window.close()", Html(Send(client, url, Form(Html(Send(client, url)), "Button", "Delete"))))
+        Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM WORKFLOW_TASK WHERE workflow_task_id = @t", New SqlParameter("@t", pdfStep))))
     End Sub
 
     <Fact>
