@@ -34,7 +34,7 @@
             <ItemTemplate><asp:LinkButton ID="EditButton" runat="server" CommandName="Edit" Text="Bearbeiten" CausesValidation="false" />
                 <asp:LinkButton ID="DeleteButton" runat="server" CommandName="Delete" Text="Löschen" CausesValidation="false" /></ItemTemplate>
             <EditItemTemplate><asp:Button ID="UpdateButton" runat="server" CommandName="Update" Text="Speichern" />
-                <asp:Button ID="FollowUpButton" runat="server" CommandName="Nachfassen" Text="Nachfassen" />
+                <asp:Button ID="FollowUpButton" runat="server" CommandName="Nachfassen" Text='<%# FollowUpText %>' />
                 <asp:Button ID="CancelButton" runat="server" CommandName="Cancel" Text="Abbrechen" CausesValidation="false" /></EditItemTemplate>
         </asp:TemplateField>
     </Columns>

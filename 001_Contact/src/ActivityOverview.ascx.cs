@@ -101,9 +101,9 @@ public class ActivityOverview : System.Web.UI.UserControl
                 }
             }
 
+            Labelling();
             if (!Page.IsPostBack)
             {
-                Labelling();
                 String aktiv = "0";
                 aktiv =  Utility.GetSettingValue("Activity");
                 if (aktiv != "0")

@@ -31,11 +31,11 @@
         <asp:BoundField DataField="BusinessUnit" ReadOnly="true" />
         <asp:BoundField DataField="ActivityID" ReadOnly="true" Visible="false" />
         <asp:TemplateField>
-            <ItemTemplate><asp:LinkButton ID="EditButton" runat="server" CommandName="Edit" Text="Bearbeiten" CausesValidation="false" />
-                <asp:LinkButton ID="DeleteButton" runat="server" CommandName="Delete" Text="Löschen" CausesValidation="false" /></ItemTemplate>
-            <EditItemTemplate><asp:Button ID="UpdateButton" runat="server" CommandName="Update" Text="Speichern" />
-                <asp:Button ID="FollowUpButton" runat="server" CommandName="Nachfassen" Text="Nachfassen" />
-                <asp:Button ID="CancelButton" runat="server" CommandName="Cancel" Text="Abbrechen" CausesValidation="false" /></EditItemTemplate>
+            <ItemTemplate><asp:LinkButton ID="EditButton" runat="server" CommandName="Edit" Text='<%# EditLabel %>' CausesValidation="false" />
+                <asp:LinkButton ID="DeleteButton" runat="server" CommandName="Delete" Text='<%# DeleteLabel %>' CausesValidation="false" /></ItemTemplate>
+            <EditItemTemplate><asp:Button ID="UpdateButton" runat="server" CommandName="Update" Text='<%# SaveLabel %>' />
+                <asp:Button ID="FollowUpButton" runat="server" CommandName="Nachfassen" Text='<%# FollowUpText %>' />
+                <asp:Button ID="CancelButton" runat="server" CommandName="Cancel" Text='<%# CancelLabel %>' CausesValidation="false" /></EditItemTemplate>
         </asp:TemplateField>
     </Columns>
 </asp:GridView>

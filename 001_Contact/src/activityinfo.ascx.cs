@@ -104,9 +104,9 @@ public class infocontrols_ActivityInfo : System.Web.UI.UserControl
                     Company = new Contact(CompanyID.ToString());
                 }
             }
+            Labelling();
             if (!Page.IsPostBack)
             {
-                Labelling();
                 string Activity = "0";
                 Activity = Renmenex.ContentUpdate.Utility.GetSettingValue("Activity");
                 if (Activity != "0")

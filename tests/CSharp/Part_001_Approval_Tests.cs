@@ -17,17 +17,23 @@ namespace Tests
         [Fact]
         public void ContactOverviewShowsTheContactOfItsHashOnly()
         {
-            // the hash that each save of a contact gives it (036 ContactHashUtility.Generate)
-            string hash = System.Convert.ToString(Scalar("EXEC udsp_CONT_Gen_PublicHash @ContactId = 101"));
-            // a delivery of the start page (3) to her, as the delivery task records it
+            // a delivery of the start page (3) to Sami (102, subscribed through form 1), as the delivery task records it
             int delivery = NewId("INSERT INTO NL_DELIVERY (newsletter_id, fk_obj_id, fk_language_id, status, test) VALUES (3, 3, 0, 1, 0)");
-            Scalar("INSERT INTO NL_DELIVERY_CONTACT (fk_delivery_id, fk_contact_id, status) VALUES (@d, 101, 1)", "@d", delivery);
+            Scalar("INSERT INTO NL_DELIVERY_CONTACT (fk_delivery_id, fk_contact_id, status) VALUES (@d, 102, 1)", "@d", delivery);
             using (var client = Admin())
             {
+                // his web address; then form 1's access by hash switched on (FormSettings) gives its contacts the form's hash
+                PostBack(client, Address + "address.aspx?ContactID=102", "AddressControl1$txbWeb", "www.simser.example.com", "AddressControl1$butSave", "");
+                PostBack(client, Address + "FormSettings.aspx?form=1&obj_id=", "formSettings1$chkActivateHash", "on", "formSettings1$butSave", "x");
+                string hash = System.Convert.ToString(Scalar("SELECT Hash FROM CONT_Data_ContactPublicAccessHash WHERE fk_CONT_Data_Contact_id = 102 AND fk_FORM_Base_Form_id = 1"));
                 string page = Text(client.GetAsync(Address + "ContactOverview.aspx?hash=" + hash).Result);
-                Assert.Contains("Kontaktova", page);
-                Assert.Contains("<span>Frau</span>", page);
-                Assert.Contains("<span>Deutsch</span>", page);
+                Assert.Contains("Simser", page);
+                Assert.Contains("<span>Herr</span>", page);
+                Assert.Contains("<a href=\"mailto:sami.simser@example.com\">", page);
+                Assert.Contains("<a href=\"http://www.simser.example.com\" target=\"_window\">", page);
+                // the fields form 1 does not show: the company, and the info panel, which has none of its fields
+                Assert.DoesNotContain("ctrlOverview_txbCompany\"", page);
+                Assert.DoesNotContain("ctrlOverview_rowLanguageID", page);
                 Assert.Contains("name=\"CatTopicID\"", page);
                 Assert.Contains(">Startseite</span>", Regex.Match(page, "id=\"NewsletterOverview1_dgdDelivery\".*?</table>", RegexOptions.Singleline).Value);
 

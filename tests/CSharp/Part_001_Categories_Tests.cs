@@ -142,6 +142,7 @@ namespace Tests
                 string found = Regex.Match(page, "id=\"ContactCategoriesSearchControl1_PeopleGrid\".*?</table>", RegexOptions.Singleline).Value;
                 Assert.Contains("carla.kontaktova@example.com", found);
                 Assert.DoesNotContain("ben.beispiel", found);
+                Assert.Contains(p + "CategoriesTextBox", page);
 
                 Text(client.PostAsync(url, new FormUrlEncodedContent(Form(page, p + "ViewPart3NextButton", "weiter"))).Result);
                 Assert.Equal(0, Number("SELECT COUNT(*) FROM NL_CATEGORIES_TOPICS WHERE fk_categories_id = 101"));
@@ -164,6 +165,7 @@ namespace Tests
                     Assert.Contains("value=\"Kontaktova\"", page);
                     if (status == "3") Assert.Contains("<option selected=\"selected\" value=\"10\">", page);
                     page = Text(client.PostAsync(url, new FormUrlEncodedContent(Form(page, p + "ddlContactStatus", status, p + "ViewPart2NextButton", "weiter"))).Result);
+                    Assert.DoesNotContain(p + "CategoriesTextBox", page); // the new name's row is for a new category only
                     page = Text(client.PostAsync(url, new FormUrlEncodedContent(Form(page, p + "ViewPart3NextButton", "weiter"))).Result);
                     Text(client.PostAsync(url, new FormUrlEncodedContent(Form(page, p + "CategoryContactDropDown", "0", p + "GenerateButton", "x"))).Result);
                     Assert.Equal(status == "3" ? "101" : null, Scalar(members, "@t", topic) as string);

@@ -242,7 +242,10 @@ namespace Tests
         {
             string hash = System.Convert.ToString(Scalar("EXEC udsp_CONT_Gen_PublicHash @ContactId = 101"));
             var client = Client();
-            Assert.Contains("Kontaktova", Text(client.GetAsync(Address + "ContactOverview.aspx?hash=" + hash).Result));
+            // a hash of no form (as each save gives one) opens the contact, but shows none of its fields
+            string page = Text(client.GetAsync(Address + "ContactOverview.aspx?hash=" + hash).Result);
+            Assert.Contains("id=\"ucContactCategories_hidContactID\" type=\"hidden\" value=\"101\"", page);
+            Assert.DoesNotContain("Kontaktova", page);
             var unknown = client.GetAsync(Address + "ContactOverview.aspx?hash=unknown").Result;
             Assert.Equal(HttpStatusCode.Found, unknown.StatusCode);
             Assert.Contains("login.aspx", unknown.Headers.Location.OriginalString);

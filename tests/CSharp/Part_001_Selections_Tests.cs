@@ -124,6 +124,22 @@ namespace Tests
                 // another contact's Info tab shows neither
                 Assert.DoesNotContain(notice, Html(client.GetAsync(Address + "Info.aspx?ContactID=1&page_ID=10171").Result));
             }
+            // for a user whose language is English the activity's links and, after its Edit, the edit row's buttons read so
+            Scalar("UPDATE [user] SET fk_language_id = 3 WHERE username = 'admin'");
+            try
+            {
+                using (var client = Admin())
+                {
+                    string page = Html(client.GetAsync(url).Result);
+                    Assert.Matches(">Edit</a>\\s*<a [^>]*>Delete</a>", page);
+                    var f = Fields(page);
+                    f["__EVENTTARGET"] = "ctl01$ActivityGrid$ctl02$EditButton";
+                    string editing = Html(client.PostAsync(url, new FormUrlEncodedContent(f)).Result);
+                    Assert.Contains("value=\"Save\"", editing);
+                    Assert.Contains("value=\"Cancel\"", editing);
+                }
+            }
+            finally { Scalar("UPDATE [user] SET fk_language_id = 0 WHERE username = 'admin'"); }
         }
 
         [Fact]

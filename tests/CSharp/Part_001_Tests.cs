@@ -36,13 +36,29 @@ namespace Tests
             {
                 string page = client.GetAsync(Editor + "?ContactID=101").Result.Content.ReadAsStringAsync().Result;
                 Assert.Matches("value=\"Kontaktova\" name=\"AddressControl1\\$txbSurName\"", page);
+                // no popup until its button opens it: Delete asks, Cancel closes the question
+                foreach (string popup in new[] { "SearchPanel", "RelationPanel", "RemovePanel", "DeletePanel" })
+                    Assert.DoesNotContain("AddressControl1_" + popup, page);
+                string asked = Html(client.PostAsync(Editor + "?ContactID=101", new FormUrlEncodedContent(Form(page, "AddressControl1$butDelete", ""))).Result);
+                Assert.Contains("AddressControl1$DeleteDeleteButton", asked);
+                string closed = Html(client.PostAsync(Editor + "?ContactID=101", new FormUrlEncodedContent(Form(asked, "AddressControl1$DeleteCancelButton", ""))).Result);
+                Assert.DoesNotContain("AddressControl1_DeletePanel", closed);
+                Assert.Equal(3L, System.Convert.ToInt64(Scalar("SELECT fk_contactstatus_id FROM NL_CONTACT WHERE contact_id = 101")));
+                // the relation search opens from its button and lists what it finds
+                string relation = Html(client.PostAsync(Editor + "?ContactID=101", new FormUrlEncodedContent(Form(page, "AddressControl1$RelationButton", ""))).Result);
+                Assert.Contains("<td>Simser</td>", Html(client.PostAsync(Editor + "?ContactID=101", new FormUrlEncodedContent(Form(relation,
+                    "AddressControl1$RelationSurNameTextBox", "Simser", "AddressControl1$RelationSearchButton", ""))).Result));
 
                 var saved = PostBack(client, Editor + "?ContactID=101", "AddressControl1$txbCity", "Spiez",
-                    "AddressControl1$txbPostalCode", "3700", "AddressControl1$butSave", "");
+                    "AddressControl1$txbPostalCode", "3700", "AddressControl1$txbWeb", "www.example.com/carla", "AddressControl1$butSave", "");
                 Assert.Equal(HttpStatusCode.Redirect, saved.StatusCode);
                 Assert.Equal("/ContentUpdate/tool/address/address.aspx?ContactID=101", saved.Headers.Location.OriginalString);
                 Assert.Equal("Spiez", Scalar("SELECT city FROM NL_CONTACT WHERE contact_id = 101"));
                 Assert.Equal("3700", Scalar("SELECT postalcode FROM NL_CONTACT WHERE contact_id = 101"));
+                // the e-mail and web links beside their fields
+                page = Html(client.GetAsync(Editor + "?ContactID=101").Result);
+                Assert.Contains("<a href=\"mailto:carla.kontaktova@example.com\">", page);
+                Assert.Contains("<a href=\"http://www.example.com/carla\" target=\"_window\">", page);
 
                 // the date of birth as it was entered, saved twice more
                 PostBack(client, Editor + "?ContactID=101", "AddressControl1$txbDateOfBirth", "12.03.1980", "AddressControl1$butSave", "");
@@ -66,6 +82,18 @@ namespace Tests
                 var saved = PostBack(client, Editor + "?ct=1", "AddressControl1$txbSurName", "Neumann", "AddressControl1$txbEmail", email, "AddressControl1$butSave", "");
                 Assert.Equal(HttpStatusCode.Redirect, saved.StatusCode);
                 Assert.Equal("3", System.Convert.ToString(Scalar("SELECT fk_contactstatus_id FROM NL_CONTACT WHERE email = @e", "@e", email)));
+
+                // with AddressSaveChange 1 the saved message links to the new contact, and the form is empty again
+                Scalar("INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('AddressSaveChange', '1')");
+                try
+                {
+                    email = Unique("neu") + "@example.com";
+                    string shown = Html(PostBack(client, Editor + "?ct=1", "AddressControl1$txbSurName", "Neufeld", "AddressControl1$txbEmail", email, "AddressControl1$butSave", ""));
+                    object id = Scalar("SELECT contact_id FROM NL_CONTACT WHERE email = @e", "@e", email);
+                    Assert.Matches("<a href=\"address.aspx\\?ContactID=" + id + "\"[^>]*>Edit</a>  Neufeld", shown);
+                    Assert.DoesNotContain("value=\"Neufeld\"", shown);
+                }
+                finally { Scalar("DELETE FROM CU_SETTINGS WHERE cu_key = 'AddressSaveChange'"); }
             }
         }
 
@@ -79,7 +107,8 @@ namespace Tests
                 Assert.Equal(HttpStatusCode.OK, refused.StatusCode);
                 string page = refused.Content.ReadAsStringAsync().Result;
                 Assert.Contains("Diese E-Mail-Adresse ist bereits vergeben.", page);
-                Assert.Contains("address.aspx?ContactID=2", Regex.Match(page, "id=\"AddressControl1_PeopleGrid\".*?</table>", RegexOptions.Singleline).Value);
+                // the contacts of that address are bound to the search's list, but its popup stays closed
+                Assert.DoesNotContain("AddressControl1_PeopleGrid", page);
                 Assert.Equal("carla.kontaktova@example.com", Scalar("SELECT email FROM NL_CONTACT WHERE contact_id = 101"));
             }
         }

@@ -23,17 +23,14 @@
 <asp:ImageButton ID="imbCompanyTypeB" runat="server" />
 <asp:ImageButton ID="imbCompanyTypeA" runat="server" />
 <asp:TextBox ID="txbContactType" runat="server" />
-<asp:Label ID="lblMsgInfo" runat="server" />
+<asp:Label ID="lblMsgInfo" runat="server" /> <%= editLink %>
 <asp:Label ID="lblMsgText" runat="server" />
 <asp:ValidationSummary ID="ValidationSummary1" runat="server" />
 <asp:Panel ID="pnlPerson" runat="server"></asp:Panel>
 <div id="PersonTitleLabel" runat="server"></div>
-<asp:HyperLink ID="CopyAddressButton" runat="server" />
-<asp:Image ID="CopyAddressImage" runat="server" />
-<asp:HyperLink ID="MailButton" runat="server" />
-<asp:Image ID="MailImage" runat="server" />
-<asp:HyperLink ID="WebButton" runat="server" />
-<asp:Image ID="WebImage" runat="server" />
+<asp:HyperLink ID="CopyAddressButton" runat="server"><asp:Image ID="CopyAddressImage" runat="server" /></asp:HyperLink>
+<asp:HyperLink ID="MailButton" runat="server"><asp:Image ID="MailImage" runat="server" /></asp:HyperLink>
+<asp:HyperLink ID="WebButton" runat="server"><asp:Image ID="WebImage" runat="server" /></asp:HyperLink>
 <asp:Literal ID="ltrPersonalFields" runat="server" />
 <asp:Panel ID="pnlAddress" runat="server"></asp:Panel>
 <div id="AddressTitleLabel" runat="server"></div>
@@ -70,7 +67,7 @@
 <asp:Button ID="butDelete" runat="server" OnClick="Delete_Click" CausesValidation="false" />
 <asp:Button ID="butSearch" runat="server" OnClick="search" CausesValidation="false" />
 <asp:Label ID="Labeltest" runat="server" />
-<asp:Panel ID="SearchPanel" runat="server"></asp:Panel>
+<asp:Panel ID="SearchPanel" runat="server" Visible="false">
 <div id="SearchTitleLabel" runat="server"></div>
 <asp:ImageButton ID="SearchCloseImageButton" runat="server" />
 <asp:Label ID="PeopleLabel" runat="server" />
@@ -78,7 +75,8 @@
 <asp:Label ID="CompanyLabel" runat="server" />
 <asp:GridView ID="CompaniesGrid" runat="server" AutoGenerateColumns="false" AllowPaging="true" PageSize="20" OnSelectedIndexChanging="CompaniesGrid_SelectedIndexChanging" OnRowDataBound="CompaniesGrid_RowDataBound" OnPageIndexChanging="CompaniesGrid_PageIndexChanging"><Columns><asp:BoundField DataField="contact_id" /><asp:BoundField DataField="company" /><asp:BoundField DataField="address_1" /><asp:BoundField DataField="city" /><asp:CommandField ShowSelectButton="true" /></Columns></asp:GridView>
 <asp:Button ID="SearchCancelButton" runat="server" OnClick="SearchCancelButton_Click" CausesValidation="false" />
-<asp:Panel ID="RelationPanel" runat="server"></asp:Panel>
+</asp:Panel>
+<asp:Panel ID="RelationPanel" runat="server" Visible="false">
 <div id="RelationTitleLabel" runat="server"></div>
 <asp:ImageButton ID="RelationCloseImageButton" runat="server" />
 <div id="RelationTextLabel" runat="server"></div>
@@ -93,18 +91,21 @@
 <asp:Button ID="RelationSearchButton" runat="server" OnClick="RelationSearchButton_Click" CausesValidation="false" />
 <asp:Button ID="RelationCancelButton" runat="server" OnClick="RelationCancelButton_Click" CausesValidation="false" />
 <asp:GridView ID="RelationGrid" runat="server" AutoGenerateColumns="false" OnSelectedIndexChanged="RelationGrid_SelectedIndexChanged"><Columns><asp:BoundField DataField="SurName" /><asp:BoundField DataField="FirstName" /><asp:BoundField DataField="Email" /><asp:BoundField DataField="City" /><asp:CommandField ShowSelectButton="true" /></Columns></asp:GridView>
-<asp:Panel ID="RemovePanel" runat="server"></asp:Panel>
+</asp:Panel>
+<asp:Panel ID="RemovePanel" runat="server">
 <div id="RemoveTitleLabel" runat="server"></div>
 <asp:ImageButton ID="RemoveCloseImageButton" runat="server" />
 <div id="RemoveTextLabel" runat="server"></div>
 <asp:Button ID="RemoveCancelButton" runat="server" OnClick="RemoveCancelButton_Click" CausesValidation="false" />
 <asp:GridView ID="RemoveGrid" runat="server" AutoGenerateColumns="false" OnRowDeleting="RemoveGrid_RowDeleting"><Columns><asp:BoundField DataField="SurName" /><asp:BoundField DataField="FirstName" /><asp:BoundField DataField="Email" /><asp:BoundField DataField="City" /><asp:CommandField ShowDeleteButton="true" /></Columns></asp:GridView>
-<asp:Panel ID="DeletePanel" runat="server"></asp:Panel>
+</asp:Panel>
+<asp:Panel ID="DeletePanel" runat="server">
 <div id="DeleteTitleLabel" runat="server"></div>
 <asp:ImageButton ID="DeleteCloseImageButton" runat="server" />
 <div id="DeleteTextLabel" runat="server"></div>
 <asp:Button ID="DeleteDeleteButton" runat="server" OnClick="DeleteDeleteButton_Click" CausesValidation="false" />
 <asp:Button ID="DeleteCancelButton" runat="server" OnClick="DeleteCancelButton_Click" CausesValidation="false" />
+</asp:Panel>
 <div id="rowCompany" runat="server"></div>
 <asp:Literal ID="lblCompany" runat="server" />
 <asp:RequiredFieldValidator ID="rfvCompany" runat="server" ControlToValidate="txbCompany" Display="Dynamic" Enabled="false" />
@@ -288,7 +289,7 @@
 <asp:RequiredFieldValidator ID="rfvEmail" runat="server" ControlToValidate="txbEmail" Display="Dynamic" Enabled="false" />
 <asp:RegularExpressionValidator ID="rxvEmail" runat="server" ControlToValidate="txbEmail" Display="Dynamic" ValidationExpression="^[^@\s]+@[^@\s]+\.[^@\s]+$" />
 <asp:TextBox ID="txbEmail" runat="server" />
-<asp:ImageButton ID="imbEmail" runat="server" />
+<asp:ImageButton ID="imbEmail" runat="server" /> <%= mailto %>
 <div id="rowadrEmail2" runat="server"></div>
 <asp:Literal ID="lbladrEmail2" runat="server" />
 <asp:RequiredFieldValidator ID="rfvadrEmail2" runat="server" ControlToValidate="txbadrEmail2" Display="Dynamic" Enabled="false" />
@@ -297,7 +298,7 @@
 <asp:Literal ID="lblWeb" runat="server" />
 <asp:RequiredFieldValidator ID="rfvWeb" runat="server" ControlToValidate="txbWeb" Display="Dynamic" Enabled="false" />
 <asp:TextBox ID="txbWeb" runat="server" />
-<asp:ImageButton ID="imbWeb" runat="server" />
+<asp:ImageButton ID="imbWeb" runat="server" /> <%= webto %>
 <div id="rowadrWeb2" runat="server"></div>
 <asp:Literal ID="lbladrWeb2" runat="server" />
 <asp:RequiredFieldValidator ID="rfvadrWeb2" runat="server" ControlToValidate="txbadrWeb2" Display="Dynamic" Enabled="false" />
@@ -357,9 +358,10 @@
 <div id="rowSource" runat="server"></div>
 <asp:Literal ID="lblSource" runat="server" />
 <asp:Label ID="addlblSource" runat="server" />
-<div id="rowTestRecipient" runat="server"></div>
+<div id="rowTestRecipient" runat="server">
 <asp:Literal ID="lblTestRecipient" runat="server" />
 <asp:CheckBox ID="ckbTestRecipient" runat="server" />
+</div>
 <div id="rowPartner" runat="server"></div>
 <asp:Literal ID="lblPartner" runat="server" />
 <asp:CheckBox ID="chbPartner" runat="server" />

@@ -3145,6 +3145,7 @@ namespace Renmenex.Contact.UI.Address.controls
             this.imbCompanyTypeA.Click += new ImageClickEventHandler(imbType_FA_Click);
             this.butNew.Click += new EventHandler(butNew_Click);
             this.butClear.Click += new EventHandler(SearchPanelClear);
+            this.SearchCloseImageButton.Click += new ImageClickEventHandler(pnlImgSearchClear);
 
             this.imbSurName.Click += new ImageClickEventHandler(imgSearch);
             this.imbFirstName.Click += new ImageClickEventHandler(imgSearch);

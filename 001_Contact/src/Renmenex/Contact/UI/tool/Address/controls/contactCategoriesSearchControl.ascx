@@ -267,9 +267,10 @@
 <asp:View ID="ViewPart3" runat="server">
 <div id="ViewPart3IntroLabel" runat="server"></div>
 <div id="ViewPart3CategoriesLabel" runat="server"></div>
-<div id="NewLi" runat="server"></div>
+<div id="NewLi" runat="server">
 <div id="NewCategoriesLabel" runat="server"></div>
 <asp:TextBox ID="CategoriesTextBox" runat="server" />
+</div>
 <asp:Button ID="ViewPart3BackButton" runat="server" OnClick="ViewPart3BackButton_Click" />
 <asp:Button ID="ViewPart3NextButton" runat="server" OnClick="ViewPart3NextButton_Click" />
 <asp:Label ID="SearchMessageLabel" runat="server" />
