@@ -9,9 +9,10 @@
   <table><tr><td id="Tab2" runat="server"></td></tr></table>
   <div id="TitlePartLabel" runat="server"></div>
   <asp:ValidationSummary ID="summary" runat="server" />
-  <div id="OriginRow" runat="server"></div>
-  <div id="OriginLabel" runat="server"></div>
-  <asp:DropDownList ID="OriginDropDown" runat="server" />
+  <div id="OriginRow" runat="server">
+    <div id="OriginLabel" runat="server"></div>
+    <asp:DropDownList ID="OriginDropDown" runat="server" />
+  </div>
   <div id="StatusLabel" runat="server"></div>
   <asp:ListBox ID="StatusFieldsList" runat="server" />
   <div id="ResponsibleLabel" runat="server"></div>

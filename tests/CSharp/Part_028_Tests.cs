@@ -53,6 +53,62 @@ namespace Tests
             Assert.StartsWith("/ContentUpdate/tool/Reports/showreport.aspx?report=re_reportlist&", location);
             Assert.Contains("&company_id=" + company + "&project=" + project + "&subproject=" + sub + "&clearable=9&status=1&duration=0&", location);
             Assert.EndsWith("&von=01.01.2026", location);
+
+            // each statistic type shows its own filters: the employee report none of the projects', the customer expenses
+            // company, project and clearable, with the company chosen before they were hidden
+            b.Post(url, "StatisticTypeDropDown", "2", "__EVENTTARGET", "StatisticTypeDropDown");
+            Assert.Contains("name=\"EmployeeDropDown\"", b.Page);
+            foreach (string filter in new[] { "ClearableDropDown", "CompanyDropDown", "ProjekteDropDown", "SubProjekteDropDown", "ProjectDurationCheckBox", "ProjectSearchCheckBox" })
+                Assert.DoesNotContain("name=\"" + filter + "\"", b.Page);
+            b.Post(url, "StatisticTypeDropDown", "5", "__EVENTTARGET", "StatisticTypeDropDown");
+            Assert.Contains("<option selected=\"selected\" value=\"" + company + "\">" + name + "</option>", b.Page);
+            Assert.DoesNotContain("name=\"SubProjekteDropDown\"", b.Page);
+            b.Post(url, "GenerateButton", "x");
+            Assert.Contains("?report=re_expense_customer_report&user=0&customer=" + company + "&project=" + project + "&profitable=9&", b.Last.Headers.Location.OriginalString);
+        }
+
+        [Fact]
+        public void Publication_and_offer_statistics_show_the_filters_of_the_chosen_report()
+        {
+            var b = new Part_033_Tests.Browser();
+            string url = Reports + "Belmelix_Reports.aspx";
+            b.Get(url);
+            Assert.Contains("name=\"ProfessurDropDown\"", b.Page);
+            Assert.DoesNotContain("name=\"JahrgangDropDown\"", b.Page);
+            b.Post(url, "StatisticTypeDropDown", "2", "__EVENTTARGET", "StatisticTypeDropDown");
+            Assert.Contains("name=\"JahrgangDropDown\"", b.Page);
+            Assert.DoesNotContain("name=\"ProfessurDropDown\"", b.Page);
+            Assert.DoesNotContain("name=\"DatumTextBox\"", b.Page);
+            b.Post(url, "GenerateButton", "x");
+            Assert.Contains("showreport.aspx?report=Belmelix_FakultaetPubli_Report&", b.Last.Headers.Location.OriginalString);
+
+            // a single offer type: no origin to choose, all are sent
+            url = Reports + "Offert_Overview.aspx";
+            b.Get(url);
+            Assert.DoesNotContain("name=\"OriginDropDown\"", b.Page);
+            b.Post(url, "GenerateButton", "x");
+            Assert.Contains("report=cr_offert_list&status=0&responsible=1&origin=0&", b.Last.Headers.Location.OriginalString);
+        }
+
+        [Fact]
+        public void Newsletter_comparison_pages_its_newsletters_and_compares_the_ticked_ones()
+        {
+            int folder = NewObj(Unique("Vergleich"), 21, 2);
+            int first = 0;
+            for (int i = 0; i < 21; i++)
+            {
+                int newsletter = NewObj(Unique("Vergleich"), 23, folder);
+                Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 0, 0, @o)", "@o", newsletter);
+                if (i == 0) first = newsletter;
+            }
+            var b = new Part_033_Tests.Browser();
+            string url = Reports + "Newsletter_Compare_DS.aspx?oid=" + folder + "&pf=";
+            b.Get(url);
+            Assert.Contains("<span class=\"GridPagerText\">Seite</span>", b.Page);
+            Assert.DoesNotContain("id=\"StatisticLabel\"", b.Page);
+            string box = Regex.Match(b.Page, "name=\"(nl\\d+)\" class=\"checkbox\" value=\"" + first + "\"").Groups[1].Value;
+            b.Post(url, box, first.ToString(), "GenerateButton", "x");
+            Assert.Contains("showreport.aspx?report=nl_compare_overview&obj_id1=" + first + "&obj_id2=0&", b.Last.Headers.Location.OriginalString);
         }
 
         [Fact]
@@ -63,6 +119,7 @@ namespace Tests
             b.Get(url);
             string topic = Regex.Match(b.Page, "name=\"CatTopicID\"").Success ? Regex.Match(b.Page, "value=\"(\\d+)\" id=\"CatTopicID\"").Groups[1].Value : "";
             Assert.NotEqual("", topic);
+            Assert.DoesNotContain("id=\"Tab5\"", b.Page);
             b.Post(url, "CatTopicID", topic, "GenerateButton", "x");
             Assert.Contains("&cattopicid=" + topic + "&", b.Last.Headers.Location.OriginalString);
 

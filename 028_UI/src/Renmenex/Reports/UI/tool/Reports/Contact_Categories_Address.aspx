@@ -9,8 +9,7 @@
   <a id="Tab2" runat="server"></a>
   <table><tr><td id="Tab3" runat="server"></td></tr></table>
   <a id="Tab4" runat="server"></a>
-  <table><tr><td id="TdTab5" runat="server"></td></tr></table>
-  <a id="Tab5" runat="server"></a>
+  <table><tr><td id="TdTab5" runat="server"><a id="Tab5" runat="server"></a></td></tr></table>
   <div id="divCondition" runat="server"></div>
   <div id="TitlePartLabel" runat="server"></div>
   <asp:Repeater ID="Category" runat="server" OnItemDataBound="Category_ItemDataBound">

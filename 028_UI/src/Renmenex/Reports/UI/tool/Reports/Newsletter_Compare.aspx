@@ -10,9 +10,10 @@
   <a id="Tab3" runat="server"></a>
   <div id="TitlePartLabel" runat="server"></div>
   <asp:Literal ID="MessageLiteral" runat="server" />
-  <div id="StatisicRow" runat="server"></div>
-  <div id="StatisticLabel" runat="server"></div>
-  <asp:RadioButtonList ID="SelectRadioButtonList" runat="server" />
+  <div id="StatisicRow" runat="server">
+    <div id="StatisticLabel" runat="server"></div>
+    <asp:RadioButtonList ID="SelectRadioButtonList" runat="server" />
+  </div>
   <asp:Button ID="GenerateButton" runat="server" OnClick="GenerateButton_Click" />
   <div id="PathLabel" runat="server"></div>
   <asp:DropDownList ID="NLKatDropDownList" runat="server" OnSelectedIndexChanged="NLKatDropDownList_SelectedIndexChanged" AutoPostBack="true" />

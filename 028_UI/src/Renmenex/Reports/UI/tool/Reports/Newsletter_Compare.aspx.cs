@@ -221,6 +221,8 @@ namespace Renmenex.Reports.UI.tool.Reports
 
     protected void CompareGrid_RowCreated(object sender, GridViewRowEventArgs e)
     {
+      if (e.Row.RowType == DataControlRowType.Pager)
+        e.Row.Cells[0].Controls.AddAt(0, new Label { Text = PageText, CssClass = "GridPagerText" });
       if (e.Row.RowType == DataControlRowType.Header)
       {
         if (string.Empty != this.SortDirection)

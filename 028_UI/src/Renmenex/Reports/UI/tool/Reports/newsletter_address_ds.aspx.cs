@@ -270,6 +270,8 @@ namespace Renmenex.Reports.UI.tool.Reports
         /// <param name="e"></param>
         protected void CompareGrid_RowCreated(object sender, GridViewRowEventArgs e)
         {
+            if (e.Row.RowType == DataControlRowType.Pager)
+                e.Row.Cells[0].Controls.AddAt(0, new Label { Text = PageText, CssClass = "GridPagerText" });
             if (e.Row.RowType == DataControlRowType.Header)
             {
                 // Determine whether a sorting field exist or not 
