@@ -7,12 +7,11 @@
 </head>
 <body>
 <form id="form1" runat="server">
-<div id="LogoLabel" runat="server"></div>
-<a id="LogoUrl" runat="server"></a>
+<div id="LogoLabel" runat="server"><a id="LogoUrl" runat="server"></a></div>
 <div id="TitleH1" runat="server"></div>
 <div id="IntroH2" runat="server"></div>
 <div id="TextP" runat="server"></div>
-<a id="lnkProfile" runat="server" Visible="false"></a>
+<a id="lnkProfile" runat="server" Visible="false"><%= ProfileLinkText %></a>
 <div id="FooterDiv" runat="server"></div>
 <div id="FooterLabel" runat="server"></div>
 <div id="FooterLinks" runat="server"></div>

@@ -120,7 +120,7 @@ namespace Renmenex.PublicForms.UI
 						Utility.GetQueryString("ci", ""),
 						Utility.GetQueryString("fi", "")
                     );
-					lnkProfile.HRef = string.Format("{0}/{1}{2}", Context.Request.ApplicationPath, "nlpro.aspx", linkParams);
+					lnkProfile.HRef = string.Format("{0}/{1}{2}", Context.Request.ApplicationPath.TrimEnd('/'), "nlpro.aspx", linkParams);
 				}
 
 				Renmenex.ContentUpdate.UtilCommon.CheckAndSendWelcomeNewsletter(int.Parse(Contact.ContactID), int.Parse(fi), int.Parse(Contact.LanguageID), "E");

@@ -8,19 +8,19 @@
   <asp:Label ID="PasswordOldLabel" runat="server"></asp:Label>
   <asp:Literal ID="lblPasswordOld" runat="server"></asp:Literal>
   <asp:RequiredFieldValidator ID="rfvPasswordOld" runat="server" ControlToValidate="txbPasswordOld" Enabled="false" Display="Dynamic"></asp:RequiredFieldValidator>
-  <asp:TextBox ID="txbPasswordOld" runat="server"></asp:TextBox>
+  <asp:TextBox ID="txbPasswordOld" runat="server" TextMode="Password"></asp:TextBox>
 </div>
 <div id="rowPasswordNew" runat="server">
   <asp:Label ID="PasswordNewLabel" runat="server"></asp:Label>
   <asp:Literal ID="lblPasswordNew" runat="server"></asp:Literal>
   <asp:RequiredFieldValidator ID="rfvPasswordNew" runat="server" ControlToValidate="txbPasswordNew" Enabled="false" Display="Dynamic"></asp:RequiredFieldValidator>
-  <asp:TextBox ID="txbPasswordNew" runat="server"></asp:TextBox>
+  <asp:TextBox ID="txbPasswordNew" runat="server" TextMode="Password"></asp:TextBox>
 </div>
 <div id="rowPasswordControl" runat="server">
   <asp:Label ID="PasswordControlLabel" runat="server"></asp:Label>
   <asp:Literal ID="lblPasswordControl" runat="server"></asp:Literal>
   <asp:RequiredFieldValidator ID="rfvPasswordControl" runat="server" ControlToValidate="txbPasswordControl" Enabled="false" Display="Dynamic"></asp:RequiredFieldValidator>
-  <asp:TextBox ID="txbPasswordControl" runat="server"></asp:TextBox>
+  <asp:TextBox ID="txbPasswordControl" runat="server" TextMode="Password"></asp:TextBox>
 </div>
 <div id="rowCaptcha" runat="server" Visible="false">
   <asp:Label ID="CaptchaLabel" runat="server"></asp:Label>

@@ -4,7 +4,7 @@
 <asp:Label ID="PasswordLabel" runat="server"></asp:Label>
 <asp:Literal ID="lblPassword" runat="server"></asp:Literal>
 <asp:RequiredFieldValidator ID="rfvPassword" runat="server" ControlToValidate="txbPassword" Display="Dynamic"></asp:RequiredFieldValidator>
-<asp:TextBox ID="txbPassword" runat="server"></asp:TextBox>
+<asp:TextBox ID="txbPassword" runat="server" TextMode="Password"></asp:TextBox>
 <div id="rowCaptcha" runat="server" Visible="false">
   <asp:Label ID="CaptchaLabel" runat="server"></asp:Label>
   <asp:Literal ID="lblCaptcha" runat="server"></asp:Literal>

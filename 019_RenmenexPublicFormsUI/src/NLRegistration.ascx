@@ -9,15 +9,16 @@
   <sys:UserControl ID="Categories1" runat="server" />
 </td></tr>
 </table>
-<div id="cEmailSearch" runat="server" Visible="false"></div>
-<asp:Literal ID="ltEmailCheck" runat="server"></asp:Literal>
-<div id="liEmailCheck" runat="server"></div>
-<div id="spanEmailCheckError" runat="server" Visible="false"></div>
-<asp:Literal ID="lblEmail2" runat="server"></asp:Literal>
-<asp:TextBox ID="txtEmailSearch" runat="server"></asp:TextBox>
-<asp:HiddenField ID="hdSelectedEmail" runat="server"></asp:HiddenField>
-<asp:Button ID="butSearch" runat="server" OnClick="butSearch_OnClick"></asp:Button>
-<div id="cContentLeft" runat="server"></div>
+<div id="cEmailSearch" runat="server" Visible="false">
+  <asp:Literal ID="ltEmailCheck" runat="server"></asp:Literal>
+  <div id="liEmailCheck" runat="server"></div>
+  <div id="spanEmailCheckError" runat="server" Visible="false"></div>
+  <asp:Literal ID="lblEmail2" runat="server"></asp:Literal>
+  <asp:TextBox ID="txtEmailSearch" runat="server"></asp:TextBox>
+  <asp:HiddenField ID="hdSelectedEmail" runat="server"></asp:HiddenField>
+  <asp:Button ID="butSearch" runat="server" OnClick="butSearch_OnClick"></asp:Button>
+</div>
+<div id="cContentLeft" runat="server">
 <div id="Text1Label" runat="server"></div>
 <asp:ValidationSummary ID="ValidationSummary1" runat="server"></asp:ValidationSummary>
 <asp:PlaceHolder ID="phForValidator" runat="server"></asp:PlaceHolder>
@@ -412,24 +413,6 @@
   <asp:RequiredFieldValidator ID="rfvCaptcha" runat="server" ControlToValidate="txbCaptcha" Enabled="false" Display="Dynamic"></asp:RequiredFieldValidator>
   <asp:TextBox ID="txbCaptcha" runat="server"></asp:TextBox>
 </div>
-<div id="rowCountryConfirm" runat="server" Visible="false">
-  <input id="chkCountryConfirm" runat="server" type="checkbox" />
-  <asp:Label ID="CountryConfirmLabel" runat="server"></asp:Label>
-  <asp:Literal ID="lblCountryConfirm" runat="server"></asp:Literal>
-  <asp:CustomValidator ID="CountryConfirmValidation" runat="server" Enabled="false" Display="Dynamic"></asp:CustomValidator>
-  <asp:Literal ID="CountryConfirmScript" runat="server"></asp:Literal>
-  <div id="titleSaveSuccessReset" runat="server" Visible="false"></div>
-  <asp:Literal ID="litSaveSuccessReset" runat="server"></asp:Literal>
-  <div id="titleSendDoiEmailSuccess" runat="server" Visible="false"></div>
-  <asp:Literal ID="litSendDoiEmailSuccess" runat="server"></asp:Literal>
-  <div id="cModalConfirmStatus2" runat="server"></div>
-  <asp:Literal ID="ltModalConfirm" runat="server"></asp:Literal>
-  <div id="cModalError" runat="server"></div>
-  <asp:Literal ID="ltModalError" runat="server"></asp:Literal>
-  <div id="cModalSaved" runat="server"></div>
-  <asp:Literal ID="ltModalSaved" runat="server"></asp:Literal>
-  <asp:Literal ID="ScriptPostSearch" runat="server"></asp:Literal>
-</div>
 </pf:OrderedChildren>
 <asp:CheckBox ID="ckbOptionallyCollapsed" runat="server"></asp:CheckBox>
 <pf:OrderedChildren ID="optionalContainer" runat="server"></pf:OrderedChildren>
@@ -440,17 +423,42 @@
 <asp:CheckBox ID="ckbTrackingConfirmation" runat="server"></asp:CheckBox>
 <asp:Button ID="butSave" runat="server" OnClick="butSave_Click"></asp:Button>
 <div id="Text3Label" runat="server"></div>
-<div id="cContentRight" runat="server"></div>
-<div id="CategoryTitleLabel" runat="server"></div>
-<asp:Literal ID="CategoryTitleLiteral" runat="server"></asp:Literal>
-<div id="CategoryTextLabel" runat="server"></div>
-<asp:Literal ID="CategoriesRequired" runat="server"></asp:Literal>
-<asp:CustomValidator ID="CategoriesValidation" runat="server" Enabled="false" Display="Dynamic" OnServerValidate="CategoriesValidation_ServerValidate"></asp:CustomValidator>
-<cc:ObjCategories ID="ObjCategories1" runat="server" />
-<div id="titleSaveSuccess" runat="server" Visible="false"></div>
-<asp:Literal ID="litSaveSuccess" runat="server"></asp:Literal>
-<div id="titleSaveUnSuccess" runat="server" Visible="false"></div>
-<asp:Literal ID="litSaveUnSuccess" runat="server"></asp:Literal>
-<input id="hidSuccess" runat="server" type="hidden" />
-<asp:Button ID="butSave2" runat="server" OnClick="butSave_Click"></asp:Button>
-<asp:Button ID="butReset" runat="server"></asp:Button>
+</div>
+<div id="cContentRight" runat="server">
+  <div id="CategoryTitleLabel" runat="server">
+    <asp:Literal ID="CategoryTitleLiteral" runat="server"></asp:Literal>
+  </div>
+  <div id="CategoryTextLabel" runat="server"></div>
+  <asp:Literal ID="CategoriesRequired" runat="server"></asp:Literal>
+  <asp:CustomValidator ID="CategoriesValidation" runat="server" Enabled="false" Display="Dynamic" OnServerValidate="CategoriesValidation_ServerValidate"></asp:CustomValidator>
+  <cc:ObjCategories ID="ObjCategories1" runat="server" />
+  <div id="titleSaveSuccess" runat="server" Visible="false">
+    <asp:Literal ID="litSaveSuccess" runat="server"></asp:Literal>
+  </div>
+  <div id="titleSaveUnSuccess" runat="server" Visible="false">
+    <asp:Literal ID="litSaveUnSuccess" runat="server"></asp:Literal>
+  </div>
+  <input id="hidSuccess" runat="server" type="hidden" />
+  <asp:Button ID="butSave2" runat="server" Visible="false" OnClick="butSave_Click"></asp:Button>
+  <asp:Button ID="butReset" runat="server" Visible="false"></asp:Button>
+</div>
+<div id="rowCountryConfirm" runat="server" Visible="false">
+  <input id="chkCountryConfirm" runat="server" type="checkbox" />
+  <asp:Label ID="CountryConfirmLabel" runat="server"></asp:Label>
+  <asp:Literal ID="lblCountryConfirm" runat="server"></asp:Literal>
+  <asp:CustomValidator ID="CountryConfirmValidation" runat="server" Enabled="false" Display="Dynamic"></asp:CustomValidator>
+  <asp:Literal ID="CountryConfirmScript" runat="server"></asp:Literal>
+</div>
+<div id="titleSaveSuccessReset" runat="server" Visible="false">
+  <asp:Literal ID="litSaveSuccessReset" runat="server"></asp:Literal>
+</div>
+<div id="titleSendDoiEmailSuccess" runat="server" Visible="false">
+  <asp:Literal ID="litSendDoiEmailSuccess" runat="server"></asp:Literal>
+</div>
+<div id="cModalConfirmStatus2" runat="server"></div>
+<asp:Literal ID="ltModalConfirm" runat="server"></asp:Literal>
+<div id="cModalError" runat="server"></div>
+<asp:Literal ID="ltModalError" runat="server"></asp:Literal>
+<div id="cModalSaved" runat="server"></div>
+<asp:Literal ID="ltModalSaved" runat="server"></asp:Literal>
+<asp:Literal ID="ScriptPostSearch" runat="server"></asp:Literal>

@@ -7,7 +7,7 @@
 <asp:Label ID="Password1Label" runat="server"></asp:Label>
 <asp:Literal ID="PasswordLabel" runat="server"></asp:Literal>
 <asp:RequiredFieldValidator ID="rfvPassword" runat="server" ControlToValidate="PasswordTextBox" Display="Dynamic"></asp:RequiredFieldValidator>
-<asp:TextBox ID="PasswordTextBox" runat="server"></asp:TextBox>
+<asp:TextBox ID="PasswordTextBox" runat="server" TextMode="Password"></asp:TextBox>
 <asp:Button ID="LoginButton" runat="server" OnClick="LoginButton_Click"></asp:Button>
 <div id="SendTitleLabel" runat="server"></div>
 <div id="SendInfoLabel" runat="server"></div>

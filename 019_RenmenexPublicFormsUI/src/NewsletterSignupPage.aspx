@@ -9,5 +9,11 @@
 <sys:UserControl ID="OptInOut1" runat="server" />
 <asp:LinkButton ID="LinkButton1" runat="server"></asp:LinkButton>
 </form>
+<h1><%= TitleLabel %></h1>
+<div><%= IntroLabel %></div>
+<form action="<%= HttpUtility.HtmlAttributeEncode(RedirectURL) %>" method="post">
+<%= RedirectContent %>
+<input type="submit" name="submit" value="<%= HttpUtility.HtmlAttributeEncode(SubmitButton) %>" />
+</form>
 </body>
 </html>

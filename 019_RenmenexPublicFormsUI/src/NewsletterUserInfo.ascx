@@ -2,11 +2,10 @@
 <div id="Info1Label" runat="server"></div>
 <div id="AddressLabel" runat="server"></div>
 <div id="Info2Label" runat="server"></div>
-<a id="AddressLink" runat="server"></a>
-<div id="CategoriesLi" runat="server"></div>
-<a id="CategoriesLink" runat="server"></a>
-<a id="AbortedLink" runat="server"></a>
-<div id="DisclaimerLi" runat="server"></div>
-<a id="DisclaimerLink" runat="server"></a>
-<div id="ForwardLi" runat="server"></div>
-<a id="ForwardLink" runat="server"></a>
+<ul>
+  <li><a id="AddressLink" runat="server"></a></li>
+  <li id="CategoriesLi" runat="server"><a id="CategoriesLink" runat="server"></a></li>
+  <li><a id="AbortedLink" runat="server"></a></li>
+  <li id="DisclaimerLi" runat="server"><a id="DisclaimerLink" runat="server"></a></li>
+  <li id="ForwardLi" runat="server"><a id="ForwardLink" runat="server"></a></li>
+</ul>

@@ -7,8 +7,7 @@
 </head>
 <body>
 <form id="form1" runat="server">
-<div id="LogoLabel" runat="server"></div>
-<a id="LogoUrl" runat="server"></a>
+<div id="LogoLabel" runat="server"><a id="LogoUrl" runat="server"></a></div>
 <div id="TitleH1" runat="server"></div>
 <div id="IntroH2" runat="server"></div>
 <div id="TextLabel" runat="server"></div>

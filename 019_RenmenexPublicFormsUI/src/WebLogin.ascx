@@ -9,7 +9,7 @@
 <asp:Label ID="Password1Label" runat="server"></asp:Label>
 <asp:Literal ID="PasswordLabel" runat="server"></asp:Literal>
 <asp:RequiredFieldValidator ID="rfvPassword" runat="server" ControlToValidate="PasswordTextBox" Display="Dynamic"></asp:RequiredFieldValidator>
-<asp:TextBox ID="PasswordTextBox" runat="server"></asp:TextBox>
+<asp:TextBox ID="PasswordTextBox" runat="server" TextMode="Password"></asp:TextBox>
 <asp:Button ID="LoginButton" runat="server" OnClick="LoginButton_Click"></asp:Button>
 <asp:LinkButton ID="SendLinkButton" runat="server" CausesValidation="false" OnClick="SendLinkButton_Click"></asp:LinkButton>
 <div id="RegistrationLabel" runat="server"></div>

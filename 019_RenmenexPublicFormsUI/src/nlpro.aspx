@@ -18,8 +18,7 @@
 </head>
 <body>
 <form id="form1" runat="server">
-<div id="LogoLabel" runat="server"></div>
-<a id="LogoUrl" runat="server"></a>
+<div id="LogoLabel" runat="server"><a id="LogoUrl" runat="server"></a></div>
 <div id="TitleH1" runat="server"></div>
 <div id="IntroH2" runat="server"></div>
 <uc:NLAddress ID="NLAddress1" runat="server" Visible="false" />
@@ -35,26 +34,21 @@
 <uc:NLOneClickUnsubscribe ID="NLOneClickUnsubscribe1" runat="server" Visible="false" />
 <asp:Button ID="SaveAddressCategory" runat="server" OnClick="SaveAddressCategory_Click" Visible="false"></asp:Button>
 <asp:Button ID="CancelAddressCategory" runat="server" OnClick="CancelAddressCategory_Click" Visible="false"></asp:Button>
-<div id="divContentRight" runat="server"></div>
-<div id="InfoTitleLabel" runat="server"></div>
-<div id="AddressLabel" runat="server"></div>
-<div id="NaviTitleLabel" runat="server"></div>
-<div id="AddressLi" runat="server"></div>
-<a id="AddressLink" runat="server"></a>
-<div id="CategoriesLi" runat="server"></div>
-<a id="CategoriesLink" runat="server"></a>
-<div id="UnsubscribeLi" runat="server"></div>
-<a id="UnsubscribeLink" runat="server"></a>
-<div id="UnsubscribeCategoryLi" runat="server"></div>
-<a id="UnsubscribeCategoryLink" runat="server"></a>
-<div id="UnsubscribeNewsletterLi" runat="server"></div>
-<a id="UnsubscribeNewsletterLink" runat="server"></a>
-<div id="DisclaimerLi" runat="server"></div>
-<a id="DisclaimerLink" runat="server"></a>
-<div id="ForwardLi" runat="server"></div>
-<a id="ForwardLink" runat="server"></a>
-<div id="PasswordLi" runat="server"></div>
-<a id="PasswordLink" runat="server"></a>
+<div id="divContentRight" runat="server">
+  <div id="InfoTitleLabel" runat="server"></div>
+  <div id="AddressLabel" runat="server"></div>
+  <div id="NaviTitleLabel" runat="server"></div>
+  <ul>
+    <li id="AddressLi" runat="server"><a id="AddressLink" runat="server"></a></li>
+    <li id="CategoriesLi" runat="server"><a id="CategoriesLink" runat="server"></a></li>
+    <li id="UnsubscribeLi" runat="server"><a id="UnsubscribeLink" runat="server"></a></li>
+    <li id="UnsubscribeCategoryLi" runat="server"><a id="UnsubscribeCategoryLink" runat="server"></a></li>
+    <li id="UnsubscribeNewsletterLi" runat="server"><a id="UnsubscribeNewsletterLink" runat="server"></a></li>
+    <li id="DisclaimerLi" runat="server"><a id="DisclaimerLink" runat="server"></a></li>
+    <li id="ForwardLi" runat="server"><a id="ForwardLink" runat="server"></a></li>
+    <li id="PasswordLi" runat="server"><a id="PasswordLink" runat="server"></a></li>
+  </ul>
+</div>
 <div id="FooterDiv" runat="server"></div>
 <div id="FooterLabel" runat="server"></div>
 <div id="FooterLinks" runat="server"></div>

@@ -8,8 +8,8 @@ using Xunit;
 
 namespace Tests
 {
-    /// <summary>019's address page (ua.aspx), the advisor's save on nlregInternal.aspx, the pending registrations
-    /// (NLRegPendingSubscription.aspx), the profile link's address (label nl_common_A_1 formularurl) for an e-mail with "_"
+    /// <summary>019's address page (ua.aspx), the post-in forms (RegistrationFormPage.aspx and its kin, posted from another
+    /// site), the advisor's save on nlregInternal.aspx, the pending registrations (NLRegPendingSubscription.aspx), the profile link's address (label nl_common_A_1 formularurl) for an e-mail with "_"
     /// (036's LIKE [_]), the course booking's mail and texts, and login.aspx's "send login data" (036 Address.CheckUserEMail).
     /// Labels: db/seed.sql, block 019.</summary>
     public class Part_019_Forms2_Tests
@@ -57,6 +57,34 @@ namespace Tests
                 Assert.Equal("", Contact(email, "city"));
                 Site.Html(Site.PostBack(client, url, "NewsletterAddress1$txbCity", "Thun", "NewsletterAddress1$butSave", "Speichern"));
                 Assert.Equal("Thun", Contact(email, "city"));
+            }
+        }
+
+        [Fact]
+        public void PostInFormsStoreTheContactMailItAndSendTheVisitorOn()
+        {
+            foreach (string form in new[] { "RegistrationFormPage", "NewsletterPostRedirectPage", "InfoFormPage", "nlregexternal", "NewsletterSignupPage" })
+            {
+                string email = Site.Unique("postin") + "@example.com";
+                using (var client = Site.Client())
+                {
+                    var posted = client.PostAsync(form + ".aspx?fi=1", new FormUrlEncodedContent(new Dictionary<string, string> {
+                        { "newsletter", "1" }, { "Email", email }, { "FirstName", "Pia" }, { "SurName", "Post" }, { "CatTopicID", "1" }, { "submit", "x" } })).Result;
+                    if (form == "NewsletterSignupPage")
+                    {
+                        // its page's form posts the fields on to the redirect (user_reg_redirect URL)
+                        string page = Site.Html(posted);
+                        Assert.Contains("<form action=\"nlreg.aspx?fi=1&amp;p=2\" method=\"post\">", page);
+                        Assert.Contains("<input type=\"hidden\" name=\"Email\" value=\"" + email + "\">", page);
+                        Assert.DoesNotContain("<input type=\"hidden\" name=\"submit\"", page);
+                        Assert.Contains("<input type=\"submit\" name=\"submit\" value=\"Weiter\" />", page);
+                    }
+                    else Assert.EndsWith("/nlreg.aspx?fi=1&p=2", posted.Headers.Location.OriginalString);
+                    Assert.Equal("3", Contact(email, "fk_contactstatus_id"));
+                    Assert.NotNull(Mail(email, "Ihre Newsletter-Anmeldung"));
+                    // its address page opens (the contact's country 0, the empty choice)
+                    Assert.Contains(email, Site.Html(client.GetAsync("ua.aspx?ci=" + Contact(email, "contact_id") + "&co=" + Contact(email, "code")).Result));
+                }
             }
         }
 

@@ -10,8 +10,9 @@ namespace Tests
 {
     /// <summary>019's profile (nlpro.aspx) beyond the address: its topics (p=2), the one-click unsubscription (p=98), the
     /// profile link (p=11), the password reminder (p=9) and the forward of a newsletter (p=5, the seeded delivery 19001);
-    /// the double opt-in confirmation of DoubleOptInPage2.aspx, the front-end login (login.aspx), the seeded course 19760
-    /// (cr.aspx, DeliveryArchivePage.aspx, cn.aspx) and the advisor's nlregInternal.aspx (form 1 open to 127.0.0.1).
+    /// the double opt-in confirmation of DoubleOptInPage2.aspx, the front-end logins (login.aspx, NewsletterLoginPage.aspx),
+    /// the seeded course 19760 (cr.aspx, DeliveryArchivePage.aspx, cn.aspx, cs.aspx) and the advisor's nlregInternal.aspx
+    /// (form 1 open to 127.0.0.1).
     /// Labels, delivery and course: db/seed.sql, block 019.</summary>
     public class Part_019_Profile_Tests
     {
@@ -90,11 +91,13 @@ namespace Tests
                 Register(client, 1, email, "1");
                 string sent = Site.Html(Site.PostBack(client, "nlpro.aspx?fi=1&p=11", "NLProfilLink1$txbEmail", email, "NLProfilLink1$butSave", "Senden"));
                 Assert.Contains("Wir haben Ihnen den Link zu Ihrem Profil gesandt.", sent);
+                Assert.DoesNotContain("NLProfilLink1$txbEmail", sent);
                 Assert.Contains("nlpro.aspx?co=" + Contact(email, "code") + "&ci=" + Contact(email, "contact_id") + "&fi=1",
                     Mail(email, "Ihr Profil-Link").Replace("=\r\n", "").Replace("=3D", "="));
 
                 string refused = Site.Html(Site.PostBack(client, "nlpro.aspx?fi=1&p=11", "NLProfilLink1$txbEmail", unknown, "NLProfilLink1$butSave", "Senden"));
                 Assert.Contains("Diese E-Mail-Adresse ist nicht angemeldet.", refused);
+                Assert.Contains("NLProfilLink1$txbEmail", refused);
             }
             Assert.Null(Mail(unknown, "Ihr Profil-Link"));
         }
@@ -124,6 +127,7 @@ namespace Tests
                 string url = "nlpro.aspx?" + Register(client, 1, email, "1") + "&fi=1&p=8";
                 string page = Site.Html(client.GetAsync(url).Result);
                 Assert.Contains("Bisheriges Passwort", page);
+                Assert.Contains("type=\"password\" name=\"NLPassword1$txbPasswordNew\"", page);
                 Assert.Contains("value=\"Speichern\"", page);
                 // the profile's link with the contact's hash sets a password without the old one
                 string hash = string.Concat(System.Security.Cryptography.MD5.Create().ComputeHash(System.Text.Encoding.UTF8.GetBytes(
@@ -176,7 +180,9 @@ namespace Tests
             {
                 string contact = Register(client, 2, email, "2");
                 Assert.Equal("2:0", Topics(email));
-                Assert.Equal(HttpStatusCode.OK, client.GetAsync("DoubleOptInPage2.aspx?" + contact + "&fi=2").Result.StatusCode);
+                string page = Site.Html(client.GetAsync("DoubleOptInPage2.aspx?" + contact + "&fi=2").Result);
+                // the link to the profile, with its text
+                Assert.Matches("<a id=\"lnkProfile\" href=\"/nlpro.aspx\\?co=\\w+&amp;ci=\\d+&amp;fi=2\">Zu Ihrem Profil</a>", page);
             }
             Assert.Equal("3", Contact(email, "fk_contactstatus_id"));
             Assert.Equal("2:1", Topics(email));
@@ -187,9 +193,12 @@ namespace Tests
         {
             using (var client = Site.Client())
             {
+                string login = Site.Html(client.GetAsync("login.aspx").Result);
+                Assert.Matches("<title>\\s*Anmelden\\s*</title>", login);
+                Assert.Contains("type=\"password\" name=\"WebLogin1$PasswordTextBox\"", login);
                 var wrong = Site.PostBack(client, "login.aspx", "WebLogin1$UserTextBox", "extranet", "WebLogin1$PasswordTextBox", "falsch",
                     "WebLogin1$LoginButton", "Login");
-                Assert.Equal(HttpStatusCode.OK, wrong.StatusCode);
+                Assert.Contains("Benutzername oder Passwort ist falsch.", Site.Html(wrong));
                 var done = Site.PostBack(client, "login.aspx", "WebLogin1$UserTextBox", "extranet", "WebLogin1$PasswordTextBox", "Extranet2024",
                     "WebLogin1$LoginButton", "Login");
                 Assert.Equal(HttpStatusCode.Found, done.StatusCode);
@@ -251,8 +260,61 @@ namespace Tests
                 string contact = Register(client, 1, Site.Unique("old") + "@example.com", "1");
                 Assert.Contains("name=\"CatTopicID\"", Site.Html(client.GetAsync("RegistrationPage.aspx?fi=1").Result));
                 Assert.Contains("NewsletterAddress1$txbEmail", Site.Html(client.GetAsync("ua.aspx?" + contact).Result));
-                Assert.Contains("value=\"Newsletter abbestellen\"", Site.Html(client.GetAsync("uu.aspx?" + contact).Result));
+                // uu.aspx: its title and menu; the question comes after "Newsletter abbestellen" only, Cancel takes it back
+                string uu = Site.Html(client.GetAsync("uu.aspx?" + contact).Result);
+                Assert.Contains("value=\"Newsletter abbestellen\"", uu);
+                Assert.Matches("<title>\\s*Abmelden\\s*</title>", uu);
+                Assert.Contains(">Themen</a></li>", uu);
+                Assert.DoesNotContain("NewsletterDischarge1$DischargeOKButton", uu);
+                string asked = Site.Html(client.PostAsync("uu.aspx?" + contact, new FormUrlEncodedContent(Site.Form(uu, "NewsletterDischarge1$NewsletterButton", "x"))).Result);
+                Assert.Contains("Möchten Sie sich wirklich abmelden?", asked);
+                Assert.DoesNotContain("value=\"Newsletter abbestellen\"", asked);
+                string back = Site.Html(client.PostAsync("uu.aspx?" + contact, new FormUrlEncodedContent(Site.Form(asked, "NewsletterDischarge1$DischargeNOKButton", "x"))).Result);
+                Assert.DoesNotContain("NewsletterDischarge1$DischargeOKButton", back);
+                Assert.Contains("value=\"Newsletter abbestellen\"", back);
             }
+        }
+
+        [Fact]
+        public void NewsletterLoginRefusesAWrongPasswordAndMailsTheLoginData()
+        {
+            string email = Site.Unique("nllogin") + "@example.com";
+            using (var client = Site.Client())
+            {
+                string url = "NewsletterLoginPage.aspx?" + Register(client, 1, email, "1");
+                string page = Site.Html(client.GetAsync(url).Result);
+                Assert.Matches("<title>\\s*Anmelden\\s*</title>", page);
+                Assert.Contains("type=\"password\" name=\"NewsletterLogin1$PasswordTextBox\"", page);
+                string wrong = Site.Html(Site.PostBack(client, url, "NewsletterLogin1$PasswordTextBox", "falsch", "NewsletterLogin1$LoginButton", "Anmelden"));
+                Assert.Contains("Das Passwort ist falsch.", wrong);
+                Assert.Null(Mail(email, "Ihre Anmeldedaten"));
+                Site.Html(Site.PostBack(client, url, "NewsletterLogin1$SendOKButton", "Anmeldedaten senden"));
+            }
+            Assert.NotNull(Mail(email, "Ihre Anmeldedaten"));
+        }
+
+        [Fact]
+        public void CourseIsCancelledAfterItsQuestionKeepingItsSettings()
+        {
+            string email = Site.Unique("kursab") + "@example.com";
+            const string settings = "SELECT lesson_interval || '|' || lesson_hour || '|' || status FROM NL_COURSE_CONTACT WHERE fk_course_id = 19760 AND fk_contact_id = @c";
+            using (var client = Site.Client())
+            {
+                Site.PostBack(client, "cr.aspx?p=1-0-0-19760", "CourseRegistration1$txbEmail", email, "CourseRegistration1$txbSurName", "Kurs",
+                    "CourseRegistration1$txbFirstName", "Kai", "CourseRegistration1$IntervalDropDown", "2", "CourseRegistration1$HourDropDown", "2",
+                    "CourseRegistration1$butSave", "x");
+                Assert.Equal("2|2|3", Convert.ToString(Site.Scalar(settings, "@c", Contact(email, "contact_id"))));
+                string url = "cs.aspx?p=3-" + Contact(email, "contact_id") + "-" + Contact(email, "code") + "-19760";
+                string page = Site.Html(client.GetAsync(url).Result);
+                Assert.DoesNotContain("CourseProperties1$DischargeOKButton", page);
+                // the question hides the settings (not posted with its OK), which the cancellation stores as they were
+                string asked = Site.Html(client.PostAsync(url, new FormUrlEncodedContent(Site.Form(page, "CourseProperties1$DeleteButton", "x"))).Result);
+                Assert.Contains("Möchten Sie den Kurs wirklich abbestellen?", asked);
+                Assert.DoesNotContain("CourseProperties1$IntervalDropDown", asked);
+                var done = client.PostAsync(url, new FormUrlEncodedContent(Site.Form(asked, "CourseProperties1$DischargeOKButton", "x"))).Result;
+                Assert.Equal(HttpStatusCode.Found, done.StatusCode);
+            }
+            Assert.Equal("2|2|9", Convert.ToString(Site.Scalar(settings, "@c", Contact(email, "contact_id"))));
         }
 
         [Fact]
@@ -263,6 +325,10 @@ namespace Tests
                 string allowed = Site.Html(client.GetAsync("nlregInternal.aspx?fi=1").Result);
                 Assert.Contains("Anmeldung durch den Kundenberater", allowed);
                 Assert.Contains("NLRegistration1$txbEmail", allowed);
+                Assert.Contains("NLRegistration1$txtEmailSearch", allowed);
+                string open = Site.Html(client.GetAsync("nlreg.aspx?fi=1").Result);
+                Assert.DoesNotContain("NLRegistration1$txtEmailSearch", open);
+                Assert.DoesNotContain("NLRegistration1$butSave2", open);
                 string refused = Site.Html(client.GetAsync("nlregInternal.aspx?fi=2").Result);
                 Assert.Contains("Diese Seite ist nur im internen Netz erreichbar.", refused);
                 Assert.DoesNotContain("NLRegistration1$txbEmail", refused);

@@ -110,8 +110,12 @@ namespace Tests
                 Assert.Contains("er.aspx", wrong.Headers.Location.OriginalString);
                 Assert.Equal("2", Status(email));
 
+                Assert.DoesNotContain("Ihre Anmeldung ist bestätigt.", client.GetAsync("doi.aspx?ci=" + id + "&co=" + code + "&fi=2").Result.Content.ReadAsStringAsync().Result);
                 var confirmed = Postback(client, "doi.aspx?ci=" + id + "&co=" + code + "&fi=2", "ActivButton", "Aktivieren");
                 Assert.Equal(HttpStatusCode.OK, confirmed.StatusCode);
+                string done = confirmed.Content.ReadAsStringAsync().Result;
+                Assert.Contains("Sie sind angemeldet.", done);
+                Assert.DoesNotContain("name=\"ActivButton\"", done);
             }
             Assert.Equal("3", Status(email));
         }
@@ -129,7 +133,13 @@ namespace Tests
 
                 // the saved message shows after a save only, not on the page nor after a refused save
                 const string savedMessage = "Ihre Angaben sind gespeichert.";
-                Assert.DoesNotContain(savedMessage, client.GetAsync(profile).Result.Content.ReadAsStringAsync().Result);
+                string page = client.GetAsync(profile).Result.Content.ReadAsStringAsync().Result;
+                Assert.DoesNotContain(savedMessage, page);
+                // the menu: its links' texts, a link that opens its page, no item whose setting (UnsubscribeCategoryVisible) is unset
+                var topics = Regex.Match(page, "id=\"CategoriesLink\" title=\"Themen\" href=\"([^\"]+)\">Themen</a>");
+                Assert.True(topics.Success);
+                Assert.Contains("NLCategories1$SaveButton", client.GetAsync(WebUtility.HtmlDecode(topics.Groups[1].Value)).Result.Content.ReadAsStringAsync().Result);
+                Assert.DoesNotContain("UnsubscribeCategoryLink", page);
                 var refused = Postback(client, profile, "NLAddress1$txbFirstName", "Paulina", "NLAddress1$txbSurName", "",
                     "NLAddress1$txbEmail", email, "NLAddress1$butSave", "Speichern");
                 Assert.DoesNotContain(savedMessage, refused.Content.ReadAsStringAsync().Result);
@@ -139,7 +149,11 @@ namespace Tests
                 Assert.Contains(savedMessage, saved.Content.ReadAsStringAsync().Result);
                 Assert.Equal("Paulina", Scalar("SELECT firstname FROM NL_CONTACT WHERE email = @value", email));
 
-                var unsubscribed = Postback(client, profile + "&p=3", "NLDischarge1$DischargeOKButton", "Abmelden");
+                // the question comes after "Abmelden" only; its OK ends the subscription
+                Assert.DoesNotContain("NLDischarge1$DischargeOKButton", client.GetAsync(profile + "&p=3").Result.Content.ReadAsStringAsync().Result);
+                string asked = Postback(client, profile + "&p=3", "NLDischarge1$NewsletterButton", "Abmelden").Content.ReadAsStringAsync().Result;
+                Assert.Contains("Möchten Sie sich wirklich abmelden?", asked);
+                var unsubscribed = client.PostAsync(profile + "&p=3", new FormUrlEncodedContent(Site.Form(asked, "NLDischarge1$DischargeOKButton", "Ja, abmelden"))).Result;
                 Assert.Equal(HttpStatusCode.Found, unsubscribed.StatusCode);
                 Assert.Contains("nltnk.aspx?fi=1", unsubscribed.Headers.Location.OriginalString);
                 Assert.Equal("9", Status(email));
