@@ -547,6 +547,25 @@ INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUE
     ('PoolLabel', 0, 'Pool'), ('PoolNrLabel', 0, 'Pool-Nr.'), ('ProductInfoLabel', 0, 'Produktinfo'),
     ('SearchPoolLabel', 0, 'Pool suchen'), ('IntValidationErrorMessage', 0, 'Bitte eine ganze Zahl eingeben.'),
     ('TaxRateLabel', 0, 'Steuersatz');
+-- the month names of the back end's date lists (013 ArchiveNewsletter, ImageDialog, fileupload), the picture of an image
+-- field without an image (039, an image source), the workflow log's line of a failed newsletter send (005 SendNewsletter),
+-- the address of the survey page's "made with" link (019 SurveyPage; the maker's address as 021's CUSoap names it), and
+-- the English rows of the project states (033) and the list loading messages (039)
+INSERT INTO UILabelling (label_key, fk_language_id, label_value) VALUES
+    ('Month1Label', 0, 'Januar'), ('Month1Label', 3, 'January'), ('Month2Label', 0, 'Februar'), ('Month2Label', 3, 'February'),
+    ('Month3Label', 0, 'März'), ('Month3Label', 3, 'March'), ('Month4Label', 0, 'April'), ('Month4Label', 3, 'April'),
+    ('Month5Label', 0, 'Mai'), ('Month5Label', 3, 'May'), ('Month6Label', 0, 'Juni'), ('Month6Label', 3, 'June'),
+    ('Month7Label', 0, 'Juli'), ('Month7Label', 3, 'July'), ('Month8Label', 0, 'August'), ('Month8Label', 3, 'August'),
+    ('Month9Label', 0, 'September'), ('Month9Label', 3, 'September'), ('Month10Label', 0, 'Oktober'), ('Month10Label', 3, 'October'),
+    ('Month11Label', 0, 'November'), ('Month11Label', 3, 'November'), ('Month12Label', 0, 'Dezember'), ('Month12Label', 3, 'December'),
+    ('CUNoImage', 0, 'data:image/svg+xml,<svg xmlns=''http://www.w3.org/2000/svg'' width=''90'' height=''70''><rect width=''90'' height=''70'' fill=''lightgrey''/><text x=''45'' y=''39'' font-size=''11'' text-anchor=''middle''>Kein Bild</text></svg>'),
+    ('CUNoImage', 3, 'data:image/svg+xml,<svg xmlns=''http://www.w3.org/2000/svg'' width=''90'' height=''70''><rect width=''90'' height=''70'' fill=''lightgrey''/><text x=''45'' y=''39'' font-size=''11'' text-anchor=''middle''>No image</text></svg>'),
+    ('NewsletterFriendlyErrorMessage', 0, 'Der Newsletter konnte nicht versandt werden.'),
+    ('NewsletterFriendlyErrorMessage', 3, 'The newsletter could not be sent.'),
+    ('RenmenexURLLabel', 0, 'http://www.renmenex.net/'), ('RenmenexURLLabel', 3, 'http://www.renmenex.net/'),
+    ('ProjectStatus1Label', 3, 'Active'), ('ProjectStatus2Label', 3, 'Completed'),
+    ('LoadDataMessage0', 3, 'The data has been loaded.'), ('LoadDataMessage1', 3, 'No procedure is given for this list.'),
+    ('LoadDataMessage2', 3, 'A database error occurred while loading the data.'), ('LoadDataMessage3', 3, 'No data was found.');
 -- end 016
 -- 005 Renmenex.ContentUpdate: settings the core reads, the object classes and their properties, the root
 -- object with a web and its start page, the class events, the registered workflow tasks (task ids: 0 Start as
@@ -758,6 +777,55 @@ INSERT INTO NL_COURSE_INTERVAL (interval_id, fk_language_id, description, days) 
     (1, 0, 'täglich', 1), (1, 3, 'daily', 1), (2, 0, 'wöchentlich', 7), (2, 3, 'weekly', 7);
 INSERT INTO NL_COURSE_HOUR (hour_id, fk_language_id, description) VALUES
     (1, 0, '08:00'), (1, 3, '8 am'), (2, 0, '18:00'), (2, 3, '6 pm');
+-- the form masks' captions (Renmenex.Contact.Labelling, German 0, English 3; the keys as the code reads them): the
+-- address screens' panel headings, grid headers, relation search and messages (001 AddressControl, ContactOverviewControl,
+-- ChangePosition, contactCategoriesSearchControl, ChangePassword, 039's contact block), the field captions and validator
+-- texts of the address screens and public forms (019), the field list and labelling screens (FieldsList, LabellingAddress;
+-- dgdHeader1 heads the visible check box there and the label text here), the CRM's texts and the names of the three
+-- expense kinds (ExpensesLabelAdmin edits them), and the field labels of 019's notification mails.
+INSERT INTO MASK_LABELLING (label_key, fk_language_id, label_value) VALUES
+    ('pnlPerson', 0, 'Person'), ('pnlPerson', 3, 'Person'), ('pnlAddress', 0, 'Adresse'), ('pnlAddress', 3, 'Address'),
+    ('pnlContact', 0, 'Kontakt'), ('pnlContact', 3, 'Contact'), ('pnlInfo', 0, 'Info'), ('pnlInfo', 3, 'Info'),
+    ('pnlEmployee', 0, 'Mitarbeitende'), ('pnlEmployee', 3, 'Employees'),
+    ('pnlSubcompany', 0, 'Tochterfirmen'), ('pnlSubcompany', 3, 'Subsidiaries'),
+    ('pnlParentcompany', 0, 'Mutterfirma'), ('pnlParentcompany', 3, 'Parent company'),
+    ('pnlCompany', 0, 'Arbeitgeber'), ('pnlCompany', 3, 'Employer'), ('pnlPanel', 0, 'Bereiche'), ('pnlPanel', 3, 'Sections'),
+    ('grdID', 0, 'ID'), ('grdID', 3, 'ID'), ('ContactID', 0, 'Kontakt-ID'), ('ContactID', 3, 'Contact ID'),
+    ('Username', 0, 'Benutzername'), ('Username', 3, 'User name'),
+    ('lblRelation', 0, 'Den Kontakt suchen, zu dem die Beziehung erstellt wird:'), ('lblRelation', 3, 'Find the contact to relate to:'),
+    ('lblRelationContactID', 0, 'Kontakt-ID'), ('lblRelationContactID', 3, 'Contact ID'),
+    ('lblRelationSurname', 0, 'Nachname'), ('lblRelationSurname', 3, 'Last name'),
+    ('lblRelationFirstname', 0, 'Vorname'), ('lblRelationFirstname', 3, 'First name'),
+    ('lblRelationEmail', 0, 'E-Mail'), ('lblRelationEmail', 3, 'E-mail'),
+    ('messageSearchID', 0, 'Es wurde kein Kontakt gefunden.'), ('messageSearchID', 3, 'No contact was found.'),
+    ('messageDelete', 0, 'Der Kontakt wurde gelöscht.'), ('messageDelete', 3, 'The contact has been deleted.'),
+    ('SalutationID', 0, 'Anrede'), ('SalutationID', 3, 'Salutation'), ('adrJob', 0, 'Funktion'), ('adrJob', 3, 'Job title'),
+    ('Address1', 0, 'Adresse'), ('Address1', 3, 'Address'), ('Address2', 0, 'Adresszusatz'), ('Address2', 3, 'Address line 2'),
+    ('PostBox', 0, 'Postfach'), ('PostBox', 3, 'PO box'), ('CountryCode', 0, 'Land'), ('CountryCode', 3, 'Country'),
+    ('PostalCode', 0, 'PLZ'), ('PostalCode', 3, 'Postcode'), ('Region', 0, 'Region'), ('Region', 3, 'Region'),
+    ('adrDistrict', 0, 'Bezirk'), ('adrDistrict', 3, 'District'),
+    ('adrSupplementID1', 0, 'Zusatz 1'), ('adrSupplementID1', 3, 'Supplement 1'),
+    ('adrSupplementID2', 0, 'Zusatz 2'), ('adrSupplementID2', 3, 'Supplement 2'),
+    ('adrSupplementID3', 0, 'Zusatz 3'), ('adrSupplementID3', 3, 'Supplement 3'),
+    ('adrSupplementID4', 0, 'Zusatz 4'), ('adrSupplementID4', 3, 'Supplement 4'),
+    ('Phone', 0, 'Telefon'), ('Phone', 3, 'Phone'), ('PhoneCompany', 0, 'Telefon Firma'), ('PhoneCompany', 3, 'Company phone'),
+    ('Mobile', 0, 'Mobiltelefon'), ('Mobile', 3, 'Mobile'), ('Fax', 0, 'Fax'), ('Fax', 3, 'Fax'),
+    ('Password', 0, 'Passwort'), ('Password', 3, 'Password'),
+    ('PasswordCheck', 0, 'Passwort bestätigen'), ('PasswordCheck', 3, 'Confirm password'),
+    ('Captcha', 0, 'Sicherheitscode'), ('Captcha', 3, 'Security code'),
+    ('butSave', 0, 'Speichern'), ('butSave', 3, 'Save'), ('butClear', 0, 'Zurücksetzen'), ('butClear', 3, 'Reset'),
+    ('dgdHeader1', 0, 'Anzeige'), ('dgdHeader1', 3, 'Display'), ('dgdHeader2', 0, 'Pflichtfeld'), ('dgdHeader2', 3, 'Mandatory'),
+    ('OverwriteLabel', 0, 'Überschreiben'), ('OverwriteLabel', 3, 'Overwrite'),
+    ('NotLabel', 0, 'Nie'), ('NotLabel', 3, 'Never'), ('EmptyLabel', 0, 'Nur leere Werte'), ('EmptyLabel', 3, 'Empty values only'),
+    ('AlwaysLabel', 0, 'Immer'), ('AlwaysLabel', 3, 'Always'),
+    ('messageError', 0, 'Der Eintrag konnte nicht gelöscht werden. Bitte zuerst einen Eintrag wählen.'),
+    ('messageError', 3, 'The entry could not be deleted. Please choose an entry first.'),
+    ('ExpensesLabel1', 0, 'Reisekosten'), ('ExpensesLabel1', 3, 'Travel costs'),
+    ('ExpensesLabel2', 0, 'Verpflegung'), ('ExpensesLabel2', 3, 'Meals'),
+    ('ExpensesLabel3', 0, 'Übernachtung'), ('ExpensesLabel3', 3, 'Accommodation'),
+    ('Preview', 0, 'Vorschau'), ('Preview', 3, 'Preview'),
+    ('DateOfEntry', 0, 'Eintragsdatum'), ('DateOfEntry', 3, 'Date of entry'),
+    ('categorie', 0, 'Kategorien'), ('categorie', 3, 'Categories');
 -- end 036
 
 -- 025 Renmenex.Shop: the shop's settings (order numbers from 1000, CHF, shipping and low-quantity surcharges; no

@@ -1,10 +1,12 @@
 Imports System.Data.SqlClient
+Imports System.Text.RegularExpressions
 Imports Renmenex.ContentUpdate
 Imports Renmenex.ContentUpdate.UI.EditorControls
 
 ''' <summary>
 ''' 039: the container editor looks up a container's RSS feed for its RSSFeed button
-''' (GetRSSObjID, as its Render calls it), against the database of the started stand-in (CU_DSN).
+''' (GetRSSObjID, as its Render calls it), against the database of the started stand-in (CU_DSN); the page editor's
+''' contact block of a part's last editor.
 ''' </summary>
 Public Class Part_039_Tests
 
@@ -43,5 +45,24 @@ Public Class Part_039_Tests
         Dim editor As New ContainerEditor()
         Assert.Equal(feed, editor.GetRSSObjID(withFeed))
         Assert.Equal(0, editor.GetRSSObjID(withDeletedFeed))
+    End Sub
+
+    ''' <summary>With the CU setting ObjectLastUserProfilInfo (made on the settings page), the page editor's "last edited
+    ''' by" of a part opens its editor's contact block, headed and captioned by 036's preloaded MASK_LABELLING keys, which
+    ''' it finds only as spelled there (db/seed.sql, 036).</summary>
+    <Fact>
+    Public Sub LastEditorsContactBlockShowsItsHeadingsAndCaptions()
+        Dim client = Admin()
+        If Scalar("SELECT cu_value FROM CU_SETTINGS WHERE cu_key = 'ObjectLastUserProfilInfo'") Is Nothing Then
+            Dim settings = Html(Send(client, "CUSettings.aspx", Form(Html(Send(client, "CUSettings.aspx")), "btnInsertEntry", "x")))
+            Send(client, "CUSettings.aspx", Form(settings, "txtInsID", CStr(Scalar("SELECT MAX(cu_settings_id) + 1 FROM CU_SETTINGS")),
+                 "txtInsKey", "ObjectLastUserProfilInfo", "txtInsValue", "1", "btnSave", "x"))
+        End If
+        ' the start page's part "content", last saved by the administrator (contact 1, Anna Muster of Bern)
+        Scalar("UPDATE OBJ SET last_user = 1 WHERE obj_id = 4401")
+        Dim block = Regex.Match(Html(Send(client, "page.aspx?page_id=3")), "id=""ProfilePanel"".*?</table>\s*</div>\s*</div>", RegexOptions.Singleline).Value
+        For Each expected In {">Person</h2>", ">Adresse</h2>", ">Kontakt</h2>", ">Land</td>", ">PLZ</td>"}
+            Assert.Contains(expected, block)
+        Next
     End Sub
 End Class
