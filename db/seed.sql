@@ -1670,7 +1670,7 @@ INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) 
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
     (2901, 14, 0, '/templates/start.aspx'), (2902, 14, 0, '/templates/contentproperty.aspx'), (2903, 14, 0, '/templates/contentproperty.aspx'),
     (2901, 0, 0, 'News'), (2902, 0, 0, 'Erste Meldung'), (2902, 0, 3, 'First news'), (2903, 0, 0, 'Zweite Meldung'), (2903, 0, 3, 'Second news'),
-    (2905, 20, 0, 'jahresbericht.pdf');
+    (2905, 20, 0, 'jahresbericht.pdf'), (2905, 31, 0, 'pdf');
 -- The news list's document list (object set 2904) with the annual report (2905) as an upload enters it.
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (2904, 'documents', 7, 'Dokumente'), (2905, 'report', 9, 'Jahresbericht');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2901, 2904, 1, 3, 3), (2904, 2905, 1, 3, 1);
@@ -1692,6 +1692,9 @@ INSERT INTO UNDA_Data_Publish_ListPage (fk_CORE_Base_Client_id, fk_UNDA_Data_Obj
 INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (150, 'ContentPropertyID');
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (3, 150, 1, 1);
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (2902, 150, 0, '1'), (2903, 150, 0, '1');
+-- They stand in German (0) and English (3), as the page editor checks before it opens a page (and with it their frame
+-- of /ContentProperty/).
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (2902, 0), (2902, 3), (2903, 0), (2903, 3);
 -- Each news page's "only content" sub-page (template /templates/page_onlyContent.aspx: its container "content"), which
 -- 011's preview lists fetch for each entry.
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES

@@ -6,9 +6,10 @@
     <span id="TitleLabel" runat="server"></span>
     <asp:Label ID="TabLabel" runat="server" />
     <span id="TitlePartLabel" runat="server"></span>
-    <div id="FolderEntry" runat="server"></div>
-    <asp:Label ID="FolderLabel" runat="server" />
-    <asp:DropDownList ID="FolderDropDownList" runat="server" />
+    <div id="FolderEntry" runat="server">
+        <asp:Label ID="FolderLabel" runat="server" />
+        <asp:DropDownList ID="FolderDropDownList" runat="server" />
+    </div>
     <asp:Label ID="FileNameLabel" runat="server" />
     <asp:TextBox ID="FileNameTextBox" runat="server" />
     <asp:Label ID="DateLabel" runat="server" />

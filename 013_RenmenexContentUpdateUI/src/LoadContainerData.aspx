@@ -7,11 +7,14 @@
 <form id="form1" runat="server">
     <cu:TabBar ID="MaskTabbar1" runat="server" />
     <asp:Label ID="lblMessage" runat="server" />
-    <cub:ExGridView ID="grdData" runat="server" AllowSorting="true" AllowPaging="true">
-        <Columns><asp:TemplateField><ItemTemplate><asp:CheckBox ID="chk" runat="server" /></ItemTemplate></asp:TemplateField></Columns>
-    </cub:ExGridView>
-    <asp:Button ID="btnLoad" runat="server" />
-    <asp:Button ID="btnSearch" runat="server" />
+    <div id="Div_LoadData">
+        <cub:ExGridView ID="grdData" runat="server" AllowSorting="true" AllowPaging="true">
+            <Columns><asp:TemplateField><ItemTemplate><asp:CheckBox ID="chk" runat="server" /></ItemTemplate></asp:TemplateField></Columns>
+        </cub:ExGridView>
+        <asp:Button ID="btnLoad" runat="server" />
+        <asp:Button ID="btnSearch" runat="server" />
+    </div>
+    <%= execScript %>
 </form>
 </body>
 </html>

@@ -6,6 +6,7 @@
 <form id="form1" runat="server">
     <cu:TabBar ID="MaskTabbar1" runat="server" />
     <asp:Label ID="lblMessage" runat="server" />
+    <%= ErrorID %>
     <asp:TextBox ID="txtDirectory" runat="server" />
     <asp:RadioButton ID="radFile" runat="server" GroupName="SearchIn" />
     <asp:Label ID="radFileLabel" runat="server" />
@@ -25,47 +26,51 @@
             <asp:TemplateField><HeaderTemplate><asp:LinkButton ID="lnkpath" runat="server" OnClick="Sort_Click" /></HeaderTemplate><ItemTemplate><asp:Label ID="DirectoryPath" runat="server" /></ItemTemplate></asp:TemplateField>
         </Columns>
     </asp:GridView>
-    <asp:Panel ID="pnlDelete" runat="server"></asp:Panel>
-    <div id="lblDeleteSetting" runat="server"></div>
-    <asp:Label ID="lblIDLabel" runat="server" />
-    <asp:Label ID="lblIDValue" runat="server" />
-    <asp:Label ID="lblValueLabel" runat="server" />
-    <asp:Label ID="lblValueValue" runat="server" />
-    <asp:Button ID="butDeleteDelete" runat="server" />
-    <asp:Button ID="butDeleteCancel" runat="server" />
-    <asp:Panel ID="pnlReplace" runat="server"></asp:Panel>
-    <div id="lblReplaceSetting" runat="server"></div>
-    <asp:Label ID="lblReplaceIDLabel" runat="server" />
-    <asp:Label ID="lblReplaceIDValue" runat="server" />
-    <asp:Label ID="lblReplaceValueLabel" runat="server" />
-    <asp:Label ID="lblReplaceValueValue" runat="server" />
-    <asp:Label ID="lblReplaceUploadFileLabel" runat="server" />
-    <input type="file" id="FileUpload" runat="server" />
-    <asp:Button ID="butReplaceReplace" runat="server" />
-    <asp:Button ID="butReplaceCancel" runat="server" />
-    <asp:Panel ID="pnlAddFile" runat="server"></asp:Panel>
-    <div id="H1" runat="server"></div>
-    <asp:Label ID="lblAddNewFileLabel" runat="server" />
-    <input type="file" id="NewFileUpload" runat="server" />
-    <asp:Button ID="btnAddFile" runat="server" />
-    <asp:Button ID="btnAddFileCancel" runat="server" />
-    <asp:Panel ID="pnlAddDirectory" runat="server"></asp:Panel>
-    <div id="lblNewDirectory" runat="server"></div>
-    <asp:RadioButton ID="RadNewFile" runat="server" GroupName="NewIn" />
-    <asp:Label ID="RadNewFileLabel" runat="server" />
-    <asp:RadioButton ID="RadNewDir" runat="server" GroupName="NewIn" />
-    <asp:Label ID="RadNewDirLabel" runat="server" />
-    <asp:Label ID="lblID" runat="server" />
-    <asp:TextBox ID="txtNewDirectory" runat="server" />
-    <asp:RadioButton ID="rdo1" runat="server" GroupName="Option" />
-    <asp:Label ID="lblSubDirectory" runat="server" />
-    <asp:RadioButton ID="rdo2" runat="server" GroupName="Option" />
-    <asp:Label ID="lblSameLevel" runat="server" />
-    <asp:RadioButton ID="rdo3" runat="server" GroupName="Option" />
-    <asp:Label ID="lblParentDirectory" runat="server" />
-    <input type="file" id="FileUpload_AddDirPannel" runat="server" />
-    <asp:Button ID="btnSave" runat="server" />
-    <asp:Button ID="btnCancel" runat="server" />
+    <asp:Panel ID="pnlDelete" runat="server" Visible="false">
+        <div id="lblDeleteSetting" runat="server"></div>
+        <asp:Label ID="lblIDLabel" runat="server" />
+        <asp:Label ID="lblIDValue" runat="server" />
+        <asp:Label ID="lblValueLabel" runat="server" />
+        <asp:Label ID="lblValueValue" runat="server" />
+        <asp:Button ID="butDeleteDelete" runat="server" />
+        <asp:Button ID="butDeleteCancel" runat="server" />
+    </asp:Panel>
+    <asp:Panel ID="pnlReplace" runat="server" Visible="false">
+        <div id="lblReplaceSetting" runat="server"></div>
+        <asp:Label ID="lblReplaceIDLabel" runat="server" />
+        <asp:Label ID="lblReplaceIDValue" runat="server" />
+        <asp:Label ID="lblReplaceValueLabel" runat="server" />
+        <asp:Label ID="lblReplaceValueValue" runat="server" />
+        <asp:Label ID="lblReplaceUploadFileLabel" runat="server" />
+        <input type="file" id="FileUpload" runat="server" />
+        <asp:Button ID="butReplaceReplace" runat="server" />
+        <asp:Button ID="butReplaceCancel" runat="server" />
+    </asp:Panel>
+    <asp:Panel ID="pnlAddFile" runat="server" Visible="false">
+        <div id="H1" runat="server"></div>
+        <asp:Label ID="lblAddNewFileLabel" runat="server" />
+        <input type="file" id="NewFileUpload" runat="server" />
+        <asp:Button ID="btnAddFile" runat="server" />
+        <asp:Button ID="btnAddFileCancel" runat="server" />
+    </asp:Panel>
+    <asp:Panel ID="pnlAddDirectory" runat="server" Visible="false">
+        <div id="lblNewDirectory" runat="server"></div>
+        <asp:RadioButton ID="RadNewFile" runat="server" GroupName="NewIn" />
+        <asp:Label ID="RadNewFileLabel" runat="server" />
+        <asp:RadioButton ID="RadNewDir" runat="server" GroupName="NewIn" />
+        <asp:Label ID="RadNewDirLabel" runat="server" />
+        <asp:Label ID="lblID" runat="server" />
+        <asp:TextBox ID="txtNewDirectory" runat="server" />
+        <asp:RadioButton ID="rdo1" runat="server" GroupName="Option" />
+        <asp:Label ID="lblSubDirectory" runat="server" />
+        <asp:RadioButton ID="rdo2" runat="server" GroupName="Option" />
+        <asp:Label ID="lblSameLevel" runat="server" />
+        <asp:RadioButton ID="rdo3" runat="server" GroupName="Option" />
+        <asp:Label ID="lblParentDirectory" runat="server" />
+        <input type="file" id="FileUpload_AddDirPannel" runat="server" />
+        <asp:Button ID="btnSave" runat="server" />
+        <asp:Button ID="btnCancel" runat="server" />
+    </asp:Panel>
 </form>
 </body>
 </html>

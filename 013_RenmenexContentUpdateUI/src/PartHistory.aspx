@@ -15,12 +15,13 @@
     <asp:Literal ID="lblTimestampInfo" runat="server" />
     <cu:ContainerEditorHistory ID="MaskContainer1" runat="server" />
     <div id="InFrame" runat="server"></div>
-    <asp:Panel ID="PartHistoryPanel" runat="server"></asp:Panel>
-    <span id="ShowHistoryTitle" runat="server"></span>
-    <label id="TimestampLabel" runat="server"></label>
-    <asp:DropDownList ID="HistoryTimestampsDropDown" runat="server" />
-    <asp:Button ID="btnShow" runat="server" OnClick="btnShow_Click" />
-    <asp:Button ID="btnCloseShowHistoryPanel" runat="server" OnClick="btnClosePartHistory_Click" />
+    <asp:Panel ID="PartHistoryPanel" runat="server" Visible="false">
+        <span id="ShowHistoryTitle" runat="server"></span>
+        <label id="TimestampLabel" runat="server"></label>
+        <asp:DropDownList ID="HistoryTimestampsDropDown" runat="server" />
+        <asp:Button ID="btnShow" runat="server" OnClick="btnShow_Click" />
+        <asp:Button ID="btnCloseShowHistoryPanel" runat="server" OnClick="btnClosePartHistory_Click" />
+    </asp:Panel>
 </form>
 </body>
 </html>

@@ -6,8 +6,9 @@
     <asp:Literal ID="LinkId" runat="server" />
     <asp:Literal ID="LinkText" runat="server" />
     <asp:Literal ID="ActiveTabLiteral" runat="server" />
-    <div id="Validation" runat="server"></div>
-    <div id="MessageText" runat="server"></div>
+    <div id="Validation" runat="server">
+        <div id="MessageText" runat="server"></div>
+    </div>
     <label id="LegendLabel" runat="server"></label>
     <label id="OriginLabel" runat="server"></label>
     <asp:RadioButton ID="InternRadioButton" runat="server" GroupName="LinkType" AutoPostBack="true" />
@@ -16,12 +17,14 @@
     <label id="ExternLabel" runat="server"></label>
     <label id="CaptionLabel" runat="server"></label>
     <asp:TextBox ID="CaptionTextBox" runat="server" />
-    <div id="URLDiv" runat="server"></div>
-    <label id="URLLabel" runat="server"></label>
-    <asp:TextBox ID="URLTextBox" runat="server" />
-    <div id="PageDiv" runat="server"></div>
-    <label id="PageLabel" runat="server"></label>
-    <asp:TextBox ID="PageCaption" runat="server" />
+    <div id="URLDiv" runat="server">
+        <label id="URLLabel" runat="server"></label>
+        <asp:TextBox ID="URLTextBox" runat="server" />
+    </div>
+    <div id="PageDiv" runat="server">
+        <label id="PageLabel" runat="server"></label>
+        <asp:TextBox ID="PageCaption" runat="server" />
+    </div>
     <label id="TargetLabel" runat="server"></label>
     <asp:DropDownList ID="TargetDropDown" runat="server" />
     <asp:TextBox ID="TargetTextBox" runat="server" />

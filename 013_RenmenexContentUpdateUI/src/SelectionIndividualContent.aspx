@@ -5,17 +5,19 @@
 <body>
 <form id="form1" runat="server">
     <cu:TabBar ID="MaskTabbar1" runat="server" />
-    <div id="divContactsGroup" runat="server"></div>
-    <div id="divContactTitle" runat="server"></div>
-    <input type="button" id="btnSaveContacts" runat="server" />
-    <input type="button" id="btnCloseContacts" runat="server" />
-    <input type="button" id="btnCancelContacts" runat="server" />
-    <div id="divGroups" runat="server"></div>
-    <div id="divGroupTitle" runat="server"></div>
-    <a id="lnkNewGroup" runat="server" href="#"></a>
-    <input type="button" id="btnSave" runat="server" />
-    <input type="button" id="btnClose" runat="server" />
-    <input type="button" id="btnCancel" runat="server" />
+    <div id="divContactsGroup" runat="server">
+        <div id="divContactTitle" runat="server"></div>
+        <input type="button" id="btnSaveContacts" runat="server" />
+        <input type="button" id="btnCloseContacts" runat="server" />
+        <input type="button" id="btnCancelContacts" runat="server" />
+    </div>
+    <div id="divGroups" runat="server">
+        <div id="divGroupTitle" runat="server"></div>
+        <a id="lnkNewGroup" runat="server" href="#"></a>
+        <input type="button" id="btnSave" runat="server" />
+        <input type="button" id="btnClose" runat="server" />
+        <input type="button" id="btnCancel" runat="server" />
+    </div>
     <input type="hidden" id="hidObjID" runat="server" />
     <input type="hidden" id="hidContacts" runat="server" />
     <input type="hidden" id="hidConditions" runat="server" />

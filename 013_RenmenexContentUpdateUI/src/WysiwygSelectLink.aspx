@@ -4,8 +4,9 @@
 <body>
 <form id="form1" runat="server">
     <asp:Literal ID="ActiveTabLiteral" runat="server" />
-    <div id="Validation" runat="server"></div>
-    <div id="MessageText" runat="server"></div>
+    <div id="Validation" runat="server">
+        <div id="MessageText" runat="server"></div>
+    </div>
     <label id="LegendLabel" runat="server"></label>
     <label id="OriginLabel" runat="server"></label>
     <asp:RadioButton ID="InternRadioButton" runat="server" GroupName="LinkType" />

@@ -1,28 +1,36 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.fileupload" %>
 <%@ Register TagPrefix="cu" Namespace="Renmenex.ContentUpdate.UI" Assembly="RenmenexContentUpdateUI" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title></title>
+<script type="text/javascript">
+// the opener's field (its id: the caller's filecomponent, else the file object's name) receives the file's name, as an
+// input's value or an element's text; the opener reloads instead where the caller or the content property asks for it
+function refreshOpener(fileName, previewUrl, liveUrl, reload) {
+    if (!window.opener || window.opener.closed) return;
+    var doc = window.opener.document, field = doc.getElementById('<asp:Literal ID="ScriptLiteral1" runat="server" />');
+    if (<asp:Literal ID="ReloadLiteral" runat="server" /> || reload) { window.opener.location.reload(); return; }
+    field = field || doc.getElementById('<asp:Literal ID="ScriptLiteral2" runat="server" />');
+    if (field) { if (field.tagName == 'INPUT') field.value = fileName; else field.innerHTML = fileName; }
+}
+// the upload's progress (updPrgImage), which each render hides
+function showHideLoadingIcon(show) { var icon = document.getElementById('updPrgImage'); if (icon) icon.style.display = show ? '' : 'none'; }
+</script>
+</head>
 <body>
 <form id="form1" runat="server" enctype="multipart/form-data">
 <asp:ScriptManager ID="scriptmanager1" runat="server" />
 <asp:MultiView ID="Views" runat="server"><asp:View ID="ChooseView" runat="server"></asp:View><asp:View ID="ChangeView" runat="server"></asp:View><asp:View ID="DeleteViewVvw" runat="server"></asp:View><asp:View ID="DisableViewVvw" runat="server"></asp:View></asp:MultiView>
-<asp:Literal ID="ScriptLiteral1" runat="server" />
-<asp:Literal ID="ReloadLiteral" runat="server" />
-<asp:Literal ID="ScriptLiteral2" runat="server" />
 <asp:Button ID="HiddenUploadButton" runat="server" />
 <asp:UpdatePanel ID="TabPanel" runat="server" UpdateMode="Conditional"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
 <table><tr><td id="ChooseTab" runat="server"></td></tr></table>
 <asp:LinkButton ID="ChooseTabLink" runat="server" />
 <table><tr><td id="ChangeTab" runat="server"></td></tr></table>
 <asp:LinkButton ID="ChangeTabLink" runat="server" />
-<table><tr><td id="DeleteTab" runat="server"></td></tr></table>
-<asp:LinkButton ID="DeleteTabLink" runat="server" OnClick="DeleteTabLink_Click" />
-<table><tr><td id="DisableTab" runat="server"></td></tr></table>
-<asp:LinkButton ID="DisableTabLink" runat="server" OnClick="DisableTabLink_Click" />
+<table><tr><td id="DeleteTab" runat="server"><asp:LinkButton ID="DeleteTabLink" runat="server" OnClick="DeleteTabLink_Click" /></td></tr></table>
+<table><tr><td id="DisableTab" runat="server"><asp:LinkButton ID="DisableTabLink" runat="server" OnClick="DisableTabLink_Click" /></td></tr></table>
 <asp:UpdateProgress ID="updPrgImage" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
 <asp:UpdatePanel ID="ViewPanel" runat="server" UpdateMode="Conditional"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
-<span id="Validation" runat="server" Visible="false"></span>
-<span id="MessageText" runat="server"></span>
+<span id="Validation" runat="server" Visible="false"><span id="MessageText" runat="server"></span></span>
 <span id="TitleLegend" runat="server"></span>
 <input type="file" id="filefield" runat="server" />
 <input type="submit" id="UploadButton" runat="server" />
@@ -30,6 +38,7 @@
 <span id="TemplatePathCaptionChooseLabel" runat="server"></span>
 <span id="TemplatePathValueChooseLabel" runat="server"></span>
 <asp:Label ID="message" runat="server" />
+<% if (!string.IsNullOrEmpty(previewLinkFileUrl)) { %><iframe id="PreviewFrame" src="<%= previewLinkFileUrl %>"></iframe><% } %>
 <asp:UpdatePanel ID="updChooseView" runat="server" UpdateMode="Conditional"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
 <asp:Panel ID="UploadProperties" runat="server" />
 <asp:Label ID="filenameLabel" runat="server" />
@@ -40,8 +49,8 @@
 <span id="liPDFbrowser" runat="server"><asp:Label ID="lblPDFBrowser" runat="server" /><asp:CheckBox ID="cbkPDFBrowser" runat="server" AutoPostBack="true" OnCheckedChanged="cbkPDFBrowser_OnCheckedChanged" /></span>
 <span id="liPDFdownload" runat="server"><asp:Label ID="lblPDFDownload" runat="server" /><asp:CheckBox ID="cbkPDFDownload" runat="server" /></span>
 <span id="liPDFPrint" runat="server"><asp:Label ID="lblPDFPrint" runat="server" /><asp:CheckBox ID="cbkPDFPrint" runat="server" /></span>
-<asp:Button ID="btnSaveClose" runat="server" />
-<asp:Button ID="SaveButton" runat="server" />
+<asp:Button ID="btnSaveClose" runat="server" CommandName="SaveClose" OnClick="save_ServerClick" />
+<asp:Button ID="SaveButton" runat="server" CommandName="Save" />
 <input type="button" id="DeleteButton" runat="server" />
 <input type="button" id="CloseButton" runat="server" />
 <input type="button" id="btnFlashViewer" runat="server" OnServerClick="btnFlashViewer_Click" />
@@ -66,22 +75,24 @@
 <span id="ChangeLegend" runat="server"></span>
 <asp:Literal ID="ChosenFilename" runat="server" />
 <asp:Literal ID="ChosenSize" runat="server" />
-<span id="MussTagsListAll" runat="server"></span>
+<span id="MussTagsListAll" runat="server">
 <asp:Label ID="MussTagsTitle" runat="server" />
-<span id="MussTagsList" runat="server"></span>
-<asp:Repeater ID="MussRepeater" runat="server" OnItemDataBound="MussRepeater_ItemDataBound"><ItemTemplate><asp:Label ID="CatLabel" runat="server" /><asp:CheckBox ID="CatBox" runat="server" AutoPostBack="true" OnCheckedChanged="CategoryChanged" /><asp:HiddenField ID="hiddenId" runat="server" /></ItemTemplate></asp:Repeater>
-<span id="TagsListAll" runat="server"></span>
+<span id="MussTagsList" runat="server"><asp:Repeater ID="MussRepeater" runat="server" OnItemDataBound="MussRepeater_ItemDataBound"><ItemTemplate><asp:Label ID="CatLabel" runat="server" /><asp:CheckBox ID="CatBox" runat="server" AutoPostBack="true" OnCheckedChanged="CategoryChanged" /><asp:HiddenField ID="hiddenId" runat="server" /></ItemTemplate></asp:Repeater></span>
+</span>
+<span id="TagsListAll" runat="server">
 <asp:Label ID="TagsTitle" runat="server" />
-<span id="TagsList" runat="server"></span>
-<asp:Repeater ID="TagsRepeater" runat="server" OnItemDataBound="MussRepeater_ItemDataBound"><ItemTemplate><asp:Label ID="CatLabel" runat="server" /><asp:CheckBox ID="CatBox" runat="server" AutoPostBack="true" OnCheckedChanged="TagChanged" /><asp:HiddenField ID="hiddenId" runat="server" /></ItemTemplate></asp:Repeater>
-<span id="newTag" runat="server" Visible="false"></span>
+<span id="TagsList" runat="server"><asp:Repeater ID="TagsRepeater" runat="server" OnItemDataBound="MussRepeater_ItemDataBound"><ItemTemplate><asp:Label ID="CatLabel" runat="server" /><asp:CheckBox ID="CatBox" runat="server" AutoPostBack="true" OnCheckedChanged="TagChanged" /><asp:HiddenField ID="hiddenId" runat="server" /></ItemTemplate></asp:Repeater></span>
+</span>
+<span id="newTag" runat="server" Visible="false">
 <asp:TextBox ID="NewTagBox" runat="server" />
 <asp:Button ID="NewTagButton" runat="server" OnClick="NewTagButton_Click" />
-<div id="LastTagRemovedPopUp" runat="server" Visible="false"></div>
+</span>
+<div id="LastTagRemovedPopUp" runat="server" Visible="false">
 <div id="LastTagPopUpTitle" runat="server"></div>
 <asp:ImageButton ID="btnLastTagPopUpTitle" runat="server" OnClick="btnLastTagPopUpTitle_Click" />
 <span id="LastTagQuestion" runat="server"></span>
 <asp:Button ID="LastTagOKButton" runat="server" OnClick="LastTagOKButton_Click" />
+</div>
 <asp:UpdatePanel ID="updDeleteView" runat="server" UpdateMode="Conditional"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
 <asp:Label ID="lblDelCategory" runat="server" />
 <asp:DropDownList ID="drpDelCategory" runat="server" />
@@ -96,12 +107,13 @@
 <asp:Button ID="btnDelSearch" runat="server" OnClick="btnDelSearch_Click" />
 <cu:FilePaginator ID="pagDelete" runat="server" />
 <asp:Repeater ID="repDelList" runat="server"><HeaderTemplate><asp:LinkButton ID="lnkFileName" runat="server" OnClick="DelListSort_Click" /> <asp:LinkButton ID="lnkDate" runat="server" OnClick="DelListSort_Click" /> <asp:LinkButton ID="lnkSize" runat="server" OnClick="DelListSort_Click" /></HeaderTemplate><ItemTemplate><asp:Literal ID="ltrFileName" runat="server" /> <asp:Literal ID="ltrDate" runat="server" /> <asp:Literal ID="ltrSize" runat="server" /> <a id="lnkDownLoad" runat="server"></a> <asp:LinkButton ID="lnkDeleteFile" runat="server" OnClick="lnkDeleteFile_Click" /></ItemTemplate></asp:Repeater>
-<div id="DeleteDiv" runat="server" Visible="false"></div>
+<div id="DeleteDiv" runat="server" Visible="false">
 <a id="DeletePopUpClose" runat="server" OnServerClick="DeletePopUpClose_Click"></a>
 <span id="DeleteLabel" runat="server"></span>
 <asp:Literal ID="DeleteQuestionLabel" runat="server" />
 <asp:Button ID="DeleteOKButton" runat="server" />
 <asp:Button ID="CancelDeleteButton" runat="server" />
+</div>
 <asp:HiddenField ID="hdSelectedFileNameInDeleteTab" runat="server" />
 <span id="ResultInfo" runat="server"></span>
 <asp:Literal ID="ResultTextLiteral" runat="server" />
@@ -126,12 +138,13 @@
 <asp:Literal ID="ResultTextLiteralDisable" runat="server" />
 <asp:Literal ID="ResultValueLiteralDisable" runat="server" />
 <asp:GridView ID="DocumentGridDisable" runat="server" />
-<div id="EnableDisableDiv" runat="server" Visible="false"></div>
+<div id="EnableDisableDiv" runat="server" Visible="false">
 <a id="EnableDisablePopUpClose" runat="server" OnServerClick="EnableDisablePopUpClose_Click"></a>
 <span id="EnableDisableLabel" runat="server"></span>
 <asp:Literal ID="EnableDisableQuestionLabel" runat="server" />
 <asp:Button ID="EnableDisableOKButton" runat="server" />
 <asp:Button ID="CancelEnableDisableButton" runat="server" />
+</div>
 <asp:Panel ID="PopUpClose" runat="server" />
 <span id="OverwriteLabel" runat="server"></span>
 <asp:Label ID="OverwriteQuestionLabel" runat="server" />

@@ -39,6 +39,7 @@
         <asp:Label ID="lblSubject" runat="server" />
         <asp:TextBox ID="Subject" runat="server" />
     </asp:Panel>
+    <%= ContentProperty %>
     <cu:ContainerEditor ID="MaskContainer1" runat="server" />
     <iframe id="InFrame" runat="server" Visible="false"></iframe>
     <asp:Panel ID="PagePropertiesPanel" runat="server" Visible="false">
@@ -574,9 +575,9 @@
         <asp:Button ID="btnDeleteVotingPageVotes" runat="server" OnClick="btnDeleteVotingPageVotes_Click" />
         <asp:Button ID="btnCancelDeleteVoting" runat="server" />
     </asp:Panel>
-    <asp:Literal ID="ClientScriptLiteral" runat="server" />
-    <asp:Literal ID="litJavascript" runat="server" />
-    <asp:Literal ID="BlogClientScript" runat="server" />
+    <script type="text/javascript"><asp:Literal ID="ClientScriptLiteral" runat="server" />
+    <asp:Literal ID="litJavascript" runat="server" /></script>
+    <script type="text/javascript"><asp:Literal ID="BlogClientScript" runat="server" /></script>
 </form>
 </body>
 </html>

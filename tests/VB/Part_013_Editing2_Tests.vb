@@ -74,6 +74,10 @@ Public Class Part_013_Editing2_Tests
         Html(Send(client, url, Form(Html(Send(client, url)), "DeleteButton", "x")))
         Assert.Equal("", CStr(Scalar("SELECT v.[value] FROM OBJ_PROP_VALUE v JOIN OBJ_PROP_FIELD f ON f.obj_prop_field_id = v.obj_prop_field_id " &
                                      "WHERE v.obj_id = @l AND f.propertyname = 'Value' AND v.language_id = 0", New SqlParameter("@l", link))))
+        ' its page explorer opens again on the page clicked, whose id its script hands to the dialog
+        Dim explorer = Html(Send(client, "WysiwygPageExplorer.aspx?StartObj=2&currentObj=3&Lang=0&webid=2"))
+        Assert.Contains("<script type=""text/javascript"">window.top.document.getElementById('PageID').value = 3;", explorer)
+        Assert.Contains("function page(id, caption, path, link) { document.location.href = ""WysiwygPageExplorer.aspx?currentObj=""+ id +""&Lang=0&webid=2"" }", explorer)
     End Sub
 
     <Fact>
@@ -87,10 +91,18 @@ Public Class Part_013_Editing2_Tests
             Dim before = Count(entries)
             Html(Send(client, url, Form(page, "btnLoad", "x")))
             Assert.Equal(before, Count(entries))
-            Html(Send(client, url, Form(page, Regex.Match(page, "name=""([^""]+\$chk)""").Groups(1).Value, "on", "btnLoad", "x")))
+            Dim loaded = Html(Send(client, url, Form(page, Regex.Match(page, "name=""([^""]+\$chk)""").Groups(1).Value, "on", "btnLoad", "x")))
             Assert.Equal(before + 1, Count(entries))
+            Assert.Contains("<SCRIPT LANGUAGE=""JavaScript""> window.opener.document.form1.submit();  window.close(); </SCRIPT>", loaded)
             Dim entry = Count("SELECT MAX(child_obj_id) FROM OBJ_RELATIONS WHERE parent_obj_id = 4406 AND type = 1")
             Assert.Equal("geladen25", Part_013_Editing_Tests.FieldText(Part_013_Editing_Tests.Part(entry, "headline")))
+
+            ' a procedure that fails: both popups hide their data and show the error
+            SetProperty(client, 4406, 4401, "SelectDataStoreProcedure", "udsp_keine25")
+            For Each popup In {url, "LoadContentListData.aspx?cuListId=4406"}
+                Assert.Matches("(?s)<div id=""Div_LoadData"">.*</div>\s*<SCRIPT LANGUAGE=""JavaScript""> document\.getElementById\('Div_LoadData'\)\.style\.display='none'; </SCRIPT>" &
+                               "<span><h2>Error:</h2>Could not find stored procedure 'udsp_keine25'", Html(Send(client, popup)))
+            Next
         Finally
             SetProperty(client, 4406, 4401, "SelectDataStoreProcedure", "")
         End Try

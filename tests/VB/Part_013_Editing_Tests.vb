@@ -54,6 +54,9 @@ Public Class Part_013_Editing_Tests
         Dim editorUrl = "page.aspx?parent_id=3&page_id=" & pageId & "&WebID=2&Lang=0"
         Dim editor = Html(Send(client, editorUrl))
         Dim fieldName = "CT" & content & "XId" & title
+        ' as SelectPage opens it (reload=2), the editor's script reloads the tree frame
+        Assert.Matches("<script type=""text/javascript"">var backendValue = [^<]*parent\.directory\.document\.location\.href = 'index\.aspx\?Mode=0&obj_id=3&Lang=0';",
+                       Html(Send(client, editorUrl & "&reload=2")))
         Assert.Matches("name=""" & fieldName & """[^>]*value=""Neuer Artikel""(?![^>]*disabled)", editor)
 
         Html(Send(client, editorUrl, Form(editor, "Event", "Save", "ActiveContainer", content.ToString(), "SaveContainerId", content.ToString(), fieldName, "Titel013")))
@@ -81,10 +84,17 @@ Public Class Part_013_Editing_Tests
         Dim link = Part(Part(pageId, "content"), "partner")
         Dim url = "SelectLink.aspx?obj_id=" & link & "&lang=0&WebID=2"
         Dim value = "SELECT [value] FROM OBJ_PROP_VALUE WHERE obj_id = @l AND obj_prop_field_id = 1 AND language_id = 0"
-        Html(Send(client, url, Form(Html(Send(client, url)), "LinkType", "InternRadioButton", "PageID", "", "SaveButton", "x")))
+        Dim page = Html(Send(client, url))
+        Assert.Contains("name=""URLTextBox""", page)
+        Assert.DoesNotContain("id=""MessageText""", page)
+        Html(Send(client, url, Form(page, "LinkType", "InternRadioButton", "PageID", "", "SaveButton", "x")))
         Assert.Equal("http://www.example.com/", CStr(Scalar(value, New SqlParameter("@l", link))))
 
-        Html(Send(client, url, Form(Html(Send(client, url)), "LinkType", "InternRadioButton", "PageID", "4414", "SaveButton", "x")))
+        page = Html(Send(client, url, Form(Html(Send(client, url)), "LinkType", "InternRadioButton", "PageID", "4414", "SaveButton", "x")))
+        Assert.Equal("4414", CStr(Scalar(value, New SqlParameter("@l", link))))
+        ' an internal link shows no address box; saved again without it, it keeps its page
+        Assert.DoesNotContain("name=""URLTextBox""", page)
+        Html(Send(client, url, Form(page, "SaveButton", "x")))
         Assert.Equal("4414", CStr(Scalar(value, New SqlParameter("@l", link))))
         Assert.Equal("True", CStr(Scalar("SELECT v.[value] FROM OBJ_PROP_VALUE v JOIN OBJ_PROP_FIELD f ON f.obj_prop_field_id = v.obj_prop_field_id " &
                                           "WHERE v.obj_id = @l AND f.propertyname = 'Intern'", New SqlParameter("@l", link))))
@@ -96,6 +106,11 @@ Public Class Part_013_Editing_Tests
         Assert.Matches("name=""CT4401XId4402""[^>]*value=""Willkommen bei Renmenex""(?![^>]*disabled)", editor)
         Assert.Contains("id=""List4406""", editor)
         Assert.Matches("(?s)Schlagzeile.*Neue Produkte im Herbst.*Messe in Bern", editor)
+        ' a page with a content property (the seeded news page 2902) opens with the frame of its property set
+        Dim news = Html(Send(Admin(), "page.aspx?page_id=2902&parent_id=2901&WebID=2&Lang=0"))
+        Dim frame = Regex.Match(news, "<iframe class=""content-property"" id=""content-property-2902"" data-objId=""2902"" src=""\.\./([^""]+)""")
+        Assert.True(frame.Success)
+        Assert.Contains("name=""PropertyBasicId"" value=""1""", Html(Site.Client().GetAsync("ContentUpdate/" & frame.Groups(1).Value).Result))
     End Sub
 
     <Fact>

@@ -73,7 +73,8 @@ Public Class Part_013_FileDialogs_Tests
     End Function
 
     ''' <summary>In the database store the Ändern tab renames the file (store, file row and object), after refusing the
-    ''' name of another file of its folder; the description is saved with it.</summary>
+    ''' name of another file of its folder; the description is saved with it, by "Save & close", whose script hands the
+    ''' name to the opener through the dialog's refreshOpener and closes; the saved message shows only then.</summary>
     <Fact>
     Public Sub The_change_tab_saves_the_description_and_in_the_database_store_a_name_no_other_file_has()
         Dim client = Admin()
@@ -87,8 +88,12 @@ Public Class Part_013_FileDialogs_Tests
         page = Html(Send(client, url, Form(page, "FilenameBox", "other", "Legend", "Prospekt", "SaveButton", "x")))
         Assert.Contains("besteht schon", Regex.Match(page, "<span id=""message"">[^<]*").Value)
         Assert.Equal("doc.pdf", Prop(file.Item1, "Filename"))
+        Assert.DoesNotContain("id=""MessageText""", page)
+        Assert.DoesNotContain("id=""DeleteOKButton""", page)
 
-        Send(client, url, Form(page, "FilenameBox", "renamed", "Legend", "Prospekt", "SaveButton", "x"))
+        Dim saved = Html(Send(client, url, Form(page, "FilenameBox", "renamed", "Legend", "Prospekt", "btnSaveClose", "x")))
+        Assert.Matches("(?s)function refreshOpener\(.*refreshOpener\('renamed\.pdf'\); self\.close\(\);", saved)
+        Assert.Contains("<span id=""Validation""><span id=""MessageText"">", saved)
         Assert.Equal("renamed.pdf", Prop(file.Item1, "Filename"))
         Assert.Equal("Prospekt", Prop(file.Item1, "Legend"))
         Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM documentstore WHERE path = @t AND filename = 'renamed.pdf'", P("@t", file.Item2))))
@@ -159,6 +164,7 @@ Public Class Part_013_FileDialogs_Tests
             Dim box = Item(page, "MussRepeater", "m" & file.Item3) & "$CatBox"
             page = Html(Send(client, url, Form(page, "__EVENTTARGET", box, box, "on")))
             Assert.Equal(1, links())
+            Assert.DoesNotContain("id=""LastTagOKButton""", page)
 
             Dim untick = Form(page, "__EVENTTARGET", box)
             untick.Remove(box)
@@ -171,7 +177,8 @@ Public Class Part_013_FileDialogs_Tests
     End Sub
 
     ''' <summary>With ImageCategories 1 the image dialog opens on its Ändern tab with the image tags; a new one is linked
-    ''' to the image and shown ticked.</summary>
+    ''' to the image and shown ticked. "Save & close" stores the description; its script, which updates the opener's
+    ''' image where the opener's language is the image's, closes the dialog.</summary>
     <Fact>
     Public Sub With_ImageCategories_1_the_image_dialog_opens_and_a_new_tag_is_linked_to_the_image_and_shown_ticked()
         Dim client = Admin()
@@ -184,6 +191,9 @@ Public Class Part_013_FileDialogs_Tests
                                         "JOIN _CUB_IMAGES_CATEGORIES c ON c._CUB_IMAGES_CATEGORIES_Id = l.fk_CUB_IMAGES_CATEGORIES_Id " &
                                         "WHERE i.templatepath = @t AND c.category_name = @n AND c.Mandatory = 0", P("@t", image.Item2), P("@n", "t" & image.Item3))))
             Assert.Matches(">t" & image.Item3 & "</span><input [^>]*checked=""checked""", page)
+            Dim saved = Html(Send(client, image.Item4, Form(page, "DescriptionBox", "Foto" & image.Item3, "btnSaveClose", "x")))
+            Assert.Equal("Foto" & image.Item3, Prop(image.Item1, "Legend"))
+            Assert.Matches("(?s)function getQueryStringLang\(.*if \(getQueryStringLang\(opener\.document\.location\.href\) == '0'\).*self\.close\(\);", saved)
         Finally
             Setting("ImageCategories", "0")
         End Try
@@ -227,19 +237,37 @@ Public Class Part_013_FileDialogs_Tests
         Assert.True(CBool(Scalar("SELECT Hide FROM _CUB_IMAGES WHERE templatepath = @t AND filename = 'photo.png'", P("@t", image.Item2))))
     End Sub
 
-    ''' <summary>The disable list of the image dialog disables the image (after its question) and enables it again.</summary>
+    ''' <summary>The administrator's right to disable images (pictureDisable), given or taken in EditCUContact.</summary>
+    Private Shared Sub PictureDisable(client As HttpClient, allowed As Boolean)
+        Dim url = "EditCUContact.aspx?ContactID=1&tab=2"
+        Dim page = Html(Send(client, url))
+        Dim box = Regex.Match(page, "name=""(repPermission\$ctl\d+\$chkPermission)"" [^>]*value=""pictureDisable""").Groups(1).Value
+        Dim fields = Form(page, "chkActive", "on", box, "pictureDisable", "btnUpdate", "x")
+        If Not allowed Then fields.Remove(box)
+        Html(Send(client, url, fields))
+    End Sub
+
+    ''' <summary>The image dialog offers its disable list only to a user with the right; there it disables the image (after
+    ''' its question) and enables it again.</summary>
     <Fact>
     Public Sub An_image_is_disabled_in_the_disable_list_and_enabled_again()
         Dim client = Admin()
         Dim image = NewImage(client)
         Dim disabled = Function() CBool(Scalar("SELECT disabled FROM _CUB_IMAGES WHERE templatepath = @t AND filename = 'photo.png'", P("@t", image.Item2)))
-        Dim page = Html(Send(client, image.Item4, Form(Html(Send(client, image.Item4)), "__EVENTTARGET", "DisableTabLink")))
-        For Each expected In {True, False}
-            Dim link = Regex.Match(page, "__doPostBack\(&#39;(repDisableImage\$ctl\d+\$lnkEnableDisable)&#39;").Groups(1).Value
-            page = Html(Send(client, image.Item4, Form(page, "__EVENTTARGET", link)))
-            Assert.Contains("photo.png", Regex.Match(page, "id=""DisablePreviewPopupPanel"".*", RegexOptions.Singleline).Value)
-            page = Html(Send(client, image.Item4, Form(page, "btnDisableConfirmed", "x")))
-            Assert.Equal(expected, disabled())
-        Next
+        Assert.DoesNotContain("DisableTabLink", Html(Send(client, image.Item4)))
+        PictureDisable(client, True)
+        Try
+            Dim page = Html(Send(client, image.Item4, Form(Html(Send(client, image.Item4)), "__EVENTTARGET", "DisableTabLink")))
+            For Each expected In {True, False}
+                Dim link = Regex.Match(page, "__doPostBack\(&#39;(repDisableImage\$ctl\d+\$lnkEnableDisable)&#39;").Groups(1).Value
+                Assert.DoesNotContain("id=""btnDisableConfirmed""", page)
+                page = Html(Send(client, image.Item4, Form(page, "__EVENTTARGET", link)))
+                Assert.Contains("photo.png", Regex.Match(page, "id=""DisablePreviewPopupPanel"".*", RegexOptions.Singleline).Value)
+                page = Html(Send(client, image.Item4, Form(page, "btnDisableConfirmed", "x")))
+                Assert.Equal(expected, disabled())
+            Next
+        Finally
+            PictureDisable(client, False)
+        End Try
     End Sub
 End Class

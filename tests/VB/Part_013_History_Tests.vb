@@ -34,11 +34,14 @@ Public Class Part_013_History_Tests
         Dim client = Admin(), pageId As Integer
         Dim ids = NewPart(client, "Verlauf013", pageId)
         Dim history = "PartHistory.aspx?page_id=" & pageId & "&previous=eA==&lang=0&Path=" & ids(0) & "&timestampId="
-        Dim versions = Regex.Matches(Html(Send(client, history & Integer.MaxValue)), "<option[^>]*value=""(\d+)""")
+        ' the list of versions opens with "change timestamp"
+        Assert.DoesNotContain("HistoryTimestampsDropDown", Html(Send(client, history & Integer.MaxValue)))
+        Dim opened = Function() Html(Send(client, history & Integer.MaxValue, Form(Html(Send(client, history & Integer.MaxValue)), "btnChangeTimestamp", "x")))
+        Dim versions = Regex.Matches(opened(), "<option[^>]*value=""(\d+)""")
         SaveField(client, ids(1), "Erste013")
         SaveField(client, ids(1), "Zweite013")
 
-        Dim latest = Html(Send(client, history & Integer.MaxValue))
+        Dim latest = opened()
         Dim now = Regex.Matches(latest, "<option[^>]*value=""(\d+)""")
         Assert.Equal(versions.Count + 2, now.Count)
         Assert.Contains("value=""Zweite013"" disabled", latest)
@@ -51,7 +54,7 @@ Public Class Part_013_History_Tests
 
         SaveField(client, ids(1), "Erste013")
         Assert.Equal("Erste013", CStr(Scalar("SELECT [value] FROM OBJ_PROP_VALUE WHERE obj_id = @f AND obj_prop_field_id = 1", New SqlParameter("@f", ids(1)))))
-        Assert.Equal(now.Count + 1, Regex.Matches(Html(Send(client, history & Integer.MaxValue)), "<option[^>]*value=""(\d+)""").Count)
+        Assert.Equal(now.Count + 1, Regex.Matches(opened(), "<option[^>]*value=""(\d+)""").Count)
     End Sub
 
     <Fact>
@@ -74,6 +77,8 @@ Public Class Part_013_History_Tests
         Dim client = Admin(), url = "ArchiveNewsletter.aspx?page_id=1360&WebID=2&Lang=0"
         Dim page = Html(Send(client, url))
         Assert.Matches("<th scope=""row"">Newsletter 1</th><th scope=""row"">[^<]+</th><th scope=""row"">1361</th>", page)
+        ' no folders: no folder choice, and the search still reads the unchosen folder
+        Assert.DoesNotContain("FolderDropDownList", page)
         Assert.DoesNotContain(">1361<", Html(Send(client, url, Form(page, "FileNameTextBox", "Sommer", "SearchButton", "x"))))
         Dim opened = Send(client, url, Form(page, "__EVENTTARGET", "NewsletterGrid", "__EVENTARGUMENT", "Select$0"))
         Assert.Equal(HttpStatusCode.Redirect, opened.StatusCode)
@@ -89,6 +94,22 @@ Public Class Part_013_History_Tests
         Assert.Contains(">Startseite</span>", found)
         Assert.DoesNotContain(">Produkte</span>", found)
         Assert.DoesNotContain("_caption_", Html(Send(client, url, Form(page, "txtDirectory", "keineSeite013", "btnSearchDirectory", "x"))))
+
+        ' a file below the root (the news list's annual report) is found by its name to be replaced; its dialog opens only
+        ' then, and refuses a file above the size limit (CU setting MaxFileSizeInBytes, 1024000 unset) with its message
+        Assert.DoesNotContain("butReplaceReplace", page)
+        Dim files = Html(Send(client, url, Form(page, "SearchIn", "radFile", "txtDirectory", "jahres", "btnSearchDirectory", "x")))
+        Dim replace = Regex.Match(files, "__doPostBack\(&#39;(grdPageSearch\$ctl\d+\$butReplace)&#39;").Groups(1).Value
+        Dim dialog = Html(Send(client, url, Form(files, "SearchIn", "radFile", "__EVENTTARGET", replace)))
+        Assert.Contains("id=""lblReplaceValueValue"">jahresbericht.pdf<", dialog)
+        Dim body As New Net.Http.MultipartFormDataContent
+        For Each f In Form(dialog, "SearchIn", "radFile", "butReplaceReplace", "x")
+            body.Add(New Net.Http.StringContent(f.Value), f.Key)
+        Next
+        body.Add(New Net.Http.ByteArrayContent(New Byte(1100000) {}), "FileUpload", "gross.pdf")
+        Dim refused = Html(client.PostAsync(Tool & url, body).Result)
+        Assert.Contains("Die Datei ist zu gross.", refused)
+        Assert.Equal("jahresbericht.pdf", CStr(Scalar("SELECT [value] FROM OBJ_PROP_VALUE WHERE obj_id = 2905 AND obj_prop_field_id = 20")))
     End Sub
 
     <Fact>

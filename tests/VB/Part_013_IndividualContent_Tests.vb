@@ -54,7 +54,9 @@ Public Class Part_013_IndividualContent_Tests
             Dim page = Html(Send(client, props))
             Dim box = Regex.Match(page, "for=""IndividualContent"">IndividualContent</label>.*?<select name=""([^""]+)""", RegexOptions.Singleline).Groups(1).Value
             Html(Send(client, props, Form(page, box, "1", "SaveButton", "x")))
-            Assert.Contains("id=""divContactsGroup""", Html(Send(client, "SelectionIndividualContent.aspx?obj_id=" & erich)))
+            Dim selection = Html(Send(client, "SelectionIndividualContent.aspx?obj_id=" & erich))
+            Assert.Contains("id=""divContactsGroup""", selection)
+            Assert.DoesNotContain("id=""lnkNewGroup""", selection)
             Dim allocate = Function(contact As String) Html(Send(client, "DoSelectionIndividualContent.ashx", New Dictionary(Of String, String) From {
                 {"act", "contact"}, {"obj_id", CStr(erich)}, {"args", contact}, {"locations", "0"}}))
             Assert.Equal("", allocate("999999"))

@@ -29,7 +29,8 @@ Public Class Part_039_ListHistory_Blog_Tests
         ' editor then shows the page's first part (which other tests' parts on the page may precede); the version is
         ' the newest that the part's own list offers
         Dim history = "PartHistory.aspx?page_id=3&previous=eA==&lang=0&Path=3-4401&timestampId="
-        Dim version = Regex.Match(Html(Send(client, history & Integer.MaxValue)), "<option[^>]*value=""(\d+)""").Groups(1).Value
+        Dim versions = Html(Send(client, history & Integer.MaxValue, Form(Html(Send(client, history & Integer.MaxValue)), "btnChangeTimestamp", "x")))
+        Dim version = Regex.Match(versions, "<option[^>]*value=""(\d+)""").Groups(1).Value
         SaveHeadline(client, kept, "Neu39")
         Assert.Equal("deleted", Html(Send(client, "ContainerEditorAsync.ashx?ContainerId=" & gone & "&lang=0&OpenPath=3-4401-4406-" & gone,
                                           New Dictionary(Of String, String) From {{"Event", "Delete"}, {"isDelete", "true"}, {"ActiveContainer", gone.ToString()}})))
