@@ -46,6 +46,7 @@ namespace Tests
                 Assert.Equal(3L, System.Convert.ToInt64(Scalar("SELECT fk_contactstatus_id FROM NL_CONTACT WHERE contact_id = 101")));
                 // the relation search opens from its button and lists what it finds
                 string relation = Html(client.PostAsync(Editor + "?ContactID=101", new FormUrlEncodedContent(Form(page, "AddressControl1$RelationButton", ""))).Result);
+                Assert.Contains("Den Kontakt suchen, zu dem die Beziehung erstellt wird:", relation);
                 Assert.Contains("<td>Simser</td>", Html(client.PostAsync(Editor + "?ContactID=101", new FormUrlEncodedContent(Form(relation,
                     "AddressControl1$RelationSurNameTextBox", "Simser", "AddressControl1$RelationSearchButton", ""))).Result));
 

@@ -36,7 +36,7 @@ namespace Tests
                 { "ContentUpdate/tool/address/address.aspx?ContactID=1", new[] { "AddressControl1_PersonTitleLabel",
                     "AddressControl1_AddressTitleLabel", "AddressControl1_ContactTitleLabel", "AddressControl1_InfoTitleLabel",
                     "AddressControl1_EmployeeTitleLabel", "AddressControl1_SubcompanyTitleLabel", "AddressControl1_ParentcompanyTitleLabel",
-                    "AddressControl1_EmployerTitleLabel", "AddressControl1_RelationTextLabel", "AddressControl1_RelationContactIDLabel" } },
+                    "AddressControl1_EmployerTitleLabel" } },
                 { "ContentUpdate/tool/address/AddressLabelling.aspx", new[] { "LabellingAddress1_butSave", "LabellingAddress1_butClear" } },
             };
             using (var client = Admin())
