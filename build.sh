@@ -29,6 +29,11 @@ for round in 1 2 3 4 5 6 7 8; do
   [ "$now" = "$prev" ] && break
   prev=$now
 done
+# a project that read another's reference assembly while the parallel round rewrote it fails at random: a serial round settles it
+if [ $(ls $L/ok-ref | wc -l) -lt $(wc -l < $L/projects.txt) ]; then
+  round=serial; rm -rf $L/ok-ref; mkdir -p $L/ok-ref
+  $MSB -m:1 -t:RefPass -p:BuildMarks=$PWD/$L/ok-ref > $L/ref-round$round.log 2>&1
+fi
 fail=0
 while IFS='|' read -r full proj; do
   [ -f $L/ok-ref/${proj//\//_} ] && continue
