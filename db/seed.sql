@@ -741,7 +741,7 @@ INSERT INTO NL_CATEGORIES_TOPICS (categories_topics_id, fk_categories_id, fk_top
 INSERT INTO NL_FORM (form_id, formName, optIn, status, publicForm) VALUES
     (1, 'Newsletter-Anmeldung', 1, 1, 1), (2, 'Anmeldung mit Bestätigung (Double-Opt-In)', 2, 1, 1);
 INSERT INTO NL_FORMFIELD (formfield_id, formfield, param_type, fk_panel_id, position) VALUES
-    (1, 'Salutation', 'int', 1, 1), (2, 'FirstName', 'string', 1, 2), (3, 'SurName', 'string', 1, 3),
+    (1, 'SalutationID', 'int', 1, 1), (2, 'FirstName', 'string', 1, 2), (3, 'SurName', 'string', 1, 3),
     (4, 'Email', 'string', 3, 4), (5, 'Company', 'string', 2, 5), (6, 'City', 'string', 2, 6);
 INSERT INTO NL_FORM_FORMFIELD (fk_form_id, fk_formfield_id, visible, obligatory, position) VALUES
     (1, 1, 1, 0, 1), (1, 2, 1, 1, 2), (1, 3, 1, 1, 3), (1, 4, 1, 1, 4), (1, 5, 0, 0, 5), (1, 6, 1, 0, 6),
@@ -1500,7 +1500,7 @@ INSERT INTO NL_RELATION (parent_contact_id, child_contact_id) VALUES (103, 1);
 -- AddressLabelling edits, with their labels; Carla as a back-end user (login carla / Carla2024), whose own profile
 -- ChangePassword edits.
 INSERT OR IGNORE INTO MASK_LABELLING (label_key, fk_language_id, label_value) VALUES
-    ('Salutation', 0, 'Anrede'), ('Salutation', 3, 'Salutation'), ('FirstName', 0, 'Vorname'), ('FirstName', 3, 'First name'),
+    ('SalutationID', 0, 'Anrede'), ('SalutationID', 3, 'Salutation'), ('FirstName', 0, 'Vorname'), ('FirstName', 3, 'First name'),
     ('SurName', 0, 'Nachname'), ('SurName', 3, 'Last name'), ('Email', 0, 'E-Mail'), ('Email', 3, 'E-mail'),
     ('Company', 0, 'Firma'), ('Company', 3, 'Company'), ('City', 0, 'Ort'), ('City', 3, 'City');
 INSERT INTO CU_CONTACT (contact_id, username, password, role_id, UILanguage_id, ContentLanguage_id, Status, Active)

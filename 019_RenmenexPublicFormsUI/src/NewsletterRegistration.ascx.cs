@@ -663,7 +663,7 @@ namespace Renmenex.PublicForms.UI
         /// </summary>
         private void setContact()
         {
-            if (ddlSalutationID.SelectedItem.Value == "")
+            if (ddlSalutationID.SelectedIndex < 0)
             {
                 Contact.SalutationID = "1";
             }
@@ -671,7 +671,6 @@ namespace Renmenex.PublicForms.UI
             {
                 Contact.SalutationID = ddlSalutationID.SelectedItem.Value;
             }
-            Contact.SalutationID = ddlSalutationID.SelectedItem.Value;
 
             // Every dropdown is read through SelectedItem.Value, so every list must be bound and
             // must have a selected item, which a bound DropDownList always has once it contains

@@ -9,7 +9,7 @@ using Xunit;
 namespace Tests
 {
     /// <summary>019's address page (ua.aspx), the post-in forms (RegistrationFormPage.aspx and its kin, posted from another
-    /// site), the advisor's save on nlregInternal.aspx, the pending registrations (NLRegPendingSubscription.aspx), the profile link's address (label nl_common_A_1 formularurl) for an e-mail with "_"
+    /// site), the older registration page (RegistrationPage.aspx), the advisor's save on nlregInternal.aspx, the pending registrations (NLRegPendingSubscription.aspx), the profile link's address (label nl_common_A_1 formularurl) for an e-mail with "_"
     /// (036's LIKE [_]), the course booking's mail and texts, and login.aspx's "send login data" (036 Address.CheckUserEMail).
     /// Labels: db/seed.sql, block 019.</summary>
     public class Part_019_Forms2_Tests
@@ -55,8 +55,32 @@ namespace Tests
                     "NewsletterAddress1$butSave", "Speichern"));
                 Assert.Contains("id=\"NewsletterAddress1_rfvSurName\"", refused);
                 Assert.Equal("", Contact(email, "city"));
-                Site.Html(Site.PostBack(client, url, "NewsletterAddress1$txbCity", "Thun", "NewsletterAddress1$butSave", "Speichern"));
+                Site.Html(Site.PostBack(client, url, "NewsletterAddress1$txbCity", "Thun", "NewsletterAddress1$ddlSalutationID", "1", "NewsletterAddress1$butSave", "Speichern"));
                 Assert.Equal("Thun", Contact(email, "city"));
+                Assert.Equal("1", Contact(email, "fk_salutation_id"));
+            }
+        }
+
+        [Fact]
+        public void OlderRegistrationPageStoresTheSalutationOneOrTheChosenAndRefusesAnEmptyEmail()
+        {
+            const string R = "NewsletterRegistration1$";
+            string name = Site.Unique("Olga"), none = Site.Unique("old") + "@example.com", frau = Site.Unique("old") + "@example.com";
+            using (var client = Site.Client())
+            {
+                Func<string, string, HttpResponseMessage> register = (email, salutation) => Site.PostBack(client, "RegistrationPage.aspx?fi=1",
+                    R + "txbFirstName", name, R + "txbSurName", "Alt", R + "txbEmail", email, R + "ddlSalutationID", salutation, "CatTopicID", "1", R + "butSave", "x");
+                Assert.Contains("<li>E-Mail</li>", Site.Html(register("", null)));
+                Assert.Equal(0L, Convert.ToInt64(Site.Scalar("SELECT COUNT(*) FROM NL_CONTACT WHERE firstname = @n", "@n", name)));
+                Assert.Equal(HttpStatusCode.Found, register(none, null).StatusCode);
+                Assert.Equal(HttpStatusCode.Found, register(frau, "2").StatusCode);
+            }
+            foreach (var c in new[] { new[] { none, "1" }, new[] { frau, "2" } })
+            {
+                Assert.Equal(c[1], Contact(c[0], "fk_salutation_id"));
+                Assert.Equal("1", Convert.ToString(Site.Scalar("SELECT group_concat(fk_categories_topics_id) FROM NL_CONTACT_CATEGORIES_TOPICS " +
+                    "WHERE fk_contact_id = @c AND checked = 1", "@c", Contact(c[0], "contact_id"))));
+                Assert.NotNull(Mail(c[0], "Ihre Newsletter-Anmeldung"));
             }
         }
 

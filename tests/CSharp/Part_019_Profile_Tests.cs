@@ -232,8 +232,9 @@ namespace Tests
             string email = Site.Unique("kursadr") + "@example.com";
             using (var client = Site.Client())
             {
-                Site.PostBack(client, "cr.aspx?p=1-0-0-19760", "CourseRegistration1$txbEmail", email,
+                Site.PostBack(client, "cr.aspx?p=1-0-0-19760", "CourseRegistration1$txbEmail", email, "CourseRegistration1$ddlSalutationID", "2",
                     "CourseRegistration1$txbSurName", "Kurs", "CourseRegistration1$txbFirstName", "Kira", "CourseRegistration1$butSave", "x");
+                Assert.Equal("2", Contact(email, "fk_salutation_id"));
                 string p = "-" + Contact(email, "contact_id") + "-" + Contact(email, "code") + "-19760";
                 Assert.Contains("CourseAbsence1_FromTextBox", Site.Html(client.GetAsync("cs.aspx?p=2" + p).Result));
                 string list = Site.Html(client.GetAsync("cs.aspx?p=4" + p).Result);
@@ -245,9 +246,11 @@ namespace Tests
                     "CourseAddress1$butSave", "Speichern"));
                 Assert.Contains("<li>Nachname</li>", refused);
                 Assert.Equal("", Contact(email, "city"));
-                string saved = Site.Html(Site.PostBack(client, "cs.aspx?p=1" + p, "CourseAddress1$txbCity", "Thun", "CourseAddress1$butSave", "Speichern"));
+                string saved = Site.Html(Site.PostBack(client, "cs.aspx?p=1" + p, "CourseAddress1$txbCity", "Thun", "CourseAddress1$ddlSalutationID", "1",
+                    "CourseAddress1$butSave", "Speichern"));
                 Assert.Contains("Ihre Angaben sind gespeichert.", saved);
                 Assert.Equal("Thun", Contact(email, "city"));
+                Assert.Equal("1", Contact(email, "fk_salutation_id"));
                 Assert.Contains("value=\"Thun\"", Site.Html(client.GetAsync("cs.aspx?p=1" + p).Result));
             }
         }
@@ -260,6 +263,18 @@ namespace Tests
                 string contact = Register(client, 1, Site.Unique("old") + "@example.com", "1");
                 Assert.Contains("name=\"CatTopicID\"", Site.Html(client.GetAsync("RegistrationPage.aspx?fi=1").Result));
                 Assert.Contains("NewsletterAddress1$txbEmail", Site.Html(client.GetAsync("ua.aspx?" + contact).Result));
+                // form 1's salutation is asked while FormFields shows it, and not once it hides it
+                string[] forms = { "nlreg.aspx?fi=1", "RegistrationPage.aspx?fi=1", "ua.aspx?" + contact };
+                Func<string, bool> asks = url => Site.Html(client.GetAsync(url).Result).Contains("$ddlSalutationID\"");
+                Assert.All(forms, url => Assert.True(asks(url)));
+                const string fields = "ContentUpdate/tool/address/FormFields.aspx?form=1&obj_id=";
+                using (var admin = Site.Admin())
+                    try
+                    {
+                        Site.PostBack(admin, fields, "FieldsList2$dgdPerson$ctl01$ckbField1", null, "FieldsList2$butSave", "x");
+                        Assert.All(forms, url => Assert.False(asks(url)));
+                    }
+                    finally { Site.PostBack(admin, fields, "FieldsList2$dgdPerson$ctl01$ckbField1", "on", "FieldsList2$butSave", "x"); }
                 // uu.aspx: its title and menu; the question comes after "Newsletter abbestellen" only, Cancel takes it back
                 string uu = Site.Html(client.GetAsync("uu.aspx?" + contact).Result);
                 Assert.Contains("value=\"Newsletter abbestellen\"", uu);
