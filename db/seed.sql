@@ -2511,22 +2511,27 @@ INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) 
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19690, 67, 0, '1');
 INSERT INTO NL_DELIVERY (delivery_id, newsletterdelivery_id, newsletter_id, fk_obj_id, obj_type, fk_language_id, status)
     VALUES (19001, 19001, 19690, 19690, 23, 0, 1);
--- A survey (19750, class 43; SurveyPage.aspx?si=19750) of one step: its placeholder container "SurveyPlaceholder"
+-- A survey (19750, class 43; SurveyPage.aspx?si=19750) of two steps: its placeholder container "SurveyPlaceholder"
 -- (ContainerType 1) holds the part "schritt1" (template /surveyquestion.ascx), whose list "SurveyQuestionList" has one
--- page with the question 19755 and its answers 19756 "gut" and 19757 "schlecht" (a ticked answer is a CP_SCORE row);
--- SurveyType 0 (044 CUSurvey writes the visitor's ticket through CP_InsertSurveyEntry).
+-- page with the question 19755 and its answers 19756 "gut" and 19757 "schlecht" (a ticked answer is a CP_SCORE row),
+-- and the part "schritt2" (template /surveycontact.ascx: the fields of the survey's FormID 1, its button's caption the
+-- field "SaveButton"); SurveyType 0 (044 CUSurvey writes the visitor's ticket through CP_InsertSurveyEntry).
 INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (313, 'SurveyType');
-INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (43, 313, 1, 1);
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (43, 313, 1, 1), (43, 67, 1, 1);
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
     (19750, 'umfrage', 43, 'Umfrage'), (19751, 'SurveyPlaceholder', 4, 'SurveyPlaceholder'), (19752, 'schritt1', 4, 'Schritt 1'),
     (19753, 'SurveyQuestionList', 7, 'Fragen'), (19754, 'seite1', 4, 'Seite 1'), (19755, 'frage1', 44, 'Frage 1'),
-    (19756, 'gut', 45, 'gut'), (19757, 'schlecht', 45, 'schlecht');
+    (19756, 'gut', 45, 'gut'), (19757, 'schlecht', 45, 'schlecht'), (19758, 'schritt2', 4, 'Schritt 2'),
+    (19759, 'SaveButton', 5, 'SaveButton');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
     (2, 19750, 1, 3, 61), (19750, 19751, 1, 3, 1), (19751, 19752, 1, 3, 1), (19752, 19753, 1, 3, 1), (19753, 19754, 1, 3, 1),
-    (19754, 19755, 1, 3, 1), (19755, 19756, 1, 3, 1), (19755, 19757, 1, 3, 2);
+    (19754, 19755, 1, 3, 1), (19755, 19756, 1, 3, 1), (19755, 19757, 1, 3, 2), (19751, 19758, 1, 3, 2), (19758, 19759, 1, 3, 1);
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
-    (19750, 313, 0, '0'), (19751, 46, 0, '1'), (19752, 14, 0, '/surveyquestion.ascx'),
-    (19756, 1, 0, 'gut'), (19756, 0, 0, 'gut'), (19757, 1, 0, 'schlecht'), (19757, 0, 0, 'schlecht');
+    (19750, 313, 0, '0'), (19750, 67, 0, '1'), (19751, 46, 0, '1'), (19752, 14, 0, '/surveyquestion.ascx'),
+    (19756, 1, 0, 'gut'), (19756, 0, 0, 'gut'), (19757, 1, 0, 'schlecht'), (19757, 0, 0, 'schlecht'),
+    (19758, 14, 0, '/surveycontact.ascx');
+INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES (197590, 19759, 1, 0, 'LongText');
+INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (197590, 'Absenden');
 -- its title (the contact's survey overview lists the answered surveys by their caption)
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
     SELECT 19750, obj_prop_field_id, l.id, l.t FROM OBJ_PROP_FIELD, (SELECT 0 AS id, 'Umfrage' AS t UNION ALL SELECT 3, 'Survey') l

@@ -418,7 +418,14 @@
 <pf:OrderedChildren ID="optionalContainer" runat="server"></pf:OrderedChildren>
 <asp:PlaceHolder ID="phJavaScript" runat="server"></asp:PlaceHolder>
 <asp:HiddenField ID="idServerStorage" runat="server"></asp:HiddenField>
-<asp:Repeater ID="CategoryRepeater" runat="server" OnItemDataBound="CategoryRepeater_ItemDataBound"><ItemTemplate></ItemTemplate></asp:Repeater>
+<script type="text/javascript">
+// A topic's confirmation box (CategoryRepeater) ticks or clears that topic in the topic list (ObjCategories' "cat" + id, posted as CatTopicID).
+function checkedChange(cb, catTopicId) { var topic = document.getElementById('cat' + catTopicId); if (topic) topic.checked = cb.checked; }
+</script>
+<asp:Repeater ID="CategoryRepeater" runat="server" OnItemDataBound="CategoryRepeater_ItemDataBound"><ItemTemplate>
+  <div><asp:CheckBox ID="cb" runat="server"></asp:CheckBox><asp:Label ID="lblMandatory" runat="server" CssClass="validation">*</asp:Label><asp:Label ID="lbl" runat="server"></asp:Label>
+  <asp:HiddenField ID="hdnMandatory" runat="server"></asp:HiddenField><asp:HiddenField ID="hdnCatTopicId" runat="server"></asp:HiddenField></div>
+</ItemTemplate></asp:Repeater>
 <asp:CustomValidator ID="cv" runat="server" Enabled="false" Display="Dynamic" OnServerValidate="cv_ServerValidate"></asp:CustomValidator>
 <asp:CheckBox ID="ckbTrackingConfirmation" runat="server"></asp:CheckBox>
 <asp:Button ID="butSave" runat="server" OnClick="butSave_Click"></asp:Button>

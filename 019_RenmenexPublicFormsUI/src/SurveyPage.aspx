@@ -2,6 +2,10 @@
 <!DOCTYPE html>
 <html>
 <head id="head" runat="server">
+<script type="text/javascript">
+// A step's button: 1 the next step, 2 the previous one, 0 stay (044 CUSurvey reads the hidden NextStep).
+function NextContainer(step) { document.getElementById('NextStep').value = step; }
+</script>
 </head>
 <body>
 <form id="form1" runat="server">

@@ -15,6 +15,10 @@
 <head id="head" runat="server">
 <link id="FormStyle" runat="server" rel="stylesheet" type="text/css" />
 <asp:Literal ID="Favicon" runat="server"></asp:Literal>
+<script type="text/javascript">
+// The link "BackToForm" under the password and password-forgotten messages (NLPassword, NLPasswordForgotten): back to the form.
+function backToForm(url) { window.location.href = url; }
+</script>
 </head>
 <body>
 <form id="form1" runat="server">

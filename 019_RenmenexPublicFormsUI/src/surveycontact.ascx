@@ -321,4 +321,4 @@
   <asp:TextBox ID="txbComment" runat="server"></asp:TextBox>
 </div>
 <asp:Literal ID="CategoriesLiteral" runat="server"></asp:Literal>
-<asp:Button ID="SaveButton" runat="server"></asp:Button>
+<asp:Button ID="SaveButton" runat="server" OnClick="butSave_Click"></asp:Button>

@@ -351,7 +351,7 @@ public class surveycontact : Renmenex.ContentUpdate.CUControl
         {
             MaskLanguage = 0;
             MaskLanguage = Convert.ToInt32(CULanguage.GetActiveLanguage(Container.LanguageCode.ToString()));
-            CatTopicID = Utility.GetQueryString("CatTopicID", "");
+            CatTopicID = Utility.GetFormRequest("CatTopicID", "");
             LangFormName = Utility.GetFormRequest("LangFormName", "");
             this.GetCheckedValue();
             PublicCategories.LanguageCheckedList = languageCheckedList;

@@ -323,7 +323,7 @@ namespace Renmenex.PublicForms.UI
 				// get language
 				MaskLanguage = 0;
 				MaskLanguage = Convert.ToInt32(CULanguage.GetActiveLanguage(Container.LanguageCode.ToString()));
-				CatTopicID = Utility.GetQueryString("CatTopicID","");
+				CatTopicID = Utility.GetFormRequest("CatTopicID","");
 				LangFormName = Utility.GetFormRequest("LangFormName","");
 				
 				

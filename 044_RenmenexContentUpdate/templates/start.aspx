@@ -3,7 +3,12 @@
      container "content" (field, image, link, list) and its placeholder "main" of parts. --%>
 <!DOCTYPE html>
 <html>
-<head><title>Start</title></head>
+<head><title>Start</title>
+<script type="text/javascript">
+// An image with Popup (CUImage): its enlarged picture in the layer PopDiv, which a click closes.
+function showImgPupUp(id, src) { var div = document.getElementById(id); div.innerHTML = '<img src="' + src + '" alt="" />'; div.style.display = 'block'; }
+</script>
+</head>
 <body>
 <form id="form1" runat="server">
   <ul class="navigation">
@@ -13,7 +18,7 @@
   </ul>
   <cu:CUContainer ID="content" runat="server" Name="content">
     <h1><cu:CUField runat="server" Name="title" /></h1>
-    <cu:CUImage runat="server" Name="logo" />
+    <cu:CUImage runat="server" Name="logo" Popup="true" />
     <cu:CULink runat="server" Name="partner" />
     <ul class="news">
       <cu:CUObjectSet runat="server" Name="news">
@@ -22,6 +27,7 @@
     </ul>
   </cu:CUContainer>
   <cu:CUPlaceholder ID="main" runat="server" />
+  <div id="PopDiv" style="display:none" onclick="this.style.display='none'"></div>
 </form>
 </body>
 </html>
