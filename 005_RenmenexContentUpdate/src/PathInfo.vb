@@ -111,7 +111,7 @@ Public Class PathInfo
     Public Shared ReadOnly Property ApplicationPath() As String
         Get
             ' Requires a current HTTP request, and the result always ends in "/".
-            Return Utility.AddFirstSlash(System.Web.HttpContext.Current.Request.ApplicationPath) & "/"
+            Return Utility.AddLastSlash(Utility.AddFirstSlash(System.Web.HttpContext.Current.Request.ApplicationPath))
         End Get
     End Property
 

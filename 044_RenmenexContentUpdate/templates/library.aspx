@@ -3,7 +3,7 @@
      044's page and part libraries with their trash, which drag and drop into it. --%>
 <!DOCTYPE html>
 <html>
-<head><title>Library</title></head>
+<head><title>Library</title><%= MyCUPage.DragNDropScript %></head>
 <body>
 <form id="form1" runat="server">
   <cu:CUPlaceholder ID="main" runat="server" />

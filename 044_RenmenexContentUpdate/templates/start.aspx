@@ -3,7 +3,7 @@
      container "content" (field, image, link, list) and its placeholder "main" of parts. --%>
 <!DOCTYPE html>
 <html>
-<head><title>Start</title></head>
+<head><title>Start</title><%= MyCUPage.DragNDropScript %></head>
 <body>
 <form id="form1" runat="server">
   <ul class="navigation">

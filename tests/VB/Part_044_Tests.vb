@@ -1,10 +1,12 @@
 Imports System.Data.SqlClient
 Imports System.Net
 Imports System.Net.Http
+Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' 044's public-site controls through the started public site: the seed's start page ("index", template
-''' /templates/start.aspx, inheriting CUPage) at "/", and the newsletter landing page (CULandingPage).
+''' /templates/start.aspx, inheriting CUPage) at "/", the newsletter landing page (CULandingPage), and the library page
+''' in arrange mode (CUPlaceholder, CULibrary, CUContainerLibrary).
 ''' </summary>
 Public Class Part_044_Tests
 
@@ -80,5 +82,23 @@ Public Class Part_044_Tests
         Assert.Empty(Clicks(4702))
         GetPage("templates/landing.aspx?Page_id=4415&di=4703&ci=abc&ph=4402")
         Assert.Empty(Clicks(4703))
+    End Sub
+
+    ''' <summary>In arrange mode the library page loads its drag-and-drop scripts where the code names them (005's
+    ''' Page.DragNDropScript, CULibrary), which define what its controls call; the drop of the library's copy of the
+    ''' teaser on the placeholder "main", sent where the script sends it, puts a new part in it, which the page shows.</summary>
+    <Fact>
+    Public Sub Arrange_mode_loads_the_drag_scripts_and_a_dropped_part_lands_in_its_placeholder()
+        Dim client = Admin(), url = "templates/library.aspx?Page_id=4492&arrange=true"
+        Dim page = Html(client.GetAsync(url).Result)
+        Assert.Contains("<script language=""javascript"" src=""/contentupdate/tool/js/DragnDrop.js""", page)
+        Dim scripts = String.Concat(From m In Regex.Matches(page, "<script[^>]* src=""([^""]+)""").Cast(Of Match)() Select Html(client.GetAsync(m.Groups(1).Value).Result))
+        For Each m As Match In Regex.Matches(page, "(?:on\w+=""|javascript:)(\w+)\(")
+            Assert.Contains("function " & m.Groups(1).Value & "(", scripts)
+        Next
+        Dim manager = Regex.Match(scripts, "open\('GET', '([^']+\.ashx)\?CUControlId=").Groups(1).Value
+        Assert.Equal("reload", Html(client.GetAsync(manager & "?CUControlId=4494&CUSourceId=-2&CUTargetId=4411&Position=1").Result))
+        Dim copy = CInt(Scalar("SELECT MAX(r.child_obj_id) FROM OBJ_RELATIONS r JOIN OBJ o ON o.obj_id = r.child_obj_id WHERE r.parent_obj_id = 4411 AND o.objname = 'teaser'"))
+        Assert.Contains("Control_DragStart(4411," & copy & ",this)", Html(client.GetAsync(url).Result))
     End Sub
 End Class
