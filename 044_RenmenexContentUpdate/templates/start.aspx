@@ -3,7 +3,7 @@
      container "content" (field, image, link, list) and its placeholder "main" of parts. --%>
 <!DOCTYPE html>
 <html>
-<head><title>Start</title>
+<head><title>Start</title><%= MyCUPage.DragNDropScript %>
 <script type="text/javascript">
 // An image with Popup (CUImage): its enlarged picture in the layer PopDiv, which a click closes.
 function showImgPupUp(id, src) { var div = document.getElementById(id); div.innerHTML = '<img src="' + src + '" alt="" />'; div.style.display = 'block'; }
