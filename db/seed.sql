@@ -986,6 +986,12 @@ INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, langua
 INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (4493, 'Neuer Teaser'), (4494, 'New teaser');
 INSERT INTO OBJ_USER (user_id, obj_id, mode) VALUES (1, 4493, 2), (1, 4494, 2), (1, 4495, 2);
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('ContainerLibraryId', '4493'), ('CUPartLibraryId', '4493');
+-- the logo's enlarged picture (CUImage with Popup: its AlternativeSrc, the image's L-filename), the picture itself
+INSERT INTO OBJ_PROP_FIELD (propertyname) VALUES ('L-filename');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 6, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'L-filename';
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
+    SELECT 4403, obj_prop_field_id, 0, 'logo.png' FROM OBJ_PROP_FIELD WHERE propertyname = 'L-filename';
 -- end 044
 -- 013 Renmenex.ContentUpdate.UI: the property "locked" of pages, which the workflow tasks Lock and Unlock set and
 -- clear and the locked-pages screen (LockedObjects.aspx) lists (one value for all languages).
