@@ -1,4 +1,13 @@
 <%@ Control Language="C#" AutoEventWireup="true" Inherits="Renmenex.Contact.UI.Controls.ObjCategories" %>
+<script type="text/javascript">
+// a topic offered in several languages is posted (its box catN, hidden) while one of its language boxes (class cat_N)
+// is checked
+function checkParentCat(box, className) {
+    var topic = document.getElementById('cat' + className.substring(4)), boxes = document.getElementsByTagName('input'), any = false;
+    for (var i = 0; i < boxes.length; i++) if (boxes[i] != topic && boxes[i].className == className && boxes[i].checked) any = true;
+    if (topic) topic.checked = any;
+}
+</script>
 <asp:Repeater ID="CategoriesRepeater" runat="server" OnItemDataBound="CategoriesRepeater_ItemDataBound">
 <ItemTemplate>
 <asp:Literal ID="CategoryTitle" runat="server" />

@@ -28,6 +28,7 @@ namespace Tests
                 string hash = System.Convert.ToString(Scalar("SELECT Hash FROM CONT_Data_ContactPublicAccessHash WHERE fk_CONT_Data_Contact_id = 102 AND fk_FORM_Base_Form_id = 1"));
                 string page = Text(client.GetAsync(Address + "ContactOverview.aspx?hash=" + hash).Result);
                 Assert.Contains("Simser", page);
+                Part_001_Tests.CallsAreDefined(client, Address + "ContactOverview.aspx?hash=" + hash, page);
                 Assert.Contains("<span>Herr</span>", page);
                 Assert.Contains("<a href=\"mailto:sami.simser@example.com\">", page);
                 Assert.Contains("<a href=\"http://www.simser.example.com\" target=\"_window\">", page);

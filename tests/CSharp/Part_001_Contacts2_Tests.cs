@@ -90,7 +90,9 @@ namespace Tests
 
                     SaveSetting(client, "individualTopicLanguage", "1");
                     string url = Address + "ContactCategories.aspx?ContactID=101&lang=";
-                    Assert.Contains("<div class=\"TopicTextAdmin\" id=\"TopicText1\"><p>Neues im Sortiment</p></div>", Text(client.GetAsync(url + "0").Result));
+                    page = Text(client.GetAsync(url + "0").Result);
+                    Assert.Contains("<div class=\"TopicTextAdmin\" id=\"TopicText1\"><p>Neues im Sortiment</p></div>", page);
+                    Part_001_Tests.CallsAreDefined(client, url + "0", page);
                     Assert.Contains("<div class=\"TopicTextAdmin\" id=\"TopicText1\"><p>New in the range</p></div>", Text(client.GetAsync(url + "3").Result));
                 }
                 finally
@@ -178,6 +180,17 @@ namespace Tests
                 var f = Form(page, part + "$NewImageButton.x", "1", part + "$NewImageButton.y", "1");
                 string form = Text(client.PostAsync(url, new FormUrlEncodedContent(f)).Result);
                 Assert.Contains("<label>Titel</label>", form);
+                // the form's check before it posts (ValidateFormFields) refuses a date that is no date
+                Part_001_Tests.CallsAreDefined(client, url, form);
+                var check = new Jint.Engine();
+                check.Execute("var els = {}, document = { getElementById: function (id) { return els[id] || (els[id] = { value: '', style: {} }); } };" +
+                    "document.getElementsByName = function (n) { return [document.getElementById(n)]; };");
+                foreach (Match m in Regex.Matches(form, "<script type=\"text/javascript\">(.*?)</script>", RegexOptions.Singleline))
+                    if (m.Value.Contains("function ValidateFormFields(")) check.Execute(m.Groups[1].Value);
+                check.Execute("els.datum = { value: '31.02.2026', style: {} };");
+                Assert.Equal("false", check.Evaluate("ValidateFormFields()").ToString());
+                check.Execute("els.datum.value = '01.02.2026';");
+                Assert.Equal("true", check.Evaluate("ValidateFormFields()").ToString());
                 Post(client, url, form, "titel", "Mietvertrag", part + "$CancelButton", "x");
                 Assert.Equal(0, Number("SELECT COUNT(*) FROM CR_DOCUMENT WHERE fk_contact_id = @c", "@c", contact));
 

@@ -75,10 +75,16 @@ namespace Tests
                     SaveSetting(client, "ContactActivityNewsletterOverview", "1");
                     string first = Text(client.GetAsync(url).Result);
                     Assert.Equal("21,20,19,18,17,16,15,14,13,12,11,10,09,08,07,06,05,04,03,02", titles(first));
+                    Part_001_Tests.CallsAreDefined(client, url, first);
                     string next = Regex.Match(first, "__doPostBack\\(&#39;(NewsletterOverview1\\$pageDelivery\\$ctl\\d+)&#39;,&#39;&#39;\\)\">2<").Groups[1].Value;
                     Assert.Equal("01,00", titles(Post(client, url, first, "__EVENTTARGET", next)));
                     string sort = Regex.Match(first, "__doPostBack\\(&#39;(NewsletterOverview1\\$dgdDelivery\\$ctl\\d+\\$lnkTitle)&#39;").Groups[1].Value;
                     Assert.Equal("00,01,02,03,04,05,06,07,08,09,10,11,12,13,14,15,16,17,18,19", titles(Post(client, url, first, "__EVENTTARGET", sort)));
+                    // a click of the reader's in them (each delivery of the newsletter counts it) opens its sub-entries
+                    Scalar("INSERT INTO NL_DELIVERY_CLICKACTION (fk_newsletterdelivery_id, fk_contact_id) VALUES (@o, @c)", "@o", newsletter, "@c", contact);
+                    string clicked = Text(client.GetAsync(url).Result);
+                    Assert.Contains("onclick=\"ShowDeliverySubEntry(", clicked);
+                    Part_001_Tests.CallsAreDefined(client, url, clicked);
                 }
                 finally
                 {

@@ -37,6 +37,7 @@ namespace Tests
             using (var client = Admin())
             {
                 // a selection basis offering the first address field (Vorname) and the topic Produkte (1|1); a blank name is refused
+                Part_001_Tests.CallsAreDefined(client, NewDefinition, Html(client.GetAsync(NewDefinition).Result));
                 Assert.Equal(HttpStatusCode.OK, PostBack(client, NewDefinition, "AddressControl1$txtDefinitionName", " ", "AddressControl1$btnSave", "x").StatusCode);
                 var saved = PostBack(client, NewDefinition, "AddressControl1$txtDefinitionName", name, "AddressControl1$chkStatus", "on",
                     "AddressControl1$repAddressField$ctl00$chkField", "on", "AddressControl1$repCategories$ctl01$chkId", "on", "AddressControl1$btnSave", "x");

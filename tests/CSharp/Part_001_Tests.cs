@@ -14,6 +14,41 @@ namespace Tests
     {
         const string Editor = "ContentUpdate/tool/address/address.aspx";
 
+        /// <summary>Each function that the page's handlers call (on... attributes, javascript: links) stands in its scripts
+        /// or in a script file that it includes (DESIGN.md, Layout).</summary>
+        internal static void CallsAreDefined(HttpClient client, string url, string page)
+        {
+            string scripts = "";
+            foreach (Match m in Regex.Matches(page, "<script([^>]*)>(.*?)</script>", RegexOptions.Singleline))
+            {
+                var src = Regex.Match(m.Groups[1].Value, "src=\"([^\"]+)\"");
+                if (!src.Success) scripts += m.Groups[2].Value;
+                else if (!src.Value.Contains(".axd")) scripts += client.GetStringAsync(new System.Uri(new System.Uri(client.BaseAddress, url), src.Groups[1].Value)).Result;
+            }
+            foreach (Match handler in Regex.Matches(page, "\\son\\w+=\"([^\"]*)\"|href=\"javascript:([^\"]*)\""))
+                foreach (Match call in Regex.Matches(WebUtility.HtmlDecode(handler.Groups[1].Value + handler.Groups[2].Value), "(?<![\\w.$])([A-Za-z_]\\w*)\\s*\\("))
+                    if (!Regex.IsMatch(call.Groups[1].Value, "^(WebForm_\\w+|__doPostBack|Page_ClientValidate|return|if|alert|confirm|setTimeout|escape|encodeURIComponent)$"))
+                        Assert.Contains("function " + call.Groups[1].Value + "(", scripts);
+        }
+
+        // the value typed into the editor's field: its onchange run (Jint) by the editor's script and ../js/cu.js, with the
+        // answer of the request that it makes; what the other field holds then
+        static string Typed(HttpClient client, string page, string field, string value, string other)
+        {
+            var engine = new Jint.Engine();
+            engine.Execute("var window = this, requests = [], els = { AddressControl1_ddlCountryCode: { value: '1' } };" +
+                "var document = { getElementById: function (id) { return els[id] || (els[id] = { value: '', style: {} }); } };" +
+                "function XMLHttpRequest() { requests.push(this); this.open = function (m, u) { this.url = u; }; this.send = function () {}; }");
+            engine.Execute(client.GetStringAsync("ContentUpdate/tool/js/cu.js").Result);
+            foreach (Match m in Regex.Matches(page, "<script type=\"text/javascript\">(.*?)</script>", RegexOptions.Singleline))
+                if (m.Value.Contains("PlzFieldID")) engine.Execute(m.Groups[1].Value);
+            engine.Execute("document.getElementById('AddressControl1_" + field + "').value = '" + value + "';");
+            engine.Execute(WebUtility.HtmlDecode(Regex.Match(page, "id=\"AddressControl1_" + field + "\" onchange=\"([^\"]*)\"").Groups[1].Value));
+            engine.SetValue("answer", client.GetStringAsync("ContentUpdate/tool/address/" + engine.Evaluate("requests[0].url")).Result);
+            engine.Execute("var r = requests[0]; r.readyState = 4; r.status = 200; r.responseText = answer; r.onreadystatechange();");
+            return engine.Evaluate("els.AddressControl1_" + other + ".value").ToString();
+        }
+
         [Fact]
         public void SearchByNameListsTheSeededContact()
         {
@@ -36,6 +71,7 @@ namespace Tests
             {
                 string page = client.GetAsync(Editor + "?ContactID=101").Result.Content.ReadAsStringAsync().Result;
                 Assert.Matches("value=\"Kontaktova\" name=\"AddressControl1\\$txbSurName\"", page);
+                CallsAreDefined(client, Editor, page);
                 // no popup until its button opens it: Delete asks, Cancel closes the question
                 foreach (string popup in new[] { "SearchPanel", "RelationPanel", "RemovePanel", "DeletePanel" })
                     Assert.DoesNotContain("AddressControl1_" + popup, page);
@@ -122,6 +158,10 @@ namespace Tests
                 Assert.Equal("[3600 - Thun]", client.GetStringAsync("ContentUpdate/tool/address/PLZLookup.aspx?plz=36").Result.Trim());
                 Assert.Equal("[3700 - Spiez]", client.GetStringAsync("ContentUpdate/tool/address/PLZLookup.aspx?city=Sp&CountryId=1").Result.Trim());
                 Assert.Equal("NOENTRIES", client.GetStringAsync("ContentUpdate/tool/address/PLZLookup.aspx?plz=99").Result.Trim());
+                // typed into the editor, a postcode fills its city and a city its postcode
+                string page = Html(client.GetAsync(Editor + "?ContactID=101").Result);
+                Assert.Equal("Thun", Typed(client, page, "txbPostalCode", "3600", "txbCity"));
+                Assert.Equal("8000", Typed(client, page, "txbCity", "Zürich", "txbPostalCode"));
             }
         }
 

@@ -1,4 +1,13 @@
 <%@ Control Language="C#" AutoEventWireup="true" Inherits="Renmenex.Contact.UI.SelectionBasisControl" %>
+<script type="text/javascript">
+// a category's row (catN) checks or unchecks the topics under it, a template's row (outN) its outboxes: the boxes of
+// its class
+function chkCategory_Click(className, checkBoxId) {
+    var checked = document.getElementById(checkBoxId).checked, boxes = document.getElementsByTagName('input');
+    for (var i = 0; i < boxes.length; i++) if (boxes[i].className == className) boxes[i].checked = checked;
+}
+function chkOutbox_Click(className, checkBoxId) { chkCategory_Click(className, checkBoxId); }
+</script>
 <span id="lblMessage" runat="server"></span>
 <fieldset><legend id="FieldSetLegend" runat="server"></legend>
     <input type="text" id="txtDefinitionID" runat="server" style="display:none" />

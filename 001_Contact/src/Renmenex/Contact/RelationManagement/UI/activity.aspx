@@ -11,7 +11,7 @@
 <%@ Register TagPrefix="uc" TagName="SurveyContactOverview" Src="controls/SurveyContactOverview.ascx" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>Aktivitäten</title></head>
+<head id="Head1" runat="server"><title>Aktivitäten</title><script type="text/javascript" src="../js/cu.js"></script></head>
 <body>
     <form id="activities" runat="server">
         <h1 id="TitleLabel" runat="server"></h1>

@@ -3,7 +3,7 @@
 <%@ Register TagPrefix="uc" TagName="AddressControl" Src="controls/AddressControl.ascx" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>Address</title></head>
+<head id="Head1" runat="server"><title>Address</title><script type="text/javascript" src="../js/cu.js"></script></head>
 <body>
     <form id="FormCategories" runat="server">
         <h1 id="TitleLabel" runat="server"></h1>

@@ -1,5 +1,19 @@
 <%@ Control Language="C#" AutoEventWireup="true" Inherits="Renmenex.Contact.RelationManagement.UI.Controls.NewsletterOverview" %>
 <%@ Register TagPrefix="cu" Namespace="Renmenex.ContentUpdate.UI" Assembly="RenmenexContentUpdateUI" %>
+<style type="text/css">.NewsletterOverview_InVisibleRow { display: none; }</style>
+<script type="text/javascript">
+// the icon (tr_ and its group) of a delivery with clicks opens and closes the rows of its sub-entries (MainRow = its group)
+function ShowDeliverySubEntry(group, iconId) {
+    var rows = document.getElementsByTagName('tr'), hidden = ' NewsletterOverview_InVisibleRow';
+    for (var i = 0; i < rows.length; i++) {
+        if (rows[i].getAttribute('MainRow') != group) continue;
+        if (rows[i].className.indexOf(hidden) >= 0) rows[i].className = rows[i].className.replace(hidden, '');
+        else rows[i].className += hidden;
+    }
+}
+// a delivery's preview as the contact received it (the public site's cp.aspx: language, delivery, contact)
+function previewNewsletter(url) { window.open(url, 'previewNewsletter'); }
+</script>
 <asp:DropDownList ID="ddl_type" runat="server" AutoPostBack="true" OnSelectedIndexChanged="ddl_type_SelectedIndexChanged" />
 <asp:GridView ID="dgdDelivery" runat="server" AutoGenerateColumns="false" AllowPaging="false">
     <Columns>

@@ -5,15 +5,28 @@
 <div id="tblEmployee" runat="server"></div>
 <div id="addrowComment" runat="server"></div>
 <div id="rowadrSupplementID5" runat="server"></div>
-<select id="plzselect" runat="server"></select>
-<asp:Literal ID="SurNameScriptLiteral" runat="server" />
-<asp:Literal ID="FirstNameScriptLiteral" runat="server" />
-<asp:Literal ID="CompanyScriptLiteral" runat="server" />
-<asp:Literal ID="Address1ScriptLiteral" runat="server" />
-<asp:Literal ID="Address2ScriptLiteral" runat="server" />
-<asp:Literal ID="PLZScriptLiteral" runat="server" />
-<asp:Literal ID="CityScriptLiteral" runat="server" />
-<asp:Literal ID="SalutationScriptLiteral" runat="server" />
+<script type="text/javascript">
+// the fields of the postcode lookup (PLZLookup, __HidePlzSelect in ../js/cu.js)
+var PlzFieldID = '<%= PlzFieldID %>', CityFieldID = '<%= CityFieldID %>', CountryFieldID = '<%= ddlCountryCode.ClientID %>', PlzSelectID = '<%= plzselect.ClientID %>';
+// the address shown to the clipboard, a line each: company, salutation and name, address lines, postcode and city
+// (each literal reads its field, or is "" where the form hides it; none is set before a contact is shown)
+function CopyAddressToClipBoard() {
+    var salutation = function () { return <asp:Literal ID="SalutationScriptLiteral" runat="server" /> }() || '';
+    var surName = function () { return <asp:Literal ID="SurNameScriptLiteral" runat="server" /> }() || '';
+    var firstName = function () { return <asp:Literal ID="FirstNameScriptLiteral" runat="server" /> }() || '';
+    var company = function () { return <asp:Literal ID="CompanyScriptLiteral" runat="server" /> }() || '';
+    var address1 = function () { return <asp:Literal ID="Address1ScriptLiteral" runat="server" /> }() || '';
+    var address2 = function () { return <asp:Literal ID="Address2ScriptLiteral" runat="server" /> }() || '';
+    var plz = function () { return <asp:Literal ID="PLZScriptLiteral" runat="server" /> }() || '';
+    var city = function () { return <asp:Literal ID="CityScriptLiteral" runat="server" /> }() || '';
+    var lines = [company, salutation + ' ' + firstName + ' ' + surName, address1, address2, plz + ' ' + city], text = '';
+    for (var i = 0; i < lines.length; i++) {
+        var line = lines[i].trim();
+        if (line != '') text += (text == '' ? '' : '#n') + line;
+    }
+    CopyToClipboard(text);
+}
+</script>
 <asp:ImageButton ID="SearchButton" runat="server" />
 <button id="ConfirmContactButton" runat="server" type="button"></button>
 <button id="RejectContactButton" runat="server" type="button"></button>
@@ -233,6 +246,7 @@
 <asp:Literal ID="lblCity" runat="server" />
 <asp:RequiredFieldValidator ID="rfvCity" runat="server" ControlToValidate="txbCity" Display="Dynamic" Enabled="false" />
 <asp:TextBox ID="txbCity" runat="server" />
+<select id="plzselect" runat="server" style="display:none"></select>
 <asp:ImageButton ID="imbCity" runat="server" />
 <div id="rowRegion" runat="server"></div>
 <asp:Literal ID="lblRegion" runat="server" />

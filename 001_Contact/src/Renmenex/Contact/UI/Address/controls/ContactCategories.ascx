@@ -1,4 +1,12 @@
 <%@ Control Language="C#" AutoEventWireup="true" Inherits="Renmenex.Contact.UI.Address.controls.ContactCategories" %>
+<style type="text/css">.TopicTextAdmin { display: none; }</style>
+<script type="text/javascript">
+// a topic's text (TopicText and the id of its topic) shows while the mouse is on its info icon; a click keeps it shown,
+// a second hides it
+function Show(id) { document.getElementById(id).style.display = 'block'; }
+function Hide(id) { var text = document.getElementById(id); if (!text.pinned) text.style.display = 'none'; }
+function ClickToShowHide(id) { var text = document.getElementById(id); text.pinned = !text.pinned; text.style.display = text.pinned ? 'block' : 'none'; }
+</script>
 <input type="hidden" id="hidContactID" runat="server" />
 <input type="hidden" name="LangFormName" value="<%= LangFormName %>" />
 <%= HiddenFields %>

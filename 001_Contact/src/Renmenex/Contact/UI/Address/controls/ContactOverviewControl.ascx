@@ -6,7 +6,11 @@
 <div id="addrowComment" runat="server"></div>
 <li id="rowadrSupplementID5" runat="server">
 </li>
-<select id="plzselect" runat="server"></select>
+<select id="plzselect" runat="server" style="display:none"></select>
+<script type="text/javascript">
+// the fields of the postcode lookup (PLZLookup, __HidePlzSelect in ../js/cu.js)
+var PlzFieldID = '<%= PlzFieldID %>', CityFieldID = '<%= CityFieldID %>', CountryFieldID = '<%= ddlCountryCode.ClientID %>', PlzSelectID = '<%= plzselect.ClientID %>';
+</script>
 <div id="pnlPersonal" runat="server">
 <div id="tlPersonal" runat="server"></div>
 <ul id="lstPersonal" runat="server">

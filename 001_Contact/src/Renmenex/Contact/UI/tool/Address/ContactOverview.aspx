@@ -4,7 +4,7 @@
 <%@ Register TagPrefix="uc" TagName="NewsletterOverview" Src="controls/NewsletterOverview.ascx" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>ContactOverview</title></head>
+<head id="Head1" runat="server"><title>ContactOverview</title><script type="text/javascript" src="../js/cu.js"></script></head>
 <body>
     <form id="form1" runat="server">
         <div id="divLanguageContainer" runat="server" visible="false"><asp:Literal ID="litLanguageList" runat="server" /></div>

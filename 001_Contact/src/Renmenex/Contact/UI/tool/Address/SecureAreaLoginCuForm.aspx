@@ -3,7 +3,7 @@
 <%@ Register TagPrefix="uc" TagName="AddressInfo" Src="infocontrols/activityaddressinfo.ascx" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>Login</title></head>
+<head id="Head1" runat="server"><title>Login</title><script type="text/javascript" src="../js/cu.js"></script></head>
 <body>
     <form id="FormSecureAreaLogin" runat="server">
         <h1 id="TitleLabel" runat="server"></h1>
