@@ -1236,6 +1236,25 @@ INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VAL
 INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (397, 'ContainerSetListSearch'), (120, 'SelectDataStoreProcedure');
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 7, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('ContainerSetListSearch', 'SelectDataStoreProcedure');
+-- and its page size (the pager), its import and export (ListImportExport.aspx), images and files uploaded as its rows
+-- (tool_FileBulkUpload.aspx), its "Load" button (LoadContainerSet) and the column button of a list not locked ("false").
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES
+    (3907, 'PageSize'), (3908, 'AllowImportExport'), (3909, 'AllowImageImport'), (3910, 'AllowFileUpload'), (3911, 'Load Button');
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES
+    (7, 3907, 1, 1), (7, 3908, 1, 1), (7, 3909, 1, 1), (7, 3910, 1, 1), (7, 3911, 1, 1), (7, 41, 1, 1);
+-- 039's survey questions in the page editor (page.aspx?page_id=19750, the survey of 044's block): the survey, its parts,
+-- question and answers stand in German (0) and English (3), as the editor opens a page and shows a part only in its
+-- language, and the administrator may write them.
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (19750, 0), (19750, 3), (19751, 0), (19751, 3), (19752, 0), (19752, 3),
+    (19753, 0), (19753, 3), (19754, 0), (19754, 3), (19755, 0), (19755, 3), (19756, 0), (19756, 3), (19757, 0), (19757, 3);
+INSERT INTO OBJ_USER (user_id, obj_id, mode) VALUES (1, 19750, 2), (1, 19751, 2), (1, 19752, 2), (1, 19753, 2), (1, 19754, 2),
+    (1, 19755, 2), (1, 19756, 2), (1, 19757, 2);
+-- A survey question's (class 44) type, its matrix (a matrix question's rows share its MatrixId), its required flag and a
+-- matrix row's text, which the survey editor saves (SaveSurveyQuestions) and its matrix rows' buttons copy and delete.
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES
+    (3901, 'QuestionType'), (3902, 'MultipleAnswer'), (3903, 'MatrixId'), (3904, 'MatrixRow'), (3905, 'AnswerRequired'), (3906, 'DetailQuestion');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES
+    (44, 3901, 1, 1), (44, 3902, 1, 1), (44, 3903, 1, 1), (44, 3904, 1, 1), (44, 3905, 1, 1), (44, 3906, 0, 1);
 -- 013 users, RSS: the role that CUContact gives a CU user it makes (role 0), the rights that EditCUContact shows (columns of CU_CONTACT; "internal" only to an internal login);
 -- the properties of an RSS feed (class 40) that RSSAdmin edits and 005 RSS writes.
 INSERT INTO ROLE (role_id, rolename, status) VALUES (0, 'Benutzer', 1);

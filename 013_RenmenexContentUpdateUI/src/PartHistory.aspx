@@ -3,6 +3,7 @@
 <html>
 <head id="Head1" runat="server"><title></title></head>
 <body>
+<script type="text/javascript" src="js/cu.js"></script>
 <form id="form1" runat="server">
     <span id="TitleLabel" runat="server"></span>
     <asp:Button ID="btnChangeTimestamp" runat="server" OnClick="btnChangeTimestamp_Click" />

@@ -3,6 +3,7 @@
 <html>
 <head id="Head1" runat="server"><title></title></head>
 <body>
+<script type="text/javascript" src="js/cu.js"></script>
 <form id="form1" runat="server">
     <input type="hidden" name="Event" value="" />
     <input type="hidden" id="ObjectsetColumn" runat="server" />

@@ -43,7 +43,7 @@ Partial Public Class ContainerEditor
                 Dim eventName As String = CType(Current.Request.Form("Event"), String)
                 ' Only the active question gets its detail fields saved. Type 8 has no Name field,
                 ' so it qualifies only on a Save or SaveClose event instead.
-                If (HttpContext.Current.Request.Form("ActiveQuestion") = OneQuestion.Id And (Not HttpContext.Current.Request.Form(FieldId & "Name") Is Nothing Or (OneQuestion.Properties("QuestionType").Value = "8" AndAlso (eventName.Equals("SaveClose", StringComparison.OrdinalIgnoreCase) OrElse eventName.Equals("Save", StringComparison.OrdinalIgnoreCase))))) Then
+                If (HttpContext.Current.Request.Form("ActiveQuestion") = CStr(OneQuestion.Id) And (Not HttpContext.Current.Request.Form(FieldId & "Name") Is Nothing Or (OneQuestion.Properties("QuestionType").Value = "8" AndAlso (eventName.Equals("SaveClose", StringComparison.OrdinalIgnoreCase) OrElse eventName.Equals("Save", StringComparison.OrdinalIgnoreCase))))) Then
                     If (OneQuestion.Properties("QuestionType").Value <> "8") Then
                         OneQuestion.Caption = HttpContext.Current.Request.Form(FieldId & "Name")
                         OneQuestion.Properties("MaxLength").Value = HttpContext.Current.Request.Form(FieldId & "MaxLength")
@@ -287,7 +287,7 @@ Partial Public Class ContainerEditor
                     ' event and the other excludes it. On AnswerDetail the detail fields belong to
                     ' the answer being left (PreviousActiveAnswer); on any other event they belong
                     ' to the active answer.
-                    If (HttpContext.Current.Request.Form("Event") = "AnswerDetail" AndAlso HttpContext.Current.Request.Form("PreviousActiveAnswer") = WorkAnswer.Id) Xor (HttpContext.Current.Request.Form("ActiveAnswer") = WorkAnswer.Id And Not HttpContext.Current.Request.Form("Event") = "AnswerDetail") Then
+                    If (HttpContext.Current.Request.Form("Event") = "AnswerDetail" AndAlso HttpContext.Current.Request.Form("PreviousActiveAnswer") = CStr(WorkAnswer.Id)) Xor (HttpContext.Current.Request.Form("ActiveAnswer") = CStr(WorkAnswer.Id) And Not HttpContext.Current.Request.Form("Event") = "AnswerDetail") Then
                         WorkAnswer.GetRelationTo(OneQuestion.Id).Position = HttpContext.Current.Request.Form(WorkId & "Pos")
                         WorkAnswer.Properties("Points").Value = HttpContext.Current.Request.Form(WorkId & "Points")
                         WorkAnswer.Properties("TextAnswer").Value = HttpContext.Current.Request.Form(WorkId & "TextAnswer")
@@ -298,7 +298,7 @@ Partial Public Class ContainerEditor
                     ' Only matrix questions pass each answer's new value on.
                     If (OneQuestion.Properties("MatrixId").Value <> "") Then SaveMatrixAnswer(mContainer.Questions, OneQuestion, WorkAnswer.Id, WorkAnswer.Value)
                 Next
-                If HttpContext.Current.Request.Form("ActiveQuestion") = OneQuestion.Id Then
+                If HttpContext.Current.Request.Form("ActiveQuestion") = CStr(OneQuestion.Id) Then
                     ' Just in the modal the position of question just saves after change
                     If (HttpContext.Current.Request.Form(FieldId & "Pos") <> "") Then OneQuestion.GetRelationTo(mContainer.Id).Position = HttpContext.Current.Request.Form(FieldId & "Pos")
                     If (HttpContext.Current.Request.Form(FieldId & "QuestionFieldType") <> "") Then
@@ -350,7 +350,7 @@ Partial Public Class ContainerEditor
                         End If
                     End If
                 Else
-                    If (HttpContext.Current.Request.Form("ActiveQuestion") = OneQuestion.Id) Then
+                    If (HttpContext.Current.Request.Form("ActiveQuestion") = CStr(OneQuestion.Id)) Then
                         If (HttpContext.Current.Request.Form(FieldId & "AnswerRequired") <> "") Then
                             OneQuestion.Properties("AnswerRequired").Value = HttpContext.Current.Request.Form(FieldId & "AnswerRequired")
                         Else
@@ -361,7 +361,7 @@ Partial Public Class ContainerEditor
             Else
                 ' Without a posted caption, only the required flag of the active question is
                 ' saved, and only on Save or SaveClose.
-                If (HttpContext.Current.Request.Form("ActiveQuestion") = OneQuestion.Id) Then
+                If (HttpContext.Current.Request.Form("ActiveQuestion") = CStr(OneQuestion.Id)) Then
                     If (HttpContext.Current.Request.Form("Event") = "Save" Or HttpContext.Current.Request.Form("Event") = "SaveClose") Then
                         If (HttpContext.Current.Request.Form(FieldId & "AnswerRequired") <> "") Then
                             OneQuestion.Properties("AnswerRequired").Value = HttpContext.Current.Request.Form(FieldId & "AnswerRequired")

@@ -230,9 +230,9 @@ Public Class PagerEditor
             End If
             Dim uri As Uri = PagerParameters.Url
             Dim rawQuery As String = String.Format("pager={0}&{1}", mc, queryOfPage)
-            ' Only host and path are taken from Url; its scheme and port are not carried into
-            ' the link.
-            Dim url As String = String.Format("http://{0}{1}?{2}", uri.Host, uri.AbsolutePath, rawQuery)
+            ' Only host, port and path are taken from Url; its scheme is not carried into the
+            ' link.
+            Dim url As String = String.Format("http://{0}{1}?{2}", uri.Authority, uri.AbsolutePath, rawQuery)
             writer.Write(String.Format("<a href=""{0}"">{1}</a>", HtmlAttributeEncode(url), index))
         End If
     End Sub
@@ -310,7 +310,7 @@ Public Class PagerEditor
 
         Dim uri As Uri = PagerParameters.Url
         Dim rawQuery As String = String.Format("pager={0}&{1}", sortPara, mQueryOfPage)
-        Dim url As String = String.Format("http://{0}{1}?{2}", uri.Host, uri.AbsolutePath, rawQuery)
+        Dim url As String = String.Format("http://{0}{1}?{2}", uri.Authority, uri.AbsolutePath, rawQuery)
 
         Return String.Format("<a href=""{0}"">{1}{2}</a>", HtmlAttributeEncode(url), headerName, arrow)
 
@@ -341,7 +341,7 @@ Public Class PagerEditor
 
         Dim uri As Uri = PagerParameters.Url
         Dim rawQuery As String = String.Format("pager={0}&{1}", sortPara, mQueryOfPage)
-        Dim url As String = String.Format("http://{0}{1}?{2}", uri.Host, uri.AbsolutePath, rawQuery)
+        Dim url As String = String.Format("http://{0}{1}?{2}", uri.Authority, uri.AbsolutePath, rawQuery)
 
         ' § separates the three values that sendClick receives in one string.
         Dim newWindowAttr As String = String.Format("ondblclick=""sendClick('{0}§{1}§{2}');"" ", objSetID, position, headerName)
@@ -401,7 +401,7 @@ Public Class PagerEditor
             If rawQuery.IndexOf("objectsetid", StringComparison.CurrentCultureIgnoreCase) < 0 Then
                 rawQuery &= "&ObjectSetId=" & mCurrentPagerParameter.CuListID
             End If
-            Dim url As String = String.Format("http://{0}{1}?{2}", uri.Host, uri.AbsolutePath, rawQuery)
+            Dim url As String = String.Format("http://{0}{1}?{2}", uri.Authority, uri.AbsolutePath, rawQuery)
             ' Both replacements are case-sensitive and apply anywhere in the URL. The handler
             ' receives the page's Path as OpenPath.
             url = url.Replace("page.aspx", "ObjectSetEditorAsync.ashx").Replace("&Path=", "&OpenPath=")

@@ -4,8 +4,10 @@ Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' 039's editors in 013's screens over HTTP with the cookie of a real login (admin / admin): the list of a part as a version
-''' of the part history held it (ObjectSetEditorHistory in PartHistory.aspx) and a blog entry's settings part (author, theme
-''' and tags elements of ContainerEditor); the database is the started stand-in's (CU_DSN).
+''' of the part history held it (ObjectSetEditorHistory in PartHistory.aspx), a blog entry's settings part (author, theme
+''' and tags elements of ContainerEditor), the list's sort link (PagerEditor) and a survey question's answers as the
+''' editor's buttons post them (Event, ActiveQuestion, ActiveAnswer, PreviousActiveAnswer: cu.js); the database is the
+''' started stand-in's (CU_DSN).
 ''' </summary>
 Public Class Part_039_ListHistory_Blog_Tests
 
@@ -66,5 +68,37 @@ Public Class Part_039_ListHistory_Blog_Tests
         Assert.Equal(Scalar("SELECT group_concat(BLOG_Base_Tag_Id, ',') FROM BLOG_Base_Tag WHERE Tag IN ('Tag39a', 'Tag39b')"),
                      Scalar(String.Format(entry, "TagIds"), New SqlParameter("@p", blogPage)))
         Assert.Contains("""Tag39a"",""Tag39b""", Html(Send(client, partUrl)))
+    End Sub
+
+    ''' <summary>A header's click goes to the sort link that the pager builds for the page's own host and port.</summary>
+    <Fact>
+    Public Sub List_is_sorted_by_a_column_through_its_headers_link()
+        Dim client = Admin()
+        Dim rows = Function(page As String) Regex.Matches(page, "id=""TD(\d+)""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToList()
+        Dim editor = Html(Send(client, "page.aspx?page_id=3&parent_id=2&WebID=2&Lang=0&Path=3-4401"))
+        Assert.True(rows(editor).IndexOf("4407") < rows(editor).IndexOf("4408"))
+        ' by the headline: "Messe in Bern" (4408) before "Neue Produkte im Herbst" (4407)
+        Dim sorted = Html(client.GetAsync(WebUtility.HtmlDecode(Regex.Match(editor, "delaySort\('([^']+)'\)").Groups(1).Value)).Result)
+        Assert.True(rows(sorted).IndexOf("4408") < rows(sorted).IndexOf("4407"))
+    End Sub
+
+    ''' <summary>The seed's survey (19750) in the page editor: a new answer to its question (AddSurveyAnswer), the answer's
+    ''' detail opened (answerDetail) and closed again, which saves the detail of the answer left (PreviousActiveAnswer).</summary>
+    <Fact>
+    Public Sub Survey_question_gets_a_new_answer_whose_detail_is_saved_when_left()
+        Dim client = Admin(), url = "page.aspx?page_id=19750&parent_id=2&WebID=2&Lang=0&Path=19750-19751-19752-19753-19754"
+        ' the question's type box (a "<Select", which Form does not read) and the answers' texts as a browser posts them
+        Dim post = Function(page As String, changes() As String) Html(Send(client, url, Form(page, {"CT19754QId19755QuestionType", "0;0", "Id19756", "gut", "Id19757", "schlecht"}.Concat(changes).ToArray())))
+        Dim answers = Function() CInt(Scalar("SELECT COUNT(*) FROM OBJ_RELATIONS WHERE parent_obj_id = 19755 AND type = 1"))
+        Dim before = answers()
+        post(Html(Send(client, url)), {"Event", "AddAnswer", "ActiveQuestion", "19755"})
+        Assert.Equal(before + 1, answers())
+        Dim answer = CInt(Scalar("SELECT MAX(child_obj_id) FROM OBJ_RELATIONS WHERE parent_obj_id = 19755 AND type = 1"))
+
+        Dim detail = post(Html(Send(client, url)), {"Event", "AnswerDetail", "ActiveAnswer", answer.ToString()})
+        Assert.Contains("name=""Id" & answer & "Points""", detail)
+        post(detail, {"Event", "AnswerDetail", "ActiveAnswer", "0", "PreviousActiveAnswer", answer.ToString(), "Id" & answer & "Points", "4"})
+        Assert.Equal("4", CStr(Scalar("SELECT v.[value] FROM OBJ_PROP_VALUE v JOIN OBJ_PROP_FIELD f ON f.obj_prop_field_id = v.obj_prop_field_id " &
+                                      "WHERE v.obj_id = @a AND f.propertyname = 'Points'", New SqlParameter("@a", answer))))
     End Sub
 End Class
