@@ -10,7 +10,36 @@
 <%@ Register Src="~/tool/Reporting/controls/ExpenseOverview.ascx" TagPrefix="uc" TagName="ExpenseOverview" %>
 <!DOCTYPE html>
 <html>
-<head><title>Leistungserfassung</title></head>
+<head><title>Leistungserfassung</title>
+<script type="text/javascript" src="tool/js/cu.js"></script>
+<script type="text/javascript">
+// validatetime(box): the reporting service's ValidateTime answers the time as hh:mm, which the box takes, or "0" for what
+// is no time: the box is then marked invalid, as Utility.InvalidateControl marks it. Its GetTotalTime then gives the
+// duration box the time from the one box to the other. The time form (time.ascx) writes the three boxes' ids into "clientids".
+function validatetime(box) {
+    var ids = document.getElementById('clientids').innerHTML.split('|'), service = Renmenex.Reporting.UI.ReportingService;
+    service.ValidateTime(box.value, function (time) {
+        if (time != '0') box.value = time;
+        box.className = box.className.split(' invalid').join('') + (time == '0' && box.value != '' ? ' invalid' : '');
+        service.GetTotalTime(document.getElementById(ids[0]).value, document.getElementById(ids[1]).value, function (total) {
+            document.getElementById(ids[2]).value = total;
+        });
+    });
+}
+// validatequantity and validateamount(box, -, amount, quantity, total), the expense form's (Expenses.ascx): a quantity that
+// is no whole number, or an amount that is no number, is marked invalid; with both, the total shows their product as
+// SetTotalAmount writes it. Every caller passes false as the second argument, which is not read.
+function validatequantity(box, flag, amountId, quantityId, totalId) {
+    var q = document.getElementById(quantityId).value, a = document.getElementById(amountId).value.split(',').join('');
+    var valid = box.value == '' || (box.id == quantityId ? /^\d+$/.test(q) : !isNaN(a));
+    box.className = box.className.split(' invalid').join('') + (valid ? '' : ' invalid');
+    if (/^\d+$/.test(q) && q * a) document.getElementById(totalId).value = (q * a).toFixed(2).replace(/\B(?=(\d{3})+\.)/g, ',');
+}
+function validateamount(box, flag, amountId, quantityId, totalId) {
+    validatequantity(box, flag, amountId, quantityId, totalId);
+}
+</script>
+</head>
 <body>
 <div id="leistungserfassung" runat="server">
 <form id="formReport" runat="server">

@@ -2,7 +2,7 @@
 <%@ Register Src="~/SuggestionBox.ascx" TagPrefix="uc" TagName="SuggestionBox" %>
 <asp:UpdatePanel ID="TimeUpdatePanel" runat="server" UpdateMode="Conditional">
   <ContentTemplate>
-    <span class="clientids" style="display:none"><asp:Literal ID="fromLiteral" runat="server" />|<asp:Literal ID="toLiteral" runat="server" />|<asp:Literal ID="durationLiteral" runat="server" /></span>
+    <span id="clientids" style="display:none"><asp:Literal ID="fromLiteral" runat="server" />|<asp:Literal ID="toLiteral" runat="server" />|<asp:Literal ID="durationLiteral" runat="server" /></span>
     <asp:CustomValidator ID="ReportCustomValidator" runat="server" ValidationGroup="RVG" />
     <asp:Panel ID="TimePanel" runat="server">
       <asp:Label ID="TimeFromLabel" runat="server" AssociatedControlID="TimeFromTextBox" />

@@ -141,6 +141,11 @@ namespace Tests
             var b = new Browser();
             b.Get("Leistungserfassung.aspx");
             Assert.Contains("id=\"Timeform_TimeFromTextBox\"", b.Page);
+            // the client functions that its boxes call: the time and expense checks in the page, the text counter in cu.js
+            Assert.Contains("onblur=\"validatetime(this)\"", b.Page);
+            foreach (string f in new[] { "function validatetime(box)", "function validatequantity(", "function validateamount(", "src=\"tool/js/cu.js\"" })
+                Assert.Contains(f, b.Page);
+            Assert.Contains("function TextCounter(", b.Client.GetStringAsync(App + "tool/js/cu.js").Result);
 
             // typing the customer posts its hidden id: its only project, sub-project and service are taken
             b.Post("Leistungserfassung.aspx", "Timeform$CompanySuggestionBox$AutocompleteTextBox", name,
@@ -214,6 +219,10 @@ namespace Tests
             ScalarP("INSERT INTO NL_RELATION (parent_contact_id, child_contact_id) VALUES (@p0, @p1)", company, person);
             var b = new Browser();
             b.Get("tool/Reporting/ProjectManagement.aspx");
+            // the date boxes' check, which they call on leaving, stands in the page
+            Assert.Contains("onblur=\"validatedate(&#39;pf_DauerVonBox&#39;, &#39;pf_DauerBisBox&#39;)\"", b.Page);
+            Assert.Contains("function validatedate(from, to)", b.Page);
+            Assert.Contains("src=\"../js/cu.js\"", b.Page);
             b.Post("tool/Reporting/ProjectManagement.aspx", "pf$KundeSuggestionBox$AutocompleteTextBox", name,
                 "pf$KundeSuggestionBox$HiddenIdentity", "provoke value", "__EVENTTARGET", "pf$KundeSuggestionBox$HiddenIdentity");
             Assert.Contains("<option selected=\"selected\" value=\"" + person + "\">Petra Projekt</option>", b.Page);

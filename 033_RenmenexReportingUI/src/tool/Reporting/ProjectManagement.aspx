@@ -13,7 +13,34 @@
 <%@ Register Src="~/tool/Reporting/controls/SubprojectForm.ascx" TagPrefix="uc" TagName="SubProjectForm" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>Projektverwaltung</title></head>
+<head id="Head1" runat="server"><title>Projektverwaltung</title>
+<script type="text/javascript" src="../js/cu.js"></script>
+<script type="text/javascript">
+// validatesingledate(box): the reporting service's ValidateDate answers the date as dd.mm.yyyy, which the box takes, or
+// "0" for what is no date: the box is then marked invalid, as Utility.InvalidateControl marks it. An empty box passes.
+function validatesingledate(id, next) {
+    var box = document.getElementById(id), mark = function (valid) {
+        box.className = box.className.split(' invalid').join('') + (valid ? '' : ' invalid');
+        if (next) next(valid);
+    };
+    if (box.value == '') mark(true);
+    else Renmenex.Reporting.UI.ReportingService.ValidateDate(box.value, function (date) {
+        if (date != '0') box.value = date;
+        mark(date != '0');
+    });
+}
+// validatedate(from, to): checks both boxes so; with two dates, the service's CompareDates answers "0" where "to" lies
+// before "from", and both are marked invalid.
+function validatedate(from, to) {
+    validatesingledate(from, function (fromValid) { validatesingledate(to, function (toValid) {
+        var f = document.getElementById(from), t = document.getElementById(to);
+        if (fromValid && toValid) Renmenex.Reporting.UI.ReportingService.CompareDates(f.value, t.value, function (plausible) {
+            if (plausible == '0') { f.className += ' invalid'; t.className += ' invalid'; }
+        });
+    }); });
+}
+</script>
+</head>
 <body id="body" runat="server">
 <form id="form1" runat="server">
   <ajaxToolkit:ToolkitScriptManager ID="scriptmanager1" runat="server" EnablePartialRendering="true">
