@@ -1243,6 +1243,8 @@ INSERT INTO CU_PERMISSION (permission_name, position, internal) VALUES
     ('partadmin', 1, 0), ('imageadmin', 2, 0), ('pictureDisable', 3, 0), ('fileadmin', 4, 0), ('fileDisable', 5, 0),
     ('setExecutable', 6, 0), ('CopyNewsletter', 7, 0), ('NewsletterStatistic', 8, 0), ('NewsletterTestPersonSetting', 9, 0),
     ('DragNDropNavigation', 10, 0), ('ExtranetUserAdmin', 11, 0), ('internal', 12, 1);
+-- The administrator deletes a newsletter that has not been sent (page.aspx; 1: only such, 2: a sent one goes offline).
+UPDATE CU_CONTACT SET DeleteNewsLetter = 1 WHERE contact_id = 1;
 INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES
     (33, 'Link'), (16, 'Copyright'), (49, 'ImageURL'), (301, 'ItemTitle'), (303, 'ItemLink'), (304, 'ItemDate'), (372, 'ItemAuthor'),
     (371, 'ItemCategory'), (302, 'ItemDescription'), (373, 'ItemOutputCategory'), (69, 'Author');
@@ -2540,6 +2542,8 @@ INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'visible' WHERE 'visible' NOT I
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT CASE propertyname WHEN 'EndURL' THEN 43 ELSE 3 END, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('EndURL', 'visible');
 INSERT OR IGNORE INTO CLASS_RELATION (parent_class_id, child_class_id) VALUES (43, 3);
+-- The page editor opens the survey in German and English (page.aspx?page_id=19750: its survey options).
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (19750, 0), (19750, 3);
 -- A course (19760, class 25, form 1; cr.aspx?p=1-0-0-19760 books it) of two lessons, the mails 19761 and 19762
 -- (cn.aspx?p=<contact>-<code>-19761 asks for the lesson after 19761; DeliveryArchivePage.aspx with the same p shows
 -- the first).

@@ -1,6 +1,11 @@
 <%@ Page AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.BlogOverview" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title></title>
+<script type="text/javascript">
+// a row of the overview: its entry in the page editor
+function editBlog(folderId, entryId, blogId, lang) { location.href = 'page.aspx?parent_id=' + folderId + '&page_id=' + entryId + '&Lang=' + lang; }
+</script>
+</head>
 <body>
 <form id="form1" runat="server">
     <asp:Label ID="lblBlogOverview" runat="server" />

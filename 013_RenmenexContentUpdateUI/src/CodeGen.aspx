@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.CodeGen" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title></title>
+<script type="text/javascript" src="js/cu.js"></script>
+</head>
 <body>
 <form id="FormCategories" runat="server">
     <asp:Label ID="TitleLabel" runat="server" />

@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.Course" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title></title>
+<script type="text/javascript" src="js/cu.js"></script>
+</head>
 <body>
 <form id="Form1" runat="server">
     <span id="TitleLabel" runat="server"></span>

@@ -1,7 +1,9 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.FileDirectorySearch" %>
 <%@ Register TagPrefix="cu" Namespace="Renmenex.ContentUpdate.UI.EditorControls" Assembly="RenmenexContentUpdateUIEditorCon" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title></title>
+<script type="text/javascript" src="js/cu.js"></script>
+</head>
 <body>
 <form id="form1" runat="server" enctype="multipart/form-data">
 <input id="idColection" type="hidden" runat="server" />

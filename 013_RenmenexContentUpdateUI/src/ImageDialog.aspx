@@ -2,6 +2,7 @@
 <%@ Register TagPrefix="cu" Namespace="Renmenex.ContentUpdate.UI" Assembly="RenmenexContentUpdateUI" %>
 <html>
 <head id="Head1" runat="server"><title></title>
+<script type="text/javascript" src="js/cu.js"></script>
 <script type="text/javascript">
 // the language of the page the dialog was opened from (its Lang, as the page editor's address names it; else 0)
 function getQueryStringLang(url) { var m = /[?&]lang=(\d+)/i.exec(url); return m ? m[1] : '0'; }
@@ -58,7 +59,7 @@ function getQueryStringLang(url) { var m = /[?&]lang=(\d+)/i.exec(url); return m
 <asp:Repeater ID="ImageListRepeater" runat="server"><HeaderTemplate><asp:LinkButton ID="ImagenameHeader" runat="server" OnClick="Sort_Click" /> <asp:LinkButton ID="DateHeader" runat="server" OnClick="Sort_Click" /> <asp:LinkButton ID="SizeHeader" runat="server" OnClick="Sort_Click" /></HeaderTemplate><ItemTemplate><table><tr id="imagerow" runat="server"><td id="tdImageCol" runat="server"><asp:Literal ID="ImagenameLiteral" runat="server" /> <asp:Literal ID="DateLiteral" runat="server" /> <asp:Literal ID="SizeLiteral" runat="server" /></td></tr></table><asp:ImageButton ID="SelectButton" runat="server" OnClick="Image_Preview" /></ItemTemplate></asp:Repeater>
 <asp:UpdatePanel ID="PreviewPanel" runat="server" UpdateMode="Conditional"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
 <div id="PreviewPopUp" runat="server" Visible="false">
-<asp:LinkButton ID="ClosePreviewLink" runat="server" />
+<asp:LinkButton ID="ClosePreviewLink" runat="server" OnClick="ClosePreviewPanel" />
 <asp:Image ID="ClosePreview" runat="server" />
 <asp:Label ID="ClosePreviewLabel" runat="server" />
 <asp:Image ID="PreviewImage" runat="server" />
@@ -118,7 +119,7 @@ function getQueryStringLang(url) { var m = /[?&]lang=(\d+)/i.exec(url); return m
 <asp:UpdatePanel ID="LastTagRemovedPanel" runat="server" UpdateMode="Conditional"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
 <div id="LastTagRemovedPopUp" runat="server" Visible="false">
 <div id="LastTagPopUpTitle" runat="server"></div>
-<asp:ImageButton ID="ImageButton1" runat="server" />
+<asp:ImageButton ID="ImageButton1" runat="server" OnClick="LastTagCloseImage_Click" />
 <span id="LastTagQuestion" runat="server"></span>
 <asp:Button ID="LastTagOKButton" runat="server" OnClick="LastTagOKButton_Click" />
 </div>
@@ -138,7 +139,7 @@ function getQueryStringLang(url) { var m = /[?&]lang=(\d+)/i.exec(url); return m
 <asp:Repeater ID="DeleteableImageRepeater" runat="server" OnItemDataBound="DeleteableImageRepeater_ItemDataBound"><HeaderTemplate><asp:LinkButton ID="ImagenameHeader" runat="server" OnClick="SortDeleteRepeater_Click" /> <asp:LinkButton ID="DateHeader" runat="server" OnClick="SortDeleteRepeater_Click" /> <asp:LinkButton ID="SizeHeader" runat="server" OnClick="SortDeleteRepeater_Click" /></HeaderTemplate><ItemTemplate><table><tr id="imagerow" runat="server"><td id="tdImgDelCol" runat="server"><asp:Literal ID="ImagenameLiteral" runat="server" /> <asp:Literal ID="DateLiteral" runat="server" /> <asp:Literal ID="SizeLiteral" runat="server" /></td></tr></table><asp:ImageButton ID="SelectButton" runat="server" OnClick="DeleteImage_Preview" /></ItemTemplate></asp:Repeater>
 <asp:UpdatePanel ID="MyPreviewPopup" runat="server" UpdateMode="Conditional"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
 <div id="MyPreviewPopuppanel" runat="server" Visible="false">
-<asp:LinkButton ID="btnDeleteClose" runat="server" />
+<asp:LinkButton ID="btnDeleteClose" runat="server" OnClick="CloseMyPreviewPanel_Click" />
 <asp:Image ID="Image1" runat="server" />
 <asp:Label ID="Label1" runat="server" />
 <span id="MyDeleteConfirmQuestion" runat="server"></span>

@@ -1,6 +1,14 @@
 <%@ Page AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.ListImportExport" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title></title>
+<script type="text/javascript" src="js/cu.js"></script>
+<script type="text/javascript">
+// a backup's restore asks first (WarningDialog; its OK imports the file named in sourcefield); after an import or
+// export the window closes and the list's page shows the list again
+function openImportWarningDialog(fileName) { document.getElementById('sourcefield').value = fileName; displayElementByID('WarningDialog', 'true'); }
+function closeImportExportWindow() { if (window.opener) window.opener.location.href = window.opener.location.href; window.close(); }
+</script>
+</head>
 <body>
 <form id="Form1" runat="server">
     <asp:Literal ID="ActiveTabLiteral" runat="server" />
@@ -32,14 +40,15 @@
     </fieldset>
     <asp:Literal ID="ScriptLiteral" runat="server" />
     <asp:Literal ID="ScriptLiteralUnload" runat="server" />
-    <div id="WarningDialog" runat="server"></div>
     <input type="hidden" id="sourcefield" runat="server" />
+    <div id="WarningDialog" runat="server" style="display:none">
     <asp:Panel ID="PopUpClose" runat="server"></asp:Panel>
     <asp:Literal ID="CloseLiteral" runat="server" />
     <label id="WarningLabel" runat="server"></label>
     <label id="WarningTextLabel" runat="server"></label>
     <asp:Button ID="YesButton" runat="server" />
     <input type="button" id="CancelButton" runat="server" />
+    </div>
     <label id="OverwriteLabel" runat="server"></label>
     <input type="button" id="NoButton" runat="server" />
     <asp:RadioButton ID="Checke" runat="server" />

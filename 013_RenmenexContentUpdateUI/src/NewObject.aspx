@@ -1,7 +1,12 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.NewObject" %>
 <%@ Register TagPrefix="uc" TagName="ObjectInfo" Src="controls/SecurityObjectInfo.ascx" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title></title>
+<script type="text/javascript">
+// the XML module library, whose modules the importer adds under the object
+function openLibrary(objId) { window.open('XMLLibrary.aspx?Obj_id=' + objId, 'Library', 'scrollbars=yes,resizable=yes,width=800,height=600'); }
+</script>
+</head>
 <body>
 <form id="Form1" runat="server">
     <uc:ObjectInfo ID="ObjectInfo1" runat="server" />

@@ -1,7 +1,9 @@
 <%@ Page AutoEventWireup="false" EnableEventValidation="false" Inherits="Renmenex.ContentUpdate.UI.PageSearch" %>
 <%@ Register TagPrefix="cu" Namespace="Renmenex.ContentUpdate.UI.EditorControls" Assembly="RenmenexContentUpdateUIEditorCon" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title></title>
+<script type="text/javascript" src="js/cu.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
     <cu:TabBar ID="MaskTabbar1" runat="server" />

@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.SelectLink" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title></title>
+<script type="text/javascript" src="js/cu.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
     <asp:Literal ID="LinkId" runat="server" />

@@ -1,6 +1,11 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.WorkflowDetail" %>
 <html>
-<head runat="server"><title></title></head>
+<head runat="server"><title></title>
+<script type="text/javascript">
+// the debug information is for administrators only
+function DisplayDebugInfo(isAdmin) { var area = document.getElementById('areaDebugInfo'); if (area) area.parentNode.style.display = isAdmin == 'True' ? '' : 'none'; }
+</script>
+</head>
 <body>
 <form id="form1" runat="server">
     <div><asp:Label ID="lblObjIDLabel" runat="server" /> <asp:Label ID="lblObjID" runat="server" /></div>

@@ -1,6 +1,11 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.bar" %>
 <html>
-<head><title></title></head>
+<head><title></title>
+<script type="text/javascript">
+// the editor mode (0 editor, 1 drag and drop, 3 administrator): the navigation frame shows the tree in it
+function modusChange(mode) { parent.directory.location.href = 'index.aspx?Mode=' + mode; }
+</script>
+</head>
 <body>
 <form id="form1" name="form1" method="post" action="bar.aspx">
     <%= strLinkEditor %>

@@ -2,7 +2,13 @@
 <%@ Register TagPrefix="cu" Namespace="Renmenex.ContentUpdate.UI" Assembly="RenmenexContentUpdateUI" %>
 <html>
 <head id="Head1" runat="server"><title></title>
+<script type="text/javascript" src="js/cu.js"></script>
 <script type="text/javascript">
+// where a file is used (ImageDetail.aspx with isFile; folder, file and referring file Base64)
+function showFileDetail(lang, folder, file, refer, isFile) {
+    window.open('ImageDetail.aspx?lang=' + lang + '&folder=' + encodeURIComponent(folder) + '&file=' + encodeURIComponent(file) + '&refer=' + encodeURIComponent(refer) + '&isFile=' + isFile,
+        'Detail', 'scrollbars=yes,resizable=yes,width=600,height=400');
+}
 // the opener's field (its id: the caller's filecomponent, else the file object's name) receives the file's name, as an
 // input's value or an element's text; the opener reloads instead where the caller or the content property asks for it
 function refreshOpener(fileName, previewUrl, liveUrl, reload) {

@@ -1,7 +1,41 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.PageEditor" %>
 <%@ Register TagPrefix="cu" Namespace="Renmenex.ContentUpdate.UI.EditorControls" Assembly="RenmenexContentUpdateUIEditorCon" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title></title>
+<script type="text/javascript" src="js/cu.js"></script>
+<script type="text/javascript">
+// the editor's dialogs: a placeholder's parts, an entry's individual content, a newsletter's categories with its criteria,
+// its statistics report, a survey's statistics and pages
+function showAddPart(lang, pageId, container, webId) { window.open('AddPart.aspx?lang=' + lang + '&page_id=' + pageId + '&container=' + container + '&WebID=' + webId, 'AddPart', 'scrollbars=yes,resizable=yes,width=800,height=600'); }
+function showIndividualContent(entryId) { window.open('SelectionIndividualContent.aspx?obj_id=' + entryId, 'IndividualContent', 'scrollbars=yes,resizable=yes,width=900,height=700'); }
+function CategoryLargeWindow(objId, lang) { window.open('Address/ObjCategories.aspx?obj_id=' + objId + '&Lang=' + lang, 'Categories', 'scrollbars=yes,resizable=yes,width=900,height=700'); }
+function RSstatistic(objId) { window.open('Reports/showreport.aspx?report=nl_delivery_overview&obj_id=' + objId, 'Statistic', 'scrollbars=yes,resizable=yes,width=900,height=700'); }
+function surveyStat(url) { window.open(url, 'Statistic', 'scrollbars=yes,resizable=yes,width=900,height=700'); }
+function surveyOptions(objId) { window.open('SurveyAdmins.aspx?page_id=' + objId + '&Lang=' + LangID, 'SurveyOptions', 'scrollbars=yes,resizable=yes,width=800,height=600'); }
+// a newsletter with individual content: its preview (html) or text version shows no such content (option 0), all (1)
+// or that of the ticked criteria (2, params: their values)
+function showPreviewNewsletters(html) {
+    document.getElementById('pnlPreviewNewsletter').style.display = '';
+    document.getElementById(backendValue.btnPreviewNewsletter.substring(1)).style.display = html ? '' : 'none';
+    document.getElementById(backendValue.btnTextPreviewNewsletter.substring(1)).style.display = html ? 'none' : '';
+}
+function previewOption() {
+    var o = document.getElementsByName('PreviewOption'), p = document.getElementsByName('OptionParam'), option = '0', params = [], i;
+    for (i = 0; i < o.length; i++) if (o[i].checked) option = o[i].value;
+    for (i = 0; i < p.length; i++) if (p[i].checked) params.push(p[i].value);
+    return '&option=' + option + (option == '2' ? '&params=' + encodeURIComponent(params.join(',')) : '');
+}
+function previewNewsletters(url) { TemplatePreview(url + previewOption()); }
+function previewTextNewsletters(pageId, lang, webId) { window.open('PlainText.aspx?page_id=' + pageId + '&Lang=' + lang + '&WebID=' + webId + previewOption(), 'PlainText', 'scrollbars=yes,resizable=yes,width=700,height=600'); }
+function enableCriteriaOption() { document.getElementById('PreviewOption2').checked = true; }
+// the remark that a language is not published yet, shown on a click on that language
+function _getLanguageRemarkMessage(mode) {
+    var s = document.getElementsByTagName('span');
+    for (var i = 0; i < s.length; i++) if (s[i].id.indexOf('lblLanguagesInfo') == 0) s[i].style.display = mode == 1 ? '' : 'none';
+}
+document.addEventListener('DOMContentLoaded', function () { _getLanguageRemarkMessage(2); });
+</script>
+</head>
 <body>
 <form id="form1" runat="server">
     <input type="hidden" name="Event" value="" />
@@ -550,7 +584,7 @@
     </asp:Panel>
     <asp:Panel ID="pnlDeleteNewsletter" runat="server">
         <span id="lblDeleteNewsletterConfirm" runat="server"></span>
-        <asp:Button ID="btnConfirmDeleteNewsletter" runat="server" />
+        <asp:Button ID="btnConfirmDeleteNewsletter" runat="server" OnClick="btnDeleteNewsletter_Click" />
         <asp:Button ID="btnCancelDeleteNewsletter" runat="server" />
     </asp:Panel>
     <asp:Panel ID="pnlNewsletterDeleteResult" runat="server" Visible="false">
@@ -561,14 +595,16 @@
         <span id="lblExistedUrlRewriteMessage" runat="server"></span>
         <asp:Button ID="btnCloseUrlRewriteMessage" runat="server" OnClick="btnCloseUrlRewriteMessage_Click" />
     </asp:Panel>
+    <div id="pnlPreviewNewsletter" style="display:none">
     <span id="hedPreviewNewsletter" runat="server"></span>
-    <asp:Label ID="lblShowNoContent" runat="server" />
-    <asp:Label ID="lblShowAllContent" runat="server" />
-    <asp:Label ID="lblShowWithCriteria" runat="server" />
+    <input type="radio" name="PreviewOption" value="0" checked="checked" /><asp:Label ID="lblShowNoContent" runat="server" />
+    <input type="radio" name="PreviewOption" value="1" /><asp:Label ID="lblShowAllContent" runat="server" />
+    <input type="radio" name="PreviewOption" value="2" id="PreviewOption2" /><asp:Label ID="lblShowWithCriteria" runat="server" />
     <asp:Repeater ID="RepeaterListOptions" runat="server"><ItemTemplate><asp:Literal ID="OptionField" runat="server" /></ItemTemplate></asp:Repeater>
     <asp:Button ID="btnPreviewNewsletter" runat="server" />
     <asp:Button ID="btnTextPreviewNewsletter" runat="server" />
     <asp:Button ID="btnCacelPreviewNewsletter" runat="server" />
+    </div>
     <asp:Panel ID="VotesDeletePanel" runat="server">
         <span id="lblDeleteVotesText" runat="server"></span>
         <asp:Button ID="btnDeleteAgendaItemVotes" runat="server" OnClick="btnDeleteAgendaItemVotes_Click" />

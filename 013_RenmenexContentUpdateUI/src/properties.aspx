@@ -2,7 +2,12 @@
 <%@ Register TagPrefix="uc" TagName="ObjectInfo" Src="controls/SecurityObjectInfo.ascx" %>
 <%@ Register TagPrefix="cu" Namespace="Renmenex.ContentUpdate.UI.EditorControls" Assembly="RenmenexContentUpdateUIEditorCon" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title></title>
+<script type="text/javascript">
+// the code generator of the object's template
+function openCodeGenerator(objId) { window.open('CodeGen.aspx?Page_id=' + objId, 'CodeGen', 'scrollbars=yes,resizable=yes,width=800,height=600'); }
+</script>
+</head>
 <body>
 <form id="Form1" runat="server">
     <uc:ObjectInfo ID="ObjectInfo1" runat="server" />

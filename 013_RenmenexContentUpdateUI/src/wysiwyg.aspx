@@ -1,10 +1,5 @@
-<%@ Page AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.wysiwyg" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.wysiwyg" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
-<body>
-<form id="form1" runat="server">
-    <asp:Literal ID="CSSLiteral" runat="server" />
-    <asp:Literal ID="FieldValueLiteral" runat="server" />
-</form>
-</body>
+<head><title></title><asp:Literal ID="CSSLiteral" runat="server" /></head>
+<body contenteditable="<%= Request.QueryString["readonly"] == "true" ? "false" : "true" %>"><asp:Literal ID="FieldValueLiteral" runat="server" /></body>
 </html>

@@ -233,7 +233,7 @@ CREATE TABLE IF NOT EXISTS CU_CONTACT (
     Status INT NOT NULL DEFAULT 1,
     Active BIT NOT NULL DEFAULT 1,
     partadmin BIT, imageadmin BIT, pictureDisable BIT, fileadmin BIT, fileDisable BIT, setExecutable BIT,
-    internal BIT, deletePage INT, CopyNewsletter BIT, DeleteNewsLetter BIT, NewsletterStatistic BIT,
+    internal BIT, deletePage INT, CopyNewsletter BIT, DeleteNewsLetter INT, NewsletterStatistic BIT,
     NewsletterTestPersonSetting BIT, AdditionalSelection NVARCHAR(4000), SelectionDefinition NVARCHAR(4000),
     DragNDropNavigation BIT, ExtranetUserAdmin BIT, ObjectStatus INT, AddNewCategories BIT
 );

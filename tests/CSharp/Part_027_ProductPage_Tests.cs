@@ -28,7 +28,7 @@ namespace Tests
             var f = Fields(page);
             foreach (string button in f.Keys.Where(k => k.EndsWith("Button")).ToList()) f.Remove(button);
             for (int i = 0; i < nameValues.Length; i += 2)
-                f["PropertyRepeater$" + Regex.Match(page, "PropertyRepeater_(ctl\\d+)_PropertyLabel_\\d+\" for=\"" + nameValues[i] + "\"").Groups[1].Value + "$PropertyTextBox"] = nameValues[i + 1];
+                f["PropertyRepeater$" + Regex.Match(page, "PropertyRepeater_(ctl\\d+)_PropertyLabel(_\\d+)?\" for=\"" + nameValues[i] + "\"").Groups[1].Value + "$PropertyTextBox"] = nameValues[i + 1];
             f["SaveButton"] = "Speichern";
             Html(client.PostAsync(url, new FormUrlEncodedContent(f)).Result);
         }

@@ -62,6 +62,22 @@ Public Class Part_013_Editing_Tests
         Html(Send(client, editorUrl, Form(editor, "Event", "Save", "ActiveContainer", content.ToString(), "SaveContainerId", content.ToString(), fieldName, "Titel013")))
         Assert.Equal("Titel013", FieldText(title))
         Assert.Contains("Titel013", Html(Site.Client().GetAsync("templates/start.aspx?Page_id=" & pageId & "&Lang=0").Result))
+
+        ' as the simple rich-text editor (field type 1): the toolbar (js/cu.js) acts on the field's editable frame, its
+        ' hyperlink in the link popup
+        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@f, 5, 0, '1')", New SqlParameter("@f", title))
+        editor = Html(Send(client, editorUrl))
+        For Each [call] In {"doFormat('" & fieldName & "','Bold')", "LinkWindow('" & fieldName & "')", "RemoveFormat('" & fieldName & "')"}
+            Assert.Contains("href=""javascript:" & [call] & """", editor)
+        Next
+        Assert.Contains("<script type=""text/javascript"" src=""js/cu.js""></script>", editor)
+        Dim script = Html(Send(client, "js/cu.js"))
+        For Each f In {"var wysiwygArray = [], wysiwyg10Array = [];", "function doFormat(name, command) {", "function RemoveFormat(name) { doFormat(name, 'RemoveFormat'); }",
+                       "function LinkWindow(name) { window.open('tool_link.aspx?field=' + encodeURIComponent(name)"}
+            Assert.Contains(f, script)
+        Next
+        Assert.Matches("<body contenteditable=""true"">(<p>)?Titel013", Html(Send(client, Regex.Match(editor, "src=""(wysiwyg\.aspx\?[^""]+)""").Groups(1).Value)))
+        Assert.Contains("execCommand('CreateLink', false, link)", Html(Send(client, "tool_link.aspx?field=" & fieldName)))
     End Sub
 
     <Fact>
@@ -106,6 +122,10 @@ Public Class Part_013_Editing_Tests
         Assert.Matches("name=""CT4401XId4402""[^>]*value=""Willkommen bei Renmenex""(?![^>]*disabled)", editor)
         Assert.Contains("id=""List4406""", editor)
         Assert.Matches("(?s)Schlagzeile.*Neue Produkte im Herbst.*Messe in Bern", editor)
+        ' its Preview (TemplatePreview, js/cu.js) opens the page's template on the public site
+        Dim preview = Regex.Match(WebUtility.HtmlDecode(editor), "onclick=""TemplatePreview\('([^']+)'\)""").Groups(1).Value
+        Assert.Contains("Willkommen bei Renmenex", Html(Site.Client().GetAsync(preview.TrimStart("/"c)).Result))
+        Assert.Contains("function TemplatePreview(url) { window.open(url,", Html(Send(Admin(), "js/cu.js")))
         ' a page with a content property (the seeded news page 2902) opens with the frame of its property set
         Dim news = Html(Send(Admin(), "page.aspx?page_id=2902&parent_id=2901&WebID=2&Lang=0"))
         Dim frame = Regex.Match(news, "<iframe class=""content-property"" id=""content-property-2902"" data-objId=""2902"" src=""\.\./([^""]+)""")

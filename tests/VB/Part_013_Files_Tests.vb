@@ -138,6 +138,8 @@ Public Class Part_013_Files_Tests
         Assert.True(popup > 0)
         Assert.Contains("photo.png", page.Substring(popup))
         Assert.Null(Prop(second.Item1, "Filename"))
+        ' its close link hides it again
+        Assert.DoesNotContain("id=""PreviewPopUp""", Post(client, url, Form(page, "__EVENTTARGET", "ClosePreviewLink")))
         Post(client, url, Form(page, "__EVENTTARGET", "PreviewChooseButton"))
         Assert.Equal("photo.png", Prop(second.Item1, "Filename"))
     End Sub

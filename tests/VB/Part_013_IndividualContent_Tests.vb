@@ -1,4 +1,5 @@
 Imports System.Data.SqlClient
+Imports System.Net
 Imports System.Text.RegularExpressions
 Imports Renmenex.ContentUpdate
 Imports T = Tests.Part_005_Tasks_Tests
@@ -61,7 +62,15 @@ Public Class Part_013_IndividualContent_Tests
                 {"act", "contact"}, {"obj_id", CStr(erich)}, {"args", contact}, {"locations", "0"}}))
             Assert.Equal("", allocate("999999"))
             Assert.Matches("^\d+\$3\$Extra\$Erich\$", allocate("3"))
-            Assert.Contains("&nbsp;Kontakt-ID&nbsp;=&nbsp;3", Html(Send(client, "page.aspx?parent_id=" & web & "&page_id=" & nl & "&lang=0&WebID=" & web)))
+            Dim editor = Html(Send(client, "page.aspx?parent_id=" & web & "&page_id=" & nl & "&lang=0&WebID=" & web))
+            Assert.Contains("&nbsp;Kontakt-ID&nbsp;=&nbsp;3", editor)
+            ' its preview (showPreviewNewsletters, previewNewsletters) shows his entry where his criterion is ticked, else not
+            Assert.Contains("onclick=""showPreviewNewsletters(true)""", editor)
+            Assert.Contains("function previewNewsletters(url) { TemplatePreview(url + previewOption()); }", editor)
+            Dim preview = Regex.Match(WebUtility.HtmlDecode(editor), "previewNewsletters\('([^']+)'\)").Groups(1).Value.TrimStart("/"c)
+            Dim criterion = Regex.Match(editor, "name=""OptionParam"" value=""([^""]+)""").Groups(1).Value
+            Assert.Contains("Nur fuer Erich", Html(Site.Client().GetAsync(preview & "&option=2&params=" & criterion).Result))
+            Assert.DoesNotContain("Nur fuer Erich", Html(Site.Client().GetAsync(preview & "&option=0").Result))
 
             T.RunTask(nl, 51, value2:="0", viaScheduler:=True)
             Dim delivery = CInt(Scalar("SELECT MIN(delivery_id) FROM NL_DELIVERY WHERE newsletter_id = @n", New SqlParameter("@n", nl)))

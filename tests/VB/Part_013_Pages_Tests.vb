@@ -6,7 +6,7 @@ Imports System.Text.RegularExpressions
 ''' <summary>
 ''' 013: the CU back end's central page screens over HTTP with the cookie of a real login (admin / admin): the
 ''' page editor page.aspx (class PageEditor) opens a page and saves its caption through the page-properties
-''' postback, NewObject.aspx creates a page under the web, Course.aspx keeps a course's public URL; the database is the started stand-in's (CU_DSN).
+''' postback and deletes a newsletter, NewObject.aspx creates a page under the web, Course.aspx keeps a course's public URL; the database is the started stand-in's (CU_DSN).
 ''' </summary>
 Public Class Part_013_Pages_Tests
 
@@ -34,6 +34,30 @@ Public Class Part_013_Pages_Tests
         Assert.Matches("value=""Vorher013"" name=""PageCaptionBox""", properties)
         Html(Send(client, url, Form(properties, "PageCaptionBox", "Nachher013", "btnSavePageProperies", "x")))
         Assert.Equal("Nachher013", Caption(pageId))
+    End Sub
+
+    ''' <summary>The Yes of the newsletter delete (the administrator may delete a newsletter not sent); a sent one stays,
+    ''' with the message that it could not be deleted.</summary>
+    <Fact>
+    Public Sub Page_editor_deletes_a_newsletter_not_sent_and_keeps_a_sent_one()
+        Dim client = Admin()
+        Dim newsletter = Function(name As String)
+                             Dim id = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, 23, @n)", New SqlParameter("@n", name))
+                             Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (1360, @o, 1, 1, 9); " &
+                                    "INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (@o, 0)", New SqlParameter("@o", id))
+                             Return id
+                         End Function
+        Dim delete = Function(id As Integer)
+                         Dim url = "page.aspx?parent_id=1360&page_id=" & id & "&WebID=2&Lang=0"
+                         Return Send(client, url, Form(Html(Send(client, url)), "btnConfirmDeleteNewsletter", "Ja"))
+                     End Function
+        Const exists = "SELECT COUNT(*) FROM OBJ WHERE obj_id = @o"
+        Dim sent = newsletter("gesendet013"), draft = newsletter("entwurf013")
+        Scalar("INSERT INTO NL_DELIVERY (newsletter_id, fk_obj_id, obj_type, fk_language_id, status) VALUES (@o, @o, 23, 0, 1)", New SqlParameter("@o", sent))
+        Assert.Contains("id=""lblNewsletterActionMessage""", Html(delete(sent)))
+        Assert.Equal(1, CInt(Scalar(exists, New SqlParameter("@o", sent))))
+        Assert.Equal(HttpStatusCode.Redirect, delete(draft).StatusCode)
+        Assert.Equal(0, CInt(Scalar(exists, New SqlParameter("@o", draft))))
     End Sub
 
     <Fact>

@@ -72,7 +72,7 @@ Public Class Part_013_Tabs_Tests
 
         Const english = "SELECT COUNT(*) FROM OBJ_LANGUAGE WHERE obj_id = @o AND language_id = 3"
         page = Html(Send(client, "languages.aspx" & q, Form(Html(Send(client, "languages.aspx" & q)), "ShowLanguagesButton", "x")))
-        Assert.Contains(">English <a id=""AllLanguages_ctl01_AddButton_1""", page)
+        Assert.Contains(">English <a id=""AllLanguages_ctl01_AddButton""", page)
         page = PostBack(client, "languages.aspx" & q, page, "AllLanguages$ctl01$AddButton")
         Assert.Equal(1, Count(english, objId))
         PostBack(client, "languages.aspx" & q, page, "LanguageList$ctl01$RemoveButton")

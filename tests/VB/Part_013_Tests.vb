@@ -207,4 +207,33 @@ Public Class Part_013_Tests
         Assert.Equal(HttpStatusCode.Redirect, after.StatusCode)
         Assert.Contains("Login.aspx", after.Headers.Location.OriginalString)
     End Sub
+
+    ''' <summary>What the screens' buttons and links call stands in the screen or in the script it loads (js/cu.js), and
+    ''' opens the page that the code has for it.</summary>
+    <Fact>
+    Public Sub Screens_define_the_functions_their_buttons_call()
+        Dim client = Admin()
+        For Each screen In {"properties.aspx?obj_id=3&Lang=0|BrowseWindow|openCodeGenerator", "CodeGen.aspx?Page_id=3|BrowseWindow",
+                            "page.aspx?parent_id=1360&page_id=1361&Lang=0&WebID=2|plainText|RSstatistic", "page.aspx?parent_id=2&page_id=19750&Lang=0|surveyOptions",
+                            "NewObject.aspx?obj_id=2&Lang=0|openLibrary", "bar.aspx|modusChange", "ListImportExport.aspx?List_ID=4406&lang=0|displayElementByID",
+                            "SelectLink.aspx?obj_id=4404|openURL", "PageSearchNew.aspx?rootId=3|openMultiUpload"}
+            Dim names = screen.Split("|"c), page = Html(Send(client, names(0))), scripts = page
+            For Each src As Match In Regex.Matches(page, "<script [^>]*src=""([^""]+)""")
+                scripts &= Html(Send(client, src.Groups(1).Value))
+            Next
+            For Each name In names.Skip(1)
+                Assert.Matches("(?<!function )\b" & name & "\(", page)
+                Assert.Contains("function " & name & "(", scripts)
+            Next
+        Next
+        ' the picker fills the field the call names (the text box's id as the code builds it)
+        Dim props = Html(Send(client, "properties.aspx?obj_id=3&Lang=0"))
+        Assert.Contains("id=""" & Regex.Match(props, "BrowseWindow\(&#39;(\w+)&#39;").Groups(1).Value & """", props)
+        For Each opened In {"browse.aspx?field=PropertyRepeater_ctl02_PropertyTextBox&obj_id=3&type=Template&folder=templates", "CodeGen.aspx?Page_id=3",
+                            "PlainText.aspx?page_id=1361&Lang=0&WebID=2", "Reports/showreport.aspx?report=nl_delivery_overview&obj_id=1361",
+                            "SurveyAdmins.aspx?page_id=19750&Lang=0", "XMLLibrary.aspx?Obj_id=2",
+                            "JavaMultiUpload.aspx?pageId=3&defaultPageId=&defaultPartId=&lang=0&isReplace=1"}
+            Html(Send(client, opened))
+        Next
+    End Sub
 End Class

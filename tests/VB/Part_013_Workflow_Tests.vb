@@ -7,8 +7,8 @@ Imports Renmenex.ContentUpdate
 ''' <summary>
 ''' 013: the workflow screens over HTTP with the administrator's login: WorkflowEditor.aspx builds a workflow (its
 ''' drag and drop sends the query strings used here), connect.aspx draws its connector lines, workflow.aspx binds it
-''' to a page's Save event, the engine runs it, WorkflowControl.aspx lists, aborts and frees the run, and WorkflowDetail.aspx
-''' shows it.
+''' to a page's Publish event, the page editor's Publish button opens the window that starts it, WorkflowControl.aspx
+''' lists, aborts and frees the run, and WorkflowDetail.aspx shows it.
 ''' </summary>
 Public Class Part_013_Workflow_Tests
 
@@ -55,19 +55,24 @@ Public Class Part_013_Workflow_Tests
         Assert.Matches("Droppables.add\('\w+_con0(_\d+)?'.*\n.*Droppables.add\('\w+_con1(_\d+)?'", page)
         Assert.True(CBool(Scalar("SELECT checkbox FROM WORKFLOW_TASK WHERE workflow_task_id = @s", New SqlParameter("@s", switchStep))))
 
-        ' bound to a new page's Save event on its workflow tab, then run through the engine as a save starts it
+        ' bound to a new page's Publish event on its workflow tab
         Dim url = "NewObject.aspx?obj_id=2&WebID=2&Lang=0"
         Dim created = Send(client, url, Form(Html(Send(client, url)), "ClassDropDown", "3", "NameTextBox", name, "NewObjectButton", "OK"))
         Dim objId = CInt(Regex.Match(created.Headers.Location.OriginalString, "obj_id=(\d+)").Groups(1).Value)
         Dim tab = "workflow.aspx?parent_id=2&obj_id=" & objId & "&WebID=2&Lang=0"
         Dim edit = Send(client, tab, Form(Html(Send(client, tab)), "__EVENTTARGET", "EventRoleGrid$ctl02$ctl00", "__EVENTARGUMENT", ""))
-        Html(Send(client, tab, Form(Html(edit), "__EVENTTARGET", "EventRoleGrid$ctl02$ctl00", "__EVENTARGUMENT", "", "EventRoleGrid$ctl02$wf3", CStr(wf))))
+        Html(Send(client, tab, Form(Html(edit), "__EVENTTARGET", "EventRoleGrid$ctl02$ctl00", "__EVENTARGUMENT", "", "EventRoleGrid$ctl02$wf4", CStr(wf))))
         Dim saved As New Obj
         saved.Load(objId)
-        Dim ev = saved.Events("Save")
+        Dim ev = saved.Events("Publish")
         ev.RoleId = -1
         Assert.Equal(wf, ev.Workflow.Id)
-        ev.Workflow.Start()
+        ' the page editor's Publish button (openworkflow) opens the event's workflow window, whose Start runs it
+        Scalar("INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (@o, 0)", New SqlParameter("@o", objId))
+        Assert.Contains("openworkflow('Publish'," & objId & ",0)", WebUtility.HtmlDecode(Html(Send(client, "page.aspx?parent_id=2&page_id=" & objId & "&WebID=2&Lang=0"))))
+        Assert.Matches("function openworkflow\(eventName, objId\) {\s*window\.open\('address/contactworkflow\.aspx\?objid=' \+ objId \+ '&eventname=' \+ eventName", Html(Send(client, "js/cu.js")))
+        Dim window = "address/contactworkflow.aspx?objid=" & objId & "&eventname=Publish"
+        Html(Send(client, window, Form(Html(Send(client, window)), "StartButton", "Start")))
         Assert.Equal("1", CStr(Scalar("SELECT v.[value] FROM OBJ_PROP_VALUE v JOIN OBJ_PROP_FIELD f ON f.obj_prop_field_id = v.obj_prop_field_id WHERE v.obj_id = @o AND f.propertyname = 'locked'",
                                       New SqlParameter("@o", objId))))
         Dim run = CInt(Scalar("SELECT workflowInfo_id FROM WORKFLOWINFO WHERE obj_id = @o AND workflow_id = @w", New SqlParameter("@o", objId), New SqlParameter("@w", wf)))
@@ -76,6 +81,7 @@ Public Class Part_013_Workflow_Tests
         Const control = "WorkflowControl.aspx?tb=0&page_id=3"
         Dim list = Html(Send(client, control, Form(Html(Send(client, control)), "wfControl$txtObjectID", CStr(objId), "wfControl$btnSearch", "x")))
         Assert.Contains("ShowInfo('" & run & "', '0', '" & Utility.Base64Encode(name) & "')", WebUtility.HtmlDecode(list))
+        Assert.Contains("function ShowInfo(workflowInfoId, lang, name) { window.open('WorkflowDetail.aspx?workflowInfo_id=' + workflowInfoId + '&lang_id=' + lang + '&name=", list)
         Assert.Contains("ShowInfo('" & run & "', '0', ", WebUtility.HtmlDecode(Html(Send(client, "WorkflowControl.aspx?tb=1&page_id=3"))))
         Dim ask = Html(Send(client, control, Form(list, "__EVENTTARGET", "wfControl$repWorkFlow$ctl01$lnkCancel", "__EVENTARGUMENT", "")))
         list = Html(Send(client, control, Form(ask, "wfControl$txtInformation", "stop013", "wfControl$btnAbort", "x")))
@@ -89,6 +95,7 @@ Public Class Part_013_Workflow_Tests
         Assert.Contains("<span id=""lblWorkflow"">" & name & "</span>", detail)
         Assert.Contains("Execute Workflow", detail)
         Assert.Contains("Aborted (1): stop013", detail)
+        Assert.Contains("function DisplayDebugInfo(isAdmin)", detail)
     End Sub
 
     ''' <summary>An empty name makes no workflow; the control screen without a page sends to the start page; an
