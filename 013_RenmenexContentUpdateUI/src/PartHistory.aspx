@@ -1,9 +1,10 @@
 <%@ Page AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.PartHistory" %>
 <%@ Register TagPrefix="cu" Namespace="Renmenex.ContentUpdate.UI.EditorControls" Assembly="RenmenexContentUpdateUIEditorCon" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
-<body>
+<head id="Head1" runat="server"><title></title>
 <script type="text/javascript" src="js/cu.js"></script>
+</head>
+<body>
 <form id="form1" runat="server">
     <span id="TitleLabel" runat="server"></span>
     <asp:Button ID="btnChangeTimestamp" runat="server" OnClick="btnChangeTimestamp_Click" />

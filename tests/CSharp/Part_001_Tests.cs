@@ -37,7 +37,7 @@ namespace Tests
         {
             var engine = new Jint.Engine();
             engine.Execute("var window = this, requests = [], els = { AddressControl1_ddlCountryCode: { value: '1' } };" +
-                "var document = { getElementById: function (id) { return els[id] || (els[id] = { value: '', style: {} }); } };" +
+                "var document = { addEventListener: function () {}, getElementById: function (id) { return els[id] || (els[id] = { value: '', style: {} }); } };" +
                 "function XMLHttpRequest() { requests.push(this); this.open = function (m, u) { this.url = u; }; this.send = function () {}; }");
             engine.Execute(client.GetStringAsync("ContentUpdate/tool/js/cu.js").Result);
             foreach (Match m in Regex.Matches(page, "<script type=\"text/javascript\">(.*?)</script>", RegexOptions.Singleline))
