@@ -54,10 +54,15 @@ Public Class Part_013_Pages_Tests
         Const exists = "SELECT COUNT(*) FROM OBJ WHERE obj_id = @o"
         Dim sent = newsletter("gesendet013"), draft = newsletter("entwurf013")
         Scalar("INSERT INTO NL_DELIVERY (newsletter_id, fk_obj_id, obj_type, fk_language_id, status) VALUES (@o, @o, 23, 0, 1)", New SqlParameter("@o", sent))
-        Assert.Contains("id=""lblNewsletterActionMessage""", Html(delete(sent)))
-        Assert.Equal(1, CInt(Scalar(exists, New SqlParameter("@o", sent))))
-        Assert.Equal(HttpStatusCode.Redirect, delete(draft).StatusCode)
-        Assert.Equal(0, CInt(Scalar(exists, New SqlParameter("@o", draft))))
+        Try
+            Assert.Contains("id=""lblNewsletterActionMessage""", Html(delete(sent)))
+            Assert.Equal(1, CInt(Scalar(exists, New SqlParameter("@o", sent))))
+            Assert.Equal(HttpStatusCode.Redirect, delete(draft).StatusCode)
+            Assert.Equal(0, CInt(Scalar(exists, New SqlParameter("@o", draft))))
+        Finally
+            ' the delivery's newsletter list (ArchiveNewsletter) is another test's
+            Scalar("DELETE FROM OBJ_RELATIONS WHERE parent_obj_id = 1360 AND child_obj_id IN (@s, @d)", New SqlParameter("@s", sent), New SqlParameter("@d", draft))
+        End Try
     End Sub
 
     <Fact>
