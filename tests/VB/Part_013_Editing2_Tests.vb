@@ -115,10 +115,15 @@ Public Class Part_013_Editing2_Tests
         Try
             Dim url = "page.aspx?page_id=3&parent_id=2&WebID=2&Lang=0&Path=3-4401"
             Dim editor = Html(Send(client, url))
-            Dim found = Grid(Html(Send(client, url, Form(editor, "SEARCH-FIELD-Fieldheadline", "Messe", "SEARCH-BUTTON", "x"))))
+            Dim result = Html(Send(client, url, Form(editor, "SEARCH-FIELD-Fieldheadline", "Messe", "SEARCH-BUTTON", "x")))
+            Dim found = Grid(result)
             Assert.Contains("Messe in Bern", found)
             Assert.DoesNotContain("Neue Produkte im Herbst", found)
             Assert.DoesNotContain("Messe in Bern", Grid(Html(Send(client, url, Form(editor, "SEARCH-FIELD-Fieldheadline", "nichts25", "SEARCH-BUTTON", "x")))))
+            ' a found row opens its entry by a post of the page with its path (OpenEntryPath, js/cu.js)
+            Assert.Contains("<tr id=""TD4408"" class=""row"" onclick=""OpenEntryPath('3-4401-4406-4408', 0)"">", found)
+            Assert.Contains("function OpenEntryPath(path) { var form = cuForm(); cuField(form, 'Path', path); cuSubmit(form); }", Html(Send(client, "js/cu.js")))
+            Assert.Contains("name=""CT4408XId4410"" class=""box"" size=""50"" value=""Messe in Bern""", Html(Send(client, url, Form(result, "Path", "3-4401-4406-4408"))))
         Finally
             SetProperty(client, 4406, 4401, "ContainerSetListSearch", "0")
         End Try

@@ -5,9 +5,9 @@ Imports System.Text.RegularExpressions
 ''' <summary>
 ''' 039's editors in 013's screens over HTTP with the cookie of a real login (admin / admin): the list of a part as a version
 ''' of the part history held it (ObjectSetEditorHistory in PartHistory.aspx), a blog entry's settings part (author, theme
-''' and tags elements of ContainerEditor), the list's sort link (PagerEditor) and a survey question's answers as the
-''' editor's buttons post them (Event, ActiveQuestion, ActiveAnswer, PreviousActiveAnswer: cu.js); the database is the
-''' started stand-in's (CU_DSN).
+''' and tags elements of ContainerEditor) and the rows of its list (ContainerEditorAsync.ashx, ObjectSetEditorAsync.ashx),
+''' the list's sort link (PagerEditor) and a survey question's answers as the editor's buttons post them (Event,
+''' ActiveQuestion, ActiveAnswer, PreviousActiveAnswer: cu.js); the database is the started stand-in's (CU_DSN).
 ''' </summary>
 Public Class Part_039_ListHistory_Blog_Tests
 
@@ -47,7 +47,7 @@ Public Class Part_039_ListHistory_Blog_Tests
     End Sub
 
     <Fact>
-    Public Sub Blog_entrys_settings_part_offers_authors_themes_and_tags_and_saves_them()
+    Public Sub Blog_entry_saves_its_settings_part_and_opens_saves_and_deletes_the_rows_of_its_list()
         Dim client = Admin(), url = "BlogOverview.aspx?obj_id=1362&Lang=0&Mode=0"
         Dim copied = Send(client, url, Form(Html(Send(client, url)), "ddlBlogPage", "1364", "btnCopy", "x"))
         Dim blogPage = CInt(Regex.Match(copied.Headers.Location.OriginalString, "page_id=(\d+)").Groups(1).Value)
@@ -68,6 +68,40 @@ Public Class Part_039_ListHistory_Blog_Tests
         Assert.Equal(Scalar("SELECT group_concat(BLOG_Base_Tag_Id, ',') FROM BLOG_Base_Tag WHERE Tag IN ('Tag39a', 'Tag39b')"),
                      Scalar(String.Format(entry, "TagIds"), New SqlParameter("@p", blogPage)))
         Assert.Contains("""Tag39a"",""Tag39b""", Html(Send(client, partUrl)))
+
+        ' a list in the entry's text part with its master entry (no screen makes it: CLASS_RELATION gives a part no class),
+        ' its rows added as its button does (newEntryAsync)
+        Dim text = Part_013_Editing_Tests.Part(Part_013_Editing_Tests.Part(blogPage, "inhalt"), "text")
+        Dim ids = {"'termine', 7, 'Termine'", "'termin', 4, 'Termin'", "'anlass', 5, 'Anlass'"}.Select(Function(v) NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (" & v & ")")).ToArray()
+        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (@t, @l, 1, 1, 2), (@l, @m, 2, 1, 0), (@m, @f, 1, 1, 1); " &
+               "INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (@l, 0), (@m, 0), (@f, 0); INSERT INTO OBJ_USER (user_id, obj_id, mode) VALUES (1, @l, 2), (1, @m, 2), (1, @f, 2)",
+               New SqlParameter("@t", text), New SqlParameter("@l", ids(0)), New SqlParameter("@m", ids(1)), New SqlParameter("@f", ids(2)))
+        Dim parts = blogPage & "-" & Part_013_Editing_Tests.Part(blogPage, "inhalt") & "-" & text
+        Dim rows = Enumerable.Range(0, 2).Select(Function(i) CInt(Html(Send(client, "ObjectSetEditorAsync.ashx?lang=0&OpenPath=" & parts,
+            New Dictionary(Of String, String) From {{"Event", "AddEntry"}, {"ObjectSetId", ids(0).ToString()}, {"ActiveObjectSet", ids(0).ToString()}})))).ToArray()
+        Dim path = parts & "-" & ids(0) & "-" & rows(0)
+        Assert.Contains("<tr id=""TD" & rows(0) & """ class=""row"" data-open-async=""" & path & """ data-container-id=""" & rows(0) & """>",
+                        Html(Send(client, "page.aspx?parent_id=1365&page_id=" & blogPage & "&WebID=1362&Lang=0")))
+        ' a row's click shows its editor, whose Save posts its fields (isAsync) and Delete the entry (isDelete); the list is
+        ' then loaded again (js/cu.js)
+        Dim script = Html(Send(client, "js/cu.js"))
+        For Each defined In {"closest('tr[data-open-async]')", "function saveContainerAsync(el, containerId, parentId, openPath, close)",
+                             "function deleteContainerAsync(el, containerId, parentId, openPath)", "function closeEditor(el)"}
+            Assert.Contains(defined, script)
+        Next
+        Dim editorUrl = "ContainerEditorAsync.ashx?ContainerId=" & rows(0) & "&lang=0&OpenPath=" & path
+        Dim rowEditor = Html(Send(client, editorUrl))
+        Assert.Contains("saveContainerAsync(this," & rows(0) & "," & ids(0) & ",'" & path & "', true)", rowEditor)
+        Dim box = "CT" & rows(0) & "XId" & Part_013_Editing_Tests.Part(rows(0), "anlass")
+        Assert.Equal("true", Html(Send(client, editorUrl, Form(rowEditor, box, "Sommerfest39", "Event", "Save", "ActiveContainer", rows(0).ToString(),
+                                                             "SaveContainerId", rows(0).ToString(), "isAsync", "true"))))
+        Dim list = "ObjectSetEditorAsync.ashx?lang=0&OpenPath=" & path & "&ObjectSetId=" & ids(0)
+        Assert.Contains(">Sommerfest39</td>", Html(Send(client, list)))
+        Assert.Equal("deleted", Html(Send(client, "ContainerEditorAsync.ashx?ContainerId=" & rows(1) & "&lang=0&OpenPath=" & parts & "-" & ids(0) & "-" & rows(1),
+                                          New Dictionary(Of String, String) From {{"Event", "Delete"}, {"isDelete", "true"}, {"ActiveContainer", rows(1).ToString()}})))
+        Dim after = Html(Send(client, list))
+        Assert.DoesNotContain("id=""TD" & rows(1) & """", after)
+        Assert.Contains("id=""TD" & rows(0) & """", after)
     End Sub
 
     ''' <summary>A header's click goes to the sort link that the pager builds for the page's own host and port.</summary>

@@ -188,6 +188,48 @@ function cuLoadList(objectSetId, url) {
     request.send(null);
 }
 
+// 039 ObjectSetEditor's rows and the editor of a blog entry's list row (ContainerEditor.6.vb): a searched list's row opens
+// its entry by a post of the page (Path, which page.aspx reads before its query string's)
+function OpenEntryPath(path) { var form = cuForm(); cuField(form, 'Path', path); cuSubmit(form); }
+// a blog entry's list row (data-open-async: its path, data-container-id: the entry) shows its editor from
+// ContainerEditorAsync.ashx in the list's cell; Save and Save / Close post the editor's fields (isAsync: "true"), Delete
+// the entry (isDelete: "deleted"); Cancel and a done Save / Close or Delete load the list again from
+// ObjectSetEditorAsync.ashx (the list is the path's last but one id)
+function cuAsync(cell, url, data, done) {
+    var request = new XMLHttpRequest();
+    request.open(data ? 'POST' : 'GET', url, true);
+    if (data) request.setRequestHeader('Content-Type', 'application/x-www-form-urlencoded');
+    request.onreadystatechange = function () {
+        if (request.readyState == 4 && request.status == 200) { if (done) done(request.responseText); else cell.innerHTML = request.responseText; }
+    };
+    request.send(data);
+}
+function cuEditorUrl(containerId, openPath) { return 'ContainerEditorAsync.ashx?ContainerId=' + containerId + '&lang=' + cuLang() + '&OpenPath=' + openPath; }
+document.addEventListener('click', function (e) {
+    var row = e.target.closest ? e.target.closest('tr[data-open-async]') : null;
+    if (row) cuAsync(row.closest('table').parentNode.parentNode, cuEditorUrl(row.getAttribute('data-container-id'), row.getAttribute('data-open-async')));
+});
+function saveContainerAsync(el, containerId, parentId, openPath, close) {
+    var editor = document.getElementById('Container' + containerId), data = new URLSearchParams();
+    editor.querySelectorAll('input, select, textarea').forEach(function (f) {
+        if (f.name && !/^(submit|button|image)$/i.test(f.type) && (!/^(checkbox|radio)$/i.test(f.type) || f.checked)) {
+            if (f.multiple) Array.prototype.forEach.call(f.selectedOptions, function (o) { data.append(f.name, o.value); });
+            else data.append(f.name, f.value);
+        }
+    });
+    data.set('Event', close ? 'SaveClose' : 'Save'); data.set('ActiveContainer', containerId); data.set('SaveContainerId', containerId); data.set('isAsync', 'true');
+    cuAsync(null, cuEditorUrl(containerId, openPath), data.toString(), function () {
+        if (close) closeEditor(el); else cuAsync(editor.parentNode, cuEditorUrl(containerId, openPath));
+    });
+}
+function deleteContainerAsync(el, containerId, parentId, openPath) {
+    cuAsync(null, cuEditorUrl(containerId, openPath), 'Event=Delete&isDelete=true&ActiveContainer=' + containerId, function () { closeEditor(el); });
+}
+function closeEditor(el) {
+    var editor = el.closest('div[id^="Container"]'), path = editor.querySelector('input[name="Path"]').value, ids = path.split('-');
+    cuAsync(editor.parentNode, 'ObjectSetEditorAsync.ashx?lang=' + cuLang() + '&OpenPath=' + path + '&ObjectSetId=' + ids[ids.length - 2]);
+}
+
 // Reporting (033), the time entry (Leistungserfassung.aspx) and the project administration (tool/Reporting/ProjectManagement.aspx):
 // TextCounter(box, counter, max): cuts the box's text at max characters and shows in counter how many are left.
 function TextCounter(boxId, counterId, max) {
