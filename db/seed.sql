@@ -2575,7 +2575,7 @@ INSERT OR IGNORE INTO CLASS_RELATION (parent_class_id, child_class_id) VALUES (4
 -- The page editor opens the survey in German and English (page.aspx?page_id=19750: its survey options).
 INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (19750, 0), (19750, 3);
 -- A course (19760, class 25, form 1; cr.aspx?p=1-0-0-19760 books it) of two lessons, the mails 19761 and 19762
--- (cn.aspx?p=<contact>-<code>-19761 asks for the lesson after 19761; DeliveryArchivePage.aspx with the same p shows
+-- (cn.aspx?p=<contact>-<code>-19761 asks for the lesson after 19761; cm.aspx with the same p shows
 -- the first).
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (25, 67, 1, 1);
 -- a course's, newsletter's and landing page's public URL (013 Course.aspx; 005 Delivery, Mail, 019's course list, 028's reports)
@@ -2589,7 +2589,7 @@ INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) 
     (2, 19760, 1, 3, 62), (19760, 19761, 1, 3, 1), (19760, 19762, 1, 3, 2);
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19760, 67, 0, '1');
 INSERT INTO NL_COURSE (course_id, fk_interval_id, fk_hour_id, status) VALUES (19760, 1, 1, 3);
--- The first lesson's delivery (19002; its archived body web/root/mail/archive/19002.html, DeliveryArchivePage.aspx).
+-- The first lesson's delivery (19002; its archived body web/root/mail/archive/19002.html, cm.aspx).
 INSERT INTO NL_DELIVERY (delivery_id, newsletterdelivery_id, newsletter_id, fk_obj_id, obj_type, fk_language_id, status)
     VALUES (19002, 19002, 19760, 19761, 23, 0, 1);
 INSERT INTO NL_COURSE_LESSON (fk_course_id, fk_lesson_id, fk_language_id, fk_delivery_id) VALUES (19760, 19761, 0, 19002);

@@ -131,7 +131,7 @@ namespace Renmenex.PublicForms.UI
         public SqlDataReader GetShortURLInfo(string shortUrl)
         {
             return SqlHelper.ExecuteReader(ConnString, CommandType.Text,
-                "SELECT id, redirect, fk_newsletterdelivery_id, fk_obj_id FROM NL_SHORTURL WHERE shorturl = @su", new SqlParameter("@su", shortUrl ?? ""));
+                "SELECT id, redirect, fk_newsletterdelivery_id, fk_obj_id FROM NL_SHORTURL WHERE shorturl_id = @su", new SqlParameter("@su", shortUrl ?? ""));
         }
 
         /// <summary>The short URL su of the notification delivery the recipient row belongs to.</summary>

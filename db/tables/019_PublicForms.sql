@@ -22,10 +22,11 @@ CREATE TABLE IF NOT EXISTS NL_DELIVERY_CHANGECOUNT (
     fk_newsletterdelivery_id INT NOT NULL, fk_obj_id INT NOT NULL, fk_contact_id INT NOT NULL, changes INT NOT NULL DEFAULT 0,
     last_change DATETIME, PRIMARY KEY (fk_newsletterdelivery_id, fk_obj_id, fk_contact_id)
 );
--- Short URLs of newsletters (ShortUrlRedirectPage ?su=) and of notification deliveries, with the recipients' clicks and opens.
+-- Short URLs of newsletters (005 Delivery.InsertUrl, UtilCommon.InsertUrl: the key shorturl_id; rd.aspx ?su=) and of
+-- notification deliveries, with the recipients' clicks and opens.
 CREATE TABLE IF NOT EXISTS NL_SHORTURL (
-    id INTEGER PRIMARY KEY AUTOINCREMENT, shorturl NVARCHAR(50) NOT NULL, redirect NVARCHAR(1024), fk_newsletterdelivery_id INT DEFAULT 0,
-    fk_obj_id INT DEFAULT 0
+    id INTEGER PRIMARY KEY AUTOINCREMENT, shorturl_id NVARCHAR(10) NOT NULL, redirect NVARCHAR(1024), fk_newsletterdelivery_id INT DEFAULT 0,
+    fk_obj_id INT DEFAULT 0, linktext NVARCHAR(150)
 );
 CREATE TABLE IF NOT EXISTS NOTIFY_Data_ShortURL (
     NOTIFY_Data_ShortURL_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_NOTIFY_Data_NotificationDelivery_id INT, ShortURL NVARCHAR(50) NOT NULL,

@@ -11,7 +11,7 @@ namespace Tests
     /// <summary>019's profile (nlpro.aspx) beyond the address: its topics (p=2), the one-click unsubscription (p=98), the
     /// profile link (p=11), the password reminder (p=9) and the forward of a newsletter (p=5, the seeded delivery 19001);
     /// the double opt-in confirmation of DoubleOptInPage2.aspx, the front-end logins (login.aspx, NewsletterLoginPage.aspx),
-    /// the seeded course 19760 (cr.aspx, DeliveryArchivePage.aspx, cn.aspx, cs.aspx) and the advisor's nlregInternal.aspx
+    /// the seeded course 19760 (cr.aspx, cm.aspx, cn.aspx, cs.aspx) and the advisor's nlregInternal.aspx
     /// (form 1 open to 127.0.0.1).
     /// Labels, delivery and course: db/seed.sql, block 019.</summary>
     public class Part_019_Profile_Tests
@@ -154,7 +154,9 @@ namespace Tests
             using (var client = Site.Client())
             {
                 string contact = Register(client, 1, email, "1"), url = "nlpro.aspx?" + contact + "&fi=1&p=5&nd=19001";
-                Assert.Contains("die Neuheiten des Monats.", Site.Html(client.GetAsync("NewsletterArchivePage.aspx?nd=19001&" + contact).Result));
+                // its copy in the browser (005 Mail.MailLink), an unknown delivery sent to er.aspx
+                Assert.Contains("die Neuheiten des Monats.", Site.Html(client.GetAsync("mc.aspx?nd=19001&" + contact).Result));
+                Assert.EndsWith("/er.aspx", client.GetAsync("mc.aspx?nd=99999&" + contact).Result.Headers.Location.OriginalString);
                 string sent = Site.Html(Site.PostBack(client, url, "NLForward1$RecipientTextBox", friend, "NLForward1$SubjectTextBox", "Empfehlung",
                     "NLForward1$butSend", "Senden"));
                 Assert.Contains("Der Newsletter ist weitergeleitet.", sent);
@@ -219,7 +221,7 @@ namespace Tests
                 string p = Contact(email, "contact_id") + "-" + Contact(email, "code") + "-19761";
                 Assert.False(Convert.ToBoolean(Site.Scalar("SELECT sendImmediately FROM NL_COURSE_CONTACT WHERE fk_course_id = 19760 AND fk_contact_id = @c", "@c", Contact(email, "contact_id"))));
 
-                Assert.Contains("willkommen zum Newsletter-Kurs.", Site.Html(client.GetAsync("DeliveryArchivePage.aspx?p=" + p).Result));
+                Assert.Contains("willkommen zum Newsletter-Kurs.", Site.Html(client.GetAsync("cm.aspx?p=" + p).Result));
                 Assert.Equal(HttpStatusCode.OK, client.GetAsync("cn.aspx?p=" + p).Result.StatusCode);
                 Assert.Contains("er.aspx", client.GetAsync("cn.aspx?p=" + p.Replace("-19761", "x-19761")).Result.Headers.Location.OriginalString);
             }

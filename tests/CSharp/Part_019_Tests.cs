@@ -175,6 +175,13 @@ namespace Tests
                 Assert.Equal(target, click.Headers.Location.OriginalString);
             }
             Assert.Equal("5|1|77|12", Convert.ToString(Scalar("SELECT fk_newsletterdelivery_id || '|' || fk_contact_id || '|' || fk_obj_id || '|' || obj_type FROM NL_DELIVERY_CLICKACTION WHERE target = @value", target)));
+
+            // a short link (with the CU setting ShortUrl a delivery stores each link through 005 InsertUrl and links rd.aspx?su=)
+            string shortTarget = target.Replace("?a=1", "?s=1");
+            string su = Renmenex.ContentUpdate.UtilCommon.InsertUrl(shortTarget.Replace("&", "&amp;"), "Link", 21, 19001);
+            using (var client = Site.Client())
+                Assert.Equal(shortTarget, client.GetAsync("rd.aspx?su=" + su + "&ci=2").Result.Headers.Location.OriginalString);
+            Assert.Equal("19001|2|21|12", Convert.ToString(Scalar("SELECT fk_newsletterdelivery_id || '|' || fk_contact_id || '|' || fk_obj_id || '|' || obj_type FROM NL_DELIVERY_CLICKACTION WHERE target = @value", shortTarget)));
         }
 
         [Fact]
@@ -183,11 +190,15 @@ namespace Tests
             string deliveryContact = new Random().Next(100000, 999999).ToString();
             using (var client = Site.Client())
             {
-                var image = client.GetAsync("OpenTrackingImage.aspx?cdid=" + deliveryContact).Result;
-                Assert.Equal(HttpStatusCode.OK, image.StatusCode);
-                Assert.Equal("image/gif", image.Content.Headers.ContentType.MediaType);
+                // FormUrl's img.aspx, and without FormUrl the web's tool/newsletter/imgcheck.aspx (the back end's), not logged in
+                foreach (string url in new[] { "img.aspx", "tool/newsletter/imgcheck.aspx" })
+                {
+                    var image = client.GetAsync(url + "?cdid=" + deliveryContact).Result;
+                    Assert.Equal(HttpStatusCode.OK, image.StatusCode);
+                    Assert.Equal("image/gif", image.Content.Headers.ContentType.MediaType);
+                }
             }
-            Assert.Equal(1, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM NL_DELIVERY_OPEN WHERE fk_deliverycontact_id = @value", deliveryContact)));
+            Assert.Equal(2, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM NL_DELIVERY_OPEN WHERE fk_deliverycontact_id = @value", deliveryContact)));
         }
 
         // the confirmation mail a registration sends (label object nl_registration_E_<form>: Sender, Subject, Text): the
