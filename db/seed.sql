@@ -1268,8 +1268,9 @@ INSERT INTO CU_PERMISSION (permission_name, position, internal) VALUES
     ('partadmin', 1, 0), ('imageadmin', 2, 0), ('pictureDisable', 3, 0), ('fileadmin', 4, 0), ('fileDisable', 5, 0),
     ('setExecutable', 6, 0), ('CopyNewsletter', 7, 0), ('NewsletterStatistic', 8, 0), ('NewsletterTestPersonSetting', 9, 0),
     ('DragNDropNavigation', 10, 0), ('ExtranetUserAdmin', 11, 0), ('internal', 12, 1);
--- The administrator deletes a newsletter that has not been sent (page.aspx; 1: only such, 2: a sent one goes offline).
-UPDATE CU_CONTACT SET DeleteNewsLetter = 1 WHERE contact_id = 1;
+-- The administrator deletes a newsletter that has not been sent (page.aspx; 1: only such, 2: a sent one goes offline)
+-- and copies a newsletter into its outbox.
+UPDATE CU_CONTACT SET DeleteNewsLetter = 1, CopyNewsletter = 1 WHERE contact_id = 1;
 INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES
     (33, 'Link'), (16, 'Copyright'), (49, 'ImageURL'), (301, 'ItemTitle'), (303, 'ItemLink'), (304, 'ItemDate'), (372, 'ItemAuthor'),
     (371, 'ItemCategory'), (302, 'ItemDescription'), (373, 'ItemOutputCategory'), (69, 'Author');

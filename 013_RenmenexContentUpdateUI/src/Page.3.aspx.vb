@@ -302,6 +302,11 @@ Partial Public Class PageEditor
         PagePropertiesPanel.Visible = False
     End Sub
 
+    Sub btnCloseDeleteDialog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        PageDeletePanel.Visible = False
+        pnlNewsletterDeleteResult.Visible = False
+    End Sub
+
     Function GetWebId(pPage As Page) As Integer
         Dim wId As Integer = pPage.WebId
         If wId <= 0 AndAlso pPage.Webs IsNot Nothing AndAlso pPage.Webs.Count > 0 Then

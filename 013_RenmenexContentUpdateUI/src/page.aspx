@@ -34,6 +34,9 @@ function _getLanguageRemarkMessage(mode) {
     for (var i = 0; i < s.length; i++) if (s[i].id.indexOf('lblLanguagesInfo') == 0) s[i].style.display = mode == 1 ? '' : 'none';
 }
 document.addEventListener('DOMContentLoaded', function () { _getLanguageRemarkMessage(2); });
+// a newsletter part's Copy and Delete (039 ContainerEditor): their panels; Cancel and No post, and the panels are hidden again
+function showCopyNewsletters() { document.getElementById(backendValue.pnlCopyNewsletter).style.display = ''; }
+function showNewsletterDeleteConfirm() { document.getElementById(backendValue.pnlDeleteNewsletter).style.display = ''; }
 </script>
 </head>
 <body>
@@ -521,14 +524,14 @@ document.addEventListener('DOMContentLoaded', function () { _getLanguageRemarkMe
         </div>
         <asp:Button ID="btnSavePageProperies" runat="server" OnClick="btnSavePageProperies_Click" />
         <asp:Button ID="btnDeletePage" runat="server" OnClick="btnDeletePage_Click" />
-        <asp:Button ID="btnCanelPageProperties" runat="server" />
+        <asp:Button ID="btnCanelPageProperties" runat="server" OnClick="btnCancelPageProperties_Click" />
     </asp:Panel>
     <asp:Panel ID="PartHistoryPanel" runat="server" Visible="false">
         <span id="ShowHistoryTitle" runat="server"></span>
         <span id="TimestampLabel" runat="server"></span>
         <asp:DropDownList ID="HistoryTimestampsDropDown" runat="server" />
         <asp:Button ID="btnShow" runat="server" OnClick="btnShow_Click" />
-        <asp:Button ID="btnCloseShowHistoryPanel" runat="server" />
+        <asp:Button ID="btnCloseShowHistoryPanel" runat="server" OnClick="btnClosePartHistory_Click" />
     </asp:Panel>
     <asp:Panel ID="PartPropertiesPanel" runat="server" Visible="false">
         <div id="div1" runat="server">
@@ -544,13 +547,13 @@ document.addEventListener('DOMContentLoaded', function () { _getLanguageRemarkMe
         <span id="NewsletterCaptionLabel" runat="server"></span>
         <asp:TextBox ID="NewsletterCaptionBox" runat="server" />
         <asp:Button ID="btnSaveNewsletterProperies" runat="server" OnClick="btnSaveNewsletterProperies_Click" />
-        <asp:Button ID="btnCanelNewsletterProperties" runat="server" />
+        <asp:Button ID="btnCanelNewsletterProperties" runat="server" OnClick="btnCancelNewsletterProperties_Click" />
     </asp:Panel>
     <asp:Panel ID="PageDeletePanel" runat="server" Visible="false">
         <span id="PageDeletePopUpTitle" runat="server"></span>
         <asp:Literal ID="DeleteLiteral" runat="server" />
         <asp:Button ID="btnReallyDeletePage" runat="server" OnClick="btnReallyDeletePage_Click" />
-        <asp:Button ID="btnCanelPageDelete" runat="server" />
+        <asp:Button ID="btnCanelPageDelete" runat="server" OnClick="btnCloseDeleteDialog_Click" />
     </asp:Panel>
     <asp:Panel ID="ObjectSetColumnEditor" runat="server" Visible="false">
         <span id="PopupTitle" runat="server"></span>
@@ -575,21 +578,21 @@ document.addEventListener('DOMContentLoaded', function () { _getLanguageRemarkMe
         <input type="button" id="btnSaveAddedColumn" runat="server" />
         <asp:Button ID="btnCancelAddColumn" runat="server" OnClick="btnCancelAddColumn_Click" />
     </asp:Panel>
-    <asp:Panel ID="pnlCopyNewsletter" runat="server">
+    <asp:Panel ID="pnlCopyNewsletter" runat="server" style="display:none">
         <span id="hedCopyNewsletter" runat="server"></span>
         <span id="lblCopyNewsletterName" runat="server"></span>
         <asp:TextBox ID="txtCopyNewsletterName" runat="server" />
         <asp:Button ID="btnMakeCopyNewsletter" runat="server" OnClick="btnMakeCopyNewsletter_Click" />
         <asp:Button ID="btnCacelCopyNewsletter" runat="server" />
     </asp:Panel>
-    <asp:Panel ID="pnlDeleteNewsletter" runat="server">
+    <asp:Panel ID="pnlDeleteNewsletter" runat="server" style="display:none">
         <span id="lblDeleteNewsletterConfirm" runat="server"></span>
         <asp:Button ID="btnConfirmDeleteNewsletter" runat="server" OnClick="btnDeleteNewsletter_Click" />
         <asp:Button ID="btnCancelDeleteNewsletter" runat="server" />
     </asp:Panel>
     <asp:Panel ID="pnlNewsletterDeleteResult" runat="server" Visible="false">
         <span id="lblNewsletterActionMessage" runat="server"></span>
-        <asp:Button ID="btnCloseNewsletterMessage" runat="server" />
+        <asp:Button ID="btnCloseNewsletterMessage" runat="server" OnClick="btnCloseDeleteDialog_Click" />
     </asp:Panel>
     <asp:Panel ID="pnlExistedUrlRewrite" runat="server" Visible="false">
         <span id="lblExistedUrlRewriteMessage" runat="server"></span>

@@ -6,7 +6,7 @@ Imports System.Text.RegularExpressions
 ''' <summary>
 ''' 013: the CU back end's central page screens over HTTP with the cookie of a real login (admin / admin): the
 ''' page editor page.aspx (class PageEditor) opens a page and saves its caption through the page-properties
-''' postback and deletes a newsletter, NewObject.aspx creates a page under the web, Course.aspx keeps a course's public URL; the database is the started stand-in's (CU_DSN).
+''' postback, closes its dialogs, copies and deletes a newsletter, NewObject.aspx creates a page under the web, Course.aspx keeps a course's public URL; the database is the started stand-in's (CU_DSN).
 ''' </summary>
 Public Class Part_013_Pages_Tests
 
@@ -19,6 +19,17 @@ Public Class Part_013_Pages_Tests
         Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 0, 0, @c)", New SqlParameter("@o", pageId), New SqlParameter("@c", caption))
         Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) SELECT @o, obj_prop_field_id, 0, '1' FROM OBJ_PROP_FIELD WHERE propertyname = 'Deletable'", New SqlParameter("@o", pageId))
         Return pageId
+    End Function
+
+    ''' <summary>A newsletter under parentId in German with a part, both the administrator's to edit (the part shows the
+    ''' newsletter's Copy and Delete).</summary>
+    Private Shared Function NewNewsletter(parentId As Integer, name As String) As Integer
+        Dim id = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, 23, @n)", New SqlParameter("@n", name))
+        Dim part = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('content', 4, 'content')")
+        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (@p, @o, 1, 1, 9), (@o, @c, 1, 1, 1); " &
+               "INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (@o, 0), (@c, 0); INSERT INTO OBJ_USER (user_id, obj_id, mode) VALUES (1, @o, 2), (1, @c, 2)",
+               New SqlParameter("@p", parentId), New SqlParameter("@o", id), New SqlParameter("@c", part))
+        Return id
     End Function
 
     <Fact>
@@ -34,35 +45,73 @@ Public Class Part_013_Pages_Tests
         Assert.Matches("value=""Vorher013"" name=""PageCaptionBox""", properties)
         Html(Send(client, url, Form(properties, "PageCaptionBox", "Nachher013", "btnSavePageProperies", "x")))
         Assert.Equal("Nachher013", Caption(pageId))
+
+        ' the dialogs that the code opens close on their Cancel or Close
+        Assert.DoesNotContain("PageCaptionBox", Html(Send(client, url, Form(properties, "btnCanelPageProperties", "x"))))
+        Dim confirm = Html(Send(client, url, Form(properties, "btnDeletePage", "x")))
+        Assert.Contains("btnReallyDeletePage", confirm)
+        Assert.DoesNotContain("btnReallyDeletePage", Html(Send(client, url, Form(confirm, "btnCanelPageDelete", "x"))))
+        Dim history = Html(Send(client, url, Form(editor, "btnShowHistory", "x")))
+        Assert.Contains("HistoryTimestampsDropDown", history)
+        Assert.DoesNotContain("HistoryTimestampsDropDown", Html(Send(client, url, Form(history, "btnCloseShowHistoryPanel", "x"))))
     End Sub
 
-    ''' <summary>The Yes of the newsletter delete (the administrator may delete a newsletter not sent); a sent one stays,
-    ''' with the message that it could not be deleted.</summary>
+    ''' <summary>A newsletter's Delete shows its confirmation, whose Yes deletes a newsletter not sent (the administrator
+    ''' may); a sent one stays, with the message that it could not be deleted, which OK closes. The newsletter's properties
+    ''' close on their Cancel.</summary>
     <Fact>
     Public Sub Page_editor_deletes_a_newsletter_not_sent_and_keeps_a_sent_one()
         Dim client = Admin()
-        Dim newsletter = Function(name As String)
-                             Dim id = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, 23, @n)", New SqlParameter("@n", name))
-                             Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (1360, @o, 1, 1, 9); " &
-                                    "INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (@o, 0)", New SqlParameter("@o", id))
-                             Return id
-                         End Function
-        Dim delete = Function(id As Integer)
-                         Dim url = "page.aspx?parent_id=1360&page_id=" & id & "&WebID=2&Lang=0"
-                         Return Send(client, url, Form(Html(Send(client, url)), "btnConfirmDeleteNewsletter", "Ja"))
-                     End Function
+        Dim url = Function(id As Integer) "page.aspx?parent_id=1360&page_id=" & id & "&WebID=2&Lang=0"
         Const exists = "SELECT COUNT(*) FROM OBJ WHERE obj_id = @o"
-        Dim sent = newsletter("gesendet013"), draft = newsletter("entwurf013")
+        Dim sent = NewNewsletter(1360, "gesendet013"), draft = NewNewsletter(1360, "entwurf013")
         Scalar("INSERT INTO NL_DELIVERY (newsletter_id, fk_obj_id, obj_type, fk_language_id, status) VALUES (@o, @o, 23, 0, 1)", New SqlParameter("@o", sent))
         Try
-            Assert.Contains("id=""lblNewsletterActionMessage""", Html(delete(sent)))
+            Dim editor = Html(Send(client, url(sent)))
+            Assert.Contains("id=""DeleteNewsletter"" onclick=""showNewsletterDeleteConfirm();""", editor)
+            Assert.Contains("function showNewsletterDeleteConfirm() { document.getElementById(backendValue.pnlDeleteNewsletter).style.display = ''; }", editor)
+            Assert.Contains("<div id=""pnlDeleteNewsletter"" style=""display:none"">", editor)
+            Dim message = Html(Send(client, url(sent), Form(editor, "btnConfirmDeleteNewsletter", "Ja")))
+            Assert.Contains("id=""lblNewsletterActionMessage""", message)
+            Assert.DoesNotContain("id=""lblNewsletterActionMessage""", Html(Send(client, url(sent), Form(message, "btnCloseNewsletterMessage", "OK"))))
             Assert.Equal(1, CInt(Scalar(exists, New SqlParameter("@o", sent))))
-            Assert.Equal(HttpStatusCode.Redirect, delete(draft).StatusCode)
+            Dim properties = Html(Send(client, url(sent), Form(editor, "btnNewsletterProperties", "x")))
+            Assert.Contains("NewsletterCaptionBox", properties)
+            Assert.DoesNotContain("NewsletterCaptionBox", Html(Send(client, url(sent), Form(properties, "btnCanelNewsletterProperties", "x"))))
+
+            Assert.Equal(HttpStatusCode.Redirect, Send(client, url(draft), Form(Html(Send(client, url(draft))), "btnConfirmDeleteNewsletter", "Ja")).StatusCode)
             Assert.Equal(0, CInt(Scalar(exists, New SqlParameter("@o", draft))))
         Finally
             ' the delivery's newsletter list (ArchiveNewsletter) is another test's
             Scalar("DELETE FROM OBJ_RELATIONS WHERE parent_obj_id = 1360 AND child_obj_id IN (@s, @d)", New SqlParameter("@s", sent), New SqlParameter("@d", draft))
         End Try
+    End Sub
+
+    ''' <summary>A newsletter's Copy (the administrator may, seeded) copies a newsletter of an outbox's folder into the
+    ''' outbox (udfn_CU_GetOutbox), under the name given, else under its own; one in no outbox is not copied.</summary>
+    <Fact>
+    Public Sub Page_editor_copies_a_newsletter_into_its_outbox_under_the_name_given_or_its_own()
+        Dim client = Admin()
+        Dim folder = Function(cls As Integer) NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('ordner013', @c, 'Ordner013')", New SqlParameter("@c", cls))
+        Dim outbox = folder(22), templates = folder(2), other = folder(2)
+        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (@a, @f, 1, 1, 1)", New SqlParameter("@a", outbox), New SqlParameter("@f", templates))
+        Dim url = Function(parent As Integer, id As Integer) "page.aspx?parent_id=" & parent & "&page_id=" & id & "&WebID=2&Lang=0"
+        Dim copy = Function(name As String) CInt(Scalar("SELECT COALESCE(MAX(o.obj_id), 0) FROM OBJ_RELATIONS r JOIN OBJ o ON o.obj_id = r.child_obj_id " &
+                                                        "WHERE r.parent_obj_id = @a AND o.obj_class_id = 23 AND o.objname = @n", New SqlParameter("@a", outbox), New SqlParameter("@n", name)))
+        Dim template = NewNewsletter(templates, "vorlage013")
+        Dim editor = Html(Send(client, url(templates, template)))
+        Assert.Contains("id=""CopyNewsletter"" onclick=""showCopyNewsletters();""", editor)
+        Assert.Contains("function showCopyNewsletters() { document.getElementById(backendValue.pnlCopyNewsletter).style.display = ''; }", editor)
+        Assert.Contains("<div id=""pnlCopyNewsletter"" style=""display:none"">", editor)
+
+        Html(Send(client, url(templates, template), Form(editor, "txtCopyNewsletterName", "Kopie 013", "btnMakeCopyNewsletter", "x")))
+        Assert.Equal("Kopie 013", Caption(copy("Kopie013")))
+        Html(Send(client, url(templates, template), Form(editor, "txtCopyNewsletterName", "", "btnMakeCopyNewsletter", "x")))
+        Assert.Equal("vorlage013", Caption(copy("vorlage013")))
+
+        Dim loose = NewNewsletter(other, "ohneabsender013")
+        Html(Send(client, url(other, loose), Form(Html(Send(client, url(other, loose))), "btnMakeCopyNewsletter", "x")))
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM OBJ WHERE objname = 'ohneabsender013'")))
     End Sub
 
     <Fact>
