@@ -1438,6 +1438,10 @@ INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUE
     ('lblIsGuestHeader', 0, 'Gastautor'), ('lblIsGuestHeader', 3, 'Guest author'),
     ('lblBlogDateTime', 0, 'Datum'), ('lblBlogDateTime', 3, 'Date'),
     ('ThemeLabel', 0, 'Thema'), ('ThemeLabel', 3, 'Theme'), ('TagLabel', 0, 'Schlagwort'), ('TagLabel', 3, 'Tag');
+-- 013 a field's width (Cols, 3 as 003's PropHelper numbers it, beside its Rows): the page editor's "add column" stores it,
+-- 005 Field draws the box by it.
+INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (3, 'Cols');
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (5, 3, 1, 1);
 -- end 013
 -- 037 Renmenex.Reporting: the states of a time entry (reporting = 1: offered when time is entered), its
 -- profitability types, as 033's time entry lists them, the states of a project (1 active), and the

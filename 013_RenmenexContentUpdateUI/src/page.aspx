@@ -12,6 +12,9 @@ function CategoryLargeWindow(objId, lang) { window.open('Address/ObjCategories.a
 function RSstatistic(objId) { window.open('Reports/showreport.aspx?report=nl_delivery_overview&obj_id=' + objId, 'Statistic', 'scrollbars=yes,resizable=yes,width=900,height=700'); }
 function surveyStat(url) { window.open(url, 'Statistic', 'scrollbars=yes,resizable=yes,width=900,height=700'); }
 function surveyOptions(objId) { window.open('SurveyAdmins.aspx?page_id=' + objId + '&Lang=' + LangID, 'SurveyOptions', 'scrollbars=yes,resizable=yes,width=800,height=600'); }
+// a part's RSS feed (039 ContainerEditor's RSSFeed button) and its product categories (a product category element's button)
+function RSSFeedWindow(rssObjId, lang, webId) { window.open('RSSAdmin.aspx?rss_id=' + rssObjId + '&lang=' + lang + '&WebID=' + webId, 'RSSAdmin', 'scrollbars=yes,resizable=yes,width=800,height=700'); }
+function ProductCategoryWindow(containerId, lang, buttonNr, startingCategoryId) { window.open('product_categories.aspx?obj_id=' + containerId + '&lang=' + lang + '&button=' + buttonNr + '&category=' + startingCategoryId, 'ProductCategories', 'scrollbars=yes,resizable=yes,width=600,height=700'); }
 // a newsletter with individual content: its preview (html) or text version shows no such content (option 0), all (1)
 // or that of the ticked criteria (2, params: their values)
 function showPreviewNewsletters(html) {
@@ -562,17 +565,17 @@ document.addEventListener('DOMContentLoaded', function () { _getLanguageRemarkMe
         <asp:TextBox ID="GroupnameBox" runat="server" />
         <input type="hidden" id="ObjIDBox" runat="server" />
         <input type="hidden" id="masterIDBox" runat="server" />
-        <input type="button" id="btnSaveColumn" runat="server" />
+        <input type="button" id="btnSaveColumn" runat="server" onclick="cuField(this.form, 'ColumnChanged', 'true'); cuSubmit(this.form);" />
         <asp:Button ID="btnCancelColumn" runat="server" OnClick="btnCancelColumn_Click" />
-        <input type="button" id="btnDeleteColumn" runat="server" />
+        <input type="button" id="btnDeleteColumn" runat="server" onclick="cuField(this.form, 'ColumnDeleted', 'true'); cuSubmit(this.form);" />
     </asp:Panel>
     <asp:Panel ID="ObjectSetAddColumn" runat="server" Visible="false">
         <span id="AddColumnPopupTitle" runat="server"></span>
         <span id="FieldCaptionlabel" runat="server"></span>
         <asp:TextBox ID="FieldCaptionBox" runat="server" />
         <span id="FieldTypelabel" runat="server"></span>
-        <asp:DropDownList ID="FieldTypeDropdown" runat="server"><asp:ListItem Value="0" /><asp:ListItem Value="1" /><asp:ListItem Value="2" /></asp:DropDownList>
-        <input type="button" id="btnSaveAddedColumn" runat="server" />
+        <asp:DropDownList ID="FieldTypeDropdown" runat="server"><asp:ListItem Value="0" /><asp:ListItem Value="1" Text="Textarea" /><asp:ListItem Value="2" Text="Wysiwyg" /></asp:DropDownList>
+        <input type="button" id="btnSaveAddedColumn" runat="server" onclick="cuField(this.form, 'ColumnAdded', 'true'); cuSubmit(this.form);" />
         <asp:Button ID="btnCancelAddColumn" runat="server" OnClick="btnCancelAddColumn_Click" />
     </asp:Panel>
     <asp:Panel ID="pnlCopyNewsletter" runat="server">

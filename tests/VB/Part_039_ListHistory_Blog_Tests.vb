@@ -5,7 +5,7 @@ Imports System.Text.RegularExpressions
 ''' <summary>
 ''' 039's editors in 013's screens over HTTP with the cookie of a real login (admin / admin): the list of a part as a version
 ''' of the part history held it (ObjectSetEditorHistory in PartHistory.aspx), a blog entry's settings part (author, theme
-''' and tags elements of ContainerEditor), the list's sort link (PagerEditor) and a survey question's answers as the
+''' and tags elements of ContainerEditor), the list's sort link (PagerEditor), its column popups (page.aspx) and a survey question's answers as the
 ''' editor's buttons post them (Event, ActiveQuestion, ActiveAnswer, PreviousActiveAnswer: cu.js); the database is the
 ''' started stand-in's (CU_DSN).
 ''' </summary>
@@ -80,6 +80,50 @@ Public Class Part_039_ListHistory_Blog_Tests
         ' by the headline: "Messe in Bern" (4408) before "Neue Produkte im Herbst" (4407)
         Dim sorted = Html(client.GetAsync(WebUtility.HtmlDecode(Regex.Match(editor, "delaySort\('([^']+)'\)").Groups(1).Value)).Result)
         Assert.True(rows(sorted).IndexOf("4408") < rows(sorted).IndexOf("4407"))
+    End Sub
+
+    ''' <summary>A list's columns in the page editor: a header's double click (sendClick) opens the column popup, whose Save
+    ''' stores the caption and position and whose Delete (offered for a list without rows only) removes the column; "add
+    ''' column" (newColumn, on a list whose Locked is "false") adds a field of the chosen type with its size. Each popup
+    ''' button posts the field that its onclick sets (cuField).</summary>
+    <Fact>
+    Public Sub List_columns_are_changed_added_and_deleted_in_their_popups()
+        Dim client = Admin()
+        Dim child = Function(parent As Integer, classId As Integer, name As String, type As Integer)
+                        Dim id = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, @c, @n)", New SqlParameter("@n", name), New SqlParameter("@c", classId))
+                        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (@p, @o, @t, 3, 9)",
+                               New SqlParameter("@p", parent), New SqlParameter("@o", id), New SqlParameter("@t", type))
+                        Return id
+                    End Function
+        ' a part of the start page with a list (in language 0, not locked), its master entry (relation type 2) holding a field
+        Dim part = child(3, 4, "cols39", 1), list = child(part, 7, "list39", 1), master = child(list, 4, "entry", 2), field = child(master, 5, "title", 1)
+        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@l, 41, 0, 'false'), (@f, 0, 0, 'Titel39'); " &
+               "INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (@l, 0)", New SqlParameter("@l", list), New SqlParameter("@f", field))
+        Dim url = "page.aspx?page_id=3&parent_id=2&WebID=2&Lang=0&Path=3-" & part
+        Dim post = Function(changes() As String) Html(Send(client, url, Form(Html(Send(client, url)), changes)))
+        Dim popup = Function(column As String) post({"ObjectsetColumn", Regex.Match(Html(Send(client, url)), "sendClick\('(\d+§\d+§" & column & ")'\)").Groups(1).Value})
+        Dim press = Function(page As String, button As String, changes() As String)
+                        Dim onclick = Regex.Match(WebUtility.HtmlDecode(Regex.Match(page, "<input[^>]*id=""" & button & """[^>]*>").Value), "onclick=""cuField\(this\.form, '(\w+)', '(\w+)'\)")
+                        Return Html(Send(client, url, Form(page, {onclick.Groups(1).Value, onclick.Groups(2).Value}.Concat(changes).ToArray())))
+                    End Function
+        Dim columns = Function() CStr(Scalar("SELECT group_concat(objname) FROM (SELECT o.objname FROM OBJ_RELATIONS r JOIN OBJ o ON o.obj_id = r.child_obj_id " &
+                                             "WHERE r.parent_obj_id = @m ORDER BY r.position)", New SqlParameter("@m", master)))
+
+        ' the news list (4406) has rows: its popup offers no Delete
+        Assert.DoesNotContain("id=""btnDeleteColumn""", post({"ObjectsetColumn", "4406§6§Schlagzeile"}))
+        press(popup("Titel39"), "btnSaveColumn", {"ColumnCaptionBox", "Neu39", "PositionBox", "4"})
+        Assert.Equal("Neu39", Caption(field))
+        Assert.Equal(4, CInt(Scalar("SELECT position FROM OBJ_RELATIONS WHERE child_obj_id = @f", New SqlParameter("@f", field))))
+
+        press(post({"ObjectSetID", list.ToString()}), "btnSaveAddedColumn", {"FieldCaptionBox", "Text 39", "FieldTypeDropdown", "1"})
+        Assert.Equal("title,Text39", columns())
+        Dim added = CInt(Scalar("SELECT MAX(child_obj_id) FROM OBJ_RELATIONS WHERE parent_obj_id = @m", New SqlParameter("@m", master)))
+        Assert.Equal("Text 39", Caption(added))
+        Assert.Equal("68|5", Scalar("SELECT group_concat([value], '|') FROM (SELECT v.[value] FROM OBJ_PROP_VALUE v JOIN OBJ_PROP_FIELD f ON f.obj_prop_field_id = v.obj_prop_field_id " &
+                                    "WHERE v.obj_id = @o AND f.propertyname IN ('cols', 'rows') ORDER BY f.propertyname)", New SqlParameter("@o", added)))
+
+        press(popup("Text 39"), "btnDeleteColumn", {})
+        Assert.Equal("title", columns())
     End Sub
 
     ''' <summary>The seed's survey (19750) in the page editor: a new answer to its question (AddSurveyAnswer), the answer's

@@ -5,8 +5,8 @@ Imports Renmenex.ContentUpdate.UI.EditorControls
 
 ''' <summary>
 ''' 039: the container editor looks up a container's RSS feed for its RSSFeed button
-''' (GetRSSObjID, as its Render calls it), against the database of the started stand-in (CU_DSN); the page editor's
-''' contact block of a part's last editor.
+''' (GetRSSObjID, as its Render calls it), against the database of the started stand-in (CU_DSN), and the page editor's
+''' RSSFeed and product category buttons open their dialogs; the page editor's contact block of a part's last editor.
 ''' </summary>
 Public Class Part_039_Tests
 
@@ -31,7 +31,7 @@ Public Class Part_039_Tests
     End Function
 
     <Fact>
-    Public Sub RssButtonTakesTheContainersFeedNotADeletedOne()
+    Public Sub RssButtonTakesTheContainersFeedNotADeletedOneAndOpensItsDialog()
         Dim withFeed, feed, withDeletedFeed As Integer
         Using cn As New SqlConnection(Site.Dsn)
             cn.Open()
@@ -45,6 +45,24 @@ Public Class Part_039_Tests
         Dim editor As New ContainerEditor()
         Assert.Equal(feed, editor.GetRSSObjID(withFeed))
         Assert.Equal(0, editor.GetRSSObjID(withDeletedFeed))
+
+        ' in the page editor the part's RSSFeed button and a product category element's button (language 0) call the
+        ' editor's functions, which open RSSAdmin for the feed (its list's entry fields) and product_categories for the part
+        Dim category As Integer
+        Using cn As New SqlConnection(Site.Dsn)
+            cn.Open()
+            category = NewObj(cn, 72, withFeed, 1)
+            NewObj(cn, 5, NewObj(cn, 4, NewObj(cn, 7, feed, 1), 1), 1)
+        End Using
+        Scalar("INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (@o, 0); UPDATE OBJ_RELATIONS SET position = 9 WHERE child_obj_id = @o", New SqlParameter("@o", category))
+        Dim client = Admin()
+        Dim page = Html(Send(client, "page.aspx?page_id=3&parent_id=2&WebID=2&Lang=0&Path=3-" & withFeed))
+        Assert.Contains("RSSFeedWindow(" & feed & ",0,2)", page)
+        Assert.Contains("ProductCategoryWindow(" & withFeed & ",0,1, 0)", page)
+        Assert.Contains("function RSSFeedWindow(rssObjId, lang, webId) { window.open('RSSAdmin.aspx?rss_id=' + rssObjId + '&lang=' + lang + '&WebID=' + webId", page)
+        Assert.Contains("function ProductCategoryWindow(containerId, lang, buttonNr, startingCategoryId) { window.open('product_categories.aspx?obj_id=' + containerId + '&lang=' + lang + '&button=' + buttonNr + '&category=' + startingCategoryId", page)
+        Assert.Contains("<option value=""t039"">", Html(Send(client, "RSSAdmin.aspx?rss_id=" & feed & "&lang=0&WebID=2")))
+        Assert.Contains("name='SelectedCategories'", Html(Send(client, "product_categories.aspx?obj_id=" & withFeed & "&lang=0&button=1&category=0")))
     End Sub
 
     ''' <summary>With the CU setting ObjectLastUserProfilInfo (made on the settings page), the page editor's "last edited
