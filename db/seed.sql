@@ -1416,6 +1416,19 @@ INSERT INTO BLOG_Base_Author (BLOG_Base_Author_Id, fk_contact_id, Firstname, Sur
 INSERT INTO BLOG_Base_Theme (BLOG_Base_Theme_Id, ParentThemeId, Position) VALUES (1, 0, 1), (2, 1, 1), (3, 0, 2);
 INSERT INTO BLOG_Base_Theme_Lang (fk_BLOG_Base_Theme_Id, LanguageId, Theme) VALUES (1, 0, 'Forschung'), (1, 3, 'Research'),
     (2, 0, 'Technik'), (2, 3, 'Technology'), (3, 0, 'Veranstaltungen'), (3, 3, 'Events');
+-- the entry's date in its settings part (1374, class 14, BlogContentType 20: BlogUtil takes it as the entry's date), shown in
+-- the page editor with its calendar (DateField: property calendar 1) in the format DateFormat 1 (dd.mm.yyyy)
+INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT n FROM (SELECT 'calendar' AS n UNION ALL SELECT 'DateFormat')
+    WHERE n NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
+INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 14, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('calendar', 'DateFormat', 'BlogContentType');
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (1374, 'datum', 14, 'Datum');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (1370, 1374, 1, 1, 4);
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (1374, 0), (1374, 3);
+INSERT INTO OBJ_USER (user_id, obj_id, mode) VALUES (1, 1374, 2);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) SELECT 1374, obj_prop_field_id, 0,
+    CASE propertyname WHEN 'Caption' THEN 'Datum' WHEN 'BlogContentType' THEN '20' ELSE '1' END
+    FROM OBJ_PROP_FIELD WHERE propertyname IN ('Caption', 'calendar', 'DateFormat', 'BlogContentType');
 -- 013 labels of the part history (PartHistory.aspx), the newsletter text and archive, the directory pages and the
 -- blog overview.
 INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUES

@@ -1,7 +1,13 @@
 <%@ Page AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.SelectPage" %>
 <%@ Register TagPrefix="cu" Namespace="Renmenex.ContentUpdate.UI.EditorControls" Assembly="RenmenexContentUpdateUIEditorCon" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title></title>
+<script type="text/javascript" src="js/cu.js"></script>
+<%-- jQuery and jQuery UI (Debian's, served at /javascript/): the workflow task forms' calendars (005 ProcessBase) --%>
+<link rel="stylesheet" href="/javascript/jquery-ui/themes/base/all.css" />
+<script type="text/javascript" src="/javascript/jquery/jquery.min.js"></script>
+<script type="text/javascript" src="/javascript/jquery-ui/jquery-ui.min.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
     <span id="TitleLabel" runat="server"></span>

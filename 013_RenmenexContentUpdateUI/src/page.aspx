@@ -3,6 +3,11 @@
 <html>
 <head id="Head1" runat="server"><title></title>
 <script type="text/javascript" src="js/cu.js"></script>
+<%-- jQuery and jQuery UI (Debian's, served at /javascript/): the scripts that 005's fields (the date fields' calendars, the
+blog entry's theme tree and tags, its leave warning), the workflow task forms and 039's editor write into the page --%>
+<link rel="stylesheet" href="/javascript/jquery-ui/themes/base/all.css" />
+<script type="text/javascript" src="/javascript/jquery/jquery.min.js"></script>
+<script type="text/javascript" src="/javascript/jquery-ui/jquery-ui.min.js"></script>
 <script type="text/javascript">
 // the editor's dialogs: a placeholder's parts, an entry's individual content, a newsletter's categories with its criteria,
 // its statistics report, a survey's statistics and pages

@@ -8,8 +8,8 @@ using static Tests.Site;
 namespace Tests
 {
     /// <summary>001 Contact: a contact's topic in a category with the options Status, Expiration and Rights
-    /// (ContactCategories.aspx and its page method SaveCategoryTopicRight), and a topic saved with CU setting SMS 1
-    /// (TopicAdmin.aspx).</summary>
+    /// (ContactCategories.aspx with its validity's calendars, and its page method SaveCategoryTopicRight), and a topic
+    /// saved with CU setting SMS 1 (TopicAdmin.aspx).</summary>
     public class Part_001_Topics2_Tests
     {
         const string Address = "ContentUpdate/tool/address/";
@@ -60,6 +60,10 @@ namespace Tests
                 Assert.Contains("<option selected value=\"" + contact + "-" + topic + "-1\">Test</option>", page);
                 Assert.Contains("name=\"dateInputFrom\" value=\"01.02.2026\"", page);
                 Assert.Contains("name=\"dateInputTo\" value=\"31.12.2026\"", page);
+                // their calendars run on Debian's jQuery and jQuery UI, each loaded once
+                foreach (string library in new[] { "/javascript/jquery/jquery.min.js", "/javascript/jquery-ui/jquery-ui.min.js" })
+                    Assert.Single(Regex.Matches(page, "src=\"" + library + "\"").Cast<Match>());
+                Assert.Matches("\\$\\('#from-[0-9a-f-]+'\\)\\.datepicker\\(", page);
 
                 // no date (or one that is none) is no validity
                 Text(PostBack(client, url, "CatTopicID", topic.ToString(), "dateInputFrom", "", "dateInputTo", "32.13.2026", "Save", "x"));

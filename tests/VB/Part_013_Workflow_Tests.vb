@@ -7,7 +7,8 @@ Imports Renmenex.ContentUpdate
 ''' <summary>
 ''' 013: the workflow screens over HTTP with the administrator's login: WorkflowEditor.aspx builds a workflow (its
 ''' drag and drop sends the query strings used here), connect.aspx draws its connector lines, workflow.aspx binds it
-''' to a page's Publish event, the page editor's Publish button opens the window that starts it, WorkflowControl.aspx
+''' to a page's Publish event, the page editor's Publish button opens the window that starts it (a step's date set by hand
+''' in TaskInfo.aspx asked there), WorkflowControl.aspx
 ''' lists, aborts and frees the run, and WorkflowDetail.aspx shows it.
 ''' </summary>
 Public Class Part_013_Workflow_Tests
@@ -71,11 +72,24 @@ Public Class Part_013_Workflow_Tests
         Scalar("INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (@o, 0)", New SqlParameter("@o", objId))
         Assert.Contains("openworkflow('Publish'," & objId & ",0)", WebUtility.HtmlDecode(Html(Send(client, "page.aspx?parent_id=2&page_id=" & objId & "&WebID=2&Lang=0"))))
         Assert.Matches("function openworkflow\(eventName, objId\) {\s*window\.open\('address/contactworkflow\.aspx\?objid=' \+ objId \+ '&eventname=' \+ eventName", Html(Send(client, "js/cu.js")))
+        ' the Lock step scheduled by hand (TaskInfo): the window's form asks its date, with a calendar on Debian's jQuery UI
+        ' and the date's check of cu.js, each loaded once
+        Html(Send(client, "TaskInfo.aspx?workflow_task_id=" & lock, Form(Html(Send(client, "TaskInfo.aspx?workflow_task_id=" & lock)), "manualschedule", "on", "Button", "Save")))
         Dim window = "address/contactworkflow.aspx?objid=" & objId & "&eventname=Publish"
-        Html(Send(client, window, Form(Html(Send(client, window)), "StartButton", "Start")))
+        Dim taskForm = Html(Send(client, window))
+        For Each library In {"../js/cu.js", "/javascript/jquery/jquery.min.js", "/javascript/jquery-ui/jquery-ui.min.js"}
+            Assert.Single(Regex.Matches(taskForm, "src=""" & library & """").Cast(Of Match)())
+        Next
+        Dim dateBox = Regex.Match(taskForm, "id=""calendar_Task_(\d+)""").Groups(1).Value
+        Assert.Contains("$(""#calendar_Task_" & dateBox & """).datepicker(", taskForm)
+        Assert.Contains("function doDateValidation(box)", Html(Send(client, "js/cu.js")))
+        Dim planned = Today.AddDays(-1).ToString("dd.MM.yyyy")
+        Html(Send(client, window, Form(taskForm, "StartButton", "Start", "Task*" & dateBox, planned)))
         Assert.Equal("1", CStr(Scalar("SELECT v.[value] FROM OBJ_PROP_VALUE v JOIN OBJ_PROP_FIELD f ON f.obj_prop_field_id = v.obj_prop_field_id WHERE v.obj_id = @o AND f.propertyname = 'locked'",
                                       New SqlParameter("@o", objId))))
         Dim run = CInt(Scalar("SELECT workflowInfo_id FROM WORKFLOWINFO WHERE obj_id = @o AND workflow_id = @w", New SqlParameter("@o", objId), New SqlParameter("@w", wf)))
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM WORKFLOWINFO_DETAIL WHERE fk_workflowInfo_id = @r AND info LIKE @i",
+                                    New SqlParameter("@r", run), New SqlParameter("@i", "% Lock = " & planned & " 00:00:00%"))))
 
         ' the workflow control lists the run; its administrator aborts it (the object's workflow stops) and sets it executable again
         Const control = "WorkflowControl.aspx?tb=0&page_id=3"

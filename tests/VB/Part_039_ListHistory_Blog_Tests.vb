@@ -4,8 +4,8 @@ Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' 039's editors in 013's screens over HTTP with the cookie of a real login (admin / admin): the list of a part as a version
-''' of the part history held it (ObjectSetEditorHistory in PartHistory.aspx), a blog entry's settings part (author, theme
-''' and tags elements of ContainerEditor), the list's sort link (PagerEditor) and a survey question's answers as the
+''' of the part history held it (ObjectSetEditorHistory in PartHistory.aspx), a blog entry's settings part (author, theme,
+''' tags and date elements of ContainerEditor), the list's sort link (PagerEditor) and a survey question's answers as the
 ''' editor's buttons post them (Event, ActiveQuestion, ActiveAnswer, PreviousActiveAnswer: cu.js); the database is the
 ''' started stand-in's (CU_DSN).
 ''' </summary>
@@ -59,12 +59,22 @@ Public Class Part_039_ListHistory_Blog_Tests
         Assert.Matches("<select name=""" & field("autor") & """ >\s*<option value=""""></option>\s*<option value=""1"" >Ada Admin</option>", editor)
         Assert.Contains(">Technik<", editor)
         Assert.Contains("name='" & field("schlagworte") & "'", editor)
+        ' the scripts that the elements write run on Debian's jQuery and jQuery UI, each loaded once, and cu.js's InsTree,
+        ' which keeps the ticked themes in the field; the entry's date opens its calendar
+        For Each library In {"/javascript/jquery/jquery.min.js", "/javascript/jquery-ui/jquery-ui.min.js"}
+            Assert.Single(Regex.Matches(editor, "src=""" & library & """").Cast(Of Match)())
+            Assert.Contains("jQuery", Html(client.GetAsync(library).Result))
+        Next
+        Assert.Contains("new InsTree({ HidSourceEId: '" & field("thema") & "' });", editor)
+        Assert.Contains("function InsTree(options)", Html(Send(client, "js/cu.js")))
+        Assert.Contains("$( ""#calendar_" & field("datum") & """ ).datepicker({dateFormat: ""dd.mm.yy""", editor)
         Html(Send(client, partUrl, Form(editor, "Event", "Save", "ActiveContainer", settings.ToString(), "SaveContainerId", settings.ToString(),
-                                        field("autor"), "2", field("thema"), "1,2", field("schlagworte"), "Tag39a, Tag39b")))
+                                        field("autor"), "2", field("thema"), "1,2", field("schlagworte"), "Tag39a, Tag39b", field("datum"), "15.12.2026")))
 
         Dim entry = "SELECT {0} FROM BLOG_Data_BlogEntry WHERE fk_object_id_BlogPage = @p AND LanguageId = 0"
         Assert.Equal(2, CInt(Scalar(String.Format(entry, "AuthorId"), New SqlParameter("@p", blogPage))))
         Assert.Equal("1,2", Scalar(String.Format(entry, "ThemeIds"), New SqlParameter("@p", blogPage)))
+        Assert.Equal("2026-12-15", Scalar(String.Format(entry, "date(BlogDateTime)"), New SqlParameter("@p", blogPage)))
         Assert.Equal(Scalar("SELECT group_concat(BLOG_Base_Tag_Id, ',') FROM BLOG_Base_Tag WHERE Tag IN ('Tag39a', 'Tag39b')"),
                      Scalar(String.Format(entry, "TagIds"), New SqlParameter("@p", blogPage)))
         Assert.Contains("""Tag39a"",""Tag39b""", Html(Send(client, partUrl)))

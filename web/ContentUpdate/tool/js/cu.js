@@ -293,3 +293,39 @@ function openURL() {
     var intern = document.getElementById('InternRadioButton');
     window.open(intern && intern.checked ? document.getElementById('PreviewURL').value : document.getElementById('URLTextBox').value, 'URLPreview');
 }
+
+// 005 Theme.RenderScript: a blog entry's theme tree (005 Tree.BuildTree: the list ul#ul<field> of boxes whose value is a
+// theme's id, with data-parent-id and data-has-child) keeps the ticked themes in the hidden field <field> as a comma list.
+// A box ticked ticks the themes above it, one cleared clears those below it; an iconsublist link shows or hides a theme's
+// sub-themes. The list of a locked field is marked disabled: its boxes are.
+function InsTree(options) { this.HidSourceEId = options.HidSourceEId; }
+InsTree.prototype.Init = function () {
+    var hidden = document.getElementById(this.HidSourceEId), list = document.getElementById('ul' + this.HidSourceEId);
+    if (!hidden || !list) return;
+    var boxes = list.querySelectorAll('input[type=checkbox]'), links = list.querySelectorAll('a.iconsublist'), i;
+    var tick = function (box, on) {
+        box.checked = on;
+        var related = on ? list.querySelectorAll('input[value="' + box.getAttribute('data-parent-id') + '"]')
+            : box.getAttribute('data-has-child') == '1' ? list.querySelectorAll('input[data-parent-id="' + box.value + '"]') : [];
+        for (var j = 0; j < related.length; j++) tick(related[j], on);
+    };
+    var store = function () {
+        var ids = [];
+        for (var j = 0; j < boxes.length; j++) if (boxes[j].checked) ids.push(boxes[j].value);
+        hidden.value = ids.join(',');
+    };
+    for (i = 0; i < boxes.length; i++) {
+        boxes[i].disabled = list.hasAttribute('disabled');
+        boxes[i].addEventListener('change', function () { tick(this, this.checked); store(); });
+    }
+    for (i = 0; i < links.length; i++) links[i].addEventListener('click', function () {
+        var sub = this.parentNode.getElementsByTagName('ul')[0];
+        sub.style.display = sub.style.display == 'none' ? 'block' : 'none';
+    });
+};
+// 005 ProcessBase.RenderEditorHtml: a workflow task's planned date (its box as a jQuery object), checked as it is typed:
+// empty or a day as dd.mm.yyyy (the task's DATE_FORMAT), else the box is marked red
+function doDateValidation(box) {
+    var m = /^(\d{2})\.(\d{2})\.(\d{4})$/.exec(box.val()), day = m && new Date(m[3], m[2] - 1, m[1]);
+    box.css('border-color', box.val() == '' || (day && day.getDate() == m[1] && day.getMonth() == m[2] - 1) ? '' : 'red');
+}

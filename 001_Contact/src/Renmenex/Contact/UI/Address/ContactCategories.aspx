@@ -3,7 +3,12 @@
 <%@ Register TagPrefix="uc" TagName="ContactCategories" Src="controls/ContactCategories.ascx" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>ContactCategories</title></head>
+<head id="Head1" runat="server"><title>ContactCategories</title>
+<%-- jQuery and jQuery UI (Debian's, served at /javascript/): the calendars of a topic's validity (controls/ContactCategories) --%>
+<link rel="stylesheet" href="/javascript/jquery-ui/themes/base/all.css" />
+<script type="text/javascript" src="/javascript/jquery/jquery.min.js"></script>
+<script type="text/javascript" src="/javascript/jquery-ui/jquery-ui.min.js"></script>
+</head>
 <body>
     <form id="FormCategories" runat="server">
         <h1 id="TitleLabel" runat="server"></h1>

@@ -4,6 +4,11 @@
 <html>
 <head id="Head1" runat="server"><title>contactworkflow</title>
     <script type="text/javascript">function closecontactworkflowwindow() { window.close(); }</script>
+    <script type="text/javascript" src="../js/cu.js"></script>
+    <%-- jQuery and jQuery UI (Debian's, served at /javascript/): the workflow task forms' calendars (005 ProcessBase) --%>
+    <link rel="stylesheet" href="/javascript/jquery-ui/themes/base/all.css" />
+    <script type="text/javascript" src="/javascript/jquery/jquery.min.js"></script>
+    <script type="text/javascript" src="/javascript/jquery-ui/jquery-ui.min.js"></script>
 </head>
 <body id="Body" runat="server">
     <form id="Form1" runat="server">
