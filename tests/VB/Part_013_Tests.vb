@@ -219,7 +219,7 @@ Public Class Part_013_Tests
                             "SelectLink.aspx?obj_id=4404|openURL", "PageSearchNew.aspx?rootId=3|openMultiUpload"}
             Dim names = screen.Split("|"c), page = Html(Send(client, names(0))), scripts = page
             For Each src As Match In Regex.Matches(page, "<script [^>]*src=""([^""]+)""")
-                scripts &= Html(Send(client, src.Groups(1).Value))
+                scripts &= Html(If(src.Groups(1).Value.StartsWith("/"), client.GetAsync(src.Groups(1).Value).Result, Send(client, src.Groups(1).Value)))
             Next
             For Each name In names.Skip(1)
                 Assert.Matches("(?<!function )\b" & name & "\(", page)
