@@ -992,6 +992,12 @@ INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, in
     SELECT 6, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'L-filename';
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
     SELECT 4403, obj_prop_field_id, 0, 'logo.png' FROM OBJ_PROP_FIELD WHERE propertyname = 'L-filename';
+-- 044's forms: a form (class 54) in a placeholder loads its Template (templates/form.ascx); a drop-down question's
+-- list (CUFormField): ObjectSet, a list's id or the name of the list in each item of the list that names it in
+-- TargetDropDown, the question that follows the item chosen.
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (345, 'ObjectSet'), (346, 'TargetDropDown');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES
+    (54, 14, 1, 1), (44, 345, 1, 1), (44, 346, 1, 1);
 -- end 044
 -- 013 Renmenex.ContentUpdate.UI: the property "locked" of pages, which the workflow tasks Lock and Unlock set and
 -- clear and the locked-pages screen (LockedObjects.aspx) lists (one value for all languages).
@@ -2559,6 +2565,12 @@ INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VAL
     (19758, 14, 0, '/surveycontact.ascx');
 INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES (197590, 19759, 1, 0, 'LongText');
 INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (197590, 'Absenden');
+-- its first step's Back and Forward buttons, captioned by its fields "BackButton" and "ForwardButton" (019 surveyquestion)
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (19763, 'BackButton', 5, 'BackButton'), (19764, 'ForwardButton', 5, 'ForwardButton');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (19752, 19763, 1, 3, 2), (19752, 19764, 1, 3, 3);
+INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (197630, 19763, 1, 0, 'LongText'), (197640, 19764, 1, 0, 'LongText');
+INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (197630, 'Zurück'), (197640, 'Weiter');
 -- its title (the contact's survey overview lists the answered surveys by their caption)
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
     SELECT 19750, obj_prop_field_id, l.id, l.t FROM OBJ_PROP_FIELD, (SELECT 0 AS id, 'Umfrage' AS t UNION ALL SELECT 3, 'Survey') l

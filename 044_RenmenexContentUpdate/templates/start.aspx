@@ -26,8 +26,9 @@ function showImgPupUp(id, src) { var div = document.getElementById(id); div.inne
       </cu:CUObjectSet>
     </ul>
   </cu:CUContainer>
-  <cu:CUPlaceholder ID="main" runat="server" />
   <div id="PopDiv" style="display:none" onclick="this.style.display='none'"></div>
 </form>
+<%-- outside the page's form: a form part (templates/form.ascx) writes its own --%>
+<cu:CUPlaceholder ID="main" runat="server" />
 </body>
 </html>

@@ -19,6 +19,8 @@ Public Class Part_044_Forms_Tests
         Using client = Site.Client()
             Dim anonymous = Site.Html(client.GetAsync("SurveyPage.aspx?si=19750").Result)
             Assert.Contains("name=""ContactID"" id=""ContactID"" type=""hidden"" value=""0""", anonymous)
+            Assert.Contains("name=""ctl00$BackButton"" value=""Zurück""", anonymous)
+            Assert.Contains("name=""ctl00$ForwardButton"" value=""Weiter""", anonymous)
 
             Dim url = "SurveyPage.aspx?si=19750&ci=" & id & "&co=e4x7t2r9n1"
             Dim page = Site.Html(client.GetAsync(url).Result)
@@ -50,6 +52,57 @@ Public Class Part_044_Forms_Tests
             Assert.Equal(1, CInt(Site.Scalar("SELECT COUNT(*) FROM NL_CONTACT_CATEGORIES_TOPICS WHERE fk_contact_id = @c AND fk_categories_topics_id = 1", New SqlParameter("@c", respondent))))
             Assert.Equal(1, CInt(Site.Scalar("SELECT COUNT(*) FROM CP_CONTACT_TICKET WHERE fk_contact_id = @c AND fk_survey_id = 19750", New SqlParameter("@c", respondent))))
             Assert.Contains(IO.Directory.GetFiles(mailDir).Except(mails).Select(AddressOf IO.File.ReadAllText), Function(m) m.Contains("To: " & email))
+        End Using
+    End Sub
+
+    ''' <summary>An object under parentId, online and in German, with its property values (field id, value; field 1's
+    ''' text in LONGTEXT, where Field.Value reads it).</summary>
+    Private Shared Function NewObj(name As String, classId As Integer, parentId As Integer, ParamArray props() As Object) As Integer
+        Dim id = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, @c, @n)", New SqlParameter("@n", name), New SqlParameter("@c", classId))
+        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (@p, @o, 1, 3, @o); INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (@o, 0)",
+               New SqlParameter("@p", parentId), New SqlParameter("@o", id))
+        For i = 0 To props.Length - 2 Step 2
+            Dim valueId = NewId("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, @f, 0, @v)", New SqlParameter("@o", id),
+                                New SqlParameter("@f", CInt(props(i))), New SqlParameter("@v", If(CInt(props(i)) = 1, "LongText", CStr(props(i + 1)))))
+            If CInt(props(i)) = 1 Then Scalar("INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (@i, @v)", New SqlParameter("@i", valueId), New SqlParameter("@v", CStr(props(i + 1))))
+        Next
+        Return id
+    End Function
+
+    ''' <summary>
+    ''' A form (class 54) in a page's placeholder, shown by 044's templates/form.ascx: its drop-down "land" lists a list's
+    ''' entries and names "ort" its TargetDropDown, so it carries each entry's "orte" in landArray for DropDownChange,
+    ''' which the page defines; the page's own form ends before the form's, whose post a visitor sends to the mailer,
+    ''' which stores the choice with the form's answers.
+    ''' </summary>
+    <Fact>
+    Public Sub FormDropDownCarriesEachItemsEntriesForItsTargetAndAVisitorsPostStoresTheChoice()
+        Dim page = NewObj("formular44", 3, 2, 14, "templates/start.aspx")
+        Dim form = NewObj("anfrage", 54, NewObj("main", 4, page, 46, "1"), 14, "/templates/form.ascx")
+        Dim fields = NewObj("felder", 4, form), list = NewObj("laender", 7, form)
+        For Each land In {({"CH", "Schweiz", "Bern", "3000"}), ({"DE", "Deutschland", "Berlin", "10115"})}
+            Dim entry = NewObj(land(0), 4, list), city = NewObj("stadt", 4, NewObj("orte", 7, entry))
+            NewObj("name", 5, entry, 1, land(1)) : NewObj("code", 5, entry, 1, land(0))
+            NewObj("name", 5, city, 1, land(2)) : NewObj("plz", 5, city, 1, land(3))
+        Next
+        NewObj("Answer1", 45, NewObj("land", 44, fields, 0, "Land", 3901, "2", 345, list.ToString(), 346, "ort"), 0, "name", 1, "code")
+        Dim ort = NewObj("ort", 44, fields, 0, "Ort", 3901, "2", 345, "orte")
+        NewObj("Answer1", 45, ort, 0, "name", 1, "plz")
+        NewObj("Answer1", 45, NewObj("Email", 44, fields, 3901, "1"))
+
+        Using client = Site.Client()
+            Dim html = Site.Html(client.GetAsync("templates/start.aspx?Page_id=" & page).Result)
+            Assert.Contains("<option value=""DE"">Deutschland</option>", html)
+            Assert.Contains("onchange=""DropDownChange(landArray,this.selectedIndex,'cu" & ort & "')""", html)
+            Assert.Contains("landArray[1]['Berlin'] = '10115';", html)
+            Assert.Contains("function DropDownChange(", html)
+            Assert.True(html.IndexOf("</form>") < html.IndexOf("<form action="), "the page's form ends before the form part's")
+            Dim sender = "besucher" & Guid.NewGuid().ToString("N").Substring(0, 8) & "@example.com"
+            Dim formPart = html.Substring(html.IndexOf("<form action="))
+            Dim action = WebUtility.HtmlDecode(Regex.Match(formPart, "<form action=""([^""]+)""").Groups(1).Value)
+            Dim sent = client.PostAsync(action, New FormUrlEncodedContent(Site.Form(formPart, "land", "DE", "ort", "10115", "Email", sender, "Recipient", "formular44@example.com"))).Result
+            Assert.Equal(HttpStatusCode.OK, sent.StatusCode)
+            Assert.Matches("Land:\s+DE\s+Ort:\s+10115", CStr(Scalar("SELECT body FROM FORM_SENT_MESSAGES WHERE sender = @s", New SqlParameter("@s", sender))))
         End Using
     End Sub
 End Class
