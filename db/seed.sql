@@ -986,6 +986,28 @@ INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, langua
 INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (4493, 'Neuer Teaser'), (4494, 'New teaser');
 INSERT INTO OBJ_USER (user_id, obj_id, mode) VALUES (1, 4493, 2), (1, 4494, 2), (1, 4495, 2);
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('ContainerLibraryId', '4493'), ('CUPartLibraryId', '4493');
+-- The library's form part "formular" (4496, class 54, template /templates/form.ascx: 044's CUForm over it, posting to its
+-- action, by default 013's mailer) with its container "fields" (4497), whose fields (questions, class 44) the page editor
+-- adds: the form's mail settings and button text (the editor's Sender, Recipient, Subject, ButtonLabelling), its
+-- check messages (005 Form.ErrorMessage's ScriptMessage: Header, and general for every field), a field's checks
+-- (Validate) and a captcha's error page (its answer's Rows).
+INSERT INTO OBJ_PROP_FIELD (propertyname) VALUES ('Recipient'), ('ButtonLabelling'), ('ScriptMessage'), ('Validate');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
+    SELECT 54, obj_prop_field_id, CASE WHEN propertyname IN ('Subject', 'ButtonLabelling', 'ScriptMessage') THEN 0 ELSE 1 END, 1
+    FROM OBJ_PROP_FIELD WHERE propertyname IN ('Template', 'Sender', 'Recipient', 'Subject', 'ButtonLabelling', 'ScriptMessage')
+    UNION ALL SELECT 44, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'Validate'
+    UNION ALL SELECT 45, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'Rows';
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (4496, 'formular', 54, 'Formular'), (4497, 'fields', 4, 'Felder');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (4493, 4496, 1, 3, 2), (4496, 4497, 1, 3, 1);
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (4496, 0), (4496, 3), (4497, 0), (4497, 3);
+INSERT INTO OBJ_USER (user_id, obj_id, mode) VALUES (1, 4496, 2), (1, 4497, 2);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (4496, 0, 0, 'Formular'), (4496, 0, 3, 'Form'), (4497, 0, 0, 'Felder'), (4497, 0, 3, 'Fields'), (4496, 14, 0, '/templates/form.ascx');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
+    SELECT 4496, f.obj_prop_field_id, v.l, v.t FROM OBJ_PROP_FIELD f INNER JOIN (
+        SELECT 'ButtonLabelling' AS p, 0 AS l, 'Senden' AS t UNION ALL SELECT 'ButtonLabelling', 3, 'Send'
+        UNION ALL SELECT 'ScriptMessage', 0, 'Header#Bitte prüfen Sie Ihre Angaben.;general#Bitte füllen Sie dieses Feld richtig aus.'
+        UNION ALL SELECT 'ScriptMessage', 3, 'Header#Please check your entries.;general#Please fill in this field correctly.') v ON v.p = f.propertyname;
 -- the logo's enlarged picture (CUImage with Popup: its AlternativeSrc, the image's L-filename), the picture itself
 INSERT INTO OBJ_PROP_FIELD (propertyname) VALUES ('L-filename');
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)

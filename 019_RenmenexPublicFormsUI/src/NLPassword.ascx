@@ -26,6 +26,7 @@
   <asp:Label ID="CaptchaLabel" runat="server"></asp:Label>
   <asp:Literal ID="lblCaptcha" runat="server"></asp:Literal>
   <asp:RequiredFieldValidator ID="rfvCaptcha" runat="server" ControlToValidate="txbCaptcha" Enabled="false" Display="Dynamic"></asp:RequiredFieldValidator>
+  <img src="captcha.aspx" alt="" />
   <asp:TextBox ID="txbCaptcha" runat="server"></asp:TextBox>
 </div>
 <asp:Button ID="butSave" runat="server" OnClick="butSave_Click"></asp:Button>

@@ -10,6 +10,7 @@
     <asp:Label ID="CaptchaLabel" runat="server"></asp:Label>
     <asp:Literal ID="lblCaptcha" runat="server"></asp:Literal>
     <asp:RequiredFieldValidator ID="rfvCaptcha" runat="server" ControlToValidate="txbCaptcha" Display="Dynamic"></asp:RequiredFieldValidator>
+    <img src="captcha.aspx" alt="" />
     <asp:TextBox ID="txbCaptcha" runat="server"></asp:TextBox>
   </div>
 </fieldset>

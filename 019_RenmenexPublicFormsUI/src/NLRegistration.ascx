@@ -411,6 +411,7 @@
   <asp:Label ID="CaptchaLabel" runat="server"></asp:Label>
   <asp:Literal ID="lblCaptcha" runat="server"></asp:Literal>
   <asp:RequiredFieldValidator ID="rfvCaptcha" runat="server" ControlToValidate="txbCaptcha" Enabled="false" Display="Dynamic"></asp:RequiredFieldValidator>
+  <img src="captcha.aspx" alt="" />
   <asp:TextBox ID="txbCaptcha" runat="server"></asp:TextBox>
 </div>
 </pf:OrderedChildren>
@@ -449,12 +450,16 @@ function checkedChange(cb, catTopicId) { var topic = document.getElementById('ca
   <asp:Button ID="butSave2" runat="server" Visible="false" OnClick="butSave_Click"></asp:Button>
   <asp:Button ID="butReset" runat="server" Visible="false"></asp:Button>
 </div>
-<div id="rowCountryConfirm" runat="server" Visible="false">
+<%-- the topic's confirmation (form's label container nl_categories_B_<form>, CountryConfirmCatId): CountryConfirmScript
+     shows it while that topic is ticked --%>
+<div id="CountryConfirm" style="display:none">
+<div id="rowCountryConfirm" runat="server">
   <input id="chkCountryConfirm" runat="server" type="checkbox" />
   <asp:Label ID="CountryConfirmLabel" runat="server"></asp:Label>
   <asp:Literal ID="lblCountryConfirm" runat="server"></asp:Literal>
-  <asp:CustomValidator ID="CountryConfirmValidation" runat="server" Enabled="false" Display="Dynamic"></asp:CustomValidator>
+  <asp:CustomValidator ID="CountryConfirmValidation" runat="server" Display="Dynamic" OnServerValidate="CountryConfirm_ServerValidate"></asp:CustomValidator>
   <asp:Literal ID="CountryConfirmScript" runat="server"></asp:Literal>
+</div>
 </div>
 <div id="titleSaveSuccessReset" runat="server" Visible="false">
   <asp:Literal ID="litSaveSuccessReset" runat="server"></asp:Literal>

@@ -5,6 +5,9 @@
 <html>
 <head id="head" runat="server">
 <link id="FormStyle" runat="server" rel="stylesheet" type="text/css" />
+<%-- jQuery (Debian's, served at /javascript/), which NLRegistration's scripts use (its topic confirmation, its
+     e-mail search) --%>
+<script type="text/javascript" src="/javascript/jquery/jquery.min.js"></script>
 </head>
 <body>
 <asp:Literal ID="IpRestricted" runat="server" Visible="false"></asp:Literal>

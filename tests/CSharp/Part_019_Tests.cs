@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Configuration;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Net;
@@ -214,13 +215,17 @@ namespace Tests
         static int Label(string name, int classId, int parent, params string[] fieldValues)
         {
             int id = Site.NewObj(name, classId, parent, 3);
-            for (int i = 0; i < fieldValues.Length; i += 2)
-            {
-                int value = Site.NewId("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 1, 0, 'LongText')",
-                    "@o", Site.NewObj(fieldValues[i], 5, id, 3));
-                Site.Scalar("INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (@v, @t)", "@v", value, "@t", fieldValues[i + 1]);
-            }
+            for (int i = 0; i < fieldValues.Length; i += 2) Field(id, fieldValues[i], fieldValues[i + 1]);
             return id;
+        }
+
+        // a field of a label object, its text in language 0; returns its id
+        static int Field(int label, string name, string text)
+        {
+            int field = Site.NewObj(name, 5, label, 3);
+            int value = Site.NewId("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 1, 0, 'LongText')", "@o", field);
+            Site.Scalar("INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (@v, @t)", "@v", value, "@t", text);
+            return field;
         }
 
         static int MailCount(string to)
@@ -260,6 +265,91 @@ namespace Tests
                 Assert.Equal(1, MailCount(seminars));
             }
             finally { Site.Scalar("DELETE FROM OBJ WHERE obj_id = @o", "@o", notification); }
+        }
+
+        // the code that captcha.aspx drew: each character in its cell of 21 pixels from x 6 (monospace, bold, 20), read as the
+        // candidate whose dark pixels, drawn the same way, differ least from the image's in that cell
+        static string ReadCaptcha(byte[] png)
+        {
+            using (var image = new Bitmap(new MemoryStream(png)))
+            using (var font = new Font(FontFamily.GenericMonospace, 20, FontStyle.Bold))
+            {
+                string code = "";
+                for (int x0 = 6; x0 + 21 <= image.Width; x0 += 21)
+                    code += "ABCDEFGHJKLMNPQRSTUVWXYZ23456789".OrderBy(c =>
+                    {
+                        using (var glyph = new Bitmap(image.Width, image.Height))
+                        using (var g = Graphics.FromImage(glyph))
+                        {
+                            g.Clear(Color.WhiteSmoke);
+                            g.DrawString(c.ToString(), font, Brushes.DarkSlateGray, x0, 4);
+                            int diff = 0;
+                            for (int x = x0; x < x0 + 21; x++)
+                                for (int y = 0; y < image.Height; y++)
+                                    if ((glyph.GetPixel(x, y).GetBrightness() < 0.4f) != (image.GetPixel(x, y).GetBrightness() < 0.4f)) diff++;
+                            return diff;
+                        }
+                    }).First();
+                return code;
+            }
+        }
+
+        [Fact]
+        public void RegistrationWithACaptchaIsStoredWithTheCodeOfItsImageOnly()
+        {
+            // form 1 asks for a captcha (nl_registration_B_1, 19004: Captcha 1): its row shows captcha.aspx, which keeps the
+            // code it draws in the session
+            int captcha = Field(19004, "Captcha", "1");
+            string email = Unique("captcha");
+            try
+            {
+                using (var client = Site.Client())
+                {
+                    Func<string> image = () =>
+                    {
+                        var png = client.GetAsync("captcha.aspx").Result;
+                        Assert.Equal("image/png", png.Content.Headers.ContentType.MediaType);
+                        return ReadCaptcha(png.Content.ReadAsByteArrayAsync().Result);
+                    };
+                    Func<string, HttpResponseMessage> register = code => Postback(client, "nlreg.aspx?fi=1", Reg + "txbFirstName", "Cora",
+                        Reg + "txbSurName", "Tester", Reg + "txbEmail", email, "CatTopicID", "1", Reg + "txbCaptcha", code, Reg + "butSave", "Speichern");
+                    Assert.Contains("<img src=\"captcha.aspx\"", Site.Html(client.GetAsync("nlreg.aspx?fi=1").Result));
+                    string refused = Site.Html(register(image() + "X"));
+                    Assert.Contains("id=\"NLRegistration1_rfvCaptcha\" class=\"validation\" style=\"color:Red;\">", refused);
+                    Assert.Null(Scalar("SELECT contact_id FROM NL_CONTACT WHERE email = @value", email));
+                    Assert.Equal(HttpStatusCode.Found, register(image()).StatusCode);
+                }
+                Assert.Equal("Cora", Scalar("SELECT firstname FROM NL_CONTACT WHERE email = @value", email));
+            }
+            finally { Site.Scalar("DELETE FROM OBJ WHERE obj_id = @o", "@o", captcha); }
+        }
+
+        [Fact]
+        public void TopicWithAConfirmationIsStoredOnlyWhenItIsConfirmed()
+        {
+            // form 1's topic 3 asks for a confirmation (nl_categories_B_1, 19619: CountryConfirmCatId), whose row the page's
+            // script shows while the topic is ticked
+            int[] fields = { Field(19619, "CountryConfirmCatId", "3"), Field(19619, "CountryConfirmErrorMessage", "Bitte bestätigen") };
+            string email = Unique("confirm");
+            try
+            {
+                using (var client = Site.Client())
+                {
+                    Func<string[], HttpResponseMessage> register = confirm => Postback(client, "nlreg.aspx?fi=1", new[] { Reg + "txbFirstName", "Lea",
+                        Reg + "txbSurName", "Tester", Reg + "txbEmail", email, "CatTopicID", "3", Reg + "butSave", "Speichern" }.Concat(confirm).ToArray());
+                    string page = Site.Html(client.GetAsync("nlreg.aspx?fi=1").Result);
+                    Assert.Contains("<div id=\"CountryConfirm\" style=\"display:none\">", page);
+                    Assert.Contains("if ($('#cat3').is(':checked')) {", page);
+                    string refused = Site.Html(register(new string[0]));
+                    Assert.Contains("class=\"ErrorLine CountryConfirm\"", refused);
+                    Assert.Contains("Bitte bestätigen</span>", refused);
+                    Assert.Null(Scalar("SELECT contact_id FROM NL_CONTACT WHERE email = @value", email));
+                    Assert.Equal(HttpStatusCode.Found, register(new[] { Reg + "chkCountryConfirm", "on" }).StatusCode);
+                }
+                Assert.Equal(1, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM NL_CONTACT_CATEGORIES_TOPICS t INNER JOIN NL_CONTACT c ON c.contact_id = t.fk_contact_id " +
+                    "WHERE c.email = @value AND t.fk_categories_topics_id = 3 AND t.checked = 1", email)));
+            }
+            finally { foreach (int field in fields) Site.Scalar("DELETE FROM OBJ WHERE obj_id = @o", "@o", field); }
         }
 
         [Fact]

@@ -52,4 +52,50 @@ Public Class Part_044_Forms_Tests
             Assert.Contains(IO.Directory.GetFiles(mailDir).Except(mails).Select(AddressOf IO.File.ReadAllText), Function(m) m.Contains("To: " & email))
         End Using
     End Sub
+
+    ''' <summary>A form part (044's form.ascx: CUForm over 005's Form): the library's "formular" added to the start page's
+    ''' placeholder (AddPart.aspx), its fields made in the page editor (a mandatory text box, a captcha) with its mail
+    ''' settings. The start page loads jQuery and jQuery UI once each and shows the form with its checks before it posts
+    ''' (formTest on submit, the mandatory field's check) and its captcha's image beside the page (templates/captcha.aspx);
+    ''' a visitor's post to its action, the mailer, sends the form's mail.</summary>
+    <Fact>
+    Public Sub Form_part_made_in_the_back_end_shows_its_checks_and_captcha_and_sends_its_mail()
+        Dim client = Admin(), url = "AddPart.aspx?lang=0&page_id=3&container=4411&WebID=2"
+        Assert.Equal(HttpStatusCode.Redirect, Send(client, url, Form(Html(Send(client, url)), "objNew", "4411,4496,9,-2", "btnSave", "x")).StatusCode)
+        Dim part = CInt(Scalar("SELECT MAX(r.child_obj_id) FROM OBJ_RELATIONS r JOIN OBJ o ON o.obj_id = r.child_obj_id WHERE r.parent_obj_id = 4411 AND o.objname = 'formular'"))
+        Try
+            Dim fields = CInt(Scalar("SELECT child_obj_id FROM OBJ_RELATIONS WHERE parent_obj_id = @p", New SqlParameter("@p", part))).ToString()
+            Dim editor = "page.aspx?page_id=3&parent_id=2&WebID=2&Lang=0&Path=3-4411-" & part & "-" & fields
+            Dim page = Html(Send(client, editor))
+            For i = 1 To 2
+                page = Html(Send(client, editor, Form(page, "Event", "AddQuestion", "ActiveContainer", fields)))
+            Next
+            Dim ids = (From m As Match In Regex.Matches(page, "name=""CT" & fields & "QId(\d+)QuestionType""") Select m.Groups(1).Value).ToArray()
+            Dim box = Function(q As Integer) "CT" & fields & "QId" & ids(q)
+            Dim subject = "Formular" & Guid.NewGuid().ToString("N").Substring(0, 6)
+            For Each active In {0, 1}
+                page = Html(Send(client, editor, Form(page, "Event", "Save", "ActiveContainer", fields, "SaveContainerId", fields, "ActiveQuestion", ids(active),
+                    box(0), "Name", box(0) & "QuestionType", "1", box(1), "Code", box(1) & "QuestionType", "7", box(active) & "Name", If(active = 0, "Name", "Code"),
+                    box(0) & "ValidateTextBox", "RequiredTextbox", box(0) & "Validate", "EmptyText", "FormSenderBox", "web@example.com",
+                    "FormRecipientBox", "empfang@example.com", "FormSubjectBox", subject)))
+            Next
+
+            Dim start = Html(Site.Client().GetAsync("templates/start.aspx?Page_id=3").Result)
+            Assert.Single(Regex.Matches(start, "src=""/javascript/jquery/jquery.min.js""").Cast(Of Match)())
+            Assert.Single(Regex.Matches(start, "src=""/javascript/jquery-ui/jquery-ui.min.js""").Cast(Of Match)())
+            Assert.Contains("form.onsubmit = function () { return formTest(); };", start)
+            Assert.Contains("function CheckValidateEmptyquestion1(){", start)
+            Dim image = Site.Client().GetAsync("templates/" & Regex.Match(start, "data-src=""(captcha\.aspx\?[^""]*)"" class=""imgCaptcha""").Groups(1).Value & "&uk=1").Result
+            Assert.Equal("image/png", image.Content.Headers.ContentType.MediaType)
+
+            Dim action = WebUtility.HtmlDecode(Regex.Match(start, "<form action=""([^""]+)"" method=""post"" id=""form_" & part & """").Groups(1).Value)
+            Dim sent = Site.Client().PostAsync(action, New FormUrlEncodedContent(New Dictionary(Of String, String) From {{"question1", "Hans"}, {"question2", "K7P2Q"}})).Result
+            Assert.Equal(HttpStatusCode.OK, sent.StatusCode)
+            Assert.Contains(IO.Directory.GetFiles(IO.Path.Combine(Environment.GetEnvironmentVariable("CU_RUN"), "mail")),
+                            Function(f) IO.File.ReadAllText(f).Contains("Subject: " & subject) AndAlso IO.File.ReadAllText(f).Contains("Hans"))
+        Finally
+            Scalar("DELETE FROM OBJ_RELATIONS WHERE parent_obj_id = 4411 AND child_obj_id = @p", New SqlParameter("@p", part))
+        End Try
+    End Sub
 End Class
+

@@ -1,0 +1,1 @@
+<%@ Page AutoEventWireup="false" EnableViewState="false" Inherits="Renmenex.ContentUpdate.Captcha" %>
