@@ -87,31 +87,29 @@ Public Class Part_013_Pages_Tests
         End Try
     End Sub
 
-    ''' <summary>A newsletter's Copy (the administrator may, seeded) copies a newsletter of an outbox's folder into the
-    ''' outbox (udfn_CU_GetOutbox), under the name given, else under its own; one in no outbox is not copied.</summary>
+    ''' <summary>A newsletter's Copy (the administrator may, seeded) copies the seeded template "Vorlage" (19902) of the
+    ''' seeded outbox's (19900) template folder (19901) into the outbox (udfn_CU_GetOutbox), under the name given, else under
+    ''' its own, and the copy opens in the editor; the seeded newsletter 1361, in a delivery (1360) and no outbox, is not copied.</summary>
     <Fact>
     Public Sub Page_editor_copies_a_newsletter_into_its_outbox_under_the_name_given_or_its_own()
         Dim client = Admin()
-        Dim folder = Function(cls As Integer) NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('ordner013', @c, 'Ordner013')", New SqlParameter("@c", cls))
-        Dim outbox = folder(22), templates = folder(2), other = folder(2)
-        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (@a, @f, 1, 1, 1)", New SqlParameter("@a", outbox), New SqlParameter("@f", templates))
         Dim url = Function(parent As Integer, id As Integer) "page.aspx?parent_id=" & parent & "&page_id=" & id & "&WebID=2&Lang=0"
         Dim copy = Function(name As String) CInt(Scalar("SELECT COALESCE(MAX(o.obj_id), 0) FROM OBJ_RELATIONS r JOIN OBJ o ON o.obj_id = r.child_obj_id " &
-                                                        "WHERE r.parent_obj_id = @a AND o.obj_class_id = 23 AND o.objname = @n", New SqlParameter("@a", outbox), New SqlParameter("@n", name)))
-        Dim template = NewNewsletter(templates, "vorlage013")
-        Dim editor = Html(Send(client, url(templates, template)))
+                                                        "WHERE r.parent_obj_id = 19900 AND o.obj_class_id = 23 AND o.objname = @n", New SqlParameter("@n", name)))
+        Dim editor = Html(Send(client, url(19901, 19902)))
         Assert.Contains("id=""CopyNewsletter"" onclick=""showCopyNewsletters();""", editor)
         Assert.Contains("function showCopyNewsletters() { document.getElementById(backendValue.pnlCopyNewsletter).style.display = ''; }", editor)
         Assert.Contains("<div id=""pnlCopyNewsletter"" style=""display:none"">", editor)
 
-        Html(Send(client, url(templates, template), Form(editor, "txtCopyNewsletterName", "Kopie 013", "btnMakeCopyNewsletter", "x")))
-        Assert.Equal("Kopie 013", Caption(copy("Kopie013")))
-        Html(Send(client, url(templates, template), Form(editor, "txtCopyNewsletterName", "", "btnMakeCopyNewsletter", "x")))
-        Assert.Equal("vorlage013", Caption(copy("vorlage013")))
+        Html(Send(client, url(19901, 19902), Form(editor, "txtCopyNewsletterName", "Kopie 013", "btnMakeCopyNewsletter", "x")))
+        Dim named = copy("Kopie013")
+        Assert.Equal("Kopie 013", Caption(named))
+        Html(Send(client, url(19901, 19902), Form(editor, "txtCopyNewsletterName", "", "btnMakeCopyNewsletter", "x")))
+        Assert.Equal("Vorlage", Caption(copy("Vorlage")))
+        Assert.Contains("id=""CopyNewsletter""", Html(Send(client, url(19900, named))))
 
-        Dim loose = NewNewsletter(other, "ohneabsender013")
-        Html(Send(client, url(other, loose), Form(Html(Send(client, url(other, loose))), "btnMakeCopyNewsletter", "x")))
-        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM OBJ WHERE objname = 'ohneabsender013'")))
+        Html(Send(client, url(1360, 1361), Form(Html(Send(client, url(1360, 1361))), "btnMakeCopyNewsletter", "x")))
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM OBJ WHERE objname = 'Newsletter1'")))
     End Sub
 
     <Fact>
