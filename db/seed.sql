@@ -2932,6 +2932,16 @@ INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) 
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
     SELECT 2711, obj_prop_field_id, 0, '1' FROM OBJ_PROP_FIELD WHERE propertyname IN ('DisplayList', 'AllowPositionSetting')
     UNION ALL SELECT 2711, 0, 0, 'Produktliste';
+-- the container's product category element (class 72): the page editor shows it as the button (its caption) that opens
+-- product_categories.aspx for the container under its ButtonReference (1), the tree from its StartingCategoryId (none: the
+-- top); the container shows the categories chosen there (PROD_Base_Object_Category above)
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (143, 'StartingCategoryId'), (144, 'ButtonReference');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (72, 143, 1, 1), (72, 144, 1, 1);
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (19940, 'kategorien', 72, 'Kategorien');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2702, 19940, 1, 3, 4);
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (19940, 0), (19940, 3);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (19940, 0, 0, 'Kategorien'), (19940, 0, 3, 'Categories'), (19940, 144, 0, '1');
 -- end 027
 -- 023 Renmenex.ProductAdmin: the UILabelling texts (German 0, English 3) of the product admin screens.
 INSERT INTO UILabelling (label_key, fk_language_id, label_value) VALUES

@@ -46,23 +46,21 @@ Public Class Part_039_Tests
         Assert.Equal(feed, editor.GetRSSObjID(withFeed))
         Assert.Equal(0, editor.GetRSSObjID(withDeletedFeed))
 
-        ' in the page editor the part's RSSFeed button and a product category element's button (language 0) call the
-        ' editor's functions, which open RSSAdmin for the feed (its list's entry fields) and product_categories for the part
-        Dim category As Integer
+        ' in the page editor the part's RSSFeed button and the seeded product category element's button (part 2702 of page
+        ' 2701, button 1, language 0) call the editor's functions, which open RSSAdmin for the feed (its list's entry fields)
+        ' and product_categories for the part, its seeded categories 3 and 4 ticked
         Using cn As New SqlConnection(Site.Dsn)
             cn.Open()
-            category = NewObj(cn, 72, withFeed, 1)
             NewObj(cn, 5, NewObj(cn, 4, NewObj(cn, 7, feed, 1), 1), 1)
         End Using
-        Scalar("INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (@o, 0); UPDATE OBJ_RELATIONS SET position = 9 WHERE child_obj_id = @o", New SqlParameter("@o", category))
         Dim client = Admin()
         Dim page = Html(Send(client, "page.aspx?page_id=3&parent_id=2&WebID=2&Lang=0&Path=3-" & withFeed))
         Assert.Contains("RSSFeedWindow(" & feed & ",0,2)", page)
-        Assert.Contains("ProductCategoryWindow(" & withFeed & ",0,1, 0)", page)
+        Assert.Matches("id=""btnProductCategories1""[^>]*onclick=""ProductCategoryWindow\(2702,0,1, 0\)""", Html(Send(client, "page.aspx?page_id=2701")))
         Assert.Contains("function RSSFeedWindow(rssObjId, lang, webId) { window.open('RSSAdmin.aspx?rss_id=' + rssObjId + '&lang=' + lang + '&WebID=' + webId", page)
         Assert.Contains("function ProductCategoryWindow(containerId, lang, buttonNr, startingCategoryId) { window.open('product_categories.aspx?obj_id=' + containerId + '&lang=' + lang + '&button=' + buttonNr + '&category=' + startingCategoryId", page)
         Assert.Contains("<option value=""t039"">", Html(Send(client, "RSSAdmin.aspx?rss_id=" & feed & "&lang=0&WebID=2")))
-        Assert.Contains("name='SelectedCategories'", Html(Send(client, "product_categories.aspx?obj_id=" & withFeed & "&lang=0&button=1&category=0")))
+        Assert.Matches("value='3'[^>]*checked='checked'[\s\S]*value='4'[^>]*checked='checked'", Html(Send(client, "product_categories.aspx?obj_id=2702&lang=0&button=1&category=0")))
     End Sub
 
     ''' <summary>With the CU setting ObjectLastUserProfilInfo (made on the settings page), the page editor's "last edited
