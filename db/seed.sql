@@ -1305,6 +1305,25 @@ INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lan
     SELECT 40, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('Link', 'Copyright', 'Author', 'ImageURL',
         'Filename', 'Template', 'ItemTitle', 'ItemLink', 'ItemDate', 'ItemAuthor', 'ItemCategory', 'ItemDescription',
         'ItemOutputCategory');
+-- A feed (19921, class 40) in the part "feed" (19920) of the page "about" (4414): the part's RSSFeed button opens
+-- RSSAdmin.aspx for it, which offers the fields of its first list's (19922) first entry; RSS.aspx?Page_id=19921 writes
+-- the list's entries (19923, 19924, each with a field "title"), linked to the feed's Link.
+INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
+    (19920, 'feed', 4, 'Feed'), (19921, 'rss', 40, 'Neuigkeiten'), (19922, 'entries', 7, 'Einträge'),
+    (19923, 'entry1', 4, 'Eintrag 1'), (19924, 'entry2', 4, 'Eintrag 2'), (19925, 'title', 5, 'Titel'), (19926, 'title', 5, 'Titel');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
+    (4414, 19920, 1, 3, 1), (19920, 19921, 1, 3, 1), (19921, 19922, 1, 3, 1), (19922, 19923, 1, 3, 1), (19922, 19924, 1, 3, 2),
+    (19923, 19925, 1, 3, 1), (19924, 19926, 1, 3, 1);
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id)
+    SELECT o.obj_id, l.id FROM OBJ o, (SELECT 0 AS id UNION ALL SELECT 3) l WHERE o.obj_id BETWEEN 19920 AND 19926;
+INSERT INTO OBJ_USER (user_id, obj_id, mode) SELECT 1, obj_id, 2 FROM OBJ WHERE obj_id BETWEEN 19920 AND 19926;
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (19920, 0, 0, 'Feed'), (19920, 0, 3, 'Feed'), (19921, 0, 0, 'Neuigkeiten'), (19921, 0, 3, 'News'),
+    (19925, 0, 0, 'Titel'), (19925, 0, 3, 'Title'), (19926, 0, 0, 'Titel'), (19926, 0, 3, 'Title'), (19921, 33, 0, 'http://www.example.com/');
+INSERT INTO OBJ_PROP_VALUE (obj_prop_value_id, obj_id, obj_prop_field_id, language_id, [value]) VALUES
+    (19921, 19925, 1, 0, 'LongText'), (19922, 19925, 1, 3, 'LongText'), (19923, 19926, 1, 0, 'LongText'), (19924, 19926, 1, 3, 'LongText');
+INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES
+    (19921, 'Neuer Katalog'), (19922, 'New catalogue'), (19923, 'Tag der offenen Tür'), (19924, 'Open day');
 -- the texts of the user, group, newsletter, RSS and XML screens (German 0, English 3).
 INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUES
     ('AccessRightLabel', 0, 'Zugriffsrechte'), ('AccessRightLabel', 3, 'Access rights'),

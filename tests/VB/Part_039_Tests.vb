@@ -32,12 +32,10 @@ Public Class Part_039_Tests
 
     <Fact>
     Public Sub RssButtonTakesTheContainersFeedNotADeletedOneAndOpensItsDialog()
-        Dim withFeed, feed, withDeletedFeed As Integer
+        ' the seeded part "feed" (19920) of the page "about" (4414) holds the feed 19921 (db/seed.sql)
+        Dim withFeed = 19920, feed = 19921, withDeletedFeed As Integer
         Using cn As New SqlConnection(Site.Dsn)
             cn.Open()
-            withFeed = NewObj(cn, 4, 3, 1)
-            NewObj(cn, 5, withFeed, 1)
-            feed = NewObj(cn, 40, withFeed, 1)
             withDeletedFeed = NewObj(cn, 4, 3, 1)
             NewObj(cn, 40, withDeletedFeed, 9)
         End Using
@@ -52,16 +50,15 @@ Public Class Part_039_Tests
         Using cn As New SqlConnection(Site.Dsn)
             cn.Open()
             category = NewObj(cn, 72, withFeed, 1)
-            NewObj(cn, 5, NewObj(cn, 4, NewObj(cn, 7, feed, 1), 1), 1)
         End Using
         Scalar("INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (@o, 0); UPDATE OBJ_RELATIONS SET position = 9 WHERE child_obj_id = @o", New SqlParameter("@o", category))
         Dim client = Admin()
-        Dim page = Html(Send(client, "page.aspx?page_id=3&parent_id=2&WebID=2&Lang=0&Path=3-" & withFeed))
+        Dim page = Html(Send(client, "page.aspx?page_id=4414&parent_id=2&WebID=2&Lang=0&Path=4414-" & withFeed))
         Assert.Contains("RSSFeedWindow(" & feed & ",0,2)", page)
         Assert.Contains("ProductCategoryWindow(" & withFeed & ",0,1, 0)", page)
         Assert.Contains("function RSSFeedWindow(rssObjId, lang, webId) { window.open('RSSAdmin.aspx?rss_id=' + rssObjId + '&lang=' + lang + '&WebID=' + webId", page)
         Assert.Contains("function ProductCategoryWindow(containerId, lang, buttonNr, startingCategoryId) { window.open('product_categories.aspx?obj_id=' + containerId + '&lang=' + lang + '&button=' + buttonNr + '&category=' + startingCategoryId", page)
-        Assert.Contains("<option value=""t039"">", Html(Send(client, "RSSAdmin.aspx?rss_id=" & feed & "&lang=0&WebID=2")))
+        Assert.Contains("<option value=""title"">", Html(Send(client, "RSSAdmin.aspx?rss_id=" & feed & "&lang=0&WebID=2")))
         Assert.Contains("name='SelectedCategories'", Html(Send(client, "product_categories.aspx?obj_id=" & withFeed & "&lang=0&button=1&category=0")))
     End Sub
 
