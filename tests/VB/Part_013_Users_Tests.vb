@@ -31,12 +31,6 @@ Public Class Part_013_Users_Tests
         Return id
     End Function
 
-    ''' <summary>A text field's value (property 1, its text in LONGTEXT) in language 0.</summary>
-    Private Shared Sub SetValue(fieldId As Integer, value As String)
-        Dim pv = NewId("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 1, 0, @v)", P("@o", fieldId), P("@v", value))
-        Scalar("INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (@i, @v)", P("@i", pv), P("@v", value))
-    End Sub
-
     ''' <summary>The postback of the link that the pattern's first group finds.</summary>
     Private Shared Function PostBack(page As String, pattern As String) As Dictionary(Of String, String)
         Return Form(page, "__EVENTTARGET", Regex.Match(page, pattern).Groups(1).Value)
@@ -140,18 +134,17 @@ Public Class Part_013_Users_Tests
     <Fact>
     Public Sub RSSAdmin_sets_up_a_feed_that_RSS_writes_as_XML()
         Dim client = Admin()
-        Dim rssId = NewObj(2, 40, "rss015")
-        SetValue(NewObj(NewObj(NewObj(rssId, 7, "news"), 4, "item1"), 5, "title"), "Erste Meldung")
+        Dim rssId = 19921 ' the seeded feed, with its list's two entries (db/seed.sql)
         Dim url = "RSSAdmin.aspx?rss_id=" & rssId & "&WebID=2&lang=0"
         Dim page = Html(Send(client, url))
         Assert.Contains("<option value=""title"">", page)
-        Html(Send(client, url, Form(page, "CaptionTextBox", "Feed015", "DescriptionTextBox", "Neues", "LinkTextBox", "http://127.0.0.1/news", "ItemTitleDropDown", "title", "SaveButton", "x")))
+        Html(Send(client, url, Form(page, "CaptionTextBox", "Feed015", "DescriptionTextBox", "Neues", "ItemTitleDropDown", "title", "SaveButton", "x")))
 
         Dim feed As New Xml.XmlDocument
         feed.LoadXml(Html(Send(client, "RSS.aspx?Page_id=" & rssId & "&Lang=0")).TrimStart(ChrW(&HFEFF)))
         Assert.Equal("Feed015", feed.SelectSingleNode("/rss/channel/title").InnerText)
         Assert.Equal("Neues", feed.SelectSingleNode("/rss/channel/description").InnerText)
-        Assert.Equal("Erste Meldung", feed.SelectSingleNode("/rss/channel/item/title").InnerText)
+        Assert.Equal({"Neuer Katalog", "Tag der offenen Tür"}, feed.SelectNodes("/rss/channel/item/title").Cast(Of Xml.XmlNode)().Select(Function(n) n.InnerText))
         Assert.Equal("", Html(Send(client, "RSS.aspx")))
     End Sub
 
