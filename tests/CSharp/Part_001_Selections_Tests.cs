@@ -36,15 +36,22 @@ namespace Tests
             string name = Unique("Sel");
             using (var client = Admin())
             {
-                // a selection basis offering the first address field (Vorname) and the topic Produkte (1|1); a blank name is refused
-                Part_001_Tests.CallsAreDefined(client, NewDefinition, Html(client.GetAsync(NewDefinition).Result));
+                // a selection basis offering the first address field (Vorname), the topic Produkte (1|1) and the seeded outbox
+                // Postausgang's (19900) template Vorlage (19902, in its folder Vorlagen); a blank name is refused
+                string basis = Html(client.GetAsync(NewDefinition).Result), template = Regex.Match(basis, "name=\"([^\"]+)\"[^>]*value=\"19900\\|19902\"[^>]*> <span[^>]*>Vorlage<").Groups[1].Value;
+                Part_001_Tests.CallsAreDefined(client, NewDefinition, basis);
                 Assert.Equal(HttpStatusCode.OK, PostBack(client, NewDefinition, "AddressControl1$txtDefinitionName", " ", "AddressControl1$btnSave", "x").StatusCode);
-                var saved = PostBack(client, NewDefinition, "AddressControl1$txtDefinitionName", name, "AddressControl1$chkStatus", "on",
+                var saved = PostBack(client, NewDefinition, "AddressControl1$txtDefinitionName", name, "AddressControl1$chkStatus", "on", template, "19900|19902",
                     "AddressControl1$repAddressField$ctl00$chkField", "on", "AddressControl1$repCategories$ctl01$chkId", "on", "AddressControl1$btnSave", "x");
                 Assert.Equal(HttpStatusCode.Found, saved.StatusCode);
                 int definition = Convert.ToInt32(Scalar("SELECT fk_nl_selection_definition_id FROM NL_SELECTION_DEFINITION_NAME WHERE definition_name = @n", "@n", name));
-                Assert.Equal(2L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM NL_SELECTION_DEFINITION_DETAIL WHERE fk_nl_selection_definition_id = @d AND status = 1 " +
-                    "AND (selectionfield_type = 1 AND fk_CUB_sys_ConditionField_id = 1 OR selectionfield_type = 2 AND fk_categories_topics_id = 1)", "@d", definition)));
+                Assert.Equal(3L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM NL_SELECTION_DEFINITION_DETAIL WHERE fk_nl_selection_definition_id = @d AND status = 1 " +
+                    "AND (selectionfield_type = 1 AND fk_CUB_sys_ConditionField_id = 1 OR selectionfield_type = 2 AND fk_categories_topics_id = 1 " +
+                    "OR selectionfield_type = 3 AND fk_newsletterTemplate_id = 19902)", "@d", definition)));
+                // reopened, the template and its outbox (all its templates) are ticked
+                basis = Html(client.GetAsync(Address + "SelectionFieldDefinition.aspx?Lang=0&isAdminMode=0&definitionID=" + definition).Result);
+                Assert.Matches("value=\"19900\\|0\" checked=\"checked\"[^>]*> <span[^>]*>Postausgang<", basis);
+                Assert.Matches("value=\"19900\\|19902\" checked=\"checked\"[^>]*> <span[^>]*>Vorlage<", basis);
                 Assert.Contains(name, Html(client.GetAsync(Address + "SelectionDefinition.aspx?lang=0").Result));
 
                 // a German and English newsletter on that basis, offering the topics Produkte and Messen
@@ -65,6 +72,11 @@ namespace Tests
                 string back = Html(PostBack(client, dialog, "txtAddressValue", "Anna", "btnSave", "x"));
                 Assert.Contains("values.fk_CUB_sys_ConditionField_id= \"1\"; \nvalues.fk_CUB_sys_ConditionFunction_id= \"1\"", back);
                 Assert.Contains("values.searchValue_Text= \"Anna\"", back);
+                // with the type Newsletter (chosen as a browser posts it, without the input button Cancel) it lists the outbox and,
+                // for it, the template the basis offers
+                string letter = Html(PostBack(client, dialog, "ddlCriteriaType", "3", "btnCancel", null));
+                Assert.Matches("name=\"ddlNewsletterOutbox\"[^>]*>\\s*<option selected=\"selected\" value=\"19900\">Postausgang</option>\\s*</select>", letter);
+                Assert.Matches("name=\"ddlNewsletterTemplate\"[^>]*>\\s*<option[^>]*value=\"0\"></option>\\s*<option value=\"19902\">Vorlage</option>\\s*</select>", letter);
                 // both topics chosen with that criterion, and one with no field, which is not saved
                 Assert.Equal(HttpStatusCode.OK, PostBack(client, url, "save", "true", "CatTopicID", "1,2",
                     "newsletterDefinition$criteriaValues", Criterion(newsletter, definition, "1", "Anna") + Criterion(newsletter, definition, "null", ""), "SaveButton", "x").StatusCode);
