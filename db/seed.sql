@@ -1628,6 +1628,15 @@ INSERT INTO _CUB_sys_ConditionFunction (_CUB_sys_ConditionFunction_id, operator)
 INSERT INTO _CUB_sys_ConditionFunction_Name (fk_CUB_sys_ConditionFunction_id, fk_CUB_Languages_id, FunctionName) VALUES
     (1, 0, 'ist gleich'), (1, 3, 'equals'), (2, 0, 'enthält'), (2, 3, 'contains');
 INSERT INTO _CUB_sys_ConditionFieldFunctionRelation (fk_CUB_sys_ConditionFieldType_id, fk_CUB_sys_ConditionFunction_id) VALUES (1, 1), (1, 2);
+-- and the newsletter fields of a criterion of the type Newsletter (036 Condition.GetNewsletterField: the types named
+-- 'Newsletter_...'; SelectionCriteria takes the value's kind from the name without 'Newsletter_', 'Receive', 'Open' and
+-- 'Sum'): received, opened the chosen newsletter (or one made from the chosen template, ReferenceTemplateID), 1 yes, 0 no
+INSERT INTO _CUB_sys_ConditionFieldType (_CUB_sys_ConditionFieldType_id, TypeName) VALUES (2, 'Newsletter_ReceiveBit'), (3, 'Newsletter_OpenBit');
+INSERT INTO _CUB_sys_ConditionField (_CUB_sys_ConditionField_id, fk_CUB_sys_ConditionFieldType_id, fieldName, position) VALUES
+    (5, 2, 'NL_DELIVERY_CONTACT', 5), (6, 3, 'NL_DELIVERY_OPEN', 6);
+INSERT INTO _CUB_sys_ConditionField_Name (fk_CUB_sys_ConditionField_id, fk_CUB_Languages_id, name) VALUES
+    (5, 0, 'Erhalten'), (5, 3, 'Received'), (6, 0, 'Geöffnet'), (6, 3, 'Opened');
+INSERT INTO _CUB_sys_ConditionFieldFunctionRelation (fk_CUB_sys_ConditionFieldType_id, fk_CUB_sys_ConditionFunction_id) VALUES (2, 1), (3, 1);
 -- the contact's Info tab (Info.aspx, shown where a page "ContactInfo" exists): its placeholders Left (activities, offers)
 -- and Right (orders, categories) with the info controls as the parts' templates
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('ContactInfoShowTab', '1');
@@ -2598,6 +2607,11 @@ INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) 
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19690, 67, 0, '1');
 INSERT INTO NL_DELIVERY (delivery_id, newsletterdelivery_id, newsletter_id, fk_obj_id, obj_type, fk_language_id, status)
     VALUES (19001, 19001, 19690, 19690, 23, 0, 1);
+-- It was made from the outbox Postausgang's template Vorlage (19902; ReferenceTemplateID, which 001's selection criteria
+-- list a template's sent newsletters by) and went to Anna (1).
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (389, 'ReferenceTemplateID');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19690, 389, 0, '19902');
+INSERT INTO NL_DELIVERY_CONTACT (fk_delivery_id, fk_contact_id, status) VALUES (19001, 1, 1);
 -- A survey (19750, class 43; SurveyPage.aspx?si=19750) of two steps: its placeholder container "SurveyPlaceholder"
 -- (ContainerType 1) holds the part "schritt1" (template /surveyquestion.ascx), whose list "SurveyQuestionList" has one
 -- page with the question 19755 and its answers 19756 "gut" and 19757 "schlecht" (a ticked answer is a CP_SCORE row),

@@ -1,8 +1,9 @@
 -- getPropertyByName(@obj_id, @propertyname, @language_id): 005's, 036's and 028's property value of an object by the
 -- property's name: the value in @language_id, else, for a property that is not per language (lang_type 1 or 2),
--- its value in any language; a long text from LONGTEXT. NULL when the object has none.
+-- its value in any language; a long text from LONGTEXT. NULL when the object has none. As text (TEXT affinity), so that
+-- a comparison with a number compares it as SQL Server does (036 GetNewsletter's ReferenceTemplateID = @id).
 WITH gpn_args AS (SELECT @obj_id AS id, @propertyname AS name, @language_id AS lang)
-SELECT COALESCE(lt.[value], v.[value])
+SELECT CAST(COALESCE(lt.[value], v.[value]) AS TEXT)
 FROM gpn_args a
 INNER JOIN OBJ o ON o.obj_id = a.id
 INNER JOIN OBJ_PROP_FIELD f ON f.propertyname = a.name

@@ -1,9 +1,10 @@
 -- udsp_NL_GetTotalContacts(@Obj_id, @nl_selection_definition_id, @language_id, @RoleId) (001 ObjCategories' recipient
 -- numbers): the contacts of the language subscribed to a topic the object offers (to one of each of its categories
 -- where NL_OBJ_CATEGORIES says AND) that meet its criteria (NL_OBJ_SelectionDefinition): an address field
--- (selectionfield type 1) equal to / containing the value, a topic or category subscribed (2); within a panel the rows
--- joined by its ConditionInPanel, the panels by ConditionOutPanel (0 AND, 1 OR): with OR one panel must hold, with AND
--- none may fail.
+-- (selectionfield type 1) equal to / containing the value, a topic or category subscribed (2), the newsletter chosen (or
+-- one made from the template chosen) received or opened (3, its field NL_DELIVERY_CONTACT or NL_DELIVERY_OPEN) or not
+-- (searchValue_number 1 or 0); within a panel the rows joined by its ConditionInPanel, the panels by ConditionOutPanel
+-- (0 AND, 1 OR): with OR one panel must hold, with AND none may fail.
 SELECT COUNT(*) FROM NL_CONTACT c
 WHERE c.fk_language_id = @language_id
   AND EXISTS (SELECT 1 FROM NL_CONTACT_CATEGORIES_TOPICS cct INNER JOIN NL_OBJ_CATEGORIES_TOPICS o
@@ -27,6 +28,11 @@ WHERE c.fk_language_id = @language_id
             WHEN 2 THEN EXISTS (SELECT 1 FROM NL_CONTACT_CATEGORIES_TOPICS cct INNER JOIN NL_CATEGORIES_TOPICS ct ON ct.categories_topics_id = cct.fk_categories_topics_id
                 WHERE cct.fk_contact_id = c.contact_id AND cct.checked = 1 AND (ct.categories_topics_id = s.fk_categories_topics_id
                 OR (COALESCE(s.fk_categories_topics_id, 0) = 0 AND ct.fk_categories_id = s.fk_categories_id)))
+            WHEN 3 THEN EXISTS (SELECT 1 FROM NL_DELIVERY d INNER JOIN NL_DELIVERY_CONTACT dc ON dc.fk_delivery_id = d.delivery_id
+                WHERE dc.fk_contact_id = c.contact_id AND (d.newsletter_id = s.fk_newsletter_id OR COALESCE(s.fk_newsletter_id, 0) = 0
+                AND getPropertyByName(d.newsletter_id, 'ReferenceTemplateID', 0) = s.fk_obj_id_NewsletterTemplate) AND (f.fieldName <> 'NL_DELIVERY_OPEN'
+                OR EXISTS (SELECT 1 FROM NL_DELIVERY_OPEN op WHERE op.fk_newsletterdelivery_id = d.newsletterdelivery_id AND op.fk_contact_id = c.contact_id)))
+                = (COALESCE(s.searchValue_number, 1) <> 0)
             ELSE 0 END)) > 0 AND (MAX(COALESCE(s.ConditionInPanel, 0)) = 1 OR SUM((CASE s.Selectionfield_type
             WHEN 1 THEN COALESCE(CASE f.fieldName WHEN 'firstname' THEN c.firstname WHEN 'surname' THEN c.surname WHEN 'company' THEN c.company
                 WHEN 'postalcode' THEN c.postalcode WHEN 'city' THEN c.city WHEN 'email' THEN c.email END, '')
@@ -34,6 +40,11 @@ WHERE c.fk_language_id = @language_id
             WHEN 2 THEN EXISTS (SELECT 1 FROM NL_CONTACT_CATEGORIES_TOPICS cct INNER JOIN NL_CATEGORIES_TOPICS ct ON ct.categories_topics_id = cct.fk_categories_topics_id
                 WHERE cct.fk_contact_id = c.contact_id AND cct.checked = 1 AND (ct.categories_topics_id = s.fk_categories_topics_id
                 OR (COALESCE(s.fk_categories_topics_id, 0) = 0 AND ct.fk_categories_id = s.fk_categories_id)))
+            WHEN 3 THEN EXISTS (SELECT 1 FROM NL_DELIVERY d INNER JOIN NL_DELIVERY_CONTACT dc ON dc.fk_delivery_id = d.delivery_id
+                WHERE dc.fk_contact_id = c.contact_id AND (d.newsletter_id = s.fk_newsletter_id OR COALESCE(s.fk_newsletter_id, 0) = 0
+                AND getPropertyByName(d.newsletter_id, 'ReferenceTemplateID', 0) = s.fk_obj_id_NewsletterTemplate) AND (f.fieldName <> 'NL_DELIVERY_OPEN'
+                OR EXISTS (SELECT 1 FROM NL_DELIVERY_OPEN op WHERE op.fk_newsletterdelivery_id = d.newsletterdelivery_id AND op.fk_contact_id = c.contact_id)))
+                = (COALESCE(s.searchValue_number, 1) <> 0)
             ELSE 0 END)) = COUNT(*)))
     ELSE NOT EXISTS (SELECT 1 FROM NL_OBJ_SelectionDefinition s
         LEFT JOIN _CUB_sys_ConditionField f ON f._CUB_sys_ConditionField_id = s.fk_CUB_sys_ConditionField_id
@@ -46,6 +57,11 @@ WHERE c.fk_language_id = @language_id
             WHEN 2 THEN EXISTS (SELECT 1 FROM NL_CONTACT_CATEGORIES_TOPICS cct INNER JOIN NL_CATEGORIES_TOPICS ct ON ct.categories_topics_id = cct.fk_categories_topics_id
                 WHERE cct.fk_contact_id = c.contact_id AND cct.checked = 1 AND (ct.categories_topics_id = s.fk_categories_topics_id
                 OR (COALESCE(s.fk_categories_topics_id, 0) = 0 AND ct.fk_categories_id = s.fk_categories_id)))
+            WHEN 3 THEN EXISTS (SELECT 1 FROM NL_DELIVERY d INNER JOIN NL_DELIVERY_CONTACT dc ON dc.fk_delivery_id = d.delivery_id
+                WHERE dc.fk_contact_id = c.contact_id AND (d.newsletter_id = s.fk_newsletter_id OR COALESCE(s.fk_newsletter_id, 0) = 0
+                AND getPropertyByName(d.newsletter_id, 'ReferenceTemplateID', 0) = s.fk_obj_id_NewsletterTemplate) AND (f.fieldName <> 'NL_DELIVERY_OPEN'
+                OR EXISTS (SELECT 1 FROM NL_DELIVERY_OPEN op WHERE op.fk_newsletterdelivery_id = d.newsletterdelivery_id AND op.fk_contact_id = c.contact_id)))
+                = (COALESCE(s.searchValue_number, 1) <> 0)
             ELSE 0 END)) > 0 AND (MAX(COALESCE(s.ConditionInPanel, 0)) = 1 OR SUM((CASE s.Selectionfield_type
             WHEN 1 THEN COALESCE(CASE f.fieldName WHEN 'firstname' THEN c.firstname WHEN 'surname' THEN c.surname WHEN 'company' THEN c.company
                 WHEN 'postalcode' THEN c.postalcode WHEN 'city' THEN c.city WHEN 'email' THEN c.email END, '')
@@ -53,4 +69,9 @@ WHERE c.fk_language_id = @language_id
             WHEN 2 THEN EXISTS (SELECT 1 FROM NL_CONTACT_CATEGORIES_TOPICS cct INNER JOIN NL_CATEGORIES_TOPICS ct ON ct.categories_topics_id = cct.fk_categories_topics_id
                 WHERE cct.fk_contact_id = c.contact_id AND cct.checked = 1 AND (ct.categories_topics_id = s.fk_categories_topics_id
                 OR (COALESCE(s.fk_categories_topics_id, 0) = 0 AND ct.fk_categories_id = s.fk_categories_id)))
+            WHEN 3 THEN EXISTS (SELECT 1 FROM NL_DELIVERY d INNER JOIN NL_DELIVERY_CONTACT dc ON dc.fk_delivery_id = d.delivery_id
+                WHERE dc.fk_contact_id = c.contact_id AND (d.newsletter_id = s.fk_newsletter_id OR COALESCE(s.fk_newsletter_id, 0) = 0
+                AND getPropertyByName(d.newsletter_id, 'ReferenceTemplateID', 0) = s.fk_obj_id_NewsletterTemplate) AND (f.fieldName <> 'NL_DELIVERY_OPEN'
+                OR EXISTS (SELECT 1 FROM NL_DELIVERY_OPEN op WHERE op.fk_newsletterdelivery_id = d.newsletterdelivery_id AND op.fk_contact_id = c.contact_id)))
+                = (COALESCE(s.searchValue_number, 1) <> 0)
             ELSE 0 END)) = COUNT(*)))) END;

@@ -91,12 +91,13 @@ CREATE TABLE IF NOT EXISTS _CUB_sys_ConditionFieldFunctionRelation (
 );
 -- A newsletter's criteria (NewsletterDefinitionSelection's rows, saved by NL_SelectionDefinition.saveFromJson):
 -- each row one condition in a panel (group) with its inner and outer AND (0) / OR (1); hidden rows are replaced ones.
+-- searchValue_number NUMERIC: a whole number reads back as SQL Server writes it (1, not 1.0).
 CREATE TABLE IF NOT EXISTS NL_OBJ_SelectionDefinition (
     nl_OBJ_SelectionDefinition_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_obj_id_Newsletter INT, fk_NL_SELECTION_DEFINITION_id INT,
     Position_Id INT, Hide BIT NOT NULL DEFAULT 0, ConditionInPanel INT, ConditionOutPanel INT, fk_categories_id INT,
     fk_categories_topics_id INT, fk_CUB_sys_ConditionField_id INT, fk_CUB_sys_ConditionFunction_id INT,
     fk_obj_id_NewsletterOutbox INT, fk_obj_id_NewsletterTemplate INT, Panel_Id INT, Panel_Id_Parent INT,
-    searchValue_number FLOAT, searchValue_Text NVARCHAR(500), searchValue_Date DATETIME, Selectionfield_type INT,
+    searchValue_number NUMERIC, searchValue_Text NVARCHAR(500), searchValue_Date DATETIME, Selectionfield_type INT,
     fk_newsletter_id INT, fk_obj_link_id INT
 );
 -- The criteria a delivery went out with (005 Delivery, udsp_Insert_NL_DELIVERY_SelectionDefinition): the newsletter's rows

@@ -415,7 +415,7 @@ namespace SqlServerStandIn
                 {
                     if (!plus.ContainsKey(depth)) plus[depth] = (new List<int>(), false);
                     var p = plus[depth]; p.At.Add(o.Count);
-                    plus[depth] = (p.At, p.Concat || o.Count > 0 && o[o.Count - 1].Kind == K.Str || next != null && next.Kind == K.Str || CastToText(o));
+                    plus[depth] = (p.At, p.Concat || o.Count > 0 && o[o.Count - 1].Kind == K.Str || next != null && next.Kind == K.Str || CastToText(o) || NullToText(o));
                 }
                 else if (next != null && next.S == "(" && x.Kind == K.Word)
                 {
@@ -454,6 +454,15 @@ namespace SqlServerStandIn
             int k = o.Count - 2;
             if (k >= 2 && o[k].S == ")" && o[k - 2].S == "(") k -= 3;
             return k >= 1 && o[o.Count - 1].S == ")" && o[k].Kind == K.Word && TextType.IsMatch(o[k].S) && o[k - 1].Is("AS");
+        }
+
+        /// <summary>o ends with "ISNULL(.., 'text')" or COALESCE's: a string, which + joins (036 GetNewsletter's date and name).</summary>
+        static bool NullToText(List<Tok> o)
+        {
+            int k = o.Count - 1, d = 0;
+            if (k < 2 || o[k].S != ")" || o[k - 1].Kind != K.Str) return false;
+            for (; k > 0 && (d += o[k].S == ")" ? 1 : o[k].S == "(" ? -1 : 0) > 0; k--) { }
+            return k > 0 && (o[k - 1].Is("IFNULL") || o[k - 1].Is("COALESCE"));
         }
 
         static readonly Regex OnStop = new Regex(@"^(ON|JOIN|INNER|LEFT|RIGHT|FULL|CROSS|WHERE|GROUP|ORDER|HAVING|UNION|EXCEPT|INTERSECT|;)$", RegexOptions.IgnoreCase);

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Net;
 using System.Net.Http;
 using System.Text;
@@ -77,6 +78,22 @@ namespace Tests
                 string letter = Html(PostBack(client, dialog, "ddlCriteriaType", "3", "btnCancel", null));
                 Assert.Matches("name=\"ddlNewsletterOutbox\"[^>]*>\\s*<option selected=\"selected\" value=\"19900\">Postausgang</option>\\s*</select>", letter);
                 Assert.Matches("name=\"ddlNewsletterTemplate\"[^>]*>\\s*<option[^>]*value=\"0\"></option>\\s*<option value=\"19902\">Vorlage</option>\\s*</select>", letter);
+                // the template's sent newsletter (19690, made from Vorlage; its delivery 19001 went to Anna), named by its last delivery's
+                // date and time, and the fields Erhalten and Geöffnet with "ist gleich"; "Erhalten ist gleich 1" goes back to the script
+                Func<string, string, string[], string> choose = (at, form, changes) => { var post = Form(form, changes); post.Remove("btnCancel");
+                    return Html(client.PostAsync(at, new FormUrlEncodedContent(post)).Result); };
+                letter = choose(dialog, letter, new[] { "ddlNewsletterTemplate", "19902", "__EVENTTARGET", "ddlNewsletterTemplate" });
+                Assert.Matches("name=\"ddlNewsletter\"[^>]*>\\s*<option selected=\"selected\" value=\"0\"></option>\\s*<option value=\"19690\">\\d\\d\\.\\d\\d\\.\\d{4} \\d\\d:\\d\\d newsletter</option>", letter);
+                letter = choose(dialog, letter, new[] { "ddlNewsletter", "19690", "__EVENTTARGET", "ddlNewsletter" });
+                Assert.Matches("name=\"ddlNewsletterField\"[^>]*>\\s*<option selected=\"selected\" value=\"5\\|2\\|Bit\\|\">Erhalten</option>\\s*<option value=\"6\\|3\\|Bit\\|\">Ge&#246;ffnet</option>", letter);
+                Assert.Matches("name=\"ddlNewsletterCondition\"[^>]*>\\s*<option[^>]*value=\"1\">ist gleich</option>\\s*</select>", letter);
+                back = choose(dialog, letter, new[] { "txtNewsletterValue", "1", "btnSave", "x" });
+                Assert.Contains("values.fk_CUB_sys_ConditionField_id= \"5\"; \nvalues.fk_CUB_sys_ConditionFunction_id= \"1\"", back);
+                Assert.Contains("values.searchValue_number= 1; ", back);
+                Assert.Contains("values.Selectionfield_type= \"3\"; \nvalues.fk_newsletter_id= \"19690\"", back);
+                // as the script posts it: those values, "new"
+                string received = Convert.ToBase64String(Encoding.UTF8.GetBytes("{" + string.Join(",", Regex.Matches(back, "values\\.(\\w+)= (.*?); \n")
+                    .Cast<Match>().Select(m => "\"" + m.Groups[1].Value + "\":" + m.Groups[2].Value)) + ",\"status\":\"new\"}")) + "##";
                 // both topics chosen with that criterion, and one with no field, which is not saved
                 Assert.Equal(HttpStatusCode.OK, PostBack(client, url, "save", "true", "CatTopicID", "1,2",
                     "newsletterDefinition$criteriaValues", Criterion(newsletter, definition, "1", "Anna") + Criterion(newsletter, definition, "null", ""), "SaveButton", "x").StatusCode);
@@ -96,6 +113,38 @@ namespace Tests
                 }
                 Assert.Matches("\\(DEU\\)</span> <span class='number'>&nbsp;[1-9]", page);
                 Assert.Contains("\"searchValue_Text\":\"Anna\"", page);
+
+                // the Newsletter criterion instead: the subscribers who received newsletter 19690, Anna in German, not Erich and
+                // Sami (German) nor Ben (English)
+                Assert.Equal(HttpStatusCode.OK, PostBack(client, url, "save", "true", "CatTopicID", "1,2", "newsletterDefinition$criteriaValues", received,
+                    "SaveButton", "x").StatusCode);
+                page = Html(client.GetAsync(url).Result);
+                foreach (var lang in new[] { "DEU", "ENG" })
+                {
+                    long readers = Convert.ToInt64(Scalar("SELECT COUNT(*) FROM NL_CONTACT c WHERE c.fk_language_id = @l AND EXISTS (SELECT 1 FROM NL_CONTACT_CATEGORIES_TOPICS t " +
+                        "WHERE t.fk_contact_id = c.contact_id AND t.checked = 1 AND t.fk_categories_topics_id IN (1, 2)) AND EXISTS (SELECT 1 FROM NL_DELIVERY_CONTACT r " +
+                        "INNER JOIN NL_DELIVERY d ON d.delivery_id = r.fk_delivery_id WHERE r.fk_contact_id = c.contact_id AND d.newsletter_id = 19690)", "@l", lang == "DEU" ? 0 : 3));
+                    Assert.Matches("\\(" + lang + "\\)</span> <span class='number'>&nbsp;" + readers + "&nbsp;", page);
+                }
+                Assert.Matches("\\(DEU\\)</span> <span class='number'>&nbsp;[1-9]", page);
+                // shown again, and opened again with the newsletter, field and value chosen, it saves again
+                // (the dialog's values as the script passes them: the row's, its texts in base64, here empty)
+                var row = Regex.Matches(Regex.Match(page, "\\{[^}]*\"Selectionfield_type\":\"3\"[^}]*\\}").Value, "\"(\\w+)\":\"([^\"]*)\"").Cast<Match>()
+                    .ToDictionary(m => m.Groups[1].Value, m => m.Groups[2].Value);
+                string reopen = Address + "SelectionCriteria.aspx?sid=0&values=" + string.Join("|", new[] { "ConditionInPanel", "ConditionOutPanel", "fk_categories_id",
+                    "fk_categories_topics_id", "fk_CUB_sys_ConditionField_id", "fk_CUB_sys_ConditionFunction_id", "fk_NL_SELECTION_DEFINITION_id", "fk_obj_id_Newsletter",
+                    "fk_obj_id_NewsletterOutbox", "fk_obj_id_NewsletterTemplate", "Hide", "nl_OBJ_SelectionDefinition_id", "Panel_Id", "Panel_Id_Parent", "Position_Id",
+                    "searchValue_number", "searchValue_Text", "searchValue_Date", "Selectionfield_type", "fk_newsletter_id", "fk_obj_link_id", "fk_obj_link_name" }
+                    .Select(n => n == "searchValue_Text" || n == "fk_obj_link_name" ? "" : row[n]));
+                string again = Html(client.GetAsync(reopen).Result);
+                Assert.Matches("name=\"ddlNewsletter\"[^>]*>\\s*<option value=\"0\"></option>\\s*<option selected=\"selected\" value=\"19690\">", again);
+                Assert.Matches("<option selected=\"selected\" value=\"5\\|2\\|Bit\\|\">Erhalten</option>", again);
+                Assert.Contains("value=\"1\" name=\"txtNewsletterValue\"", again);
+                Assert.Contains("values.searchValue_number= 1; ", choose(reopen, again, new[] { "btnSave", "x" }));
+                // deleted (the script posts no criterion): no criterion is left
+                Assert.Equal(HttpStatusCode.OK, PostBack(client, url, "save", "true", "CatTopicID", "1,2", "newsletterDefinition$criteriaValues", "", "SaveButton", "x").StatusCode);
+                Assert.Equal(0L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM NL_OBJ_SelectionDefinition WHERE fk_obj_id_Newsletter = @o AND Hide = 0", "@o", newsletter)));
+                Assert.DoesNotContain("\"Selectionfield_type\":\"3\"", Html(client.GetAsync(url).Result));
             }
         }
 

@@ -49,7 +49,13 @@ Public Class Part_005_Delivery_Tests
             Dim anna = Newsletter(web, 0, "Anna")
             Dim either = Newsletter(web, 1, "Anna", "Erich")
             Dim both = Newsletter(web, 0, "Anna", "Erich")
-            For Each n In {anna, either, both}
+            ' and "Erhalten ist gleich 1" of a newsletter made from the seeded template Vorlage (19902): 19690 went to Anna
+            Dim received = Newsletter(web, 0)
+            Scalar("INSERT INTO NL_OBJ_SelectionDefinition (fk_obj_id_Newsletter, Position_Id, Hide, ConditionInPanel, ConditionOutPanel, " &
+                   "fk_CUB_sys_ConditionField_id, fk_CUB_sys_ConditionFunction_id, fk_obj_id_NewsletterOutbox, fk_obj_id_NewsletterTemplate, Panel_Id, " &
+                   "Panel_Id_Parent, searchValue_number, Selectionfield_type, fk_newsletter_id) VALUES (@n, 1, 0, 0, 0, 5, 1, 19900, 19902, 1, 0, 1, 3, 0)",
+                   New SqlParameter("@n", received))
+            For Each n In {anna, either, both, received}
                 T.RunTask(n, 51, value2:="0", viaScheduler:=True)
             Next
 
@@ -58,6 +64,7 @@ Public Class Part_005_Delivery_Tests
                                              "ON d.delivery_id = s.fk_delivery_id WHERE d.newsletter_id = @n", New SqlParameter("@n", anna))))
             Assert.Equal("1 3", Recipients(either))
             Assert.Equal("", Recipients(both))
+            Assert.Equal("1", Recipients(received))
         Finally
             Scalar("DELETE FROM OBJ_RELATIONS WHERE parent_obj_id = 1 AND child_obj_id = @w", New SqlParameter("@w", web))
         End Try
