@@ -1416,7 +1416,8 @@ INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VAL
     (1360, 0, 0, 'Versand'), (1360, 11, 0, '127.0.0.1:@HTTP_PORT@'), (1361, 0, 0, 'Newsletter 1');
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
     SELECT 1361, obj_prop_field_id, 0, '/templates/start.aspx' FROM OBJ_PROP_FIELD WHERE propertyname = 'PlainTextTemplate';
--- A newsletter outbox (19900, class 22) under the web: its template folder (19901, class 2, its first child) holds the
+-- A newsletter outbox (19900, class 22) in the delivery project "Versand" (1360, class 21, whose TemplateServer PlainText.aspx
+-- reads for the newsletters under it): its template folder (19901, class 2, its first child) holds the
 -- newsletter template "Vorlage" (19902, class 23) with its part (19903). page.aspx's Copy of a newsletter copies it
 -- into the nearest outbox above (005 Newsletter.GetOutbox), 005's CreateNewsletter into its folder's parent, and 001's
 -- selection criteria list an outbox's templates from its first folder.
@@ -1424,13 +1425,15 @@ INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
     (19900, 'Postausgang', 22, 'Postausgang'), (19901, 'Vorlagen', 2, 'Vorlagen'), (19902, 'Vorlage', 23, 'Vorlage'),
     (19903, 'inhalt', 4, 'Inhalt');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
-    (2, 19900, 1, 3, 93), (19900, 19901, 1, 3, 1), (19901, 19902, 1, 3, 1), (19902, 19903, 1, 3, 1);
+    (1360, 19900, 1, 3, 2), (19900, 19901, 1, 3, 1), (19901, 19902, 1, 3, 1), (19902, 19903, 1, 3, 1);
 INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES
     (19900, 0), (19900, 3), (19901, 0), (19901, 3), (19902, 0), (19902, 3), (19903, 0), (19903, 3);
 INSERT INTO OBJ_USER (user_id, obj_id, mode) VALUES (1, 19900, 2), (1, 19901, 2), (1, 19902, 2), (1, 19903, 2);
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES
     (19900, 0, 0, 'Postausgang'), (19900, 0, 3, 'Outbox'), (19901, 0, 0, 'Vorlagen'), (19901, 0, 3, 'Templates'),
     (19902, 0, 0, 'Vorlage'), (19902, 0, 3, 'Template'), (19903, 0, 0, 'Inhalt'), (19903, 0, 3, 'Content');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value])
+    SELECT 19902, obj_prop_field_id, 0, '/templates/start.aspx' FROM OBJ_PROP_FIELD WHERE propertyname = 'PlainTextTemplate';
 -- 013 individual content (SelectionIndividualContent, page.aspx, 044's CUObjectSet with the setting NLIndivContent): an
 -- entry names in IndividualContent whom it is meant for (1 contacts, 2 conditions, 3 both); the setting is on in a fresh
 -- install (each application caches the settings: one added later reaches the public site's mails only after its restart).

@@ -107,6 +107,7 @@ Public Class Part_013_Pages_Tests
         Html(Send(client, url(19901, 19902), Form(editor, "txtCopyNewsletterName", "", "btnMakeCopyNewsletter", "x")))
         Assert.Equal("Vorlage", Caption(copy("Vorlage")))
         Assert.Contains("id=""CopyNewsletter""", Html(Send(client, url(19900, named))))
+        Assert.Contains("Newsletter: Kopie 013", Html(Send(client, "PlainText.aspx?page_id=" & named & "&Lang=0&WebID=2")))
 
         Html(Send(client, url(1360, 1361), Form(Html(Send(client, url(1360, 1361))), "btnMakeCopyNewsletter", "x")))
         Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM OBJ WHERE objname = 'Newsletter1'")))
