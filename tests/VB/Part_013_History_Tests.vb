@@ -80,7 +80,9 @@ Public Class Part_013_History_Tests
         ' no folders: no folder choice, and the search still reads the unchosen folder
         Assert.DoesNotContain("FolderDropDownList", page)
         Assert.DoesNotContain(">1361<", Html(Send(client, url, Form(page, "FileNameTextBox", "Sommer", "SearchButton", "x"))))
-        Dim opened = Send(client, url, Form(page, "__EVENTTARGET", "NewsletterGrid", "__EVENTARGUMENT", "Select$0"))
+        ' its row's click (the outbox's newsletters, the copies of another test among them, are listed too)
+        Dim row = Regex.Matches(page.Substring(0, page.IndexOf(">1361<")), "Select\$").Count - 1
+        Dim opened = Send(client, url, Form(page, "__EVENTTARGET", "NewsletterGrid", "__EVENTARGUMENT", "Select$" & row))
         Assert.Equal(HttpStatusCode.Redirect, opened.StatusCode)
         Assert.EndsWith("page.aspx?parent_id=1360&page_id=1361&lang=0&WebID=2", opened.Headers.Location.OriginalString)
     End Sub
