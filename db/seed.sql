@@ -2626,7 +2626,7 @@ INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (67, 'FormID
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (23, 67, 1, 1);
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (19690, 'newsletter', 23, 'Newsletter');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2, 19690, 1, 3, 60);
-INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19690, 67, 0, '1');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19690, 67, 0, '1'), (19690, 0, 0, 'Newsletter');
 INSERT INTO NL_DELIVERY (delivery_id, newsletterdelivery_id, newsletter_id, fk_obj_id, obj_type, fk_language_id, status)
     VALUES (19001, 19001, 19690, 19690, 23, 0, 1);
 -- It was made from the outbox Postausgang's template Vorlage (19902; ReferenceTemplateID, which 001's selection criteria
