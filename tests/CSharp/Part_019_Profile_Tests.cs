@@ -10,7 +10,7 @@ namespace Tests
 {
     /// <summary>019's profile (nlpro.aspx) beyond the address: its topics (p=2), the one-click unsubscription (p=98), the
     /// profile link (p=11), the password reminder (p=9) and the forward of a newsletter (p=5, the seeded delivery 19001);
-    /// the double opt-in confirmation of DoubleOptInPage2.aspx, the front-end logins (login.aspx, NewsletterLoginPage.aspx),
+    /// the double opt-in confirmation of nldoi.aspx, the front-end logins (login.aspx, NewsletterLoginPage.aspx),
     /// the seeded course 19760 (cr.aspx, cm.aspx, cn.aspx, cs.aspx) and the advisor's nlregInternal.aspx
     /// (form 1 open to 127.0.0.1).
     /// Labels, delivery and course: db/seed.sql, block 019.</summary>
@@ -177,15 +177,28 @@ namespace Tests
         [Fact]
         public void DoubleOptInPageConfirmsThePendingTopics()
         {
-            string email = Site.Unique("doi2") + "@example.com";
-            using (var client = Site.Client())
+            // form 2's mail text (LONGTEXT 19067) with the newsletter link [NLDoubleOptInURL] (036 Utility) to nldoi.aspx
+            string email = Site.Unique("doi2") + "@example.com", text = Convert.ToString(Site.Scalar("SELECT [value] FROM LONGTEXT WHERE obj_prop_value_id = 19067"));
+            Site.Scalar("UPDATE LONGTEXT SET [value] = @t WHERE obj_prop_value_id = 19067", "@t", text.Replace("[DoubleOptInURL]", "[NLDoubleOptInURL]"));
+            try
             {
-                string contact = Register(client, 2, email, "2");
-                Assert.Equal("2:0", Topics(email));
-                string page = Site.Html(client.GetAsync("DoubleOptInPage2.aspx?" + contact + "&fi=2").Result);
-                // the link to the profile, with its text
-                Assert.Matches("<a id=\"lnkProfile\" href=\"/nlpro.aspx\\?co=\\w+&amp;ci=\\d+&amp;fi=2\">Zu Ihrem Profil</a>", page);
+                using (var client = Site.Client())
+                {
+                    Register(client, 2, email, "2");
+                    string code = Contact(email, "code"), id = Contact(email, "contact_id");
+                    Assert.Equal("2:0", Topics(email));
+                    string link = Site.BaseUrl + "/nldoi.aspx?co=" + code + "&ci=" + id + "&fi=2";
+                    Assert.Contains(link, Mail(email, "=?Windows-1252?Q?Bitte=20best=E4tigen=20Sie=20Ihre=20Anmeldung?=").Replace("=\r\n", "").Replace("=3D", "="));
+                    // a wrong code is refused
+                    Assert.EndsWith("/er.aspx", client.GetAsync("nldoi.aspx?co=wrong&ci=" + id + "&fi=2").Result.Headers.Location.OriginalString);
+                    Assert.Equal("2:0", Topics(email));
+                    string page = Site.Html(client.GetAsync(link).Result);
+                    Assert.Contains("<div id=\"TextP\">Vielen Dank, Ihre Anmeldung ist bestätigt.</div>", page);
+                    // the link to the profile, with its text
+                    Assert.Matches("<a id=\"lnkProfile\" href=\"/nlpro.aspx\\?co=\\w+&amp;ci=\\d+&amp;fi=2\">Zu Ihrem Profil</a>", page);
+                }
             }
+            finally { Site.Scalar("UPDATE LONGTEXT SET [value] = @t WHERE obj_prop_value_id = 19067", "@t", text); }
             Assert.Equal("3", Contact(email, "fk_contactstatus_id"));
             Assert.Equal("2:1", Topics(email));
         }
