@@ -683,7 +683,7 @@ Public Class Properties
     End Sub
 
     Private Sub AddToLibraryButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddToLibraryButton.Click
-        Response.Redirect("XMLExport.aspx?Obj_id=" & Me.Obj.Id)
+        Response.Redirect("XMLexporter.aspx?Obj_id=" & Me.Obj.Id)
     End Sub
 
     Private Sub CopyObjectButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CopyObjectButton.Click

@@ -148,8 +148,9 @@ Public Class Part_013_Users_Tests
         Assert.Equal("", Html(Send(client, "RSS.aspx")))
     End Sub
 
-    ''' <summary>XMLexporter writes a page's branch into the XML library, XMLLibrary links it to XMLimporter, which
-    ''' makes it again under another page with its field; an unknown object writes no file.</summary>
+    ''' <summary>The Properties tab's "Add to library" opens XMLexporter, which writes a page's branch into the XML
+    ''' library, XMLLibrary links it to XMLimporter, which makes it again under another page with its field; an unknown
+    ''' object writes no file.</summary>
     <Fact>
     Public Sub XMLexporter_and_XMLimporter_copy_a_branch_to_another_page()
         Dim client = Admin()
@@ -163,7 +164,9 @@ Public Class Part_013_Users_Tests
         Send(client, "XMLexporter.aspx?Obj_id=987654", Form(unknown, "FilenameTextBox", "none" & tag & ".xml", "ExportButton", "x"))
         Assert.False(IO.File.Exists(IO.Path.Combine(Run, "sites", "ContentUpdate", "XML", "none" & tag & ".xml")))
 
-        Dim url = "XMLexporter.aspx?Obj_id=" & sourceId
+        Dim props = "properties.aspx?parent_id=2&obj_id=" & sourceId & "&Lang=0"
+        Dim url = Send(client, props, Form(Html(Send(client, props)), "AddToLibraryButton", "x")).Headers.Location.OriginalString.Split("/"c).Last()
+        Assert.Equal("XMLexporter.aspx?Obj_id=" & sourceId, url)
         Dim exported = Send(client, url, Form(Html(Send(client, url)), "FilenameTextBox", "../" & tag & ".xml", "NameTextBox", "Zweig", "ExportButton", "x"))
         Dim library = Html(Send(client, exported.Headers.Location.OriginalString.Split("/"c).Last()))
         Dim link = WebUtility.HtmlDecode(Regex.Match(library, "href='(XMLimporter\.aspx\?[^']*" & tag & "\.xml)'").Groups(1).Value)
