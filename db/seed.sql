@@ -2680,6 +2680,10 @@ INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (19750, 0), (197
 -- (cn.aspx?p=<contact>-<code>-19761 asks for the lesson after 19761; cm.aspx with the same p shows
 -- the first).
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (25, 67, 1, 1);
+-- its template library (TemplateLibraryID, 309 as 003's PropHelper numbers it), whose templates its "Neue Lektion" offers
+-- (013 selectnewsletter.aspx): the outbox's folder Vorlagen (19901)
+INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (309, 'TemplateLibraryID');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (25, 309, 1, 1);
 -- a course's, newsletter's and landing page's public URL (013 Course.aspx; 005 Delivery, Mail, 019's course list, 028's reports)
 INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'PublicURL' WHERE 'PublicURL' NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
@@ -2689,7 +2693,7 @@ INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
     (19760, 'kurs', 25, 'Newsletter-Kurs'), (19761, 'lektion1', 23, 'Lektion 1'), (19762, 'lektion2', 23, 'Lektion 2');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
     (2, 19760, 1, 3, 62), (19760, 19761, 1, 3, 1), (19760, 19762, 1, 3, 2);
-INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19760, 67, 0, '1');
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19760, 67, 0, '1'), (19760, 309, 0, '19901');
 INSERT INTO NL_COURSE (course_id, fk_interval_id, fk_hour_id, status) VALUES (19760, 1, 1, 3);
 -- The first lesson's delivery (19002; its archived body web/root/mail/archive/19002.html, cm.aspx).
 INSERT INTO NL_DELIVERY (delivery_id, newsletterdelivery_id, newsletter_id, fk_obj_id, obj_type, fk_language_id, status)

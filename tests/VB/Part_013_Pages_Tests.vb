@@ -6,7 +6,8 @@ Imports System.Text.RegularExpressions
 ''' <summary>
 ''' 013: the CU back end's central page screens over HTTP with the cookie of a real login (admin / admin): the
 ''' page editor page.aspx (class PageEditor) opens a page and saves its caption through the page-properties
-''' postback, closes its dialogs, copies and deletes a newsletter, NewObject.aspx creates a page under the web, Course.aspx keeps a course's public URL; the database is the started stand-in's (CU_DSN).
+''' postback, closes its dialogs, copies and deletes a newsletter, NewObject.aspx creates a page under the web, Course.aspx keeps a course's public URL
+''' and its "Neue Lektion" makes a lesson on selectnewsletter.aspx; the database is the started stand-in's (CU_DSN).
 ''' </summary>
 Public Class Part_013_Pages_Tests
 
@@ -150,5 +151,27 @@ Public Class Part_013_Pages_Tests
         Dim url = "Course.aspx?page_id=" & course & "&lang=0&WebID=2"
         Html(Send(client, url, Form(Html(Send(client, url)), "PublicURLTextBox", "http://127.0.0.1/kurs013", "SaveButton", "x")))
         Assert.Equal("http://127.0.0.1/kurs013", Form(Html(Send(client, url)))("PublicURLTextBox"))
+    End Sub
+
+    ''' <summary>The course's "Neue Lektion" opens selectNewsletter.aspx with the templates of its template library (seeded:
+    ''' Vorlagen, 19901): with no template chosen its button makes nothing; Vorlage and a name make a lesson under the course
+    ''' as the page editor's Copy makes a newsletter, which opens in the page editor and which the course's lesson grid lists.</summary>
+    <Fact>
+    Public Sub SelectNewsletter_makes_a_lesson_of_the_course_from_its_template_library()
+        Dim client = Admin()
+        Dim course = "Course.aspx?page_id=19760&lang=0&WebID=2"
+        Dim url = Send(client, course, Form(Html(Send(client, course)), "NewLessonletterButton", "x")).Headers.Location.OriginalString.Split("/"c).Last()
+        Dim page = Html(Send(client, url))
+        Assert.Contains("<option value=""19902"">Vorlage</option>", page)
+        Const lessons = "SELECT COUNT(*) FROM OBJ_RELATIONS WHERE parent_obj_id = 19760"
+        Dim before = CInt(Scalar(lessons))
+        Html(Send(client, url, Form(page, "NameTextBox", "Lektion 074", "AddButton", "x")))
+        Assert.Equal(before, CInt(Scalar(lessons)))
+
+        Dim made = Send(client, url, Form(page, "TemplateDropDown", "19902", "NameTextBox", "Lektion 074", "AddButton", "x"))
+        Dim lesson = CInt(Scalar("SELECT MAX(child_obj_id) FROM OBJ_RELATIONS WHERE parent_obj_id = 19760"))
+        Assert.Equal("Lektion 074", Caption(lesson))
+        Assert.Equal("page.aspx?parent_id=19760&page_id=" & lesson & "&reload=2&WebID=2&Lang=0", made.Headers.Location.OriginalString.Split("/"c).Last())
+        Assert.Contains("<td class=""Title"">Lektion 074</td>", Html(Send(client, course)))
     End Sub
 End Class
