@@ -1520,6 +1520,10 @@ INSERT OR IGNORE INTO UILabelling (label_key, fk_language_id, label_value) VALUE
 -- 005 Field draws the box by it.
 INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (3, 'Cols');
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (5, 3, 1, 1);
+-- 013 directory pages: a page (class 3) is a directory page by PageAsFileDirectory (1, 2), its folder's name DirectoryName;
+-- with PageDirectorySearchModifyActive 1 the page editor opens File_Directory_Search.aspx for it (ids as in 003's PropHelper).
+INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (130, 'PageAsFileDirectory'), (131, 'DirectoryName'), (138, 'PageDirectorySearchModifyActive');
+INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (3, 130, 1, 1), (3, 131, 1, 1), (3, 138, 1, 1);
 -- end 013
 -- 037 Renmenex.Reporting: the states of a time entry (reporting = 1: offered when time is entered), its
 -- profitability types, as 033's time entry lists them, the states of a project (1 active), and the

@@ -119,7 +119,7 @@ Partial Public Class PageEditor
             Me.btnSearchDirectory.Visible = True
 
             Me.btnSearchDirectory.Value = CULabelling.getString("SearchDirectoryButton")
-            Me.btnSearchDirectory.Attributes("onclick") = "javascript:window.open('FileDirectorySearch.aspx?rootId=" & Me.CUPage.Id & "','messageWindow1','scrollbars=no,resizable=yes,width=1124,height=700')"
+            Me.btnSearchDirectory.Attributes("onclick") = "javascript:window.open('File_Directory_Search.aspx?rootId=" & Me.CUPage.Id & "','messageWindow1','scrollbars=no,resizable=yes,width=1124,height=700')"
         End If
 
     End Sub

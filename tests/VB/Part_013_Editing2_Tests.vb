@@ -15,7 +15,7 @@ Public Class Part_013_Editing2_Tests
     Private Shared ReadOnly EntryRequest As New Dictionary(Of String, String) From {{"Event", "AddEntry"}, {"ObjectSetId", "4406"}, {"ActiveObjectSet", "4406"}}
 
     ''' <summary>Sets the object's property (a box or a choice) through its properties.aspx.</summary>
-    Private Shared Sub SetProperty(client As HttpClient, objId As Integer, parentId As Integer, name As String, value As String)
+    Friend Shared Sub SetProperty(client As HttpClient, objId As Integer, parentId As Integer, name As String, value As String)
         Dim url = "properties.aspx?parent_id=" & parentId & "&obj_id=" & objId & "&Lang=0"
         Dim page = Html(Send(client, url))
         Dim control = Regex.Match(page, "for=""" & name & """>[^<]*</label>\s*<(?:input type=""text""|select)[^>]*name=""([^""]+)""")

@@ -187,7 +187,7 @@ Public Class Part_013_FileManager_Tests
         Dim web = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, 1, @n)", New SqlParameter("@n", name))
         Dim page = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('docs', 3, 'docs')")
         Dim id = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, 9, @n)", New SqlParameter("@n", name))
-        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (1, @w, 1, 3, 5), (@w, @p, 1, 3, 1), (@p, @o, 1, 3, 1)",
+        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (1, @w, 1, 3, 5), (@w, @p, 1, 3, 1), (@p, @o, 1, 3, 1); INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (@p, 0)",
                New SqlParameter("@w", web), New SqlParameter("@p", page), New SqlParameter("@o", id))
         Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@w, 25, 0, '/ContentUpdate/'), (@o, 4, 0, '/files/'), (@o, 25, 0, '/ContentUpdate/files/')",
                New SqlParameter("@w", web), New SqlParameter("@o", id))
@@ -197,9 +197,22 @@ Public Class Part_013_FileManager_Tests
         Upload(client, url, Form(Html(Send(client, url)), "UploadButton", "Upload"), "filefield", name & ".pdf", content)
         Assert.Equal(content, Site.Client().GetAsync("files/" & name & ".pdf").Result.Content.ReadAsByteArrayAsync().Result)
 
-        ' found below the web by a part of its name, then renamed: object, file row and file
-        url = "File_Directory_Search.aspx?rootId=" & web
-        Dim found = Html(Send(client, url, Form(Html(Send(client, url)), "txtFileNameSearch", name.Substring(0, 7), "btnSearch", "x")))
+        ' the page made a directory page in its Properties tab: the page editor shows its directory-name row and the search
+        ' button, which opens the search for the page
+        For Each field In {"Deletable", "PageAsFileDirectory", "PageDirectorySearchModifyActive"}
+            Part_013_Editing2_Tests.SetProperty(client, page, web, field, "1")
+        Next
+        Assert.Equal(3, CInt(Scalar("SELECT COUNT(*) FROM OBJ_PROP_VALUE WHERE obj_id = @p AND obj_prop_field_id IN (53, 130, 138) AND [value] = '1'", New SqlParameter("@p", page))))
+        url = "page.aspx?page_id=" & page & "&parent_id=" & web & "&WebID=" & web & "&Lang=0"
+        Dim editor = Html(Send(client, url))
+        Assert.Contains("id=""liDirectoryName""", Html(Send(client, url, Form(editor, "btnPageProperties", "x"))))
+        url = Regex.Match(WebUtility.HtmlDecode(editor), "id=""btnSearchDirectory""[^>]*window\.open\('([^']*)'").Groups(1).Value
+        Assert.Equal("File_Directory_Search.aspx?rootId=" & page, url)
+
+        ' found below the page by a part of its name, none by an unknown name, then renamed: object, file row and file
+        Dim search = Html(Send(client, url))
+        Assert.Contains(">0 ", Html(Send(client, url, Form(search, "txtFileNameSearch", name & "zz", "btnSearch", "x"))))
+        Dim found = Html(Send(client, url, Form(search, "txtFileNameSearch", name.Substring(0, 7), "btnSearch", "x")))
         Assert.Contains(">" & id & "</span>", found)
         Send(client, url, Form(found, "idColection", "|" & id, "actionSelectedIndex", "2", "txtNewName", name & "x", "btnApply", "x"))
         Assert.Equal(name & "x.pdf", CStr(Scalar("SELECT [value] FROM OBJ_PROP_VALUE WHERE obj_id = @o AND obj_prop_field_id = 20", New SqlParameter("@o", id))))
