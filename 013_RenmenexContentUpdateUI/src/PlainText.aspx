@@ -6,7 +6,7 @@
     <span id="TitleLabel" runat="server"></span>
     <asp:Label ID="TabLabel" runat="server" />
     <span id="PlainTextLegend" runat="server"></span>
-    <asp:TextBox ID="PlainTextTextBox" runat="server" />
+    <asp:TextBox ID="PlainTextTextBox" runat="server" TextMode="MultiLine" />
     <asp:Literal ID="ContainerInfo" runat="server" />
 </form>
 </body>
