@@ -70,7 +70,7 @@ function showNewsletterDeleteConfirm() { document.getElementById(backendValue.pn
     <asp:Button ID="btnAddSubPage" runat="server" OnClick="btnAddSubPage_Click" />
     <asp:Button ID="btnAddPartControl" runat="server" />
     <asp:Button ID="btnPartProperty" runat="server" OnClick="btnPartProperty_Click" />
-    <input type="button" id="btnSearchDirectory" runat="server" />
+    <input type="button" id="btnSearchDirectory" runat="server" Visible="false" />
     <input type="button" id="btnIndividualContent" runat="server" />
     <asp:Button ID="btnShowHistory" runat="server" OnClick="btnShowHistory_Click" />
     <asp:Literal ID="lblStatus" runat="server" />
@@ -79,7 +79,7 @@ function showNewsletterDeleteConfirm() { document.getElementById(backendValue.pn
     <asp:Literal ID="lblActiveLang" runat="server" />
     <asp:Literal ID="lblUser" runat="server" />
     <asp:Literal ID="lblActiveUser" runat="server" />
-    <asp:Button ID="btnBackToList" runat="server" />
+    <asp:Button ID="btnBackToList" runat="server" Visible="false" />
     <asp:Panel ID="MailSubject" runat="server" Visible="false">
         <asp:Label ID="lblSubject" runat="server" />
         <asp:TextBox ID="Subject" runat="server" />

@@ -34,7 +34,8 @@ Public Class Part_013_ContentList_Tests
     Public Sub Content_list_page_made_by_SelectPage_opens_its_properties_and_is_deleted_once_confirmed()
         Dim client = Admin()
         Dim folder As Integer, list = ContentList(folder)
-        Dim url = "SelectPage.aspx?TempFolder=" & folder & "&Page_id=" & list & "&parent_id=2&WebID=2&Lang=0"
+        Dim back = "page.aspx?page_id=" & list & "&parent_id=2&WebID=2&Lang=0"
+        Dim url = "SelectPage.aspx?TempFolder=" & folder & "&Page_id=" & list & "&parent_id=2&WebID=2&Lang=0&backUrl=" & WebUtility.UrlEncode(back)
         Dim page = Html(Send(client, url))
         Dim template = Regex.Match(page, "<option value=""(\d+)"">Meldung38</option>").Groups(1).Value
         Dim created = Send(client, url, Form(page, "AddDropDown", template, "AddTextBox", "Liste38", "AddButton", "x"))
@@ -46,7 +47,10 @@ Public Class Part_013_ContentList_Tests
         Assert.Equal("Liste38", Scalar("SELECT l.ContentName FROM UNDA_Data_ObjContent_Properties p JOIN UNDA_Data_ObjContent_Properties_Lang l " &
                                        "ON l.fk_UNDA_Data_ObjContent_Properties_id = p.UNDA_Data_ObjContent_Properties_id WHERE p.fk_UNDA_Data_Obj_id = @p", New SqlParameter("@p", pageId)))
 
-        Dim properties = Html(Send(client, editorUrl, Form(Html(Send(client, editorUrl)), "btnPageProperties", "x")))
+        ' opened from the list, its "Zurück" goes back to the list in the browser (no postback)
+        Dim editor = Html(Send(client, editorUrl))
+        Assert.Contains("value=""Zurück"" onclick=""javacript:window.location=&quot;/ContentUpdate/tool/" & WebUtility.HtmlEncode(back) & "&quot;; return false;""", editor)
+        Dim properties = Html(Send(client, editorUrl, Form(editor, "btnPageProperties", "x")))
         Assert.Matches("value=""Liste38"" name=""PageCaptionBox""", properties)
         Dim confirm = Html(Send(client, editorUrl, Form(properties, "btnDeletePage", "x")))
         Dim relations = "SELECT COUNT(*) FROM OBJ_RELATIONS WHERE child_obj_id = @p"

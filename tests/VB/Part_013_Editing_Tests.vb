@@ -121,6 +121,8 @@ Public Class Part_013_Editing_Tests
         Dim editor = Html(Send(Admin(), "page.aspx?page_id=3&parent_id=2&WebID=2&Lang=0&Path=3-4401"))
         Assert.Matches("name=""CT4401XId4402""[^>]*value=""Willkommen bei Renmenex""(?![^>]*disabled)", editor)
         Assert.Contains("id=""List4406""", editor)
+        ' neither a directory page's search nor a content list's "Zurück"
+        Assert.DoesNotMatch("id=""btn(SearchDirectory|BackToList)""", editor)
         Assert.Matches("(?s)Schlagzeile.*Neue Produkte im Herbst.*Messe in Bern", editor)
         ' its Preview (TemplatePreview, js/cu.js) opens the page's template on the public site
         Dim preview = Regex.Match(WebUtility.HtmlDecode(editor), "onclick=""TemplatePreview\('([^']+)'\)""").Groups(1).Value

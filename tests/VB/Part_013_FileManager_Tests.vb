@@ -206,7 +206,7 @@ Public Class Part_013_FileManager_Tests
         url = "page.aspx?page_id=" & page & "&parent_id=" & web & "&WebID=" & web & "&Lang=0"
         Dim editor = Html(Send(client, url))
         Assert.Contains("id=""liDirectoryName""", Html(Send(client, url, Form(editor, "btnPageProperties", "x"))))
-        url = Regex.Match(WebUtility.HtmlDecode(editor), "id=""btnSearchDirectory""[^>]*window\.open\('([^']*)'").Groups(1).Value
+        url = Regex.Match(WebUtility.HtmlDecode(editor), "id=""btnSearchDirectory"" type=""button"" value=""Verzeichnis durchsuchen""[^>]*window\.open\('([^']*)'").Groups(1).Value
         Assert.Equal("File_Directory_Search.aspx?rootId=" & page, url)
 
         ' found below the page by a part of its name, none by an unknown name, then renamed: object, file row and file
