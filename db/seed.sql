@@ -2624,13 +2624,16 @@ INSERT INTO LONGTEXT (obj_prop_value_id, [value]) SELECT obj_prop_value_id, 'htt
 INSERT INTO NL_FORM_ALLOWED_IPADDRESS (fk_form_id, ip_address) VALUES (1, '127.0.0.1');
 INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('NLArchivPath', '@RUN@/sites/root/mail/archive/'),
     ('NLAttachementPath', '@RUN@/sites/root/mail/attachement/');
--- A newsletter (mail 19690, property FormID: its recipients' form 1) and one delivery of it (19001), whose archived
+-- A newsletter (mail 19690 in the outbox Postausgang, in German and English, property FormID: its recipients' form 1,
+-- Vorlage's PlainTextTemplate) and one delivery of it (19001), whose archived
 -- body web/root/mail/archive/19001.html holds (forward nlpro.aspx?p=5&nd=19001, fm.aspx, cp.aspx?ni=19001).
 INSERT INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (67, 'FormID');
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (23, 67, 1, 1);
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (19690, 'newsletter', 23, 'Newsletter');
-INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2, 19690, 1, 3, 60);
-INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19690, 67, 0, '1'), (19690, 0, 0, 'Newsletter');
+INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (19900, 19690, 1, 3, 2);
+INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (19690, 0), (19690, 3);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19690, 67, 0, '1'), (19690, 0, 0, 'Newsletter'),
+    (19690, 71, 0, '/templates/start.aspx');
 INSERT INTO NL_DELIVERY (delivery_id, newsletterdelivery_id, newsletter_id, fk_obj_id, obj_type, fk_language_id, status)
     VALUES (19001, 19001, 19690, 19690, 23, 0, 1);
 -- It was made from the outbox Postausgang's template Vorlage (19902; ReferenceTemplateID, which 001's selection criteria
@@ -2680,7 +2683,8 @@ INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lan
 INSERT OR IGNORE INTO CLASS_RELATION (parent_class_id, child_class_id) VALUES (43, 3);
 -- The page editor opens the survey in German and English (page.aspx?page_id=19750: its survey options).
 INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (19750, 0), (19750, 3);
--- A course (19760, class 25, form 1; cr.aspx?p=1-0-0-19760 books it) of two lessons, the mails 19761 and 19762
+-- A course (19760, class 25, form 1; cr.aspx?p=1-0-0-19760 books it) in the delivery project Versand, in German and
+-- English, of two lessons, the mails 19761 and 19762 with Vorlage's PlainTextTemplate
 -- (cn.aspx?p=<contact>-<code>-19761 asks for the lesson after 19761; cm.aspx with the same p shows
 -- the first).
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (25, 67, 1, 1);
@@ -2696,8 +2700,11 @@ INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lan
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES
     (19760, 'kurs', 25, 'Newsletter-Kurs'), (19761, 'lektion1', 23, 'Lektion 1'), (19762, 'lektion2', 23, 'Lektion 2');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
-    (2, 19760, 1, 3, 62), (19760, 19761, 1, 3, 1), (19760, 19762, 1, 3, 2);
-INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19760, 67, 0, '1'), (19760, 309, 0, '19901');
+    (1360, 19760, 1, 3, 3), (19760, 19761, 1, 3, 1), (19760, 19762, 1, 3, 2);
+INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (19760, 0), (19760, 3), (19761, 0), (19761, 3), (19762, 0), (19762, 3);
+INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (19760, 67, 0, '1'), (19760, 309, 0, '19901'),
+    (19761, 71, 0, '/templates/start.aspx'), (19762, 71, 0, '/templates/start.aspx'), (19761, 0, 0, 'Lektion 1'),
+    (19762, 0, 0, 'Lektion 2');
 INSERT INTO NL_COURSE (course_id, fk_interval_id, fk_hour_id, status) VALUES (19760, 1, 1, 3);
 -- The first lesson's delivery (19002; its archived body web/root/mail/archive/19002.html, cm.aspx).
 INSERT INTO NL_DELIVERY (delivery_id, newsletterdelivery_id, newsletter_id, fk_obj_id, obj_type, fk_language_id, status)

@@ -155,12 +155,17 @@ Public Class Part_013_Pages_Tests
 
     ''' <summary>The course's "Neue Lektion" opens selectNewsletter.aspx with the templates of its template library (seeded:
     ''' Vorlagen, 19901): with no template chosen its button makes nothing; Vorlage and a name make a lesson under the course
-    ''' as the page editor's Copy makes a newsletter, which opens in the page editor and which the course's lesson grid lists.</summary>
+    ''' as the page editor's Copy makes a newsletter, which opens in the page editor and which the course's lesson grid lists.
+    ''' The grid's link opens the seeded lesson 19761 in the page editor, and its text version is its template's, read through
+    ''' the delivery project above the course (seeded: Versand, 1360).</summary>
     <Fact>
     Public Sub SelectNewsletter_makes_a_lesson_of_the_course_from_its_template_library()
         Dim client = Admin()
-        Dim course = "Course.aspx?page_id=19760&lang=0&WebID=2"
-        Dim url = Send(client, course, Form(Html(Send(client, course)), "NewLessonletterButton", "x")).Headers.Location.OriginalString.Split("/"c).Last()
+        Dim course = "Course.aspx?page_id=19760&lang=0&WebID=2", grid = Html(Send(client, course))
+        Dim editor = Regex.Match(grid, "href=""(page\.aspx\?parent_id=19760&page_id=19761&[^""]+)""").Groups(1).Value
+        Assert.Contains("onclick=""plainText(19761,0,2)""", Html(Send(client, editor)))
+        Assert.Contains("Startseite [/templates/start.aspx?Page_id=3", WebUtility.HtmlDecode(Html(Send(client, "PlainText.aspx?page_id=19761&Lang=0&WebID=2"))))
+        Dim url = Send(client, course, Form(grid, "NewLessonletterButton", "x")).Headers.Location.OriginalString.Split("/"c).Last()
         Dim page = Html(Send(client, url))
         Assert.Contains("<option value=""19902"">Vorlage</option>", page)
         Const lessons = "SELECT COUNT(*) FROM OBJ_RELATIONS WHERE parent_obj_id = 19760"
