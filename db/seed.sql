@@ -971,6 +971,7 @@ INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VAL
     (4492, 14, 0, 'templates/library.aspx'), (4490, 0, 0, 'Extranet'), (4491, 0, 0, 'Login'), (4492, 0, 0, 'Bibliothek');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES
     (2, 4490, 1, 3, 90), (2, 4491, 1, 3, 91), (2, 4492, 1, 3, 92), (4492, 4411, 1, 3, 1);
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (4490, 0), (4490, 3), (4491, 0), (4491, 3), (4492, 0), (4492, 3);
 -- The part library (CU settings ContainerLibraryId: AddPart.aspx copies its parts into a page's placeholder, and
 -- CUPartLibraryId: 044's libraries on library.aspx offer them): the rubric "Teile" (4493) with the part "teaser" (4494,
 -- template /templates/teaser.ascx, a field "text").
@@ -1882,9 +1883,9 @@ INSERT INTO UNDA_Data_Publish_ListPage (fk_CORE_Base_Client_id, fk_UNDA_Data_Obj
 INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (150, 'ContentPropertyID');
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (3, 150, 1, 1);
 INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (2902, 150, 0, '1'), (2903, 150, 0, '1');
--- They stand in German (0) and English (3), as the page editor checks before it opens a page (and with it their frame
--- of /ContentProperty/).
-INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (2902, 0), (2902, 3), (2903, 0), (2903, 3);
+-- The list and its pages stand in German (0) and English (3), as the page editor checks before it opens a page (and with
+-- it their frame of /ContentProperty/).
+INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (2901, 0), (2901, 3), (2902, 0), (2902, 3), (2903, 0), (2903, 3);
 -- Each news page's "only content" sub-page (template /templates/page_onlyContent.aspx: its container "content"), which
 -- 011's preview lists fetch for each entry.
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES

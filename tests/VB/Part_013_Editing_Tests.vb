@@ -131,6 +131,8 @@ Public Class Part_013_Editing_Tests
         Dim frame = Regex.Match(news, "<iframe class=""content-property"" id=""content-property-2902"" data-objId=""2902"" src=""\.\./([^""]+)""")
         Assert.True(frame.Success)
         Assert.Contains("name=""PropertyBasicId"" value=""1""", Html(Site.Client().GetAsync("ContentUpdate/" & frame.Groups(1).Value).Result))
+        ' the news list itself (2901) stands in the languages too: the tree's click opens it with its toolbar, not Start.aspx
+        Assert.Contains("TemplatePreview('/templates/start.aspx?Page_Id=2901", WebUtility.HtmlDecode(Html(Send(Admin(), "page.aspx?parent_id=2&page_id=2901&WebID=2&Lang=0"))))
     End Sub
 
     <Fact>
