@@ -68,8 +68,8 @@ Public Class Part_013_History_Tests
     Public Sub PlainText_shows_the_newsletter_as_its_template_renders_it()
         Dim raw = Html(Send(Admin(), "PlainText.aspx?page_id=1361&WebID=2&Lang=0")), page = WebUtility.HtmlDecode(raw)
         Assert.Contains("Newsletter: Newsletter 1", page)
-        ' a multi-line box, line by line: the navigation's text stands on a line of its own after several lines
-        Assert.Matches("<textarea[^>]* id=""PlainTextTextBox"">([^<\n]*\n){3,}Startseite \[", raw)
+        ' a multi-line box, line by line: the navigation's text (other tests' pages may stand before the start page) follows several lines
+        Assert.Matches("<textarea[^>]* id=""PlainTextTextBox"">([^<\n]*\n){3,}[^<\n]*Startseite \[", raw)
         ' The text of the public start page (its navigation) that the delivery's TemplateServer renders for the newsletter.
         Assert.Contains("Startseite [/templates/start.aspx?Page_id=3", page)
     End Sub
