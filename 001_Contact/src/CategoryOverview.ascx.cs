@@ -289,7 +289,7 @@ public class infocontrols_CategoryOverview : System.Web.UI.UserControl
             // six IDs are expected in order: ID literal, name box, parent dropdown, parent name
             // box, parent ID box and language dropdown. Otherwise three are expected: name box, ID
             // box and modal.
-            if (this.ViewState["SelectEditCategory"] != null)
+            if (SelectEditCategory)
             {
                 string[] Atts = this.ViewState["CustomAttributes"].ToString().Split(';');
                 Literal Id = (Literal)this.Parent.FindControl(Atts[0]);
