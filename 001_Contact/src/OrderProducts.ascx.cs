@@ -356,6 +356,7 @@ public partial class OrderProductsEditor : System.Web.UI.UserControl
 
         BoundProductGrid();
         OrderProductPanel.Visible = false;
+        FlagFixProductPanel = true;
         OrderShippingPanel.Visible = true;
     }
 
