@@ -11,9 +11,9 @@
 <asp:DataGrid ID="TableGrid" runat="server" AutoGenerateColumns="false">
     <Columns>
         <asp:BoundColumn DataField="activityType_ID" />
-        <asp:BoundColumn DataField="activitytype" />
-        <asp:BoundColumn DataField="name" />
         <asp:BoundColumn DataField="fk_language_id" />
+        <asp:BoundColumn DataField="name" />
+        <asp:BoundColumn DataField="activitytype" />
         <asp:ButtonColumn CommandName="Edit" ButtonType="LinkButton" Text="Bearbeiten" />
     </Columns>
 </asp:DataGrid>

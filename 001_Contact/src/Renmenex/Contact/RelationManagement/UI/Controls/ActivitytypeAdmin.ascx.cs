@@ -110,9 +110,9 @@ namespace Renmenex.Contact.RelationManagement.UI.Controls {
 		private void FillGUIFields(System.Web.UI.WebControls.DataGridItem dataRow)
 		{
 			txt_Nr.Text = dataRow.Cells[0].Text;
-			txt_type.Text = dataRow.Cells[1].Text;
+			txt_type.Text = dataRow.Cells[3].Text;
 			ddl_fk_language_id.SelectedIndex = -1;
-			ddl_fk_language_id.Items.FindByValue(dataRow.Cells[3].Text).Selected = true;
+			ddl_fk_language_id.Items.FindByValue(dataRow.Cells[1].Text).Selected = true;
 			
 		}
 
