@@ -228,10 +228,6 @@ namespace Renmenex.Contact.RelationManagement.UI.Controls
 
                 DSDelivery = DB.GetDatasetSP("udsp_NL_ContactNewsletterOverview", param);
 
-                // This unguarded conversion runs before the try below. If it throws, the guarded
-                // fallback to 0 is never reached.
-                pageDelivery._TotalRecord = Convert.ToInt32(param[6].Value);
-
                 try
                 {
                     pageDelivery._TotalRecord = Convert.ToInt32(param[6].Value);
@@ -349,6 +345,7 @@ namespace Renmenex.Contact.RelationManagement.UI.Controls
 
         protected void ddl_type_SelectedIndexChanged(object sender, System.EventArgs e)
         {
+            pageDelivery._CurrentPage = 0;
             setDeliveryGrid(cid);
         }
 
@@ -471,7 +468,7 @@ namespace Renmenex.Contact.RelationManagement.UI.Controls
                         }
                         else
                         {
-                            spnTitle.InnerHtml = "&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;" + subdelivery_title;
+                            spnTitle.InnerHtml = "&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;" + HttpUtility.HtmlEncode(subdelivery_title);
                         }
                         
                         spnClick.InnerText = "";
