@@ -10,9 +10,9 @@
 <asp:LinkButton ID="deleteLinkButton" runat="server" Visible="false" /><asp:Label ID="Label1" runat="server" />
 <asp:DataGrid ID="TableGrid" runat="server" AutoGenerateColumns="false">
     <Columns>
+        <asp:BoundColumn DataField="fk_language_id" />
         <asp:BoundColumn DataField="activitystatus_id" />
         <asp:BoundColumn DataField="statusname" />
-        <asp:BoundColumn DataField="fk_language_id" />
         <asp:BoundColumn DataField="name" />
         <asp:ButtonColumn CommandName="Edit" ButtonType="LinkButton" Text="Bearbeiten" />
     </Columns>

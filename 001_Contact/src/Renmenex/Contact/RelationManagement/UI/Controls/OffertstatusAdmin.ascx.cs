@@ -109,16 +109,14 @@ namespace Renmenex.Contact.RelationManagement.UI.Controls
         /// </summary>
         private void FillGUIFields(DataGridItem dataRow)
         {
-            // Cells are read by position and must match the grid column layout: 0 id, 1 name, 2
-            // language id.
-            txt_Nr.Text = dataRow.Cells[0].Text;
-            txt_statusname.Text = dataRow.Cells[1].Text;
+            // Cells are read by position and must match the grid column layout: 0 language id, 1
+            // id, 2 name, 3 language name.
+            txt_Nr.Text = dataRow.Cells[1].Text;
+            txt_statusname.Text = dataRow.Cells[2].Text;
             // Clears the old selection first, since a DropDownList throws when more than one item
             // is selected.
             ddl_fk_language_id.SelectedIndex = -1;
-            // FindByValue returns null when the row's language is not in the list, which makes
-            // this line throw.
-            ddl_fk_language_id.Items.FindByValue(dataRow.Cells[2].Text).Selected = true;
+            ddl_fk_language_id.Items.FindByValue(dataRow.Cells[0].Text).Selected = true;
         }
 
 
