@@ -12,8 +12,8 @@
     <Columns>
         <asp:BoundColumn DataField="projecttype_id" />
         <asp:BoundColumn DataField="projecttype" />
-        <asp:BoundColumn DataField="unitname" />
         <asp:BoundColumn DataField="businessunit_id" />
+        <asp:BoundColumn DataField="unitname" />
         <asp:ButtonColumn CommandName="Edit" ButtonType="LinkButton" Text="Bearbeiten" />
     </Columns>
 </asp:DataGrid>

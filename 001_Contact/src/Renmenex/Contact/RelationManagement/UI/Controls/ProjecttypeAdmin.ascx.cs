@@ -115,12 +115,12 @@ namespace Renmenex.Contact.RelationManagement.UI.Controls
         private void FillGUIFields(DataGridItem dataRow)
         {
             // Cell positions follow the query in LoadGrid: 0 id, 1 name, 2 unit id, 3 unit name.
-            // The drop-down value is the unit id, yet cell 3 is looked up.
+            // The drop-down value is the unit id, so cell 2 is looked up.
             txt_Nr.Text = dataRow.Cells[0].Text;
             txt_type.Text = dataRow.Cells[1].Text;
             // Clears the old selection so that only one item ends up selected.
             ddl_business_unit_id.SelectedIndex = -1;
-            ddl_business_unit_id.Items.FindByValue(dataRow.Cells[3].Text).Selected = true;
+            ddl_business_unit_id.Items.FindByValue(dataRow.Cells[2].Text).Selected = true;
         }
 
 
