@@ -112,15 +112,15 @@ namespace Renmenex.Contact.RelationManagement.UI
 					CompanyID = Convert.ToInt32(Request.QueryString["CompanyID"]);
                 if (Request.QueryString["ActivityID"] != null)
 					ActivityID = Convert.ToInt32(Request.QueryString["ActivityID"]);
+				// Contact is only created when ContactID is present and non-empty. The tab panels
+				// below read Contact.ContactID only under the same query-string condition.
+				Contact = new Renmenex.Contact.Contact(ContactID.ToString());
                 if (Request.QueryString["m"] != null)
 				{
 					string email = Request.QueryString["m"].ToString();
 					Contact.Email = email;
 					Contact.Search();
 				}
-				// Contact is only created when ContactID is present and non-empty. The tab panels
-				// below read Contact.ContactID only under the same query-string condition.
-				Contact = new Renmenex.Contact.Contact(ContactID.ToString());
 			}
 			// The outer address tab bar is built for every request, with the activity caption
 			// selected so this page shows as the active address tab.
@@ -185,8 +185,8 @@ namespace Renmenex.Contact.RelationManagement.UI
 				showTabA = 0;
 				showTabO = 1;
 			}
-			// The product tab index is set to 2 here, but its caption goes into whatever slot
-			// comes next in the filling pass below.
+			// The product tab index is set to 2 here, and set again to the slot its caption
+			// takes in the filling pass below.
 			if (setPrd != "0"&& setPrd != "")
 			{
 				showTabP = 2;
@@ -228,6 +228,7 @@ namespace Renmenex.Contact.RelationManagement.UI
 			}
 			if (setPrd != "" && setPrd != "0")
 			{
+				showTabP = setTab;
 				tabName[setTab] = CULabelling.getString("ProductsLabel");
 				tabLink[setTab] = "../activity.aspx?ContactID=" + contactID + "&tb=" + setTab;
 				setTab++;
@@ -293,7 +294,7 @@ namespace Renmenex.Contact.RelationManagement.UI
 			if (tab == showTabN)
 			{
 				NewsletterOverview1.Visible = true;
-				if(Request.QueryString["ContactID"] != "")
+				if(!string.IsNullOrEmpty(Request.QueryString["ContactID"]))
 				{
 					NewsletterOverview1.cid = Convert.ToInt32( Contact.ContactID);
 					NewsletterOverview1.lang = Identity.UILanguageId;
@@ -303,7 +304,7 @@ namespace Renmenex.Contact.RelationManagement.UI
 			if (tab == showTabW )
 			{
 				CompetitionOverview1.Visible = true;
-				if(Request.QueryString["ContactID"] != "")
+				if(!string.IsNullOrEmpty(Request.QueryString["ContactID"]))
 				{
 					CompetitionOverview1.cid = Convert.ToInt32( Contact.ContactID);
 					CompetitionOverview1.lang = Identity.UILanguageId;
@@ -317,7 +318,7 @@ namespace Renmenex.Contact.RelationManagement.UI
 			if (tab == showTabS )
 			{
 				SurveyOverview1.Visible = true;
-				if(Request.QueryString["ContactID"] != "")
+				if(!string.IsNullOrEmpty(Request.QueryString["ContactID"]))
 				{
 					SurveyOverview1.cid = Convert.ToInt32( Contact.ContactID);
 					SurveyOverview1.lang = Identity.UILanguageId;
