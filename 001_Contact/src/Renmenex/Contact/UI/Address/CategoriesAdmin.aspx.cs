@@ -226,18 +226,18 @@ namespace Renmenex.Contact.UI.Address
             List<SqlParameter> para = new List<SqlParameter>();
 
             para.Add(new SqlParameter("@CategoriesID", dataRow.Cells[0].Text));
-            // The lookup uses the UI language, not the language chosen in the dropdown.
-            para.Add(new SqlParameter("@LanguageID", MaskLanguage));
+            // The lookup uses the language chosen in the dropdown.
+            para.Add(new SqlParameter("@LanguageID", ddl_fk_language_id.SelectedItem.Value));
 
             DataSet test = DB.GetDataset("Select * From NL_CATEGORIES Where categories_id = @CategoriesID And fk_language_id = @LanguageID", para.ToArray());
 
-            if (test != null && test.Tables.Count > 0)
+            if (test != null && test.Tables.Count > 0 && test.Tables[0].Rows.Count > 0)
             {
                 DataTable dt = test.Tables[0];
 
                 ddl_ShowStatus.SelectedIndex = -1;
                 // Null or empty maps to "0", and only a case-insensitive "true" maps to "1".
-                // dt.Rows[0] throws if the query returns no row.
+                // dt.Rows[0] is only read when the query returns a row.
                 ddl_ShowStatus.Items.FindByValue(string.IsNullOrEmpty(dt.Rows[0][showStatus].ToString()) ? "0"
                         : dt.Rows[0][showStatus].ToString().Equals("true", StringComparison.OrdinalIgnoreCase) ? "1" : "0" ).Selected = true;
 
