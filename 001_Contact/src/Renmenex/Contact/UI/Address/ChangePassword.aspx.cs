@@ -142,8 +142,10 @@ namespace Renmenex.Contact.UI.Address
                 if (reader.Read())
                 {
                      this.spnCurrentUsername.InnerText = reader["username"].ToString();
-                     this.ddGUILanguage.SelectedValue = reader["UILanguage_id"].ToString();
-                     this.ddContentLanguage.SelectedValue = reader["ContentLanguage_id"].ToString();
+                     if (this.ddGUILanguage.Items.FindByValue(reader["UILanguage_id"].ToString()) != null)
+                         this.ddGUILanguage.SelectedValue = reader["UILanguage_id"].ToString();
+                     if (this.ddContentLanguage.Items.FindByValue(reader["ContentLanguage_id"].ToString()) != null)
+                         this.ddContentLanguage.SelectedValue = reader["ContentLanguage_id"].ToString();
                 }
             }
             
