@@ -206,7 +206,7 @@ namespace Renmenex.Contact.UI.Address
                 // The command argument must hold the integer id bound in the grid markup,
                 // otherwise Convert.ToInt32 throws.
                 int id = Convert.ToInt32(e.CommandArgument);
-                DataTable dt = GetFormData(id, Convert.ToInt32(ContactID));
+                DataTable dt = GetFormData(id, Convert.ToInt32(MaskLanguage));
                 // A failed load makes GetFormData return null, and then dt.Rows throws here.
                 if (dt.Rows.Count > 0)
                 {
@@ -293,7 +293,7 @@ namespace Renmenex.Contact.UI.Address
         /// </summary>
         public DataTable GetFormData(int? id, int langId)
         {
-            SqlConnection objConnection;
+            SqlConnection objConnection = null;
             SqlParameter[] arParms = new SqlParameter[2];
             arParms[0] = new SqlParameter("@FormDefinitionId", (object)id);
             arParms[1] = new SqlParameter("@fk_language_id", (object)langId);
@@ -318,6 +318,10 @@ namespace Renmenex.Contact.UI.Address
                 // The reader is closed here too, so a failure during Load does not leave it open.
                 if (sdr != null) sdr.Close();
                 return null;
+            }
+            finally
+            {
+                if (objConnection != null) objConnection.Close();
             }
         }
 
