@@ -43,14 +43,16 @@ namespace Renmenex.Contact.UI.Address
             Categories1.Admin = true;
             Categories1.ObjID = this.ObjID;
 
-            string Address_php = Request.Url.Host + Request.ApplicationPath + "/tool/PropertiesBar.asp" + Request.Url.Query;
+            string Address_php = Request.ServerVariables["LOCAL_ADDR"] + Request.ApplicationPath + "/tool/PropertiesBar.asp" + Request.Url.Query;
 
             try
             {
                 System.Net.WebRequest req = System.Net.WebRequest.Create("http://" + Address_php);
-                System.Net.WebResponse resp = req.GetResponse();
-                System.IO.StreamReader sr = new System.IO.StreamReader(resp.GetResponseStream(), System.Text.Encoding.ASCII);
-                this.BarTabs = sr.ReadToEnd();
+                using (System.Net.WebResponse resp = req.GetResponse())
+                using (System.IO.StreamReader sr = new System.IO.StreamReader(resp.GetResponseStream(), System.Text.Encoding.ASCII))
+                {
+                    this.BarTabs = sr.ReadToEnd();
+                }
             }
             catch (System.Net.WebException webEx)
             {
