@@ -78,6 +78,8 @@ namespace Renmenex.Contact.UI.Address
 
 			sqlConnection1.ConnectionString = Contact.Connection;
 			sqlConnection1.Open();
+			try
+			{
 
 			sqlCommand1.Connection = sqlConnection1;			
 			sqlCommand1.CommandText = "SELECT postal_code + ' - ' + city AS pc_city FROM NL_POSTALCODE "+ sqlWhere;
@@ -96,6 +98,13 @@ namespace Renmenex.Contact.UI.Address
 			else
 			{
 				city.Text = "NOENTRIES";
+			}
+			}
+			finally
+			{
+				if (sqlDRPLZ != null)
+					sqlDRPLZ.Close();
+				sqlConnection1.Close();
 			}
 		}
 
