@@ -372,7 +372,7 @@ namespace Renmenex.Contact.UI.Address
 
         private void ShowErrorEmailInUse(string emailToCheck)
         {
-            ShowErrorLabel(string.Format("eMail '{0}' is already used by an existing active contact. please change it.", emailToCheck));
+            ShowErrorLabel(string.Format("eMail '{0}' is already used by an existing active contact. please change it.", HttpUtility.HtmlEncode(emailToCheck)));
         }
 
         protected void btnDeny_Click(object sender, EventArgs e)
@@ -567,7 +567,7 @@ namespace Renmenex.Contact.UI.Address
                         #endregion
 
                         #region dann LabelForChangeRequestValue
-                        LabelForChangeRequestValue.Text = dataBoundItem.valueChangeRequest.ToString();
+                        LabelForChangeRequestValue.Text = HttpUtility.HtmlEncode(dataBoundItem.valueChangeRequest.ToString());
                         #endregion
                     }
                     catch (Exception ex)
@@ -582,7 +582,7 @@ namespace Renmenex.Contact.UI.Address
                     {
 
                         #region dann LabelForChangeRequestValue
-                        LabelForChangeRequestValue.Text = dataBoundItem.valueChangeRequest.ToString();
+                        LabelForChangeRequestValue.Text = HttpUtility.HtmlEncode(dataBoundItem.valueChangeRequest.ToString());
                         #endregion
                     }
                     catch (Exception ex)
