@@ -227,7 +227,7 @@ namespace Renmenex.Contact.UI.Address
         /// <returns>DataTable.</returns>
         private DataTable GetListSecureArea(int contactId, int langId)
         {
-            SqlConnection conn;
+            SqlConnection conn = null;
             SqlDataReader dr = null;
             SqlParameter[] paramArr = new SqlParameter[2];
             paramArr[0] = new SqlParameter("@ContactId", contactId);
@@ -247,10 +247,14 @@ namespace Renmenex.Contact.UI.Address
                 if (dr != null) dr.Close();
                 return null;
             }
+            finally
+            {
+                if (conn != null) conn.Close();
+            }
         }
         private DataTable Get1ContactLogin(int id)
         {
-            SqlConnection conn;
+            SqlConnection conn = null;
             SqlDataReader dr = null;
             SqlParameter[] paramArr = new SqlParameter[1];
             paramArr[0] = new SqlParameter("@ContactLoginId", id);
@@ -265,8 +269,12 @@ namespace Renmenex.Contact.UI.Address
             }
             catch (Exception ex)
             {
-                if (dr != null) dr.Close();
                 return null;
+            }
+            finally
+            {
+                if (dr != null) dr.Close();
+                if (conn != null) conn.Close();
             }
         }
         private DataTable GetListForm(int langId)
@@ -282,7 +290,7 @@ namespace Renmenex.Contact.UI.Address
             strSql += "LEFT OUTER JOIN FORM_Data_FormDefinition_Lang fdl\t";
             strSql += "ON fdl.FORM_Data_FormDefinition_Lang_ID = (SELECT TOP 1 l2.FORM_Data_FormDefinition_Lang_ID  FROM FORM_Data_FormDefinition_Lang l2 WHERE l2.fk_form_data_formdefinition_id = fd.form_data_formdefinition_id AND (l2.fk_language_id = @fk_language_id OR l2.fk_language_id = @DefaultLang) ORDER BY CASE WHEN @fk_language_id < @DefaultLang THEN l2.fk_language_id ELSE -l2.fk_language_id END ASC )";
 
-            SqlConnection conn;
+            SqlConnection conn = null;
             SqlDataReader dr = null;
             try
             {
@@ -299,12 +307,16 @@ namespace Renmenex.Contact.UI.Address
                 if (dr != null) dr.Close();
                 return null;
             }
+            finally
+            {
+                if (conn != null) conn.Close();
+            }
         }
         private DataTable GetListActive()
         {
             string strSql = "SELECT c.CONT_Code_ActiveState_id, c.ActiveState FROM CONT_Code_ActiveState c WHERE c.Hide = 0 ";
 
-            SqlConnection conn;
+            SqlConnection conn = null;
             SqlDataReader dr = null;
             try
             {
@@ -317,8 +329,12 @@ namespace Renmenex.Contact.UI.Address
             }
             catch (Exception ex)
             {
-                if (dr != null) dr.Close();
                 return null;
+            }
+            finally
+            {
+                if (dr != null) dr.Close();
+                if (conn != null) conn.Close();
             }
         }
         private void SaveData()
@@ -401,6 +417,7 @@ namespace Renmenex.Contact.UI.Address
             }
             catch (Exception ex)
             {
+                throw;
             }
         }
         #endregion Query
