@@ -247,7 +247,7 @@ namespace Renmenex.Contact.UI.Address
                 deleteMessage = CULabelling.getString("DeleteNewsletterBasisQuestionLabel");
             else
                 deleteMessage = string.Format(CULabelling.getString("DeleteNewsletterBasisQuestionLabel"), 
-                    ContentUpdate.Utility.Base64Decode2(commandArgument[1]));
+                    HttpUtility.HtmlEncode(ContentUpdate.Utility.Base64Decode2(commandArgument[1])));
             
             lblDeleteQuestion.InnerHtml = deleteMessage;
         }
