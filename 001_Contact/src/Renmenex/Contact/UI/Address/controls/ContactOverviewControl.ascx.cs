@@ -437,8 +437,8 @@ namespace Renmenex.Contact.UI.Address.controls
                 {
                     if (!SetAndCheckSelectedValue(ddlSalutationID, Contact.SalutationID))
                     {
-                        // Each SetAndCheckSelectedValue call in this block appends its own label,
-                        // so a failed first lookup leaves two labels next to the field.
+                        // Only a SetAndCheckSelectedValue call that finds the value appends a
+                        // label, so the field shows at most one label.
                         FillDdlSalutation(false, langId);
                         if (SetAndCheckSelectedValue(ddlSalutationID, Contact.SalutationID))
                         {
@@ -482,10 +482,10 @@ namespace Renmenex.Contact.UI.Address.controls
                     ddlTitleID.Visible = false;
                 }
 
-				txbSurName.Text = Contact.SurName;
-				txbFirstName.Text = Contact.FirstName;
-				txbadrMiddleName.Text = Contact.Middlename;                
-				txbCompany.Text = Contact.Company;
+				txbSurName.Text = HttpUtility.HtmlEncode(Contact.SurName);
+				txbFirstName.Text = HttpUtility.HtmlEncode(Contact.FirstName);
+				txbadrMiddleName.Text = HttpUtility.HtmlEncode(Contact.Middlename);                
+				txbCompany.Text = HttpUtility.HtmlEncode(Contact.Company);
 
                 if (Contact.PositionID != "0")
                 {
@@ -508,7 +508,7 @@ namespace Renmenex.Contact.UI.Address.controls
                     ddlPositionID.Visible = false;
                 }
 
-				txbadrJob_position.Text = Contact.JobPosition;
+				txbadrJob_position.Text = HttpUtility.HtmlEncode(Contact.JobPosition);
                 if (Contact.JobID != "0")
                 {
                     if (!SetAndCheckSelectedValue(ddlJobID, Contact.JobID))
@@ -530,7 +530,7 @@ namespace Renmenex.Contact.UI.Address.controls
                     ddlJobID.Visible = false;
                 }
 
-				txbadrJob.Text = Contact.Job;
+				txbadrJob.Text = HttpUtility.HtmlEncode(Contact.Job);
                 if (Contact.BranchID != "0")
                 {
                     if (!SetAndCheckSelectedValue(ddlBranchID, Contact.BranchID))
@@ -552,9 +552,9 @@ namespace Renmenex.Contact.UI.Address.controls
                     ddlBranchID.Visible = false;
                 }
 
-				txbadrBranch.Text = Contact.Branch;
+				txbadrBranch.Text = HttpUtility.HtmlEncode(Contact.Branch);
                 SetSelectedValue(ddlEmployeeID, Contact.EmployeeID);
-				txbadrEmployee.Text = Contact.Employee;
+				txbadrEmployee.Text = HttpUtility.HtmlEncode(Contact.Employee);
                 if (Contact.DepartementID != "0")
                 {
                     if (!SetAndCheckSelectedValue(ddlDepartementID, Contact.DepartementID))
@@ -576,7 +576,7 @@ namespace Renmenex.Contact.UI.Address.controls
                     ddlDepartementID.Visible = false;
                 }
 
-				txbadrDepartement.Text = Contact.Departement;
+				txbadrDepartement.Text = HttpUtility.HtmlEncode(Contact.Departement);
                 
 				string dateFormat = Renmenex.ContentUpdate.Utility.GetSettingValue("DafeOfBirthFormat");
 
@@ -591,10 +591,10 @@ namespace Renmenex.Contact.UI.Address.controls
 				}
 				else
 				{
-					txbDateOfBirth.Text = Contact.DateOfBirth;
+					txbDateOfBirth.Text = HttpUtility.HtmlEncode(Contact.DateOfBirth);
 				}		
 
-				txbCompanyFormation.Text = Contact.CompanyFormation;
+				txbCompanyFormation.Text = HttpUtility.HtmlEncode(Contact.CompanyFormation);
                 if (Contact.SexID != "0")
                 {
                     if (!SetAndCheckSelectedValue(ddlSexID, Contact.SexID))
@@ -638,11 +638,11 @@ namespace Renmenex.Contact.UI.Address.controls
                 }
 
                 SetSelectedValue(ddlInvestorType, Contact.InvestorTypeID);
-                txbadrInvestorType.Text = Contact.InvestorType;
+                txbadrInvestorType.Text = HttpUtility.HtmlEncode(Contact.InvestorType);
 
-				txbAddress1.Text = Contact.Address1;
-				txbAddress2.Text = Contact.Address2;
-				txbPostBox.Text = Contact.PostBox;
+				txbAddress1.Text = HttpUtility.HtmlEncode(Contact.Address1);
+				txbAddress2.Text = HttpUtility.HtmlEncode(Contact.Address2);
+				txbPostBox.Text = HttpUtility.HtmlEncode(Contact.PostBox);
                 if (Contact.CountryCode != "0")
                 {
                     if (!SetAndCheckSelectedValue(ddlCountryCode, Contact.CountryCode))
@@ -664,9 +664,9 @@ namespace Renmenex.Contact.UI.Address.controls
                     ddlCountryCode.Visible = false;
                 }
 
-				txbPostalCode.Text = Contact.PostalCode;
-				txbCity.Text = Contact.City;
-				txbRegion.Text = Contact.Region;
+				txbPostalCode.Text = HttpUtility.HtmlEncode(Contact.PostalCode);
+				txbCity.Text = HttpUtility.HtmlEncode(Contact.City);
+				txbRegion.Text = HttpUtility.HtmlEncode(Contact.Region);
                 if (Contact.RegionID != "0")
                 {
                     if (!SetAndCheckSelectedValue(ddladrRegionID, Contact.RegionID))
@@ -688,7 +688,7 @@ namespace Renmenex.Contact.UI.Address.controls
                     ddladrRegionID.Visible = false;
                 }
 
-				txbadrDistrict.Text = Contact.District;
+				txbadrDistrict.Text = HttpUtility.HtmlEncode(Contact.District);
                 if (Contact.DistrictID != "0")
                 {
                     if (!SetAndCheckSelectedValue(ddladrDistrictID, Contact.DistrictID))
@@ -710,14 +710,14 @@ namespace Renmenex.Contact.UI.Address.controls
                     ddladrDistrictID.Visible = false;
                 }
 				
-				txbPhone.Text = Contact.Phone;
-				txbPhoneCompany.Text = Contact.PhoneCompany;
-				txbadrPhone3.Text = Contact.Phone3;
-				txbadrPhone4.Text = Contact.Phone4;
-				txbadrPhone5.Text = Contact.Phone5;
-				txbMobile.Text = Contact.Mobile;
-				txbFax.Text = Contact.Fax;
-				txbEmail.Text = Contact.Email;
+				txbPhone.Text = HttpUtility.HtmlEncode(Contact.Phone);
+				txbPhoneCompany.Text = HttpUtility.HtmlEncode(Contact.PhoneCompany);
+				txbadrPhone3.Text = HttpUtility.HtmlEncode(Contact.Phone3);
+				txbadrPhone4.Text = HttpUtility.HtmlEncode(Contact.Phone4);
+				txbadrPhone5.Text = HttpUtility.HtmlEncode(Contact.Phone5);
+				txbMobile.Text = HttpUtility.HtmlEncode(Contact.Mobile);
+				txbFax.Text = HttpUtility.HtmlEncode(Contact.Fax);
+				txbEmail.Text = HttpUtility.HtmlEncode(Contact.Email);
 				
 				if (Contact.Email != "")
 				{	
@@ -730,8 +730,8 @@ namespace Renmenex.Contact.UI.Address.controls
 				{
 					mailto = "";
 				}
-				txbadrEmail2.Text = Contact.Email2;
-				txbWeb.Text = Contact.Web;
+				txbadrEmail2.Text = HttpUtility.HtmlEncode(Contact.Email2);
+				txbWeb.Text = HttpUtility.HtmlEncode(Contact.Web);
 				if (Contact.Web != "")
 				{
 					webto = "<a href=\"http://" + HttpUtility.HtmlAttributeEncode(Contact.Web) + "\" target=\"_window\"><img src=\"../img/icon/web.png\" border=\"0\"></a>";
@@ -740,10 +740,10 @@ namespace Renmenex.Contact.UI.Address.controls
 				{
 					webto = "";
 				}
-				txbadrWeb2.Text = Contact.Web2;
+				txbadrWeb2.Text = HttpUtility.HtmlEncode(Contact.Web2);
 
 				addlblContactID.Text = Contact.ContactID;
-				txbPassword.Text = Contact.Password;
+				txbPassword.Text = HttpUtility.HtmlEncode(Contact.Password);
 				addlblSubscriberDate.Text = Contact.SubscriberDate;
 
                 SetSelectedValue(ddlLanguageID, Contact.LanguageID);
@@ -769,19 +769,19 @@ namespace Renmenex.Contact.UI.Address.controls
                     ddlContactStatus.Visible = false;
                 }
 
-				txbComment.Text = Contact.Comment;
+				txbComment.Text = HttpUtility.HtmlEncode(Contact.Comment);
 				addlblBounceCounter.Text = Contact.BounceCounter;
 				// This loads a second Contact only to show the user name of the last editor.
-				addlblLastUserID.Text = (new  Contact(Contact.LastUserID)).Username;
+				addlblLastUserID.Text = HttpUtility.HtmlEncode((new  Contact(Contact.LastUserID)).Username);
 				addlblLastUserDate.Text = Contact.LastUserDate;
-				addlblSource.Text = Contact.Source;
+				addlblSource.Text = HttpUtility.HtmlEncode(Contact.Source);
 				ckbTestRecipient.Checked = Contact.TestRecipient;
 				chbPartner.Checked = Contact.Partner;
-				txbadrSupplement1.Text = Contact.Supplement1;
-				txbadrSupplement2.Text = Contact.Supplement2;
-				txbadrSupplement3.Text = Contact.Supplement3;
-				txbadrSupplement4.Text = Contact.Supplement4;
-				txbadrSupplement5.Text = Contact.Supplement5;
+				txbadrSupplement1.Text = HttpUtility.HtmlEncode(Contact.Supplement1);
+				txbadrSupplement2.Text = HttpUtility.HtmlEncode(Contact.Supplement2);
+				txbadrSupplement3.Text = HttpUtility.HtmlEncode(Contact.Supplement3);
+				txbadrSupplement4.Text = HttpUtility.HtmlEncode(Contact.Supplement4);
+				txbadrSupplement5.Text = HttpUtility.HtmlEncode(Contact.Supplement5);
                 if (Contact.Supplement1ID != "0")
                 {
                     if (!SetAndCheckSelectedValue(ddladrSupplementID1, Contact.Supplement1ID))
@@ -863,7 +863,7 @@ namespace Renmenex.Contact.UI.Address.controls
                     ddladrSupplementID4.Visible = false;
                 }
 
-				txbUsername.Text = Contact.Username;
+				txbUsername.Text = HttpUtility.HtmlEncode(Contact.Username);
 			}
 			else
 			{
@@ -1340,7 +1340,7 @@ namespace Renmenex.Contact.UI.Address.controls
         }
 
 		/// <summary>
-		/// Same display rule as SetAndCheckSelectedValue but without a result. Each call appends a
+		/// Similar display rule to SetAndCheckSelectedValue but without a result. Each call appends a
 		/// read-only Label with the selected text to the dropdown's parent and hides the dropdown
 		/// itself.
 		/// </summary>
@@ -1382,10 +1382,9 @@ namespace Renmenex.Contact.UI.Address.controls
 
         /// <summary>
         /// Selects the item whose trimmed value matches case-insensitively and reports whether one
-        /// was found. The dropdown is always hidden and a Label with the selected text is appended
-        /// to its parent, so each call adds one more label. With no matching item, SelectedItem can
-        /// still resolve to the first item after the reset, so the label shows that item's text
-        /// while the result is false.
+        /// was found. The dropdown is always hidden, and a Label with the selected text is appended
+        /// to its parent only when an item matched, so a value that is not in the list adds no
+        /// label.
         /// </summary>
         private bool SetAndCheckSelectedValue(DropDownList dropdown, string value)
         {
@@ -1417,7 +1416,8 @@ namespace Renmenex.Contact.UI.Address.controls
             dropdown.Visible = false;
 
             // Let's add the label with the text to show to the same screen as the drop down
-            dropdown.Parent.Controls.Add(new Label() { Text = dropdown.SelectedItem.Text });
+            if (retVal)
+                dropdown.Parent.Controls.Add(new Label() { Text = dropdown.SelectedItem.Text });
             return retVal;
         }
         
