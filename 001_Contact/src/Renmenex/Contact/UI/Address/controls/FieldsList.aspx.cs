@@ -356,12 +356,13 @@ namespace Renmenex.Contact.UI.Address.controls
                         sParam[3] = new SqlParameter("@fieldValue2", Convert.ToInt16(fieldValue2));
                         sParam[4] = new SqlParameter("@overwrite", overwriteDdl.SelectedValue);
                         sParam[5] = new SqlParameter("@mandatory_area", Convert.ToInt16(mandatoryArea));
-                        // A failed update is ignored and the loop moves on to the next row, so a
-                        // save can be partial with no message.
+                        // A failed update stops the save and the error is passed on; rows
+                        // already updated stay saved.
                         int rowsaffected = DB.Execute(sql, sParam);
                     }
                     catch
                     {
+                        throw;
                     }
 
                 }
