@@ -158,10 +158,13 @@ namespace Renmenex.Contact.UI.Address.controls {
             sParam[4].Value = txtIPTo.Text;
             sParam[5] = new System.Data.SqlClient.SqlParameter("@ValidFrom", System.Data.SqlDbType.DateTime2);
             // An empty date is sent as NULL to mean "no limit". Non-empty text that fails to parse
-            // is sent as DateTime.MinValue (0001-01-01), which DateTime2 can hold, not as NULL.
+            // stops the save and names the field in the error label.
             if(!string.IsNullOrEmpty(txtValidFrom.Text)){
                 DateTime validFrom;
-                DateTime.TryParse(txtValidFrom.Text, out validFrom);
+                if (!DateTime.TryParse(txtValidFrom.Text, out validFrom)) {
+                    lblError.InnerText = lblValidFrom.InnerText;
+                    return;
+                }
                 sParam[5].Value = validFrom;
             }else {
                 sParam[5].Value = DBNull.Value;
@@ -169,7 +172,10 @@ namespace Renmenex.Contact.UI.Address.controls {
             sParam[6] = new System.Data.SqlClient.SqlParameter("@ValidTo", System.Data.SqlDbType.DateTime2);
             if (!string.IsNullOrEmpty(txtValidTo.Text)) {
                 DateTime validTo;
-                DateTime.TryParse(txtValidTo.Text, out validTo);
+                if (!DateTime.TryParse(txtValidTo.Text, out validTo)) {
+                    lblError.InnerText = lblValidTo.InnerText;
+                    return;
+                }
                 sParam[6].Value = validTo;
             } else {
                 sParam[6].Value = DBNull.Value;
@@ -188,7 +194,7 @@ namespace Renmenex.Contact.UI.Address.controls {
                 this.LoadGrid();
             } catch (Exception ex) {
                 // Shows the raw exception text from the database layer.
-                lblError.InnerHtml = ex.Message;
+                lblError.InnerText = ex.Message;
             }
         }
 
