@@ -163,7 +163,7 @@ namespace Renmenex.Contact.UI.Address.controls
                     sql = "NL_UpdateMaskLabelling '" + Convert.ToString(grid.DataKeys[i]).Replace("'", "''") + "','" + val.Replace("'", "''") + "'," + Convert.ToInt32(ddlLanguage.SelectedItem.Value);
                     int cnt = DB.Execute(sql);
                 }
-                catch { }
+                catch { throw; }
             }
         }
 
