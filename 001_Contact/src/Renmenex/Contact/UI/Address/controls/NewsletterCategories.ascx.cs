@@ -200,6 +200,7 @@ namespace Renmenex.Contact.UI.Address.controls {
             contactCategories.Load();
             dsCategories = contactCategories.CategoryList;
             dsTopics = contactCategories.TopicList;
+            Session["CatTopicList"] = new List<string>();
             this.Category.DataSource = dsCategories;
             this.Category.DataBind();
 
@@ -340,9 +341,8 @@ namespace Renmenex.Contact.UI.Address.controls {
                 }
             }
 
-            // An empty ObjID skips bequeathing. A null ObjID passes this check and reaches
-            // int.Parse.
-            if (Request.Form["bequeathcheckbox"] != null && this.ObjID != "") {
+            // A null or empty ObjID skips bequeathing.
+            if (Request.Form["bequeathcheckbox"] != null && !string.IsNullOrEmpty(this.ObjID)) {
                 ObjAdmin.BequeathCategories(int.Parse(this.ObjID), Request.Form["bequeathcheckbox"].ToString());
             }
 
@@ -498,7 +498,7 @@ namespace Renmenex.Contact.UI.Address.controls {
                     ckbTopic = "Checked";
 
                     // dt der Kat abrufen
-                    CatTopicListStart = (List<String>)Session["CatTopicList"];
+                    CatTopicListStart = (List<String>)Session["CatTopicList"] ?? new List<String>();
                     CatTopicListStart.Add(e.Item.Cells[3].Text);
                     Session["CatTopicList"] = CatTopicListStart;
                     
