@@ -187,6 +187,7 @@ namespace Renmenex.Contact.UI.Address.controls
         /// Handles manual searches triggered by the search button</summary>
         protected void btnSearch_Click(object sender, EventArgs e)
         {
+            SearchButtonIdUsed = "button";
             search();
         }
         //------------------ Search --------------------
