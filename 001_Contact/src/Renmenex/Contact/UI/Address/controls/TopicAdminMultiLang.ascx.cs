@@ -479,12 +479,11 @@ namespace Renmenex.Contact.UI.Address.controls
                 param[8] = new SqlParameter("@smscode", SqlDbType.VarChar, 4);
                 param[8].Value = smscodebox.Text;
                 DB.ExecuteNonQuerySP("NL_SaveTopicSMS", param);
+                txt_Nr.InnerText = sTopicID;
             }
 
-            // This runs after the topic is saved. For a new topic in the non-SMS branch, txt_Nr
-            // already holds the id, so the language rows attach to it. In the SMS branch txt_Nr is
-            // still empty, and SaveCheckList computes its own max+1, which runs after the insert
-            // and can differ.
+            // This runs after the topic is saved. For a new topic, both branches have already
+            // written the id to txt_Nr, so the language rows attach to it.
             SaveCheckList();
             // Rebinding shows the saved values. It also replaces the grid that was bound during
             // Page_Load, before this event ran.
