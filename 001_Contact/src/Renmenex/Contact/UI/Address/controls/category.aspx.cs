@@ -34,11 +34,11 @@ namespace Renmenex.Contact.UI.Address.controls
 		{
 			get
 			{
-				// Built lazily; if the UI language id cannot be read, languageId stays empty and
+				// Built lazily; if the UI language id cannot be read, languageId stays null and
 				// Convert.ToInt32 turns it into 0.
 				if ((object)_CULabelling == null)
 				{
-					string languageId = string.Empty;
+					string languageId = null;
 					try
 					{
 						languageId = Renmenex.ContentUpdate.Identity.UILanguageId.ToString();
@@ -228,14 +228,16 @@ namespace Renmenex.Contact.UI.Address.controls
 					LoginCheckChkBox = (CheckBox)grdCat.Items[n].FindControl("chkLoginCheck");
 				   
 					if (cbRequest.Checked)
+					{
 						strValue = strValue + cbRequest.Attributes["value"] + ",";
+						// A category counts as having a checked topic when at least one topic is
+						// selected; those categories get the group condition stored.
+						checkedTopics = true;
+					}
 
 					if (catTopicVisible.Checked)
 					{
 						visibleValue = visibleValue + catTopicVisible.Attributes["value"] + ",";
-						// A category counts as having a checked topic when at least one topic is
-						// marked visible; those categories get the group condition stored.
-						checkedTopics = true;
 					}
 
 					if (catMandatory.Checked)
