@@ -80,6 +80,7 @@ namespace Renmenex.Contact.UI.Address.controls
             //INTERNAL
             if (UtilCommon.IsExistedColumn(sqlDr, "internal"))
                 InternalCatTopic = DB.GetDataset("SELECT categories_topics_id FROM NL_CATEGORIES_TOPICS WHERE internal=1").Tables[0];
+            sqlDr.Close();
 
             if (!this.Page.IsPostBack)
             {
@@ -116,7 +117,7 @@ namespace Renmenex.Contact.UI.Address.controls
                 DropDownList ddlCat = (DropDownList)TestRecipientGrid.HeaderRow.FindControl("ddCategory");
                 if (ddlCat != null && ddlCat.SelectedValue != null)
                 {
-                    if (Session["SelectedCatTopic"].ToString() != ddlCat.SelectedValue)
+                    if (Convert.ToString(Session["SelectedCatTopic"]) != ddlCat.SelectedValue)
                         SelectedLanguage = "-1";
 
                     SelectedCatTopic = ddlCat.SelectedValue;
@@ -238,6 +239,7 @@ namespace Renmenex.Contact.UI.Address.controls
             TestRecipientGrid.DataSource = DSTestRecipient;
             TestRecipientGrid.EditIndex = editIndex;
             TestRecipientGrid.DataBind();
+            if (TestRecipientGrid.HeaderRow != null) this.BindDropDown();
         }
 
         private void SaveRow(GridViewRow dgiEditRow)
