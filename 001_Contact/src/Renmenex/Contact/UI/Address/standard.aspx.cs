@@ -378,8 +378,8 @@ namespace Renmenex.Contact.UI.Address
                 }
                 else
                 {
-                    query = string.Format("Delete NL_{0} Where fk_language_id = @fk_language_id AND {0}_id = @id",
-                                             tables[selectedTab]);
+                    query = string.Format("Delete NL_{0} Where fk_language_id = @fk_language_id AND {1}_id = @id",
+                                             tables[selectedTab], tables[selectedTab].StartsWith("Supplement") ? "supplement" : tables[selectedTab]);
                     spaID[1] = new SqlParameter("@id", SqlDbType.Int);
                     spaID[1].Value = Utility.ToInt32(this.txt_Nr.Text, -1);
                 }
