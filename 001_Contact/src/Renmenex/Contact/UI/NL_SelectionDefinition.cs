@@ -409,20 +409,16 @@ namespace Renmenex.Contact.UI
             Dictionary<string, string> ht = new Dictionary<string, string>();
             str = str.Replace("{", "");
             str = str.Replace("}", "");
-            string[] posts = str.Split(new char[] { ',' });
+            MatchCollection posts = Regex.Matches(str, @"""([^""]*)""\s*:\s*(?:""((?:[^""\\]|\\.)*)""|([^,]*))");
             string field;
             string val;
-            foreach (string attr in posts)
+            foreach (Match attr in posts)
             {
-                string[] key_val = attr.Split(new char[] { ':' });
-                if (key_val.Length == 2)
+                field = attr.Groups[1].Value.ToLower().Trim();
+                val = attr.Groups[2].Success ? attr.Groups[2].Value : attr.Groups[3].Value;
+                if (!ht.ContainsKey(field))
                 {
-                    field = key_val[0].Replace("\"", "").ToLower().Trim();
-                    val = key_val[1].Replace("\"", "");
-                    if (!ht.ContainsKey(field))
-                    {
-                        ht.Add(field, val);
-                    }
+                    ht.Add(field, val);
                 }
             }
             if (ht.ContainsKey("searchValue_Text".ToLower()))
@@ -554,10 +550,10 @@ namespace Renmenex.Contact.UI
             List<string> cat = new List<string>();
             while (dr.Read())
             {
-                script.AppendFormat("\t{0}: \"{1}\",\r\n", dr["cattop_id"], dr["topic"]);
+                script.AppendFormat("\t{0}: \"{1}\",\r\n", dr["cattop_id"], System.Web.HttpUtility.JavaScriptStringEncode(dr["topic"].ToString()));
                 if (!cat.Contains(dr["cat_id"].ToString()))
                 {
-                    script2.AppendFormat("\t{0}: \"{1}\",\r\n", dr["cat_id"], dr["category"]);
+                    script2.AppendFormat("\t{0}: \"{1}\",\r\n", dr["cat_id"], System.Web.HttpUtility.JavaScriptStringEncode(dr["category"].ToString()));
                     cat.Add(dr["cat_id"].ToString());
                 }
             }
@@ -581,7 +577,7 @@ namespace Renmenex.Contact.UI
             script2.AppendLine("\r\n\r\nvar objName = {");
             while (dr.Read())
             {
-                script2.AppendFormat("\t\t{0}: \"{1}\",\r\n", dr["obj_id"], dr["value"]);
+                script2.AppendFormat("\t\t{0}: \"{1}\",\r\n", dr["obj_id"], System.Web.HttpUtility.JavaScriptStringEncode(dr["value"].ToString()));
             }
             dr.Close();
             script2.AppendLine("};\r\n// end of objName");
@@ -597,7 +593,7 @@ namespace Renmenex.Contact.UI
             {
                 if (dr["id"].ToString().Trim() != "")
                 {
-                    script.AppendFormat("\t\t{0}: \"{1}\",\r\n", dr["id"].ToString().Replace("-","L_"+dr["newsletter_id"].ToString()+"_"), dr["name"]);
+                    script.AppendFormat("\t\t{0}: \"{1}\",\r\n", dr["id"].ToString().Replace("-","L_"+dr["newsletter_id"].ToString()+"_"), System.Web.HttpUtility.JavaScriptStringEncode(dr["name"].ToString()));
                 }
             }
             script.AppendLine("};\r\n// end of linkObjName");
