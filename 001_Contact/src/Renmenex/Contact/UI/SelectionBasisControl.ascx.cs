@@ -529,7 +529,7 @@ namespace Renmenex.Contact.UI
 
         private void btnDelete_Click(object sender, EventArgs e)
         {
-            string l_DefinitionName = txtDefinitionName.Value.Trim();
+            string l_DefinitionName = HttpUtility.HtmlEncode(txtDefinitionName.Value.Trim());
             // With language 0 the label text is used unformatted; for other languages it is used
             // as a format string that takes the definition name.
             string l_delete = MaskLanguage == 0 ? CULabelling.getString("DeleteNewsletterBasisQuestionLabel") : string.Format(CULabelling.getString("DeleteNewsletterBasisQuestionLabel"), l_DefinitionName);
