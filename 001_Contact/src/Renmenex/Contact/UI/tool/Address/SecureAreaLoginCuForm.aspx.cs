@@ -107,9 +107,9 @@ namespace Renmenex.Contact.UI.tool.Address
                 DataRowView drview = (DataRowView)e.Row.DataItem;
                 Label lbl = (Label)e.Row.FindControl("lblDisable");
 
-                // A database null arrives as DBNull, not null, so this check passes and
-                // Convert.ToBoolean then throws for such a row.
-                if (drview["Disable"] != null)
+                // A database null arrives as DBNull, not null, so both are checked before
+                // Convert.ToBoolean is called.
+                if (drview["Disable"] != null && drview["Disable"] != DBNull.Value)
                 {
                     lbl.Text = (Convert.ToBoolean(drview["Disable"]) == true) ? this.cuLabelling.getString("SecureYesFieldLabel") : this.cuLabelling.getString("SecureNoFieldLabel");
                 }
