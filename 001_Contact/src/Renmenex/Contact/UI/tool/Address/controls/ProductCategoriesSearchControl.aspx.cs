@@ -418,6 +418,8 @@ namespace Renmenex.Contact.UI.tool.Address.controls
             }
             else
             {
+                this.ViewState.Remove("orderid");
+                ProductGridInit();
                 DeleteButton.Visible = false;
             }
         }
@@ -472,10 +474,11 @@ namespace Renmenex.Contact.UI.tool.Address.controls
                 
             }
 
-            // The selection restored last is the value captured before fillFields rebuilt the
-            // list, so it wins over the CatTopicID assignment above. Rebuilding the list resets
+            // The value captured before fillFields rebuilt the list is restored only when no new
+            // category was created. Rebuilding the list resets
             // the selection to "-1", which is why it has to be restored at all.
-            CategoriesRadioButtonList.SelectedValue = currentvalue;
+            if (this.ViewState["CatTopicID"].ToString() == "0")
+                CategoriesRadioButtonList.SelectedValue = currentvalue;
         }
 
         protected void ViewPart3BackButton_Click(object sender, EventArgs e)
@@ -593,11 +596,10 @@ namespace Renmenex.Contact.UI.tool.Address.controls
         /// </summary>
         protected void PeopleGrid_PageIndexChanging(Object sender, GridViewPageEventArgs e)
         {
-            // Paging rebinds with data from getSearchDataSet, not with the DataSet from the last
-            // SearchContacts call.
+            // Paging rebinds with the result of a fresh SearchContacts call for the stored
+            // order.
             PeopleGrid.PageIndex = e.NewPageIndex;
-            this.DSSearch = getSearchDataSet();
-            changeGrid(DSSearch);
+            SearchContacts();
         }
         /// <summary>
         /// paging for contactgrid
@@ -605,8 +607,7 @@ namespace Renmenex.Contact.UI.tool.Address.controls
         protected void CompaniesGrid_PageIndexChanging(Object sender, GridViewPageEventArgs e)
         {
             CompaniesGrid.PageIndex = e.NewPageIndex;
-            this.DSSearch = getSearchDataSet();
-            changeGrid(DSSearch);
+            SearchContacts();
         }
         protected void CompaniesGrid_RowDataBound(Object sender, GridViewRowEventArgs e)
         {
