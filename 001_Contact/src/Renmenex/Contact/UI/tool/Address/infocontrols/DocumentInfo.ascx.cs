@@ -189,7 +189,7 @@ namespace Renmenex.Contact.UI.tool.Address.infocontrols
                         Field f = new Field();
                         f.Load(o.Id);
 
-                        lt.Text = f.Value;
+                        lt.Text = HttpUtility.HtmlEncode(f.Value);
                     }
                     if (o.ClassId == 14)
                     {
@@ -373,7 +373,7 @@ namespace Renmenex.Contact.UI.tool.Address.infocontrols
             }
             else
             {
-                FieldList.InnerHtml = FieldList.InnerHtml + "<li><label>" + file.Caption + "</label><a href=\"javascript:contactfileWindow(" + file.Id + ", 0);\"><img src=\"../img/class/class9.gif\" alt=\"\" /><span id=\"file\">" + file.FileName + "</span></a></li>";
+                FieldList.InnerHtml = FieldList.InnerHtml + "<li><label>" + file.Caption + "</label><a href=\"javascript:contactfileWindow(" + file.Id + ", 0);\"><img src=\"../img/class/class9.gif\" alt=\"\" /><span id=\"file\">" + HttpUtility.HtmlEncode(file.FileName) + "</span></a></li>";
             }
 
             FieldList.InnerHtml = FieldList.InnerHtml + "</ul>";
