@@ -75,7 +75,7 @@ namespace Renmenex.ContentProperty.Domain.Xml
             // language only. "News " and "news" in language 1 give the same id, but the same name
             // in another language creates a separate entry.
             var bContent = list.Contents.FirstOrDefault(bc => bc.ContentLanguages.Any(cl =>
-                    cl.GroupName.Equals(command.Name.Trim(), StringComparison.OrdinalIgnoreCase) &&
+                    cl.GroupName.Trim().Equals(command.Name.Trim(), StringComparison.OrdinalIgnoreCase) &&
                     cl.fk_CORE_Code_Language_id == command.LanguageId));
 
             // A match returns its id and leaves the list unchanged, so repeated inserts of one
@@ -135,7 +135,7 @@ namespace Renmenex.ContentProperty.Domain.Xml
             // Same lookup rule as for origins: the trimmed name is compared case-insensitively,
             // within the command's language only.
             var bContent = list.Contents.FirstOrDefault(bc => bc.ContentLanguages.Any(cl =>
-                    cl.Type.Equals(command.Name.Trim(), StringComparison.OrdinalIgnoreCase) &&
+                    cl.Type.Trim().Equals(command.Name.Trim(), StringComparison.OrdinalIgnoreCase) &&
                     cl.fk_CORE_Code_Language_id == command.LanguageId));
 
             if (bContent != null)
@@ -188,7 +188,7 @@ namespace Renmenex.ContentProperty.Domain.Xml
             // Same lookup rule as for origins: the trimmed name is compared case-insensitively,
             // within the command's language only.
             var bContent = list.Contents.FirstOrDefault(bc => bc.ContentLanguages.Any(cl =>
-                    cl.Theme.Equals(command.Name.Trim(), StringComparison.OrdinalIgnoreCase) &&
+                    cl.Theme.Trim().Equals(command.Name.Trim(), StringComparison.OrdinalIgnoreCase) &&
                     cl.fk_CORE_Code_Language_id == command.LanguageId));
 
             if (bContent != null)
@@ -241,7 +241,7 @@ namespace Renmenex.ContentProperty.Domain.Xml
             // Same lookup rule as for origins: the trimmed name is compared case-insensitively,
             // within the command's language only.
             var bContent = list.Contents.FirstOrDefault(bc => bc.ContentLanguages.Any(cl =>
-                    cl.Tag.Equals(command.Name.Trim(), StringComparison.OrdinalIgnoreCase) &&
+                    cl.Tag.Trim().Equals(command.Name.Trim(), StringComparison.OrdinalIgnoreCase) &&
                     cl.fk_CORE_Code_Language_id == command.LanguageId));
 
             if (bContent != null)
@@ -294,7 +294,7 @@ namespace Renmenex.ContentProperty.Domain.Xml
             // Same lookup rule as for origins: the trimmed name is compared case-insensitively,
             // within the command's language only.
             var bContent = list?.Contents.FirstOrDefault(bc => bc.ContentLanguages.Any(cl =>
-                    cl.ProjectName.Equals(command.Name.Trim(), StringComparison.OrdinalIgnoreCase) &&
+                    cl.ProjectName.Trim().Equals(command.Name.Trim(), StringComparison.OrdinalIgnoreCase) &&
                     cl.fk_CORE_Code_Language_id == command.LanguageId));
 
             if (bContent != null)
@@ -347,7 +347,7 @@ namespace Renmenex.ContentProperty.Domain.Xml
             // Same lookup rule as for origins: the trimmed name is compared case-insensitively,
             // within the command's language only.
             var bContent = list.Contents.FirstOrDefault(bc => bc.ContentLanguages.Any(cl =>
-                    cl.DossierName.Equals(command.Name.Trim(), StringComparison.OrdinalIgnoreCase) &&
+                    cl.DossierName.Trim().Equals(command.Name.Trim(), StringComparison.OrdinalIgnoreCase) &&
                     cl.fk_CORE_Code_Language_id == command.LanguageId));
 
             if (bContent != null)
@@ -400,7 +400,7 @@ namespace Renmenex.ContentProperty.Domain.Xml
             // Same lookup rule as for origins: the trimmed name is compared case-insensitively,
             // within the command's language only.
             var bContent = list.Contents.FirstOrDefault(bc => bc.ContentLanguages.Any(cl =>
-                    cl.MeetingPlace.Equals(command.Name.Trim(), StringComparison.OrdinalIgnoreCase) &&
+                    cl.MeetingPlace.Trim().Equals(command.Name.Trim(), StringComparison.OrdinalIgnoreCase) &&
                     cl.fk_CORE_Code_Language_id == command.LanguageId));
 
             if (bContent != null)
