@@ -306,7 +306,7 @@ namespace Renmenex.ContentProperty.Services
                         IsActive = propertyCommand.IsActive,
                         ObjWebId = propertyCommand.ObjWebId
                     };
-                    dataSource = ToDataSource(GetContentExpressionGlossary(linkCmd));
+                    dataSource = ToDataSource(GetContentExpressionLinks(linkCmd));
                     break;
                 case FieldKey.CoFi_ContentExpressionGlossary:
                     var glossaryCmd = new GetBaseContentExpressionCommand()
