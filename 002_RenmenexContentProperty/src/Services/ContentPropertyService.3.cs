@@ -306,9 +306,12 @@ namespace Renmenex.ContentProperty.Services
                 if (commandCopy.DestinationClassId == 9)
                 {
                     var documentContentTypeId = SettingHelper.ContentTypeDocumentId(commandCopy.ClientId);
-                    // Types is never null here: the block above only skips creating the list when
-                    // the source has no types. In that case a destination that still has no type
-                    // list would throw at this call.
+                    // The block above only creates the list when the source has types, so a
+                    // destination that still has no type list gets one here.
+                    if (destinationProperies.Types == null)
+                    {
+                        destinationProperies.Types = new List<DataObjContentType>();
+                    }
                     if (!destinationProperies.Types.Exists(it => it.fk_UNDA_Base_ContentType_id == documentContentTypeId))
                     {
                         destinationProperies.Types.Add(new DataObjContentType
