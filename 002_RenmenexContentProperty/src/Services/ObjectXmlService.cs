@@ -53,7 +53,7 @@ namespace Renmenex.ContentProperty.Services {
                 command.CommandType = CommandType.StoredProcedure;
                 command.Parameters.Add(new SqlParameter("ObjId", SqlDbType.Int) { Value = objId });
 
-                XmlReader xr = command.ExecuteXmlReader();
+                using (XmlReader xr = command.ExecuteXmlReader()) {
                 StringBuilder stb = new StringBuilder();
                 XmlDocument xd = new XmlDocument();
                 // Only the first node is taken. If it is not an element, this section is an empty
@@ -66,6 +66,7 @@ namespace Renmenex.ContentProperty.Services {
                 }
                 xmlStr = stb.ToString();
                 return xmlStr;
+                }
             } catch (System.Exception ex) {
                 // On any failure, the exception message is returned as plain text. It is then
                 // appended inside OBJ_DATA_POOL with the other sections.
@@ -87,7 +88,7 @@ namespace Renmenex.ContentProperty.Services {
                 command.Parameters.Add(new SqlParameter("PageOnly", SqlDbType.Bit) { Value = pageOnly });
                 command.Parameters.Add(new SqlParameter("WithSubPage", SqlDbType.Bit) { Value = withSubPage });
 
-                XmlReader xr = command.ExecuteXmlReader();
+                using (XmlReader xr = command.ExecuteXmlReader()) {
                 StringBuilder stb = new StringBuilder();
                 XmlDocument xd = new XmlDocument();
                 // As with the metadata, only the first element returned by the procedure is copied
@@ -100,6 +101,7 @@ namespace Renmenex.ContentProperty.Services {
                 }
                 xmlStr = stb.ToString();
                 return xmlStr;
+                }
             } catch (System.Exception ex) {
                 return xmlStr + ex.Message;
             }
