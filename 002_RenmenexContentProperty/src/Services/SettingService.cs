@@ -24,18 +24,18 @@ namespace Renmenex.ContentProperty.Services
 
         public List<SettingDto> GetAllSetting(int clientId = 0)
         {
-            // The cache key does not include clientId, so whichever client loads first fills the
-            // cache, and every client gets that list until it expires.
-            if (IsSettingToCache(SettingKeyToCache))
+            // The cache key includes clientId, so each client's settings are cached separately.
+            var cacheKey = SettingKeyToCache + "_" + clientId;
+            if (IsSettingToCache(cacheKey))
             {
-                return GetSettingFromCache(SettingKeyToCache);
+                return GetSettingFromCache(cacheKey);
             }
             else
             {
                 var settings = _dbConnection.Query<SettingDto>("udsp_UNDA_GetSettings", new { ClientId = clientId },
                     commandType: CommandType.StoredProcedure).ToList();
 
-                SetSettingToCache(SettingKeyToCache, settings, 60);
+                SetSettingToCache(cacheKey, settings, 60);
 
                 return settings;
             }
