@@ -151,8 +151,10 @@ namespace Renmenex.ContentProperty.Services
                         // again by property id.
                         fullProperty.Properties.Add(otherFullProperty.Properties[0]);
                         fullProperty.PropertiesLangs.AddRange(otherFullProperty.PropertiesLangs);
-                        fullProperty.Accesses.AddRange(otherFullProperty.Accesses);
-                        fullProperty.AccessRights.AddRange(otherFullProperty.AccessRights);
+                        if (fullProperty.Accesses.Count == 0)
+                            fullProperty.Accesses.AddRange(otherFullProperty.Accesses);
+                        if (fullProperty.AccessRights.Count == 0)
+                            fullProperty.AccessRights.AddRange(otherFullProperty.AccessRights);
                         fullProperty.AppointmentInviteds.AddRange(otherFullProperty.AppointmentInviteds);
                         fullProperty.AppointmentOptionals.AddRange(otherFullProperty.AppointmentOptionals);
                         fullProperty.Authors.AddRange(otherFullProperty.Authors);
@@ -290,6 +292,9 @@ namespace Renmenex.ContentProperty.Services
                     catch (Exception ex)
                     {
                         _logger.Error("SaveXmlToProperty - ({0}): {1}", zipFile, ex.Message);
+
+                        if (Directory.Exists(pathBase)) Directory.Delete(pathBase, true);
+                        if (Directory.Exists(pathCommand)) Directory.Delete(pathCommand, true);
                     }
                 }
             }
