@@ -20,6 +20,7 @@ namespace Renmenex.ObjectXml
 
         public bool Readonly { get; set; }
         private int _objSeq = 0;
+        private int _uniqueSeq = 0;
 
         public XmlObjectService(string src)
         {
@@ -60,7 +61,7 @@ namespace Renmenex.ObjectXml
         {
             
             if (Readonly) throw new Exception("XML file load in readonly mode, no modify allow");
-            _xml.Save(_dest);
+            _xml.Save(string.IsNullOrEmpty(dest) ? _dest : dest);
             return true;
 
         }
@@ -142,8 +143,8 @@ namespace Renmenex.ObjectXml
                     }
                 }
             }
-            // This saves to _dest directly and skips the Readonly check in Save.
-            _xml.Save(_dest);
+            // This saves through Save, so the Readonly check applies.
+            Save();
 
             return true;
         }
@@ -656,7 +657,7 @@ namespace Renmenex.ObjectXml
             }
 
             // The sequence value is read from the file only while _objSeq is 0; after that the
-            // in-memory counter drives it, and GetNewObjId and GetUniqueObjId share this counter.
+            // in-memory counter drives it.
             if (_objSeq == 0)
             {
                 _objSeq = int.Parse(sequence.Value);
@@ -677,18 +678,17 @@ namespace Renmenex.ObjectXml
                 _xml.Add(sequence);
             }
 
-            if (_objSeq == 0)
+            if (_uniqueSeq == 0)
             {
-                _objSeq = int.Parse(sequence.Value);
+                _uniqueSeq = int.Parse(sequence.Value);
             }
 
-            // This shares _objSeq with GetNewObjId, so when both are used on one instance, the
-            // value written here continues from whichever sequence was read first.
-            sequence.SetValue(--_objSeq);
+            // This keeps its own counter, separate from the one GetNewObjId uses.
+            sequence.SetValue(--_uniqueSeq);
             // Save throws when Readonly is set, so on a read-only instance the counter has already
             // been decremented but nothing is returned.
             Save();
-            return _objSeq;
+            return _uniqueSeq;
         }
 
         public bool DeletePage(XElement elm)
@@ -878,15 +878,17 @@ namespace Renmenex.ObjectXml
             // object listed twice is mapped once.
             var list = Query("obj", "id", "", true).Select(q => q.ParseObj()).ToList();
             var strDebug = "";
+            int firstId = -1;
             foreach (var o in list.Where(o=>!idMap.ContainsKey(o.obj_id)))
             {
-                idMap.Add(o.obj_id, GetNewObjId());
+                var newObjId = GetNewObjId();
+                if (idMap.Count == 0) firstId = newObjId;
+                idMap.Add(o.obj_id, newObjId);
             }
             var elements = Query("obj", "id", "", true).ToList();
             var rel = GetList("obj_relation");
-            // This relation links the given parent to child -1, the first id the renumbering hands
-            // out when the sequence starts at 0.
-            var r = new Obj_Relation { mode = 3, type = 3, parent_obj_id = parentId, child_obj_id = -1 };
+            // This relation links the given parent to the first id the renumbering hands out.
+            var r = new Obj_Relation { mode = 3, type = 3, parent_obj_id = parentId, child_obj_id = firstId };
             rel.Add(r.ToXElement(false));
 
             foreach (var xel in elements)
@@ -898,10 +900,9 @@ namespace Renmenex.ObjectXml
                     xel.SetAttributeValue("id", newId);
                     xel.SetAttributeValue("old_id", id);
                     xel.SetAttributeValue("x_new", "1");
-                    // -1 is the first id GetNewObjId hands out on a file with no stored sequence,
-                    // so the object renumbered to -1 gets the unique id and parent page id
-                    // attached.
-                    if (newId == -1)
+                    // The object renumbered to the first new id gets the unique id and parent
+                    // page id attached.
+                    if (newId == firstId)
                     {
                         xel.SetAttributeValue("unique_id", uniqueId);
                         xel.SetAttributeValue("parent_page_id", parentId);
