@@ -232,6 +232,9 @@ namespace Renmenex.MessageHandler.UI.Controls
         {
             MessageGrid.PageIndex = e.NewPageIndex;
             MessagePanel.Visible = false;
+            sortIndex = Convert.ToInt32(this.ViewState["_sortIndex_"]);
+            sortExpression = this.ViewState["_sortExpression_"].ToString();
+            sortDirection = this.ViewState["_sortDirection_"].ToString();
             InitGrid();
         }
 
