@@ -55,11 +55,10 @@ namespace Renmenex.ContentUpdate.Templates.PDF
                     // failed language is simply absent from Task.Data.
                     try
                     {
-                        string filename = this.GetFilename(obj, this.Task.Value3, lang.Id);
-                        // LanguageCode is set after GetFilename, which already reads the caption,
-                        // so the page name comes from the object's language as it stood before
-                        // this line.
+                        // LanguageCode is set before GetFilename, which reads the caption, so the
+                        // page name comes from the language being generated.
                         obj.LanguageCode = lang.Id;
+                        string filename = this.GetFilename(obj, this.Task.Value3, lang.Id);
                         // Collapses doubled backslashes, for example "C:\pdf\" + "a.pdf" gives
                         // "C:\pdf\\a.pdf", which becomes "C:\pdf\a.pdf".
                         string path = string.Format(@"{0}\{1}", localPath, filename).Replace(@"\\", @"\");
@@ -273,7 +272,7 @@ namespace Renmenex.ContentUpdate.Templates.PDF
                 WebClient wc = new WebClient();
                 // The cache query adds a timestamp to the url so a cached copy of the template is
                 // not returned.
-                string baseTemplateContent = wc.DownloadString(string.Format(@"{0}?cache={1:yyMMddHHmmss}", templatePath, DateTime.Now));
+                string baseTemplateContent = wc.DownloadString(string.Format(@"{0}{2}cache={1:yyMMddHHmmss}", templatePath, DateTime.Now, templatePath.Contains("?") ? "&" : "?"));
 
                 //Get setting key
                 Regex regex = new Regex(@"data-pdf-setting=""[a-z0-9_]+""", RegexOptions.IgnoreCase);
