@@ -169,11 +169,18 @@ namespace CULogin
             var _FilePath =  System.IO.Path.Combine(path, fileName);
             _FilePath = System.IO.File.Exists(_FilePath) ? _FilePath : Server.MapPath(_FilePath);
             
-            fStrea = new FileStream(_FilePath, FileMode.Open);
-            l_Laenge = fStrea.Length;
-            byte[] Inhalt = new byte[(int)l_Laenge];
-            fStrea.Read(Inhalt, 0, (int)l_Laenge);
-            fStrea.Close();
+            fStrea = new FileStream(_FilePath, FileMode.Open, FileAccess.Read);
+            byte[] Inhalt;
+            try
+            {
+                l_Laenge = fStrea.Length;
+                Inhalt = new byte[(int)l_Laenge];
+                fStrea.Read(Inhalt, 0, (int)l_Laenge);
+            }
+            finally
+            {
+                fStrea.Close();
+            }
             Response.AppendHeader("Content-disposition", "attachment;filename=" + fileName);
             Response.ContentType = fileType;
             Response.BinaryWrite(Inhalt);
