@@ -31,7 +31,7 @@ namespace Renmenex.CUFrontendLogin.controls
             CUSessionState sessionMain = (CUSessionState)Session["CUSessionState"];
 
             //If visible the message will be false.
-            trLoginMessage.Visible = true;
+            trLoginMessage.Visible = false;
 
             if (!_fLoginToDo.Value.Equals("1")
                 && Session["_txtLoginUserName"] != null && Session["_txtLoginUserPassword"] != null)
