@@ -446,8 +446,8 @@ namespace Renmenex.ContentUpdate.UI
 
        
 
-        request.Method = Context.Request.HttpMethod;
-        request.ContentType = Context.Request.ContentType;
+        request.Method = "POST";
+        request.ContentType = "application/x-www-form-urlencoded";
         request.Referer = Context.Request.Url.AbsoluteUri.ToString();
 
         string datastring = String.Format("formDefId={0}&username={1}&languageId={2}",
