@@ -53,16 +53,18 @@ namespace Renmenex.WebModule
                 foreach (XmlNode childNode in root.ChildNodes)
                 {
                     XmlElement node = childNode as XmlElement;
+                    if (node == null)
+                        continue;
 
-                    string sourceAttr = node.GetAttribute("source");
+                    string sourceAttr = node.GetAttribute("source").Trim();
                     string typeAttr = node.GetAttribute("type");
 
                     // Any type other than "regex" (compared ignoring case), or a missing type,
                     // makes an exact-match entry.
                     if (!string.IsNullOrEmpty(typeAttr) && typeAttr.Equals(regexComparisonType, StringComparison.OrdinalIgnoreCase))
                     {
-                        // Duplicates are checked against the untrimmed source, so the first entry
-                        // wins only when spacing matches.
+                        // Duplicates are checked against the trimmed source, so the first entry
+                        // wins.
                         if(!_regexMappings.ContainsKey(sourceAttr))
                             _regexMappings.Add(sourceAttr.Trim(), node.GetAttribute("target").Trim());
                     }
