@@ -38,9 +38,9 @@ namespace Renmenex.ContentProperty.Controls {
                     }
                     else {
                         if (Parent != null) {
-                            // Matches only a parent whose direct base type is BaseUserControl; a
-                            // deeper subclass falls through and leaves the properties null.
-                            if (Parent.GetType().BaseType == typeof(BaseUserControl)) {
+                            // Matches any parent that is a BaseUserControl, including a deeper
+                            // subclass.
+                            if (Parent is BaseUserControl) {
                                 var usControl = (BaseUserControl)Parent;
                                 _contentProperties = usControl.ContentProperties;
                             }

@@ -31,7 +31,7 @@ namespace Renmenex.ContentProperty.Controls
                     }
                     else
                     {
-                        if (Parent != null && (Parent.GetType().BaseType == typeof(BaseUserControl)))
+                        if (Parent != null && (Parent is BaseUserControl))
                         {
                             var parentUserCtrl = (BaseUserControl)Parent;
                             _contentProperties = parentUserCtrl.ContentProperties;

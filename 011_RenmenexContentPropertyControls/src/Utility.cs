@@ -132,7 +132,7 @@ namespace Renmenex.ContentProperty.Controls
         }
         public static BaseUserControl GetBaseUserControlParent(Control parentControl)
         {
-            if (parentControl != null && parentControl.GetType().BaseType == typeof(BaseUserControl)) return (BaseUserControl)parentControl;
+            if (parentControl != null && parentControl is BaseUserControl) return (BaseUserControl)parentControl;
             return null;
         }
         public static int GetLanguageIdFromParent(Control parentControl)
@@ -154,7 +154,7 @@ namespace Renmenex.ContentProperty.Controls
             var clientId = 0;
             if (parentControl != null)
             {
-                if (parentControl.GetType().BaseType == typeof(BaseUserControl))
+                if (parentControl is BaseUserControl)
                 {
                     var parentUserCtrl = GetBaseUserControlParent(parentControl);
                     clientId = parentUserCtrl != null ? parentUserCtrl.BaseClientId : 0;
@@ -173,7 +173,7 @@ namespace Renmenex.ContentProperty.Controls
 
             if (parentControl != null)
             {
-                if (parentControl.GetType().BaseType == typeof(BaseUserControl))
+                if (parentControl is BaseUserControl)
                 {
                     var parentUserCtrl = GetBaseUserControlParent(parentControl);
                     objParentId = parentUserCtrl != null ? parentUserCtrl.ObjParentId : 0;
@@ -192,7 +192,7 @@ namespace Renmenex.ContentProperty.Controls
 
             if (parentControl != null)
             {
-                if (parentControl.GetType().BaseType == typeof(BaseUserControl))
+                if (parentControl is BaseUserControl)
                 {
                     var parentUserCtrl = GetBaseUserControlParent(parentControl);
                     objId = parentUserCtrl != null ? parentUserCtrl.ObjId : 0;
