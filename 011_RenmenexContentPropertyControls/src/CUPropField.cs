@@ -59,9 +59,9 @@ namespace Renmenex.ContentProperty.Controls {
                         _contentProperties = Utility.CreateContentProperties(clientId, parentId, ObjId, languageId);
                     }    else {
                         if (Parent != null) {
-                            // Only a parent whose direct base type is BaseUserControl matches;
-                            // deeper subclasses are not recognised.
-                            if (Parent.GetType().BaseType == typeof(BaseUserControl)) {
+                            // Any parent deriving from BaseUserControl matches, including deeper
+                            // subclasses.
+                            if (Parent is BaseUserControl) {
                                 var usControl = (BaseUserControl)Parent;
                                 _contentProperties = usControl.ContentProperties;
                             }
@@ -147,31 +147,31 @@ namespace Renmenex.ContentProperty.Controls {
                 var fieldKey = (FieldKeyType)Enum.Parse(typeof(FieldKeyType), FieldKey.ToLower(), true);
                 switch (fieldKey) {
                     case FieldKeyType.ContentName:
-                        res = p.ContentName;
+                        res = HttpUtility.HtmlEncode(p.ContentName);
                         break;
                     case FieldKeyType.Version:
                         res = p.Version.ToString();
                         break;
                     case FieldKeyType.FreeMeetingPlace:
-                        res = p.FreeMeetingPlace;
+                        res = HttpUtility.HtmlEncode(p.FreeMeetingPlace);
                         break;
                     case FieldKeyType.StatusEditor:
-                        res = p.EditorContentStatus;
+                        res = HttpUtility.HtmlEncode(p.EditorContentStatus);
                         break;
                     case FieldKeyType.StatusPublish:
-                        res = p.ContentStatus;
+                        res = HttpUtility.HtmlEncode(p.ContentStatus);
                         break;
                     case FieldKeyType.Classification:
-                        res = p.Classification;
+                        res = HttpUtility.HtmlEncode(p.Classification);
                         break;
                     case FieldKeyType.Priority:
-                        res = p.PriorityName;
+                        res = HttpUtility.HtmlEncode(p.PriorityName);
                         break;
                     case FieldKeyType.AppointmentType:
-                        res = p.AppointmentType;
+                        res = HttpUtility.HtmlEncode(p.AppointmentType);
                         break;
                     case FieldKeyType.InvitationType:
-                        res = p.InvitationType;
+                        res = HttpUtility.HtmlEncode(p.InvitationType);
                         break;
                     case FieldKeyType.DeleteContent:
                         res = ToString(p.SwitchDelete);

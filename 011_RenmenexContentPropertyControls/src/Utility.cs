@@ -47,7 +47,7 @@ namespace Renmenex.ContentProperty.Controls
             if (sourceList == null) return str;
             var sourceOrderBy = IsSortAscending(sortDirection) ? sourceList.OrderBy(c => c) : sourceList.OrderByDescending(c => c);
             var sources = maxItem > 0 ? sourceOrderBy.Take(maxItem).ToArray() : sourceOrderBy.ToArray();
-            return string.Join(separator, sources);
+            return string.Join(separator, sources.Select(HttpUtility.HtmlEncode));
         }
         public static string ToString(IEnumerable<Contact> sourceList, string sortDirection, string separator, int maxItem = 0, string defaultString = null)
         {
@@ -55,7 +55,7 @@ namespace Renmenex.ContentProperty.Controls
             if (sourceList == null) return str;
             var sourceOrderBy = IsSortAscending(sortDirection) ? sourceList.OrderBy(c => c.Fullname) : sourceList.OrderByDescending(c => c.Fullname);
             var sources = maxItem > 0 ? sourceOrderBy.Take(maxItem).Select(c => c.Fullname).ToArray() : sourceOrderBy.Select(c => c.Fullname).ToArray();
-            return string.Join(separator, sources);
+            return string.Join(separator, sources.Select(HttpUtility.HtmlEncode));
         }
 
         #endregion
