@@ -36,7 +36,7 @@ namespace Renmenex.ContentProperty.Controls
                     {
                         if (Parent != null)
                         {
-                            if (Parent.GetType().BaseType == typeof(BaseUserControl))
+                            if (Parent is BaseUserControl)
                             {
                                 var parentUserCtrl = (BaseUserControl)Parent;
                                 _contentProperties = parentUserCtrl.ContentProperties;
