@@ -250,7 +250,7 @@ namespace Renmenex.ContentUpdate
 
                     //Check database lenght against defined lenght
                     if(null != dSet.Tables[0].Rows[0]["CHARACTER_MAXIMUM_LENGTH"])
-                        if (!td.DataType.ToLower().Contains(dbDataSize))
+                        if ("" != dbDataSize && !td.DataType.ToLower().Replace(" ", "").Contains("-1" == dbDataSize ? "(max)" : "(" + dbDataSize + ")"))
                         {
                             isColumnOk = false;
 
