@@ -130,6 +130,7 @@ namespace Renmenex.ContentUpdate
 
             FileDownloadError = "Could not download the file. (" + BasicDefinition.FileName + ")";
             FileDownloadErrorSysException = "";
+            ImportErrorGeneral = "";
         }
 
         /// <summary>
