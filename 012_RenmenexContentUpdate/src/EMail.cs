@@ -167,9 +167,8 @@ namespace Renmenex.ContentUpdate
 
             // Create SmtpClient object:
             SmtpClient s = new SmtpClient();
-            // With pickup-directory delivery the message is dropped into the IIS pickup folder;
-            // Host is not used for the transfer.
-            s.DeliveryMethod = SmtpDeliveryMethod.PickupDirectoryFromIis;
+            // With network delivery the message is handed to the configured relay host.
+            s.DeliveryMethod = SmtpDeliveryMethod.Network;
             s.Host = strSMTP;
 
             // Send the message:
