@@ -37,10 +37,11 @@ namespace Renmenex.WebServices.ContactAccess
         /// <param name="apiKey">APIKey / ASPSESSION id</param>
         /// <param name="username">der Username des Kontaktes</param>
         /// <param name="objId">der Zugriff auf die ID</param>
+        [WebMethod(EnableSession = true)]
         public void UpdateObjAccessByUsername(string apiKey, string username, int objId)
         {
-            // Without a [WebMethod] attribute, ASMX does not publish this method, so SOAP and HTTP
-            // clients cannot call it. It resolves to the UpdateObjAccess overload that takes a
+            // The [WebMethod] attribute makes ASMX publish this method, so SOAP and HTTP
+            // clients can call it. It resolves to the UpdateObjAccess overload that takes a
             // string username, not an int id.
             UtilContactAccess.UpdateObjAccess(apiKey, username, objId);
         }
