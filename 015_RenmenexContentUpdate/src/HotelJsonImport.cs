@@ -821,11 +821,11 @@ namespace Renmenex.ContentUpdate
     }
 
     /// <summary>
-    /// Only entries of type "hotel" with at least one image are imported. A null typ throws here.
+    /// Only entries of type "hotel" with at least one image are imported. A null typ is invalid.
     /// </summary>
     private bool CheckValidHotel(models.Hotel hotel)
     {
-      return hotel.typ.Equals("hotel", StringComparison.InvariantCultureIgnoreCase) && hotel.images != null && hotel.images.Length > 0;
+      return string.Equals(hotel.typ, "hotel", StringComparison.InvariantCultureIgnoreCase) && hotel.images != null && hotel.images.Length > 0;
     }
 
     #region Json helper
@@ -1033,7 +1033,8 @@ namespace Renmenex.ContentUpdate
               float latitude = 0;
               float longitude = 0;
               Coordinates hotelCoordinates = null;
-              if (float.TryParse(xmlHotel.geodata_latitude, out latitude) && float.TryParse(xmlHotel.geodata_longitude, out longitude))
+              if (float.TryParse(xmlHotel.geodata_latitude, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, out latitude) &&
+                  float.TryParse(xmlHotel.geodata_longitude, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, out longitude))
               {
                 hotelCoordinates = new Coordinates(latitude, longitude);
                 hotel.latitude = latitude;
@@ -1110,7 +1111,7 @@ namespace Renmenex.ContentUpdate
                 try
                 {
                   Single squareMeter = 0;
-                  Single.TryParse(confereceRoom.squaremeter, out squareMeter);
+                  Single.TryParse(confereceRoom.squaremeter, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, out squareMeter);
 
                   var room = new models.MeetingRoom
                   {
@@ -1319,12 +1320,15 @@ namespace Renmenex.ContentUpdate
       var cityList = new models.XmlCityList();
       var filePath = System.IO.Path.Combine(xmlFolderPath, this._allCitiesXmlFilename);
       System.IO.FileInfo fileInfo = new System.IO.FileInfo(filePath);
-      // The city cache is refreshed after 20 hours, while places refresh weekly. A failed download
-      // still overwrites the cache with whatever was retrieved.
+      // The city cache is refreshed after 20 hours, while places refresh weekly. An empty download
+      // leaves the cache untouched and the cached file is used instead.
       if (!fileInfo.Exists || System.DateTime.Now.Subtract(fileInfo.LastWriteTime).TotalMinutes >= 20 * 60)
       {
         cityList = this.GetAllEntriesFromXmlWebService<models.XmlCityList, models.XmlCity>("/groups/cities/?languages=de_DE", cityList);
-        this.SerializeObject<models.XmlCityList>(cityList, fileInfo.FullName);
+        if (cityList.Result != null && cityList.Result.Count > 0)
+          this.SerializeObject<models.XmlCityList>(cityList, fileInfo.FullName);
+        else if (fileInfo.Exists)
+          cityList = this.ConvertXml<models.XmlCityList>(fileInfo);
       }
       else
       {
@@ -1368,7 +1372,10 @@ namespace Renmenex.ContentUpdate
       if (!fileInfo.Exists || System.DateTime.Now.Subtract(fileInfo.LastWriteTime).TotalHours >= 7 * 24)
       {
         placeList = this.GetAllEntriesFromXmlWebService<models.XmlPlaceList, models.XmlPlace>("/groups/places/?languages=de_DE", placeList);
-        this.SerializeObject(placeList, fileInfo.FullName);
+        if (placeList.Result != null && placeList.Result.Count > 0)
+          this.SerializeObject(placeList, fileInfo.FullName);
+        else if (fileInfo.Exists)
+          placeList = this.ConvertXml<models.XmlPlaceList>(fileInfo);
       }
       else
       {
