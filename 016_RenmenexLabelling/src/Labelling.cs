@@ -17,6 +17,7 @@ namespace Renmenex.Labelling
 		/// </summary>
 		private int LanguageCode;
 		private Dictionary<string,string> labels = null;
+		private static readonly object labelsCacheLock = new object();
 
 		/// <summary>
 		/// Create the object for a specified language.
@@ -73,18 +74,21 @@ namespace Renmenex.Labelling
 			get
 			{
 				string cacheKey = "CULabelling_Labels";
-				// The cache container is created lazily on first access.
-				if(HttpContext.Current.Application[cacheKey]==null)
+				lock(labelsCacheLock)
 				{
-					HttpContext.Current.Application[cacheKey] = new Dictionary<int,Dictionary<string,string>>();
-				}
-				Dictionary<int,Dictionary<string,string>> temp= HttpContext.Current.Application[cacheKey] as Dictionary<int,Dictionary<string,string>>;
-				if(!temp.ContainsKey(LanguageCode))
-				{
-					temp[LanguageCode]=LoadLabels();
-				}
+					// The cache container is created lazily on first access.
+					if(HttpContext.Current.Application[cacheKey]==null)
+					{
+						HttpContext.Current.Application[cacheKey] = new Dictionary<int,Dictionary<string,string>>();
+					}
+					Dictionary<int,Dictionary<string,string>> temp= HttpContext.Current.Application[cacheKey] as Dictionary<int,Dictionary<string,string>>;
+					if(!temp.ContainsKey(LanguageCode))
+					{
+						temp[LanguageCode]=LoadLabels();
+					}
 
-				return  temp[LanguageCode]  ;
+					return  temp[LanguageCode]  ;
+				}
 			}
 		}
 
