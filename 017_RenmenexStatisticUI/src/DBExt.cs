@@ -14,7 +14,7 @@ public class DBExt : DB {
 
     public static SqlDataReader SpGetReader(string spName, SqlParameter[] parameterValues) {
         SqlConnection conn = new SqlConnection(Connection);
-        return SqlHelper.ExecuteReader(conn, CommandType.StoredProcedure, spName, parameterValues);
+        return SqlHelper.ExecuteReader(conn.ConnectionString, CommandType.StoredProcedure, spName, parameterValues);
     }
 
     public static SqlDataReader SqlGetReader(string sqlStatement, SqlParameter[] parameterValues) {
