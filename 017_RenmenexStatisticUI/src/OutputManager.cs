@@ -139,6 +139,12 @@ namespace Renmenex.StatisticUI
             }
             finally
             {
+               if (reader != null)
+               {
+                   reader.Close();
+               }
+               command.Dispose();
+               conn.Close();
                // Runs on success and failure alike and sets status 2 with an end date, so a run
                // never stays stuck as running.
                SqlParameter[] pars2 = new SqlParameter[2];
