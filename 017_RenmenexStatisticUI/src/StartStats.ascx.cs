@@ -235,8 +235,10 @@ namespace Renmenex.StatisticUI
                     {
                         btnGenerate.Enabled = true;
                     }
-
-                    btnGenerate.Enabled = false;
+                    else
+                    {
+                        btnGenerate.Enabled = false;
+                    }
                 }
 
             }
