@@ -34,15 +34,15 @@ namespace Renmenex.StatisticUI.Tools.STAT.controls
                 }
 
                 if (_dataRow.Row["StatisticName"] != DBNull.Value)
-                    liStatsName.InnerHtml = _dataRow.Row["StatisticName"].ToString();
+                    liStatsName.InnerHtml = HttpUtility.HtmlEncode(_dataRow.Row["StatisticName"].ToString());
                 if (_dataRow.Row["StatisicGroup"] != DBNull.Value)
-                    liStatsGroup.InnerHtml = _dataRow.Row["StatisicGroup"].ToString();
+                    liStatsGroup.InnerHtml = HttpUtility.HtmlEncode(_dataRow.Row["StatisicGroup"].ToString());
                 if (_dataRow.Row["StatisticTitle"] != DBNull.Value)
-                    liStatsTitle.InnerHtml = _dataRow.Row["StatisticTitle"].ToString();
+                    liStatsTitle.InnerHtml = HttpUtility.HtmlEncode(_dataRow.Row["StatisticTitle"].ToString());
                 if (_dataRow.Row["StatisticDescription"] != DBNull.Value)
-                    liStatsDescription.InnerHtml = _dataRow.Row["StatisticDescription"].ToString();
+                    liStatsDescription.InnerHtml = HttpUtility.HtmlEncode(_dataRow.Row["StatisticDescription"].ToString());
                 if (_dataRow.Row["Creator"] != DBNull.Value)
-                    liStartedBy.InnerHtml = _dataRow.Row["Creator"].ToString();
+                    liStartedBy.InnerHtml = HttpUtility.HtmlEncode(_dataRow.Row["Creator"].ToString());
                 if (_dataRow.Row["Date_Start"] != DBNull.Value)
                 {
                     DateTime d = DateTime.Parse(_dataRow.Row["Date_Start"].ToString());
@@ -119,7 +119,7 @@ namespace Renmenex.StatisticUI.Tools.STAT.controls
                 {
                     if (previousStr != row["SelectionName"].ToString())
                     {
-                        currentStr = row["SelectionName"].ToString();
+                        currentStr = HttpUtility.HtmlEncode(row["SelectionName"].ToString());
                     }
                     else
                     {
@@ -142,7 +142,7 @@ namespace Renmenex.StatisticUI.Tools.STAT.controls
                         rcontent = row["TopicName"].ToString();
                     }
                     sbLi.AppendLine("<li>");
-                    sbLi.AppendFormat("<label>{0}</label><div>{1}</div>",currentStr, rcontent);
+                    sbLi.AppendFormat("<label>{0}</label><div>{1}</div>",currentStr, HttpUtility.HtmlEncode(rcontent));
                     
                     sbLi.AppendLine("</li>");
                 }
