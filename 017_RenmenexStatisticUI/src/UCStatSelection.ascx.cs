@@ -78,7 +78,9 @@ public class StatSelection : UserControl {
                 {
                     tempSelectionName = dr["SelectionName"].ToString();
                     sb.AppendFormat("{{ SelectionName: \"{0}\", SelectionID: \"{1}\", SelectionFunction: \"{2}\" }},",
-                        dr["SelectionName"], dr["STAT_Data_Statistic_Selection_id"], dr["FunctionName"]);
+                        HttpUtility.JavaScriptStringEncode(dr["SelectionName"].ToString()),
+                        HttpUtility.JavaScriptStringEncode(dr["STAT_Data_Statistic_Selection_id"].ToString()),
+                        HttpUtility.JavaScriptStringEncode(dr["FunctionName"].ToString()));
                 }
             }
             sb.Insert(0, "<script> var categorySelectionList = [");
