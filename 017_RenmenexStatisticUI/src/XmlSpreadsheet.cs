@@ -197,7 +197,7 @@ public class XmlSpreadsheet {
 
         foreach (KeyValuePair<string, string> kvp in replaceDict)
         {
-            str = str.Replace(kvp.Key, kvp.Value);
+            str = str.Replace(kvp.Key, kvp.Value.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;"));
         }
 
         return str;
@@ -236,7 +236,7 @@ public class XmlSpreadsheet {
                 }
                 else if (reader.GetFieldType(i) == typeof(string))
                 {
-                    strCell = reader[i].ToString().Replace("&", "&amp;"); // escape '&' char
+                    strCell = reader[i].ToString().Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;"); // escape '&', '<' and '>' chars
                     
                     sbRow.Append("\t" + wrapWith(wrapWith(strCell, "Data", stringType), "Cell", numberStyle) + "\r\n");
                 }
