@@ -182,7 +182,8 @@ namespace Renmenex.ContentUpdate.WebServices.Voting {
             //Access policy
             string allowHosts = SettingHelper.GetSetting("VOTE", "AllowHost");
             var request = HttpContext.Current.Request;
-            if (request.UrlReferrer == null || !(allowHosts.IndexOf(request.UrlReferrer.Host, StringComparison.Ordinal) >= 0))return false;
+            string[] allowedHosts = Regex.Split(allowHosts, @"[^A-Za-z0-9.\-]+");
+            if (request.UrlReferrer == null || !Array.Exists(allowedHosts, h => string.Equals(h, request.UrlReferrer.Host, StringComparison.OrdinalIgnoreCase)))return false;
             
             return true;
         }
