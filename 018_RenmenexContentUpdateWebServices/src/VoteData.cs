@@ -96,8 +96,8 @@ namespace Renmenex.ContentUpdate.WebServices.Voting
                     {
                         sbContacts.AppendFormat("\"{0}\" : {{firstname: \"{1}\", surname: \"{2}\" }},",
                             row["contact_id"],
-                            row["firstname"],
-                            row["surname"]);
+                            System.Web.HttpUtility.JavaScriptStringEncode(row["firstname"].ToString()),
+                            System.Web.HttpUtility.JavaScriptStringEncode(row["surname"].ToString()));
                     }
                     sbContacts.Remove(sbContacts.Length - 1, 1);
                 }
@@ -119,7 +119,7 @@ namespace Renmenex.ContentUpdate.WebServices.Voting
 
                         sbQuestions.AppendFormat("{{ answerId:{0}, answerValue: \"{1}\", contactId: {2} }},",
                             row["fk_obj_id_answer"].ToString(),
-                            row["answerValue"].ToString(),
+                            System.Web.HttpUtility.JavaScriptStringEncode(row["answerValue"].ToString()),
                             row["fk_nl_contact_id"].ToString()
                             );
                     }
