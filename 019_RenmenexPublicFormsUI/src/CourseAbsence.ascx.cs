@@ -176,11 +176,20 @@ namespace Renmenex.PublicForms.UI
 
         private void SaveAbsence(int Status)
         {
+            DateTime startDate = ParseDate(FromTextBox.Text);
+            DateTime endDate = ParseDate(ToTextBox.Text);
+            cusvDateFrom.IsValid = startDate != DateTime.MinValue;
+            cusvDateTo.IsValid = endDate != DateTime.MinValue;
+            if (!cusvDateFrom.IsValid || !cusvDateTo.IsValid)
+            {
+                return;
+            }
+
             Course.ContactID = Convert.ToInt32(Contact.ContactID);
             Course.searchAbsence();
 
-            Course.StartDate = ParseDate(FromTextBox.Text);
-            Course.EndDate = ParseDate(ToTextBox.Text);
+            Course.StartDate = startDate;
+            Course.EndDate = endDate;
             Course.Status = Status;
             Course.saveAbsence();
 
