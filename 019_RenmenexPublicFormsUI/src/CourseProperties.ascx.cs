@@ -64,6 +64,7 @@ namespace Renmenex.PublicForms.UI {
             DischargePanel.Visible  = false;
 
             CULabelling.LanguageCode = Convert.ToInt32(CULanguage.GetActiveLanguage(this.Contact.LanguageID));
+            Language = Convert.ToString(CULabelling.LanguageCode);
             this.Labelling();
 
             IntervalUL.Visible      = Course.IntervalVisible;           
