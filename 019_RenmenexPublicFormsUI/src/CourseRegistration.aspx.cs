@@ -466,7 +466,7 @@ namespace Renmenex.PublicForms.UI {
               Contact.Update();
             }
           }
-          SaveCourseContact();
+          checkCourseContact();
           BuildEmail("course_mail_A");
         }
         setRedirect();
@@ -597,9 +597,9 @@ namespace Renmenex.PublicForms.UI {
       Contact.Email2 = txbEmail2.Text;
       Contact.Web2 = txbWeb2.Text;
       Contact.ContactStatus = "3";
-      if(this.Query.FormID == "2"){
+      if(Address.GetOptInMode(Convert.ToInt32(this.Query.FormID)) == "2"){
           Contact.ContactStatus = "2";}
-      if (this.Query.FormID == "3") {
+      if (Address.GetOptInMode(Convert.ToInt32(this.Query.FormID)) == "3") {
           Contact.ContactStatus = "2";
       }
       Contact.Password = Address.getPassword();
@@ -711,7 +711,7 @@ namespace Renmenex.PublicForms.UI {
                             languageCheckedList.Add(CatTopicArr[0], checkboxValue);
         
         } else {
-                    if (CatTopicID.IndexOf("," + CatTopicArr[0] + ",") >= 0 )
+                    if (CatTopicID.IndexOf("," + CatTopicArr[0] + ",") >= 0 && !languageCheckedList.ContainsKey(CatTopicArr[0]))
                         CatTopicID = CatTopicID.Replace("," + CatTopicArr[0] + ",", ",");
                 }
 
