@@ -75,11 +75,17 @@ namespace Renmenex.PublicForms.UI
 
 
             this.RedirectURL = Utility.GetFormRequest("redirect", CULabelling.Fields["URL"].Value);
+            if (this.RedirectURL != CULabelling.Fields["URL"].Value && !IsLocalUrl(this.RedirectURL))
+            {
+                this.RedirectURL = CULabelling.Fields["URL"].Value;
+            }
+
+            bool isNewUser = Address.CheckISNewUser(this.UserEmail);
 
 
             if (!Page.IsPostBack)
             {
-                if (Address.CheckISNewUser(this.UserEmail))
+                if (isNewUser)
                 {
                     if (Address.getCompareFormFields(this.FormID))
                     {
@@ -93,7 +99,8 @@ namespace Renmenex.PublicForms.UI
                     {
                         for (int i = 0; i < Request.Form.Count; i++)
                         {
-                            fillContactFields(Request.Form.AllKeys[i].Replace("WebGenerate1:", ""), Request.Form[i]);
+                            if (Request.Form.AllKeys[i].Replace("WebGenerate1:", "") != "ContactID")
+                                fillContactFields(Request.Form.AllKeys[i].Replace("WebGenerate1:", ""), Request.Form[i]);
                         }
                     }
                     fillContactFields("ContactStatus", "3");
@@ -164,7 +171,7 @@ namespace Renmenex.PublicForms.UI
 
             if (Request.Form["SRID"] != null && Request.Form["SRID"] != "")
             {
-                this.SaveSurveyTicket(Convert.ToInt32(this.Contact.ContactID), this.Address.CheckISNewUser(this.UserEmail), Convert.ToInt32(Request.Form["SRID"]), Request.Form["SRTicket"]);
+                this.SaveSurveyTicket(Convert.ToInt32(this.Contact.ContactID), isNewUser, Convert.ToInt32(Request.Form["SRID"]), Request.Form["SRTicket"]);
             }
 
             BuildEmail("user_info_mail_" + this.FormID, false);
@@ -208,10 +215,23 @@ namespace Renmenex.PublicForms.UI
                     DBparam2.Add(new SqlParameter("@FieldValue", FieldValue));
 
                     DSFieldValue = DB.ExecuteDataset("SELECT value_intern FROM NL_FORMULARFILEDSVALUE WHERE (field_id = @fieldID ) AND (value_extern = @FieldValue )", DBparam2.ToArray());
-                    fillContactFields(FieldFilter, DSFieldValue.Tables[0].Rows[0]["value_intern"].ToString());
+                    if (DSFieldValue.Tables[0].Rows.Count > 0)
+                    {
+                        fillContactFields(FieldFilter, DSFieldValue.Tables[0].Rows[0]["value_intern"].ToString());
+                    }
                 }
             }
             strResponse = strResponse + HttpUtility.HtmlEncode(FieldName) + " / " + HttpUtility.HtmlEncode(FieldFilter + fk_field_id) + " = " + HttpUtility.HtmlEncode(FieldValue) + "<br>";
+        }
+
+        private bool IsLocalUrl(string url)
+        {
+            Uri target;
+            if (!Uri.TryCreate(Request.Url, url, out target))
+            {
+                return false;
+            }
+            return string.Equals(target.Host, Request.Url.Host, StringComparison.OrdinalIgnoreCase);
         }
 
         void fillContactFields(string DBField, string FieldValue)
@@ -322,7 +342,7 @@ namespace Renmenex.PublicForms.UI
                 }
                 else
                 {
-                    if (!(CatTopicID.IndexOf("," + sFormArray[0] + ",") < 0))
+                    if (!(CatTopicID.IndexOf("," + sFormArray[0] + ",") < 0) && !languageCheckedList.ContainsKey(sFormArray[0]))
                         CatTopicID = CatTopicID.Replace("," + sFormArray[0] + ",", ",");
                 }
             }
