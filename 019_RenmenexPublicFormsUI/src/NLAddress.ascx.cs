@@ -1176,6 +1176,16 @@ namespace Renmenex.PublicForms.UI
 		{
             // The salutation is selected directly, without clearing a previous selection first.
             if (ddlSalutationID.Items.FindByValue(Contact.SalutationID) != null) ddlSalutationID.Items.FindByValue(Contact.SalutationID).Selected = true;
+            if (UseRadioForSalutation)
+            {
+                RadioButtonList rblSalutationID = rowSalutationID.FindControl("ddlSalutationID") as RadioButtonList;
+                if (rblSalutationID != null)
+                {
+                    rblSalutationID.SelectedIndex = -1;
+                    ListItem rblItem = rblSalutationID.Items.FindByValue(Contact.SalutationID);
+                    if (rblItem != null) rblItem.Selected = true;
+                }
+            }
             DropdownSelectByValue(this.ddlTitleID, Contact.TitleID);
             txbSurName.Text = Contact.SurName;
             txbFirstName.Text = Contact.FirstName;
@@ -1528,7 +1538,7 @@ namespace Renmenex.PublicForms.UI
             if ((rowName.ToLower() == "city" || rowName.ToLower() == "postalcode") && !getIsSeparatePostalCity())
             {
                 Control currentRow = FindControl("rowPostalCode");
-                TextBox currentTxb = FindControl("txbCity") as TextBox;
+                TextBox currentTxb = FindControl(rowName.ToLower() == "city" ? "txbCity" : "txbPostalCode") as TextBox;
                 if (currentRow != null && currentTxb != null)
                 {
                     RequiredFieldValidator newRfvCurrrent = new RequiredFieldValidator() { EnableClientScript = false, ErrorMessage = ValLabelling.GetString(rowName, DefaultRequiredFieldMessage), CssClass = "ErrorMsg", ControlToValidate = currentTxb.ID, ForeColor = Color.Empty };
