@@ -259,7 +259,7 @@ namespace Renmenex.PublicForms.UI
             if (rfvEmail != null) rfvEmail.Validate();
             if (rowCaptcha.Visible && rfvCaptcha != null) rfvCaptcha.Validate();
 
-            if (rowCaptcha.Visible && Session["CUCaptchaText"] != null && !txbCaptcha.Text.Equals(Session["CUCaptchaText"].ToString()))
+            if (rowCaptcha.Visible && (Session["CUCaptchaText"] == null || !txbCaptcha.Text.Equals(Session["CUCaptchaText"].ToString())))
             {
                 rfvCaptcha.IsValid = false;
                 txbCaptcha.Text = string.Empty;
