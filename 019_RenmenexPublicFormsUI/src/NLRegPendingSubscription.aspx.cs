@@ -112,7 +112,7 @@ namespace Renmenex.PublicForms.UI
 
         protected void butSend_OnClick(object sender, EventArgs e)
         {
-            string test = Request.Form["contactId"];
+            string test = Request.Form["contactId"] ?? string.Empty;
             string[] ids = test.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
 
             Renmenex.Contact.Contact contact = new Renmenex.Contact.Contact();
