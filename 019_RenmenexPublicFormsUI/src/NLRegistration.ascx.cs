@@ -235,7 +235,7 @@ namespace Renmenex.PublicForms.UI
             setVisible();
 
             #region convert the query string property of this page.
-            string[] queryStringParts = Request.Url.Query.Remove(0, 1).Split("&".ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
+            string[] queryStringParts = Request.Url.Query.TrimStart('?').Split("&".ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
             this.QueryStringColection = new NameValueCollection(queryStringParts.Length);
 
             foreach (string qsPart in queryStringParts)
@@ -733,7 +733,7 @@ namespace Renmenex.PublicForms.UI
                 }
                 else
                 {
-                    if (Session["CUCaptchaText"] != null && !txbCaptcha.Text.Equals(Session["CUCaptchaText"].ToString()))
+                    if (Session["CUCaptchaText"] == null || !txbCaptcha.Text.Equals(Session["CUCaptchaText"].ToString()))
                     {
                         rfvCaptcha.IsValid = false;
                         txbCaptcha.Text = string.Empty;
@@ -1999,8 +1999,8 @@ namespace Renmenex.PublicForms.UI
 
             Contact.IP = Request.UserHostAddress;
 
-            Contact.Code = Address.getCode();
-            Contact.Password = Address.getPassword();
+            if (string.IsNullOrEmpty(Contact.Code)) Contact.Code = Address.getCode();
+            if (string.IsNullOrEmpty(Contact.Password)) Contact.Password = Address.getPassword();
             if (txbPassword.Text != "")
             {
                 if (IsUpdate(Contact.Password, "Password", false))
@@ -2075,7 +2075,7 @@ namespace Renmenex.PublicForms.UI
 
             if (ddladrDistrictID.SelectedIndex >= 0)
             {
-                if (IsUpdate(Contact.District, "adrDistrictID", true)) Contact.District = ddladrDistrictID.SelectedItem.Value;
+                if (IsUpdate(Contact.DistrictID, "adrDistrictID", true)) Contact.DistrictID = ddladrDistrictID.SelectedItem.Value;
             }
 
             if (ddlLanguageID.SelectedIndex >= 0)
@@ -2090,26 +2090,26 @@ namespace Renmenex.PublicForms.UI
 
             if (ddladrSupplementID1.SelectedIndex >= 0)
             {
-                if (IsUpdate(Contact.Supplement1, "adrSupplementID1", true))
-                    Contact.Supplement1 = ddladrSupplementID1.SelectedItem.Value;
+                if (IsUpdate(Contact.Supplement1ID, "adrSupplementID1", true))
+                    Contact.Supplement1ID = ddladrSupplementID1.SelectedItem.Value;
             }
 
             if (ddladrSupplementID2.SelectedIndex >= 0)
             {
-                if (IsUpdate(Contact.Supplement2, "adrSupplementID2", true))
-                    Contact.Supplement2 = ddladrSupplementID2.SelectedItem.Value;
+                if (IsUpdate(Contact.Supplement2ID, "adrSupplementID2", true))
+                    Contact.Supplement2ID = ddladrSupplementID2.SelectedItem.Value;
             }
 
             if (ddladrSupplementID3.SelectedIndex >= 0)
             {
-                if (IsUpdate(Contact.Supplement3, "adrSupplementID3", true))
-                    Contact.Supplement3 = ddladrSupplementID3.SelectedItem.Value;
+                if (IsUpdate(Contact.Supplement3ID, "adrSupplementID3", true))
+                    Contact.Supplement3ID = ddladrSupplementID3.SelectedItem.Value;
             }
 
             if (ddladrSupplementID4.SelectedIndex >= 0)
             {
-                if (IsUpdate(Contact.Supplement4, "adrSupplementID4", true))
-                    Contact.Supplement4 = ddladrSupplementID4.SelectedItem.Value;
+                if (IsUpdate(Contact.Supplement4ID, "adrSupplementID4", true))
+                    Contact.Supplement4ID = ddladrSupplementID4.SelectedItem.Value;
             }
 
             if (ddlInvestorTypeID.SelectedIndex >= 0)
@@ -2500,7 +2500,7 @@ namespace Renmenex.PublicForms.UI
                 }
                 else
                 {
-                    if (CatTopicID.IndexOf("," + allParamInKeyname[0] + ",") >= 0) CatTopicID = CatTopicID.Replace("," + allParamInKeyname[0] + ",", ",");
+                    if (CatTopicID.IndexOf("," + allParamInKeyname[0] + ",") >= 0 && !languageCheckedList.ContainsKey(allParamInKeyname[0])) CatTopicID = CatTopicID.Replace("," + allParamInKeyname[0] + ",", ",");
                 }
             }
         }
@@ -3170,8 +3170,8 @@ namespace Renmenex.PublicForms.UI
             }
             else
             {
-                int i = URL.IndexOf(".aspx");
-                URL = URL.Substring(0, i - 5);
+                string basePath = Request.Url.GetLeftPart(UriPartial.Path);
+                URL = basePath.Substring(0, basePath.LastIndexOf('/') + 1);
             }
             return URL;
         }
