@@ -153,7 +153,7 @@ namespace Renmenex.PublicForms.UI
 
         /// <summary>
         /// Reads the language fields listed in LangFormName and keeps CatTopicID in line with them:
-        /// a topic with a chosen language is added, a topic whose field is empty is removed.
+        /// a topic with a chosen language is added, a topic with no chosen language is removed.
         /// </summary>
         private void GetCheckedValue() 
         {
@@ -183,7 +183,7 @@ namespace Renmenex.PublicForms.UI
                 }
                 else
                 {
-                    if (CatTopicID.IndexOf("," + arrLang[0] + ",") >= 0)
+                    if (CatTopicID.IndexOf("," + arrLang[0] + ",") >= 0 && !languageCheckedList.ContainsKey(arrLang[0]))
                         CatTopicID = CatTopicID.Replace("," + arrLang[0] + ",", ",");
                 }
             }
