@@ -146,7 +146,13 @@ namespace Renmenex.PublicForms.UI
 
         protected void DischargeNOKButton_Click(object sender, EventArgs e)
         {
+            CULabelling.LoadByName("user_discharge_C");
             setVisible(true);
+            CULabelling.LoadByName("user_categories_A");
+            if (CULabelling.Fields["visible"].Value != "1")
+            {
+                CategoriesButton.Visible = false;
+            }
         }
 
         /// <summary>
