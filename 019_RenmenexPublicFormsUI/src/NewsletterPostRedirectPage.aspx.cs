@@ -90,6 +90,9 @@ namespace Renmenex.PublicForms.UI {
 
 
             RedirectURL = Utility.GetFormRequest("redirect", CULabelling.Fields["URL"].Value);
+            Uri redirectTarget;
+            if (!Uri.TryCreate(Request.Url, RedirectURL, out redirectTarget) || !string.Equals(redirectTarget.Host, Request.Url.Host, StringComparison.OrdinalIgnoreCase))
+                RedirectURL = CULabelling.Fields["URL"].Value;
             PostURL = Utility.GetFormRequest("posturl", "");
             PostEncoding = Utility.GetFormRequest("postencoding", "");
 
@@ -107,7 +110,8 @@ namespace Renmenex.PublicForms.UI {
                         } else {
                             // Vergleich nicht an, weil keine Felder eingerichtet sind
                             for (int i = 0; i < Request.Form.Count; i++) {
-                                fillContactFields(Request.Form.AllKeys[i].Replace("WebGenerate1:", ""), Request.Form[i]);
+                                if (Request.Form.AllKeys[i].Replace("WebGenerate1:", "") != "ContactID")
+                                    fillContactFields(Request.Form.AllKeys[i].Replace("WebGenerate1:", ""), Request.Form[i]);
                             }
                         }
 
@@ -205,7 +209,9 @@ namespace Renmenex.PublicForms.UI {
                     oParameterList2.Add(new SqlParameter("@FieldValue", FieldValue));
                     DSFieldValue = DB.ExecuteDataset("SELECT value_intern FROM NL_FORMULARFILEDSVALUE WHERE (field_id = @fieldID ) AND (value_extern = @FieldValue )", oParameterList2.ToArray());
 
-                    fillContactFields(NLField, DSFieldValue.Tables[0].Rows[0]["value_intern"].ToString());
+                    if (DSFieldValue.Tables[0].Rows.Count > 0) {
+                        fillContactFields(NLField, DSFieldValue.Tables[0].Rows[0]["value_intern"].ToString());
+                    }
                 }
             }
         }
@@ -268,7 +274,7 @@ namespace Renmenex.PublicForms.UI {
                     this.languageCheckedList.Add(caLa[0], v);
                 } else {
 
-                    if (this.CatTopicID.IndexOf("," + caLa[0] + ",") >= 0)
+                    if (this.CatTopicID.IndexOf("," + caLa[0] + ",") >= 0 && !this.languageCheckedList.ContainsKey(caLa[0]))
                         this.CatTopicID = this.CatTopicID.Replace("," + caLa[0] + ",", ",");
 
                 }
