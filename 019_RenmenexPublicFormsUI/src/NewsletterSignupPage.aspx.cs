@@ -91,6 +91,9 @@ namespace Renmenex.PublicForms.UI {
             IntroLabel = CULabelling.Fields["IntroLabel"].Value;
             SubmitButton = CULabelling.Fields["SubmitButton"].Value;
             RedirectURL = Utility.GetFormRequest("redirect", CULabelling.Fields["URL"].Value);
+            Uri redirectTarget;
+            if (!Uri.TryCreate(Request.Url, RedirectURL, out redirectTarget) || !string.Equals(redirectTarget.Host, Request.Url.Host, StringComparison.OrdinalIgnoreCase))
+                RedirectURL = CULabelling.Fields["URL"].Value;
 
             if (!Page.IsPostBack) {
 
@@ -106,7 +109,10 @@ namespace Renmenex.PublicForms.UI {
                         } else {
                             // Vergleich nicht an, weil keine Felder eingerichtet sind
                             for (int i = 0; i < Request.Form.Count; i++) {
-                                fillContactFields(Request.Form.AllKeys[i].Replace("WebGenerate1:", ""), Request.Form[i]);
+                                String formField = Request.Form.AllKeys[i].Replace("WebGenerate1:", "");
+                                if (!IsInternalContactField(formField)) {
+                                    fillContactFields(formField, Request.Form[i]);
+                                }
                             }
                         }
 
@@ -192,6 +198,13 @@ namespace Renmenex.PublicForms.UI {
             }
         }
 
+        private static bool IsInternalContactField(String DBField) {
+            foreach (String f in new String[] { "ContactID", "ContactStatus", "ContactTypeID", "Code", "TestRecipient" }) {
+                if (String.Equals(f, DBField, StringComparison.OrdinalIgnoreCase)) return true;
+            }
+            return false;
+        }
+
 
         //PublicForms.UI::BuildEmail()
         private void BuildEmail() {
@@ -227,7 +240,7 @@ namespace Renmenex.PublicForms.UI {
                     this.languageCheckedList.Add(caLa[0], v);
                 } else {
 
-                    if (this.CatTopicID.IndexOf("," + caLa[0] + ",") >= 0)
+                    if (this.CatTopicID.IndexOf("," + caLa[0] + ",") >= 0 && !this.languageCheckedList.ContainsKey(caLa[0]))
                         this.CatTopicID = this.CatTopicID.Replace("," + caLa[0] + ",", ",");
 
                 }
