@@ -60,8 +60,10 @@ namespace Renmenex.PublicForms.UI
 					}
 				}
 			}
-			// If the current lesson is last or not found, NextObjID stays 0 and object 0 is
-			// loaded.
+			// If the current lesson is last or not found, NextObjID stays 0 and the user is
+			// sent to the error page.
+			if (NextObjID == 0)
+				Response.Redirect("er.aspx");
 			Obj.Load(NextObjID);
 			Delivery = new Renmenex.ContentUpdate.LessonDelivery(Obj);
 
