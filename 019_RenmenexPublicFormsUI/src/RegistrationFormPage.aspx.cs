@@ -79,6 +79,9 @@ namespace Renmenex.PublicForms.UI
             this.IntroLabel = CULabelling.Fields["IntroLabel"].Value;
             this.SubmitButton = CULabelling.Fields["SubmitButton"].Value;
             this.RedirectURL = Utility.GetFormRequest("redirect", CULabelling.Fields["URL"].Value);
+            Uri redirectTarget;
+            if (!Uri.TryCreate(Request.Url, this.RedirectURL, out redirectTarget) || !string.Equals(redirectTarget.Host, Request.Url.Host, StringComparison.OrdinalIgnoreCase))
+                this.RedirectURL = CULabelling.Fields["URL"].Value;
             if (!Page.IsPostBack)
     		{
                 if (Address.GetContactID(this.UserEmail) == "0")
@@ -95,7 +98,8 @@ namespace Renmenex.PublicForms.UI
                     {
                         for (int i = 0; i < Request.Form.Count; i++)
                         {
-                            fillContactFields(Request.Form.AllKeys[i].Replace("WebGenerate1:", ""), Request.Form[i]);
+                            if (Request.Form.AllKeys[i].Replace("WebGenerate1:", "") != "ContactID")
+                                fillContactFields(Request.Form.AllKeys[i].Replace("WebGenerate1:", ""), Request.Form[i]);
                         }
                     }
                     fillContactFields("ContactStatus", "3");
@@ -187,7 +191,8 @@ namespace Renmenex.PublicForms.UI
                     DBparam2.Add(new SqlParameter("@FieldValue", FieldValue));
 
                     DSFieldValue = DB.ExecuteDataset("SELECT value_intern FROM NL_FORMULARFILEDSVALUE WHERE (field_id = @fieldID ) AND (value_extern = @FieldValue )", DBparam2.ToArray());
-					fillContactFields(FieldFilter, DSFieldValue.Tables[0].Rows[0]["value_intern"].ToString());
+					if (DSFieldValue.Tables[0].Rows.Count > 0)
+						fillContactFields(FieldFilter, DSFieldValue.Tables[0].Rows[0]["value_intern"].ToString());
 				}
 			}
 			strResponse = strResponse + HttpUtility.HtmlEncode(FieldName) + " / " + HttpUtility.HtmlEncode(FieldFilter + fk_field_id) + " = " + HttpUtility.HtmlEncode(FieldValue) +"<br>";
@@ -248,7 +253,7 @@ namespace Renmenex.PublicForms.UI
                 }
                 else
                 {
-                    if (!(CatTopicID.IndexOf("," + sFormArray[0] + ",") < 0))
+                    if (!(CatTopicID.IndexOf("," + sFormArray[0] + ",") < 0) && !languageCheckedList.ContainsKey(sFormArray[0]))
                         CatTopicID = CatTopicID.Replace("," + sFormArray[0] + ",", ",");
                 }
             }
