@@ -119,6 +119,7 @@ namespace Renmenex.PublicForms.UI
 			}
 			else if (redirectWhenInvalid)
 			{
+				dr.Close();
 				HttpContext.Current.Response.Redirect("er.aspx");
 			}
 			dr.Close();
@@ -157,6 +158,7 @@ namespace Renmenex.PublicForms.UI
 			}
 			else
 			{
+				dr.Close();
 				HttpContext.Current.Response.Redirect("er.aspx");
 			}
 			dr.Close();
@@ -195,6 +197,7 @@ namespace Renmenex.PublicForms.UI
 			}
 			else
 			{
+				dr.Close();
 				HttpContext.Current.Response.Redirect("er.aspx?msg=hash&form="+formid);
 			}
 			dr.Close();
@@ -232,6 +235,7 @@ namespace Renmenex.PublicForms.UI
 			}
 			else
 			{
+				dr.Close();
 				HttpContext.Current.Response.Redirect("er.aspx");
 			}
 			dr.Close();
