@@ -51,7 +51,7 @@ namespace Renmenex.PublicForms.UI
 						Address address = new Address();
 						tmpFinalText = address.ReplaceContact(contact, tmpFinalText, "[url]", "1");
 						tmpFinalText = tmpFinalText.Replace(".aspx?", ".aspx?admin=1&");
-						tmpFinalText = tmpFinalText.Replace("[DeliveryID]", Request.QueryString["nd"]);
+						tmpFinalText = tmpFinalText.Replace("[DeliveryID]", HttpUtility.HtmlEncode(Request.QueryString["nd"]));
 
 						contact.LanguageID = currentCotnactLanguageID;
                         
@@ -71,7 +71,7 @@ namespace Renmenex.PublicForms.UI
 			}
 			else
 			{
-				Response.Write("File not found: " + path);
+				Response.Write("File not found: " + HttpUtility.HtmlEncode(path));
 			}
 		}
 
