@@ -423,7 +423,7 @@ namespace Renmenex.PublicForms.UI
         {
             CULabelling.LoadByName("nl_common_B_" + FormIDLabel);
             InfoTitleLabel.InnerHtml = CULabelling.Fields["InfoTitleLabel"].Value;
-            AddressLabel.InnerHtml = this.Contact.FirstName + " " + this.Contact.SurName + "<br />" + this.Contact.Email;
+            AddressLabel.InnerHtml = HttpUtility.HtmlEncode(this.Contact.FirstName + " " + this.Contact.SurName) + "<br />" + HttpUtility.HtmlEncode(this.Contact.Email);
             NaviTitleLabel.InnerHtml = CULabelling.Fields["NaviTitleLabel"].Value;
 
             string Test;
