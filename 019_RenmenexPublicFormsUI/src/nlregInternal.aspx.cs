@@ -71,7 +71,12 @@ namespace Renmenex.PublicForms.UI
             AdvisorContainer.LoadByName("customeradvisor_k_" + CustomerID);
             AdvisorContainer.LanguageCode = CULabelling.LanguageCode;
 
-            if (AdvisorContainer.Fields["advisor_iprestricted"].Value.Equals(AdvisorContainer.Fields["advisor_iprestricted"].Properties["Options"].Value))
+            Container FormAdvisorContainer = new Container();
+            FormAdvisorContainer.LoadByName("customeradvisor_k_" + FormID.ToString());
+            FormAdvisorContainer.LanguageCode = CULabelling.LanguageCode;
+
+            if (AdvisorContainer.Fields["advisor_iprestricted"].Value.Equals(AdvisorContainer.Fields["advisor_iprestricted"].Properties["Options"].Value)
+                || FormAdvisorContainer.Fields["advisor_iprestricted"].Value.Equals(FormAdvisorContainer.Fields["advisor_iprestricted"].Properties["Options"].Value))
             {
                 string ip = HttpContext.Current.Request.UserHostAddress;
                 if (ip != "::1")
