@@ -98,6 +98,9 @@ namespace Renmenex.PublicForms.UI
 
             // Get form values
             RedirectURL = this.Utility.GetFormRequest("redirect", CULabelling.Fields["RedirectURL"].Value);
+            Uri redirectTarget;
+            if (!Uri.TryCreate(Request.Url, RedirectURL, out redirectTarget) || !string.Equals(redirectTarget.Host, Request.Url.Host, StringComparison.OrdinalIgnoreCase))
+                RedirectURL = CULabelling.Fields["RedirectURL"].Value;
             PostURL = this.Utility.GetFormRequest("posturl", CULabelling.Fields["PostURL"].Value);
             PostEncoding = this.Utility.GetFormRequest("postencoding", "");
             if (Address.GetContactID(UserEmail) == "0")
@@ -116,7 +119,8 @@ namespace Renmenex.PublicForms.UI
                     {
                         for (int i = 0; i < Request.Form.Count; i++)
                         {
-                            fillContactFields(Request.Form.AllKeys[i].Replace("WebGenerate1:", ""), Request.Form[i]);
+                            if (Request.Form.AllKeys[i].Replace("WebGenerate1:", "") != "ContactID")
+                                fillContactFields(Request.Form.AllKeys[i].Replace("WebGenerate1:", ""), Request.Form[i]);
                         }
                     }
 
@@ -241,7 +245,10 @@ namespace Renmenex.PublicForms.UI
                     FieldValues.Add(new SqlParameter("@FieldValue", FieldValue));
 
                     this.DSFieldValue = DB.ExecuteDataset("SELECT value_intern FROM NL_FORMULARFILEDSVALUE WHERE (field_id = @fieldID ) AND (value_extern = @FieldValue )", FieldValues.ToArray());
-                    fillContactFields(ContactFieldName, this.DSFieldValue.Tables[0].Rows[0]["value_intern"].ToString());
+                    if (this.DSFieldValue.Tables[0].Rows.Count > 0)
+                    {
+                        fillContactFields(ContactFieldName, this.DSFieldValue.Tables[0].Rows[0]["value_intern"].ToString());
+                    }
                 }
             }
         }
@@ -329,7 +336,7 @@ namespace Renmenex.PublicForms.UI
                 }
                 else
                 {
-                    if (CatTopicID.IndexOf("," + TopicData[0] + ",") >= 0)
+                    if (CatTopicID.IndexOf("," + TopicData[0] + ",") >= 0 && !this.languageCheckedList.ContainsKey(TopicData[0]))
                         CatTopicID = CatTopicID.Replace("," + TopicData[0] + ",", ",");
                 }
             }
