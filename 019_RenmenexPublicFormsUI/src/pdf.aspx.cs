@@ -236,7 +236,7 @@ namespace Renmenex.PublicForms.UI
 			#endregion
 
 			newsletterText = content;
-			int nlDeliveryContactId = Renmenex.PublicForms.UI.nl_preview.Get_Delivery_Contact_ID(utility.GetQueryString("nd", "0"), utility.GetQueryString("ci", "0"));
+			int nlDeliveryContactId = Renmenex.PublicForms.UI.nl_preview.Get_Delivery_Contact_ID(utility.GetQueryString("nd", "0"), String.IsNullOrEmpty(contactID) ? "0" : contactID);
             newsletterText = Renmenex.PublicForms.UI.nl_preview.ReplaceIndividualContent(Renmenex.Contact.DB.Connection, newsletterText, nlDeliveryContactId, true);
             newsletterText = Renmenex.PublicForms.UI.nl_preview.EncryptImageParams(newsletterText, ConfigurationManager.AppSettings["PublicKeyBarcode"]);
 
