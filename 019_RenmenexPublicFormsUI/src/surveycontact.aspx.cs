@@ -414,7 +414,7 @@ public class surveycontact : Renmenex.ContentUpdate.CUControl
     private void setVisible(int Form)
     {
         // Alle fuer diese Unit sichtbaren Felder
-        DSVisibleFields = Formfield.VisibleFields(1);
+        DSVisibleFields = Formfield.VisibleFields(Form);
         for (int i = 0; i <= DSVisibleFields.Tables[0].Rows.Count - 1; i++)
         {
             setVisibleFields(DSVisibleFields.Tables[0].Rows[i]["formfield"].ToString(), Convert.ToBoolean(DSVisibleFields.Tables[0].Rows[i]["visible"]));
@@ -1076,7 +1076,7 @@ public class surveycontact : Renmenex.ContentUpdate.CUControl
             }
             else
             {
-                if (CatTopicID.IndexOf(("," + (Temp[0] + ","))) >= 0)
+                if (CatTopicID.IndexOf(("," + (Temp[0] + ","))) >= 0 && !languageCheckedList.ContainsKey(Temp[0]))
                     CatTopicID = CatTopicID.Replace(("," + (Temp[0] + ",")), ",");
             }
         }
