@@ -376,7 +376,7 @@ namespace Renmenex.PublicForms.UI
 
 		private void setVisible(int Form)
 		{
-			DSVisibleFields = Formfield.VisibleFields(1);
+			DSVisibleFields = Formfield.VisibleFields(Form);
 			for (int i=0;i<DSVisibleFields.Tables[0].Rows.Count;i++)
 			{
 				setVisibleFields(DSVisibleFields.Tables[0].Rows[i]["formfield"].ToString(), Convert.ToBoolean(DSVisibleFields.Tables[0].Rows[i]["visible"]));
@@ -767,7 +767,7 @@ languageCheckedList.Add(cat[0],CategorieChecked);
 }
 else
 {
-if(!(CatTopicID.IndexOf("," + cat[0] + ",") < 0))CatTopicID = CatTopicID.Replace("," + cat[0] + ",",",");
+if(!(CatTopicID.IndexOf("," + cat[0] + ",") < 0) && !languageCheckedList.ContainsKey(cat[0]))CatTopicID = CatTopicID.Replace("," + cat[0] + ",",",");
 }
 
 
