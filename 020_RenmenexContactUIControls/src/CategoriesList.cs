@@ -96,7 +96,7 @@ namespace Renmenex.Contact.UI.Controls
                         // Only the language is matched, not the topic, so every topic that offers
                         // this language and has this category-topic id matches; a null topic id
                         // means no topic filter.
-                        SetTopicLanguageRecursive(tempTopicLanguage.categoryTopicId, new int?(tempTopicLanguage.language.Value), null, true);
+                        SetTopicLanguageRecursive(null, new int?(tempTopicLanguage.language.Value), tempTopicLanguage.categoryTopicId, true);
                     }
                     else
                     {
