@@ -731,7 +731,7 @@ namespace Renmenex.Contact.UI.Controls
 
                 if (CategoryColection != null && CategoryColection.Count > 0 && CategoryColection[CurrentCatTopicID.ToString()] != null)
                 {
-                    if (CategoryColection[CurrentCatTopicID.ToString()] != string.Empty && ("," + CategoryColection[CurrentCatTopicID.ToString()] + ",").IndexOf(languageID) > 0)
+                    if (CategoryColection[CurrentCatTopicID.ToString()] != string.Empty && ("," + CategoryColection[CurrentCatTopicID.ToString()] + ",").IndexOf("," + languageID + ",") >= 0)
                         Checked = "checked=\"checked\" ";
                 }
 
