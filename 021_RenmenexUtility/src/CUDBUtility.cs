@@ -356,8 +356,15 @@ namespace Renmenex.Utility
         public static bool __GetLoginBeforeUseProfil(int _aFormularId, out string _oErrorMessage)
         {
             DataView tFormSettings = __GetFormularSettings(_aFormularId, out _oErrorMessage);
+            if (tFormSettings == null)
+                return false;
+            if (tFormSettings.Count == 0)
+            {
+                _oErrorMessage = "CUDBUtility.__GetLoginBeforeUseProfil: form not found";
+                return false;
+            }
             // The column is read as "Password" while the query selects "password"; DataRow lookup
-            // is case-insensitive here. An unknown form id gives no rows and throws.
+            // is case-insensitive here. An unknown form id gives no rows and returns false.
             return Convert.ToBoolean(tFormSettings[0]["Password"]);
         }
 
