@@ -50,15 +50,17 @@ namespace Renmenex.Utility
 
                     // A failed delete is logged under its own ".Error" key and reported with only
                     // the exception text, unlike connection errors, which carry the method name.
+                    string _mFileTarget = _mPathTargetComplete + gsFileNameTarget;
+                    if (!_mPathTargetComplete.Equals("") && !_mPathTargetComplete.EndsWith("/") && !_mPathTargetComplete.EndsWith("\\")) _mFileTarget = _mPathTargetComplete + "/" + gsFileNameTarget;
                     try
                     {
-                        _mFTPConnection.DeleteFile(_mPathTargetComplete + gsFileNameTarget);
-                        _mMessage = DateTime.Now.ToString() + Environment.NewLine + "FTPFileDelete " + _mPathTargetComplete + gsFileNameTarget;
+                        _mFTPConnection.DeleteFile(_mFileTarget);
+                        _mMessage = DateTime.Now.ToString() + Environment.NewLine + "FTPFileDelete " + _mFileTarget;
                         CULog.__SaveAsFileIfActivate("Renmenex.Utility..Utility.CUFTP.DeleteTargetFile", _mMessage + Environment.NewLine + Environment.NewLine, out gsErrorMessage);
                     }
                     catch (Exception e)
                     {
-                        _mMessage = DateTime.Now.ToString() + Environment.NewLine + "FTPFileDelete " + _mPathTargetComplete + gsFileNameTarget +Environment.NewLine+ e.Message;
+                        _mMessage = DateTime.Now.ToString() + Environment.NewLine + "FTPFileDelete " + _mFileTarget +Environment.NewLine+ e.Message;
                         CULog.__SaveAsFileIfActivate("Renmenex.Utility.CUFTP.DeleteTargetFile.Error", _mMessage + Environment.NewLine + Environment.NewLine, out gsErrorMessage);
                         gsErrorMessage = e.Message;
                         gsError = true;
