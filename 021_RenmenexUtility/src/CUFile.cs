@@ -326,6 +326,7 @@ namespace Renmenex.Utility
                     string _mTargetDeleteMask = _mDataView[i]["TargetDeleteMask"].ToString();
 
                     List<string> _mSortedFileList = new List<string>();
+                    bool _mTargetCleaned = false;
 
                     FileInfo _mSourceFileInfo = new FileInfo(_mSource);
                     // A Source ending in a separator has an empty file name, so with a mask it is
@@ -416,10 +417,16 @@ namespace Renmenex.Utility
                                     Directory.CreateDirectory(_mTargetPath);
                                 }
 
-                                // The cleanup runs before every file of a masked source, so each
-                                // file in the batch can delete the one written before it if the
-                                // masks overlap. Its error text overwrites _oErrorMessage.
-                                if (!_mTargetDeleteMask.Equals("")) CUDirectory.__FileDelete(_mTargetPath, _mTargetDeleteMask, out _oErrorMessage);
+                                // The cleanup runs once per row, before the first file is placed,
+                                // so files placed earlier in the same batch are kept. Its error
+                                // text is added to _oErrorMessage.
+                                if (!_mTargetCleaned && !_mTargetDeleteMask.Equals(""))
+                                {
+                                    string _mDeleteErrorMessage;
+                                    CUDirectory.__FileDelete(_mTargetPath, _mTargetDeleteMask, out _mDeleteErrorMessage);
+                                    _oErrorMessage = _oErrorMessage + _mDeleteErrorMessage;
+                                }
+                                _mTargetCleaned = true;
                                 // File.Move and File.Copy without overwrite throw if the target
                                 // exists, so an existing target is removed first.
                                 if (File.Exists(_mTargetPath + _mTargetName)) File.Delete(_mTargetPath + _mTargetName);
@@ -574,9 +581,9 @@ namespace Renmenex.Utility
                         string[] _mFTPFilenamesWithMask = gsFTPConnection.GetFiles();
                         for (int j = 0; j < _mFTPFilenamesWithMask.Length; j++)
                         {
-                            // Only the server name is lowercased, so StartsWith/EndsWith values
-                            // containing capitals never match. An empty value matches every name.
-                            if (_mFTPFilenamesWithMask[j].ToLower().StartsWith(_mDataView[i]["FTPFileNameStartWith"].ToString()) && _mFTPFilenamesWithMask[j].ToLower().EndsWith(_mDataView[i]["FTPFileNameEndsWith"].ToString())) 
+                            // The server name and the StartsWith/EndsWith values are lowercased,
+                            // so matching ignores case. An empty value matches every name.
+                            if (_mFTPFilenamesWithMask[j].ToLower().StartsWith(_mDataView[i]["FTPFileNameStartWith"].ToString().ToLower()) && _mFTPFilenamesWithMask[j].ToLower().EndsWith(_mDataView[i]["FTPFileNameEndsWith"].ToString().ToLower())) 
                             {
                                 _mMessage.Append("Download: ");
                                 _mMessage.Append(_mFTPFilenamesWithMask[j]);
@@ -590,14 +597,12 @@ namespace Renmenex.Utility
                                     _mMessage.AppendLine("<br />");
                                 }
                                 _mMessage.AppendLine("<br />");
-                            }
-                            // This check sits outside the name filter, so it tries to compress a
-                            // local file for every listed server file. Files that were not
-                            // downloaded fail to open, the error is swallowed, and the result is
-                            // false.
-                            if (_mDataView[i]["DownloadZip"].ToString().ToLower().Equals("true"))
-                            {
-                                __GZipCompress(_mDataView[i]["DownloadDirectory"].ToString() + "\\" + _mFTPFilenamesWithMask[j], true);
+                                // Only files that passed the name filter and were downloaded
+                                // are compressed.
+                                if (_mDataView[i]["DownloadZip"].ToString().ToLower().Equals("true"))
+                                {
+                                    __GZipCompress(_mDataView[i]["DownloadDirectory"].ToString() + "\\" + _mFTPFilenamesWithMask[j], true);
+                                }
                             }
                         }
                     }
