@@ -133,9 +133,9 @@ namespace Renmenex.Utility
         public static bool __SaveAsFile(string _aFileName, string _aContent, string _aLogSave, out string _oErrorMessage)
         {
             bool hLogSave = false;
-            if (Boolean.TryParse(_aLogSave, out hLogSave) == true)
+            if (Boolean.TryParse(_aLogSave, out hLogSave) == false)
             {
-                hLogSave = true;
+                hLogSave = false;
             }
             
             return __SaveAsFile ( _aFileName, _aContent, hLogSave, out _oErrorMessage );
@@ -162,9 +162,9 @@ namespace Renmenex.Utility
         {
             string hErrorMessage = "";
             bool hLogSave = false;
-            if (Boolean.TryParse(_aLogSave, out hLogSave) == true)
+            if (Boolean.TryParse(_aLogSave, out hLogSave) == false)
             {
-                hLogSave = true;
+                hLogSave = false;
             }
 
             return __SaveAsFile(_aFileName, _aContent, hLogSave, out hErrorMessage);
@@ -188,7 +188,7 @@ namespace Renmenex.Utility
             _oErrorMessage = "";
             if (CUSettings.__GetApplicationValue("Renmenex.Utility.Log.Activate", out hValue, out _oErrorMessage) == true && hValue.ToLower().Equals("true") == true )
             {
-                CULog.__SaveAsFile(_aFileName, _aContent, out _oErrorMessage);
+                return CULog.__SaveAsFile(_aFileName, _aContent, out _oErrorMessage);
             }
 
             return false;
