@@ -89,7 +89,12 @@ namespace Renmenex.Utility
 
             try {
                 if (ConfigurationSettings.AppSettings[_aKey] != null) {
-                    ConfigurationSettings.AppSettings[_aKey] = _oSetting;
+                    ExeConfigurationFileMap oMap = new ExeConfigurationFileMap();
+                    oMap.ExeConfigFilename = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile;
+                    System.Configuration.Configuration oConfig = ConfigurationManager.OpenMappedExeConfiguration(oMap, ConfigurationUserLevel.None);
+                    oConfig.AppSettings.Settings[_aKey].Value = _oSetting;
+                    oConfig.Save(ConfigurationSaveMode.Modified);
+                    ConfigurationManager.RefreshSection("appSettings");
                     _oErrorMessage = string.Empty;
                     return true;
                 }
