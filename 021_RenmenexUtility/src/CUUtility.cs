@@ -91,6 +91,8 @@ namespace Renmenex.Utility
                 int iStart = 0;
                 int iEnd = 0;
 
+                if (!sSource.Contains(sPartStart) || !sSource.Contains(sPartEnd)) return sSource;
+
                 if (sSource.Contains(sPartStart)) iStart = sSource.IndexOf(sPartStart);
 
                 sPart1 = sSource.Substring(0, iStart);
