@@ -132,8 +132,7 @@ namespace Renmenex.Utility
                     if (_mRedirectCount < 2) {
                         _oHttpWebResponseSource = string.Empty;
                         _oErrorMessage = string.Empty;
-                        __GetAsString(((HttpWebResponse)exWeb.Response).Headers["Location"], out _oHttpWebResponseSource, out _oErrorMessage);
-                        return true;
+                        return __GetAsString(((HttpWebResponse)exWeb.Response).Headers["Location"], out _oHttpWebResponseSource, out _oErrorMessage);
 
                     }
                     else {
@@ -229,8 +228,7 @@ namespace Renmenex.Utility
 
                 if (exWeb.Response != null && (( HttpWebResponse )exWeb.Response).StatusCode.Equals(HttpStatusCode.Found)) {
                     // handle response for 302 
-                    __GetString(( (HttpWebResponse)exWeb.Response ).Headers["Location"], out _oHttpWebResponseSource, out _oErrorMessage);
-                    return true;
+                    return new CUWebPage().__GetAsString(( (HttpWebResponse)exWeb.Response ).Headers["Location"], out _oHttpWebResponseSource, out _oErrorMessage);
 
                 }
 
@@ -391,7 +389,7 @@ namespace Renmenex.Utility
             try
             {
                 webRequest = (HttpWebRequest)HttpWebRequest.Create(_aUrl);
-                byte[] byte1 = Encoding.ASCII.GetBytes(_aBody);
+                byte[] byte1 = Encoding.UTF8.GetBytes(_aBody);
                 webRequest.Method = "POST";
                 webRequest.ContentType = "application/soap+xml; charset=utf-8";
                 webRequest.ContentLength = byte1.Length;
