@@ -229,14 +229,14 @@ namespace Renmenex.Utility
         {
 
             DataTable tDataTable = new DataTable();
-            // The return value of the read is ignored. If the read fails, tDataTable is null and
-            // WriteXmlSchema throws out of this method.
-            __GetDataTableFromXmlFile(_aXmlPath, out tDataTable, out _oErrorMessage);
+            // If the read fails, the method returns false with the read's error message.
+            if (!__GetDataTableFromXmlFile(_aXmlPath, out tDataTable, out _oErrorMessage))
+                return false;
             // The .xsd path comes from replacing every ".xml" in the whole path, so a directory
             // name containing ".xml" is changed as well.
             tDataTable.WriteXmlSchema(_aXmlPath.Replace(".xml", ".xsd"));
             _oErrorMessage = "";
-            return false;
+            return true;
         }
         public static bool __SqlBulkCopyToDBTable(string _aXmlPath, string _aDBConnection, string _aDBTableTarget, out string _oErrorMessage)
         {
