@@ -75,11 +75,12 @@ namespace Renmenex.ProductAdmin.UI
 		{
 			// Links are written again here so that a page can change TabLinks after Page_Load, for
 			// example with a new product id, and still have the change rendered.
-			for (int i = 0; i < this.TabLinks.Length; i++) 
+			for (int i = 0; (this.TabLinks != null) && (i < this.TabLinks.Length); i++) 
 			{
 				//  Hole Zeile aus der Tabelle
 				HyperLink hl = (HyperLink)TabBarTable.Rows[0].FindControl("tabLink" + i.ToString()); 
-				hl.NavigateUrl = TabLinks[i];
+				if (hl != null)
+					hl.NavigateUrl = TabLinks[i];
 			}
 		}
 		
@@ -134,31 +135,38 @@ namespace Renmenex.ProductAdmin.UI
 				}
                 if (Product.Utility.GetSettingValue("PROD_Enable_Accessories").ToLower() == "false")
 				{
-					TabBarTable.Rows[0].Cells[3].Visible = false;
+					if (TabBarTable.Rows[0].Cells.Count > 3)
+						TabBarTable.Rows[0].Cells[3].Visible = false;
 				}
                 if (Product.Utility.GetSettingValue("PROD_Enable_Images").ToLower() == "false")
 				{
-					TabBarTable.Rows[0].Cells[4].Visible = false;
+					if (TabBarTable.Rows[0].Cells.Count > 4)
+						TabBarTable.Rows[0].Cells[4].Visible = false;
 				}
                 if (Product.Utility.GetSettingValue("PROD_Enable_Articles".ToLower()) == "false")
 				{
-					TabBarTable.Rows[0].Cells[5].Visible = false;
+					if (TabBarTable.Rows[0].Cells.Count > 5)
+						TabBarTable.Rows[0].Cells[5].Visible = false;
 				}
                 if (Product.Utility.GetSettingValue("PROD_Enable_Download").ToLower() == "false")
 				{
-					TabBarTable.Rows[0].Cells[6].Visible = false;
+					if (TabBarTable.Rows[0].Cells.Count > 6)
+						TabBarTable.Rows[0].Cells[6].Visible = false;
 				}
                 if (Product.Utility.GetSettingValue("PROD_Enable_Certification").ToLower() == "false")
 				{
-					TabBarTable.Rows[0].Cells[7].Visible = false;
+					if (TabBarTable.Rows[0].Cells.Count > 7)
+						TabBarTable.Rows[0].Cells[7].Visible = false;
 				}
                 if (Product.Utility.GetSettingValue("PROD_Enable_Categories").ToLower() == "false")
 				{
-					TabBarTable.Rows[0].Cells[8].Visible = false;
+					if (TabBarTable.Rows[0].Cells.Count > 8)
+						TabBarTable.Rows[0].Cells[8].Visible = false;
 				}
                 if (Product.Utility.GetSettingValue("PROD_Enable_Articles").ToLower() == "false")
 				{
-					TabBarTable.Rows[0].Cells[9].Visible = false;
+					if (TabBarTable.Rows[0].Cells.Count > 9)
+						TabBarTable.Rows[0].Cells[9].Visible = false;
 				}
 			}
 
