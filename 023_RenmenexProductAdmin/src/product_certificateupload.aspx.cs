@@ -250,6 +250,8 @@ namespace Renmenex.ProductAdmin
                     }
                     if (File.Exists(serverpath))
                     {
+                        Session["PROD_CertificateUploadBytes"] = fuImageUpload.FileBytes;
+                        ViewState["_UploadFileName"] = fuImageUpload.FileName;
                         imgOldImage.ImageUrl = sourcePath;
                         imgOldImage.Width = 200;
                         imgOldImage.Height = 100;
@@ -258,7 +260,7 @@ namespace Renmenex.ProductAdmin
                     else
                     {
                         SaveFile(fuImageUpload.FileName);
-                        SaveData(fuImageUpload.FileName);
+                        SaveData(Renmenex.ContentUpdate.Utility.ReplaceCharacter(fuImageUpload.FileName));
                     }
                 }
             }
@@ -486,8 +488,9 @@ namespace Renmenex.ProductAdmin
         #region btnOverwrite_Click
         protected void btnOverwrite_Click(object sender, EventArgs e)
         {
-            SaveFile(fuImageUpload.FileName);
-            SaveData(fuImageUpload.FileName);
+            string uploadName = ViewState["_UploadFileName"] != null ? ViewState["_UploadFileName"].ToString() : fuImageUpload.FileName;
+            SaveFile(uploadName);
+            SaveData(Renmenex.ContentUpdate.Utility.ReplaceCharacter(uploadName));
             divOverwrite.Style.Add("display", "none");
         }
         #endregion
@@ -495,20 +498,21 @@ namespace Renmenex.ProductAdmin
         #region btnNewName_Click
         protected void btnNewName_Click(object sender, EventArgs e)
         {
-            string noOverwite = fuImageUpload.FileName;
+            string uploadName = ViewState["_UploadFileName"] != null ? ViewState["_UploadFileName"].ToString() : fuImageUpload.FileName;
+            string noOverwite = uploadName;
             string sourcePath = Utility.GetSettingValue("PROD_Certificate_Path_Origin");
             sourcePath = Utility.ConCatPath("~", sourcePath);
             string serverpath = "";
             int i = 1;
             do
             {
-                noOverwite = Utility.AddTailToFileName(fuImageUpload.FileName, i.ToString());
+                noOverwite = Utility.AddTailToFileName(uploadName, i.ToString());
                 serverpath = Server.MapPath(Utility.ConCatPath(sourcePath, noOverwite));
                 i++;
             } while (File.Exists(serverpath));
 
             SaveFile(noOverwite);
-            SaveData(noOverwite);
+            SaveData(Renmenex.ContentUpdate.Utility.ReplaceCharacter(noOverwite));
             divOverwrite.Style.Add("display", "none");
         }
         #endregion
@@ -660,6 +664,11 @@ namespace Renmenex.ProductAdmin
                 {
                     fuImageUpload.SaveAs(ServerPath);
                 }
+                else if (Session["PROD_CertificateUploadBytes"] is byte[])
+                {
+                    File.WriteAllBytes(ServerPath, (byte[])Session["PROD_CertificateUploadBytes"]);
+                    Session.Remove("PROD_CertificateUploadBytes");
+                }
 
                 Utility.GetHeightWidth("PROD_Certificate_Size_ProductMnt", ref h, ref w);
                 sourcePath2 = Utility.ConCatPath("~", sourcePath2);
@@ -782,7 +791,7 @@ if (opener && !opener.closed)
     self.close();
 }}
 ";
-            strScript = string.Format(strScript, imgCurrentImage.ImageUrl.Replace("~/", "../../"), ChosenFilename.Text);
+            strScript = string.Format(strScript, HttpUtility.JavaScriptStringEncode(imgCurrentImage.ImageUrl.Replace("~/", "../../")), HttpUtility.JavaScriptStringEncode(ChosenFilename.Text));
             ClientScript.RegisterClientScriptBlock(this.GetType(), "CloseScript", strScript, true);
         }
         #endregion
