@@ -367,6 +367,10 @@ namespace Renmenex.ProductAdmin
                 {
                     fuImageUpload.SaveAs(fullOriginFilePath);
                 }
+                else if (this.Session["PROD_UploadFileBytes"] is byte[])
+                {
+                    File.WriteAllBytes(fullOriginFilePath, (byte[])this.Session["PROD_UploadFileBytes"]);
+                }
 
                 #region Create editingimage
                 Utility.GetHeightWidth("PROD_Image_Size_ProductMnt", ref Height, ref Width);
@@ -492,7 +496,7 @@ if (opener && !opener.closed)
     self.close();
 }}
 ";
-            script = string.Format(script, this.imgCurrentImage.ImageUrl.Replace("~/", "../../"), this.ChosenFilename.Text);
+            script = string.Format(script, HttpUtility.JavaScriptStringEncode(this.imgCurrentImage.ImageUrl.Replace("~/", "../../")), HttpUtility.JavaScriptStringEncode(this.ChosenFilename.Text));
 
             this.ClientScript.RegisterClientScriptBlock(this.GetType(), "CloseScript", script, true);
 
@@ -620,11 +624,13 @@ if (opener && !opener.closed)
                         this.imgOldImage.Width = 200;
                         this.imgOldImage.Height = 100;
                         this.divOverwrite.Style.Add("display", "");
+                        this.Session["PROD_UploadFileName"] = strFilename;
+                        this.Session["PROD_UploadFileBytes"] = this.fuImageUpload.FileBytes;
                     }
                     else
                     {
                         this.SaveFile(strFilename);
-                        this.SaveData(strFilename);
+                        this.SaveData(Renmenex.ContentUpdate.Utility.ReplaceCharacter(strFilename));
                     }
                 }
             }
@@ -822,14 +828,18 @@ if (opener && !opener.closed)
 
         protected void btnOverwrite_Click(object sender, EventArgs e)
         {
-            this.SaveFile(this.fuImageUpload.FileName);
-            this.SaveData(this.fuImageUpload.FileName);
+            string uploadName = Convert.ToString(this.Session["PROD_UploadFileName"]);
+            this.SaveFile(uploadName);
+            this.SaveData(Renmenex.ContentUpdate.Utility.ReplaceCharacter(uploadName));
+            this.Session.Remove("PROD_UploadFileName");
+            this.Session.Remove("PROD_UploadFileBytes");
             this.divOverwrite.Style.Add("display", "none");
         }
 
         protected void btnNewName_Click(object sender, EventArgs e)
         {
-            string filename = this.fuImageUpload.FileName;
+            string uploadName = Convert.ToString(this.Session["PROD_UploadFileName"]);
+            string filename = uploadName;
             string originPath = Utility.GetSettingValue("PROD_Image_Path_Origin");
             originPath = Utility.ConCatPath("~", originPath);
             string originFilePath;
@@ -837,7 +847,7 @@ if (opener && !opener.closed)
 
             do
             {
-                filename = Utility.AddTailToFileName(this.fuImageUpload.FileName, index.ToString());
+                filename = Utility.AddTailToFileName(uploadName, index.ToString());
                 
                 originFilePath = Server.MapPath(Utility.ConCatPath(originPath, filename));
                 index++;
@@ -845,7 +855,9 @@ if (opener && !opener.closed)
             while (File.Exists(originFilePath));
 
             this.SaveFile(filename);
-            this.SaveData(filename);
+            this.SaveData(Renmenex.ContentUpdate.Utility.ReplaceCharacter(filename));
+            this.Session.Remove("PROD_UploadFileName");
+            this.Session.Remove("PROD_UploadFileBytes");
             this.divOverwrite.Style.Add("display", "none");
         }
         #endregion
