@@ -432,7 +432,7 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
                     
                     string redirectErrorPage = ContainerOrdersummaryPage.Links["redirect_doorder_fail"].Url + "?failMessage=" + messageFailPayment.Value;
                     context.Response.StatusCode = 301;
-                    context.Response.RedirectLocation = Path.Combine(ContainerOrdersummaryPage.Web.LiveServer, redirectErrorPage);
+                    context.Response.RedirectLocation = new Uri(new Uri(context.Request.Url, ContainerOrdersummaryPage.Web.LiveServer), redirectErrorPage).ToString();
                     context.Response.End();
                 }
             }
