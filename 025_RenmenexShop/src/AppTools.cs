@@ -341,10 +341,10 @@ namespace Renmenex.Shop
                         "(DATEDIFF([day], [date], GETDATE()) = 0) ", sqlParameterArray)
                         );
 
-                    if(mRate == 0)
+                    if(mRate == 0 && this.mSourceCurrencyId == 1 && this.mTargetCurrencyId == 2)
                     {
-                        // The service always asks for CHF to EUR, whatever the source and target
-                        // IDs are.
+                        // The service always asks for CHF to EUR, so it is only used when the
+                        // source and target IDs are that pair.
                         getRateFromService();
                         saveRate();
                     }
