@@ -31,7 +31,7 @@ namespace Renmenex.Shop
         {
             // Both queries sort by company name.
             string selectStatement = (ShowAll)
-                                        ? "SELECT * FROM SHOP_CCARD_COMPANY WHERE ORDER BY ccard_company"
+                                        ? "SELECT * FROM SHOP_CCARD_COMPANY ORDER BY ccard_company"
                                         : "SELECT * FROM SHOP_CCARD_COMPANY WHERE status = 1 ORDER BY ccard_company";
             using (SqlDataReader data = SqlHelper.ExecuteReader(DBTools.DSN, CommandType.Text, selectStatement))
             {
