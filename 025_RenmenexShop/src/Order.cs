@@ -308,7 +308,8 @@ namespace Renmenex.Shop
 					mCustomer = new Customer();
 					mCustomer.Load(mContactID.ToString());
 				}
-				mCustomer.OpenOrder = this;
+				if (mCustomer != null)
+					mCustomer.OpenOrder = this;
 				return mCustomer;
 			}
 		}
@@ -609,7 +610,11 @@ namespace Renmenex.Shop
 
 					product.UpdateProduct();
 
-					OrderProducts.Add(product);
+					// Lines with status 1 or 3 are read back from the database on the next access.
+					if (status == 1 || status == 3)
+						mOrderProducts = null;
+					else
+						OrderProducts.Add(product);
 				}
 				catch (Exception ex)
 				{
