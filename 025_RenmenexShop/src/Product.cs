@@ -328,13 +328,13 @@ namespace Renmenex.Shop
             parameters[1].Value = this.Nr;
 
             parameters[2] = new SqlParameter("@created", SqlDbType.DateTime);
-            // Any non-empty Created value is replaced with the current time, while an empty string
-            // is kept and passed to the conversion below.
-            if (this.Created != "")
+            // A missing or empty Created value is set to the current time; any other value is kept
+            // and passed to the conversion below.
+            if (string.IsNullOrEmpty(this.Created))
             {
-                Created = System.DateTime.Now.ToString(System.Globalization.CultureInfo.InvariantCulture);
+                Created = System.DateTime.Now.ToString(System.Globalization.CultureInfo.CurrentCulture);
             }
-            parameters[2].Value = System.Convert.ToDateTime(Created, System.Globalization.CultureInfo.InvariantCulture);
+            parameters[2].Value = System.Convert.ToDateTime(Created, System.Globalization.CultureInfo.CurrentCulture);
 
             parameters[3] = new SqlParameter("@status", SqlDbType.Int);
             parameters[3].Value = this.Status;
