@@ -276,6 +276,11 @@ namespace Renmenex.Shop
             //order
             if (!string.IsNullOrEmpty(Sorting))
             {
+                if (mPoolNr > 0)
+                {
+                    sql += " AND (poolNr = @PoolNr ) ";
+                    parameters.Add(new SqlParameter("PoolNr", mPoolNr));
+                }
                 if (IsSafeSorting(Sorting, SortDirection))
                 {
                     sql += " ORDER BY " + Sorting + " " + SortDirection;
