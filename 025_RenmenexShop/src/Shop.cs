@@ -260,7 +260,7 @@ namespace Renmenex.Shop
         public static OrderAddress GetAddress(int contactId, int? addressTyp)
         {
             if (addressTyp.HasValue && (addressTyp.Value == 0 || addressTyp.Value == 1)) //Typ der Shop-Addresse bekannt (Billing oder Delivery Address)
-                return LoadLatestOrderAddress(contactId, addressTyp.Value);
+                return LoadLatestOrderAddress(contactId, addressTyp.Value) ?? new OrderAddress(new Renmenex.Contact.Contact(contactId.ToString(CultureInfo.InvariantCulture)));
 
             return new OrderAddress(new Renmenex.Contact.Contact(contactId.ToString(CultureInfo.InvariantCulture)));
         }
@@ -570,8 +570,8 @@ namespace Renmenex.Shop
                 "SET quantity = @Quantity, price = @Price, total = @Total, taxtotal= @TaxTotal " +
                 "WHERE order_product_id = @OrderProductId ",
                 new SqlParameter("Quantity", quantity.ToString()),
-                new SqlParameter("Price", Price.ToString()),
-                new SqlParameter("Total", Total.ToString()),
+                new SqlParameter("Price", Price),
+                new SqlParameter("Total", Total),
                 new SqlParameter("TaxTotal", TotalInclTax),
                 new SqlParameter("OrderProductId", ID)
                 );
