@@ -147,8 +147,7 @@ namespace Renmenex.Shop
         // ################################################################
         public int? ProductId
         {
-            // Null here is written as -1 by Insert, but Update passes the nullable value straight
-            // to the product_id parameter.
+            // Null here is written as -1 by both Insert and Update.
             get { return _ProductId; }
             set { _ProductId = value; }
         }
@@ -364,7 +363,7 @@ namespace Renmenex.Shop
         SqlHelper.ExecuteNonQuery(DBTools.DSN, CommandType.Text, @"UPDATE SHOP_ORDER_PRODUCT SET product_id = @ProductId, order_id=@OrderId, quantity=@Quantity, price=@Price,
 												total=@Total, taxtotal=@TaxTotal, TotalBeforeDiscount = @TotalBeforeDiscount, DiscountQuantityPercentage=@DiscountQuantityPercentage, DiscountQuantityTotal=@DiscountQuantityTotal, DiscountPeriodPercentage=@DiscountPeriodPercentage, DiscountPeriodTotal=@DiscountPeriodTotal, serial= @Serial, comment=@Comment, attribute=@ProductName, status=@Status, attribute2 = @TaxPercentage, attribute3 = @ProductPriceText, AppliedCategoryDiscount = @AppliedCategoryDiscount
 										WHERE  order_product_id = @Id", new SqlParameter("Id", Id),
-                                         new SqlParameter("ProductId", ProductId),
+                                         new SqlParameter("ProductId", (this.ProductId != null ? this.ProductId.Value : -1)),
                                          new SqlParameter("OrderId", OrderId),
                                          new SqlParameter("Quantity", Quantity),
                                          new SqlParameter("Price", Price),
@@ -482,11 +481,11 @@ namespace Renmenex.Shop
         public static List<SimpleOrderProduct> GetListOfSimpleOrderProducts(int orderId)
         {
             List<SimpleOrderProduct> products = new List<SimpleOrderProduct>();
-            // product_id is not selected, so items returned here have a null ProductId; saving
-            // them again passes that null to the product_id parameter in Update.
+            // product_id is selected so that items returned here keep their product reference
+            // when saved again.
             using (SqlDataReader dr = SqlHelper.ExecuteReader(DBTools.DSN, CommandType.Text,
                         @"
-                                SELECT order_product_id,order_id,quantity,price,total,taxtotal,TotalBeforeDiscount, DiscountQuantityPercentage,DiscountQuantityTotal,DiscountPeriodPercentage,DiscountPeriodTotal,serial,comment,attribute,attribute2,attribute3,AppliedCategoryDiscount
+                                SELECT order_product_id,product_id,order_id,quantity,price,total,taxtotal,TotalBeforeDiscount, DiscountQuantityPercentage,DiscountQuantityTotal,DiscountPeriodPercentage,DiscountPeriodTotal,serial,comment,attribute,attribute2,attribute3,AppliedCategoryDiscount
                                 FROM   SHOP_ORDER_PRODUCT
                                 WHERE  order_id = @OrderId ",
                         new SqlParameter("OrderId", orderId)))
@@ -511,6 +510,7 @@ namespace Renmenex.Shop
                         Comment = DBTools.ToString(dr["comment"]),
                         ProductName = DBTools.ToString(dr["attribute"]),
                         Id = DBTools.ToInt32(dr["order_product_id"]),
+                        ProductId = dr["product_id"] == DBNull.Value ? (int?)null : DBTools.ToInt32(dr["product_id"]),
                         TaxPercentage = DBTools.ToString(dr["attribute2"]),
                         ProductPriceText = DBTools.ToString(dr["attribute3"]),
                         AppliedCategoryDiscount = DBTools.ToBoolean(dr["AppliedCategoryDiscount"])
