@@ -280,7 +280,7 @@ namespace Renmenex.ProductControls
                 {
                     hyperLinkDetailPage.HRef = data.DetailPage.Link;
                     // need the parent page link.
-                    if (!this.Preview && this.Page.Request.QueryString["page_id"] != null) hyperLinkDetailPage.HRef += "?parentPageId=" + HttpUtility.UrlEncode(this.Page.Request.QueryString["page_id"]);  else hyperLinkDetailPage.HRef += "&parentPageId=" + HttpUtility.UrlEncode(this.Page.Request.QueryString["page_id"]);
+                    if (!this.Preview && this.Page.Request.QueryString["page_id"] != null) hyperLinkDetailPage.HRef += "?parentPageId=" + HttpUtility.UrlEncode(this.Page.Request.QueryString["page_id"]);  else if (this.Preview) hyperLinkDetailPage.HRef += "&parentPageId=" + HttpUtility.UrlEncode(this.Page.Request.QueryString["page_id"]);
                 }
                 
                 var specificationIdToDisplay = SettingHelper.GetSetting("PROD", "Display_Specification_id");
