@@ -122,6 +122,7 @@ namespace Renmenex.ProductControls
                 var documentControl = control as CUProductDocument;
                 if (documentControl != null)
                 {
+                    if (_pool == null) _pool = new ProductDataPool();
                     documentControl.DataSource = _pool.LoadDocumentWithSort(ProductId, Product.LanguageCode, documentControl.Sorting, documentControl.GroupByType);
                 }
 
@@ -327,7 +328,7 @@ namespace Renmenex.ProductControls
             string specificationIdToDisplay = SettingHelper.GetSetting("PROD", "Display_Specification_id");
             // The setting is compared as a string with each specification's Id. If the setting is
             // absent or nothing matches, both literals keep their text.
-            var specificationItemToDisplay = Product.Specifications.Where(s => s.Id.ToString() == specificationIdToDisplay).FirstOrDefault();
+            var specificationItemToDisplay = Product.Specifications == null ? null : Product.Specifications.Where(s => s.Id.ToString() == specificationIdToDisplay).FirstOrDefault();
             if (specificationItemToDisplay != null)
             {
                 var literalXSpecification = FindControl("BindXSpecification") as Literal;
