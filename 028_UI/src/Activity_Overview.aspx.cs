@@ -144,6 +144,10 @@ public partial class Activity_Overview : System.Web.UI.Page
 	/// </summary>
 	protected void GenerateButton_Click(object sender, EventArgs e)
 	{
+		if (!Page.IsValid)
+		{
+			return;
+		}
 		//prepare the query string
 		string responsible = "0";
 		bool SwitchResponsible = false;
