@@ -193,6 +193,8 @@ public class Newsletter_Overview_DS : System.Web.UI.Page
     protected void CompareGrid_PageIndexChanging(object sender, GridViewPageEventArgs e)
     {
         CompareGrid.PageIndex = e.NewPageIndex;
+        sortExpression = (string)ViewState["_sortExpression_"] ?? sortExpression;
+        sortDirection = (string)ViewState["_sortDirection_"] ?? sortDirection;
         BoundCompareGrid();
     }
 
