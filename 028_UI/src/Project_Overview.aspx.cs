@@ -453,6 +453,7 @@ public class Project_Overview : System.Web.UI.Page
     /// </summary>
     protected void ProjectDropDown_SelectedIndexChanged(object sender, EventArgs e)
     {
+        ProjekteDropDown.Items.Clear();
         if (CompanyDropDown.SelectedItem.Value != "0")
         {
             string strQuery2;
@@ -469,7 +470,6 @@ public class Project_Overview : System.Web.UI.Page
 
             myDataSet2 = Renmenex.Contact.DB.GetDataset(strQuery2);
 
-            ProjekteDropDown.Items.Clear();
             ProjekteDropDown.AppendDataBoundItems = true;
             ProjekteDropDown.DataSource = myDataSet2;
             ProjekteDropDown.DataTextField = "text";
@@ -477,12 +477,12 @@ public class Project_Overview : System.Web.UI.Page
             ProjekteDropDown.DataBind();
             ProjekteDropDown.SelectedIndex = -1;
         }
-        // "All" is inserted in every case. When the company is "0", the old project items are kept
-        // below it, so a repeated "all" may appear.
+        // "All" is inserted in every case. When the company is "0", the list holds "all" alone.
         ProjekteDropDown.Items.Insert(0, CULabelling.getString("AllLabel"));
         ProjekteDropDown.Items[0].Value = "0";
         ProjekteDropDown.SelectedIndex = -1;
 
+        SubProjekteDropDown.Items.Clear();
         SubProjekteDropDown.DataSource = "";
         SubProjekteDropDown.DataBind();
 
@@ -497,6 +497,7 @@ public class Project_Overview : System.Web.UI.Page
     /// </summary>
     protected void SubProjectDropDown_SelectedIndexChanged(object sender, EventArgs e)
     {
+        SubProjekteDropDown.Items.Clear();
         if (ProjekteDropDown.SelectedItem.Value != "0")
         {
             string strQuery2;
@@ -511,7 +512,6 @@ public class Project_Overview : System.Web.UI.Page
 
             myDataSet2 = Renmenex.Contact.DB.GetDataset(strQuery2);
 
-            SubProjekteDropDown.Items.Clear();
             SubProjekteDropDown.AppendDataBoundItems = true;
             SubProjekteDropDown.DataSource = myDataSet2;
             SubProjekteDropDown.DataTextField = "text";
