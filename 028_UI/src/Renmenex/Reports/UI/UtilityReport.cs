@@ -4,6 +4,7 @@ using Microsoft.ApplicationBlocks.Data;
 using System.Text;
 using System.Text.RegularExpressions;
 using System.Security.Cryptography;
+using System.Globalization;
 
 using System.Data.SqlClient;
 
@@ -196,8 +197,8 @@ namespace Renmenex.Reports.UI
             }
 
             // The token uses only alphanumeric characters, so it cannot break the quoted literal.
-            // The time is written in month/day/year order.
-            string strSQL = "INSERT INTO RS_REPORT_SESSION (rs_session,rs_time,status) VALUES ('" + session + "','" + DateTime.Now.ToString("MM/dd/yyyy HH:mm:ss") + "', 1)";
+            // The time is written in ISO 8601 form, which does not depend on culture or login language.
+            string strSQL = "INSERT INTO RS_REPORT_SESSION (rs_session,rs_time,status) VALUES ('" + session + "','" + DateTime.Now.ToString("yyyy'-'MM'-'dd'T'HH':'mm':'ss", CultureInfo.InvariantCulture) + "', 1)";
             DB.Execute(strSQL);
 
             return session;
@@ -241,7 +242,7 @@ namespace Renmenex.Reports.UI
 
         private static bool IsSafeOrderBy(string orderBy)
         {
-            return orderBy != null && Regex.IsMatch(orderBy, @"^[\w\s,\.\[\]]+$");
+            return orderBy != null && Regex.IsMatch(orderBy, @"^\s*(?:\[[\w\s]+\]|\w+)(?:\.(?:\[[\w\s]+\]|\w+))*(?:\s+(?:asc|desc))?(?:\s*,\s*(?:\[[\w\s]+\]|\w+)(?:\.(?:\[[\w\s]+\]|\w+))*(?:\s+(?:asc|desc))?)*\s*$", RegexOptions.IgnoreCase);
         }
 
         /// <summary>
