@@ -158,7 +158,7 @@ namespace Renmenex.Reports.UI.tool.Reports
                 sp_params[7].Value = rsde["DeliveryQuantity"];
 
                 // Runs one stored procedure call per delivery row.
-                SqlHelper.ExecuteReader(sp_dsn, CommandType.StoredProcedure, "Save_AddressDelivery_Controlling", sp_params);
+                SqlHelper.ExecuteNonQuery(sp_dsn, CommandType.StoredProcedure, "Save_AddressDelivery_Controlling", sp_params);
             }
             rsde.Close();
         }
