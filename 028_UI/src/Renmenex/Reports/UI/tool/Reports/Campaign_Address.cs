@@ -256,6 +256,8 @@ namespace Renmenex.Reports.UI.tool.Reports
         protected void CompareGrid_PageIndexChanging(object sender, GridViewPageEventArgs e)
         {
             CompareGrid.PageIndex = e.NewPageIndex;
+            sortExpression = this.ViewState["_sortExpression_"].ToString();
+            sortDirection = this.ViewState["_sortDirection_"].ToString();
             BoundCompareGrid();
         }
         protected void CompareGrid_RowDataBound(object sender, GridViewRowEventArgs e)
