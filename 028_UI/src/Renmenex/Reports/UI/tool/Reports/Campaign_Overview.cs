@@ -155,6 +155,7 @@ namespace Renmenex.Reports.UI.tool.Reports
         {
             this.ViewState["_sortExpression_"] = sortExpression;
             this.ViewState["_sortDirection_"] = sortDirection;
+            this.ViewState["_sortIndex_"] = sortIndex;
 
             CompareGrid.PageSize = 20;
 
@@ -183,6 +184,7 @@ namespace Renmenex.Reports.UI.tool.Reports
         protected void CompareGrid_PageIndexChanging(object sender, GridViewPageEventArgs e)
         {
             CompareGrid.PageIndex = e.NewPageIndex;
+            RestoreSort();
             BoundCompareGrid();
         }
         protected void CompareGrid_RowDataBound(object sender, GridViewRowEventArgs e)
@@ -217,7 +219,21 @@ namespace Renmenex.Reports.UI.tool.Reports
 
         protected void NLKatDropDownList_SelectedIndexChanged(object sender, EventArgs e)
         {
+            RestoreSort();
             BoundCompareGrid();
+        }
+
+        private void RestoreSort()
+        {
+            if (this.ViewState["_sortExpression_"] != null && this.ViewState["_sortDirection_"] != null)
+            {
+                sortExpression = this.ViewState["_sortExpression_"].ToString();
+                sortDirection = this.ViewState["_sortDirection_"].ToString();
+            }
+            if (this.ViewState["_sortIndex_"] != null)
+            {
+                sortIndex = (int)this.ViewState["_sortIndex_"];
+            }
         }
     }
 }
