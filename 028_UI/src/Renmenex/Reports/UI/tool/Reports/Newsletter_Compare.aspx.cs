@@ -165,7 +165,30 @@ namespace Renmenex.Reports.UI.tool.Reports
         SortDirection = this.SortDirection == "DESC" ? "ASC" : "DESC";
       }
 
+      SaveSelectedRows();
       BoundCompareGrid(SortExpression, SortDirection);
+      RemapSelectedRows();
+      CompareGrid.DataBind();
+    }
+
+    private void RemapSelectedRows()
+    {
+      Dictionary<string, string> old = Session["CheckedNL"] as Dictionary<string, string>;
+      if (old == null || RSSource == null)
+        return;
+      List<string> ids = new List<string>();
+      Dictionary<string, string> remapped = new Dictionary<string, string>();
+      for (int i = 0; i < RSSource.Tables[0].Rows.Count; i++)
+      {
+        string id = RSSource.Tables[0].Rows[i]["obj_id"].ToString();
+        ids.Add(id);
+        if (old.ContainsValue(id))
+          remapped["nl" + i] = id;
+      }
+      foreach (KeyValuePair<string, string> kvp in old)
+        if (!ids.Contains(kvp.Value) && !remapped.ContainsKey(kvp.Key))
+          remapped[kvp.Key] = kvp.Value;
+      Session["CheckedNL"] = remapped;
     }
 
 
@@ -208,7 +231,7 @@ namespace Renmenex.Reports.UI.tool.Reports
           d.Close();
 
           e.Row.Cells[0].Text = "<input id=\"NLID" + row + "\" type=\"checkbox\" name=\"nl" + row +"\" class=\"checkbox\" value=\"" + (RSSource.Tables[0]).Rows[row]["obj_id"].ToString()
-              + "\"" + AllreadySelected + " /> " + (RSSource.Tables[0]).Rows[row]["newsletter_title"].ToString();
+              + "\"" + AllreadySelected + " /> " + HttpUtility.HtmlEncode((RSSource.Tables[0]).Rows[row]["newsletter_title"].ToString());
           e.Row.Cells[1].Text = DelLinks;
           try
           {
