@@ -136,6 +136,7 @@ namespace Renmenex.Reports.UI.tool.Reports
       // flip the direction.
       this.ViewState["_sortExpression_"] = sortExpression ;
       this.ViewState["_sortDirection_"] = sortDirection ;
+      this.ViewState["_sortIndex_"] = sortIndex ;
 
       CompareGrid.PageSize = 20 ;
       RSSource = UtilityReport.GetDeliveryList(NLKatDropDownList.SelectedValue, sortExpression + " " + sortDirection) ;
@@ -148,6 +149,7 @@ namespace Renmenex.Reports.UI.tool.Reports
     {
       // Sort expressions are expected as "<column index> <field>", for example "2 delivery_date";
       // the index picks the header cell to style.
+      SaveSelectedRows() ;
       sortIndex = Convert.ToInt32(e.SortExpression.Split(' ')[0]) ;
       sortExpression = e.SortExpression.Split(' ')[1] ;
       // This check runs only after Split has already indexed [1], so an empty expression throws
@@ -163,11 +165,37 @@ namespace Renmenex.Reports.UI.tool.Reports
       }
          
       BoundCompareGrid();
+      RemapSelectedRows() ;
+      CompareGrid.DataBind() ;
+    }
+
+    private void RemapSelectedRows()
+    {
+      if (Session["CheckedNL"] == null) return ;
+      Dictionary<string, string> previous = (Dictionary<string, string>)Session["CheckedNL"] ;
+      Dictionary<string, string> remapped = new Dictionary<string, string>() ;
+      for (int r = 0 ; r < RSSource.Tables[0].Rows.Count ; r++)
+      {
+        string id = RSSource.Tables[0].Rows[r]["obj_id"].ToString() ;
+        if (previous.ContainsValue(id)) remapped["nl" + r] = id ;
+      }
+      foreach (KeyValuePair<string, string> entry in previous)
+        if (!remapped.ContainsValue(entry.Value) && !remapped.ContainsKey(entry.Key)) remapped[entry.Key] = entry.Value ;
+      Session["CheckedNL"] = remapped ;
+    }
+
+    private void RestoreSort()
+    {
+      if (this.ViewState["_sortExpression_"] == null) return ;
+      sortExpression = this.ViewState["_sortExpression_"].ToString() ;
+      sortDirection = this.ViewState["_sortDirection_"].ToString() ;
+      if (this.ViewState["_sortIndex_"] != null) sortIndex = (int)this.ViewState["_sortIndex_"] ;
     }
 
     protected void CompareGrid_PageIndexChanging(object sender, GridViewPageEventArgs e)
     {
       SaveSelectedRows() ;
+      RestoreSort() ;
       CompareGrid.PageIndex = e.NewPageIndex;
       BoundCompareGrid();
     }
@@ -204,7 +232,7 @@ namespace Renmenex.Reports.UI.tool.Reports
             test += "<a href=\"" + _url_ + "/cp.aspx?ln="+ TestRS["fk_language_id"] + "&ni=" + TestRS["newsletterdelivery_id"].ToString() + "\" target=\"_new\"><img src=\"../img/class/class23-L" + TestRS["fk_language_id"] + ".gif\" border=\"0\" /></a>" ;
           }
           TestRS.Close() ;
-          e.Row.Cells[0].Text = "<input id=\"NLID"+ nv + "\" type=\"checkbox\" name=\"nl" + nv + "\" class=\"checkbox\" value=\"" + RSSource.Tables[0].Rows[nv]["obj_id"].ToString() + "\"" + check + " /> " + RSSource.Tables[0].Rows[nv]["newsletter_title"].ToString();
+          e.Row.Cells[0].Text = "<input id=\"NLID"+ nv + "\" type=\"checkbox\" name=\"nl" + nv + "\" class=\"checkbox\" value=\"" + RSSource.Tables[0].Rows[nv]["obj_id"].ToString() + "\"" + check + " /> " + HttpUtility.HtmlEncode(RSSource.Tables[0].Rows[nv]["newsletter_title"].ToString());
           e.Row.Cells[1].Text = test ;
           try
           { 
@@ -277,6 +305,7 @@ namespace Renmenex.Reports.UI.tool.Reports
 
     protected void NLKatDropDownList_SelectedIndexChanged(object sender, System.EventArgs e)
     {
+      RestoreSort() ;
       BoundCompareGrid() ;
     }
   }
