@@ -187,6 +187,8 @@ namespace Renmenex.Reports.UI.tool.Reports
         protected void SurveyGrid_PageIndexChanging(object sender, System.Web.UI.WebControls.GridViewPageEventArgs e)
         {
             SurveyGrid.PageIndex = e.NewPageIndex;
+            sortExpression = this.ViewState["_sortExpression_"].ToString();
+            sortDirection = this.ViewState["_sortDirection_"].ToString();
             this.BoundSurveyGrid();
         }
 
