@@ -180,6 +180,7 @@ namespace Renmenex.Reports.UI.tool.Reports
         {
             this.ViewState["_sortExpression_"] = sortExpression;
             this.ViewState["_sortDirection_"] = sortDirection;
+            this.ViewState["_sortIndex_"] = sortIndex;
             // The page size is fixed at 20 and must be set before DataBind, because RowDataBound
             // uses it to turn a row index into a data set index.
             CompareGrid.PageSize = 20;
@@ -210,6 +211,7 @@ namespace Renmenex.Reports.UI.tool.Reports
         protected void CompareGrid_PageIndexChanging(object sender, GridViewPageEventArgs e)
         {
             CompareGrid.PageIndex = e.NewPageIndex;
+            RestoreSort();
             BoundCompareGrid();
         }
 
@@ -287,7 +289,15 @@ namespace Renmenex.Reports.UI.tool.Reports
 
         protected void NLKatDropDownList_SelectedIndexChanged(object sender, EventArgs e)
         {
+            RestoreSort();
             BoundCompareGrid();
+        }
+
+        private void RestoreSort()
+        {
+            if (this.ViewState["_sortExpression_"] != null) sortExpression = this.ViewState["_sortExpression_"].ToString();
+            if (this.ViewState["_sortDirection_"] != null) sortDirection = this.ViewState["_sortDirection_"].ToString();
+            if (this.ViewState["_sortIndex_"] != null) sortIndex = (int)this.ViewState["_sortIndex_"];
         }
     }
 }
