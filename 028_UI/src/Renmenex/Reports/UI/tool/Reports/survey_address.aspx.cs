@@ -220,6 +220,14 @@ namespace Renmenex.Reports.UI.tool.Reports
     protected void SurveyGrid_PageIndexChanging(object sender, GridViewPageEventArgs e)
     {
       SurveyGrid.PageIndex = e.NewPageIndex;
+      if (ViewState["_sortExpression_"] != null)
+      {
+        sortExpression = ViewState["_sortExpression_"].ToString();
+      }
+      if (ViewState["_sortDirection_"] != null)
+      {
+        sortDirection = ViewState["_sortDirection_"].ToString();
+      }
       BoundSurveyGrid();
     }
 
@@ -239,7 +247,7 @@ namespace Renmenex.Reports.UI.tool.Reports
           }
 
           e.Row.Cells[0].Text = "<input id=\"NLID" + row + "\" type=\"radio\" name=\"report\" class=\"RadioButton\" value=\"" + (RSSource.Tables[0]).Rows[row]["survey_id"].ToString()
-              + "\"" + FirstNotSelect + " /> " + (RSSource.Tables[0]).Rows[row]["survey_caption"].ToString();
+              + "\"" + FirstNotSelect + " /> " + HttpUtility.HtmlEncode((RSSource.Tables[0]).Rows[row]["survey_caption"].ToString());
         }
       }
     }
