@@ -248,7 +248,7 @@ public partial class Newsletter_Overview : System.Web.UI.Page
                 }
                 reader.Close();
 
-                e.Row.Cells[0].Text = "<input id=\"NLID" + i + "\" type=\"radio\" name=\"ShowReport\" class=\"checkbox\" value=\"" + RSSource.Tables[0].Rows[i]["obj_id"] + "\"" + title + " /> " + RSSource.Tables[0].Rows[i]["newsletter_title"];
+                e.Row.Cells[0].Text = "<input id=\"NLID" + i + "\" type=\"radio\" name=\"ShowReport\" class=\"checkbox\" value=\"" + RSSource.Tables[0].Rows[i]["obj_id"] + "\"" + title + " /> " + HttpUtility.HtmlEncode(Convert.ToString(RSSource.Tables[0].Rows[i]["newsletter_title"]));
                 e.Row.Cells[1].Text = s;
                 try
                 {
