@@ -173,6 +173,7 @@ public partial class Newsletter_Send : System.Web.UI.Page
     {
         this.ViewState["_sortExpression_"] = sortExpression;
         this.ViewState["_sortDirection_"] = sortDirection;
+        this.ViewState["_sortIndex_"] = sortIndex;
 
 
         CompareGrid.PageSize = 20;
@@ -181,6 +182,19 @@ public partial class Newsletter_Send : System.Web.UI.Page
         CompareGrid.DataSource = RSSource;
         CompareGrid.DataBind();
         CompareGrid.Visible = true;
+    }
+
+    private void RestoreSort()
+    {
+        if (this.ViewState["_sortExpression_"] != null && this.ViewState["_sortDirection_"] != null)
+        {
+            sortExpression = this.ViewState["_sortExpression_"].ToString();
+            sortDirection = this.ViewState["_sortDirection_"].ToString();
+        }
+        if (this.ViewState["_sortIndex_"] != null)
+        {
+            sortIndex = Convert.ToInt32(this.ViewState["_sortIndex_"]);
+        }
     }
 
     protected void CompareGrid_Sorting(object sender, GridViewSortEventArgs e)
@@ -202,6 +216,7 @@ public partial class Newsletter_Send : System.Web.UI.Page
     protected void CompareGrid_PageIndexChanging(object sender, GridViewPageEventArgs e)
     {
         CompareGrid.PageIndex = e.NewPageIndex;
+        RestoreSort();
         BoundCompareGrid();
     }
 
@@ -225,7 +240,7 @@ public partial class Newsletter_Send : System.Web.UI.Page
                 }
                 reader.Close();
 
-                e.Row.Cells[0].Text = RSSource.Tables[0].Rows[i]["newsletter_title"].ToString();
+                e.Row.Cells[0].Text = HttpUtility.HtmlEncode(RSSource.Tables[0].Rows[i]["newsletter_title"].ToString());
                 e.Row.Cells[1].Text = s;
                 try
                 {
@@ -257,6 +272,7 @@ public partial class Newsletter_Send : System.Web.UI.Page
     #endregion
     protected void NLKatDropDownList_SelectedIndexChanged(object sender, EventArgs e)
     {
+        RestoreSort();
         BoundCompareGrid();
     }
     
