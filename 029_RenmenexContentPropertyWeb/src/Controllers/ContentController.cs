@@ -411,6 +411,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
             int destinationClassId=3, int clientId = 0, int contactId=0, string title=null)
         {
             var result = new ResultDto {IsSuccess = true};
+            contactId = SecurityHelper.GetContactId(clientId);
             if (sourceId < 0 && destinationId < 0)
             {
                 var sourcePath = Server.MapPath(string.Format("~/xml/{0}{1}.xml", parentId, sourceId));
