@@ -273,6 +273,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
                         {
                             _logger.Info("Save group error");
                             _logger.Debug(agex.Message);
+                            dbGroup.Clear();
                         }
                     }
                     foreach (var item in adData.Groups)
@@ -300,6 +301,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
                         {
                             _logger.Info("Save user error");
                             _logger.Debug(auex.Message);
+                            dbUser.Clear();
                         }
                     }
                 }
