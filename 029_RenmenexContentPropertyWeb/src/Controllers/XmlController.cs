@@ -310,7 +310,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
                 {
                     xmlFile = $"{Server.MapPath("~/Xml/Object/")}{xmlname}";
                     file.SaveAs(xmlFile);
-                    System.IO.File.Copy(xmlFile, dataLogDir+xmlname);
+                    System.IO.File.Copy(xmlFile, dataLogDir+xmlname, true);
                 }
 
                 var import = new ImportObjectXml(xmlFile, pageId) { ContentPropertyService = _contentPropertyService, IsPreview = isPreview };
@@ -322,7 +322,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
                         var zipName = Path.GetFileName(zipFile.FileName);
                         var zipFilename = Path.Combine(Server.MapPath("~/Xml"), zipName);
                         zipFile.SaveAs(zipFilename);
-                        System.IO.File.Copy(zipFilename, dataLogDir+zipName);
+                        System.IO.File.Copy(zipFilename, dataLogDir+zipName, true);
 
                         ExtracImages(zipFile, logger, zipFilename);
                     }
