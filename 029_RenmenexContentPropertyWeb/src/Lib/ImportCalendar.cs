@@ -83,7 +83,7 @@ namespace Renmenex.ContentProperty.Web.Lib
             {
                 Obj content = CopyContent();
 
-                result = true;
+                result = content != null;
             }
             catch(System.Exception ex)
             {
@@ -263,7 +263,8 @@ namespace Renmenex.ContentProperty.Web.Lib
             }
             catch(System.Exception ex)
             {
-                _logger.Debug(string.Format("CopyContent: {0}", ex.Message));
+                _logger.Error(string.Format("CopyContent: {0}", ex.Message));
+                objCopy = null;
             }
 
             return objCopy;
