@@ -149,6 +149,10 @@ namespace Renmenex.ContentProperty.Web.Lib
                         sb.AppendFormat(sqlTemplate, _PageId, item.Key, item.Value);
                     }
                 }
+                if (sb.Length == 0)
+                {
+                    return;
+                }
                 // The connection is shared by every SQL helper here and is closed after each call,
                 // so each one reopens it.
                 if (_conn.State != ConnectionState.Open)
@@ -404,8 +408,8 @@ namespace Renmenex.ContentProperty.Web.Lib
                     CopyAdditionalPageData(createdObjId, elm.Attribute("old_id").Value, parentRelObj);
                 }
 
-                // Entries (class 4) get their other parent links as well; a parent that is not in
-                // the mapping throws and that link is skipped.
+                // Entries (class 4) get their other parent links as well; a new parent that is not
+                // yet in the mapping is created first.
                 if (obj.obj_class_id == 4)
                 {
                     var entryObj = new Renmenex.ContentUpdate.Obj(createdObjId);
@@ -414,7 +418,14 @@ namespace Renmenex.ContentProperty.Web.Lib
                     {
                         try
                         {
-                            ObjAdmin.InsertRelation(_objIdMapping[otherRelation.parent_obj_id], createdObjId, RelationMode.Link, RelationType.Normal);
+                            int otherParentId = otherRelation.parent_obj_id;
+                            if (otherParentId < 0)
+                            {
+                                otherParentId = _objIdMapping.ContainsKey(otherParentId)
+                                    ? _objIdMapping[otherParentId]
+                                    : AddObj(_xmlService.Query("obj", "id", otherParentId.ToString(), false).FirstOrDefault());
+                            }
+                            ObjAdmin.InsertRelation(otherParentId, createdObjId, RelationMode.Link, RelationType.Normal);
                         }
                         catch (Exception e)
                         {
