@@ -2,6 +2,7 @@ using System;
 using System.Diagnostics;
 using System.Data.SqlClient;
 using System.Collections.Generic;
+using System.Globalization;
 
 namespace Renmenex.ContentUpdate
 {
@@ -89,7 +90,7 @@ namespace Renmenex.ContentUpdate
         DateTime dt = GetNextScheduleDate();
         // The date is formatted invariant-style as yyyy-MM-dd HH:mm:ss so SQL Server reads it the
         // same regardless of culture.
-        string sqlObjWorkflowTask = string.Format("Update OBJ_WORKFLOW_TASK set plannedDate = '{0:yyyy-MM-dd HH:mm:ss}' ", (dt));
+        string sqlObjWorkflowTask = string.Format(CultureInfo.InvariantCulture, "Update OBJ_WORKFLOW_TASK set plannedDate = '{0:yyyy-MM-dd HH:mm:ss}' ", (dt));
         sqlObjWorkflowTask += " where obj_workflow_id = " + Settings.ObjWorkflowID;
         sqlObjWorkflowTask += " and workflow_task_id = " + Settings.WorkflowTaskID;
 
