@@ -56,11 +56,12 @@ namespace Renmenex.ContentUpdate
       int iStunde = 0;
       int iMinute = 0;
 
-      // A time without ':' leaves only one element and the next index throws.
+      // A time without ':' leaves only one element; the minute then stays 0.
       string[] strArrTime = strTime.Split(':');
 
       iStunde = ParseInt(strArrTime[0]);
-      iMinute = ParseInt(strArrTime[1]);
+      if (strArrTime.Length > 1)
+        iMinute = ParseInt(strArrTime[1]);
 
 
       // Shifts back to Monday: Sunday (0) goes back 6 days, Monday (1) back 0.
