@@ -23,6 +23,9 @@ namespace Renmenex.SurveyManagement.UI.ApiControllers {
     /// </summary>
     public class SurveyStructuresController : ApiController {
 
+        private static readonly HashSet<string> AllowedImageExtensions = new HashSet<string>(
+            StringComparer.OrdinalIgnoreCase) { ".jpg", ".jpeg", ".png", ".gif", ".bmp" };
+
         #region action methods
 
         /// <summary>
@@ -273,6 +276,11 @@ namespace Renmenex.SurveyManagement.UI.ApiControllers {
                               string uploadedFilePath = file.LocalFileName;
 
                               image.FileName = Path.GetFileName(file.Headers.ContentDisposition.FileName.Replace("\"", ""));
+
+                              if (!AllowedImageExtensions.Contains(Path.GetExtension(image.FileName))) {
+                                  File.Delete(uploadedFilePath);
+                                  return Request.CreateErrorResponse(HttpStatusCode.BadRequest, "Unsupported image file type.");
+                              }
 
                               string destFilePath = Path.Combine(destinationDirectory, image.FileName);
 
