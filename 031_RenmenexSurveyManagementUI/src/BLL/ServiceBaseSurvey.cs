@@ -156,7 +156,7 @@ namespace Renmenex.SurveyManagement.UI.BLL
                 SurveyProgressStateId = Convert.ToInt32(rw["fk_SURVEY_Code_SurveyProgressState_id"]), 
                 ProgressStateName = Convert.ToString(rw["ProgressStateName"]),
                 LanguageId = Convert.ToInt32(rw["fk_Language_id"]), 
-                ContactId = Convert.ToInt32(rw["fk_Contact_id"]),
+                ContactId = Convert.IsDBNull(rw["fk_Contact_id"]) ? 0 : Convert.ToInt32(rw["fk_Contact_id"]),
                 StartDate = Convert.IsDBNull(rw["Started_Date"]) ? null : (DateTime?)Convert.ToDateTime(rw["Started_Date"]),
                 FinishDate = Convert.IsDBNull(rw["Finished_Date"]) ? null : (DateTime?)Convert.ToDateTime(rw["Finished_Date"]),
                 FirstName = Convert.ToString(rw["Adr_Firstname"]),
