@@ -145,9 +145,10 @@ namespace Renmenex.SurveyManagement.UI.BLL
                 foreach (var node in contactInfos.Where(r => r.IsContactInfo))
                 {
                     // This is one query per contact row. When the procedure returns no row, the
-                    // result is null and AddInfo4ExcelContact throws a NullReferenceException.
+                    // result is null and the personal details are left unset.
                     var contInfo = GetContactBySummaryId(node.SummaryId, langId);
-                    AddInfo4ExcelContact(node, contInfo);
+                    if (contInfo != null)
+                        AddInfo4ExcelContact(node, contInfo);
 
                     newList.Add(node);
                     AddChild4Contact(node, contactInfos);
