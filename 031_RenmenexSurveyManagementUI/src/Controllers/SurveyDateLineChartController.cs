@@ -16,7 +16,7 @@ namespace Renmenex.SurveyManagement.UI.Controllers
         /// The "Get" prefix binds this to HTTP GET. surveyId and langId must be in the query for
         /// this action to be selected; the dates may be left out.
         /// </summary>
-        public IEnumerable<LineChartObject> GetListLineChart(int surveyId, DateTime? dateFrom, DateTime? dateTo, int langId)
+        public IEnumerable<LineChartObject> GetListLineChart(int surveyId, int langId, DateTime? dateFrom = null, DateTime? dateTo = null)
         {
             return this._service.GetListLineChart(surveyId, dateFrom, dateTo, langId);
         }
