@@ -13,10 +13,10 @@ namespace Renmenex.SurveyManagement.UI.Controllers
         private readonly ServiceDllSurveyOnline _service = new ServiceDllSurveyOnline();
 
         /// <summary>
-        /// All parameters are nullable, so a GET with no query still matches, and missing values
+        /// All parameters are optional, so a GET with no query still matches, and missing values
         /// arrive as null.
         /// </summary>
-        public IEnumerable<DdlSurveyOnline> Get(DateTime? dateFrom, DateTime? dateTo, int? surveyId)
+        public IEnumerable<DdlSurveyOnline> Get(DateTime? dateFrom = null, DateTime? dateTo = null, int? surveyId = null)
         {
             return this._service.Get(dateFrom, dateTo, surveyId);
         }
