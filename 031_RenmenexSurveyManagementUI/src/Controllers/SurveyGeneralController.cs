@@ -150,7 +150,10 @@ namespace Renmenex.SurveyManagement.UI.Controllers
                             string path = lstSurveySettings.Where(x => x.Id == 7).Single().Value;
 
                             var imagePath = lstSurveySettings.Where(x => x.Id == 9).Single().Value;
-                            CreateFileInLocal(path, imagePath, fileName, lang.Id, surveyId, content, arrFolder);
+                            if (!CreateFileInLocal(path, imagePath, fileName, lang.Id, surveyId, content, arrFolder))
+                            {
+                                throw new IOException("Could not write survey files to " + path);
+                            }
                         }
                     }
                 }
