@@ -68,7 +68,7 @@ namespace Renmenex.SurveyManagement.UI.Helper
         public static string GetRelativePath(string filePath, string relativeTo)
         {
             Uri fileUri = new Uri(filePath, UriKind.RelativeOrAbsolute);
-            return fileUri.MakeRelativeUri(new System.Uri(relativeTo)).ToString();
+            return new System.Uri(relativeTo).MakeRelativeUri(fileUri).ToString();
         }
 
         /// <summary>
@@ -111,10 +111,11 @@ namespace Renmenex.SurveyManagement.UI.Helper
         /// </summary>
         public static void CreatedFileOnFTP(string ftpUser, string ftpPassWord, string serverAddress, string ftpFolderName, byte[] content, string fileName)
         {
+            FTPConnection ftpConnection = null;
             try
             {
                 // create an instance of an FTPConnection object
-                FTPConnection ftpConnection = new FTPConnection();
+                ftpConnection = new FTPConnection();
                 // setup our FTP connection object
                 // the ftp server we wish to connect to
                 ftpConnection.ServerAddress = serverAddress;
@@ -155,6 +156,10 @@ namespace Renmenex.SurveyManagement.UI.Helper
                 // Callers receive a plain Exception whose message holds the full original text
                 // with its stack trace; the original type is not kept.
                 throw new System.Exception(ex.ToString());
+            }
+            finally
+            {
+                if (ftpConnection != null) ftpConnection.Dispose();
             }
         }
         /// <summary>
