@@ -5,6 +5,7 @@ using System.Web.UI;
 using System.Web.UI.HtmlControls;
 using System.Web.UI.WebControls;
 using System.Web.UI.WebControls.WebParts;
+using System.Text.RegularExpressions;
 
 using System.Security.Permissions;
 using System.Security.Principal;
@@ -37,7 +38,13 @@ namespace Renmenex.Reporting.UI
 
                 Utility.SaveSupportFile(savePath);
 
-                Response.Write(string.Format("<script language='javascript'>{0};window.close();</script>", Request.QueryString["call_function"]));
+                string callFunction = Request.QueryString["call_function"] ?? string.Empty;
+                if (!Regex.IsMatch(callFunction, @"^[A-Za-z_$][\w$]*(\.[A-Za-z_$][\w$]*)*(\(\))?$"))
+                {
+                    callFunction = string.Empty;
+                }
+
+                Response.Write(string.Format("<script language='javascript'>{0};window.close();</script>", callFunction));
             }
         }
     }
