@@ -279,7 +279,8 @@ namespace Renmenex.Reporting.UI
 				Service service = new Service(report.ServiceID);
 				ServiceType serviceType = new ServiceType(service.ServiceTypeID);
 				//services are added to the dropdown when the project (and thus subproject) is known in advance. However, the service must be added seperately
-				SubProjectDropDown.SelectedValue = report.SubProjectID.ToString();
+				// A subproject that is no longer active falls back to the first entry, the standard project.
+				Utility.SetDropDownSelection(ref SubProjectDropDown, report.SubProjectID.ToString(), 0);
 				// The service is added when it is missing, because an inactive service would not
 				// be in the active list.
 				Utility.SetDropDownSelectionCreate(ref ServiceDropDown, report.ServiceID.ToString(), serviceType.Text);
