@@ -68,7 +68,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
             if (ProjectId != null && ProjectId != "")
             {
                 double[] result = Project.GetSollIst(ProjectId);
-                col2.InnerText = Utility.FormatTime((int)result[0] * 60);
+                col2.InnerText = Utility.FormatTime((int)(result[0] * 60));
                 col3.InnerText = Utility.FormatTime((int)result[1]);
                 col4.InnerText = Utility.FormatTime((int)(result[0] * 60 - result[1]));
                 if (result[0] * 60 - result[1] > 0)
