@@ -154,10 +154,10 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
 
                 starttimeliteral.Text = DB.ToDateTime(data["startdate"]).ToString("HH:mm");
                 endtimeliteral.Text = DB.ToDateTime(data["enddate"]).ToString("HH:mm");
-                customerliteral.Text = DB.ToString(data["company"]);
-                projectliteral.Text = DB.ToString(data["project_name"]);
-                subprojectliteral.Text = DB.ToString(data["sub_project_name"]);
-                servicesliteral.Text = DB.ToString(data["service_name"]);
+                customerliteral.Text = HttpUtility.HtmlEncode(DB.ToString(data["company"]));
+                projectliteral.Text = HttpUtility.HtmlEncode(DB.ToString(data["project_name"]));
+                subprojectliteral.Text = HttpUtility.HtmlEncode(DB.ToString(data["sub_project_name"]));
+                servicesliteral.Text = HttpUtility.HtmlEncode(DB.ToString(data["service_name"]));
                 verliteral.Text = DB.ToString(data["profitability_name"]).Substring(0, 1).ToUpper();
                 staliteral.Text = DB.ToString(data["state_name"]).Substring(0, 1).ToUpper();
 
