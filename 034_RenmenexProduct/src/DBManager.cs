@@ -10,6 +10,7 @@ namespace Renmenex.Product
     ///</summary>
     public class DBManager
     {
+        [ThreadStatic]
         private static SqlConnection _connection;
 
         public static SqlConnection GetConnection()
