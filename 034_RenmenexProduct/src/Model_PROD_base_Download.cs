@@ -113,6 +113,11 @@ namespace Renmenex.Product
             catch
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != System.Data.ConnectionState.Closed)
+                    conn.Close();
+            }
 
             return valid;
         }
@@ -132,6 +137,11 @@ namespace Renmenex.Product
             }
             catch
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != System.Data.ConnectionState.Closed)
+                    conn.Close();
             }
             return valid;
         }
@@ -200,6 +210,11 @@ namespace Renmenex.Product
             }
             catch
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != System.Data.ConnectionState.Closed)
+                    conn.Close();
             }
 
             return valid;
