@@ -130,6 +130,11 @@ namespace Renmenex.Product
             catch (Exception ex)
             { 
             }
+            finally
+            {
+                if (conn != null && conn.State != System.Data.ConnectionState.Closed)
+                    conn.Close();
+            }
 
             return valid;
         }
@@ -152,6 +157,11 @@ namespace Renmenex.Product
             }
             catch (Exception ex)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != System.Data.ConnectionState.Closed)
+                    conn.Close();
             }
             return valid;
         }
@@ -223,6 +233,11 @@ namespace Renmenex.Product
             }
             catch (Exception ex)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != System.Data.ConnectionState.Closed)
+                    conn.Close();
             }
             return valid;
         }
