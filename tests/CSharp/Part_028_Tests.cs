@@ -44,6 +44,10 @@ namespace Tests
             Assert.Contains("<option value=\"" + project + "\">Auswertung</option>", b.Page);
             b.Post(url, "ProjekteDropDown", project.ToString(), "__EVENTTARGET", "ProjekteDropDown");
             Assert.Contains("<option value=\"" + sub + "\">Analyse</option>", b.Page);
+            b.Post(url, "CompanyDropDown", "0", "__EVENTTARGET", "CompanyDropDown");
+            Assert.DoesNotContain(">Analyse</option>", b.Page);
+            b.Post(url, "CompanyDropDown", company.ToString(), "__EVENTTARGET", "CompanyDropDown");
+            b.Post(url, "ProjekteDropDown", project.ToString(), "__EVENTTARGET", "ProjekteDropDown");
 
             // a chosen status; the duration ticked without hours is sent as 0
             Assert.Contains("<option value=\"1\">Definitiv</option>", b.Page);
