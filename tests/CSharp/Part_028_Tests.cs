@@ -105,9 +105,11 @@ namespace Tests
                 Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@o, 0, 0, @o)", "@o", newsletter);
                 if (i == 0) first = newsletter;
             }
+            ScalarP("UPDATE OBJ_PROP_VALUE SET [value] = @p0 WHERE obj_id = @p1", "Preise <Herbst>", first);
             var b = new Part_033_Tests.Browser();
             string url = Reports + "Newsletter_Compare_DS.aspx?oid=" + folder + "&pf=";
             b.Get(url);
+            Assert.Contains("Preise &lt;Herbst&gt;", b.Page);
             Assert.Contains("<span class=\"GridPagerText\">Seite</span>", b.Page);
             Assert.DoesNotContain("id=\"StatisticLabel\"", b.Page);
             string box = Regex.Match(b.Page, "name=\"(nl\\d+)\" class=\"checkbox\" value=\"" + first + "\"").Groups[1].Value;
