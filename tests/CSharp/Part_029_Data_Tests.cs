@@ -123,13 +123,18 @@ namespace Tests
             Assert.Contains("<obj id=\"2903\" objname=\"second-news\"", xml);
             Assert.Contains("<value>/templates/contentproperty.aspx</value>", xml);
 
-            var form = new MultipartFormDataContent();
-            form.Add(new StringContent("2903"), "id");
-            form.Add(new StringContent(Unique("obj_") + ".xml"), "xmlname");
-            form.Add(new StringContent("7"), "contactId");
-            form.Add(new ByteArrayContent(System.Text.Encoding.UTF8.GetBytes(xml.Replace("<obj id=\"2903\"", "<obj x_modified=\"1\" id=\"2903\""))), "file", "obj.xml");
-            using (var client = Site.Client())
-                Assert.Contains("\"Success\":true", client.PostAsync("ContentProperty/Xml/EditorImport", form).Result.Content.ReadAsStringAsync().Result);
+            // Saved twice under one name, as the editor does within a minute.
+            string xmlname = Unique("obj_") + ".xml";
+            for (int i = 0; i < 2; i++)
+            {
+                var form = new MultipartFormDataContent();
+                form.Add(new StringContent("2903"), "id");
+                form.Add(new StringContent(xmlname), "xmlname");
+                form.Add(new StringContent("7"), "contactId");
+                form.Add(new ByteArrayContent(System.Text.Encoding.UTF8.GetBytes(xml.Replace("<obj id=\"2903\"", "<obj x_modified=\"1\" id=\"2903\""))), "file", "obj.xml");
+                using (var client = Site.Client())
+                    Assert.Contains("\"Success\":true", client.PostAsync("ContentProperty/Xml/EditorImport", form).Result.Content.ReadAsStringAsync().Result);
+            }
             Assert.Equal(7L, Convert.ToInt64(Scalar("SELECT last_user FROM OBJ WHERE obj_id = 2903")));
             Assert.Equal(7L, Convert.ToInt64(Scalar("SELECT UserID_Modified FROM UNDA_Data_Publish_ListPage WHERE fk_UNDA_Data_Obj_id_Page = 2903")));
             Assert.Contains("no upload file", Post("Xml/EditorImport"));
