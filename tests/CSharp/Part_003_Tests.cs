@@ -73,6 +73,24 @@ namespace Tests
         }
 
         [Fact]
+        public void EditorImport_LinksANewEntry_UnderEachOfItsParents()
+        {
+            int[] first = NewContainerWithText(), second = NewContainerWithText();
+            string xml = "<objects><OBJ_LIST>"
+                + "<obj id=\"-6\" objname=\"entry003\" obj_class_id=\"4\" caption=\"entry003\" x_new=\"1\" />"
+                + "</OBJ_LIST><REL_LIST>"
+                + "<obj_relation id=\"0\" child_obj_id=\"-6\" parent_obj_id=\"" + first[0] + "\" position=\"2\" mode=\"1\" type=\"1\" status=\"1\" x_new=\"1\" />"
+                + "<obj_relation id=\"0\" child_obj_id=\"-6\" parent_obj_id=\"" + second[0] + "\" position=\"2\" mode=\"2\" type=\"1\" status=\"1\" x_new=\"1\" />"
+                + "</REL_LIST><PROP_LIST /><recycleBin /></objects>";
+
+            Assert.Equal(true, Json(Import(xml))["Success"]);
+
+            object entry = Scalar("SELECT o.obj_id FROM OBJ o JOIN OBJ_RELATIONS r ON r.child_obj_id = o.obj_id WHERE r.parent_obj_id = @c AND o.objname = 'entry003'", "@c", first[0]);
+            Assert.NotNull(entry);
+            Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM OBJ_RELATIONS WHERE parent_obj_id = @c AND child_obj_id = @e", "@c", second[0], "@e", entry)));
+        }
+
+        [Fact]
         public void EditorImport_DeletesTheSavedObjectsOfTheRecycleBin()
         {
             int[] ids = NewContainerWithText();
