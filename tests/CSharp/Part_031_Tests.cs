@@ -159,6 +159,13 @@ namespace Tests
         }
 
         [Fact]
+        public void LineChart_CountsTheRespondentsPerDay_WithTheDatesLeftOut()
+        {
+            var chart = List("api/SurveyDateLineChart/GetListLineChart?surveyId=1&langId=0");
+            Assert.Equal(1, Convert.ToInt32(chart.Single(p => (string)p["StartDate"] == "03.02.2024")["PersonCount"]));
+        }
+
+        [Fact]
         public void ResultSummary_ShowsTheAnswersOfTheRespondent()
         {
             string html = Send(HttpMethod.Get, "SurveyGeneral/SurverResultSummary/1").Content.ReadAsStringAsync().Result;
