@@ -265,7 +265,7 @@ namespace Renmenex.ContentUpdate
                     new SqlParameter("@nextTaskId", Settings.WorkflowTaskID),
                     new SqlParameter("@objWorkflowId", Settings.ObjWorkflowID));
                 DatabaseManager.ExecuteNonQuery(sqlObjWorkflowTask,
-                    new SqlParameter("@plannedDate", newDate.ToString("yyyy-MM-dd HH:mm:ss")),
+                    new SqlParameter("@plannedDate", newDate.ToString("yyyy-MM-dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)),
                     new SqlParameter("@objWorkflowTaskId", Settings.ObjWorkflowTaskID));
 
                 DatabaseManager.WriteMessage(" Scheduled task for next try: " + newDate.ToString());
