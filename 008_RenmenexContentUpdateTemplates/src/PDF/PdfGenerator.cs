@@ -47,7 +47,7 @@ namespace Renmenex.ContentUpdate.Templates.PDF
             {
                 WebClient client = new WebClient();
                 //NSNEW-873: add order and language parameters to the template url
-                result = client.DownloadString(pathToTemplate + "?OrderId=" + OrderID.ToString() + "&LanguageId=" + LanguageId.ToString() + "&Lang=" + LanguageId.ToString());
+                result = client.DownloadString(pathToTemplate + (pathToTemplate.Contains("?") ? "&" : "?") + "OrderId=" + OrderID.ToString() + "&LanguageId=" + LanguageId.ToString() + "&Lang=" + LanguageId.ToString());
             }
             catch (Exception ex)
             {
