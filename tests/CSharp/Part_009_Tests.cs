@@ -68,6 +68,7 @@ namespace Tests
                 string page = Site.Html(client.GetAsync("templates/loginbox.aspx?Page_id=4491").Result);
                 Assert.Contains("Benutzername", page);
                 Assert.Contains("name=\"LoginNet$itbLoginUserName\"", page);
+                Assert.DoesNotContain("trLoginMessage", page);
             }
         }
     }
