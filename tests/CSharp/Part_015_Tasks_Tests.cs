@@ -33,7 +33,7 @@ namespace Tests
             string root = Path.Combine(Environment.GetEnvironmentVariable("CU_RUN") ?? "run", "sites", "root");
             System.IO.File.WriteAllText(Path.Combine(root, tag + ".json"), ("[{'id':1,'name':'Hotel Eins','typ':'hotel','latitude':47.1,'longitude':8.0,"
                 + "'images':['@/x.jpg'],'tagungsraeume':[{'id':0,'name':'Saal'}]},{'id':2,'name':'Hotel Zwei','typ':'Hotel','latitude':47.0,"
-                + "'longitude':8.0,'images':['@/y.jpg']},{'id':3,'name':'Ohne Bild','typ':'hotel'}]").Replace("'", "\"").Replace("@", BaseUrl));
+                + "'longitude':8.0,'images':['@/y.jpg']},{'id':3,'name':'Ohne Bild','typ':'hotel'},{'id':4,'name':'Ohne Typ','images':['@/z.jpg']}]").Replace("'", "\"").Replace("@", BaseUrl));
             int web = NewObj("web015" + tag, 1, 1);
             int page = PageWithTask(web, "HotelJsonImport", null);
             int settings = NewObj("aloom-di-settings", 4, page);
@@ -54,6 +54,7 @@ namespace Tests
             string log = RunScheduler(page);
 
             Assert.Contains("Invalid hotel 3", log);
+            Assert.Contains("Invalid hotel 4", log);
             Func<string, string> values = name => Convert.ToString(Scalar("SELECT group_concat(v, ' ') FROM (SELECT COALESCE(l.[value], v.[value]) AS v "
                 + "FROM OBJ_RELATIONS r INNER JOIN OBJ_RELATIONS f ON f.parent_obj_id = r.child_obj_id INNER JOIN OBJ o ON o.obj_id = f.child_obj_id AND o.objname = @n "
                 + "INNER JOIN OBJ_PROP_VALUE v ON v.obj_id = o.obj_id AND v.obj_prop_field_id = 1 LEFT JOIN LONGTEXT l ON l.obj_prop_value_id = v.obj_prop_value_id "
