@@ -71,6 +71,10 @@ namespace Tests
             Save(contact, v[1], v[4] + ",0,Gut");
             Assert.Equal(2L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM VOTE_Data_Vote WHERE fk_obj_id_page = @p", "@p", v[1])));
             Assert.Equal("Gut", Scalar("SELECT answerValue FROM VOTE_Data_Vote WHERE fk_obj_id_page = @p AND fk_obj_id_question = @q", "@p", v[1], "@q", v[4]));
+
+            // an answer with quotes is loaded back as a script string
+            Save(contact, v[1], v[4] + ",0,Sehr \"gut\"");
+            Assert.Contains("answerValue: \"Sehr \\\"gut\\\"\"", Call("LoadExistingVotes", contact, v[1]));
         }
 
         [Fact]
