@@ -266,7 +266,8 @@ namespace Renmenex.ContentUpdate.WebServices.SecurePagesLogin
             {
                 return false;
             }
-            return allowHostHash.IndexOf(request.UrlReferrer.Host, StringComparison.Ordinal) >= 0;
+            string[] allowedHosts = Regex.Split(allowHostHash, @"[^A-Za-z0-9.\-]+");
+            return Array.Exists(allowedHosts, h => string.Equals(h, request.UrlReferrer.Host, StringComparison.OrdinalIgnoreCase));
         }
 
         /// <summary>
