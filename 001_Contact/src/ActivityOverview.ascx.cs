@@ -69,6 +69,7 @@ public class ActivityOverview : System.Web.UI.UserControl
             {
                 ActivityID = Convert.ToInt32(Request.QueryString["ActivityID"]);
             }
+            Contact = new Renmenex.Contact.Contact(ContactID.ToString());
             // direktwahl
             if (Request.QueryString["m"] != null)
             {
@@ -76,7 +77,6 @@ public class ActivityOverview : System.Web.UI.UserControl
                 Contact.Email = email;
                 Contact.Search();
             }
-            Contact = new Renmenex.Contact.Contact(ContactID.ToString());
 
             if (Contact.ContactTypeID == "2")
             {
