@@ -75,6 +75,7 @@ public class infocontrols_ActivityInfo : System.Web.UI.UserControl
             }
 
 
+            Contact = new Contact(ContactID.ToString());
             if (Request.QueryString["m"] != null)
             {
                 String Input = Request.QueryString["m"].ToString();
@@ -82,7 +83,6 @@ public class infocontrols_ActivityInfo : System.Web.UI.UserControl
                 Contact.Search();
             }
 
-            Contact = new Contact(ContactID.ToString());
             if (Contact.ContactTypeID == "2") // Die Person ist selbst eine Firma
             {
                 CompanyID = ContactID;
