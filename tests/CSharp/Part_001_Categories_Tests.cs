@@ -84,6 +84,21 @@ namespace Tests
         }
 
         [Fact]
+        public void SupplementEntryIsDeleted()
+        {
+            using (var client = Admin())
+            {
+                const string url = Address + "standard.aspx?Tab=10";
+                string name = Unique("Zusatz");
+                Text(PostBack(client, url, "txt_name", name, "ddl_status", "1", "butSave", ""));
+                int id = Number("SELECT supplement_id FROM NL_SUPPLEMENT1 WHERE supplement = @n AND fk_language_id = 0", "@n", name);
+                string asked = Text(PostBack(client, url, "txt_Nr", id.ToString(), "butDelete", ""));
+                Text(client.PostAsync(url, new FormUrlEncodedContent(Form(asked, "butYesDelete", ""))).Result);
+                Assert.Equal(0, Number("SELECT COUNT(*) FROM NL_SUPPLEMENT1 WHERE supplement = @n", "@n", name));
+            }
+        }
+
+        [Fact]
         public void AddressFieldLabelIsChanged()
         {
             using (var client = Admin())
