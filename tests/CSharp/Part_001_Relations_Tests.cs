@@ -44,6 +44,8 @@ namespace Tests
                 const string row = "ActivityOverview1$ActivityGrid$ctl02$";
                 string notice = Unique("Besuch ");
                 Part_001_Tests.CallsAreDefined(client, Activities + "0", Html(client.GetAsync(Activities + "0").Result));
+                // opened with the contact's mail as well (m)
+                Assert.Equal(HttpStatusCode.OK, client.GetAsync(Activities + "0&m=carla@example.com").Result.StatusCode);
                 var f = New(client, Activities + "0", "ActivityOverview1");
                 f[row + "NoticeTextBox"] = notice;
                 f[row + "ActivityTypeDropDown"] = "2";
