@@ -307,9 +307,7 @@ namespace Renmenex.Shop.Admin.UI
                 ImageButton categorySelected = (ImageButton)e.CommandSource;
                 string categoryName = ((Literal)e.Item.FindControl("CategoryLiteral")).Text;
                 TextBox catID = (TextBox)e.Item.FindControl("CatID");
-                // Checks the key, not its value, so once SelectEditCategory has been set to
-                // anything this branch is taken.
-                if (this.ViewState["SelectEditCategory"] != null)
+                if (SelectEditCategory)
                 {
                     // Indices follow the order set by CategoriesAdmin; a shorter list throws here.
                     String[] attributes = ViewState["CustomAttributes"].ToString().Split(';');
