@@ -187,8 +187,8 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
                 // format groups thousands, so 1234.5 shows as "1,234.50" in the current culture.
                 dailytotalcounter += DB.ToDouble(drv["total"]);
 
-                kundeliteral.Text = DB.ToString(drv["company"]);
-                projektliteral.Text = DB.ToString(drv["project_name"]);
+                kundeliteral.Text = HttpUtility.HtmlEncode(DB.ToString(drv["company"]));
+                projektliteral.Text = HttpUtility.HtmlEncode(DB.ToString(drv["project_name"]));
                 okbutton.CommandArgument = editbutton.CommandArgument = copybutton.CommandArgument = DB.ToString(drv["expense_id"]);
                 // The popup id is built from the expense id, for example "popup17". It must match
                 // the BehaviorID set below so each cancel link closes only its own row's popup.
