@@ -5,7 +5,7 @@
 <fieldset><legend><asp:Literal ID="lbSelectionGroup" runat="server" /></legend>
     <asp:Repeater ID="rptMainSelection" runat="server">
         <ItemTemplate><div>
-            <label><%# Eval("SelectionName") %></label>
+            <label><%# HttpUtility.HtmlEncode(Eval("SelectionName")) %></label>
             <asp:HiddenField ID="statID" runat="server" Value='<%# Eval("fk_STAT_Statistic_id") %>' />
             <asp:HiddenField ID="selID" runat="server" Value='<%# Eval("STAT_Data_Statistic_Selection_id") %>' />
             <asp:HiddenField ID="categoryTopicID" runat="server" Value='<%# Eval("fk_categories_topics_id") %>' />
