@@ -12,16 +12,21 @@ namespace Tests
     {
         static HttpStatusCode UpdateObjAccess(string apiKey, int contactId, int objId)
         {
+            return Call("UpdateObjAccess", apiKey, "<contactId>" + contactId + "</contactId>", objId);
+        }
+
+        static HttpStatusCode Call(string method, string apiKey, string who, int objId)
+        {
             string envelope = "<?xml version=\"1.0\" encoding=\"utf-8\"?><soap:Envelope xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\"><soap:Body>"
-                + "<UpdateObjAccess xmlns=\"http://www.webservices.example/\"><apiKey>" + apiKey + "</apiKey><contactId>" + contactId
-                + "</contactId><objId>" + objId + "</objId></UpdateObjAccess></soap:Body></soap:Envelope>";
+                + "<" + method + " xmlns=\"http://www.webservices.example/\"><apiKey>" + apiKey + "</apiKey>" + who
+                + "<objId>" + objId + "</objId></" + method + "></soap:Body></soap:Envelope>";
             using (var client = Site.Client())
             {
                 var request = new HttpRequestMessage(HttpMethod.Post, "WebServices/ContactAccess.asmx")
                 {
                     Content = new StringContent(envelope, Encoding.UTF8, "text/xml")
                 };
-                request.Headers.Add("SOAPAction", "\"http://www.webservices.example/UpdateObjAccess\"");
+                request.Headers.Add("SOAPAction", "\"http://www.webservices.example/" + method + "\"");
                 return client.SendAsync(request).Result.StatusCode;
             }
         }
@@ -41,6 +46,14 @@ namespace Tests
             Assert.Equal(HttpStatusCode.OK, UpdateObjAccess("77", contactId, 4414));
             Assert.Equal(HttpStatusCode.OK, UpdateObjAccess("key", contactId, 4414));
             Assert.Equal(0L, Accesses(contactId, 4414));
+        }
+
+        [Fact]
+        public void UpdateObjAccessByUsernameRecordsTheAccessOfThatUser()
+        {
+            int objId = new Random().Next(100000, 900000);
+            Assert.Equal(HttpStatusCode.OK, Call("UpdateObjAccessByUsername", "1", "<username>admin</username>", objId));
+            Assert.Equal(1L, Accesses(1, objId));
         }
     }
 }
