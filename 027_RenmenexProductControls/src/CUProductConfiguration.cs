@@ -16,6 +16,7 @@ namespace Renmenex.ProductControls
 
         protected override void OnItemDataBound(RepeaterItemEventArgs e)
         {
+            base.OnItemDataBound(e);
             try
             {
                 if (e.Item.ItemType != ListItemType.AlternatingItem && e.Item.ItemType != ListItemType.Item) return;
