@@ -254,6 +254,24 @@ namespace Tests
                 foreach (var size in new[] { "productmnt/ansicht023120x90.png:120x90", "size1/ansicht023320x240.png:320x240", "size2/ansicht023640x480.png:640x480" })
                     using (var stored = Image.FromFile(Path.Combine(images, size.Split(':')[0])))
                         Assert.Equal(size.Split(':')[1], stored.Width + "x" + stored.Height);
+
+                // the same name again asks first; the overwrite button (a postback without the file) stores the new one
+                byte[] png2;
+                using (var bmp = new Bitmap(400, 300))
+                using (var ms = new MemoryStream())
+                {
+                    bmp.Save(ms, ImageFormat.Png);
+                    png2 = ms.ToArray();
+                }
+                var again = new MultipartFormDataContent();
+                foreach (var f in Fields(Get(client, url))) again.Add(new StringContent(f.Value), "\"" + f.Key + "\"");
+                again.Add(new StringContent("Hochladen"), "\"btnUpload\"");
+                again.Add(new ByteArrayContent(png2), "\"fuImageUpload\"", "\"ansicht023.png\"");
+                var prompt = Fields(client.PostAsync(url, again).Result.Content.ReadAsStringAsync().Result);
+                prompt["btnOverwrite"] = "Überschreiben";
+                page = client.PostAsync(url, new FormUrlEncodedContent(prompt)).Result.Content.ReadAsStringAsync().Result;
+                Assert.Equal(png2, File.ReadAllBytes(Path.Combine(images, "origin", "ansicht023.png")));
+                Assert.Contains("src=\"../../files/product/images/productmnt/ansicht023120x90.png\"", page);
             }
         }
         [Fact]
