@@ -223,6 +223,7 @@ namespace Tests
             Assert.Equal("Newsletter-Praxis", read.ProductName);
             Assert.Equal(250, read.Total, 2);
             Assert.Equal("2.6", read.TaxPercentage);
+            Assert.Equal(2, read.ProductId);
         }
 
         [Fact]
@@ -233,6 +234,7 @@ namespace Tests
             var contactId = address.SaveOrderNLContact("pw", 0);
             var older = NewOrderOfContact(contactId, 1, 1, 3);
             var newer = NewOrderOfContact(contactId, 3, 1, 3);
+            Assert.Single(newer.OrderProducts);
 
             var customer = new Customer();
             customer.Load(contactId.ToString());
