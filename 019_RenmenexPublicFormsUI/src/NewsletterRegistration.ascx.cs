@@ -858,7 +858,7 @@ namespace Renmenex.PublicForms.UI
                 else
                 {
                     //*** alle nicht enthaltenen Topics aus 'CatTopicID' entfernen ***
-                    if (CatTopicID.IndexOf("," + StrLangAndFormname[0] + ",") >= 0) CatTopicID = CatTopicID.Replace("," + StrLangAndFormname[0] + ",", ",");
+                    if (CatTopicID.IndexOf("," + StrLangAndFormname[0] + ",") >= 0 && !languageCheckedList.ContainsKey(StrLangAndFormname[0])) CatTopicID = CatTopicID.Replace("," + StrLangAndFormname[0] + ",", ",");
                 }
             }
         }
