@@ -450,7 +450,7 @@ namespace Renmenex.PublicForms.UI
                 }
                 else
                 {
-                    if (CatTopicID.IndexOf("," + parts[0] + ",") >= 0)
+                    if (CatTopicID.IndexOf("," + parts[0] + ",") >= 0 && !languageCheckedList.ContainsKey(parts[0]))
                         CatTopicID = CatTopicID.Replace("," + parts[0] + ",", ",");
                 }
             }
