@@ -808,9 +808,9 @@ namespace Renmenex.PublicForms.UI
                 }
                 else
                 {
-                    // No posted language means the topic is dropped from the selection, even if
+                    // No language posted in any of its fields means the topic is dropped, even if
                     // its own checkbox was posted.
-                    if (CatTopicID.IndexOf("," + tmp[0] + ",") >= 0)
+                    if (CatTopicID.IndexOf("," + tmp[0] + ",") >= 0 && !languageCheckedList.ContainsKey(tmp[0]))
                         CatTopicID = CatTopicID.Replace("," + tmp[0] + ",", ",");
 
                 }
