@@ -155,7 +155,7 @@ public class NLProfilLink : System.Web.UI.UserControl
             vldEmailRequired.Validate();
         if (this.rowCaptcha.Visible && vldCaptcha != null)
             vldCaptcha.Validate();
-        if (this.rowCaptcha.Visible && Session["CUCaptchaText"] != null && !txbInputAdviceCaptcha.Text.Equals(Session["CUCaptchaText"].ToString()))
+        if (this.rowCaptcha.Visible && (Session["CUCaptchaText"] == null || !txbInputAdviceCaptcha.Text.Equals(Session["CUCaptchaText"].ToString())))
         {
             vldCaptcha.IsValid = false;            
             txbInputAdviceCaptcha.Text = string.Empty;
