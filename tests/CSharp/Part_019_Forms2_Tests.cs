@@ -179,6 +179,10 @@ namespace Tests
                 Assert.Contains("From: \"Renmenex Kurs\" <kurs@example.com>", mail);
                 Assert.Contains(Site.BaseUrl + "/cs.aspx?p=3-" + Contact(email, "contact_id") + "-" + Contact(email, "code") + "-19760", mail);
                 Assert.Contains("Nächste Lektion", Site.Html(client.GetAsync("cn.aspx?p=" + Contact(email, "contact_id") + "-" + Contact(email, "code") + "-19761").Result));
+                // booked again: the contact keeps one booking of the course
+                Site.PostBack(client, "cr.aspx?p=1-0-0-19760", "CourseRegistration1$txbEmail", email,
+                    "CourseRegistration1$txbSurName", "Kurs", "CourseRegistration1$txbFirstName", "Karl", "CourseRegistration1$butSave", "Anmelden");
+                Assert.Equal(1L, Convert.ToInt64(Site.Scalar("SELECT COUNT(*) FROM NL_COURSE_CONTACT WHERE fk_course_id = 19760 AND fk_contact_id = @c", "@c", Contact(email, "contact_id"))));
             }
         }
 
