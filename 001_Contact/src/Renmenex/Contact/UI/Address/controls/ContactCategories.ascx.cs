@@ -1353,7 +1353,7 @@ namespace Renmenex.Contact.UI.Address.controls
                 }
                 else
                 {
-                    if (CatTopicID.IndexOf("," + arrKey[0] + ",") >= 0) CatTopicID = CatTopicID.Replace("," + arrKey[0] + ",", ",");
+                    if (CatTopicID.IndexOf("," + arrKey[0] + ",") >= 0 && !languageCheckedList.ContainsKey(arrKey[0])) CatTopicID = CatTopicID.Replace("," + arrKey[0] + ",", ",");
                 }
 
 
