@@ -87,7 +87,8 @@ Public Class mailer
             Mail_Send(strText)
 
             'Umleitung ?
-            If Request.Form("Redirect") <> "" Then
+            Dim redirectTarget As Uri = Nothing
+            If Request.Form("Redirect") <> "" AndAlso Uri.TryCreate(Request.Url, Request.Form("Redirect"), redirectTarget) AndAlso String.Equals(redirectTarget.Host, Request.Url.Host, StringComparison.OrdinalIgnoreCase) Then
                 Response.Redirect(Request.Form("Redirect"))
             Else
                 If Formular.Properties("Redirect").Value <> "" Then
