@@ -104,11 +104,17 @@ namespace Renmenex.Product
                 _FillParams(cmd);
                 cmd.ExecuteNonQuery();
                 __PROD_base_Product_Accessories_id = Utility.ToInt32(cmd.Parameters["@PROD_base_Product_Accessories_id"].Value);
+                conn.Close();
                 _UpdatePosition(mfk_PROD_base_Product_id);
                 ret = true;
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                    conn.Close();
             }
 
             return ret;
@@ -128,11 +134,17 @@ namespace Renmenex.Product
                 cmd.CommandType = CommandType.StoredProcedure;
                 _FillParams(cmd);
                 cmd.ExecuteNonQuery();
+                conn.Close();
                 _UpdatePosition(mfk_PROD_base_Product_id);
                 ret = true;
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                    conn.Close();
             }
 
             return ret;
@@ -198,6 +210,11 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                    conn.Close();
+            }
 
             return dt;
         }
@@ -220,11 +237,17 @@ namespace Renmenex.Product
                 Utility.AddParam(cmd, "@PROD_base_Product_Accessories_id", SqlDbType.Int, mPROD_base_Product_Accessories_id);
                 Utility.AddParam(cmd, "@fk_Contact_Id_Modified", SqlDbType.Int, mfk_Contact_Id_Modified);
                 cmd.ExecuteNonQuery();
+                conn.Close();
                 _UpdatePosition(mfk_PROD_base_Product_id);
                 ret = true;
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                    conn.Close();
             }
 
             return ret;
@@ -320,6 +343,11 @@ on d1.PROD_base_Product_Accessories_id = d2.PROD_base_Product_Accessories_id
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                    conn.Close();
+            }
 
             return ret;
         }
@@ -346,6 +374,11 @@ on d1.PROD_base_Product_Accessories_id = d2.PROD_base_Product_Accessories_id
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                    conn.Close();
             }
 
             return dt;
