@@ -76,6 +76,10 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != System.Data.ConnectionState.Closed) conn.Close();
+            }
 
             return status;
         }
@@ -97,6 +101,10 @@ namespace Renmenex.Product
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != System.Data.ConnectionState.Closed) conn.Close();
             }
 
             return status;
@@ -215,6 +223,10 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != System.Data.ConnectionState.Closed) conn.Close();
+            }
 
             return status;
         }
@@ -247,6 +259,10 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != System.Data.ConnectionState.Closed) conn.Close();
+            }
 
             return dt;
         }
@@ -278,6 +294,10 @@ namespace Renmenex.Product
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != System.Data.ConnectionState.Closed) conn.Close();
             }
 
             return dt;
