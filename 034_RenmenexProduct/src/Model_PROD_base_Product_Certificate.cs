@@ -110,6 +110,7 @@ namespace Renmenex.Product
 
                 this.__PROD_base_Product_Certificate_id = Utility.ToInt32(cmd.Parameters["@PROD_base_Product_Certificate_id"].Value);
 
+                conn.Close();
                 _UpdatePosition(mfk_PROD_base_Product_id, this.__PROD_base_Product_Certificate_id);
 
                 bRet = true;
@@ -117,6 +118,13 @@ namespace Renmenex.Product
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                {
+                    conn.Close();
+                }
             }
             return bRet;
         }
@@ -136,6 +144,7 @@ namespace Renmenex.Product
                 _FillParams(cmd);
                 cmd.ExecuteNonQuery();
 
+                conn.Close();
                 _UpdatePosition(mfk_PROD_base_Product_id,this.__PROD_base_Product_Certificate_id);
 
 
@@ -144,6 +153,13 @@ namespace Renmenex.Product
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                {
+                    conn.Close();
+                }
             }
             return bRet;
         }
@@ -224,6 +240,13 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                {
+                    conn.Close();
+                }
+            }
             return dt;
         }
         /// <summary>
@@ -247,6 +270,7 @@ namespace Renmenex.Product
 
                 cmd.ExecuteNonQuery();
 
+                conn.Close();
                 _UpdatePosition(mfk_PROD_base_Product_id,this.__PROD_base_Product_Certificate_id);
 
                 bRet = true;
@@ -254,6 +278,13 @@ namespace Renmenex.Product
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                {
+                    conn.Close();
+                }
             }
 
             return bRet;
@@ -375,6 +406,13 @@ on d1.PROD_base_Product_Certificate_id = d2.PROD_base_Product_Certificate_id
             catch (Exception)
             {
 
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                {
+                    conn.Close();
+                }
             }
 
             return bRet;
