@@ -78,6 +78,10 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
             return result;
         }
 
@@ -108,6 +112,10 @@ namespace Renmenex.Product
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
             }
             return result;
         }
@@ -168,6 +176,10 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
             return dt;
         }
 
@@ -193,6 +205,10 @@ namespace Renmenex.Product
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
             }
             return result;
         }
