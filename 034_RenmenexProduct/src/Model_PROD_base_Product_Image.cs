@@ -92,6 +92,10 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
             return result;
         }
 
@@ -114,6 +118,10 @@ namespace Renmenex.Product
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
             }
             return result;
         }
@@ -211,6 +219,10 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
             return result;
         }
 
@@ -298,6 +310,10 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
             return dt;
         }
 
@@ -354,7 +370,7 @@ where
 on d1.PROD_base_Product_Image_id = d2.PROD_base_Product_Image_id
 
 ";
-            conn = DBManager.GetConnection();
+            SqlConnection conn = DBManager.GetConnection();
             try
             {
                 cmd = new SqlCommand(strSQLCmd, conn);
@@ -367,6 +383,10 @@ on d1.PROD_base_Product_Image_id = d2.PROD_base_Product_Image_id
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
             }
             return result;
         }
@@ -389,6 +409,10 @@ on d1.PROD_base_Product_Image_id = d2.PROD_base_Product_Image_id
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
             }
 
             return res;
