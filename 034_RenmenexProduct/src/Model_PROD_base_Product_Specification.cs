@@ -137,6 +137,7 @@ namespace Renmenex.Product
             bool result = false;
 
             conn = DBManager.GetConnection();
+            var ownConn = conn;
 
             try
             {
@@ -158,6 +159,10 @@ namespace Renmenex.Product
 
             }
             catch (Exception ex) { }
+            finally
+            {
+                if (ownConn != null && ownConn.State != ConnectionState.Closed) ownConn.Close();
+            }
 
             return result;
         }
@@ -170,6 +175,7 @@ namespace Renmenex.Product
             bool result = false;
 
             conn = DBManager.GetConnection();
+            var ownConn = conn;
 
             try
             {
@@ -186,6 +192,10 @@ namespace Renmenex.Product
 
             }
             catch (Exception ex) { }
+            finally
+            {
+                if (ownConn != null && ownConn.State != ConnectionState.Closed) ownConn.Close();
+            }
 
             return result;
         }
@@ -268,6 +278,10 @@ namespace Renmenex.Product
             catch (Exception ex)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
 
 
             return table;
@@ -284,6 +298,7 @@ namespace Renmenex.Product
             bool result = false;
 
             conn = DBManager.GetConnection();
+            var ownConn = conn;
 
             try
             {
@@ -306,6 +321,10 @@ namespace Renmenex.Product
 
             }
             catch (Exception ex) { }
+            finally
+            {
+                if (ownConn != null && ownConn.State != ConnectionState.Closed) ownConn.Close();
+            }
 
             return result;
         }
@@ -433,6 +452,10 @@ on d1.PROD_base_Product_Specification_id = d2.PROD_base_Product_Specification_id
 
             }
             catch (Exception ex) { }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
 
             return result;
         }
