@@ -70,6 +70,7 @@ namespace Renmenex.Product
         {
             bool status = false;
             conn = DBManager.GetConnection();
+            SqlConnection createConn = conn;
             try
             {
                 cmd = new SqlCommand("udsp_PROD_Insert_Certificate", conn);
@@ -91,6 +92,10 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (createConn != null && createConn.State != System.Data.ConnectionState.Closed) createConn.Close();
+            }
 
             return status;
         }
@@ -99,6 +104,7 @@ namespace Renmenex.Product
         {
             bool status = false;
             conn = DBManager.GetConnection();
+            SqlConnection updateConn = conn;
             try
             {
                 cmd = new SqlCommand("udsp_PROD_Update_Certificate", conn);
@@ -116,6 +122,10 @@ namespace Renmenex.Product
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (updateConn != null && updateConn.State != System.Data.ConnectionState.Closed) updateConn.Close();
             }
 
             return status;
@@ -183,6 +193,10 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != System.Data.ConnectionState.Closed) conn.Close();
+            }
 
             return dt;
         }
@@ -191,6 +205,7 @@ namespace Renmenex.Product
         {
             bool status = false;
             conn = DBManager.GetConnection();
+            SqlConnection deleteConn = conn;
             try
             {
                 cmd = new SqlCommand("udsp_PROD_Delete_Certificate", conn);
@@ -206,6 +221,10 @@ namespace Renmenex.Product
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (deleteConn != null && deleteConn.State != System.Data.ConnectionState.Closed) deleteConn.Close();
             }
 
             return status;
@@ -290,6 +309,10 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != System.Data.ConnectionState.Closed) conn.Close();
+            }
 
             return status;
         }
@@ -359,6 +382,10 @@ on d1.PROD_code_Certificate_id = d2.PROD_code_Certificate_id
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != System.Data.ConnectionState.Closed) conn.Close();
             }
 
             return status;
