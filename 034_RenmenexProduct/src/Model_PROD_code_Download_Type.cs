@@ -106,6 +106,10 @@ namespace Renmenex.Product
 
             }
             catch (Exception ex) { }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
 
             return result;
         }
@@ -131,6 +135,10 @@ namespace Renmenex.Product
 
             }
             catch (Exception ex) { }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
 
             return result;
         }
@@ -213,6 +221,10 @@ namespace Renmenex.Product
             catch (Exception ex)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
 
 
             return table;
@@ -247,6 +259,10 @@ namespace Renmenex.Product
 
             }
             catch (Exception ex) { }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
 
             return result;
         }
@@ -331,6 +347,10 @@ namespace Renmenex.Product
 
             }
             catch (Exception ex) { }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
 
             return result;
         }
