@@ -124,6 +124,10 @@ namespace Renmenex.Product
 
             }
             catch (Exception ex) { }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
 
             return result;
         }
@@ -152,6 +156,10 @@ namespace Renmenex.Product
 
             }
             catch (Exception ex) { }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
 
             return result;
         }
@@ -234,6 +242,10 @@ namespace Renmenex.Product
             catch (Exception ex)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
 
 
             return table;
@@ -271,6 +283,10 @@ namespace Renmenex.Product
 
             }
             catch (Exception ex) { }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
 
             return result;
         }
@@ -379,6 +395,7 @@ where
 on d1.PROD_code_ImageLangSetting_id = d2.PROD_code_ImageLangSetting_id
 
 ";
+            var callerConn = conn;
             conn = DBManager.GetConnection();
             try
             {
@@ -392,6 +409,11 @@ on d1.PROD_code_ImageLangSetting_id = d2.PROD_code_ImageLangSetting_id
 
             }
             catch (Exception ex) { }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+                conn = callerConn;
+            }
 
             return result;
         }
