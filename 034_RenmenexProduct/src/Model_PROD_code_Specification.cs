@@ -90,6 +90,10 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
             return result;
         }
 
@@ -113,6 +117,11 @@ namespace Renmenex.Product
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (cmd != null) cmd.Dispose();
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
             }
             return result;
         }
@@ -180,6 +189,10 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
 
             return dt;
         }
@@ -206,6 +219,10 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
+            }
             return dt;
         }
 
@@ -229,6 +246,10 @@ namespace Renmenex.Product
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
             }
             return result;
         }
@@ -296,6 +317,10 @@ namespace Renmenex.Product
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed) conn.Close();
             }
 
             return res;
