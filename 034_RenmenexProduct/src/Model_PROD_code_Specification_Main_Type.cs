@@ -88,6 +88,13 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                {
+                    conn.Close();
+                }
+            }
             return bRet;
         }
 
@@ -112,12 +119,19 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                {
+                    conn.Close();
+                }
+            }
             return bRet;
         }
 
         /// <summary>
-        /// Only the id and the active flag are copied from the result, so the name, name id and
-        /// language keep whatever they held before.
+        /// Loads the type with its name in the language held in __fk_language_id; the id, active flag,
+        /// name, name id and language are copied from the result.
         /// </summary>
         public bool _Read(int Specification_Main_Type_id)
         {
@@ -131,6 +145,7 @@ namespace Renmenex.Product
                     cmd.CommandType = CommandType.StoredProcedure;
 
                     Utility.AddParam(cmd, "@PROD_code_Specification_Main_Type_id", SqlDbType.Int, Specification_Main_Type_id);
+                    Utility.AddParam(cmd, "@fk_language_id", SqlDbType.Int, this.mfk_language_id);
 
                     reader = cmd.ExecuteReader();
 
@@ -208,6 +223,9 @@ namespace Renmenex.Product
         {
             this.mPROD_code_Specification_Main_Type_id = Utility.ToInt32(reader["PROD_code_Specification_Main_Type_id"]);
             this.mactive = Utility.ToBoolean(reader["active"]);
+            this.mPROD_code_Specification_Main_Type_Name_id = Utility.ToInt32(reader["PROD_code_Specification_Main_Type_Name_id"]);
+            this.mfk_language_id = Utility.ToInt32(reader["fk_language_id"]);
+            this.mspecificationMainTypeName = Convert.ToString(reader["specificationMainTypeName"]);
 
 
         }
