@@ -104,6 +104,7 @@ namespace Renmenex.Product
 
                 // Runs after the insert so the new row's position counts in the renumbering and
                 // the new row wins ties with existing rows.
+                conn.Close();
                 _UpdatePosition(this.__PROD_code_Specification_Type_id);
 
                 bRet = true;
@@ -111,6 +112,13 @@ namespace Renmenex.Product
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                {
+                    conn.Close();
+                }
             }
             return bRet;
         }
@@ -134,6 +142,7 @@ namespace Renmenex.Product
                 _FillParams(cmd);
                 cmd.ExecuteNonQuery();
 
+                conn.Close();
                 this._UpdatePosition(this.__PROD_code_Specification_Type_id);
 
                 bRet = true;
@@ -141,6 +150,13 @@ namespace Renmenex.Product
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                {
+                    conn.Close();
+                }
             }
             return bRet;
         }
@@ -225,6 +241,13 @@ namespace Renmenex.Product
             catch (Exception)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                {
+                    conn.Close();
+                }
+            }
             return dt;
         }
 
@@ -250,6 +273,7 @@ namespace Renmenex.Product
 
                 cmd.ExecuteNonQuery();
 
+                conn.Close();
                 _UpdatePosition(this.__PROD_code_Specification_Type_id);
 
                 bRet = true;
@@ -257,6 +281,13 @@ namespace Renmenex.Product
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                {
+                    conn.Close();
+                }
             }
 
             return bRet;
@@ -388,6 +419,13 @@ on d1.PROD_code_Specification_Type_id = d2.PROD_code_Specification_Type_id
             {
 
             }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                {
+                    conn.Close();
+                }
+            }
 
             return bRet;
         }
@@ -425,6 +463,13 @@ on d1.PROD_code_Specification_Type_id = d2.PROD_code_Specification_Type_id
             catch (Exception)
             {
 
+            }
+            finally
+            {
+                if (conn != null && conn.State != ConnectionState.Closed)
+                {
+                    conn.Close();
+                }
             }
 
             return bRet;
