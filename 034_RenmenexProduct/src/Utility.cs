@@ -32,7 +32,8 @@ namespace Renmenex.Product
         public static int ToInt32(DropDownList drp, int defaultValue)
         {
             int val = defaultValue;
-            int.TryParse(drp.SelectedValue, out val);
+            if (!int.TryParse(drp.SelectedValue, out val))
+                val = defaultValue;
 
             return val;
             
@@ -395,10 +396,10 @@ namespace Renmenex.Product
             {
                 System.IO.FileStream sourceFile = new System.IO.FileStream(sourceImage, System.IO.FileMode.Open, System.IO.FileAccess.Read);
                 System.Drawing.Image image = System.Drawing.Image.FromStream(sourceFile);
-                sourceFile.Close();
 
                 int newHeight = image.Height;
                 int newWidth = image.Width;
+                int origWidth = width, origHeight = height;
 
                 
                 //we don't set the width and height, so just use the source image
@@ -417,16 +418,16 @@ namespace Renmenex.Product
 
                     if (width < newWidth || height < newHeight)
                     {
-                        if (width > 0 & height == 0)
+                        if (!keepRatio && origWidth > 0 & origHeight == 0)
                         {
                             //use width as main index, calculate other parameters
-                            newHeight = newHeight * newWidth / image.Width;
+                            newHeight = newHeight * width / image.Width;
                             newWidth = width;
                         }
-                        else if (height > 0 && width == 0)
+                        else if (!keepRatio && origHeight > 0 && origWidth == 0)
                         {
                             //use height as main index, calculate other parameters
-                            newWidth = newWidth * newHeight / image.Height;
+                            newWidth = newWidth * height / image.Height;
                             newHeight = height;
                         }
                         //user set the width and height and don't keep ratio
@@ -467,7 +468,7 @@ namespace Renmenex.Product
 
                     g.DrawImage(image, DestRect);
 
-                    if (ReferenceEquals(format, ImageFormat.Gif))
+                    if (format.Equals(ImageFormat.Gif))
                     {
                         OctreeQuantizer quantizer = new OctreeQuantizer(255, 8);
                         Bitmap bmp = quantizer.Quantize(NewImage);
@@ -476,7 +477,7 @@ namespace Renmenex.Product
                         bmp.Dispose();
                     }
 
-                    if (ReferenceEquals(format, ImageFormat.Jpeg))
+                    else if (format.Equals(ImageFormat.Jpeg))
                     {
                         System.Drawing.Imaging.ImageCodecInfo[] CodecInfo = null;
                         CodecInfo = ImageCodecInfo.GetImageEncoders();
@@ -486,6 +487,10 @@ namespace Renmenex.Product
                         eps.Param[0] = new EncoderParameter(System.Drawing.Imaging.Encoder.Quality, 90L);
                         NewImage.Save(targetImage, CodecInfo[1], eps);
                     }
+                    else
+                    {
+                        NewImage.Save(targetImage, format);
+                    }
 
                     
                     g.Dispose();
@@ -493,6 +498,7 @@ namespace Renmenex.Product
                     NewImage.Dispose();
                     
                 }
+                sourceFile.Close();
             }
         }
         #endregion
@@ -529,7 +535,7 @@ namespace Renmenex.Product
 
                 System.Text.RegularExpressions.Regex r = new System.Text.RegularExpressions.Regex(pattern, ro);
 
-                new_str = r.Replace(str,"");
+                new_str = r.Replace(new_str,"");
             }
 
             if (new_str.Length > length)
