@@ -137,7 +137,7 @@ namespace Renmenex.Helper
                         }
                         else
                         {
-                            cmd.Parameters.Add(new OleDbParameter(string.Format("@{0}", column.ColumnName), GetOleDbTypeDataType(column.DataType)) { Value = "" });
+                            cmd.Parameters.Add(new OleDbParameter(string.Format("@{0}", column.ColumnName), GetOleDbTypeDataType(column.DataType)) { Value = DBNull.Value });
                         }
                     }
 
@@ -278,7 +278,7 @@ namespace Renmenex.Helper
                     foreach (DataRow item in schemaHoaDon.Rows)
                     {
                         var sheetname = item["TABLE_NAME"].ToString();
-                        if (sheetname.EndsWith("$"))
+                        if (!sheetname.EndsWith("$"))
                         {
                             continue;
                         }
