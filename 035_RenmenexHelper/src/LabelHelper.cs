@@ -130,14 +130,14 @@ namespace Renmenex.Helper
 
         private static string GetLabel(string projectPrefix, int languageId, string labelKey, string defaultValue, LabelType labelType)
         {
-            // Email labels share the "CodeLabelProgram" key with program labels, so whichever of
-            // the two is requested first for a language fills the shared cache entry for both.
-            string applicationKey = projectPrefix.ToUpper() + (labelType == LabelType.FormLable ? "CodeLabelForm" : "CodeLabelProgram");
+            // Form, program and email labels each have their own cache key.
+            string applicationKey = projectPrefix.ToUpper() + (labelType == LabelType.FormLable ? "CodeLabelForm" : labelType == LabelType.EmailLabel ? "CodeLabelEmail" : "CodeLabelProgram");
             Dictionary<int, Dictionary<string, LabelStructure>> dictionary = new Dictionary<int, Dictionary<string, LabelStructure>>();
             // Without an HTTP context the dictionary is a fresh local one, so every call outside a
             // request runs the query again and nothing is cached.
             if (HttpContext.Current != null)
             {
+                HttpContext.Current.Application.Lock();
                 if (HttpContext.Current.Application[applicationKey] == null)
                 {
                     HttpContext.Current.Application[applicationKey] = new Dictionary<int, Dictionary<string, LabelStructure>>();
@@ -146,19 +146,24 @@ namespace Renmenex.Helper
                 // language id; once a language is loaded it is never reloaded for the life of the
                 // application.
                 dictionary = HttpContext.Current.Application[applicationKey] as Dictionary<int, Dictionary<string, LabelStructure>>;
+                HttpContext.Current.Application.UnLock();
             }
             // An empty result is still stored, so a language with no rows keeps returning the
             // default value until the application restarts.
-            if (!dictionary.ContainsKey(languageId))
+            Dictionary<string, LabelStructure> labels;
+            lock (dictionary)
             {
-                // Email labels fall into the form-label branch here and are read from the
-                // _Code_LabelForm tables, even though their cache key is the program-label one.
-                dictionary[languageId] = labelType == LabelType.ProgramLabel ?
-                    LoadProgramLabel(projectPrefix, languageId) :
-                    LoadFormLabel(projectPrefix, languageId);
-            }
+                if (!dictionary.ContainsKey(languageId))
+                {
+                    // Email labels fall into the form-label branch here and are read from the
+                    // _Code_LabelForm tables.
+                    dictionary[languageId] = labelType == LabelType.ProgramLabel ?
+                        LoadProgramLabel(projectPrefix, languageId) :
+                        LoadFormLabel(projectPrefix, languageId);
+                }
 
-            Dictionary<string, LabelStructure> labels = dictionary[languageId];
+                labels = dictionary[languageId];
+            }
 
             if (labels.ContainsKey(labelKey))
             {
