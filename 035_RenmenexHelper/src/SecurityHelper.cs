@@ -75,7 +75,7 @@ namespace Renmenex.Helper
                 {
                     using (CryptoStream csEncrypt = new CryptoStream(msEncrypt, encryptor, CryptoStreamMode.Write))
                     {
-                        using (StreamWriter swEncrypt = new StreamWriter(csEncrypt, Encoding.ASCII))
+                        using (StreamWriter swEncrypt = new StreamWriter(csEncrypt, new UTF8Encoding(false)))
                         {
                             swEncrypt.Write(plainText);
                         }
