@@ -17,6 +17,11 @@ namespace Renmenex.Helper
         protected static Dictionary<string, string> GeneralSetting = new Dictionary<string, string>();
 
         /// <summary>
+        /// Khóa đồng bộ cho bộ cache cấu hình
+        /// </summary>
+        private static readonly object SettingLock = new object();
+
+        /// <summary>
         /// Lấy thông số cấu hình
         /// </summary>
         /// <param name="projectPrefix">Tên project</param>
@@ -242,7 +247,15 @@ namespace Renmenex.Helper
         /// <returns>Giá trị cấu hình</returns>
         public static string GetSetting(SettingConfig settingConfig, string settingKey, string defaultValue, int clientId)
         {
-            string generalSettingKey = string.Format("{0}_{1}", clientId, settingKey.ToLower());
+            lock (SettingLock)
+            {
+                return GetSettingUnlocked(settingConfig, settingKey, defaultValue, clientId);
+            }
+        }
+
+        private static string GetSettingUnlocked(SettingConfig settingConfig, string settingKey, string defaultValue, int clientId)
+        {
+            string generalSettingKey = string.Format("{0}_{1}_{2}", settingConfig.TableName.ToLower(), clientId, settingKey.ToLower());
             if (GeneralSetting != null && GeneralSetting.ContainsKey(generalSettingKey))
             {
                 return GeneralSetting[generalSettingKey];
@@ -287,7 +300,7 @@ namespace Renmenex.Helper
                     {
                         while (reader.Read())
                         {
-                            var key = string.Format("{0}_{1}", clientId, (reader["Setting_Key"].ToString()).ToLower());
+                            var key = string.Format("{0}_{1}_{2}", settingConfig.TableName.ToLower(), clientId, (reader["Setting_Key"].ToString()).ToLower());
                             if (!GeneralSetting.ContainsKey(key))
                             {
                                 GeneralSetting.Add(key, reader["Setting_Value"].ToString());
@@ -315,6 +328,18 @@ namespace Renmenex.Helper
                     addedConditions = "AND ISNULL(fk_CORE_Base_Client_Id, 0) = " + clientId;
                 }
 
+                var keyCondition = settingConfig.Condition;
+                if (!string.IsNullOrEmpty(keyCondition))
+                {
+                    keyCondition = keyCondition.Trim();
+                    if (keyCondition.StartsWith("where", StringComparison.OrdinalIgnoreCase))
+                    {
+                        keyCondition = keyCondition.Substring(5);
+                    }
+
+                    addedConditions += " AND (" + keyCondition + ")";
+                }
+
                 const string Query = "Select {0} as Setting_Value, {1} as Setting_Key From {2} Where {1} = @SettingKey {3} ORDER BY {1} ASC";
 
                 var keySelectQuery = string.Format(Query, settingConfig.ValueColumnName, settingConfig.KeyColumnName,
@@ -326,7 +351,7 @@ namespace Renmenex.Helper
                     {
                         if (reader.Read())
                         {
-                            var key = string.Format("{0}_{1}", clientId, (reader["Setting_Key"].ToString()).ToLower());
+                            var key = string.Format("{0}_{1}_{2}", settingConfig.TableName.ToLower(), clientId, (reader["Setting_Key"].ToString()).ToLower());
                             if (!GeneralSetting.ContainsKey(key))
                             {
                                 GeneralSetting.Add(key, reader["Setting_Value"].ToString());
@@ -353,9 +378,12 @@ namespace Renmenex.Helper
         /// </summary>
         public static void RemoveAllSettings()
         {
-            if (GeneralSetting != null && GeneralSetting.Count > 0)
+            lock (SettingLock)
             {
-                GeneralSetting.Clear();
+                if (GeneralSetting != null && GeneralSetting.Count > 0)
+                {
+                    GeneralSetting.Clear();
+                }
             }
         }
     }
