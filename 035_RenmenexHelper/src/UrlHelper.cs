@@ -30,7 +30,7 @@ namespace Renmenex.Helper
             if (HttpContext.Current != null)
             {
                 HttpContext context = HttpContext.Current;
-                domainUrl = context.Request.Url.AbsoluteUri.Replace(context.Request.Url.PathAndQuery, "");
+                domainUrl = context.Request.Url.GetLeftPart(UriPartial.Authority);
             }
             return domainUrl;
         }
@@ -224,7 +224,7 @@ namespace Renmenex.Helper
 
         /// <summary>
         /// Rebuilds the current address with stepKey set to currentStep and every other query value
-        /// kept as it is. Values are not URL-encoded again.
+        /// kept as it is. Values are URL-encoded again.
         /// </summary>
         public static string GetStepUrl(int currentStep, string stepKey)
         {
@@ -252,7 +252,7 @@ namespace Renmenex.Helper
                         }
                         else
                         {
-                            redirectQuery = string.Format("{0}&{1}={2}", redirectQuery, key, context.Request.QueryString[key]);
+                            redirectQuery = string.Format("{0}&{1}={2}", redirectQuery, key, HttpUtility.UrlEncode(context.Request.QueryString[key]));
                         }
                     }
                 }
