@@ -129,9 +129,9 @@ namespace Renmenex.Contact
                 a.OwnerID = DBTools.ToInt32(r["fk_owner_id"]);
                  
 				// Mapped fields
-                a.Prio = Int32.Parse(DBTools.ToString(r["priority"]));
-				// Priority is parsed from its string form, so a null or non-numeric value throws
-				// and ends the load partway.
+                a.Prio = DBTools.ToInt32(r["priority"]);
+				// Priority is converted like the other integer columns, so a null value does not
+				// end the load partway.
 				this.Add(a); 
 			}
 			r.Close();
