@@ -213,7 +213,7 @@ namespace Renmenex.Contact
             }
             catch (Exception)
             {
-                
+                throw;
             }
             finally
             {
@@ -284,7 +284,7 @@ namespace Renmenex.Contact
             }
             catch
             {
-                
+                throw;
             }
             finally
             {
@@ -623,7 +623,7 @@ namespace Renmenex.Contact
                 returnTable = ds.Tables[0];
 
             // Get Newsletter link button/text captions if default language doesn't match UI language
-            DataRow[] rs =returnTable.Select("id < 0", "newsletter_id");
+            DataRow[] rs =returnTable.Select("id >= 0", "newsletter_id");
             int tmp_newsletter_id = 0;
             Renmenex.ContentUpdate.Obj objNewsletter = new Renmenex.ContentUpdate.Obj();
             string  formId = string.Empty ;
