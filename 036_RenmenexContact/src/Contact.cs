@@ -1998,16 +1998,16 @@ namespace Renmenex.Contact {
                                 string[] CatLanguages = CatTopic[i].Split(new char[] { ':' }, StringSplitOptions.RemoveEmptyEntries);
                                 if (CatLanguages.Length >= 2)
                                 {
-                                    string LanguageID = CatLanguages[0];
+                                    string LanguageID = int.Parse(CatLanguages[0]).ToString();
                                     string Topics = CatLanguages[1];
 
                                     string[] TopicList = Topics.Split(new char[] { '-' }, StringSplitOptions.RemoveEmptyEntries);
                                     foreach (string st in TopicList)
                                     {
                                         if (!DOIMode)
-                                            DB.Execute("NL_SaveContactCategoryTopicSubscribe_Extended " + LanguageID + "," + ContactID + "," + Checked + "," + FromID + ", 0, " + st);
+                                            DB.Execute("NL_SaveContactCategoryTopicSubscribe_Extended " + LanguageID + "," + ContactID + "," + Checked + "," + FromID + ", 0, " + int.Parse(st));
                                         else
-                                            DB.Execute("NL_SaveContactRegCategoryTopicSubscribe_Extended " + LanguageID + "," + ContactID + "," + Checked + "," + FromID + "," + st);
+                                            DB.Execute("NL_SaveContactRegCategoryTopicSubscribe_Extended " + LanguageID + "," + ContactID + "," + Checked + "," + FromID + "," + int.Parse(st));
                                     }
                                     //Make String for Default Language Topic for this Category
                                     if (TopicList.Length > 0)
@@ -2024,7 +2024,7 @@ namespace Renmenex.Contact {
                             {
                                 string sSQL = string.Format("{0} {1}, {2}, {3}, {4}",
                                                              DOIMode == false ? "NL_SaveContactCategoryTopicSubscribe" : "NL_SaveContactRegCategoryTopicSubscribe",
-                                                             CatTopic[i], ContactID, Checked, FromID);
+                                                             int.Parse(CatTopic[i]), ContactID, Checked, FromID);
                                 DB.Execute(sSQL);
                             }
                         }
@@ -2911,7 +2911,7 @@ namespace Renmenex.Contact {
             }
             else
             {
-                subWhere = " Where contact_id = " + ContactID;
+                subWhere = " Where contact_id = '" + QuoteLiteral(ContactID) + "'";
             }
           
             DB.FillDataset("Select * From NL_Contact " + subWhere, ref dsResult);
@@ -3584,7 +3584,7 @@ namespace Renmenex.Contact {
             string subWhere = "";
 
 
-            subWhere = " WHERE (fk_contact_id = " + contactID + ") AND (fk_media_id = " + mediaID + " )";
+            subWhere = " WHERE (fk_contact_id = '" + QuoteLiteral(contactID) + "') AND (fk_media_id = '" + QuoteLiteral(mediaID) + "' )";
 
             SQLString = "SELECT * FROM NL_CONTACT_MEDIA " + subWhere;
             DB.FillDataset(SQLString, ref dsResult);
@@ -4583,7 +4583,7 @@ namespace Renmenex.Contact {
             version.Type = ModificationType.Address;
             version.ContactId = this.ContactID;
 
-            if (System.Web.HttpContext.Current.Session != null && System.Web.HttpContext.Current.Session["Version"] != null)
+            if (System.Web.HttpContext.Current != null && System.Web.HttpContext.Current.Session != null && System.Web.HttpContext.Current.Session["Version"] != null)
                 System.Web.HttpContext.Current.Session["Version"] = version;
         }
 
