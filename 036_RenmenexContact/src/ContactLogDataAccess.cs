@@ -10,8 +10,8 @@ namespace Renmenex.Contact
         /// <summary>
         /// The second half of the UNION turns the comma-separated CategoriesToAddOnApproval column
         /// into extra rows with id 0 and a null language. For example, "3,7" yields two rows with
-        /// categoryTopicId 3 and 7. UNION also drops exact duplicate rows. The reader is never
-        /// closed here.
+        /// categoryTopicId 3 and 7. UNION also drops exact duplicate rows. The reader is disposed
+        /// once reading ends.
         /// </summary>
         public List<ITopicCategoryForContactLogData> LoadAllTopicCategories(int contactLogId)
         {
@@ -19,8 +19,9 @@ namespace Renmenex.Contact
             System.Data.SqlClient.SqlParameter[] parameters = (new System.Collections.Generic.List<System.Data.SqlClient.SqlParameter>() { 
 								  new System.Data.SqlClient.SqlParameter("@p0", contactLogId)}).ToArray();
             
-            SqlDataReader toCategoryReader = DB.ExecuteReader(
-				"SELECT [_CUB_log_NL_Contact_Categories_Id]\r\n\t\t\t\t  ,[_CUB_log_NL_Contact_id]\r\n\t\t\t\t  ,[categoryTopicId]\r\n\t\t\t\t  ,[language]\r\n\t\t\t\tFROM [_CUB_log_NL_Contact_Categories]\r\n\t\t\t\tWHERE [_CUB_log_NL_Contact_id] = @p0 \r\n                UNION\r\n                SELECT 0,@p0,categories.Value,null\r\n                FROM _CUB_log_NL_CONTACT\r\n\t                CROSS APPLY [dbo].[udfn_SplitStringList](CategoriesToAddOnApproval,',') as categories\r\n                WHERE [_CUB_log_NL_Contact_id] = @p0", parameters);
+            using (SqlDataReader toCategoryReader = DB.ExecuteReader(
+				"SELECT [_CUB_log_NL_Contact_Categories_Id]\r\n\t\t\t\t  ,[_CUB_log_NL_Contact_id]\r\n\t\t\t\t  ,[categoryTopicId]\r\n\t\t\t\t  ,[language]\r\n\t\t\t\tFROM [_CUB_log_NL_Contact_Categories]\r\n\t\t\t\tWHERE [_CUB_log_NL_Contact_id] = @p0 \r\n                UNION\r\n                SELECT 0,@p0,categories.Value,null\r\n                FROM _CUB_log_NL_CONTACT\r\n\t                CROSS APPLY [dbo].[udfn_SplitStringList](CategoriesToAddOnApproval,',') as categories\r\n                WHERE [_CUB_log_NL_Contact_id] = @p0", parameters))
+            {
             // An empty result leaves the list empty rather than null.
             if (toCategoryReader.HasRows)
             {
@@ -28,6 +29,7 @@ namespace Renmenex.Contact
                 {
                     results.Add(CreateTopicCategoryForContactLogFromSqlReader(toCategoryReader));
                 }
+            }
             }
             return results;
         }
