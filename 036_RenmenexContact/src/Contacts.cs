@@ -227,7 +227,7 @@ namespace Renmenex.Contact
 
 		/// <summary>
 		/// Lists contacts that are not yet children of ParentContactID; rows with no relation at
-		/// all pass through the IS NULL branch. A contact with several relations can appear once
+		/// all pass the NOT EXISTS check. A contact with several relations can appear once
 		/// per joined row.
 		/// </summary>
 		public void SearchForNewRelation()
@@ -242,14 +242,14 @@ namespace Renmenex.Contact
 				// A non-zero ContactID checks only that one contact, ignores the name and e-mail
 				// fields and skips the status filter; the IDs are ints, so they are joined into
 				// the text directly.
-				subsql = " WHERE  (contact_id = " + mContactID + ") and ((NOT (NL_RELATION.parent_contact_id = " + mParentContactID + ")) OR (NL_RELATION.parent_contact_id IS NULL))";
+				subsql = " WHERE  (contact_id = " + mContactID + ") and (NOT EXISTS (SELECT 1 FROM NL_RELATION r WHERE r.child_contact_id = NL_CONTACT.contact_id AND r.parent_contact_id = " + mParentContactID + "))";
 			}
 			else
 			{
 				// Name fields match as prefixes here (like value + '%'), unlike the exact match in
 				// Search. The statement ends in "AND ", which is trimmed below when no field
 				// follows.
-				subsql = " WHERE  (contact_id > 0 ) AND ((NOT (NL_RELATION.parent_contact_id = " + mParentContactID + ")) OR (NL_RELATION.parent_contact_id IS NULL)) AND fk_contactstatus_id < 10 AND ";
+				subsql = " WHERE  (contact_id > 0 ) AND (NOT EXISTS (SELECT 1 FROM NL_RELATION r WHERE r.child_contact_id = NL_CONTACT.contact_id AND r.parent_contact_id = " + mParentContactID + ")) AND fk_contactstatus_id < 10 AND ";
 				if(mName != "")
 				{
 					subsql += "Surname like @Name + '%' AND ";
