@@ -55,9 +55,16 @@ namespace Renmenex.Contact
 	using (System.Data.SqlClient.SqlCommand cmd = new System.Data.SqlClient.SqlCommand(cmdText, conn))
 						{
 							cmd.Parameters.AddRange(sqlParams);
+							try
+							{
 							using (System.Data.SqlClient.SqlDataAdapter da = new System.Data.SqlClient.SqlDataAdapter(cmd))
 	{
 								da.Fill(ds);
+							}
+							}
+							finally
+							{
+								cmd.Parameters.Clear();
 							}
 						}
 					}
@@ -117,11 +124,17 @@ namespace Renmenex.Contact
 	using (System.Data.SqlClient.SqlCommand cmd = new System.Data.SqlClient.SqlCommand(cmdText, conn))
 						{
 							cmd.Parameters.AddRange(sqlParams);
+							try
+							{
 							using (System.Data.SqlClient.SqlDataAdapter da = new System.Data.SqlClient.SqlDataAdapter(cmd))
 	{
 								da.Fill(ds);
 							}
-							cmd.Parameters.Clear();
+							}
+							finally
+							{
+								cmd.Parameters.Clear();
+							}
 						}
 					}
 				}
@@ -290,6 +303,8 @@ namespace Renmenex.Contact
 				}
     catch
     {
+					if (i == maxcount - 1)
+						throw;
 					retry = true;
 				}
 			}
@@ -310,6 +325,8 @@ namespace Renmenex.Contact
 				}
     catch
     {
+					if (i == maxcount - 1)
+						throw;
 					retry = true;
 				}
 			}
@@ -370,7 +387,15 @@ namespace Renmenex.Contact
 					using (SqlCommand cmd = new SqlCommand(spName, sqlConn) { CommandType = CommandType.StoredProcedure })
 					{
 	cmd.Parameters.AddRange(sqlParams);
+						try
+						{
 						return cmd.ExecuteReader(CommandBehavior.CloseConnection);
+						}
+						catch
+						{
+							cmd.Parameters.Clear();
+							throw;
+						}
 					}
 				}
     catch (Exception ex)
