@@ -129,7 +129,7 @@ namespace Renmenex.Contact
 					dictionary = new Dictionary(lookupTableId);
 					value = dictionary.LookUp(value);
 				}
-				if (Convert.ToInt32(allocation["targetype"]) == 0)
+				if (Convert.ToInt32(allocation["targetattribute"]) == 0)
 				{
 					// The target field must be a settable public property of Contact, set by name
 					// with the string value.
