@@ -90,8 +90,10 @@ namespace Renmenex.Contact
 		/// </summary>
 		public static bool IsExistedColumnInFormField(string columnName)
 		{
-			SqlDataReader result = DB.ExecuteReader("SELECT TOP 1 * FROM NL_FORMFIELD WHERE formfield_id = 0");
-			return Renmenex.ContentUpdate.UtilCommon.IsExistedColumn(result, columnName);
+			using (SqlDataReader result = DB.ExecuteReader("SELECT TOP 1 * FROM NL_FORMFIELD WHERE formfield_id = 0"))
+			{
+				return Renmenex.ContentUpdate.UtilCommon.IsExistedColumn(result, columnName);
+			}
 		}
 
 		public bool IsDifferentPasswordInForm(int formId)
