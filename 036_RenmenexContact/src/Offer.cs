@@ -149,7 +149,7 @@ namespace Renmenex.Contact
             sqlParameters[4] = new SqlParameter("@fk_activitystatus_id", System.Data.SqlDbType.Int) { Value = OfferStatusID };
             sqlParameters[5] = new SqlParameter("@fk_projecttype_id", System.Data.SqlDbType.Int) { Value = ProjectTypeID };
             sqlParameters[6] = new SqlParameter("@fk_responsible_id", System.Data.SqlDbType.Int) { Value = ResponsibleID };
-            sqlParameters[7] = new SqlParameter("@offerdate", System.Data.SqlDbType.DateTime) { Value = OfferDate };
+            sqlParameters[7] = new SqlParameter("@offerdate", System.Data.SqlDbType.DateTime) { Value = OfferDate == DateTime.MinValue ? (object)DBNull.Value : (object)OfferDate };
             sqlParameters[8] = new SqlParameter("@notice", System.Data.SqlDbType.Text) { Value = Notice };
             sqlParameters[9] = new SqlParameter("@status", System.Data.SqlDbType.Int) { Value = Status };
             sqlParameters[10] = new SqlParameter("@priority", System.Data.SqlDbType.Int) { Value = Prio };
