@@ -11,7 +11,7 @@ namespace Renmenex.Contact
 
         /// <summary>
         /// Returns null both when no row is found and when mapping the row fails; the reader is
-        /// left open.
+        /// closed before returning.
         /// </summary>
         public IOldAddressData LoadById(int id)
         {
@@ -27,6 +27,10 @@ namespace Renmenex.Contact
                 }
             }
             catch { }
+            finally
+            {
+                if (iDataReader != null) iDataReader.Dispose();
+            }
             return null;
         }
 
@@ -47,6 +51,10 @@ namespace Renmenex.Contact
                 }
             }
             catch { }
+            finally
+            {
+                if (iDataReader != null) iDataReader.Dispose();
+            }
             return null;
         }
 
@@ -70,6 +78,10 @@ namespace Renmenex.Contact
                 }
             }
             catch { }
+            finally
+            {
+                if (iDataReader != null) iDataReader.Dispose();
+            }
             return returnValue;
         }
 
@@ -90,6 +102,10 @@ namespace Renmenex.Contact
                 }
             }
             catch { }
+            finally
+            {
+                if (iDataReader != null) iDataReader.Dispose();
+            }
             return returnValue;
         }
 
