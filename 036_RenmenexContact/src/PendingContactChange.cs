@@ -168,12 +168,10 @@ namespace Renmenex.Contact
         public List<PendingContactChange.PendingContactChangeValue> GetDifferentListValues()
         {
             List<PendingContactChange.PendingContactChangeValue> result = new List<PendingContactChange.PendingContactChangeValue>();
-            // Values are compared as strings. `as string` turns any non-string value into null, so
-            // a bool row such as TestRecipient or Partner compares null with null and is never
-            // listed as different. For example, a request switching Partner from false to true
-            // does not appear in this result.
+            // Values are compared by their own Equals, so a bool row such as TestRecipient or
+            // Partner is listed as different when its value changes, just like a string row.
             result.AddRange(ValueList.FindAll(x =>
-                !string.Equals(x.valueNLContact as string, x.valueChangeRequest as string)));
+                !object.Equals(x.valueNLContact, x.valueChangeRequest)));
 
            return result;
         }
