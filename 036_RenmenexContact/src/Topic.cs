@@ -249,7 +249,7 @@ namespace Renmenex.Contact
             while (reader.Read())
             {
                 Topic t = new Topic();
-                t.Checked = true;
+                t.Checked = DBTools.ToBoolean(reader["checked"]);
                 // Id here gets the categories_topics_id, not the topics_id, despite the alias.
                 t.Id = DBTools.ToInt32(reader["topics_id"]);
                 t.Name = DBTools.ToString(reader["name"]);
