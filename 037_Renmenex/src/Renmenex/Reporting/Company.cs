@@ -75,7 +75,7 @@ namespace Renmenex.Reporting
 
             // When company is not among the criteria, the expression starts with the 8 characters
             // " + ' ' +", which are cut off.
-            if (FIELDS != "")
+            if (FIELDS != "" && parts.Length > 0)
             {
                 //Wenn + ' ' + am Anfang des Feldnamen erhalten ist, Anfang abschneiden
                 if (FIELDS.StartsWith(" + ' ' +"))
