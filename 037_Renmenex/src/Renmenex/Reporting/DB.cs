@@ -244,9 +244,8 @@ namespace Renmenex.Reporting
         {
             if (IsDate(source))
             {
-                // The cast requires source to be a boxed DateTime; a date string that passes
-                // IsDate throws here.
-                return ((DateTime)source).ToShortDateString();
+                // source may be a boxed DateTime or a date string; both are parsed here.
+                return ToDateTime(source).ToShortDateString();
             }
 
             return string.Empty;
@@ -259,7 +258,7 @@ namespace Renmenex.Reporting
                 // This condition is true for every date, so any date passing IsDate is formatted.
                 if (ToDateTime(source) != DateTime.MinValue || ToDateTime(source) != DateTime.MaxValue)
                 {
-                    return ((DateTime)source).ToString();
+                    return ToDateTime(source).ToString();
                 }
                 else
                 {
