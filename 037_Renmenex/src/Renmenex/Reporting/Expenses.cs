@@ -142,7 +142,7 @@ namespace Renmenex.Reporting
             Parameters.Add(Utility.CreateParam("@fk_cu_contact_id", SqlDbType.Int, fk_cu_contact_id));
             Parameters.Add(Utility.CreateParam("@expense_date", SqlDbType.DateTime, expense_date));
             Parameters.Add(Utility.CreateParam("@quantity", SqlDbType.Money, quantity));
-            Parameters.Add(Utility.CreateParam("@amount", SqlDbType.Char, amount));
+            Parameters.Add(Utility.CreateParam("@amount", SqlDbType.Money, amount));
             Parameters.Add(Utility.CreateParam("@description", SqlDbType.NVarChar, 255, description));
             Parameters.Add(Utility.CreateParam("@fk_expense_state_type_id", SqlDbType.Int, fk_expense_state_type_id));
             Parameters.Add(Utility.CreateParam("@fk_main_project_id", SqlDbType.Int, fk_main_project_id));
