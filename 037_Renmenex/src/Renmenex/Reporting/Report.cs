@@ -174,7 +174,7 @@ namespace Renmenex.Reporting
         /// </summary>
         public DataSet GetReport(int id)
         {
-            string sql = " SELECT     fk_cu_contact_id, username, startdate, enddate, fk_report_state_type_id,\r\n                                       reporttext, fk_company_id, fk_main_project_id, fk_sub_project_id, fk_service_type_id,\r\n                                       profitable, fk_support_id, createddate, createduid\r\n                            FROM       Report \r\n                            WHERE      (report_id = @id)";
+            string sql = " SELECT     fk_cu_contact_id, username, startdate, enddate, fk_report_state_type_id,\r\n                                       reporttext, fk_company_id, fk_main_project_id, fk_sub_project_id, fk_service_type_id,\r\n                                       profitable, fk_support_id, created AS createddate, created_uid AS createduid\r\n                            FROM       Report \r\n                            WHERE      (report_id = @id)";
             SqlParameter[] param = new SqlParameter[1];
             param[0] = new SqlParameter("@id", SqlDbType.Int);
             param[0].Value = id;
