@@ -426,16 +426,15 @@ namespace Renmenex.Reporting
             cmd.CommandType = CommandType.StoredProcedure;
             cmd.Parameters.AddRange(param);
 
-            // Any exception from the procedure is caught and reported as 0. A result of 0
-            // therefore means either a failure or no rows affected, and output parameters may then
-            // hold no value.
+            // Any exception from the procedure is passed on to the caller after the connection is
+            // closed.
             try
             {
                 returnValue = cmd.ExecuteNonQuery();
             }
             catch (Exception)
             {
-                returnValue = 0;
+                throw;
             }
             finally
             {
