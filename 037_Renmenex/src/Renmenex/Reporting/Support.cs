@@ -234,9 +234,9 @@ namespace Renmenex.Reporting
                         InfoDate = DB.ToDateTime(Reader["infodate"]);
                     }
 
-                    if (DB.IsDate(Reader["infodate"]))
+                    if (DB.IsDate(Reader["enddate"]))
                     {
-                        EndDate = DB.ToDateTime(Reader["infodate"]);
+                        EndDate = DB.ToDateTime(Reader["enddate"]);
                     }
 
                     Title = DB.ToString(Reader["title"]);
