@@ -759,11 +759,12 @@ namespace Renmenex.Reporting
             // trigger rather than by this insert.
             sql += @" SELECT @@IDENTITY AS 'Identity'";
 
-            SqlDataReader dr = SQLHelper.ExecuteReader(sql, param);
+            using (SqlDataReader dr = SQLHelper.ExecuteReader(sql, param))
+            {
+                dr.Read();
 
-            dr.Read();
-
-            return DB.ToInt32(dr["Identity"]);
+                return DB.ToInt32(dr["Identity"]);
+            }
         }
 
         /// <summary>
@@ -875,7 +876,8 @@ namespace Renmenex.Reporting
             List<SqlParameter> param = new List<SqlParameter>();
             param.Add(CreateParam("@name", SqlDbType.NVarChar, 64, username));
 
-            SqlDataReader dr = SQLHelper.ExecuteReader(sql, param.ToArray());
+            using (SqlDataReader dr = SQLHelper.ExecuteReader(sql, param.ToArray()))
+            {
 
             if (dr.HasRows)
             {
@@ -897,6 +899,7 @@ namespace Renmenex.Reporting
             {
                 return false;
             }
+            }
         }
         /// <summary>
         /// Prüft auf Projektleiter
@@ -910,7 +913,8 @@ namespace Renmenex.Reporting
             List<SqlParameter> param = new List<SqlParameter>();
             param.Add(CreateParam("@name", SqlDbType.NVarChar, 64, username));
 
-            SqlDataReader dr = SQLHelper.ExecuteReader(sql, param.ToArray());
+            using (SqlDataReader dr = SQLHelper.ExecuteReader(sql, param.ToArray()))
+            {
 
             if (dr.HasRows)
             {
@@ -929,6 +933,7 @@ namespace Renmenex.Reporting
             {
                 return false;
             }
+            }
         }
 
         /// <summary>
@@ -943,7 +948,8 @@ namespace Renmenex.Reporting
             List<SqlParameter> param = new List<SqlParameter>();
             param.Add(CreateParam("@name", SqlDbType.NVarChar, 64, username));
 
-            SqlDataReader dr = SQLHelper.ExecuteReader(sql, param.ToArray());
+            using (SqlDataReader dr = SQLHelper.ExecuteReader(sql, param.ToArray()))
+            {
 
             if (dr.HasRows)
             {
@@ -962,6 +968,7 @@ namespace Renmenex.Reporting
             {
                 return false;
             }
+            }
         }
 
         public static Enums.ReportRole GetReportRole(string username)
@@ -971,7 +978,8 @@ namespace Renmenex.Reporting
             List<SqlParameter> param = new List<SqlParameter>();
             param.Add(CreateParam("@name", SqlDbType.NVarChar, 64, username));
 
-            SqlDataReader dr = SQLHelper.ExecuteReader(sql, param.ToArray());
+            using (SqlDataReader dr = SQLHelper.ExecuteReader(sql, param.ToArray()))
+            {
 
             if (dr.HasRows)
             {
@@ -991,6 +999,7 @@ namespace Renmenex.Reporting
             else
             {
                 return Enums.ReportRole.None;
+            }
             }
         }
 
@@ -1176,10 +1185,12 @@ namespace Renmenex.Reporting
             param.Add(Utility.CreateParam("@child_contact_id", SqlDbType.Int, contact_id));
 
             // Any matching relation row means the contact belongs to the company.
-            SqlDataReader dr = SQLHelper.GetSingleResult(sql, param.ToArray());
+            using (SqlDataReader dr = SQLHelper.GetSingleResult(sql, param.ToArray()))
+            {
             
             // Prüfen ob Daten im Datenreader vorhanden sind und die Zuordnung mit true oder mit false zurück liefern
             return dr.HasRows;
+            }
         }
 
         /// <summary>
