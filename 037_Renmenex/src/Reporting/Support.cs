@@ -110,7 +110,7 @@ namespace Reporting
                     if (DB.IsDate(dr["startdate"])) { this.StartDate = DB.ToDateTime((dr["startdate"])); }
                     if (DB.IsDate(dr["responsedate"])) { this.ResponseDate = DB.ToDateTime((dr["responsedate"])); }
                     if (DB.IsDate(dr["infodate"])) { this.InfoDate = DB.ToDateTime((dr["infodate"])); }
-                    if (DB.IsDate(dr["infodate"])) { this.EndDate = DB.ToDateTime((dr["infodate"])); }
+                    if (DB.IsDate(dr["enddate"])) { this.EndDate = DB.ToDateTime((dr["enddate"])); }
                     this.Title = DB.ToString((dr["title"]));
                     this.Description = DB.ToString((dr["description"]));
                     this.ProblemText = DB.ToString((dr["problem_text"]));
