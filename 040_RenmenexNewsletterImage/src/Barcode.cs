@@ -12,6 +12,8 @@ namespace Renmenex.NewsletterImage
     {
         private readonly BarcodeDto _dto;
         private static FontFamily _fontFamily;
+        private static PrivateFontCollection _privateFonts;
+        private static System.IntPtr _fontMemPointer;
         private readonly string _trueTypeFont = "Renmenex.NewsletterImage.idautomationshi25m.ttf";
 
         private readonly Color _background = Color.White;
@@ -66,6 +68,7 @@ namespace Renmenex.NewsletterImage
                 else
                 {
                     var privateFonts = new System.Drawing.Text.PrivateFontCollection();
+                    _privateFonts = privateFonts;
 
                     var fontMemPointer = Marshal.AllocCoTaskMem((int)fontStream.Length);
 
@@ -74,7 +77,7 @@ namespace Renmenex.NewsletterImage
 
                     Marshal.Copy(fontArray, 0, fontMemPointer, (int)fontStream.Length);
                     privateFonts.AddMemoryFont(fontMemPointer, (int)fontStream.Length);
-                    Marshal.FreeCoTaskMem(fontMemPointer);
+                    _fontMemPointer = fontMemPointer;
 
                     _fontFamily = privateFonts.Families[0];
                 }
