@@ -233,8 +233,8 @@ namespace Renmenex.MessageHandler
                 }
 
                 // Both date bounds keep only the date and compare strictly. DateFrom 05.03.2020
-                // therefore excludes midnight of that day, and DateTo 05.03.2020 stops before that
-                // day begins. Style 104 parses the dd.MM.yyyy string that is built here.
+                // therefore excludes midnight of that day, and DateTo 05.03.2020 includes that
+                // whole day. Style 104 parses the dd.MM.yyyy string that is built here.
                 if (mDateFrom.Year > 1900)
                 {
                     mySQL1 += " AND (created > CONVERT(DATETIME,'" + mDateFrom.ToString("dd.MM.yyyy") + "',104))";
@@ -242,7 +242,7 @@ namespace Renmenex.MessageHandler
 
                 if (mDateTo.Year > 1900)
                 {
-                    mySQL1 += " AND (created < CONVERT(DATETIME,'" + mDateTo.ToString("dd.MM.yyyy") + "',104))";
+                    mySQL1 += " AND (created < CONVERT(DATETIME,'" + mDateTo.AddDays(1).ToString("dd.MM.yyyy") + "',104))";
                 }
 
             }
