@@ -497,6 +497,13 @@ public class _Default : System.Web.UI.Page
 		FillGrid();
 
 		StatusLabel.Text = "Eintrag wurde gelöscht.";
+
+		MapSearchUpdateButton.Enabled = false;
+		MapSearchUpdateButton.Visible = false;
+		MapSearchSpeichernButton.Visible = true;
+		MapSearchAbbrechenButton.Visible = false;
+		MapSearchDeletEntryButton.Enabled = false;
+		MapSearchDeletEntryButton.Visible = false;
 	}
 	//-------------------------------------------------------------------
 	protected void MapSearchDeletAllButton_Click(object sender, EventArgs e)
