@@ -166,13 +166,20 @@ namespace Renmenex.CUManager
 
             con.Open();
 
-            SqlCommand cmd = new SqlCommand(SQL, con);
+            try
+            {
+                SqlCommand cmd = new SqlCommand(SQL, con);
 
-            cmd.Parameters.AddRange(param);
+                cmd.Parameters.AddRange(param);
 
-            cmd.CommandType = CommandType.Text;
+                cmd.CommandType = CommandType.Text;
 
-            return cmd.ExecuteNonQuery();
+                return cmd.ExecuteNonQuery();
+            }
+            finally
+            {
+                con.Close();
+            }
         }
 
         public static int RunStoredProcedure(string StoredProcedure, SqlParameter[] param)
