@@ -90,14 +90,14 @@ namespace Renmenex.CUManager
 
             using (reader = SQLHelper.ExecuteReader(Constr, SQL, param))
             {
-                reader.Read();
+                bool hasRow = reader.Read();
 
                 for (int i = 0; i < reader.FieldCount; i++)
                 {
                     TableSchema schema = new TableSchema();
                     schema.FieldName = reader.GetName(i);
                     schema.FieldType = reader.GetFieldType(i);
-                    schema.FieldValue = reader[i];
+                    schema.FieldValue = hasRow ? reader[i] : DBNull.Value;
 
                     if (schema.FieldName == "CUURL")
                     {
