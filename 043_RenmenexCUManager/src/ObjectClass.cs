@@ -57,18 +57,18 @@ namespace Renmenex.CUManager
         }
 
         /// <summary>
-        /// LoadAll matches neither branch, so it loads nothing and leaves all lists unchanged.
+        /// LoadAll runs both branches, loading properties and relations.
         /// </summary>
         public void Load(LoadCommandType CommandType)
         {
-            if (CommandType == LoadCommandType.LoadProperties) 
+            if (CommandType == LoadCommandType.LoadProperties || CommandType == LoadCommandType.LoadAll) 
             {
                 GetProperties();
                 GetUnusedProperties();
-                return; 
+                if (CommandType != LoadCommandType.LoadAll) return; 
             }
 
-            if (CommandType == LoadCommandType.LoadRelations) 
+            if (CommandType == LoadCommandType.LoadRelations || CommandType == LoadCommandType.LoadAll) 
             {
                 GetObjectClassRelations();
                 GetUnusedObjectClassRelations();
