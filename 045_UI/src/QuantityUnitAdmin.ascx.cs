@@ -81,7 +81,7 @@ public partial class QuantityUnitAdmin : System.Web.UI.UserControl
         }
 
         // This needs a selected language; without obj_id in the query string the list stays empty
-        // and converting its null value yields 0.
+        // and its empty value is taken as 0.
         FillGrid();
     }
 
@@ -91,7 +91,7 @@ public partial class QuantityUnitAdmin : System.Web.UI.UserControl
         quantityunits.ShowAll = true;
         // Unit names are stored per language, so the grid lists the names for the chosen language
         // only.
-        quantityunits.LanguageID = Convert.ToInt32(LanguageDropDownList.SelectedValue);
+        quantityunits.LanguageID = LanguageDropDownList.SelectedValue != "" ? Convert.ToInt32(LanguageDropDownList.SelectedValue) : 0;
         quantityunits.Load();
 
         QuantityUnitGrid.DataSource = quantityunits;
