@@ -160,6 +160,11 @@ namespace Renmenex.Shop.Admin.UI
     /// </summary>
     protected void DeleteOKButton_Click(object sender, EventArgs e)
     {
+      if (String.IsNullOrEmpty(QuantityPriceID.Value))
+      {
+        DeletePopUp.Visible = false;
+        return;
+      }
       QuantityPrice qp = new QuantityPrice();
       qp.ID = Convert.ToInt32(QuantityPriceID.Value);
       qp.Delete();
