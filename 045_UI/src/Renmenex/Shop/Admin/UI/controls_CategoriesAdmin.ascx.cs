@@ -73,7 +73,7 @@ namespace Renmenex.Shop.Admin.UI
         {
             // Without obj_id the language list stays empty, and any later read of its
             // SelectedValue fails to convert.
-            if (Request.QueryString["obj_id"] != null)
+            if (!string.IsNullOrEmpty(Request.QueryString["obj_id"]))
             {
                 // Binds only once, so the languages survive postbacks through view state rather
                 // than being reloaded.
@@ -254,6 +254,7 @@ namespace Renmenex.Shop.Admin.UI
                 CategoryOverviewControl.InitCategoryList();
             }
             DeletePopUp.Visible = false;
+            ShowDropDowns(true);
         }
 
         protected void DeleteCancelButton_Click(object sender, EventArgs e)
