@@ -1368,7 +1368,8 @@ ORDER BY
     public void __LeaveArea(int dimensionId) {
         if (_secureDimension != null && _secureDimension.ContainsKey(dimensionId)) {
             string categoriesTopicsIDs = _secureDimension[dimensionId];
-            gsUserCategoryTopicIds = gsUserCategoryTopicIds.Replace(categoriesTopicsIDs, "");
+            if (!String.IsNullOrEmpty(categoriesTopicsIDs))
+                gsUserCategoryTopicIds = gsUserCategoryTopicIds.Replace(categoriesTopicsIDs, "");
             _secureDimension.Remove(dimensionId);
         }
     }
