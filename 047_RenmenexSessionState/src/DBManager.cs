@@ -11,9 +11,10 @@ namespace Renmenex.SessionState
     public class DBManager
     {
         /// <summary>
-        /// Each database has one connection per process, held in a static field and handed to every
-        /// caller.
+        /// Each database has one connection per process (the Renmenex-DB one per thread), held in a
+        /// static field and handed to every caller.
         /// </summary>
+        [ThreadStatic]
         private static SqlConnection _connection;
         private static SqlConnection _connectionChart;
         private static SqlConnection _connectionMarket;
