@@ -13,6 +13,8 @@ namespace Renmenex.ContentUpdate.WebServices.SecurePagesLogin.Helper
 
         protected static Dictionary<string, string> GeneralSetting = new Dictionary<string, string>();
 
+        private static readonly object SettingLock = new object();
+
         #endregion
 
         /// <summary>
@@ -73,6 +75,8 @@ namespace Renmenex.ContentUpdate.WebServices.SecurePagesLogin.Helper
         /// <returns></returns>
         public static string GetSetting(SettingConfig settingConfig, string settingKey, string defaultValue)
         {
+            lock (SettingLock)
+            {
             #region "if already cached, return from cache"
 
             if (GeneralSetting != null && GeneralSetting.ContainsKey(settingKey.ToLower()))
@@ -160,13 +164,17 @@ namespace Renmenex.ContentUpdate.WebServices.SecurePagesLogin.Helper
                 }
             }
             return result;
+            }
         }
 
         public static void RemoveAllSettings()
         {
+            lock (SettingLock)
+            {
             if (GeneralSetting != null && GeneralSetting.Count > 0)
             {
                 GeneralSetting.Clear();
+            }
             }
         }
     }
