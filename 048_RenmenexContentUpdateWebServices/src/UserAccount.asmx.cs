@@ -168,12 +168,13 @@ namespace Renmenex.ContentUpdate.WebServices.SecurePagesLogin
                 {
                     try
                     {
-                        message = "Debug: password sent to " + userEmail;
+                        message = "";
                         EmailHelper.ResetPassword(0, userEmail, hash, username, formDefId, noscript);
                     }
                     catch (Exception ex)
                     {
-                        message = message + " <br/>Email sending error: " + ex.Message;
+                        Trace.TraceError(ex.ToString());
+                        message = message + " <br/>Email sending error";
                     }
                     result = true;
                 }
