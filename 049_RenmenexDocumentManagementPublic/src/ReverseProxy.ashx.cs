@@ -67,6 +67,12 @@ namespace Renmenex.DocumentManagement.Public
                     sw.WriteLine("StackTrace:" + ex.StackTrace);
                     sw.WriteLine("-----------------------------");
                 }
+                if (!(ex is System.Threading.ThreadAbortException))
+                {
+                    WebException webEx = ex as WebException;
+                    HttpWebResponse errorResponse = webEx != null ? webEx.Response as HttpWebResponse : null;
+                    context.Response.StatusCode = errorResponse != null ? Convert.ToInt32(errorResponse.StatusCode) : (int)HttpStatusCode.BadGateway;
+                }
             }
         }
     }
