@@ -167,7 +167,9 @@ namespace Renmenex.Utils
                     }
 
                     //Do the actual replacements
-                    newelement = newelement.Replace(mail, newmail).Replace(text, newtext);
+                    newelement = newelement.Replace(mail, newmail);
+                    if (text.Length > 0)
+                        newelement = newelement.Replace(text, newtext);
                     // Replace changes every copy of the element in the page, not only this one.
                     html = html.Replace(element, newelement);
 
