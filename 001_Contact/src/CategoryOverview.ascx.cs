@@ -67,7 +67,7 @@ public class infocontrols_CategoryOverview : System.Web.UI.UserControl
         get
         {
             // An empty hidden field gives an empty array, never null.
-            if (SelectedValues.Value.Length > 0)
+            if (SelectedValues.Value.Trim(sep).Length > 0)
             {
                 return SelectedValues.Value.Trim(sep).Split(sep);
             }
