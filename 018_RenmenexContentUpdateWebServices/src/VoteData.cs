@@ -252,8 +252,12 @@ namespace Renmenex.ContentUpdate.WebServices.Voting
                 }
             } else {
                 //Load setting and save it into list
-                string sqlCmd = "Select {0} as Setting_Value, {1} as Setting_Key From {2} Where {1} = @settingKey ORDER BY {1} ASC";
-                sqlCmd = string.Format(sqlCmd, settingConfig.ValueColumnName, settingConfig.KeyColumnName, settingConfig.TableName);
+                string where = (settingConfig.Condition ?? "").Trim();
+                if (where.StartsWith("where", StringComparison.OrdinalIgnoreCase)) {
+                    where = where.Substring(5);
+                }
+                string sqlCmd = "Select {0} as Setting_Value, {1} as Setting_Key From {2} Where {1} = @settingKey {3}ORDER BY {1} ASC";
+                sqlCmd = string.Format(sqlCmd, settingConfig.ValueColumnName, settingConfig.KeyColumnName, settingConfig.TableName, where == "" ? "" : "AND (" + where + ") ");
                 try {
                     using (System.Data.SqlClient.SqlDataReader rs = Microsoft.ApplicationBlocks.Data.SqlHelper.ExecuteReader(DatabaseHelper.DSN, System.Data.CommandType.Text, sqlCmd, new SqlParameter("settingKey", settingKey))) {
                         if (rs.Read()) {
