@@ -43,6 +43,25 @@ namespace Tests
         }
 
         [Fact]
+        public void ALinkedDownloadCanBeReadAgain()
+        {
+            // pd_Download.Save links the download (which renumbers the product's downloads), then the screen reads it back
+            var link = new Model_PROD_base_Product_Download { __fk_PROD_base_Product_id = 90341, __fk_PROD_base_download_id = 1 };
+            Assert.True(link._Create());
+            var read = new Model_PROD_base_Product_Download();
+            Assert.True(read._Read(link.__PROD_base_Product_Download_id));
+            Assert.Equal(90341, read.__fk_PROD_base_Product_id);
+        }
+
+        [Fact]
+        public void EmptyInputFallsBackToTheDefault()
+        {
+            // pd_Images: the image language list may be empty; pd_BasicTechData: a description may be missing
+            Assert.Equal(Setting.LANGUAGE_ONLY, Utility.ToInt32(new System.Web.UI.WebControls.DropDownList(), Setting.LANGUAGE_ONLY));
+            Assert.Equal("", Utility.TruncateText(null, 100));
+        }
+
+        [Fact]
         public void ImageSizeSettingGivesWidthBeforeHeight()
         {
             // pd_Images and the upload pages size images from settings such as PROD_Image_Size_ProductMnt ("WxH")
