@@ -24,6 +24,19 @@ namespace Tests
         }
 
         [Fact]
+        public void CachedSettingsStayPerProjectAndHiddenOnesHidden()
+        {
+            string key = Site.Unique("Key_");
+            Site.ScalarP("INSERT INTO PROD_Code_GeneralSettings (Setting_Key, Setting_Value, hide) VALUES (@p0, 'prod', 0), (@p1, 'hidden', 1); "
+                + "INSERT INTO CONT_Code_GeneralSettings (Setting_Key, Setting_Value, hide) VALUES (@p0, 'cont', 0)", key, key + "_Hidden");
+            SettingHelper.RemoveAllSettings();
+            Assert.Equal("prod", SettingHelper.GetSetting("PROD", key));
+            // the cache is filled now: the same key of another project, and a hidden key, are read on their own
+            Assert.Equal("cont", SettingHelper.GetSetting("CONT", key));
+            Assert.Equal(string.Empty, SettingHelper.GetSetting("PROD", key + "_Hidden"));
+        }
+
+        [Fact]
         public void SurveyLabelsPerLanguageAndMissingKeysShown()
         {
             // as 031's UIHelper.LabelHelper calls it; outside a request the language is 0 (German)
