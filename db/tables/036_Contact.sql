@@ -72,7 +72,7 @@ CREATE TABLE IF NOT EXISTS NL_TOPICS (
 CREATE TABLE IF NOT EXISTS NL_CATEGORIES_TOPICS (
     categories_topics_id INTEGER PRIMARY KEY AUTOINCREMENT, fk_categories_id INT NOT NULL, fk_topics_id INT,
     fk_parent_topics_id INT DEFAULT 0, status INT DEFAULT 1, position INT DEFAULT 0, visible BIT NOT NULL DEFAULT 1,
-    type INT DEFAULT 0, fk_search_id INT
+    type INT DEFAULT 0, fk_search_id INT, OptInCat BIT NOT NULL DEFAULT 0
 );
 -- The category topics a page or form object offers (Categories.Save*ObjCategory, CategoriesTopics): checked is
 -- preselected, visible shown, mandatory must be kept, the other flags as the CU editor sets them.
