@@ -124,6 +124,57 @@ namespace Tests
         }
 
         [Fact]
+        public void AContactAddedOutsideARequestIsSaved()
+        {
+            // a background job saves a new contact with no page request (HttpContext.Current null)
+            string email = "job" + Guid.NewGuid().ToString("N").Substring(0, 8) + "@example.com";
+            var contact = new Contact { FirstName = "Jana", SurName = "Job", Email = email, LanguageID = "0", ContactStatus = "3", ContactTypeID = "1" };
+            contact.Save();
+            Assert.Equal(contact.ContactID, new Address().GetContactID(email));
+        }
+
+        [Fact]
+        public void AnUnconfirmedSubscriptionIsAnUncheckedTopicOfTheContact()
+        {
+            // Contact.Topics after a double opt-in registration saved the topic unconfirmed
+            var contact = new Contact { FirstName = "Tina", SurName = "Topic", Email = "top" + Guid.NewGuid().ToString("N").Substring(0, 8) + "@example.com", LanguageID = "0", ContactStatus = "2", ContactTypeID = "1" };
+            SaveNew(contact);
+            int id = int.Parse(contact.ContactID);
+            Utility.SaveContactCategoryTopics(id, new List<int> { 1 }, false, 2, 0);
+            var topics = new Topics(id);
+            Assert.NotEmpty(topics);
+            Assert.DoesNotContain(topics, t => t.Checked);
+            Utility.SaveContactCategoryTopics(id, new List<int> { 1 }, true, 2, 0);
+            Assert.All(new Topics(id), t => Assert.True(t.Checked));
+        }
+
+        [Fact]
+        public void AChangedPartnerFlagIsListedAmongTheChangesToApprove()
+        {
+            // 001 PendingContactChanges: the contact beside an entry of its history, the rows that differ
+            var contact = new Contact { FirstName = "Paul", SurName = "Partner", Email = "par" + Guid.NewGuid().ToString("N").Substring(0, 8) + "@example.com", LanguageID = "0", ContactStatus = "3", ContactTypeID = "1" };
+            SaveNew(contact);
+            var edited = new Contact(contact.ContactID);
+            edited.Partner = true;
+            edited.Save();
+            int id = int.Parse(contact.ContactID);
+            int entry = Convert.ToInt32(Scalar("SELECT MAX(_CUB_log_NL_CONTACT_id) FROM _CUB_log_NL_CONTACT WHERE fk_contact_id = @id", new SqlParameter("@id", id)));
+            var change = new PendingContactChange();
+            change.LoadPendingContactChange(id, entry);
+            Assert.Contains(change.GetDifferentListValues(), v => v.valueInformation.LabelIdentifier == "Partner");
+            Assert.DoesNotContain(change.GetDifferentListValues(), v => v.valueInformation.LabelIdentifier == "TestRecipient");
+        }
+
+        [Fact]
+        public void AnOfferWithoutADateIsSaved()
+        {
+            // 001 OffertInfo: an empty date field leaves OfferDate unset
+            string notice = "Angebot " + Guid.NewGuid().ToString("N").Substring(0, 8);
+            new Offer { ContactID = 2, OfferTypeID = 1, OfferStatusID = 1, ProjectTypeID = 1, ResponsibleID = 1, Notice = notice }.Save();
+            Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM CR_OFFER WHERE notice = @n AND offerdate IS NULL", new SqlParameter("@n", notice))));
+        }
+
+        [Fact]
         public void WebLoginFindsTheContactOnlyWithItsPassword()
         {
             // 019 WebLogin: Address.CheckUserEMail(user, password) gives the contact id or "0"
