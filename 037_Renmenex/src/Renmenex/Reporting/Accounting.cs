@@ -28,8 +28,8 @@ namespace Renmenex.Reporting
             param[5] = new SqlParameter("@AccountOperationId", SqlDbType.Int);
             param[5].Direction = ParameterDirection.Output;
 
-            // The return value is ignored. If the procedure fails, the output has no value and the
-            // parse below throws.
+            // The return value is ignored. If the procedure fails, RunStoredProcedure passes its
+            // error on.
             SQLHelper.RunStoredProcedure("RunAccounting", param);
 
             // Only after the procedure has run does the output parameter carry the new id.
