@@ -144,6 +144,15 @@ namespace Tests
             Assert.Equal(-1, Accounting.RunAccounting("1", projectId.ToString(), "10.03.2026", "3"));
         }
 
+        /// <summary>CompanySearch.ascx: a search text of spaces only lists the customers unfiltered instead of failing.</summary>
+        [Fact]
+        public void CustomerSearchWithBlankTextListsTheCustomers()
+        {
+            int id = NewId("INSERT INTO NL_CONTACT (company, fk_contacttype_id, fk_contactstatus_id, city) VALUES ('Leer AG', 2, 1, 'Bern')");
+            DataTable found = company.Search("   ", "", "", "", "").Tables[0];
+            Assert.Single(found.Select("contact_id = " + id));
+        }
+
         /// <summary>Text that is no date is stored as NULL rather than failing (Utility.CreateParam), so such an
         /// entry is listed on no day.</summary>
         [Fact]
