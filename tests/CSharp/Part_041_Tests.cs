@@ -99,5 +99,15 @@ namespace Tests
             Assert.Equal(5, Assert.Single(opened).Status);
             Assert.Equal("NLRegistration", opened[0].Form);
         }
+
+        [Fact]
+        public void SearchUpToTodayFindsTheMailOfToday()
+        {
+            string id = Guid.NewGuid().ToString("N").Substring(0, 8);
+            Site.Scalar("INSERT INTO FORM_SENT_MESSAGES (recipient, status, created) VALUES (@r, 3, datetime('now', 'localtime'))", "@r", "eva" + id + "@example.com");
+            var today = new Messages { ConnString = Site.Dsn, Recipient = "eva" + id, DateFrom = DateTime.Today, DateTo = DateTime.Today };
+            today.Search();
+            Assert.Single(today);
+        }
     }
 }
