@@ -78,6 +78,24 @@ namespace Tests
         }
 
         [Fact]
+        public void AfterDeletingAPickedEntryTheFormOffersSaveAgain()
+        {
+            string name = Unique("Kiosk ");
+            Scalar("INSERT INTO FILIALE_ADRESSE (Name, fk_FilialeType0) VALUES (@n, 1)", "@n", name);
+            using (var client = Site.Client())
+            {
+                string page = Html(client.GetAsync(Page).Result);
+                page = Html(Post(client, Page, page, "NameTextBox", name, "NameSuchenImageButton.x", "1", "NameSuchenImageButton.y", "1"));
+                string link = Regex.Match(page, "__doPostBack\\(&#39;(AddressGridView\\$[^&]+)&#39;").Groups[1].Value;
+                page = Html(Post(client, Page, page, "__EVENTTARGET", link, "__EVENTARGUMENT", ""));
+                page = Html(Post(client, Page, page, "MapSearchDeletEntryButton", "Eintrag löschen"));
+                Assert.Equal(0L, Count("Name = @n", "@n", name));
+                Assert.Contains("name=\"MapSearchSpeichernButton\"", page);
+                Assert.DoesNotContain("MapSearchUpdateButton", page);
+            }
+        }
+
+        [Fact]
         public void EmptyFormSavesNothingAndSearchFiltersTheGrid()
         {
             string name = Unique("Agentur ");
