@@ -84,7 +84,7 @@ namespace Renmenex.Shop.Admin.UI
             get
             {
 
-                if (SelectedValues.Value.Length > 0)
+                if (SelectedValues.Value.Trim(sep).Length > 0)
                 {
     
                     // Trims the outer separators first so "?3?17?" splits into "3" and "17" with
