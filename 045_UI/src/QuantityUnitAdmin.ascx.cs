@@ -67,7 +67,7 @@ public partial class QuantityUnitAdmin : System.Web.UI.UserControl
             StatusDropDownList.Items.Add(new ListItem(CULabelling.getString("DeactivatedLabel"), "0"));
         }
 
-        if (Request.QueryString["obj_id"] != null)
+        if (!string.IsNullOrEmpty(Request.QueryString["obj_id"]))
         {
             // Binds the languages only once; rebinding on postback would reset the user's choice.
             if (LanguageDropDownList.Items.Count == 0)
