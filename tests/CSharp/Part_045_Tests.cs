@@ -116,6 +116,42 @@ namespace Tests
         }
 
         [Fact]
+        public void ShopFieldsOpenFromAnEmptyObjectAndACategoryDeleteGivesBackTheLists()
+        {
+            using (var client = Admin())
+            {
+                // a tab link of the page opened without obj_id carries it empty: the units of language 0
+                Assert.Contains("Packung", Html(client.GetAsync(Shop + "ShopFieldsAdmin.aspx?tab=4&obj_id=").Result));
+
+                // Delete, then OK: the popup closes and the language and status lists are back
+                string url = Shop + "ShopFieldsAdmin.aspx?tab=0&obj_id=2";
+                string page = Post(client, url, Html(client.GetAsync(url).Result), "CategoriesAdminControl$DeleteButton", "Löschen");
+                page = Post(client, url, page, "CategoriesAdminControl$DeleteOKButton", "OK");
+                Assert.DoesNotContain("CategoriesAdminControl_DeletePopUp", page);
+                Assert.Contains("CategoriesAdminControl$LanguageDropDownList", page);
+                Assert.Contains("CategoriesAdminControl$StatusDropDownList", page);
+            }
+        }
+
+        [Fact]
+        public void ScaledPriceDeleteWithNoRowPickedAndASearchWithACategoryTickedOff()
+        {
+            using (var client = Admin())
+            {
+                // Delete, then OK with no price picked: the popup closes, nothing is deleted
+                string url = Shop + "ProductAdmin.aspx?tab=1&prod_id=1&obj_id=2";
+                string page = Post(client, url, Html(client.GetAsync(url).Result), "ScaledPriceAdminControl$DeleteButton", "Löschen");
+                Assert.DoesNotContain("ScaledPriceAdminControl_DeletePopUp", Post(client, url, page, "ScaledPriceAdminControl$DeleteOKButton", "OK"));
+
+                // a category ticked and ticked off again leaves "?" in the search's field: the search is not narrowed
+                url = Shop + "ProductAdmin.aspx?obj_id=2";
+                page = Post(client, url, Html(client.GetAsync(url).Result), "ArticleAdminControl$SearchButton", "Suchen");
+                Assert.Contains("Handbuch Redaktion", Post(client, url, page, "ArticleAdminControl$ArtNrSearchTextBox", "B-100",
+                    "ArticleAdminControl$SCatO$SelectedValues", "?", "ArticleAdminControl$SearchDialogButton", "Suchen"));
+            }
+        }
+
+        [Fact]
         public void OrdersOfAContactAreListedWithTheirLines()
         {
             var order = new Renmenex.Shop.Order();
