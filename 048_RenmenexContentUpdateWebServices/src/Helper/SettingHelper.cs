@@ -139,8 +139,13 @@ namespace Renmenex.ContentUpdate.WebServices.SecurePagesLogin.Helper
             }
             else
             {
-                var mesSql = string.Format("Select {0} as Setting_Value, {1} as Setting_Key From {2} Where {1} = @SettingKey ORDER BY {1} ASC",
-                    settingConfig.ValueColumnName, settingConfig.KeyColumnName, settingConfig.TableName);
+                var where = (settingConfig.Condition ?? "").Trim();
+                if (where.StartsWith("where", StringComparison.OrdinalIgnoreCase))
+                {
+                    where = where.Substring(5);
+                }
+                var mesSql = string.Format("Select {0} as Setting_Value, {1} as Setting_Key From {2} Where {1} = @SettingKey {3}ORDER BY {1} ASC",
+                    settingConfig.ValueColumnName, settingConfig.KeyColumnName, settingConfig.TableName, where == "" ? "" : "AND (" + where + ") ");
 
                 try
                 {
