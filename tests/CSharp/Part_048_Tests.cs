@@ -129,7 +129,9 @@ namespace Tests
         {
             string user = ActiveUser("geheim123");
             Assert.Equal(false, Call("RequestPassword", new { username = NewUser(), formDefId = 1, languageId = 3 })["result"]);
-            Assert.Equal(true, Call("RequestPassword", new { username = user, formDefId = 1, languageId = 3 })["result"]);
+            var asked = Call("RequestPassword", new { username = user, formDefId = 1, languageId = 3 });
+            Assert.Equal(true, asked["result"]);
+            Assert.Equal("", asked["message"]);
             string hash = MailedHash(user);
             Assert.Contains("/login.aspx?username=" + user + "&hash=" + hash, (string)Scalar("SELECT body FROM FORM_SENT_MESSAGES WHERE recipient = @u ORDER BY email_id DESC", user));
             Assert.Equal(true, Call("ValidateRequest", new { username = user, hashCode = hash })["result"]);
