@@ -41,7 +41,7 @@ CREATE TABLE IF NOT EXISTS REPORT (
     fk_report_state_type_id INT, reporttext NVARCHAR(255), fk_company_id INT, fk_main_project_id INT,
     fk_sub_project_id INT, fk_service_type_id INT, profitable INT, fk_support_id INT, fk_responsibility_typ_id INT,
     clearable BIT DEFAULT 1, reported_time INT, stamp DATETIME, createuser NVARCHAR(100), createdate DATETIME,
-    mutationuser NVARCHAR(100), mutationdate DATETIME, createddate DATETIME, createduid INT,
+    mutationuser NVARCHAR(100), mutationdate DATETIME,
     created DATETIME DEFAULT CURRENT_TIMESTAMP, created_uid INT, modified DATETIME, modified_uid INT
 );
 -- An accounting run (Accounting.RunAccounting / GetAccountings): a customer's time entries, of one project or of all,
