@@ -1,5 +1,5 @@
 #!/usr/bin/env bash
-# Builds the SQL Server stand-in (into artifacts/sqlserver), then every project of build.proj in the two passes of DESIGN.md:
+# Builds the SQL Server stand-in (into artifacts/sqlserver), then every project of build.proj in two passes:
 #  1. reference pass into artifacts/ref (rounds until nothing changes; seeds start the cycles),
 #  2. full pass into artifacts/bin against those reference assemblies.
 # Exits non-zero when a listed project fails its pass; the errors are in artifacts/logs.
