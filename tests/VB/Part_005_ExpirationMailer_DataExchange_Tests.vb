@@ -6,7 +6,7 @@ Imports T = Tests.Part_005_Tasks_Tests
 ''' 005: the trial accounts' reminder (ExpirationMailer) and the data exchange's JSON files (DataExchange), run through
 ''' the engine as Scheduler.aspx?hourly=1 runs it, read back in the mail folder, the files and the database.
 ''' </summary>
-Public Class Part_005_Tasks3_Tests
+Public Class Part_005_ExpirationMailer_DataExchange_Tests
 
     Public Sub New()
         Utility.ConnString = Site.Dsn

@@ -6,7 +6,7 @@ Imports T = Tests.Part_005_Tasks_Tests
 ''' 005: the workflow tasks that delete, hide, switch off, archive by date and shadow-copy objects, each run through the
 ''' engine as the one step of a page's hourly workflow (Part_005_Tasks_Tests.RunTask), read back in the database.
 ''' </summary>
-Public Class Part_005_Tasks2_Tests
+Public Class Part_005_ObjectFileNewsletterTasks_Tests
 
     Public Sub New()
         Utility.ConnString = Site.Dsn

@@ -6,7 +6,7 @@ Imports T = Tests.Part_005_Tasks_Tests
 ''' 005: the file tasks' checks of the objects that use a file (CleanUpIntranetFiles, RetrieveFileInformation), run through
 ''' the engine as Scheduler.aspx?hourly=1 runs it, read back in the files, the database and the task's DEVLOG row.
 ''' </summary>
-Public Class Part_005_Tasks4_Tests
+Public Class Part_005_FileUsageChecks_Tests
 
     Public Sub New()
         Utility.ConnString = Site.Dsn
