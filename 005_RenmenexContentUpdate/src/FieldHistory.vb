@@ -568,8 +568,8 @@ Public Class FieldHistory
 			Case "4"
 				' A value that holds only markup counts as empty and gets an empty textarea
 				' instead of an editor.
-				Dim f2f As String = Utility.RemoveTags(Me.Properties("Value").Value, True)
-				If Not f2f = "" Then
+				Dim plainValue As String = Utility.RemoveTags(Me.Properties("Value").Value, True)
+				If Not plainValue = "" Then
 					maskBoxString = Editor(maskBoxName, disabled)
 				Else
 					maskBoxString = EmptyTextBox(maskBoxName, disabled)
@@ -579,7 +579,7 @@ Public Class FieldHistory
 				' note: for the interactive contentsite CS , it does not make senes to preload links if the connected Page has only
 				' following languages : 0 , 2 , 3 . in these cases the next Language should be used
 
-				Dim f2r As String = Utility.RemoveTags(Me.Properties("Value").LongValue, True)
+				Dim plainLongValue As String = Utility.RemoveTags(Me.Properties("Value").LongValue, True)
 				
 				maskBoxString = Editor(maskBoxName, disabled)
 				

@@ -522,8 +522,8 @@ Public Class ImageHistory
             End If
             If format Is Drawing.Imaging.ImageFormat.Png Then
                 Dim oQuantizer As New Drawing.Bitmap(convImg.Width, convImg.Height, Drawing.Imaging.PixelFormat.Format32bppArgb)
-                Dim graps As Drawing.Graphics = Drawing.Graphics.FromImage(oQuantizer)
-                graps.DrawImageUnscaledAndClipped(convImg, New Drawing.Rectangle(System.Drawing.Point.Empty, convImg.Size))
+                Dim graphics As Drawing.Graphics = Drawing.Graphics.FromImage(oQuantizer)
+                graphics.DrawImageUnscaledAndClipped(convImg, New Drawing.Rectangle(System.Drawing.Point.Empty, convImg.Size))
                 Dim pngEncoder As Drawing.Imaging.ImageCodecInfo = FindEncoder(Drawing.Imaging.ImageFormat.Png)
                 oQuantizer.Save(targetImage, pngEncoder, Nothing)
             End If

@@ -41,13 +41,13 @@ Public Class XMLImportExportUtility
 	Public Shared Function getSettingCheckbox(ByVal parentObj As Obj, ByVal settingname As String) As Boolean
 		Dim onoffvalue As String = ""
 		Dim optionvalue As String = ""
-		Dim seletingobj As Obj = getSettingObject(parentObj, settingname)
-		If Not seletingobj Is Nothing Then
-			If Not (seletingobj.Properties("Value") Is Nothing) Then
-				onoffvalue = seletingobj.Properties("Value").Value
+		Dim settingObj As Obj = getSettingObject(parentObj, settingname)
+		If Not settingObj Is Nothing Then
+			If Not (settingObj.Properties("Value") Is Nothing) Then
+				onoffvalue = settingObj.Properties("Value").Value
 			End If
-			If Not (seletingobj.Properties("Options") Is Nothing) Then
-				optionvalue = seletingobj.Properties("Options").Value
+			If Not (settingObj.Properties("Options") Is Nothing) Then
+				optionvalue = settingObj.Properties("Options").Value
 			End If
 			' The checkbox counts as on only when Value is non-empty and equals Options exactly.
 			If Not String.IsNullOrEmpty(onoffvalue) And onoffvalue = optionvalue Then

@@ -2477,14 +2477,14 @@ Public Class Obj
 
         Dim sqlScript As String = "SELECT fk_categories_topics_id FROM NL_OBJ_CATEGORIES_TOPICS WHERE fk_obj_id=@fk_obj_id AND checked=1"
         Dim connectionString As String = Utility.ConnString
-        Dim zql As SqlDataReader
+        Dim reader As SqlDataReader
         Dim paramValues(0) As SqlParameter
         paramValues(0) = New SqlParameter("@fk_obj_id", Me.Id)
-        zql = SqlHelper.ExecuteReader(connectionString, System.Data.CommandType.Text, sqlScript, paramValues)
+        reader = SqlHelper.ExecuteReader(connectionString, System.Data.CommandType.Text, sqlScript, paramValues)
 
         GetCategoriesTopicsList = New List(Of String)
-        Do While zql.Read
-            GetCategoriesTopicsList.Add(zql("fk_categories_topics_id").ToString)
+        Do While reader.Read
+            GetCategoriesTopicsList.Add(reader("fk_categories_topics_id").ToString)
         Loop
 
     End Function

@@ -19,9 +19,9 @@ Public NotInheritable Class Security
         Try
             Dim ticket As FormsAuthenticationTicket
             Dim groups() As String
-            Dim airCookie As HttpCookie = HttpContext.Current.Request.Cookies(FormsAuthentication.FormsCookieName)
-            If Not airCookie Is Nothing Then
-                ticket = FormsAuthentication.Decrypt(airCookie.Value)
+            Dim authCookie As HttpCookie = HttpContext.Current.Request.Cookies(FormsAuthentication.FormsCookieName)
+            If Not authCookie Is Nothing Then
+                ticket = FormsAuthentication.Decrypt(authCookie.Value)
                 If Not ticket Is Nothing Then
                     Dim userData As String = ticket.UserData.Split("+"c)(1)
                     groups = ticket.UserData.Split("+"c)(0).Split("|"c)

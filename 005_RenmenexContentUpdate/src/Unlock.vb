@@ -12,9 +12,9 @@ Public Class Unlock
     Public Overrides Sub OnStart()
         Try
             WriteMessage("The Unlock is being processed...")
-            Dim kissObj As Obj = Task.Workflow.Obj
-            kissObj.Load(Task.ObjId)
-            kissObj.Properties("locked").Value = ""
+            Dim currentObj As Obj = Task.Workflow.Obj
+            currentObj.Load(Task.ObjId)
+            currentObj.Properties("locked").Value = ""
         Catch ex As Exception
             Call DevLog.Write("ContentUpdate.Unlock", ex.Message)
             Exit Sub

@@ -1528,13 +1528,13 @@ Public NotInheritable Class Utility
                 ' get all of matched Placeholder control
                 Dim matches As System.Text.RegularExpressions.MatchCollection = rg.Matches(sTemplate)
                 Dim s As String
-                Dim foo1, foo2 As String
+                Dim idDoubleQuoted, idSingleQuoted As String
                 For Each m As System.Text.RegularExpressions.Match In matches
                     If (m.Success) Then
                         s = m.Value
-                        foo1 = String.Format("id=""{0}""", placeHolderName)
-                        foo2 = String.Format("id='{0}'", placeHolderName)
-                        If s.IndexOf(foo1, StringComparison.OrdinalIgnoreCase) > 0 Or s.IndexOf(foo2, StringComparison.OrdinalIgnoreCase) > 0 Then
+                        idDoubleQuoted = String.Format("id=""{0}""", placeHolderName)
+                        idSingleQuoted = String.Format("id='{0}'", placeHolderName)
+                        If s.IndexOf(idDoubleQuoted, StringComparison.OrdinalIgnoreCase) > 0 Or s.IndexOf(idSingleQuoted, StringComparison.OrdinalIgnoreCase) > 0 Then
                             result = True
                             Exit For
                         End If
@@ -1552,9 +1552,9 @@ Public NotInheritable Class Utility
                     For Each m As System.Text.RegularExpressions.Match In matches
                         If (m.Success) Then
                             s = m.Value
-                            foo1 = String.Format("id=""{0}""", placeHolderName)
-                            foo2 = String.Format("id='{0}'", placeHolderName)
-                            If s.IndexOf(foo1, StringComparison.OrdinalIgnoreCase) > 0 Or s.IndexOf(foo2, StringComparison.OrdinalIgnoreCase) > 0 Then
+                            idDoubleQuoted = String.Format("id=""{0}""", placeHolderName)
+                            idSingleQuoted = String.Format("id='{0}'", placeHolderName)
+                            If s.IndexOf(idDoubleQuoted, StringComparison.OrdinalIgnoreCase) > 0 Or s.IndexOf(idSingleQuoted, StringComparison.OrdinalIgnoreCase) > 0 Then
                                 result = True
                                 Exit For
                             End If
