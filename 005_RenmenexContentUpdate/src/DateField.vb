@@ -178,7 +178,7 @@ Public Class DateField
         If strValue.Trim().Length = 0 Then
 
             Try
-                strValue = BuildDefautlDateTime.ToString("u")
+                strValue = BuildDefaultDateTime.ToString("u")
             Catch ex As Exception
                 strTextBox = "<span id=""calendar_" & tbName & """>" & ex.Message & "</span>"
                 Return strTextBox
@@ -460,7 +460,7 @@ Public Class DateField
     ''' <summary>
     ''' if .Value is empty gets default date.
     ''' </summary>
-    Private Function BuildDefautlDateTime() As Date
+    Private Function BuildDefaultDateTime() As Date
         Try
             Dim newDate As Date = GetDefautDate()
             Dim newTime As TimeSpan = GetDefautTime()
@@ -600,7 +600,7 @@ Public Class DateField
                     Next
 
                     ' The TimeSpan constructor normalises overflow. At 23:40 with +[hour:2]
-                    ' the result is 1.01:40, and BuildDefautlDateTime keeps only Hours, so the
+                    ' the result is 1.01:40, and BuildDefaultDateTime keeps only Hours, so the
                     ' default becomes 01:40 on the same date. At 00:10 with -[min:30] the span
                     ' is negative, and the Date constructor then throws.
                     ts = New TimeSpan(DateTime.Now.Hour + hourDiff, DateTime.Now.Minute + minuteDiff, 0)

@@ -177,7 +177,7 @@ Public Class DateFieldHistory
             Try
                 ' "u" yields "yyyy-MM-dd HH:mm:ssZ", and the Z is trimmed below. Any failure
                 ' in the default rules is shown inline in the span instead of being thrown.
-                strValue = BuildDefautlDateTime.ToString("u")
+                strValue = BuildDefaultDateTime.ToString("u")
             Catch ex As Exception
                 s = String.Format("<span id=""calendar_{0}"">{1}</span>", n, ex.Message)
                 Return s
@@ -279,7 +279,7 @@ Public Class DateFieldHistory
     ''' <summary>
     ''' Builds the DefaultDate/DefaultTime properties
     ''' </summary>
-    Private Function BuildDefautlDateTime() As DateTime
+    Private Function BuildDefaultDateTime() As DateTime
         Try
             Dim datePortion As DateTime = GetDefautDate()
             Dim timePortion As TimeSpan = GetDefautTime()
@@ -396,7 +396,7 @@ Public Class DateFieldHistory
             ' +[hour:2] this gives 1.01:10, whose Hours is 1, so the default becomes 01:10 on
             ' the same default date. Minutes carry too, so 50 + 20 gives one more hour and 10
             ' minutes. A result below zero gives negative Hours, and the DateTime constructor
-            ' in BuildDefautlDateTime then throws. Seconds are always 0 here.
+            ' in BuildDefaultDateTime then throws. Seconds are always 0 here.
             defaultTimeValue = New TimeSpan(Date.Now.Hour + hour, Date.Now.Minute + min, 0)
         Catch ex As Exception
             Throw New Exception("Setting for DefaultTime property incorrect <br/> --------" & ex.Message)

@@ -1086,7 +1086,7 @@ Public Class Delivery
     ''' Only the first row is read. On error, the failure is logged and the outputs keep their
     ''' previous values.
     ''' </summary>
-    Public Sub getDeliveryContentByLang(ByVal langID As Integer, ByRef htmlText As String, ByRef plaintText As String)
+    Public Sub getDeliveryContentByLang(ByVal langID As Integer, ByRef htmlText As String, ByRef plainText As String)
         Dim params(1) As SqlParameter, dr As SqlDataReader
 
         params(0) = New SqlParameter("@newsletter_id", SqlDbType.Int)
@@ -1099,10 +1099,10 @@ Public Class Delivery
             If dr.HasRows Then
                 dr.Read()
                 htmlText = dr("Text").ToString()
-                plaintText = dr("PlainText").ToString()
+                plainText = dr("PlainText").ToString()
             Else
                 htmlText = ""
-                plaintText = ""
+                plainText = ""
             End If
         Catch ex As Exception
             DevLog.Write("Delivery.getDeliveryContentByLang", "Error at: " & ex.Message)
@@ -1114,7 +1114,7 @@ Public Class Delivery
     ''' reference language. The counter is the 1-based order of occurrence, and repeated
     ''' placeholders are counted again.
     ''' </summary>
-    Private Sub createIndividualContentFromExistingText(ByVal refLangID As Integer, ByVal htmlTextCached As String, ByVal plaintTextCached As String)
+    Private Sub createIndividualContentFromExistingText(ByVal refLangID As Integer, ByVal htmlTextCached As String, ByVal plainTextCached As String)
         Dim delivery_id As Integer = mDeliveryID
         Dim newsletter_id As Integer = mMail.Id
         Dim language_id As Integer = mMailLanguageID

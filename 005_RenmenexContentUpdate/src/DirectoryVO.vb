@@ -4,22 +4,22 @@
 Public Class DirectoryVO
     Public Property DirectoryName() As String
         Set(ByVal value As String)
-            _direcoryName = value
+            _directoryName = value
         End Set
         Get
-            Return _direcoryName
+            Return _directoryName
         End Get
     End Property
 
     Public Property DirectoryPath() As String
         Set(ByVal value As String)
-            _direcoryPath = value
+            _directoryPath = value
         End Set
         Get
-            Return _direcoryPath
+            Return _directoryPath
         End Get
     End Property
 
-    Private _direcoryName As String
-    Private _direcoryPath As String
+    Private _directoryName As String
+    Private _directoryPath As String
 End Class

@@ -70,9 +70,9 @@ Public Class ExtendedLabelling
         ' can match here.
         Dim k As String = key.ToLower()
         If Labels.ContainsKey(_languageCode) Then
-            Dim lables As Dictionary(Of String, String) = Labels(_languageCode)
-            If lables.ContainsKey(k) Then
-                result = lables(k)
+            Dim languageLabels As Dictionary(Of String, String) = Labels(_languageCode)
+            If languageLabels.ContainsKey(k) Then
+                result = languageLabels(k)
             End If
         End If
         ' A missing or empty cached label falls back to Labelling, which receives the original key

@@ -181,7 +181,7 @@ Public Class Obj
         Dim tempPath As String = ""
         Dim fileName As String = ""
         Dim isObjectForDelete As Boolean = False
-        Dim isFileObjectExits As Boolean = False
+        Dim isFileObjectExists As Boolean = False
 
         Dim dcAllFiles As New Dictionary(Of String, KeyValuePair(Of String, String))
         Dim dcAllImages As New Dictionary(Of Integer, KeyValuePair(Of CubFile, FileStoreStatus))
@@ -1260,8 +1260,8 @@ Public Class Obj
         Return Admin.AddEntry(targetParentId)
     End Function
 
-    Public Function AddEntry(ByVal targetParentId As Integer, isNotDeteleParentRelation As Boolean) As Container
-        Return Admin.AddEntry(targetParentId, isNotDeteleParentRelation)
+    Public Function AddEntry(ByVal targetParentId As Integer, isNotDeleteParentRelation As Boolean) As Container
+        Return Admin.AddEntry(targetParentId, isNotDeleteParentRelation)
     End Function
 
     'START CATALOG #1420 2011-02-21

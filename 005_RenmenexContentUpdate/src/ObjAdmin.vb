@@ -472,7 +472,7 @@ Public Class ObjAdmin
     ''' A self-relation is never stored; the call returns without any error.
     ''' </summary>
     Public Shared Sub InsertRelation(ByVal parentId As Integer, ByVal childId As Integer, ByVal relationMode As RelationMode, ByVal relationType As RelationType,
-                                             position As Integer, Optional status As RelationStatus = RelationStatus.None, Optional presersePosition As Boolean = False)
+                                             position As Integer, Optional status As RelationStatus = RelationStatus.None, Optional preservePosition As Boolean = False)
         If (parentId = childId) Then Exit Sub
         ' The upper bound 6 gives seven parameters.
         Dim paras As SqlParameter() = New SqlParameter(6) {}
@@ -489,7 +489,7 @@ Public Class ObjAdmin
         paras(5) = New SqlParameter("@status", SqlDbType.Int)
         paras(5).Value = status
         paras(6) = New SqlParameter("@preservePosition", SqlDbType.Bit)
-        paras(6).Value = presersePosition
+        paras(6).Value = preservePosition
         Try
             ' 720-second timeout. A SqlException is only logged, so callers cannot tell that
             ' the insert failed; other exceptions propagate.
@@ -2021,12 +2021,12 @@ Public Class ObjAdmin
                 ' A parent inside the source subtree is swapped for the object at the same row
                 ' number in the target. A parent outside it keeps its id, so the copy links to
                 ' the same outside object.
-                Dim rowRelInChidrenType = childSourceTable.Select("obj_id=" & parentId.ToString())
+                Dim rowRelInChildrenType = childSourceTable.Select("obj_id=" & parentId.ToString())
 
-                If (rowRelInChidrenType.Length > 0) Then
-                    Dim rowNumberRelInChidrenType = rowRelInChidrenType.ElementAt(0)("row_number").ToString()
+                If (rowRelInChildrenType.Length > 0) Then
+                    Dim rowNumberRelInChildrenType = rowRelInChildrenType.ElementAt(0)("row_number").ToString()
 
-                    Dim renewrowRelation = childTargetTable.Select("row_number=" & rowNumberRelInChidrenType)
+                    Dim renewrowRelation = childTargetTable.Select("row_number=" & rowNumberRelInChildrenType)
                     If (renewrowRelation.Length > 0) Then
                         Integer.TryParse(renewrowRelation(0)("obj_id").ToString(), parentId)
                     End If

@@ -147,7 +147,7 @@ Public Class Publish
             WriteMessage(" Preparing Pages.....")
 
             ' Value2 holds target web ids, e.g. "12,15"; then lastWebObjId is 15, and status
-            ' changes wait for that web (IsDeplayStatusChange). A single id or an empty value
+            ' changes wait for that web (IsDelayStatusChange). A single id or an empty value
             ' leaves lastWebObjId at 0, so statuses change on every web. A non-numeric id makes
             ' CInt throw and ends the run.
             If Task.Value2 <> "" Then
@@ -1211,7 +1211,7 @@ Public Class Publish
                         '   + public=3 Content data status
                         If (Not FTP_PublishToTempFolder.Equals("2")) Then
                             'Hide change page status publish in alternative sever.
-                            If (Not IsDeplayStatusChange(_web.Id)) Then
+                            If (Not IsDelayStatusChange(_web.Id)) Then
                                 ChangeStatus(pagetoPublishObj, RelationStatus.Published)
                                 ChangeChildrenContainerStatus(pagetoPublishObj, RelationStatus.Published)
                             End If
@@ -1248,7 +1248,7 @@ Public Class Publish
                         ' the temp folder name with "/".
                         _page.LoadByUrl(pageItem.Key.Replace(_web.Properties.Item("path").Value & _web.PathInfo.FTPTempFolderName, "/"))
                         'Hide change page status publish in alternative sever.
-                        If (Not IsDeplayStatusChange(_web.Id)) Then
+                        If (Not IsDelayStatusChange(_web.Id)) Then
                             ChangeStatus(_page, RelationStatus.Published)
                             ChangeChildrenContainerStatus(_page, RelationStatus.Published)
                         End If
@@ -1526,7 +1526,7 @@ Public Class Publish
                         Next
 
                         'Hide change file status publish in the source alternative sever.
-                        If Not IsDeplayStatusChange(_web.Id) Then
+                        If Not IsDelayStatusChange(_web.Id) Then
                             ChangeStatus(file, RelationStatus.Published)
                         End If
 
@@ -2678,7 +2678,7 @@ Public Class Publish
     ''' <summary>
     ''' True for every web except lastWebObjId, and always False when Value2 held no comma list.
     ''' </summary>
-    Private Function IsDeplayStatusChange(ByVal currentWebId As Integer) As Boolean
+    Private Function IsDelayStatusChange(ByVal currentWebId As Integer) As Boolean
         If lastWebObjId = 0 Or currentWebId = lastWebObjId Then
             Return False
         Else

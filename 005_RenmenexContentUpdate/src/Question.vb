@@ -67,12 +67,12 @@ Public Class Question
         Get
 
 
-            Dim myQuestoonString As String
+            Dim myQuestionString As String
             Dim myDR As SqlClient.SqlDataReader
             Dim Hit As Integer
 
-            myQuestoonString = "Select COUNT(*) as anz From CP_SCORE WHERE  survey_id=" & mSurveyId.ToString & " AND Question_Id=" & [Id]
-            myDR = SqlHelper.ExecuteReader(ConnString, CommandType.Text, myQuestoonString)
+            myQuestionString = "Select COUNT(*) as anz From CP_SCORE WHERE  survey_id=" & mSurveyId.ToString & " AND Question_Id=" & [Id]
+            myDR = SqlHelper.ExecuteReader(ConnString, CommandType.Text, myQuestionString)
 
             ' COUNT always returns one row, so 0 is only kept if Read fails.
             Hit = 0
@@ -94,12 +94,12 @@ Public Class Question
         Get
 
 
-            Dim myQuestoonString As String
+            Dim myQuestionString As String
             Dim myDR As SqlClient.SqlDataReader
             Dim Hit As Integer
 
-            myQuestoonString = "Select COUNT(DISTINCT ticket) as anz From CP_SCORE WHERE  survey_id=" & mSurveyId & " AND Question_Id=" & [Id]
-            myDR = SqlHelper.ExecuteReader(ConnString, CommandType.Text, myQuestoonString)
+            myQuestionString = "Select COUNT(DISTINCT ticket) as anz From CP_SCORE WHERE  survey_id=" & mSurveyId & " AND Question_Id=" & [Id]
+            myDR = SqlHelper.ExecuteReader(ConnString, CommandType.Text, myQuestionString)
 
             Hit = 0
 

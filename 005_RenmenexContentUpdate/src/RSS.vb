@@ -214,9 +214,9 @@ Public Class RSS
 
                         If (CStr(Me.Properties("itemLink").Value) <> "") Then
                             If (CStr(objBuildObj.Links(Me.Properties("itemLink").Value).Url) <> "") Then
-                                objItem.Link = buldURI(objBuildObj.Links(Me.Properties("itemLink").Value).Url)
+                                objItem.Link = buildUri(objBuildObj.Links(Me.Properties("itemLink").Value).Url)
                             ElseIf (CStr(Me.Properties("Link").Value) <> "") Then
-                                objItem.Link = buldURI(CStr(Me.Properties("Link").Value))
+                                objItem.Link = buildUri(CStr(Me.Properties("Link").Value))
                             Else
                                 If objBuildObj.Pages.Count <> 0 Then
                                     'Page object
@@ -232,7 +232,7 @@ Public Class RSS
                             End If
                         Else
                             If (CStr(Me.Properties("Link").Value) <> "") Then
-                                objItem.Link = buldURI(CStr(Me.Properties("Link").Value))
+                                objItem.Link = buildUri(CStr(Me.Properties("Link").Value))
                             Else
                                 If objBuildObj.Pages.Count <> 0 Then
                                     'Page object
@@ -384,7 +384,7 @@ Public Class RSS
     ''' Empty input returns Nothing. Values starting with "http:" are used as given; all others are
     ''' appended to LiveServer &amp; LivePath.
     ''' </summary>
-    Private Function buldURI(ByVal s As String) As Uri
+    Private Function buildUri(ByVal s As String) As Uri
         If (s <> "") Then
             If s.StartsWith("http:") Then
                 Return New Uri(s)

@@ -675,7 +675,7 @@ Public NotInheritable Class UtilDirectory
                                          ByVal directoryName As String, _
                                          ByRef errorCode As PublicFileOperationCODE) As Integer
         Dim displayDirectoryName As String = directoryName
-        Dim directroyPage As String = ReplaceCharacter(directoryName, False).Trim()
+        Dim directoryPage As String = ReplaceCharacter(directoryName, False).Trim()
         Dim isValidName As Boolean = IsValidDirectoryName(directoryName)
 
         If Not isValidName Then
@@ -726,9 +726,9 @@ Public NotInheritable Class UtilDirectory
 
         'init for filename[id].aspx
         If String.IsNullOrEmpty(newDirectoryPage.Properties("Filename").Value) Then
-            newDirectoryPage.Properties("Filename").Value = String.Format("{0}_{1}.aspx", directroyPage, newDirectoryPage.Id)
+            newDirectoryPage.Properties("Filename").Value = String.Format("{0}_{1}.aspx", directoryPage, newDirectoryPage.Id)
         Else
-            newDirectoryPage.Properties("Filename").Value = directroyPage & newDirectoryPage.Properties("Filename").Value.Replace("[id]", newDirectoryPage.Id)
+            newDirectoryPage.Properties("Filename").Value = directoryPage & newDirectoryPage.Properties("Filename").Value.Replace("[id]", newDirectoryPage.Id)
         End If
 
         If Not (defaultPart Is Nothing) Then
@@ -765,7 +765,7 @@ Public NotInheritable Class UtilDirectory
     ''using for function auto process
     Public Shared Function CreateDirPage(ByVal parentPage As Page, _
                                          ByVal directoryName As String, _
-                                         ByVal defauldPageId As Integer, _
+                                         ByVal defaultPageId As Integer, _
                                          ByVal defaultPartId As Integer, _
                                          ByVal callFromWorkflow As Boolean, _
                                          ByRef errorCode As PublicFileOperationCODE) As Integer
@@ -775,7 +775,7 @@ Public NotInheritable Class UtilDirectory
         End If
 
         Dim displayDirectoryName As String = directoryName
-        Dim directroyPage As String = ReplaceCharacter(directoryName, False).Trim()
+        Dim directoryPage As String = ReplaceCharacter(directoryName, False).Trim()
 
         If directoryName = String.Empty OrElse HasRelativeSegment(directoryName) Then
             errorCode = PublicFileOperationCODE.INVALID_DIRNAME
@@ -826,7 +826,7 @@ Public NotInheritable Class UtilDirectory
 
         If defaultPage Is Nothing Then
             defaultPage = New Obj
-            defaultPage.Load(defauldPageId)
+            defaultPage.Load(defaultPageId)
         End If
 
         If defaultPart Is Nothing Then
@@ -859,9 +859,9 @@ Public NotInheritable Class UtilDirectory
 
         'init for filename[id].aspx
         If String.IsNullOrEmpty(newDirectoryPage.Properties("Filename").Value) Then
-            newDirectoryPage.Properties("Filename").Value = String.Format("{0}_{1}.aspx", directroyPage, newDirectoryPage.Id)
+            newDirectoryPage.Properties("Filename").Value = String.Format("{0}_{1}.aspx", directoryPage, newDirectoryPage.Id)
         Else
-            newDirectoryPage.Properties("Filename").Value = directroyPage & newDirectoryPage.Properties("Filename").Value.Replace("[id]", newDirectoryPage.Id)
+            newDirectoryPage.Properties("Filename").Value = directoryPage & newDirectoryPage.Properties("Filename").Value.Replace("[id]", newDirectoryPage.Id)
         End If
 
 
@@ -1212,13 +1212,13 @@ Public NotInheritable Class UtilDirectory
 
     End Sub
 
-    Public Shared Function MoveResetFileDate(ByVal sourecPath As String, ByVal targetPath As String, ByVal modifiedDate As String) As String
-        If System.IO.File.Exists(sourecPath) Then
+    Public Shared Function MoveResetFileDate(ByVal sourcePath As String, ByVal targetPath As String, ByVal modifiedDate As String) As String
+        If System.IO.File.Exists(sourcePath) Then
             Try
                 If System.IO.File.Exists(targetPath) Then
                     System.IO.File.Delete(targetPath)
                 End If
-                System.IO.File.Move(sourecPath, targetPath)
+                System.IO.File.Move(sourcePath, targetPath)
             Catch ex As Exception
                 Throw ex
             End Try
@@ -1235,7 +1235,7 @@ Public NotInheritable Class UtilDirectory
             End Try
         End If
 
-        Return "<response>File " & sourecPath.Substring(sourecPath.LastIndexOf(".")) & " was successfully uploaded.</response>"
+        Return "<response>File " & sourcePath.Substring(sourcePath.LastIndexOf(".")) & " was successfully uploaded.</response>"
     End Function
     Public Shared Sub InsertCUBFile(ByVal objFile As Obj, Optional ByVal language As Integer = -1)
         If (language = -1) Then
@@ -1533,8 +1533,8 @@ Public NotInheritable Class UtilDirectory
         RepairPartFile(partFileContainer, directoryPage)
     End Sub
     Private Shared Sub RepairPartFile(ByVal partFile As Obj, ByVal directoryPage As Obj)
-        For Each conetntSetPart As Obj In partFile.ObjectSets
-            For Each objPart As Obj In conetntSetPart.Objects
+        For Each contentSetPart As Obj In partFile.ObjectSets
+            For Each objPart As Obj In contentSetPart.Objects
                 If Not (objPart.GetChildObjects(9).Count > 0) Then
                     Return
                 End If

@@ -1140,14 +1140,14 @@ Public NotInheritable Class Utility
         Dim LoadDataSettings As Integer = 0
         Dim Languageloop As Integer = 1
         Dim returnValue As Integer = -1
-        Dim uilanugage As Integer = 0
+        Dim uiLanguageId As Integer = 0
 
         Try
-            uilanugage = Renmenex.ContentUpdate.Identity.UILanguageId
+            uiLanguageId = Renmenex.ContentUpdate.Identity.UILanguageId
         Catch
         End Try
 
-        Dim labelSet As New Renmenex.Labelling.Labelling(uilanugage)
+        Dim labelSet As New Renmenex.Labelling.Labelling(uiLanguageId)
         For i As Integer = 1 To ContainerSetList.Count
             If ContainerSetList(i).ClassId = 7 Then 'ContainerSet
                 If ContainerSetList(i).Id = containerSetID Then
@@ -1304,14 +1304,14 @@ Public NotInheritable Class Utility
         Dim LoadDataSettings As Integer = 0
         Dim Languageloop As Integer = 1
         Dim returnValue As Integer = -1
-        Dim uilanugage As Integer = 0
+        Dim uiLanguageId As Integer = 0
 
         Try
-            uilanugage = Renmenex.ContentUpdate.Identity.UILanguageId
+            uiLanguageId = Renmenex.ContentUpdate.Identity.UILanguageId
         Catch
         End Try
 
-        Dim labelSet As New Renmenex.Labelling.Labelling(uilanugage)
+        Dim labelSet As New Renmenex.Labelling.Labelling(uiLanguageId)
 
         LoadDataSettings = ContainerSet.Properties("Storeprocedure").LangType
         ' prevents an error in ContainerSet.AddEntry() if the CU List's data is empty

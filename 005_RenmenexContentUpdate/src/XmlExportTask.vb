@@ -36,7 +36,7 @@ Public Class XmlExportTask
     Private ReferenceTextList As New Dictionary(Of Integer, Dictionary(Of Integer, String)) 'obj_id, 'cellnr, 'ref_textvalue
 
     Private includingpicturecopy As Boolean = False
-    Private inculdingfilecopy As Boolean = False
+    Private includingFileCopy As Boolean = False
     Private sameFolder As Boolean = False
     Private archive As Boolean = False
     Private archivePath As String = ""
@@ -111,7 +111,7 @@ Public Class XmlExportTask
                 Me.mail_success_obj = XMLImportExportUtility.getSettingObject(settingObj, "success")
                 Me.mail_unsuccess_obj = XMLImportExportUtility.getSettingObject(settingObj, "unsuccess")
                 Me.includingpicturecopy = XMLImportExportUtility.getSettingCheckbox(settingObj, "includingpicturecopy")
-                Me.inculdingfilecopy = XMLImportExportUtility.getSettingCheckbox(settingObj, "includingfilecopy")
+                Me.includingFileCopy = XMLImportExportUtility.getSettingCheckbox(settingObj, "includingfilecopy")
                 Me.sameFolder = XMLImportExportUtility.getSettingCheckbox(settingObj, "samefolder")
                 Me.archive = XMLImportExportUtility.getSettingCheckbox(settingObj, "archive")
                 Me.deleteOldFiles = XMLImportExportUtility.getSettingCheckbox(settingObj, "deleteOldFiles")
@@ -206,7 +206,7 @@ Public Class XmlExportTask
                     ' GetFileInfos without a path lists the working directory set above.
                     If (sameFolder = True And deleteOldFiles = True) Then
                         DevLog.Append(_devlogID, "Delete old file")
-                        deleleAllOldFiles(exportTransferType, exportFolder)
+                        deleteAllOldFiles(exportTransferType, exportFolder)
                     Else
                         DevLog.Append(_devlogID, "Delete old file")
 
@@ -245,7 +245,7 @@ Public Class XmlExportTask
                         ' This deletes every file and subfolder in the export folder, not only
                         ' earlier exports.
                         If sameFolder = True And deleteOldFiles = True Then
-                            deleleAllOldFiles(exportTransferType, exportFolder)
+                            deleteAllOldFiles(exportTransferType, exportFolder)
                         End If
                         DevLog.Append(_devlogID, "Save XMLDocument to XmlTextWriter")
                         ' This creates the file, or truncates an existing one with the same
@@ -581,7 +581,7 @@ Public Class XmlExportTask
                 'reset languageCode
                 [Obj].LanguageCode = Me.defaultLanguageCode
 
-                If [Obj].ClassId = Classes.File And inculdingfilecopy Then
+                If [Obj].ClassId = Classes.File And includingFileCopy Then
                     ' save file info
                     Dim tmpFile As New File()
                     tmpFile.Load([Obj].Id)
@@ -716,7 +716,7 @@ Public Class XmlExportTask
         Dim src As String = ""
         Dim desc As String = ""
 
-        If inculdingfilecopy = True Then
+        If includingFileCopy = True Then
             If sameFolder = False Then
                 ' CreateDirectory also creates the data_ folder, and does nothing when it
                 ' already exists.
@@ -796,7 +796,7 @@ Public Class XmlExportTask
         Dim src As String = ""
         Dim desc As String = ""
 
-        If inculdingfilecopy = True Then
+        If includingFileCopy = True Then
             If sameFolder = False Then
                 FTPCon.CreateDirectory(fullpath & "data_" & filename & "/files")
             End If
@@ -868,7 +868,7 @@ Public Class XmlExportTask
         End If
     End Sub
 
-    Private Sub deleleAllOldFiles(ByVal type As String, ByVal fullpath As String)
+    Private Sub deleteAllOldFiles(ByVal type As String, ByVal fullpath As String)
         ' "2" means the FTP connection's working directory; otherwise the given local folder
         ' is cleared.
         If type = "2" Then

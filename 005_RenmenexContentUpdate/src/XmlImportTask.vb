@@ -759,7 +759,7 @@ Public Class XmlImportTask
         'All entries in the CU list which are not defined in the XML file will be deleted automatically,
         'except all entries defined as "manual" in the IH reference field
 
-        Dim hasDeletedEntyInCuList As Boolean = False
+        Dim hasDeletedEntryInCuList As Boolean = False
 
         Try
             ' Acts only when the delete setting is off, rows are matched by reference key, and
@@ -802,7 +802,7 @@ Public Class XmlImportTask
 
                                     curObjItem.objItem.Delete()
                                     deletedEntriesCount += 1
-                                    hasDeletedEntyInCuList = True
+                                    hasDeletedEntryInCuList = True
                                 End If
                             End If
                         Next
@@ -814,7 +814,7 @@ Public Class XmlImportTask
             WriteMessageDebug("Error happen at the [XmlImportTask.vb].DeleteEntriesInCuListWithoutInXmlFile function:" & vbNewLine & ex.Message)
         End Try
 
-        Return hasDeletedEntyInCuList
+        Return hasDeletedEntryInCuList
     End Function
 
     Private Function getReferenceKey(ByVal node As XmlNode, ByVal _aCurrentObject As Obj) As String

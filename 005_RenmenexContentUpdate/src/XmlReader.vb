@@ -120,7 +120,7 @@ Public Class XmlReader
             While Not eventHandled
                 Try
                     WriteMessage("... XML Reader is running...")
-                    Fibonnaci(40)
+                    Fibonacci(40)
                 Catch
                 End Try
             End While
@@ -143,7 +143,7 @@ Public Class XmlReader
             While Not p.HasExited
                 Try
                     WriteMessage("... XML Reader is running...")
-                    Fibonnaci(40)
+                    Fibonacci(40)
                 Catch
                 End Try
             End While
@@ -157,15 +157,15 @@ Public Class XmlReader
     End Sub
 
     ''' <summary>
-    ''' Used only as a CPU-bound delay. Because 0 and 1 both return 1, Fibonnaci(40) = 165580141,
+    ''' Used only as a CPU-bound delay. Because 0 and 1 both return 1, Fibonacci(40) = 165580141,
     ''' which still fits in an Integer. The call makes hundreds of millions of recursive calls, so
     ''' each pass of the loop takes a noticeable time.
     ''' </summary>
-    Private Function Fibonnaci(ByVal n As Integer) As Integer
+    Private Function Fibonacci(ByVal n As Integer) As Integer
         If n <= 1 Then
             Return 1
         Else
-            Return Fibonnaci(n - 1) + Fibonnaci(n - 2)
+            Return Fibonacci(n - 1) + Fibonacci(n - 2)
         End If
     End Function
 
