@@ -33,7 +33,7 @@ Public Class CreateNewsletter
                     If (Me.Task.Value2.Length < 1) Then
                         caption_title = Me.ReplaceString("Unnamed[Datum]")
                     Else
-                        caption_title = Me.ReplaceString(Me.Task.Value2.ToString())
+                        caption_title = Me.ReplaceString(Me.Task.Value2)
                     End If
                     NLTitle = Me.Task.Caption.ToString()
 

@@ -37,13 +37,13 @@ Public Class RSS
 
         ' Without a Description property the caption is used, so the channel description is never
         ' empty.
-        If (CStr(Me.Properties("Description").Value) <> "") Then
-            channel.Description = Utility.EditorReplaceUmlaut(CStr(Me.Properties("Description").Value), True)
+        If (Me.Properties("Description").Value <> "") Then
+            channel.Description = Utility.EditorReplaceUmlaut(Me.Properties("Description").Value, True)
         Else
             channel.Description = Utility.EditorReplaceUmlaut(Me.Caption, True)
         End If
 
-        If (CStr(Me.Properties("Link").Value) <> "") Then
+        If (Me.Properties("Link").Value <> "") Then
             ' Link must be an absolute URI; a relative value makes New Uri throw
             ' UriFormatException.
             channel.Link = New Uri(Me.Properties("Link").Value)
@@ -51,7 +51,7 @@ Public Class RSS
             channel.Link = New Uri(Me.Web.LiveServer)
         End If
 
-        If (CStr(Me.Properties("ImageURL").Value) <> "") Then
+        If (Me.Properties("ImageURL").Value <> "") Then
             channel.Image = New RssImage
 
             channel.Image.Title = Utility.EditorReplaceUmlaut(channel.Title, True)
@@ -62,14 +62,14 @@ Public Class RSS
             ' Values starting with "http" are used as given; others are appended to LiveServer &
             ' LivePath, e.g. "img/logo.gif" becomes LiveServer & LivePath & "img/logo.gif".
             If Me.Properties("ImageURL").Value.StartsWith("http") Then
-                channel.Image.Url = New Uri(CStr(Me.Properties("ImageURL").Value))
+                channel.Image.Url = New Uri(Me.Properties("ImageURL").Value)
             Else
-                channel.Image.Url = New Uri(Me.Web.LiveServer & Me.Web.LivePath & CStr(Me.Properties("ImageURL").Value))
+                channel.Image.Url = New Uri(Me.Web.LiveServer & Me.Web.LivePath & Me.Properties("ImageURL").Value)
             End If
         End If
 
-        channel.Copyright = Utility.EditorReplaceUmlaut(CStr(Me.Properties("Copyright").Value), True)
-        channel.ManagingEditor = Utility.EditorReplaceUmlaut(CStr(Me.Properties("Author").Value), True)
+        channel.Copyright = Utility.EditorReplaceUmlaut(Me.Properties("Copyright").Value, True)
+        channel.ManagingEditor = Utility.EditorReplaceUmlaut(Me.Properties("Author").Value, True)
         channel.Generator = "renmenex ContentUpdate V3.9.3 (www.renmenex.com)"
 
         ' Any LanguageCode other than 1, 2 or 3 gives "de-ch".
@@ -132,7 +132,7 @@ Public Class RSS
         ' itemCategory has the form "id#value", where id is the object id of the category field.
         ' Once it is non-empty, only children whose category field equals sCategoryValue are
         ' written. With fewer than two parts, filtering stays on with an empty name and value.
-        If CStr(Me.Properties("itemCategory").Value) <> "" Then
+        If Me.Properties("itemCategory").Value <> "" Then
             bSortByCategory = True
             Dim arrCategory() As String = Me.Properties("itemCategory").Value.Split("#"c)
             If arrCategory.Length >= 2 Then
@@ -190,33 +190,33 @@ Public Class RSS
                         objItem = New RssItem
                         objField = New Field
 
-                        If (CStr(Me.Properties("itemTitle").Value) <> "") Then
+                        If (Me.Properties("itemTitle").Value <> "") Then
                             objItem.Title &= Utility.EditorReplaceUmlaut(objBuildObj.Fields(Me.Properties("itemTitle").Value).Value, True)
                         Else
                             ' Title fallback order: field "Titel", field "Title", the first field,
                             ' then the caption. objField keeps the chosen field so the description
                             ' loop can leave it out.
-                            If CStr(objBuildObj.Fields("Titel").Value) <> "" Then
+                            If objBuildObj.Fields("Titel").Value <> "" Then
                                 objField = objBuildObj.Fields("Titel")
-                            ElseIf CStr(objBuildObj.Fields("Title").Value) <> "" Then
+                            ElseIf objBuildObj.Fields("Title").Value <> "" Then
                                 objField = objBuildObj.Fields("Title")
                             Else
                                 If objBuildObj.Fields.Count > 0 Then
                                     objField = objBuildObj.Fields(1)
                                 End If
                             End If
-                            If CStr(objField.Value) <> "" Then
+                            If objField.Value <> "" Then
                                 objItem.Title = Utility.EditorReplaceUmlaut(objField.Value, True)
                             Else
                                 objItem.Title = Utility.EditorReplaceUmlaut(objBuildObj.Caption, True)
                             End If
                         End If
 
-                        If (CStr(Me.Properties("itemLink").Value) <> "") Then
-                            If (CStr(objBuildObj.Links(Me.Properties("itemLink").Value).Url) <> "") Then
+                        If (Me.Properties("itemLink").Value <> "") Then
+                            If (objBuildObj.Links(Me.Properties("itemLink").Value).Url <> "") Then
                                 objItem.Link = buildUri(objBuildObj.Links(Me.Properties("itemLink").Value).Url)
-                            ElseIf (CStr(Me.Properties("Link").Value) <> "") Then
-                                objItem.Link = buildUri(CStr(Me.Properties("Link").Value))
+                            ElseIf (Me.Properties("Link").Value <> "") Then
+                                objItem.Link = buildUri(Me.Properties("Link").Value)
                             Else
                                 If objBuildObj.Pages.Count <> 0 Then
                                     'Page object
@@ -231,8 +231,8 @@ Public Class RSS
                                 End If
                             End If
                         Else
-                            If (CStr(Me.Properties("Link").Value) <> "") Then
-                                objItem.Link = buildUri(CStr(Me.Properties("Link").Value))
+                            If (Me.Properties("Link").Value <> "") Then
+                                objItem.Link = buildUri(Me.Properties("Link").Value)
                             Else
                                 If objBuildObj.Pages.Count <> 0 Then
                                     'Page object
@@ -250,7 +250,7 @@ Public Class RSS
 
                         objItem.Description = ""
                         'komma-trennung für mehrere itemDescription-Felder
-                        If (CStr(Me.Properties("itemDescription").Value) <> "") Then
+                        If (Me.Properties("itemDescription").Value <> "") Then
                             ' Names are split on ";", the separator set in strItemSeparator. Each
                             ' name is found with FindObj and handled by its ClassId; every class
                             ' not listed is read as a text field.
@@ -258,20 +258,20 @@ Public Class RSS
                             For i = 0 To arrItemDescription.Length - 1
                                 Select Case (objBuildObj.FindObj(arrItemDescription(i)).ClassId)
                                     Case 6
-                                        If (CStr(objBuildObj.Images(arrItemDescription(i)).Tag) <> "") Then
+                                        If (objBuildObj.Images(arrItemDescription(i)).Tag <> "") Then
                                             'Image
                                             Dim bild As Image = objBuildObj.Images(arrItemDescription(i))
                                             bild.Preview = Me.Preview
                                             objItem.Description &= " <p>" & bild.Tag & "</p>"
                                         End If
                                     Case 9
-                                        If (CStr(objBuildObj.Files(arrItemDescription(i)).FileName) <> "") Then
+                                        If (objBuildObj.Files(arrItemDescription(i)).FileName <> "") Then
                                             'PDF
                                             objItem.Description &= " <p><a href=""" & objBuildObj.Files(arrItemDescription(i)).Src & """>" & objBuildObj.Files(arrItemDescription(i)).FileName & "</a></p>"
                                         End If
                                     Case 12
                                         'mailadress
-                                        If (CStr(objBuildObj.Links(arrItemDescription(i)).Properties("Value").Value) <> "") Then
+                                        If (objBuildObj.Links(arrItemDescription(i)).Properties("Value").Value <> "") Then
                                             objItem.Description &= " <p>" & objBuildObj.Links(arrItemDescription(i)).Tag & "</p>"
                                         End If
                                     Case Else
@@ -291,19 +291,19 @@ Public Class RSS
 
                         ' The item author falls back to the feed's own author property when the
                         ' configured field is empty or not set.
-                        If (CStr(Me.Properties("itemAuthor").Value) <> "") Then
-                            If (CStr(objBuildObj.Fields(Me.Properties("itemAuthor").Value).Value) <> "") Then
+                        If (Me.Properties("itemAuthor").Value <> "") Then
+                            If (objBuildObj.Fields(Me.Properties("itemAuthor").Value).Value <> "") Then
                                 objItem.Author = Utility.EditorReplaceUmlaut(objBuildObj.Fields(Me.Properties("itemAuthor").Value).Value, True)
                             Else
-                                objItem.Author = Utility.EditorReplaceUmlaut(CStr(Me.Properties("author").Value), True)
+                                objItem.Author = Utility.EditorReplaceUmlaut(Me.Properties("author").Value, True)
                             End If
                         Else
-                            objItem.Author = Utility.EditorReplaceUmlaut(CStr(Me.Properties("author").Value), True)
+                            objItem.Author = Utility.EditorReplaceUmlaut(Me.Properties("author").Value, True)
                         End If
 
                         ' Names are split on ";"; each named field's value becomes one category of
                         ' the item.
-                        If (CStr(Me.Properties("ItemOutputCategory").Value) <> "") Then
+                        If (Me.Properties("ItemOutputCategory").Value <> "") Then
                             'komma-trennung für mehrere itemDescription-Felder
                             arrItemOutputCat = Me.Properties("ItemOutputCategory").Value.Split(chsep)
                             For i = 0 To arrItemOutputCat.Length - 1
@@ -317,17 +317,17 @@ Public Class RSS
                         ' item is added directly in child order. The choice applies to the whole
                         ' feed, so the two kinds never mix. The date comes from the date field,
                         ' then the text field, and else from ModifiedDate after a reload.
-                        If (CStr(Me.Properties("itemDate").Value) <> "") Then
+                        If (Me.Properties("itemDate").Value <> "") Then
                             Dim datTmp As Date = Nothing
                             'Try to parse Field-Value as date, if parsing not possible read from db
-                            If (CStr(objBuildObj.DateFields(Me.Properties("itemDate").Value).Value) <> "") Then
+                            If (objBuildObj.DateFields(Me.Properties("itemDate").Value).Value <> "") Then
                                 If Date.TryParse(objBuildObj.DateFields(Me.Properties("itemDate").Value).Value, culture, System.Globalization.DateTimeStyles.None, datTmp) Then
                                     objItem.PubDate = datTmp
                                 Else
                                     objBuildObj.Load(objBuildObj.Id)
                                     objItem.PubDate = objBuildObj.ModifiedDate
                                 End If
-                            ElseIf (CStr(objBuildObj.Fields(Me.Properties("itemDate").Value).Value) <> "") Then
+                            ElseIf (objBuildObj.Fields(Me.Properties("itemDate").Value).Value <> "") Then
                                 If Date.TryParse(objBuildObj.Fields(Me.Properties("itemDate").Value).Value, culture, System.Globalization.DateTimeStyles.None, datTmp) Then
                                     objItem.PubDate = datTmp
                                 Else
