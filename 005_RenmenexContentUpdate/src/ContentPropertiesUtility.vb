@@ -98,7 +98,7 @@ Public Class ContentPropertiesUtility
     Public Shared Sub SetDefaultPropertyValuesToDocument(file As File)
         ' Only class 9 objects with a positive id and an assigned content property id are handled;
         ' anything else returns without a log entry.
-        If file Is Nothing OrElse file.Id <= 0 OrElse file.ClassId <> 9 Then
+        If file Is Nothing OrElse file.Id <= 0 OrElse file.ClassId <> CUClass.File Then
             Exit Sub
         End If
 
@@ -185,7 +185,7 @@ Public Class ContentPropertiesUtility
     End Sub
 
     Public Shared Sub SavePublishDocument(file As File)
-        If file Is Nothing OrElse file.Id <= 0 OrElse file.ClassId <> 9 Then
+        If file Is Nothing OrElse file.Id <= 0 OrElse file.ClassId <> CUClass.File Then
             Exit Sub
         End If
 
@@ -285,7 +285,7 @@ Public Class ContentPropertiesUtility
     Public Shared Sub UpdatePublishDocumentUsePdfBrowser(file As File)
         ' Does nothing unless the PDFBrowser setting is on, on top of the same object guards as
         ' SavePublishDocument.
-        If Not UtilCommon.IsSettingTrue("PDFBrowser") OrElse file Is Nothing OrElse file.Id <= 0 OrElse file.ClassId <> 9 Then
+        If Not UtilCommon.IsSettingTrue("PDFBrowser") OrElse file Is Nothing OrElse file.Id <= 0 OrElse file.ClassId <> CUClass.File Then
             Exit Sub
         End If
 
@@ -411,7 +411,7 @@ Public Class ContentPropertiesUtility
 
             ' Only a class 5 field named "Seitentitel", in any case, triggers a save; its value
             ' becomes the nearest page's content name and the title is passed as Nothing.
-            If field.ClassId = 5 AndAlso field.ObjName.Equals("Seitentitel", StringComparison.OrdinalIgnoreCase) Then
+            If field.ClassId = CUClass.Field AndAlso field.ObjName.Equals("Seitentitel", StringComparison.OrdinalIgnoreCase) Then
                 Dim page As Obj = Utility.GetNearestParent(field.Id, CUClass.Page)
 
                 If page IsNot Nothing Then
