@@ -3242,8 +3242,7 @@ Public NotInheritable Class UtilCommon
             data.Add("ObjIds", strObjIds)
             Dim webClient As New System.Net.WebClient()
             Dim resultData As Byte() = webClient.UploadValues(collectFileUrl, data)
-            Dim resultRead = System.Text.Encoding.Default.GetString(resultData)
-            Return resultRead
+            Return System.Text.Encoding.Default.GetString(resultData)
         Catch ex As Exception
             DevLog.Write("[UtilCommon.vb].DeleteContentsOnIntranet", ex.Message)
             Return Boolean.FalseString

@@ -667,8 +667,7 @@ Public NotInheritable Class UtilDirectory
                                         ByVal newDirectoryName As String, _
                                         ByRef errorMessage As String) As Integer
         Dim errorCode As PublicFileOperationCODE = PublicFileOperationCODE.NONE
-        Dim result As Integer = CreateDirPage(pageObject, newDirectoryName, errorCode)
-        Return result
+        Return CreateDirPage(pageObject, newDirectoryName, errorCode)
     End Function
 
     Public Shared Function CreateDirPage(ByVal parentPage As Page, _

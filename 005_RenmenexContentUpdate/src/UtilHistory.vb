@@ -241,8 +241,7 @@ Public NotInheritable Class UtilHistory
             Try
                 If Thread.GetNamedDataSlot("ContactId") IsNot Nothing Then
                     Dim data = Thread.GetData(Thread.GetNamedDataSlot("ContactId"))
-                    Dim result = CInt(data)
-                    Return result
+                    Return CInt(data)
                 Else
                     Return 0
                 End If
@@ -321,8 +320,7 @@ Public NotInheritable Class UtilHistory
         ' to 10. For example, position 12 and id 345 give "1000120000000345", which sorts
         ' before position 13 and id 7, "1000130000000007". The order holds only while the
         ' position is between 0 and 99999. Every non-negative Integer id fits in 10 digits.
-        Dim result As String = "1" & sortedValue.ToString().PadLeft(5, Convert.ToChar("0")) & uniqueKey.ToString().PadLeft(10, Convert.ToChar("0"))
-        Return result
+        Return "1" & sortedValue.ToString().PadLeft(5, Convert.ToChar("0")) & uniqueKey.ToString().PadLeft(10, Convert.ToChar("0"))
     End Function
 
     ''' <summary>

@@ -1792,8 +1792,7 @@ Public NotInheritable Class Utility
         If (value.EndsWith("z", StringComparison.OrdinalIgnoreCase)) Then value = value.TrimEnd("zZ".ToCharArray())
         If (value.IndexOf(".") < 0) AndAlso (format = "3" OrElse format = "4") Then culture = "en-US"
         Dim provider As New CultureInfo(culture, False)
-        Dim ret As Boolean = DateTime.TryParse(value, provider.DateTimeFormat, DateTimeStyles.None, result)
-        Return ret
+        Return DateTime.TryParse(value, provider.DateTimeFormat, DateTimeStyles.None, result)
     End Function
 
     Public Shared Function TableReplaceUmlaut(tableName As System.Data.DataTable, columnName As String, isReverse As Boolean) As System.Data.DataTable
