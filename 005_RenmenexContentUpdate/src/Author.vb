@@ -59,7 +59,7 @@ Public Class Author
 
         'Check if Load autors on backend is allowed...
         Dim allowInitAuthor As Boolean = False
-        allowInitAuthor = CheckAllowInitSeletedAuthor(containerId, 91)
+        allowInitAuthor = CheckAllowInitSelectedAuthor(containerId, 91)
         Dim rd As SqlDataReader = SqlHelper.ExecuteReader(Utility.ConnString, _
                                                                     CommandType.Text, "udsp_BLOG_GetAuthors")
         ' The current contact's author is preselected only when the check allows it and no value
@@ -87,7 +87,7 @@ Public Class Author
     End Function
 
     'check if page state is approved or online to get a default value for selected authors
-    Private Function CheckAllowInitSeletedAuthor(ByVal containerId As Integer, ByVal blogPageClassId As Integer) As Boolean
+    Private Function CheckAllowInitSelectedAuthor(ByVal containerId As Integer, ByVal blogPageClassId As Integer) As Boolean
         Dim allowed As Boolean = False
         'Check if Load autors on backend is allowed...
 

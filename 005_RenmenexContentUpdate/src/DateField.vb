@@ -446,7 +446,7 @@ Public Class DateField
         ' returns a real .net date format string
         Dim datFormat As String = ""
         ' VB Case blocks do not fall through, so "1" and "3" return an empty string.
-        ' GetDefautDate then falls back to "dd.MM.yyyy".
+        ' GetDefaultDate then falls back to "dd.MM.yyyy".
         Select Case dateFormatVal
             Case "1"
             Case "2"
@@ -462,8 +462,8 @@ Public Class DateField
     ''' </summary>
     Private Function BuildDefaultDateTime() As Date
         Try
-            Dim newDate As Date = GetDefautDate()
-            Dim newTime As TimeSpan = GetDefautTime()
+            Dim newDate As Date = GetDefaultDate()
+            Dim newTime As TimeSpan = GetDefaultTime()
 
             ' Only the Hours, Minutes and Seconds components are used, so any whole days in
             ' the default time span are dropped. A negative component throws
@@ -475,7 +475,7 @@ Public Class DateField
         End Try
 
     End Function
-    Private Function GetDefautDate() As Date
+    Private Function GetDefaultDate() As Date
 
         ' The value is lowercased and all spaces are removed, so "[Actual] + [Day:2]" is
         ' accepted.
@@ -556,7 +556,7 @@ Public Class DateField
         End If
     End Function
 
-    Private Function GetDefautTime() As TimeSpan
+    Private Function GetDefaultTime() As TimeSpan
 
         Dim value As String = Me.Properties("DefaultTime").Value.ToLower.Trim
 

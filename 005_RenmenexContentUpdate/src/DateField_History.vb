@@ -281,14 +281,14 @@ Public Class DateFieldHistory
     ''' </summary>
     Private Function BuildDefaultDateTime() As DateTime
         Try
-            Dim datePortion As DateTime = GetDefautDate()
-            Dim timePortion As TimeSpan = GetDefautTime()
+            Dim datePortion As DateTime = GetDefaultDate()
+            Dim timePortion As TimeSpan = GetDefaultTime()
             Return New DateTime(datePortion.Year, datePortion.Month, datePortion.Day, timePortion.Hours, timePortion.Minutes, timePortion.Seconds)
         Catch ex As Exception
             Throw ex
         End Try
     End Function
-    Private Function GetDefautDate() As DateTime
+    Private Function GetDefaultDate() As DateTime
         ' Lowercased with all spaces removed, so "[Actual] + [Month:1]" matches the same rule
         ' as "[actual]+[month:1]".
         Dim d As String = Properties("DefaultDate").Value.ToLower.Trim.Replace(" ", "")
@@ -357,7 +357,7 @@ Public Class DateFieldHistory
 
         Return defaultDateValue
     End Function
-    Private Function GetDefautTime() As TimeSpan
+    Private Function GetDefaultTime() As TimeSpan
         Dim d As String = Properties("DefaultTime").Value.ToLower.Trim
         If d.Length = 0 Then
             Return New TimeSpan(0, 0, 0) '00:00:00
