@@ -1,4 +1,0 @@
-Partial Public Class ImageDialog
-    Inherits System.Web.UI.Page
-
-End Class

@@ -1,3 +1,0 @@
-Partial Public Class ImageDialog
-
-End Class
