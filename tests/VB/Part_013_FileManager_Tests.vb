@@ -200,7 +200,7 @@ Public Class Part_013_FileManager_Tests
         ' the page made a directory page in its Properties tab: the page editor shows its directory-name row and the search
         ' button, which opens the search for the page
         For Each field In {"Deletable", "PageAsFileDirectory", "PageDirectorySearchModifyActive"}
-            Part_013_Editing2_Tests.SetProperty(client, page, web, field, "1")
+            Part_013_EntriesAndLinks_Tests.SetProperty(client, page, web, field, "1")
         Next
         Assert.Equal(3, CInt(Scalar("SELECT COUNT(*) FROM OBJ_PROP_VALUE WHERE obj_id = @p AND obj_prop_field_id IN (53, 130, 138) AND [value] = '1'", New SqlParameter("@p", page))))
         url = "page.aspx?page_id=" & page & "&parent_id=" & web & "&WebID=" & web & "&Lang=0"

@@ -10,7 +10,7 @@ Imports System.Text.RegularExpressions
 ''' library's names of the exports, and product_categories' update of the web product overview's positions; the
 ''' database is the started stand-in's (CU_DSN).
 ''' </summary>
-Public Class Part_013_Files2_Tests
+Public Class Part_013_FoldersStoreAndAdmin_Tests
 
     Private Shared ReadOnly Run As String = If(Environment.GetEnvironmentVariable("CU_RUN"), "run")
 

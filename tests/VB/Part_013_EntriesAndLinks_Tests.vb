@@ -10,7 +10,7 @@ Imports System.Text.RegularExpressions
 ''' search, internal links corrected, a relation cycle found, an unsaved blog page deleted. The database is the started
 ''' stand-in's (CU_DSN).
 ''' </summary>
-Public Class Part_013_Editing2_Tests
+Public Class Part_013_EntriesAndLinks_Tests
 
     Private Shared ReadOnly EntryRequest As New Dictionary(Of String, String) From {{"Event", "AddEntry"}, {"ObjectSetId", "4406"}, {"ActiveObjectSet", "4406"}}
 
