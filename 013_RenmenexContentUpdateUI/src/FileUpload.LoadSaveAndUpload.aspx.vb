@@ -155,7 +155,7 @@ Partial Public Class fileupload
 
         lang = GetDefaultLanguage()
         If Request.QueryString("Lang") <> "" Then
-            lang = CStr(Request.QueryString("Lang"))
+            lang = Request.QueryString("Lang")
         End If
         File.LanguageCode = CInt(lang)
 

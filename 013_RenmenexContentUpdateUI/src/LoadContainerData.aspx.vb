@@ -229,7 +229,7 @@ Public Class LoadContainerData
             Dim ContainerObj As New Obj(CUListId)
 
             Try
-                Me.SPName = ContainerObj.Properties("SelectDataStoreProcedure").Value.ToString()
+                Me.SPName = ContainerObj.Properties("SelectDataStoreProcedure").Value
                 Me.BindGrid(Me.SPName)
             Catch ex As Exception
                 DevLog.Write("LoadContainerData.aspx.vb", "LoadContainerData.aspx.vb", "BindGrid -cuListId=" & CUListId, ex.ToString)

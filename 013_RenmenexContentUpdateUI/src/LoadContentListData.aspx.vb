@@ -148,7 +148,7 @@ Public Class LoadContentListData
 
             Dim CUSet As Obj = New Obj(CUListId)
             Try
-                SPName = CUSet.Properties("SelectDataStoreProcedure").Value.ToString()
+                SPName = CUSet.Properties("SelectDataStoreProcedure").Value
                 BindGrid(SPName)
             Catch ex As Exception
                 DevLog.Write("LoadContentListData.aspx.vb", "LoadContentListData.aspx.vb", "BindGrid -cuListId=" & CUListId, ex.ToString())

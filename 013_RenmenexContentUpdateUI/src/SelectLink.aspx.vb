@@ -41,7 +41,7 @@ Partial Public Class SelectLink
         ''Lang
         Lang = UtilCommon.GetDefaultLanguage().ToString()
         If Not (Request.QueryString("lang") = "") Then
-            Lang = CStr(Request.QueryString("lang"))
+            Lang = Request.QueryString("lang")
         End If
         Me.CuObj.LanguageCode = CInt(Lang)
 
@@ -125,7 +125,7 @@ Partial Public Class SelectLink
         End If
 
         'target
-        Select Case CStr(DirectCast(CuObj, Obj).Properties("Target").Value)
+        Select Case DirectCast(CuObj, Obj).Properties("Target").Value
             Case "_self"
                 index = 0
             Case "_new", "_blank"
@@ -179,7 +179,7 @@ Partial Public Class SelectLink
         End If
 
         'target
-        Select Case CStr(DirectCast(CuObj, Obj).Properties("Target").Value)
+        Select Case DirectCast(CuObj, Obj).Properties("Target").Value
             Case "_self"
                 index = 0
             Case "_new", "_blank"

@@ -101,7 +101,7 @@ Public Class WorkflowOverviewUserControl
     ''' becomes 0, and field and direction are normalized again in BindWorkflowInfo.
     ''' </summary>
     Private Sub ItemCommand(ByVal cmdArg As String)
-        Dim [paramarray]() As String = CType(cmdArg, String).Split(CType("|", Char))
+        Dim [paramarray]() As String = cmdArg.Split(CType("|", Char))
         Dim iPageIndex As Integer = 0
         Integer.TryParse([paramarray](0), iPageIndex)
 
