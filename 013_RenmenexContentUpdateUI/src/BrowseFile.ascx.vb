@@ -168,12 +168,12 @@ Public Class BrowseFile
     Function FileIconTest(ByVal FileType As String) As String
         Dim iWhile, iCol As Integer
         Dim arr() As String
-        Dim Spa As String = "vcard,doc,dok,dot,eps,gif,jpg,pdf,ppt,tif,xls,xlt,mpt,xml,zip"
+        Dim iconTypes As String = "vcard,doc,dok,dot,eps,gif,jpg,pdf,ppt,tif,xls,xlt,mpt,xml,zip"
 
         FileIconTest = "dok"
 
         If FileType <> "" Then
-            arr = Spa.Split(",".ToCharArray)
+            arr = iconTypes.Split(",".ToCharArray)
             For iWhile = 1 To UBound(arr)
                 If arr(iWhile) = LCase(FileType.Trim) Then
                     FileIconTest = arr(iWhile)

@@ -137,10 +137,10 @@ Public Class BrowseImage
             Dim file = CType(e.Item.DataItem, FileInfo)
             Dim img = CType(e.Item.FindControl("imgDiv"), HtmlControls.HtmlGenericControl)
             If file.Extension.ToLower() = ".jpg" Or file.Extension.ToLower() = ".gif" Or file.Extension.ToLower() = ".bmp" Or file.Extension.ToLower() = ".jpeg" Or file.Extension.ToLower() = ".png" Then
-                Dim ttt As New WebControls.Image
+                Dim previewImage As New WebControls.Image
                 CUObj.PreviewFileName = file.Name
-                ttt.ImageUrl = CUObj.Src
-                img.Controls.Add(ttt)
+                previewImage.ImageUrl = CUObj.Src
+                img.Controls.Add(previewImage)
             Else
                 e.Item.Visible = False
             End If

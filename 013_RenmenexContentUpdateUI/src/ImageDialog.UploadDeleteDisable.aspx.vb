@@ -376,22 +376,22 @@ Partial Class ImageDialog
 
         If e.Item.ItemType = ListItemType.AlternatingItem Or e.Item.ItemType = ListItemType.Item Then
             Dim img As CubImage = DirectCast(e.Item.DataItem, CubImage)
-            Dim imageNameTearchLiteral As Literal = DirectCast(e.Item.FindControl("ImagenameLiteral"), Literal)
-            Dim dateTearchLiteral As Literal = DirectCast(e.Item.FindControl("DateLiteral"), Literal)
-            Dim sizeTearchLiteral As Literal = DirectCast(e.Item.FindControl("SizeLiteral"), Literal)
+            Dim imageNameLiteral As Literal = DirectCast(e.Item.FindControl("ImagenameLiteral"), Literal)
+            Dim dateLiteral As Literal = DirectCast(e.Item.FindControl("DateLiteral"), Literal)
+            Dim sizeLiteral As Literal = DirectCast(e.Item.FindControl("SizeLiteral"), Literal)
 
             Dim imageName As String = img.FileName
             Dim referFileName = UtilCommon.DisplayReferFilename(imageName, img.ReferFileName)
-            imageNameTearchLiteral.Text = imageName + referFileName
-            dateTearchLiteral.Text = img.Modified.ToString("dd.MM.yyyy hh:mm:ss")
-            sizeTearchLiteral.Text = img.FileSize.ToString("N2") + " kb"
+            imageNameLiteral.Text = imageName + referFileName
+            dateLiteral.Text = img.Modified.ToString("dd.MM.yyyy hh:mm:ss")
+            sizeLiteral.Text = img.FileSize.ToString("N2") + " kb"
 
-            Dim imageNameTearch As ImageButton = DirectCast(e.Item.FindControl("SelectButton"), ImageButton)
+            Dim selectButton As ImageButton = DirectCast(e.Item.FindControl("SelectButton"), ImageButton)
 
-            imageNameTearch.CommandArgument = String.Format("{0}|{1}|{2}|{3}|{4}", Utility.Base64Encode(imageName), pagDelete._CurrentPage, Utility.Base64Encode(pagDelete._SortField), Utility.Base64Encode(pagDelete._SortDirection), Utility.Base64Encode(referFileName))
+            selectButton.CommandArgument = String.Format("{0}|{1}|{2}|{3}|{4}", Utility.Base64Encode(imageName), pagDelete._CurrentPage, Utility.Base64Encode(pagDelete._SortField), Utility.Base64Encode(pagDelete._SortDirection), Utility.Base64Encode(referFileName))
 
             Dim imagerow As HtmlTableRow = DirectCast(e.Item.FindControl("imagerow"), HtmlTableRow)
-            imagerow.Attributes.Add("onclick", ClientScript.GetPostBackClientHyperlink(imageNameTearch, "click"))
+            imagerow.Attributes.Add("onclick", ClientScript.GetPostBackClientHyperlink(selectButton, "click"))
 
 
             Dim tdImgDelCol As HtmlTableCell = DirectCast(e.Item.FindControl("tdImgDelCol"), HtmlTableCell)
@@ -411,7 +411,7 @@ Partial Class ImageDialog
 
             tdImgDelCol.Attributes.Add("tsrc", returnResolution)
             tdImgDelCol.Attributes.Add("tname", imageName + referFileName)
-            tdImgDelCol.Attributes.Add("tsize", sizeTearchLiteral.Text)
+            tdImgDelCol.Attributes.Add("tsize", sizeLiteral.Text)
 
         End If
 
@@ -442,27 +442,27 @@ Partial Class ImageDialog
 
         If e.Item.ItemType = ListItemType.AlternatingItem Or e.Item.ItemType = ListItemType.Item Then
             Dim img As CubImage = DirectCast(e.Item.DataItem, CubImage)
-            Dim imageNameTearchLiteral As Literal = DirectCast(e.Item.FindControl("ltrDisableFileName"), Literal)
-            Dim dateTearchLiteral As Literal = DirectCast(e.Item.FindControl("ltrDisableDate"), Literal)
-            Dim sizeTearchLiteral As Literal = DirectCast(e.Item.FindControl("ltrDisableSize"), Literal)
-            Dim imageNameTearch As LinkButton = DirectCast(e.Item.FindControl("lnkEnableDisable"), LinkButton)
+            Dim imageNameLiteral As Literal = DirectCast(e.Item.FindControl("ltrDisableFileName"), Literal)
+            Dim dateLiteral As Literal = DirectCast(e.Item.FindControl("ltrDisableDate"), Literal)
+            Dim sizeLiteral As Literal = DirectCast(e.Item.FindControl("ltrDisableSize"), Literal)
+            Dim enableDisableLink As LinkButton = DirectCast(e.Item.FindControl("lnkEnableDisable"), LinkButton)
             Dim detailAnchor As HtmlControls.HtmlAnchor = DirectCast(e.Item.FindControl("lnkDetail"), HtmlControls.HtmlAnchor)
 
             Dim imageName As String = img.FileName
             Dim referFileName = UtilCommon.DisplayReferFilename(imageName, img.ReferFileName)
-            imageNameTearchLiteral.Text = imageName + referFileName
-            dateTearchLiteral.Text = img.Modified.ToString("dd.MM.yyyy hh:mm:ss")
-            sizeTearchLiteral.Text = img.FileSize.ToString("N2") + " kb"
+            imageNameLiteral.Text = imageName + referFileName
+            dateLiteral.Text = img.Modified.ToString("dd.MM.yyyy hh:mm:ss")
+            sizeLiteral.Text = img.FileSize.ToString("N2") + " kb"
 
             If img.Disabled Then
-                imageNameTearch.CommandName = "Disabled"
-                imageNameTearch.Text = CULabelling.getString("Disabled")
+                enableDisableLink.CommandName = "Disabled"
+                enableDisableLink.Text = CULabelling.getString("Disabled")
             Else
-                imageNameTearch.CommandName = "Enable"
-                imageNameTearch.Text = CULabelling.getString("EnabledLabel")
+                enableDisableLink.CommandName = "Enable"
+                enableDisableLink.Text = CULabelling.getString("EnabledLabel")
             End If
 
-            imageNameTearch.CommandArgument = String.Format("{0}|{1}|{2}|{3}|{4}", Utility.Base64Encode(imageName), pagDisable._CurrentPage, Utility.Base64Encode(pagDisable._SortField), Utility.Base64Encode(pagDisable._SortDirection), Utility.Base64Encode(referFileName))
+            enableDisableLink.CommandArgument = String.Format("{0}|{1}|{2}|{3}|{4}", Utility.Base64Encode(imageName), pagDisable._CurrentPage, Utility.Base64Encode(pagDisable._SortField), Utility.Base64Encode(pagDisable._SortDirection), Utility.Base64Encode(referFileName))
 
             detailAnchor.InnerText = CULabelling.getString("DetailsLabel")
             detailAnchor.HRef = "#"
@@ -489,7 +489,7 @@ Partial Class ImageDialog
 
             tdImgDisCol.Attributes.Add("tsrc", returnResolution)
             tdImgDisCol.Attributes.Add("tname", imageName + referFileName)
-            tdImgDisCol.Attributes.Add("tsize", sizeTearchLiteral.Text)
+            tdImgDisCol.Attributes.Add("tsize", sizeLiteral.Text)
 
         End If
 

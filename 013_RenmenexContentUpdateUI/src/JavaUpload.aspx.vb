@@ -440,13 +440,13 @@ Partial Class JavaUpload
 
     End Sub
 
-    Private Sub replaceExistFile(ByVal newFile As FileInfo, ByVal existedFile As Obj, ByVal parentDage As Obj)
+    Private Sub replaceExistFile(ByVal newFile As FileInfo, ByVal existedFile As Obj, ByVal directoryPage As Obj)
         Try
             existedFile.Properties("Size").Value = (newFile.Length / 1000).ToString("f2")
             existedFile.Properties("Date").Value = Date.Now.ToString()
             existedFile.Properties("Author").Value = Identity.IdentityName
             If existedFile.FileStore = FileStoreStatus.Database Then
-                UtilDirectory.InsertDocumentStore(newFile, parentDage, UtilCommon.MimeType(newFile.Extension))
+                UtilDirectory.InsertDocumentStore(newFile, directoryPage, UtilCommon.MimeType(newFile.Extension))
             End If
         Catch ex As Exception
             DevLog.Write("JavaUpload", "replaceExistFile", "replaceExistFile", ex.ToString)

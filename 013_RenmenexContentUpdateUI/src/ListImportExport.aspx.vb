@@ -117,15 +117,15 @@ Public Partial Class ListImportExport
         FileUpload = False
 
         Dim FilePath As String = ""
-        Dim que As String = ""
+        Dim mimeType As String = ""
         Dim backupFileName As String = txtBackupFileName.Text.Trim()
 
         If (ExcelRadio.Checked = True) Then
             Importer.ExportList(ContentImporter.FileType.Excel, backupFileName)
-            que = "application/xls"
+            mimeType = "application/xls"
         ElseIf (CSVRadio.Checked = True) Then
             Importer.ExportList(ContentImporter.FileType.CSV, backupFileName)
-            que = "application/csv"
+            mimeType = "application/csv"
         End If
         If (CUObjSet.Properties("AutoClearListOnExport").Value = "1") Or _
             (CUObjSet.Properties("AutoClearListOnExport").Value = "true") Then
@@ -147,7 +147,7 @@ Public Partial Class ListImportExport
             ' streaming filesize
             Response.AddHeader("Content-Length", sizeInByte.ToString("F0"))
             ' streaming filetype
-            Response.AddHeader("Content-Type", que)
+            Response.AddHeader("Content-Type", mimeType)
             Response.TransmitFile(FilePath)
             Response.End()
         End If

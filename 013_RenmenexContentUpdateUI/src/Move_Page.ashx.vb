@@ -53,7 +53,7 @@ Public Class MovePage
         If context.Request.QueryString("action") Is Nothing Then
 
             Dim pos As Integer = 2147483647  'MaxValue
-            Dim sll As String = "UPDATE obj_relations SET parent_obj_id = @dest_id, position =" & pos & " WHERE child_obj_id = @target_id  AND parent_obj_id = @parent_id AND [type] = 1"
+            Dim sql As String = "UPDATE obj_relations SET parent_obj_id = @dest_id, position =" & pos & " WHERE child_obj_id = @target_id  AND parent_obj_id = @parent_id AND [type] = 1"
 
             Dim args(2) As SqlParameter
             args(0) = New SqlParameter("@dest_id", destID)
@@ -61,7 +61,7 @@ Public Class MovePage
             args(2) = New SqlParameter("@target_id", targetID)
 
             Dim obj As Object
-            obj = SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, sll, args)
+            obj = SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, sql, args)
             If (Not IsDBNull(obj)) Then ret = obj
 
         Else
@@ -80,35 +80,35 @@ Public Class MovePage
             If destID = parentID AndAlso destID = beforeObjID Then Return False
 
 
-            Dim sll As String = String.Empty
+            Dim sql As String = String.Empty
 
-            sll = " DECLARE @dest_position int "
-            sll += " SET @dest_position = ISNULL((SELECT position FROM OBJ_RELATIONS WHERE parent_obj_id =@dest_id AND child_obj_id=@before_obj_id),0)"
+            sql = " DECLARE @dest_position int "
+            sql += " SET @dest_position = ISNULL((SELECT position FROM OBJ_RELATIONS WHERE parent_obj_id =@dest_id AND child_obj_id=@before_obj_id),0)"
 
 
             If below Then 'move below target
 
-                sll += "   UPDATE OBJ_RELATIONS"
-                sll += "   SET position = position + 1"
-                sll += "   WHERE (parent_obj_id = @dest_id)"
-                sll += "   AND position > @dest_position"
+                sql += "   UPDATE OBJ_RELATIONS"
+                sql += "   SET position = position + 1"
+                sql += "   WHERE (parent_obj_id = @dest_id)"
+                sql += "   AND position > @dest_position"
 
-                sll += " UPDATE OBJ_RELATIONS"
-                sll += " SET position = @dest_position +1"
-                sll += vbTab & ", parent_obj_id = @dest_id"
-                sll += " WHERE parent_obj_id = @old_parent_id AND child_obj_id = @target_id"
+                sql += " UPDATE OBJ_RELATIONS"
+                sql += " SET position = @dest_position +1"
+                sql += vbTab & ", parent_obj_id = @dest_id"
+                sql += " WHERE parent_obj_id = @old_parent_id AND child_obj_id = @target_id"
 
             Else 'move above target
 
-                sll += " UPDATE OBJ_RELATIONS"
-                sll += " SET position = position + 1"
-                sll += " WHERE (parent_obj_id = @dest_id)"
-                sll += " AND position >= @dest_position"
+                sql += " UPDATE OBJ_RELATIONS"
+                sql += " SET position = position + 1"
+                sql += " WHERE (parent_obj_id = @dest_id)"
+                sql += " AND position >= @dest_position"
 
-                sll += " UPDATE OBJ_RELATIONS"
-                sll += " SET position = @dest_position"
-                sll += vbTab & ", parent_obj_id = @dest_id"
-                sll += " WHERE parent_obj_id = @old_parent_id AND child_obj_id = @target_id"
+                sql += " UPDATE OBJ_RELATIONS"
+                sql += " SET position = @dest_position"
+                sql += vbTab & ", parent_obj_id = @dest_id"
+                sql += " WHERE parent_obj_id = @old_parent_id AND child_obj_id = @target_id"
 
             End If
 
@@ -120,7 +120,7 @@ Public Class MovePage
             args(1) = New SqlParameter("@before_obj_id", beforeObjID)
 
             Dim obj As Object
-            obj = SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, sll, args)
+            obj = SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, sql, args)
             If (Not IsDBNull(obj)) Then ret = obj
 
         End If

@@ -180,8 +180,8 @@ Partial Class RSSAdmin
 
     Private Sub DescriptionProperty()
         Dim arrDescription() As String
-        Dim lep As String = ";"
-        Dim cdelm As Char() = lep.ToCharArray()
+        Dim separator As String = ";"
+        Dim cdelm As Char() = separator.ToCharArray()
         arrDescription = CUObj.Properties("itemDescription").Value.Split(cdelm)
         strDescription = ""
         For i = 0 To CUObjContainer.Objects.Count
@@ -202,8 +202,8 @@ Partial Class RSSAdmin
     End Sub
     Private Sub OutputCategoryProperty()
         Dim arrDescription() As String
-        Dim lep As String = ";"
-        Dim cdelm As Char() = lep.ToCharArray()
+        Dim separator As String = ";"
+        Dim cdelm As Char() = separator.ToCharArray()
         arrDescription = CUObj.Properties("itemOutputCategory").Value.Split(cdelm)
         strOutputCategory = ""
 
