@@ -815,8 +815,7 @@ Public Class FileDirectorySearch
     Private Function FullParentsCaption(ByVal directoryPageId As Integer) As String
         Dim pageObj As New Page
         pageObj.Load(directoryPageId)
-        Dim fullCaption As String = FullParentsCaption(pageObj)
-        Return fullCaption
+        Return FullParentsCaption(pageObj)
     End Function
 
     Private Function checkExistFile(ByVal fileName As String, ByVal pageObj As Obj) As Boolean
