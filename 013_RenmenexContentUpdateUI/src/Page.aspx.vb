@@ -242,7 +242,6 @@ Partial Public Class PageEditor
             End If
 
         End If
-        ' $Jira.Issue: PAIT2-1681
         If Not String.IsNullOrEmpty(Request.QueryString("fromList")) Then
             btnBackToList.Visible = True
             btnBackToList.OnClientClick = String.Format("javacript:window.location=""{0}""; return false;", System.Web.HttpUtility.JavaScriptStringEncode(GetBackUrl(System.Web.HttpUtility.UrlDecode(Request.QueryString("backUrl")))))
