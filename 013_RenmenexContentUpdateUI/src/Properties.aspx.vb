@@ -68,12 +68,12 @@ Public Class Properties
 
             If Request.QueryString("Mode") <> "" And Not Request.QueryString("Mode") = "3" Then
                 Dim PageId As Integer = Me.Obj.Id
-                If Me.Obj.ClassId <> 3 AndAlso Me.Obj.ClassId <> 23 Then
-                    Dim PageCollection As Objects = Me.Obj.GetParentObjects(3)
+                If Me.Obj.ClassId <> CUClass.Page AndAlso Me.Obj.ClassId <> CUClass.Mail Then
+                    Dim PageCollection As Objects = Me.Obj.GetParentObjects(CUClass.Page)
                     If PageCollection.Count > 0 Then
                         PageId = PageCollection(PageCollection.Count).Id
                     Else
-                        Dim SetCollection As Objects = Me.Obj.GetParentObjects(23)
+                        Dim SetCollection As Objects = Me.Obj.GetParentObjects(CUClass.Mail)
                         If SetCollection.Count > 0 Then
                             PageId = SetCollection(SetCollection.Count).Id
                         End If
@@ -139,7 +139,7 @@ Public Class Properties
                 PropertyEditButton.Visible = True
             Case "TEMPLATEPATH", "FILETEMPLATEPATH"
                 PropertyTextBox.Visible = True
-                If Me.Obj.ClassId <> 1 Then PropertyBrowseButton.Visible = True
+                If Me.Obj.ClassId <> CUClass.Web Then PropertyBrowseButton.Visible = True
                 If Request.ServerVariables("Remote_Host") = "203.0.113.10" And Not prop.Value = "" Then PropertyLiteral.Text = "<a  target=files href=""" & Replace(Server.MapPath(prop.Value), "E:", "I:") & """ ><img border=0 src=img/link.gif /></a>"
             Case "OUTPUTSWFPATH"
                 PropertyTextBox.Visible = True
@@ -231,7 +231,7 @@ Public Class Properties
             Case "CONTAINERTYPE"
                 PropertyDropDown.Items.Add(New ListItem("Standard", ""))
                 PropertyDropDown.Items.Add(New ListItem("Placeholder", "1"))
-                If Me.Obj.Parent.ClassId = 91 Then
+                If Me.Obj.Parent.ClassId = CUClass.BlogPage Then
                     PropertyDropDown.Items.Add(New ListItem("Blog Content Container", "2"))
                     PropertyDropDown.Items.Add(New ListItem("Blog Property Container", "3"))
                 End If
@@ -255,7 +255,7 @@ Public Class Properties
                     PropertyTextBox.Text = "LongText"
                     PropertyTextBox.Enabled = False
                 Else
-                    If Me.Obj.ClassId = 5 Then
+                    If Me.Obj.ClassId = CUClass.Field Then
                         PropertyTextBox.TextMode = TextBoxMode.MultiLine
                         PropertyTextBox.Rows = 4
                     End If
@@ -379,7 +379,7 @@ Public Class Properties
 
             Case "BlogContentType".ToUpper
                 PropertyDropDown.Items.Add(New ListItem("", ""))
-                If Me.Obj.ClassId = 5 Then
+                If Me.Obj.ClassId = CUClass.Field Then
                     PropertyDropDown.Items.Add(New ListItem("Blog Title", "1"))
                     PropertyDropDown.Items.Add(New ListItem("Blog Introduction", "2"))
                     PropertyDropDown.Items.Add(New ListItem("Blog Content Text", "3"))
@@ -387,9 +387,9 @@ Public Class Properties
                     PropertyDropDown.Items.Add(New ListItem("Blog Guest Author Firstname", "5"))
                     PropertyDropDown.Items.Add(New ListItem("Blog Guest Author Function", "6"))
                     PropertyDropDown.Items.Add(New ListItem("Blog Guest Author Description", "7"))
-                ElseIf Me.Obj.ClassId = 14 Then
+                ElseIf Me.Obj.ClassId = CUClass.DateField Then
                     PropertyDropDown.Items.Add(New ListItem("Blog Content Date", "20"))
-                ElseIf Me.Obj.ClassId = 6 Then
+                ElseIf Me.Obj.ClassId = CUClass.Image Then
                     PropertyDropDown.Items.Add(New ListItem("Blog Content Image", "30"))
                     PropertyDropDown.Items.Add(New ListItem("Blog Guest Author Image Small", "31"))
                     PropertyDropDown.Items.Add(New ListItem("Blog Guest Author Image Big", "32"))
@@ -516,7 +516,7 @@ Public Class Properties
                                 CheckCreateProperty(Me.Obj.Properties(Item.ItemIndex + 1), "-1")
                                 Me.Obj.Properties(Item.ItemIndex + 1).Value = "-1"
                             Else
-                                If Me.Obj.ClassId = 14 AndAlso Me.Obj.Properties(Item.ItemIndex + 1).PropId = ObjectProperty.PropertyId.Text Then
+                                If Me.Obj.ClassId = CUClass.DateField AndAlso Me.Obj.Properties(Item.ItemIndex + 1).PropId = ObjectProperty.PropertyId.Text Then
                                     If Me.Obj.Properties("DateFieldType").Value.Equals("2") Then
                                         If val.Trim().Length = 0 Then
                                             CheckCreateProperty(Me.Obj.Properties(Item.ItemIndex + 1), "")
@@ -564,7 +564,7 @@ Public Class Properties
                         If Me.Obj.ClassId = CUClass.Page AndAlso Me.Obj.Properties(Item.ItemIndex + 1).Name.Equals("PageDeleteType") Then
                             UtilDirectory.SetPageDeleteType(Me.Obj.Id, Not val2 = "0")
                         End If
-                        If Me.Obj.ClassId = 4 Then
+                        If Me.Obj.ClassId = CUClass.Container Then
                             UpdateEntryIndividualContentSelection(Me.Obj.Id, val2)
                         End If
                         If (Me.Obj.Properties(Item.ItemIndex + 1).Name.Equals("disabled", StringComparison.OrdinalIgnoreCase)) AndAlso val2 <> formerValue Then
@@ -633,7 +633,7 @@ Public Class Properties
         ObjNameTextBox.Text = Me.Obj.ObjName
         PropertyRepeater.DataSource = Me.Obj.Properties
         PropertyRepeater.DataBind()
-        If Me.Obj.ClassId = 5 Then
+        If Me.Obj.ClassId = CUClass.Field Then
             UtilCommon.UpdateParentPagename(Nothing, Me.Obj.Parent.Fields)
         End If
 
@@ -752,7 +752,7 @@ Public Class Properties
         Dim currPageObject As Obj = Nothing
         If Me.Obj.ClassId = CUClass.BlogPage Then
             BlogUtil.DeleteBlogPage(Me.Obj)
-        ElseIf (Me.Obj.ClassId = 4) Then
+        ElseIf (Me.Obj.ClassId = CUClass.Container) Then
             currPageObject = BlogUtil.GetBlogPageByImage(Me.Obj)
         End If
         If (AllowUrlRewrite()) Then
@@ -769,7 +769,7 @@ Public Class Properties
 
         UtilCommon.DeleteResourceFiles(physicalFileColl, True)
 
-        If Me.Obj.ClassId = 4 Then
+        If Me.Obj.ClassId = CUClass.Container Then
             BlogUtil.UpdateBlogOverviewImage(currPageObject, Me.Obj.LanguageCode)
         End If
 
