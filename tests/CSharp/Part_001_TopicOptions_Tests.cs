@@ -10,7 +10,7 @@ namespace Tests
     /// <summary>001 Contact: a contact's topic in a category with the options Status, Expiration and Rights
     /// (ContactCategories.aspx with its validity's calendars, and its page method SaveCategoryTopicRight), and a topic
     /// saved with CU setting SMS 1 (TopicAdmin.aspx).</summary>
-    public class Part_001_Topics2_Tests
+    public class Part_001_TopicOptions_Tests
     {
         const string Address = "ContentUpdate/tool/address/";
 

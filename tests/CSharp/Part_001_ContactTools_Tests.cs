@@ -10,7 +10,7 @@ namespace Tests
     /// <summary>001 Contact under /ContentUpdate/tool/address/, with 036 and the stand-in: a contact's topic tab (unsubscribe
     /// log, topic texts), the search wizard's lists, product categories, the confirmation workflow, documents on the Info
     /// tab, mutations, the overview by hash and the survey overview.</summary>
-    public class Part_001_Contacts2_Tests
+    public class Part_001_ContactTools_Tests
     {
         const string Address = "ContentUpdate/tool/address/";
 

@@ -10,7 +10,7 @@ namespace Tests
     /// <summary>001 Contact: the queue of contact deletion requests (PendingContactDeletions.aspx, with 036's
     /// PendingContactChange), which the queue of address changes leaves out, and the contact's newsletter tab paged and
     /// sorted (activity.aspx tb=3, CU setting ContactActivityNewsletterOverview 1).</summary>
-    public class Part_001_Contacts3_Tests
+    public class Part_001_DeletionQueueAndNewsletterTab_Tests
     {
         const string Address = "ContentUpdate/tool/address/";
 

@@ -13,7 +13,7 @@ namespace Tests
     /// NewsletterDefinitionSelection (on ObjCategories) and its dialogs SelectionGroup and SelectionCriteria, run by Jint
     /// with the little of a browser they use; a form's field positions as ChangePosition's script posts them; the
     /// contact's Info tab. Seed (db/seed.sql, 001): the address field Vorname (1), topic Produkte (1).</summary>
-    public class Part_001_Selections2_Tests
+    public class Part_001_SelectionDialogs_Tests
     {
         const string Address = "ContentUpdate/tool/address/";
 
