@@ -15,7 +15,7 @@ namespace Tests
         const string Editor = "ContentUpdate/tool/address/address.aspx";
 
         /// <summary>Each function that the page's handlers call (on... attributes, javascript: links) stands in its scripts
-        /// or in a script file that it includes (DESIGN.md, Layout).</summary>
+        /// or in a script file that it includes.</summary>
         internal static void CallsAreDefined(HttpClient client, string url, string page)
         {
             string scripts = "";
