@@ -73,7 +73,7 @@ public class ActivityOverview : System.Web.UI.UserControl
             // direktwahl
             if (Request.QueryString["m"] != null)
             {
-                String email = Request.QueryString["m"].ToString();
+                String email = Request.QueryString["m"];
                 Contact.Email = email;
                 Contact.Search();
             }

@@ -712,7 +712,7 @@ public partial class OrderProductsEditor : System.Web.UI.UserControl
     /// </summary>
     private void DeleteAddedProducts ()
     {
-        for (int i = 0; i < Convert.ToInt32(ProductGrid.Rows.Count); i++)
+        for (int i = 0; i < ProductGrid.Rows.Count; i++)
         {
             if (((Product) Order.OrderProducts[i]).Status == 1)
             {

@@ -78,7 +78,7 @@ public class infocontrols_ActivityInfo : System.Web.UI.UserControl
             Contact = new Contact(ContactID.ToString());
             if (Request.QueryString["m"] != null)
             {
-                String Input = Request.QueryString["m"].ToString();
+                String Input = Request.QueryString["m"];
                 Contact.Email = Input;
                 Contact.Search();
             }

@@ -639,8 +639,8 @@ namespace Renmenex.Contact.UI.Controls
                 // render without form data restore them.
                 if (Request.Form[checkBoxName] != null)
                 {
-                    LangSet = Request.Form[checkBoxName].ToString().Split(new char[] { ',' });
-                    Session[checkBoxName] = Request.Form[checkBoxName].ToString();
+                    LangSet = Request.Form[checkBoxName].Split(new char[] { ',' });
+                    Session[checkBoxName] = Request.Form[checkBoxName];
                 }
                 else
                 {

@@ -34,7 +34,7 @@ namespace Renmenex.Contact.UI
             // Text that is not a number makes Convert.ToInt32 throw.
             if ((Request.QueryString["ContactID"] != null))
             {
-                ContactID = Request.QueryString["ContactID"].ToString();
+                ContactID = Request.QueryString["ContactID"];
                 if (ContactID != "")
                 {
                     MyCUPage.ContactId = Convert.ToInt32(ContactID);

@@ -117,7 +117,7 @@ namespace Renmenex.Contact.RelationManagement.UI
 				Contact = new Renmenex.Contact.Contact(ContactID.ToString());
                 if (Request.QueryString["m"] != null)
 				{
-					string email = Request.QueryString["m"].ToString();
+					string email = Request.QueryString["m"];
 					Contact.Email = email;
 					Contact.Search();
 				}

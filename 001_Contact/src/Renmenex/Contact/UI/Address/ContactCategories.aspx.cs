@@ -57,7 +57,7 @@ namespace Renmenex.Contact.UI.Address
             ContactID = "";
             if (Request.QueryString["ContactID"] != null && Request.QueryString["ContactID"] != "")
             {
-                ContactID = Request.QueryString["ContactID"].ToString();
+                ContactID = Request.QueryString["ContactID"];
                 ContactCategories1.ContactID = ContactID;
                 Contact = new Contact();
                 Contact.Load(ContactID);

@@ -46,7 +46,7 @@ namespace Renmenex.Contact.UI.Address
             ContactID = 0;
             if (Request.QueryString["ContactID"] != null && Request.QueryString["ContactID"] != "")
             {
-                Int32.TryParse(Request.QueryString["ContactID"].ToString(), out ContactID);
+                Int32.TryParse(Request.QueryString["ContactID"], out ContactID);
             }
 
             // The grid is bound only on the first request. On postbacks it is rebuilt from view

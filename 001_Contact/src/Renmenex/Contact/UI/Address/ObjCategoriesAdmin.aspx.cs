@@ -34,7 +34,7 @@ namespace Renmenex.Contact.UI.Address
         
             if (Request.QueryString["Obj_id"] != null)
             {
-                this.ObjID = Request.QueryString["Obj_id"].ToString();
+                this.ObjID = Request.QueryString["Obj_id"];
             }
             else
             {

@@ -22,8 +22,8 @@ namespace Renmenex.Contact.UI.Address
 		{
 			string strWhere = "";
 			List<SqlParameter> parameters = new List<SqlParameter>();
-			string strCity = (string)Request.QueryString["city"]  == null ? "" : (string)Request.QueryString["city"] ;
-			string strPLZ  = (string)Request.QueryString["plz"]  == null ? "" : (string)Request.QueryString["plz"] ;
+			string strCity = Request.QueryString["city"]  == null ? "" : Request.QueryString["city"] ;
+			string strPLZ  = Request.QueryString["plz"]  == null ? "" : Request.QueryString["plz"] ;
 			string strCountryId = Request.QueryString["CountryId"];
 			this.Contact = new Renmenex.Contact.Contact();
 

@@ -76,7 +76,7 @@ namespace Renmenex.Contact.UI.Address
             ContactID = 0;
             if (Request.QueryString["ContactID"] != null && Request.QueryString["ContactID"] != "")
             {
-                int.TryParse(Request.QueryString["ContactID"].ToString(), out ContactID);
+                int.TryParse(Request.QueryString["ContactID"], out ContactID);
             }
 
             if (!this.IsPostBack)

@@ -140,7 +140,7 @@ namespace Renmenex.Contact.RelationManagement.UI.Controls
 							// and the 30 gets rank 4.
 							sqlStringC += " HAVING (SUM(points) > " + Convert.ToInt32(DSSurvey.Tables[0].Rows[n]["points"]) + ")";
 							DSRank = DB.GetDataset(sqlStringC);
-							int rango2 = Convert.ToInt32(DSRank.Tables[0].Rows.Count) + 1;
+							int rango2 = DSRank.Tables[0].Rows.Count + 1;
 
 							sqlStringE = "SELECT" ;
 							sqlStringE += " CP_CONTACT_TICKET.ticket" ;
@@ -152,7 +152,7 @@ namespace Renmenex.Contact.RelationManagement.UI.Controls
 							// 2.
 							sqlStringE += " HAVING (SUM(points) = " + Convert.ToInt32(DSSurvey.Tables[0].Rows[n]["points"]) + ")";
 							DSEqual = DB.GetDataset(sqlStringE);
-							int igual = Convert.ToInt32(DSEqual.Tables[0].Rows.Count);
+							int igual = DSEqual.Tables[0].Rows.Count;
 					
 							myCommonRow[1] = DSSurvey.Tables[0].Rows[n]["saveTime"].ToString();
 							myCommonRow[2] = DSSurvey.Tables[0].Rows[n]["points"].ToString();;

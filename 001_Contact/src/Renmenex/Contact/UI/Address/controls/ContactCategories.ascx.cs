@@ -82,7 +82,7 @@ namespace Renmenex.Contact.UI.Address.controls
             if (Session["CatTopicList"] == null)
                 Session["CatTopicList"] = string.Empty;
             if (Request.Form["LangFormName"] != null)
-                LangFormName = Request.Form["LangFormName"].ToString();
+                LangFormName = Request.Form["LangFormName"];
             TestPerson = Renmenex.ContentUpdate.Utility.GetSettingValue("NewsletterTestPersonSetting");
             if (IsPublic) TestPerson = "";
 

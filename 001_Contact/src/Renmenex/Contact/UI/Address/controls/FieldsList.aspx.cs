@@ -207,7 +207,7 @@ namespace Renmenex.Contact.UI.Address.controls
             if (e.Item.ItemType == ListItemType.Item || e.Item.ItemType == ListItemType.AlternatingItem)
             {
                 // label the description column
-                e.Item.Cells[0].Text = LocRM.GetString(Convert.ToString(e.Item.Cells[0].Text));
+                e.Item.Cells[0].Text = LocRM.GetString(e.Item.Cells[0].Text);
 
                 // check the visible field
                 CheckBox visible = (CheckBox)e.Item.FindControl("ckbField" + panel);

@@ -141,7 +141,7 @@ namespace Renmenex.Contact.UI.Address.controls
             CatVisible = 0;
             for (int i = 0; i < dsTopics.Tables[0].Rows.Count; i++)
             {
-                if (dsTopics.Tables[0].Rows[i]["visible"].ToString().ToString() == "True")
+                if (dsTopics.Tables[0].Rows[i]["visible"].ToString() == "True")
                 {
                     CatVisible++;
                 }

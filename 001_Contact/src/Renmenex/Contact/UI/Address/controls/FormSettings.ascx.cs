@@ -140,8 +140,8 @@ namespace Renmenex.Contact.UI.Address.controls
             }
 
             string sql = "UPDATE NL_FORM " +
-                                   " SET formName = '" + Convert.ToString(lblFormNameTitle.InnerText).Replace("'", "''") + "', " + 
-                                   " formText = '" + Convert.ToString(lblFormDescriptonText.InnerText).Replace("'", "''") + "', " +
+                                   " SET formName = '" + lblFormNameTitle.InnerText.Replace("'", "''") + "', " + 
+                                   " formText = '" + lblFormDescriptonText.InnerText.Replace("'", "''") + "', " +
                                    " status = " + Convert.ToInt16(txbStatus.Text) + ", " +
                                    " password = " + Convert.ToInt16(ckbPassword.Checked) + ", " +
                                    " passwordCreate = " + Convert.ToInt16(create) + ", " +

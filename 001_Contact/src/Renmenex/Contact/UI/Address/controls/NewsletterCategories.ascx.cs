@@ -343,7 +343,7 @@ namespace Renmenex.Contact.UI.Address.controls {
 
             // A null or empty ObjID skips bequeathing.
             if (Request.Form["bequeathcheckbox"] != null && !string.IsNullOrEmpty(this.ObjID)) {
-                ObjAdmin.BequeathCategories(int.Parse(this.ObjID), Request.Form["bequeathcheckbox"].ToString());
+                ObjAdmin.BequeathCategories(int.Parse(this.ObjID), Request.Form["bequeathcheckbox"]);
             }
 
             // Only admins post visibility checkboxes. For anyone else the stored visibility is

@@ -68,7 +68,7 @@ namespace Renmenex.Contact.UI.tool.Address
 
             if (Request.QueryString["Obj_id"] != null)
             {
-                ObjID = Request.QueryString["Obj_id"].ToString();
+                ObjID = Request.QueryString["Obj_id"];
             }
             else
             {

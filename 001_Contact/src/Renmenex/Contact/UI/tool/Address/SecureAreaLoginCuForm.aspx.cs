@@ -66,7 +66,7 @@ namespace Renmenex.Contact.UI.tool.Address
             {
                 // A non-numeric ContactID leaves loginContactId at 0, and the grid and tab bar
                 // then use contact 0.
-                int.TryParse(Request.QueryString["ContactID"].ToString(), out this.loginContactId);
+                int.TryParse(Request.QueryString["ContactID"], out this.loginContactId);
             }
 
             if (!this.Page.IsPostBack)

@@ -18,8 +18,8 @@ namespace Renmenex.Contact.UI.tool.Address
         {
             string tid = "";
             string lang = "";
-            if (Request.QueryString["tid"] != null) tid = Request.QueryString["tid"].ToString();
-            if (Request.QueryString["lang"] != null) lang = Request.QueryString["lang"].ToString();
+            if (Request.QueryString["tid"] != null) tid = Request.QueryString["tid"];
+            if (Request.QueryString["lang"] != null) lang = Request.QueryString["lang"];
 
             litWysiwyg.Text = "";
             int topicId;
