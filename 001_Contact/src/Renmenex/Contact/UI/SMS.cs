@@ -117,7 +117,7 @@ namespace Renmenex.Contact.UI
                 SqlCommand sqlCmd1 = new SqlCommand(insertSql, con);
                 sqlCmd1.CommandType = CommandType.Text;
                 sqlCmd1.Parameters.Add(param);
-                int tmp = sqlCmd1.ExecuteNonQuery();                
+                int recipientCount = sqlCmd1.ExecuteNonQuery();                
 
                 /*
                  * Füge die Empfäger mit Festnetznummern ein
@@ -133,10 +133,10 @@ namespace Renmenex.Contact.UI
                                     WHERE     (NL_CATEGORIES_TOPICS.fk_topics_id in (" + tmp_topics + ") ) AND (NL_CONTACT.fk_contactstatus_id = 3) and NL_Contact.phone5 <> ''\r\n                                    )";
 
                 sqlCmd1.CommandText = insertSql;
-                tmp += sqlCmd1.ExecuteNonQuery();
+                recipientCount += sqlCmd1.ExecuteNonQuery();
 
                 con.Close();
-                return new int[]{ tmp , sms_id};
+                return new int[]{ recipientCount , sms_id};
             }
             catch (Exception )
             {

@@ -504,11 +504,11 @@ namespace Renmenex.Contact.UI.Address
                     // Text des Labels ist der angegebene Text aus der DropDownList
                         try
                         {
-                            ListItem gfm = ddl.Items.FindByValue(dataBoundItem.valueChangeRequest.ToString());
+                            ListItem itemByValue = ddl.Items.FindByValue(dataBoundItem.valueChangeRequest.ToString());
 
-                            if (gfm != null)
+                            if (itemByValue != null)
                             {
-                                LabelForChangeRequestValue.Text = gfm.Text;
+                                LabelForChangeRequestValue.Text = itemByValue.Text;
                             }
                         }
                         catch (Exception ex)
@@ -638,18 +638,18 @@ namespace Renmenex.Contact.UI.Address
 
                     try
                     {
-                        var wegMitIt = DisplayedPCC.ValueList.Find(x => x.valueInformation.LabelIdentifier == hfLabelIdentifier.Value);
+                        var relevantChangeValue = DisplayedPCC.ValueList.Find(x => x.valueInformation.LabelIdentifier == hfLabelIdentifier.Value);
 
-                        switch (wegMitIt.valueInformation.ControlType)
+                        switch (relevantChangeValue.valueInformation.ControlType)
                         {
                             case PendingContactChange.ControlTypeToEdit.Checkbox: //"CheckBox":
-                                wegMitIt.valueToUse = Checkbox.Checked;
+                                relevantChangeValue.valueToUse = Checkbox.Checked;
                                 break;
                             case PendingContactChange.ControlTypeToEdit.DropDown: //"DropDownList":
-                                wegMitIt.valueToUse = ddl.SelectedValue;
+                                relevantChangeValue.valueToUse = ddl.SelectedValue;
                                 break;
                             case PendingContactChange.ControlTypeToEdit.Textbox: //"TextBox":
-                                wegMitIt.valueToUse = Textbox.Text;
+                                relevantChangeValue.valueToUse = Textbox.Text;
                                 break;
                             case PendingContactChange.ControlTypeToEdit.NotEditable://"Label":
                                 break;

@@ -98,7 +98,7 @@ namespace Renmenex.Contact.UI.Address
             {
                 
                 Control target = Page.FindControl("catRepeater");
-                List<int> targethouses = new List<int>();
+                List<int> topicIds = new List<int>();
 
                 foreach (Control container in target.Controls)
                 {
@@ -113,7 +113,7 @@ namespace Renmenex.Contact.UI.Address
                                 {
                                     //get selected elements of checkboxlist (in tl)
 
-                                    targethouses.Add(int.Parse(li.Value));
+                                    topicIds.Add(int.Parse(li.Value));
                                
                                 }
                             }
@@ -121,7 +121,7 @@ namespace Renmenex.Contact.UI.Address
                     }
                 }
 
-                SMS sms = new SMS(smstext.Text, targethouses);
+                SMS sms = new SMS(smstext.Text, topicIds);
 
                 int[] ret = sms.CreateSMS();
                 int anz = ret[0];
