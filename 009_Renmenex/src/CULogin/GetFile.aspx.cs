@@ -162,24 +162,24 @@ namespace CULogin
 
         private void DownloadFile(string path, string fileName, string fileType)
         {
-            FileStream fStrea;
+            FileStream fStream;
             long l_Laenge;
 
             // check if file exists at path given, otherwise map the path
             var _FilePath =  System.IO.Path.Combine(path, fileName);
             _FilePath = System.IO.File.Exists(_FilePath) ? _FilePath : Server.MapPath(_FilePath);
             
-            fStrea = new FileStream(_FilePath, FileMode.Open, FileAccess.Read);
+            fStream = new FileStream(_FilePath, FileMode.Open, FileAccess.Read);
             byte[] Inhalt;
             try
             {
-                l_Laenge = fStrea.Length;
+                l_Laenge = fStream.Length;
                 Inhalt = new byte[(int)l_Laenge];
-                fStrea.Read(Inhalt, 0, (int)l_Laenge);
+                fStream.Read(Inhalt, 0, (int)l_Laenge);
             }
             finally
             {
-                fStrea.Close();
+                fStream.Close();
             }
             Response.AppendHeader("Content-disposition", "attachment;filename=" + fileName);
             Response.ContentType = fileType;

@@ -776,9 +776,9 @@ namespace Renmenex.Contact.UI.Address.controls
             }
             else // end not ispostback
             {
-                string contaktId = Request.QueryString["ContactId"];
+                string contactId = Request.QueryString["ContactId"];
 
-                System.Data.DataTable dtHash = this.Contact.GetHashValueByContactId(contaktId);
+                System.Data.DataTable dtHash = this.Contact.GetHashValueByContactId(contactId);
                 if (dtHash != null)
                 {
                     txHashValue.Text = GetHashvalue(dtHash);

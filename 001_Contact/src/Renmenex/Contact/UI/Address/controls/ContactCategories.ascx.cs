@@ -285,8 +285,8 @@ namespace Renmenex.Contact.UI.Address.controls
 
             if (CatTopicID != string.Empty && CatTopicID.Replace(",", "") != string.Empty)
             {
-                string[] lstVale = CatTopicID.Split(new char[] { ',' }, StringSplitOptions.RemoveEmptyEntries);
-                contactCategories.SaveTopicList(lstVale);
+                string[] lstValue = CatTopicID.Split(new char[] { ',' }, StringSplitOptions.RemoveEmptyEntries);
+                contactCategories.SaveTopicList(lstValue);
                 #region TopicLanguage
                 // save new or update change
                 if (Session["CatTopicList"] is List<string>)
@@ -316,7 +316,7 @@ namespace Renmenex.Contact.UI.Address.controls
                         }
                     }
                     isExistID = false;
-                    foreach (string s in lstVale)
+                    foreach (string s in lstValue)
                     {
                         if (strId == s) isExistID = true;
                     }
@@ -335,7 +335,7 @@ namespace Renmenex.Contact.UI.Address.controls
                     }
 
                 }
-                foreach (string str in lstVale)
+                foreach (string str in lstValue)
                 {
                     isExistID = false;
                     foreach (string s in CatTopicListStart)
@@ -1010,13 +1010,13 @@ namespace Renmenex.Contact.UI.Address.controls
                 }
 
                 bool checkListVisible = dimensionFields.showStatus == 1 || dimensionFields.showExpiration == 1 || dimensionFields.showRights == 1;
-                Literal Rigth = (Literal)e.Item.FindControl("Right");
-                Rigth.Visible = IsIndividualLanguage;
+                Literal right = (Literal)e.Item.FindControl("Right");
+                right.Visible = IsIndividualLanguage;
                 if (_hasCheck && checkListVisible)
                 {
                     if (IsIndividualLanguage)
                     {
-                        Rigth.Text += "<ol class='StatusRight Correction'>";
+                        right.Text += "<ol class='StatusRight Correction'>";
                     }
                     else
                     {
@@ -1090,7 +1090,7 @@ namespace Renmenex.Contact.UI.Address.controls
                     {
                         if (IsIndividualLanguage)
                         {
-                            Rigth.Text += "<li><label>" + strRightsDIV + "</label>" + strSubScribeDiv + "</li>";
+                            right.Text += "<li><label>" + strRightsDIV + "</label>" + strSubScribeDiv + "</li>";
                         }
                         else
                         {
@@ -1121,7 +1121,7 @@ namespace Renmenex.Contact.UI.Address.controls
                     strTmpHtmlCode += "</select></li>";
                     if (IsIndividualLanguage)
                     {
-                        Rigth.Text += strTmpHtmlCode;
+                        right.Text += strTmpHtmlCode;
                     }
                     else
                     {
@@ -1147,48 +1147,48 @@ namespace Renmenex.Contact.UI.Address.controls
 
                     // from
                     string currCalId = "from-" + Guid.NewGuid().ToString().ToLower();
-                    string dtContorlFrom = "<input type=\"text\" name=\"dateInputFrom\" value=\"" + startDate + "\" id=\"" + currCalId + "\" style='width:70px;' class=\"\">";
+                    string dtControlFrom = "<input type=\"text\" name=\"dateInputFrom\" value=\"" + startDate + "\" id=\"" + currCalId + "\" style='width:70px;' class=\"\">";
                     string dtPickerFrom = GenerateJsDatePicker(currCalId);
-                    dtContorlFrom = dtContorlFrom + dtPickerFrom;
+                    dtControlFrom = dtControlFrom + dtPickerFrom;
                     if (dimensionFields.showExpiration == 0)
                     {
-                        dtContorlFrom = "<input type=\"hidden\" name=\"dateInputFrom\" value=\"" + startDate + "\" id=\"" + currCalId + "\" style='width:70px;' class=\"\">";
+                        dtControlFrom = "<input type=\"hidden\" name=\"dateInputFrom\" value=\"" + startDate + "\" id=\"" + currCalId + "\" style='width:70px;' class=\"\">";
                     }
 
                     // to
                     string valId = currCalId.Replace("from", "to");
-                    string dtContorlTo = "<input type=\"text\" name=\"dateInputTo\" value=\"" + endDate + "\" id=\"" + valId + "\" style='width:70px;' class=\"\">";
+                    string dtControlTo = "<input type=\"text\" name=\"dateInputTo\" value=\"" + endDate + "\" id=\"" + valId + "\" style='width:70px;' class=\"\">";
                     string dtPickerTo = GenerateJsDatePicker(valId);
-                    dtContorlTo = dtContorlTo + dtPickerTo;
+                    dtControlTo = dtControlTo + dtPickerTo;
                     if (dimensionFields.showExpiration == 0)
                     {
-                        dtContorlTo = "<input type=\"hidden\" name=\"dateInputTo\" value=\"" + endDate + "\" id=\"" + valId + "\" style='width:70px;' class=\"\">";
+                        dtControlTo = "<input type=\"hidden\" name=\"dateInputTo\" value=\"" + endDate + "\" id=\"" + valId + "\" style='width:70px;' class=\"\">";
                     }
 
                     if (IsIndividualLanguage)
                     {
                         if (dimensionFields.showExpiration != 0)
                         {
-                            Rigth.Text += "<li><label>" + CULabelling.getString("DateFromLabel") + "</label>" + dtContorlFrom + "</li>";
-                            Rigth.Text += "<li><label>" + CULabelling.getString("DateToLabel") + "</label>" + dtContorlTo + "</li>";
+                            right.Text += "<li><label>" + CULabelling.getString("DateFromLabel") + "</label>" + dtControlFrom + "</li>";
+                            right.Text += "<li><label>" + CULabelling.getString("DateToLabel") + "</label>" + dtControlTo + "</li>";
                         }
                         else
                         {
-                            Rigth.Text += dtContorlFrom;
-                            Rigth.Text += dtContorlTo;
+                            right.Text += dtControlFrom;
+                            right.Text += dtControlTo;
                         }
                     }
                     else
                     {
                         if (dimensionFields.showExpiration != 0)
                         {
-                            e.Item.Cells[2].Text += "<li><label>" + CULabelling.getString("DateFromLabel") + "</label>" + dtContorlFrom + "</li>";
-                            e.Item.Cells[2].Text += "<li><label>" + CULabelling.getString("DateToLabel") + "</label>" + dtContorlTo + "</li>";
+                            e.Item.Cells[2].Text += "<li><label>" + CULabelling.getString("DateFromLabel") + "</label>" + dtControlFrom + "</li>";
+                            e.Item.Cells[2].Text += "<li><label>" + CULabelling.getString("DateToLabel") + "</label>" + dtControlTo + "</li>";
                         }
                         else
                         {
-                            e.Item.Cells[2].Text += dtContorlFrom;
-                            e.Item.Cells[2].Text += dtContorlTo;
+                            e.Item.Cells[2].Text += dtControlFrom;
+                            e.Item.Cells[2].Text += dtControlTo;
                         }
                     }
                 }
@@ -1197,8 +1197,8 @@ namespace Renmenex.Contact.UI.Address.controls
                 {
                     if (IsIndividualLanguage)
                     {
-                        Rigth.Text += hiddenInputCatTopicId;
-                        Rigth.Text += hiddenInputCatId;
+                        right.Text += hiddenInputCatTopicId;
+                        right.Text += hiddenInputCatId;
                     }
                     else
                     {
@@ -1210,7 +1210,7 @@ namespace Renmenex.Contact.UI.Address.controls
                 {
                     if (IsIndividualLanguage)
                     {
-                        Rigth.Text += "</ol>";
+                        right.Text += "</ol>";
                     }
                     else
                     {
