@@ -128,7 +128,7 @@ namespace Renmenex.Contact.UI.Address.controls
             {
                 Obj objBequeath = new Obj();
                 objBequeath.Load(int.Parse(Request.QueryString["obj_id"]));
-                if (!(objBequeath.ClassID == 23))
+                if (!(objBequeath.ClassID == (int)TargetObject.Newsletter))
                 {
                     VisibleLiteral.Text = "style='display:block'"; 
                     bequeathlabel.Style.Clear();

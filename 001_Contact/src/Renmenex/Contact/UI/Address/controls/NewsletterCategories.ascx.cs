@@ -180,7 +180,7 @@ namespace Renmenex.Contact.UI.Address.controls {
             if (Request.Url.AbsoluteUri.IndexOf("Contact") == -1 && Request.QueryString["obj_id"] != null) {
                 Renmenex.Contact.Obj actObj = new Renmenex.Contact.Obj();
                 actObj.Load(iObjId);
-                if (actObj.ClassID != 23) {
+                if (actObj.ClassID != (int)TargetObject.Newsletter) {
                     this.VisibleLiteral.Text = "style='display:block'";
                     this.bequeaththispagelabel.Style.Clear();
                     this.bequeathsubpagelabel.Style.Clear();
