@@ -290,7 +290,7 @@ namespace Renmenex.Contact.UI.Address.controls
         private void TopicGrid_ItemDataBound(object sender, DataGridItemEventArgs e)
         {
             System.Boolean Checked = false;
-            System.Boolean ChecktypeA = false;
+            System.Boolean VisibleChecked = false;
             System.Boolean Mandatory = false;
             if (e.Item.ItemType == ListItemType.Item || e.Item.ItemType == ListItemType.AlternatingItem)
             {
@@ -298,7 +298,7 @@ namespace Renmenex.Contact.UI.Address.controls
                 {
                     if (e.Item.Cells[5].Text == "True")
                     {
-                        ChecktypeA = true;
+                        VisibleChecked = true;
                     }
                 }
                 if (e.Item.Cells[6].Text=="True") Mandatory = true;
@@ -309,7 +309,7 @@ namespace Renmenex.Contact.UI.Address.controls
 
                
                 CheckBox visible = (CheckBox)e.Item.Cells[1].FindControl("CatTopicVisibleID");
-                visible.Checked = ChecktypeA;
+                visible.Checked = VisibleChecked;
                 // The topic id is stored as a value attribute, because SaveReturn reads it back
                 // from there on postback.
                 visible.Attributes.Add("value", e.Item.Cells[3].Text);
