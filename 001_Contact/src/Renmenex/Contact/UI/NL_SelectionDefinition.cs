@@ -104,7 +104,7 @@ namespace Renmenex.Contact.UI
                                     @nl_selectionfield_id, @status", param);
         }
 
-        public static void SaveDefinitionDetailByCatgories(int sel_def_id, int cat_id, int cat_top_id, bool status)
+        public static void SaveDefinitionDetailByCategories(int sel_def_id, int cat_id, int cat_top_id, bool status)
         {
             SqlParameter[] param = new SqlParameter[4];
             SqlParameter p = new SqlParameter("@nl_selection_definition_id", SqlDbType.Int);

@@ -240,7 +240,7 @@ namespace Renmenex.Contact.UI
                 Int32.TryParse(l_ids[0], out l_category_id);
                 Int32.TryParse(l_ids[1], out l_topic_id);
 
-                NL_SelectionDefinition.SaveDefinitionDetailByCatgories(Definition_ID.Value, l_category_id, l_topic_id, l_chk.Checked);
+                NL_SelectionDefinition.SaveDefinitionDetailByCategories(Definition_ID.Value, l_category_id, l_topic_id, l_chk.Checked);
             }
         }
 

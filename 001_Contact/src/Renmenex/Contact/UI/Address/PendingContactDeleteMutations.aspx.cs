@@ -70,7 +70,7 @@ namespace Renmenex.Contact.UI.Address
                 loadDataToCompare(e.ContactId.Value);
                 DisplayComparision();
             }else{
-                HideComparision();
+                HideComparison();
             }
         }
 
@@ -295,7 +295,7 @@ namespace Renmenex.Contact.UI.Address
             {
                 oContact.ContactStatus = "99";
                 oContact.Update();
-                DeleteTheSelectedOldAddresse();
+                DeleteTheSelectedOldAddress();
                 SelectedContactId = 0;
                 ShowMessageLabel(CULabelling.getString("AcceptChangeSuccess"));
             }
@@ -310,7 +310,7 @@ namespace Renmenex.Contact.UI.Address
             bool success = true;
             try
             {
-                success = DeleteTheSelectedOldAddresse();
+                success = DeleteTheSelectedOldAddress();
             }
             catch
             {
@@ -326,7 +326,7 @@ namespace Renmenex.Contact.UI.Address
                 ShowErrorLabel(CULabelling.getString("DenyChangeFailed"));
             }
         }
-        private bool DeleteTheSelectedOldAddresse()
+        private bool DeleteTheSelectedOldAddress()
         {
             int id = (int)GridViewContactMutationsToApprove.SelectedDataKey.Value;
             return new OldAddress().Delete(id);
@@ -429,7 +429,7 @@ namespace Renmenex.Contact.UI.Address
             RepeaterComparisionValues.DataBind();
             GridViewContactMutationsToApprove.Visible = false;
         }
-        protected void HideComparision()
+        protected void HideComparison()
         {
             ActiveStep = 1;
             ComparisionTable.Visible = false;

@@ -293,7 +293,7 @@ namespace Renmenex.Contact.UI.Address
             }
             else
             {
-                HideComparision();
+                HideComparison();
             }
         }
 
@@ -313,7 +313,7 @@ namespace Renmenex.Contact.UI.Address
             GridViewContactDeletionsToApprove.Visible = false;
         }
 
-        protected void HideComparision()
+        protected void HideComparison()
         {
             ActiveStep = 1;
             ComparisionTable.Visible = false;

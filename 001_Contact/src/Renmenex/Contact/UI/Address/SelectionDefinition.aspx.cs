@@ -57,7 +57,7 @@ namespace Renmenex.Contact.UI.Address
             spnDeleteTitleLabel.InnerText = CULabelling.getString("DeleteButton");
         }
 
-        private void LoadDifinitions(string sortField, string sortDirection)
+        private void LoadDefinitions(string sortField, string sortDirection)
         {
             if (Array.FindIndex(SortFields, f => string.Equals(f, sortField, StringComparison.OrdinalIgnoreCase)) < 0)
                 sortField = "nl_selection_definition_id";
@@ -101,7 +101,7 @@ namespace Renmenex.Contact.UI.Address
         private void DeleteDefinition(int id)
         {
             NL_SelectionDefinition.DeleteDefinition(id);
-            LoadDifinitions(CurrentSortField, CurrentSortDirection);
+            LoadDefinitions(CurrentSortField, CurrentSortDirection);
         }
 
         private string MakeSelectionFieldDefinitionUrl(int id)
@@ -159,7 +159,7 @@ namespace Renmenex.Contact.UI.Address
 
             if (!Page.IsPostBack)
             {
-                LoadDifinitions(CurrentSortField, CurrentSortDirection);
+                LoadDefinitions(CurrentSortField, CurrentSortDirection);
 
                 //hide add new, select columns if it's not displayed
 
@@ -220,7 +220,7 @@ namespace Renmenex.Contact.UI.Address
             string newSortField = ContentUpdate.Utility.Base64Decode2(commandArgument[0]);
             string newSortDirection = ContentUpdate.Utility.Base64Decode2(commandArgument[1]);
 
-            LoadDifinitions(newSortField, newSortDirection);
+            LoadDefinitions(newSortField, newSortDirection);
         }
 
         protected void imgUpdate_Click(object sender, ImageClickEventArgs e)

@@ -706,14 +706,14 @@ namespace Renmenex.Contact.UI.Address.controls
                 return minDate;
             }
 
-            string[] competibleDateFormat = {
+            string[] compatibleDateFormat = {
                 "dd.MM.yyyy", "dd.MM.yy", "d.MM.yy" ,"dd.M.yy" ,"d.M.yy", "yyyy-MM-dd",
                 "dd.MM.yyyy HH:mm",  "dd.MM.yy HH:mm",  "d.MM.yy HH:mm",  "dd.M.yy HH:mm",  "d.M.yy HH:mm",  "yyyy-MM-dd HH:mm",
                 "dd.MM.yyyy HH:mm:ss",  "dd.MM.yy HH:mm:ss",  "d.MM.yy HH:mm:ss",  "dd.M.yy HH:mm:ss",  "d.M.yy HH:mm:ss",  "yyyy-MM-dd HH:mm:ss"
             };
 
             DateTime temporaryDate;
-            if (!DateTime.TryParseExact(strDate, competibleDateFormat, new CultureInfo("de-CH"), DateTimeStyles.None, out temporaryDate))
+            if (!DateTime.TryParseExact(strDate, compatibleDateFormat, new CultureInfo("de-CH"), DateTimeStyles.None, out temporaryDate))
             {
                 temporaryDate = minDate;
                 Renmenex.ContentUpdate.DevLog.Write("ContactCategories", "ContactCategories.ascx.cs", "ConvertDate method", string.Format("Cannot convert the '{0}' string to date time.", strDate));
@@ -1028,7 +1028,7 @@ namespace Renmenex.Contact.UI.Address.controls
 
 
                 #region 認購區塊
-                IList<SubScribeStatus> subScriebeStatus = GetSubScribeStatusByLanguageAndStatus();
+                IList<SubScribeStatus> subScribeStatus = GetSubScribeStatusByLanguageAndStatus();
                 string strRightsDIV = "";
                 string strSubScribeDiv = "";
                 string hiddenInputCatTopicId = "<input type=\"hidden\" name=\"hiddenInputCatTopicId\" value=\"" + categories_topics_id + "\" >";
@@ -1104,9 +1104,9 @@ namespace Renmenex.Contact.UI.Address.controls
                     string strTmpHtmlCode = string.Empty;
                     strTmpHtmlCode += "<li><label>" + strRightsDIV + "&nbsp;</label>" + strSubScribeDiv + "<select name=\"ddl_ShowStatus\" id=\"ddl_ShowStatus_" + categories_topics_id + "\" class=\"TextBox\">";
                     object fk_subscribeStatus_id = DB.GetScalar("Select fk_subscribeStatus_id From NL_CONTACT_CATEGORIES_TOPICS Where fk_contact_id = " + ContactID + " And fk_categories_topics_id = " + categories_topics_id);
-                    if (subScriebeStatus != null && subScriebeStatus.Count > 0)
+                    if (subScribeStatus != null && subScribeStatus.Count > 0)
                     {
-                        foreach (SubScribeStatus s in subScriebeStatus)
+                        foreach (SubScribeStatus s in subScribeStatus)
                         {
                             if (fk_subscribeStatus_id.ToString().Equals(s._SubScribeStatusId.ToString(), StringComparison.OrdinalIgnoreCase))
                             {
