@@ -49,14 +49,12 @@ namespace Renmenex.Contact.UI.Controls
             get
             {
                 object o = ViewState["FormLang"];
-                int i;
 
                 if(o != null)
                 {
                     try
                     {
-                        i = (int) o;
-                        return i;
+                        return (int) o;
                     }
                     catch
                     {
