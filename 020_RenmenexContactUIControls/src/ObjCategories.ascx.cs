@@ -729,9 +729,9 @@ namespace Renmenex.Contact.UI.Controls
                     Checked += string.Format(" class=\"cat_{0}\" onclick=\"checkParentCat(this, 'cat_{0}')\"", CurrentCatTopicID);
                 }
 
-                if (CategoryColection != null && CategoryColection.Count > 0 && CategoryColection[CurrentCatTopicID.ToString()] != null)
+                if (CategoryColection != null && CategoryColection.Count > 0 && CategoryColection[CurrentCatTopicID] != null)
                 {
-                    if (CategoryColection[CurrentCatTopicID.ToString()] != string.Empty && ("," + CategoryColection[CurrentCatTopicID.ToString()] + ",").IndexOf("," + languageID + ",") >= 0)
+                    if (CategoryColection[CurrentCatTopicID] != string.Empty && ("," + CategoryColection[CurrentCatTopicID] + ",").IndexOf("," + languageID + ",") >= 0)
                         Checked = "checked=\"checked\" ";
                 }
 

@@ -452,7 +452,7 @@ namespace Renmenex.Contact.UI.Address
         {
             Delete(Convert.ToInt32(hfDeleteId.Value));
             RefreshControl();
-            BindGrid(Convert.ToInt32(ContactID), Convert.ToInt32(MaskLanguage));
+            BindGrid(ContactID, Convert.ToInt32(MaskLanguage));
             hfDeleteId.Value = "-1";
         }
 

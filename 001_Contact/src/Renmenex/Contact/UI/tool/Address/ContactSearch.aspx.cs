@@ -30,7 +30,7 @@ namespace Renmenex.Contact.UI.tool.Address
             }
             catch { }
 
-            CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(MaskLanguage));
+            CULabelling = new Renmenex.Labelling.Labelling(MaskLanguage);
             LocRM = new Renmenex.Contact.Labelling((MaskLanguage).ToString());
             Labelling();
         }
