@@ -12,7 +12,7 @@ namespace Tests
     /// site), the older registration page (RegistrationPage.aspx), the advisor's save on nlregInternal.aspx, the pending registrations (NLRegPendingSubscription.aspx), the profile link's address (label nl_common_A_1 formularurl) for an e-mail with "_"
     /// (036's LIKE [_]), the course booking's mail and texts, and login.aspx's "send login data" (036 Address.CheckUserEMail).
     /// Labels: db/seed.sql, block 019.</summary>
-    public class Part_019_Forms2_Tests
+    public class Part_019_RegistrationForms_Tests
     {
         static string Contact(string email, string column) { return Convert.ToString(Site.Scalar("SELECT " + column + " FROM NL_CONTACT WHERE email = @e", "@e", email)); }
 
