@@ -182,22 +182,22 @@ namespace Renmenex.ContentUpdate.WebServices.Voting
 
         public static int GetSetting(string projectPrefix, string settingKey, int defaultValue)
         {
-            int rtUlt = defaultValue;
-            if (!int.TryParse(GetSetting(projectPrefix, settingKey), out rtUlt))
+            int result = defaultValue;
+            if (!int.TryParse(GetSetting(projectPrefix, settingKey), out result))
             {
-                rtUlt = defaultValue;
+                result = defaultValue;
             }
-            return rtUlt;
+            return result;
         }
 
         public static bool GetSetting(string projectPrefix, string settingKey, bool defaultValue)
         {
-            bool rtUlt = defaultValue;
-            if (!bool.TryParse(GetSetting(projectPrefix, settingKey).ToLower(), out rtUlt))
+            bool result = defaultValue;
+            if (!bool.TryParse(GetSetting(projectPrefix, settingKey).ToLower(), out result))
             {
-                rtUlt = defaultValue;
+                result = defaultValue;
             }
-            return rtUlt;
+            return result;
         }
 
         public static string GetSetting(string projectPrefix, string settingKey, string defaultValue)
@@ -216,7 +216,7 @@ namespace Renmenex.ContentUpdate.WebServices.Voting
             if (GeneralSetting != null && GeneralSetting.ContainsKey(settingKey.ToLower())) {
                 return GeneralSetting[settingKey.ToLower()];
             }
-            string rtUlt = defaultValue;
+            string result = defaultValue;
             if (GeneralSetting == null || (GeneralSetting != null && GeneralSetting.Count == 0)) {
                 /*
                  * Load All Settings in first call
@@ -248,7 +248,7 @@ namespace Renmenex.ContentUpdate.WebServices.Voting
                     //Þegar þessa villu kemur, nær villuvakinn (error trapping) ekki að gripa hana þannig að hún er kyrfilega étin.
                 }
                 if (GeneralSetting.ContainsKey(settingKey.ToLower())) {
-                    rtUlt = GeneralSetting[settingKey.ToLower()];
+                    result = GeneralSetting[settingKey.ToLower()];
                 }
             } else {
                 //Load setting and save it into list
@@ -264,7 +264,7 @@ namespace Renmenex.ContentUpdate.WebServices.Voting
                             if (!GeneralSetting.ContainsKey(rs["Setting_Key"].ToString().ToLower())) {
                                 GeneralSetting.Add(rs["Setting_Key"].ToString().ToLower(), rs["Setting_Value"].ToString());
                             }
-                            rtUlt = rs["Setting_Value"].ToString();
+                            result = rs["Setting_Value"].ToString();
                         }
                         rs.Close();
                     }
@@ -273,7 +273,7 @@ namespace Renmenex.ContentUpdate.WebServices.Voting
                     //Þegar þessa villu kemur, nær villuvakinn (error trapping) ekki að gripa hana þannig að hún er kyrfilega étin.
                 }
             }
-            return rtUlt;
+            return result;
         }
 
         public static void RemoveAllSettings() {
