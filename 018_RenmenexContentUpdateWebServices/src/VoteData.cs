@@ -63,7 +63,7 @@ namespace Renmenex.ContentUpdate.WebServices.Voting
                     row["IsActive"].ToString(),
                     row["Editable"].ToString(),
                     row["AccessGranted"].ToString().ToLower(),
-                    row["Status"].ToString().ToString());
+                    row["Status"].ToString());
             }
             catch (Exception ex)
             {
