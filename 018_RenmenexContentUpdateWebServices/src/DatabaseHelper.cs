@@ -18,9 +18,7 @@ namespace Renmenex.ContentUpdate.WebServices.Voting
         {
             using (SqlConnection conn = new SqlConnection(DSN))
             {
-                DataSet ret = SqlHelper.ExecuteDataset(conn, CommandType.StoredProcedure, storeprocName, sqlParams);
-
-                return ret;
+                return SqlHelper.ExecuteDataset(conn, CommandType.StoredProcedure, storeprocName, sqlParams);
             }
         }
 
@@ -36,9 +34,7 @@ namespace Renmenex.ContentUpdate.WebServices.Voting
         {
             using (SqlConnection conn = new SqlConnection(DSN))
             {
-                object retVal = SqlHelper.ExecuteScalar(conn, CommandType.StoredProcedure, storeprocName, sqlParams);
-
-                return retVal;
+                return SqlHelper.ExecuteScalar(conn, CommandType.StoredProcedure, storeprocName, sqlParams);
             }
         }
 
