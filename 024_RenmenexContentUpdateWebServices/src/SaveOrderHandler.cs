@@ -60,18 +60,18 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
                 formContainer.LoadByName("orderformlabel");
 
                 // load the order content of the users confirm order label, in order to be able to format the users e-mail content
-                Container orderCconfirmationContainer = new Container();
-                orderCconfirmationContainer.LanguageCode = dto.LanguageId;
-                orderCconfirmationContainer.LoadByName("orderconfirmationlabel");
+                Container orderConfirmationContainer = new Container();
+                orderConfirmationContainer.LanguageCode = dto.LanguageId;
+                orderConfirmationContainer.LoadByName("orderconfirmationlabel");
 
                 Container orderSummaryContainer = new Container();
                 orderSummaryContainer.LanguageCode = dto.LanguageId;
                 orderSummaryContainer.LoadByName("ordersummarylabel");
 
                 // load the email subject and the email template
-                string emailSubject = orderCconfirmationContainer.Fields["email_subject"].Value;
-                string emailTemplate = orderCconfirmationContainer.Fields["email_template"].Value;
-                string bodyIntro = orderCconfirmationContainer.Fields["email_bodyintro"].Value;
+                string emailSubject = orderConfirmationContainer.Fields["email_subject"].Value;
+                string emailTemplate = orderConfirmationContainer.Fields["email_template"].Value;
+                string bodyIntro = orderConfirmationContainer.Fields["email_bodyintro"].Value;
 
                 // replace the words, set in the backend, by the [simple] words inside the template
                 // [BodyIntro], [ProductLabel], [QuantityLabel], [PriceLabel], [AmountLabel], [OrderNumberLabel], [OrderNumberValue], [OrderDateLabel], [OrderDateValue]
@@ -82,10 +82,10 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
                 emailTemplate = emailTemplate.Replace("[PriceLabel]", cartContainer.Fields["cart_yourprice"].Value);
                 emailTemplate = emailTemplate.Replace("[AmountLabel]", cartContainer.Fields["cart_amount"].Value);
                 emailTemplate = emailTemplate.Replace("[VATLabel]", cartContainer.Fields["cart_vat"].Value);
-                emailTemplate = emailTemplate.Replace("[OrderNumberLabel]", orderCconfirmationContainer.Fields["email_ordernumber"].Value);
+                emailTemplate = emailTemplate.Replace("[OrderNumberLabel]", orderConfirmationContainer.Fields["email_ordernumber"].Value);
                 emailTemplate = emailTemplate.Replace("[OrderNumberValue]", dto.OrderNr.ToString());
                 emailTemplate = emailTemplate.Replace("[PaymentMethodLabel]", orderSummaryContainer.Fields["summary_paymenttitle"].Value);
-                emailTemplate = emailTemplate.Replace("[OrderDateLabel]", orderCconfirmationContainer.Fields["email_orderdatetime"].Value);
+                emailTemplate = emailTemplate.Replace("[OrderDateLabel]", orderConfirmationContainer.Fields["email_orderdatetime"].Value);
                 emailTemplate = emailTemplate.Replace("[OrderDateValue]", DateTime.Now.ToString(Renmenex.Shop.Order.OrderDateFormat));
 
                 // Get payment name
@@ -102,13 +102,13 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
                 string bankAccountForPayinadvance = string.Empty;
                 if (dto.PaymentID != null && dto.PaymentID == 1)
                 {
-                    bankAccountForPayinadvance = orderCconfirmationContainer.Fields["email_bankaccountforpayinadvance"].Value;
+                    bankAccountForPayinadvance = orderConfirmationContainer.Fields["email_bankaccountforpayinadvance"].Value;
                 }
                 emailTemplate = emailTemplate.Replace("[BankAccountInformation]", bankAccountForPayinadvance);
 
                 // create the items of the products list temaplate and replace it's variable names
-                string itemTemplate = orderCconfirmationContainer.Fields["email_productitemtemplate"].Value;
-                string itemTextTemplate = orderCconfirmationContainer.Fields["email_productitemtexttemplate"].Value;
+                string itemTemplate = orderConfirmationContainer.Fields["email_productitemtemplate"].Value;
+                string itemTextTemplate = orderConfirmationContainer.Fields["email_productitemtexttemplate"].Value;
 
                 // fill the products list
                 string productsList = string.Empty;
@@ -152,7 +152,7 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
                                               Replace("[TotalProductValue]", dto.TotalProductsValue.Value.ToString("###,###,##0.00"));
 
                 // load the fee template
-                string feeTemplate = orderCconfirmationContainer.Fields["email_feetemplate"].Value;
+                string feeTemplate = orderConfirmationContainer.Fields["email_feetemplate"].Value;
 
                 // add the order fees
                 string orderFees = string.Empty;
@@ -167,7 +167,7 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
                 emailTemplate = emailTemplate.Replace("[OrderFees]", orderFees);
 
                 // load the tax item template
-                string taxTemplate = orderCconfirmationContainer.Fields["email_taxtemplate"].Value;
+                string taxTemplate = orderConfirmationContainer.Fields["email_taxtemplate"].Value;
                 taxTemplate = taxTemplate.Replace("[Taxes]", cartContainer.Fields["cart_taxes"].Value);
 
                 // add the taxes
@@ -184,8 +184,8 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
                                               Replace("[TotalOrderValue]", dto.TotalCosts.Value.ToString("###,###,##0.00"));
 
                 // load the address template
-                string addressTemplate = orderCconfirmationContainer.Fields["email_addresstemplate"].Value;
-                string addressItemTemplate = orderCconfirmationContainer.Fields["email_addressitemtemplate"].Value;
+                string addressTemplate = orderConfirmationContainer.Fields["email_addresstemplate"].Value;
+                string addressItemTemplate = orderConfirmationContainer.Fields["email_addressitemtemplate"].Value;
 
                 // add shipping address
                 string shippingAddress = string.Empty;
@@ -261,11 +261,11 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
 
                 MessageHandler.SendMessage mailToUser = new MessageHandler.SendMessage();
 
-                orderCconfirmationContainer.Fields["email_sendermail"].IsMail = true;
-                orderCconfirmationContainer.Fields["email_senderalias"].IsMail = true;
-                orderCconfirmationContainer.Fields["email_blindcopymail"].IsMail = true;
+                orderConfirmationContainer.Fields["email_sendermail"].IsMail = true;
+                orderConfirmationContainer.Fields["email_senderalias"].IsMail = true;
+                orderConfirmationContainer.Fields["email_blindcopymail"].IsMail = true;
 
-                mailToUser.Sender = orderCconfirmationContainer.Fields["email_sendermail"].Value;
+                mailToUser.Sender = orderConfirmationContainer.Fields["email_sendermail"].Value;
                 mailToUser.HTML = true;
 
                 // mail to shipping address email
@@ -287,16 +287,16 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
                 // send BCC email
                 try
                 {
-                    if (!string.IsNullOrEmpty(orderCconfirmationContainer.Fields["email_blindcopymail"].Value))
+                    if (!string.IsNullOrEmpty(orderConfirmationContainer.Fields["email_blindcopymail"].Value))
                     {
                         MessageHandler.SendMessage bccEmail = new MessageHandler.SendMessage
                         {
-                            Sender = orderCconfirmationContainer.Fields["email_sendermail"].Value,
+                            Sender = orderConfirmationContainer.Fields["email_sendermail"].Value,
                             Subject = emailSubject,
                             HTML = true,
                             Body = emailTemplate,
                             AttachementPath = pdfPath,
-                            Recipient = orderCconfirmationContainer.Fields["email_blindcopymail"].Value
+                            Recipient = orderConfirmationContainer.Fields["email_blindcopymail"].Value
                         };
 
                         bccEmail.Send();
