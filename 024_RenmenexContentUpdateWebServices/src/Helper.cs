@@ -64,8 +64,7 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
         {
             get
             {
-                SaveOrderDTO retVal = HttpContext.Current.Session[IdentifierForTemporaryOrderInSession] as SaveOrderDTO;
-                return retVal;
+                return HttpContext.Current.Session[IdentifierForTemporaryOrderInSession] as SaveOrderDTO;
             }
             set
             {
