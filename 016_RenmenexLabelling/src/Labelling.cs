@@ -134,8 +134,7 @@ namespace Renmenex.Labelling
 		}
 		public static DataSet getLanguages()
 		{
-			DataSet ds = DB.GetDataset("select name, language_id from LANGUAGE");
-			return ds;
+			return DB.GetDataset("select name, language_id from LANGUAGE");
 		}
 		public static DataSet getLabels(int langID1, int langID2, int mode)
 		{
