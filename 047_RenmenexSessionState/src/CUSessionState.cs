@@ -1134,11 +1134,11 @@ namespace Renmenex.SessionState{
 
     }
 
-    int UserStatus(string userId)
+    int UserStatus(string userName)
     {
         SqlCommand command = new SqlCommand();
         command.CommandText = " SELECT contact_id, fk_contactstatus_id from NL_Contact where username =@username AND fk_contactstatus_id < 9 ";
-        command.Parameters.Add("@username", SqlDbType.VarChar, 50).Value = userId;
+        command.Parameters.Add("@username", SqlDbType.VarChar, 50).Value = userName;
 
         command.Connection = Renmenex.SessionState.DBManager.GetConnection();
         int _mContactStatus = -1;
