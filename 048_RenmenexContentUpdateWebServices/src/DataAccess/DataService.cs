@@ -43,7 +43,7 @@ namespace Renmenex.ContentUpdate.WebServices.SecurePagesLogin.DataAccess
             return success;
         }
 
-        public static int Register(int salutationId, string username, string pwd, string name, string vorName, string categorTopicId, int formDefId, string hash, DateTime dateExpire, out int loginDataId)
+        public static int Register(int salutationId, string username, string pwd, string name, string vorName, string categoryTopicId, int formDefId, string hash, DateTime dateExpire, out int loginDataId)
         {
             loginDataId = 0;
             int contactId = 0;
@@ -72,8 +72,8 @@ namespace Renmenex.ContentUpdate.WebServices.SecurePagesLogin.DataAccess
 
                     if (loginDataId > 0 && contactId > 0)
                     {
-                        var categorceTopies = categorTopicId.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
-                        foreach (var c in categorceTopies)
+                        var categoryTopics = categoryTopicId.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
+                        foreach (var c in categoryTopics)
                         {
                             var topicId = 0;
                             if (int.TryParse(c, out topicId))
