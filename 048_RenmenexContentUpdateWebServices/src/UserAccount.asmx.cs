@@ -102,9 +102,9 @@ namespace Renmenex.ContentUpdate.WebServices.SecurePagesLogin
             }
             else
             {
-                var password_ = password;
+                var plainPassword = password;
                 password = Renmenex.Utility.CUSecurity.__Encrypt(password, SettingHelper.GetSetting("CONT", "SecurePagesLogin_SharedKey"));
-                success = DataService.Login(username, password, password_, HttpContext.Current.Request.UserHostAddress, formDefId, out loginContactId, out emailString);
+                success = DataService.Login(username, password, plainPassword, HttpContext.Current.Request.UserHostAddress, formDefId, out loginContactId, out emailString);
                 errorMessage = "";
                 if (success)
                 {
