@@ -92,10 +92,9 @@ namespace Renmenex.ContentUpdate.WebServices.SecurePagesLogin.DataAccess
         {
             using (var conn = new SqlConnection(SettingHelper.GetAppSetting("DSN")))
             {
-                var result = conn.Query<int>("udsp_CONT_SecurePages_Activate",
+                return conn.Query<int>("udsp_CONT_SecurePages_Activate",
                     new {Email = username, HashCode = hashCode},
                     commandType: CommandType.StoredProcedure).First();
-                return result;
             }
         }
 
@@ -167,8 +166,7 @@ namespace Renmenex.ContentUpdate.WebServices.SecurePagesLogin.DataAccess
                     new { Email = username, HashCode = hashCode, DateExpire = expireDate, FormId = formDefId },
                     commandType: CommandType.StoredProcedure).First();
                 userEmail = r["Email"].ToString();
-                bool result = Boolean.Parse(r["RequestResult"].ToString());
-                return result;
+                return Boolean.Parse(r["RequestResult"].ToString());
             }
         }
 
@@ -211,10 +209,9 @@ namespace Renmenex.ContentUpdate.WebServices.SecurePagesLogin.DataAccess
             {
                 using (SqlConnection conn = new SqlConnection(SettingHelper.GetAppSetting("DSN")))
                 {
-                    var result = conn.Query<PasswordRule>("udsp_FORM_Get_PasswordRule",
+                    return conn.Query<PasswordRule>("udsp_FORM_Get_PasswordRule",
                         new { FormId = formId, UserName = username, LanguageId = languageId },
                         commandType: CommandType.StoredProcedure).FirstOrDefault();
-                    return result;
                 }
             }
             catch (Exception)
