@@ -78,11 +78,11 @@ namespace Renmenex.DocumentManagement.Public
                                         file.Preview = false;
 
                                         String path = HttpContext.Current.Server.MapPath(file.PathInfo.Source);
-                                        System.IO.FileInfo file2 = new System.IO.FileInfo(path);
-                                        if (file2.Exists)
+                                        System.IO.FileInfo fileInfo = new System.IO.FileInfo(path);
+                                        if (fileInfo.Exists)
                                         {
                                             Int64 FileSize;
-                                            FileSize = file2.Length;
+                                            FileSize = fileInfo.Length;
 
                                             context.Response.ClearContent();
 
