@@ -68,7 +68,7 @@ namespace Renmenex.Contact
 		
 			// The contact is loaded only to learn its type, which decides whether activities are
 			// matched by company or by contact.
-			Contact Kneu = new Contact(ContactID.ToString());
+			Contact contact = new Contact(ContactID.ToString());
 		    // The TOP value is concatenated into the SQL, but it comes from an int property, so it
 		    // can only be digits.
 		    string sql = "SELECT " + (MaxRows>0 ? "Top " + MaxRows : "") + 
@@ -82,7 +82,7 @@ namespace Renmenex.Contact
 
 			// Type "2" is treated as a company, so its activities are matched on fk_company_id;
 			// every other type matches fk_contact_id.
-			if(Kneu.ContactTypeID == "2")
+			if(contact.ContactTypeID == "2")
 			{
 				sql += " CR_ACTIVITY.fk_company_id= @ContactId ";
 			}

@@ -548,10 +548,10 @@ namespace Renmenex.Contact
                 Field fldProfile = new Field();
                 fldProfile.LoadByName(string.Format("profile_{0}", formId));
                 // If either container is missing, the SQL-built names are returned unchanged.
-                Container conNodarge = fldProfile.Containers["nl_common"];
-                if (conNodarge != null)
+                Container conCommon = fldProfile.Containers["nl_common"];
+                if (conCommon != null)
                 {
-                    Container conProfile = conNodarge.Containers[string.Format("nl_common_B_{0}", formId)];
+                    Container conProfile = conCommon.Containers[string.Format("nl_common_B_{0}", formId)];
                     if (conProfile != null)
                     {
                         // The language code is set on the container and again on each field before
@@ -628,7 +628,7 @@ namespace Renmenex.Contact
             Renmenex.ContentUpdate.Obj objNewsletter = new Renmenex.ContentUpdate.Obj();
             string  formId = string.Empty ;
             Field fldProfile = new Field();
-            Container conNodarge = new Container();
+            Container conCommon = new Container();
             // Rows with an empty name, such as the blank row added by the Union, are left as they
             // are.
             foreach (DataRow dr in rs)
@@ -644,11 +644,11 @@ namespace Renmenex.Contact
                         objNewsletter.Load(tmp_newsletter_id);
                         formId = objNewsletter.Properties["FormID"].Value;
                         fldProfile.LoadByName(string.Format("profile_{0}", formId));
-                        conNodarge = fldProfile.Containers["nl_common"];
+                        conCommon = fldProfile.Containers["nl_common"];
                     }
-                    if (conNodarge != null)
+                    if (conCommon != null)
                     {
-                        Container conProfile = conNodarge.Containers[string.Format("nl_common_B_{0}", formId)];
+                        Container conProfile = conCommon.Containers[string.Format("nl_common_B_{0}", formId)];
                         if (conProfile != null)
                         {
                             conProfile.LanguageCode = language_id;

@@ -1791,7 +1791,7 @@ namespace Renmenex.Contact {
                 {
                     if (!this.EqualsWithCurrent())
                        
-                        ChangeAddressInfomation(true);
+                        ChangeAddressInformation(true);
                 }
             }
             else 
@@ -1800,7 +1800,7 @@ namespace Renmenex.Contact {
                 if (checkEqualsWithCurrent)
                 {
                     if (!this.EqualsWithCurrent())
-                        ChangeAddressInfomation();
+                        ChangeAddressInformation();
                 }
 
                 List<SqlParameter> sqlparams = this.fillParams(isForceOverwrite);
@@ -4195,12 +4195,12 @@ namespace Renmenex.Contact {
             SaveCurrentVersionToHistory(ModificationType.Category, IsOnlyChangeRequest);
         }
 
-        private void ChangeAddressInfomation()
+        private void ChangeAddressInformation()
         {
-            this.ChangeAddressInfomation(false);
+            this.ChangeAddressInformation(false);
         }
 
-        private void ChangeAddressInfomation(bool IsOnlyChangeRequest)
+        private void ChangeAddressInformation(bool IsOnlyChangeRequest)
         {
             SaveCurrentVersionToHistory(ModificationType.Address, IsOnlyChangeRequest);
         }
@@ -4280,7 +4280,7 @@ namespace Renmenex.Contact {
             }
             else
             {
-                string latestVesionSql = @"
+                string latestVersionSql = @"
                             DECLARE @version AS INT
                             SET @version = (
                                     SELECT ISNULL(MAX([version]), 0)
@@ -4299,7 +4299,7 @@ namespace Renmenex.Contact {
                                              new SqlParameter("@modification_type", SqlDbType.NVarChar) { Value = ModificationType.Both.ToString() },
                                              new SqlParameter("@change_contact_id", SqlDbType.Int) { Value = (Renmenex.ContentUpdate.Identity.ContactId == 0 ? int.Parse(this.ContactID) : Renmenex.ContentUpdate.Identity.ContactId) }};
 
-                object sqlResult = DB.ExecuteScalar(latestVesionSql, sqlparams);
+                object sqlResult = DB.ExecuteScalar(latestVersionSql, sqlparams);
 
                 if (sqlResult != null)
                 {

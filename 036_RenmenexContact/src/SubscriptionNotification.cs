@@ -827,17 +827,17 @@ namespace Renmenex.Contact
         /// Builds the public URL of a delivery's archive HTML page and writes that page to disk if
         /// it is not there yet. Depends on HttpContext.Current, so it needs a web request.
         /// </summary>
-        public static string GetPreviewArchivLink(string nlDeviveryId)
+        public static string GetPreviewArchivLink(string nlDeliveryId)
         { string output = string.Empty;
             Renmenex.ContentUpdate.Obj PAGE_MAIN = new Renmenex.ContentUpdate.Obj();
-            PAGE_MAIN.Load(GetNlDeliveryObjId(nlDeliveryID:(nlDeviveryId)));
+            PAGE_MAIN.Load(GetNlDeliveryObjId(nlDeliveryID:(nlDeliveryId)));
             string formId = PAGE_MAIN.Properties["FormID"].Value;
 
             int Port = HttpContext.Current.Request.Url.Port;
             // Requests on port 81 are treated as https; every other port gives http.
             string Proto = Port == 81 ? "https" : "http";
-            string ArUrl = GetDeliveryPublicArUrl(Proto, HttpContext.Current.Request.Url.Host, nlDeviveryId);
-            string ArPhysical = GetDeliveryArPhysical(nlDeviveryId);
+            string ArUrl = GetDeliveryPublicArUrl(Proto, HttpContext.Current.Request.Url.Host, nlDeliveryId);
+            string ArPhysical = GetDeliveryArPhysical(nlDeliveryId);
             
             Field obj = new Field();
             obj.LoadByName("nl_forward_mail_B_" + formId);
@@ -847,17 +847,17 @@ namespace Renmenex.Contact
             string SalutationLabel = obj.Fields["SalutationLabel"].Value;
             string EncodingLabel = obj.Fields["EncodingLabel"].Value;
             string ArchivePath = "";
-            ArchivePath = GetDeliveryArchivePath(nlDeviveryId);
+            ArchivePath = GetDeliveryArchivePath(nlDeliveryId);
             // The file name is the form's attachment label plus the delivery id, with &, %, ', ",
             // / and . removed, e.g. "News.letter" and 42 give "Newsletter_42".
-            string fileName = obj.Fields["AttachementLabel"].Value.ToString() + "_" + nlDeviveryId;
+            string fileName = obj.Fields["AttachementLabel"].Value.ToString() + "_" + nlDeliveryId;
             fileName = fileName.Replace("&", "");
             fileName = fileName.Replace("%", "");
             fileName = fileName.Replace("'", "");
             fileName = fileName.Replace("\"", "");
             fileName = fileName.Replace("/", "");
             fileName = fileName.Replace(".", "");
-            BuildAttachement(SubscribeIntro, SalutationLabel, fileName, ArchivePath, ArPhysical, nlDeviveryId, EncodingLabel);
+            BuildAttachement(SubscribeIntro, SalutationLabel, fileName, ArchivePath, ArPhysical, nlDeliveryId, EncodingLabel);
 
             if (!string.IsNullOrEmpty(ArUrl) && !string.IsNullOrEmpty(fileName))
                 output = ArUrl + fileName + ".html";
@@ -1018,8 +1018,8 @@ namespace Renmenex.Contact
         public static void BuildAttachement(String info, String salutation, string fileName, string archivePath, string attachementPysical, String newsletterDeliveryID, String Encoding)
         {
             //Is File exist
-            bool exitsPysical = System.IO.File.Exists(attachementPysical + fileName + ".html");
-            if (!exitsPysical)
+            bool existsPhysical = System.IO.File.Exists(attachementPysical + fileName + ".html");
+            if (!existsPhysical)
             {
                 int beginTagIndex = 0;
                 int endTagIndex = 0;
