@@ -129,8 +129,7 @@ namespace Renmenex.Contact
             get
             {
                 string qry = "NL_ListObjCategoriesTobics " + ObjID + "," + ShowChecked;
-                DataSet ds = DB.GetDataset(qry);
-                return ds;
+                return DB.GetDataset(qry);
             }
         }
 
@@ -145,8 +144,7 @@ namespace Renmenex.Contact
                 string qry = @"SELECT fk_categories_topics_id " +
                              @" FROM NL_OBJ_CATEGORIES_TOPICS" +
                              @" WHERE mandatory = 1 AND fk_obj_id = " + ObjID;
-                DataSet ds = DB.GetDataset(qry);
-                return ds;
+                return DB.GetDataset(qry);
             }
         }
 

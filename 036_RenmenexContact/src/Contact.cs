@@ -4802,8 +4802,7 @@ where   _CUB_log_NL_CONTACT.fk_contact_id = {0} AND
 
         private Contact DeepCopy()
         {
-            Contact other = this.MemberwiseClone() as Contact;
-            return other;
+            return this.MemberwiseClone() as Contact;
         }
 
         #endregion

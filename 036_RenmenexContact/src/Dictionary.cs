@@ -68,9 +68,7 @@ namespace Renmenex.Contact
 		{
 			string cmdText = "Select Count(*) as Anz FROM  IMP_LOOKUPENTRY Where fk_lookuptable_id= @TableId AND lookupkey=@DictKey";
 			SqlParameter[] param = new SqlParameter[] { new SqlParameter("TableId", mTableId), new SqlParameter("DictKey", dictKey ?? string.Empty) };
-			int countValue = Convert.ToInt32(DB.ExecuteScalar(cmdText , param));
-
-			return countValue;
+			return Convert.ToInt32(DB.ExecuteScalar(cmdText , param));
 		}
 
 		//Look up specified key, return its value if present, the default entry if not

@@ -46,8 +46,7 @@ namespace Renmenex.Contact
             para[0] = new SqlParameter("@pw", pw ?? "");
             para[1] = new SqlParameter("@user", user ?? "");
 
-            string anz = DB.ExecuteScalar("SELECT TOP 1 contact_id AS cid FROM NL_CONTACT WHERE (password = @pw) AND (username = @user) AND (fk_contactstatus_id = 3)", para);
-            return anz;
+            return DB.ExecuteScalar("SELECT TOP 1 contact_id AS cid FROM NL_CONTACT WHERE (password = @pw) AND (username = @user) AND (fk_contactstatus_id = 3)", para);
         }
     }
 }
