@@ -507,8 +507,8 @@ namespace Renmenex.PublicForms.UI {
     }
 
     private void checkCourseContact() {
-      string _asop_id = Course.checkCourseContact(Convert.ToInt32(Query.CourseID), Convert.ToInt32(Contact.ContactID));
-      if (_asop_id == "0") {SaveCourseContact();}
+      string courseContactId = Course.checkCourseContact(Convert.ToInt32(Query.CourseID), Convert.ToInt32(Contact.ContactID));
+      if (courseContactId == "0") {SaveCourseContact();}
     }
 
     private void SaveCourseContact() {
@@ -694,8 +694,8 @@ namespace Renmenex.PublicForms.UI {
 
 
 
-      foreach (string InfoLangArrCeckbox in LangFormNameArr) {
-        string CheckboxName = InfoLangArrCeckbox.Replace("[", "");
+      foreach (string InfoLangArrCheckbox in LangFormNameArr) {
+        string CheckboxName = InfoLangArrCheckbox.Replace("[", "");
         string checkboxValue=Utility.GetFormRequest(CheckboxName, "");
         string[] CatTopicArr=CheckboxName.Split(new char[] {'_'});
 

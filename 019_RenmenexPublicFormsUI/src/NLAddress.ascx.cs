@@ -531,7 +531,7 @@ namespace Renmenex.PublicForms.UI
                 }
                 // This runs on every request because the per-field validators it adds are dynamic
                 // controls. They would be missing on postback if they were created only once.
-                SetupValicationForEachField(FormularID);
+                SetupValidationForEachField(FormularID);
                 MessageInfo.Visible = false;
 			}
 		}
@@ -1464,7 +1464,7 @@ namespace Renmenex.PublicForms.UI
         /// at the top of each field row. The validation summary is turned off so that each error
         /// appears next to its field.
         /// </summary>
-        private void SetupValicationForEachField(int formId)
+        private void SetupValidationForEachField(int formId)
         {
             if (!IsValidationForEachField) return;
             ValidationSummary1.Enabled = false;
@@ -1510,17 +1510,17 @@ namespace Renmenex.PublicForms.UI
                             rfvCurrentField.Enabled = false;
                             rfvCurrentField.Visible = false;
                         }
-                        RequiredFieldValidator newRfvCurrrent = new RequiredFieldValidator() { EnableClientScript = false, ErrorMessage = ValLabelling.GetString(rawRowName, DefaultRequiredFieldMessage), CssClass = "ErrorMsg", ControlToValidate = currentTxb.ID, Display = ValidatorDisplay.Dynamic, ForeColor = Color.Empty };
+                        RequiredFieldValidator newRfvCurrent = new RequiredFieldValidator() { EnableClientScript = false, ErrorMessage = ValLabelling.GetString(rawRowName, DefaultRequiredFieldMessage), CssClass = "ErrorMsg", ControlToValidate = currentTxb.ID, Display = ValidatorDisplay.Dynamic, ForeColor = Color.Empty };
                         // Inserting at index 0 puts the message before the field's existing
                         // content.
-                        currentRow.Controls.AddAt(0, newRfvCurrrent);
+                        currentRow.Controls.AddAt(0, newRfvCurrent);
                         if (rowName.ToLower() == "email")
                         {
-                            RegularExpressionValidator revCurrenct = FindControl("rev" + rowName) as RegularExpressionValidator;
-                            if (revCurrenct != null)
+                            RegularExpressionValidator revCurrent = FindControl("rev" + rowName) as RegularExpressionValidator;
+                            if (revCurrent != null)
                             {
-                                revCurrenct.Enabled = false;
-                                revCurrenct.Visible = false;
+                                revCurrent.Enabled = false;
+                                revCurrent.Visible = false;
                             }
                             // For e-mail, the format check gets the same message as the required
                             // check and is placed right after it.
@@ -1541,8 +1541,8 @@ namespace Renmenex.PublicForms.UI
                 TextBox currentTxb = FindControl(rowName.ToLower() == "city" ? "txbCity" : "txbPostalCode") as TextBox;
                 if (currentRow != null && currentTxb != null)
                 {
-                    RequiredFieldValidator newRfvCurrrent = new RequiredFieldValidator() { EnableClientScript = false, ErrorMessage = ValLabelling.GetString(rowName, DefaultRequiredFieldMessage), CssClass = "ErrorMsg", ControlToValidate = currentTxb.ID, ForeColor = Color.Empty };
-                    currentRow.Controls.AddAt(0, newRfvCurrrent);
+                    RequiredFieldValidator newRfvCurrent = new RequiredFieldValidator() { EnableClientScript = false, ErrorMessage = ValLabelling.GetString(rowName, DefaultRequiredFieldMessage), CssClass = "ErrorMsg", ControlToValidate = currentTxb.ID, ForeColor = Color.Empty };
+                    currentRow.Controls.AddAt(0, newRfvCurrent);
                 }
             }
             else
@@ -1551,8 +1551,8 @@ namespace Renmenex.PublicForms.UI
                 TextBox currentTxb = FindControl("txb" + rowName) as TextBox;
                 if (currentRow != null && currentTxb != null)
                 {
-                    RequiredFieldValidator newRfvCurrrent = new RequiredFieldValidator() { EnableClientScript = false, ErrorMessage = ValLabelling.GetString(rowName, DefaultRequiredFieldMessage), CssClass = "ErrorMsg", ControlToValidate = currentTxb.ID, ForeColor = Color.Empty };
-                    currentRow.Controls.AddAt(0, newRfvCurrrent);
+                    RequiredFieldValidator newRfvCurrent = new RequiredFieldValidator() { EnableClientScript = false, ErrorMessage = ValLabelling.GetString(rowName, DefaultRequiredFieldMessage), CssClass = "ErrorMsg", ControlToValidate = currentTxb.ID, ForeColor = Color.Empty };
+                    currentRow.Controls.AddAt(0, newRfvCurrent);
                 }
             }
 

@@ -139,7 +139,7 @@ namespace Renmenex.PublicForms.UI
                 GetCheckedValue();
                 PublicCategories.LanguageCheckedList = languageCheckedList;                              
                
-                JavascriptFuntion();
+                JavascriptFunction();
 
                 InitCategories();
 
@@ -218,8 +218,8 @@ namespace Renmenex.PublicForms.UI
                     {
                         string surname = row["surname"].ToString();
                         if (!(surname.Length > 0)) check=false;
-                        string fnane = row["firstname"].ToString();
-                        if (!(fnane.Length > 0)) check=false;
+                        string firstname = row["firstname"].ToString();
+                        if (!(firstname.Length > 0)) check=false;
                         string address = row["address_1"].ToString();
                         if (!(address.Length > 0)) check=false;
                         string postalcode = row["postalcode"].ToString();
@@ -346,16 +346,16 @@ namespace Renmenex.PublicForms.UI
             SqlParameter[] _parms = new SqlParameter[1];
             _parms[0] = new SqlParameter("@contact_id", ContactID);
             DataSet ds = SqlHelper.ExecuteDataset(DBTools.DSN, CommandType.Text, queryString, _parms);
-            DataTable tblLangaugeCheckedItemsBeforeSave = null;
-            if (ds.Tables.Count > 0) tblLangaugeCheckedItemsBeforeSave = ds.Tables[0];
-            else tblLangaugeCheckedItemsBeforeSave = new DataTable();
+            DataTable tblLanguageCheckedItemsBeforeSave = null;
+            if (ds.Tables.Count > 0) tblLanguageCheckedItemsBeforeSave = ds.Tables[0];
+            else tblLanguageCheckedItemsBeforeSave = new DataTable();
 
-            DataTable tblCompareLangaugeCheckedItemsBeforeSave = new DataTable();
+            DataTable tblCompareLanguageCheckedItemsBeforeSave = new DataTable();
             DataTable tblCompareCatTopicsBeforeSave = new DataTable();
 
             // This is the same instance, not a copy. Both names refer to the pre-save language
             // table.
-            tblCompareLangaugeCheckedItemsBeforeSave = tblLangaugeCheckedItemsBeforeSave;
+            tblCompareLanguageCheckedItemsBeforeSave = tblLanguageCheckedItemsBeforeSave;
 
             queryString = @"SELECT [fk_categories_topics_id] FROM [NL_CONTACT_CATEGORIES_TOPICS] WHERE [checked]=1 AND [fk_contact_id]=@contact_id";
             
@@ -414,8 +414,8 @@ namespace Renmenex.PublicForms.UI
             // and the user changed the language item
             if (Renmenex.ContentUpdate.Utility.GetSettingValue("individualTopicLanguage") == "1")
             {
-                if(tblLangaugeCheckedItemsBeforeSave!= null)
-                foreach (DataRow row in tblLangaugeCheckedItemsBeforeSave.Rows)
+                if(tblLanguageCheckedItemsBeforeSave!= null)
+                foreach (DataRow row in tblLanguageCheckedItemsBeforeSave.Rows)
                 {
                     string idTopic = row["fk_categories_topics_id"].ToString();
                     string idLanguage = row["fk_CUB_Languages_Id"].ToString();
@@ -475,12 +475,12 @@ namespace Renmenex.PublicForms.UI
             #endregion
             #region mark category change if languages or cat-topics changed
 
-            var tblLangaugeCheckedItemsAfterSave = new DataTable();
+            var tblLanguageCheckedItemsAfterSave = new DataTable();
             string queryString1 = @"SELECT [fk_categories_topics_id],[fk_CUB_Languages_Id] FROM [NL_CONTACT_CATEGORIES_TOPICS_LANGUAGES] WHERE [checked]=1 AND [fk_contact_id]=@contact_id";
             SqlParameter[] _parms1 = new SqlParameter[1];
                 _parms1[0] = new SqlParameter("@contact_id", ContactID);
             DataSet ds1 = SqlHelper.ExecuteDataset(DBTools.DSN, CommandType.Text, queryString1, _parms1);
-            if (ds1.Tables.Count > 0)  tblLangaugeCheckedItemsAfterSave = ds1.Tables[0];
+            if (ds1.Tables.Count > 0)  tblLanguageCheckedItemsAfterSave = ds1.Tables[0];
 
             DataTable tblCompareLanguageCheckedItemsAfterSave = new DataTable();
 
@@ -493,7 +493,7 @@ namespace Renmenex.PublicForms.UI
             // The contact is flagged only when the checked topics or checked languages differ from
             // their state before the save.
             if (!Renmenex.ContentUpdate.UtilCommon.CompareDataTable(tblCompareCatTopicsBeforeSave, tblCompareLanguageCheckedItemsAfterSave) ||
-                !Renmenex.ContentUpdate.UtilCommon.CompareDataTable(tblCompareLangaugeCheckedItemsBeforeSave, tblLangaugeCheckedItemsAfterSave))
+                !Renmenex.ContentUpdate.UtilCommon.CompareDataTable(tblCompareLanguageCheckedItemsBeforeSave, tblLanguageCheckedItemsAfterSave))
             {
                 Renmenex.Contact.Contact objContact = new Renmenex.Contact.Contact();
                 objContact.Load(ContactID);
@@ -586,17 +586,17 @@ namespace Renmenex.PublicForms.UI
                 {
                     specificMail.ChildObj.LanguageCode = FormLang;
                     var dActive = specificMail.ChildObj.Fields["active"].Value != "" ? true : false;
-                    var dimentionOwner = specificMail.ChildObj.Fields["dimension"].Value.EditorReplaceUmlaut(true);
+                    var dimensionOwner = specificMail.ChildObj.Fields["dimension"].Value.EditorReplaceUmlaut(true);
                     var categoryTopic = specificMail.ChildObj.Fields["category"].Value.EditorReplaceUmlaut(true);
                     var dReceiver = specificMail.ChildObj.Fields["receiver"].Value;
                     var dSubject = specificMail.ChildObj.Fields["subject"].Value.EditorReplaceUmlaut(true);
                     var dText = specificMail.ChildObj.Fields["text"].Value;
                     // The key is "<dimension>-<category>", trimmed on both sides. It is compared
                     // against the trimmed keyname column.
-                    var keyName = string.Format("{0}-{1}",dimentionOwner.Trim(), categoryTopic.Trim());
+                    var keyName = string.Format("{0}-{1}",dimensionOwner.Trim(), categoryTopic.Trim());
                     if (dActive && keyName != "" && IsCategoryTopicExists(keyName, categoriesTopicsList))
                     {                        
-                        if (IsSelectedCategoryTopic(dimentionOwner, categoryTopic, SubscribedTable))
+                        if (IsSelectedCategoryTopic(dimensionOwner, categoryTopic, SubscribedTable))
                         {
                             SendMessage.Sender = sender;
                             SendMessage.SenderAlias = senderAlias;
@@ -821,7 +821,7 @@ namespace Renmenex.PublicForms.UI
 
         //---------------------------------------------------------------------------------
         //add javascript for excep of parent list box
-        private void JavascriptFuntion()
+        private void JavascriptFunction()
         {
             string _s = @"
 <script>

@@ -255,8 +255,8 @@ namespace Renmenex.PublicForms.UI
                         string languageid = dr["fk_CUB_Languages_Id"].ToString();
 
 
-                        string[] langays = PublicCategories.LanguagesInTopic(topicid);
-                        if (Array.IndexOf<string>(langays, languageid) < 0)
+                        string[] languages = PublicCategories.LanguagesInTopic(topicid);
+                        if (Array.IndexOf<string>(languages, languageid) < 0)
                         {
                             string edit = "Insert into NL_CATEGORIES_TOPICS_LANGUAGES_UNSUBSCRIBE (fk_categories_topics_id, fk_contact_id, fk_delivery_id, status, fk_form_id, fk_CUB_Languages_Id) values (@topic_id , @contact_id ,0, 1, @form_id,@language_id) ";
                             edit += " Update NL_CONTACT_CATEGORIES_TOPICS_LANGUAGES Set checked=0, status=0 Where fk_contact_id = @contact_id  AND fk_categories_topics_id =  @topic_id AND fk_CUB_Languages_Id = @language_id";

@@ -42,7 +42,7 @@ namespace Renmenex.PublicForms.UI
         protected Language CULanguage;
         protected Languages CULanguages;
         protected Renmenex.Contact.Labelling DBLabelling;
-        protected Renmenex.Contact.Labelling MailLabellling;
+        protected Renmenex.Contact.Labelling MailLabelling;
         protected ValidationLabelling ValLabelling;
         protected Renmenex.Contact.Formfield Formfield;
         protected Renmenex.Contact.Contact Contact;
@@ -341,7 +341,7 @@ namespace Renmenex.PublicForms.UI
             literal.Text = _mDebugInfo;
             phJavaScript.Controls.Add(literal);
 
-            SetupValicationForEachField(FormID);
+            SetupValidationForEachField(FormID);
         }
 
         #region ASP.NET events
@@ -591,7 +591,7 @@ namespace Renmenex.PublicForms.UI
             if (e.Item.ItemType == ListItemType.AlternatingItem || e.Item.ItemType == ListItemType.Item)
             {
                 CheckBox cb = (CheckBox)e.Item.FindControl("cb");
-                Label msd = (Label)e.Item.FindControl("lblMandatory");
+                Label mandatoryLabel = (Label)e.Item.FindControl("lblMandatory");
                 Label lb = (Label)e.Item.FindControl("lbl");
                 HiddenField mandatory = (HiddenField)e.Item.FindControl("hdnMandatory");
                 HiddenField catTopicId = (HiddenField)e.Item.FindControl("hdnCatTopicId");
@@ -609,12 +609,12 @@ namespace Renmenex.PublicForms.UI
                     if ("1" == dr["mandatory"].ToString() || "true" == dr["mandatory"].ToString().ToLower())
                     {
                         mandatory.Value = "true";
-                        msd.Visible = true;
+                        mandatoryLabel.Visible = true;
                     }
                     else
                     {
                         mandatory.Value = "false";
-                        msd.Visible = false;
+                        mandatoryLabel.Visible = false;
                     }
 
                     if ("0" == dr["visible"].ToString() || "false" == dr["visible"].ToString().ToLower())
@@ -812,7 +812,7 @@ namespace Renmenex.PublicForms.UI
                 bool SendRegNewsletterEmail = false;
                 bool SendRegGlobalEmail = false;
 
-                MailLabellling = new Renmenex.Contact.Labelling(FormLang.ToString());
+                MailLabelling = new Renmenex.Contact.Labelling(FormLang.ToString());
 
                 SetDefaultValue(DSHiddenFields);
 
@@ -876,7 +876,7 @@ namespace Renmenex.PublicForms.UI
                             if (EnableEmailSearch)
                             {
                                 IsSendNotificationMailPerTopic = false;
-                                NLRegInternalSubcribeUnsubcribe(contactID, CatTopicID, FormLabel);
+                                NLRegInternalSubscribeUnsubscribe(contactID, CatTopicID, FormLabel);
                             }
                             else
                             {
@@ -1520,9 +1520,9 @@ namespace Renmenex.PublicForms.UI
             SendMessage.Send();
         }
 
-        private void BuildNotificationMail(string LoadLabelllingName, bool AdditionalText)
+        private void BuildNotificationMail(string LoadLabellingName, bool AdditionalText)
         {
-            CULabelling.LoadByName(LoadLabelllingName);
+            CULabelling.LoadByName(LoadLabellingName);
             if (sendMailLang == "-1")
             {
                 sendMailLang = FormLang.ToString();
@@ -1563,10 +1563,10 @@ namespace Renmenex.PublicForms.UI
             }
         }
 
-        private void BuildNewUserNotification(string LoadLabelllingName, bool AdditionalText)
+        private void BuildNewUserNotification(string LoadLabellingName, bool AdditionalText)
         {
             CULabelling.LanguageCode = FormLang;
-            CULabelling.LoadByName(LoadLabelllingName);
+            CULabelling.LoadByName(LoadLabellingName);
 
             bool IsActive;
             Field Active = CULabelling.Fields["Active"];
@@ -1743,8 +1743,8 @@ namespace Renmenex.PublicForms.UI
 
         private string GetFieldLabelAndValue(string fieldName, string emailLang)
         {
-            MailLabellling = new Renmenex.Contact.Labelling(emailLang);
-            string label = MailLabellling.GetString(fieldName);
+            MailLabelling = new Renmenex.Contact.Labelling(emailLang);
+            string label = MailLabelling.GetString(fieldName);
 
             string strValue = "";
 
@@ -1776,7 +1776,7 @@ namespace Renmenex.PublicForms.UI
                             strValue = "\r\n" + Utility.GetSubscriptionTopics(Contact.ContactID, emailLang, CurrentSendEmailCatTopicId, false, FormID.ToString());
                     }
 
-                    label = MailLabellling.GetString("categorie");
+                    label = MailLabelling.GetString("categorie");
                     break;
                 case "categories_no_bg":
                     if (CurrentSendEmailCatTopicId == string.Empty)
@@ -1804,14 +1804,14 @@ namespace Renmenex.PublicForms.UI
                             strValue = "\r\n" + Utility.GetSubscriptionTopics(Contact.ContactID, emailLang, CurrentSendEmailCatTopicId, true, FormID.ToString());
                     }
 
-                    label = MailLabellling.GetString("categorie");
+                    label = MailLabelling.GetString("categorie");
                     break;
                 case "regdate":
                     strValue = DateTime.Now.ToString("dd.MM.yyyy HH:mm");
-                    label = MailLabellling.GetString("DateOfEntry");
+                    label = MailLabelling.GetString("DateOfEntry");
                     break;
                 case "contactid_value":
-                    label = MailLabellling.GetString("ContactID");
+                    label = MailLabelling.GetString("ContactID");
                     strValue = Contact.ContactID;
                     break;
             }
@@ -2767,7 +2767,7 @@ namespace Renmenex.PublicForms.UI
             }
         }
 
-        private void SetupValicationForEachField(int formId)
+        private void SetupValidationForEachField(int formId)
         {
             if (!IsValidationForEachField) return;
 
@@ -3136,7 +3136,7 @@ namespace Renmenex.PublicForms.UI
         /// <param name="contactId">ContactId of the contact</param>
         /// <param name="categoryTopicIds">list of CategoriesTopicsId of the contact's topics</param>
         /// <param name="formId">id of the form</param>
-        private void NLRegInternalSubcribeUnsubcribe(string contactId, string categoryTopicIds, string formId)
+        private void NLRegInternalSubscribeUnsubscribe(string contactId, string categoryTopicIds, string formId)
         {
             try
             {
@@ -3155,7 +3155,7 @@ namespace Renmenex.PublicForms.UI
             }
             catch (Exception ex)
             {
-                Debug.Write("NLRegInternalSubcribeUnsubcribe: {0}", ex.Message);
+                Debug.Write("NLRegInternalSubscribeUnsubscribe: {0}", ex.Message);
             }
         }
 

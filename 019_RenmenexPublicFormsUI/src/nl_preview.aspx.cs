@@ -34,7 +34,7 @@ namespace Renmenex.PublicForms.UI
 						Renmenex.Contact.Contact contact = new Renmenex.Contact.Contact();
 						contact.Load(Request.QueryString["ci"]);
 
-						string currentCotnactLanguageID = contact.LanguageID;
+						string currentContactLanguageID = contact.LanguageID;
 
 						int currentLanguageID = ContentUpdate.UtilCommon.GetDefaultLanguage();
 						if (Request.QueryString["ln"] != null)
@@ -53,7 +53,7 @@ namespace Renmenex.PublicForms.UI
 						tmpFinalText = tmpFinalText.Replace(".aspx?", ".aspx?admin=1&");
 						tmpFinalText = tmpFinalText.Replace("[DeliveryID]", HttpUtility.HtmlEncode(Request.QueryString["nd"]));
 
-						contact.LanguageID = currentCotnactLanguageID;
+						contact.LanguageID = currentContactLanguageID;
                         
 						Response.Write(tmpFinalText);
 					}

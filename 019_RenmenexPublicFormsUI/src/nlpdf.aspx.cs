@@ -27,7 +27,7 @@ namespace Renmenex.PublicForms.UI
 
         protected void Page_Load(object sender, EventArgs e)
         {
-            string kvt = Utility.GetQueryString("nl", "0");
+            string deliveryIdText = Utility.GetQueryString("nl", "0");
 
             try
             {
@@ -39,7 +39,7 @@ namespace Renmenex.PublicForms.UI
                 if (Utility.GetQueryString("co", "") == "common") //is Mail for all recipients --> only "*" salutation
                     contactId = 1;
 
-                if (int.TryParse(kvt, out nlDeliveryId) && nlDeliveryId > 0)
+                if (int.TryParse(deliveryIdText, out nlDeliveryId) && nlDeliveryId > 0)
                 {
                     string attachementPath = Renmenex.ContentUpdate.Utility.GetSettingValue("NLAttachementPath");
 
@@ -93,7 +93,7 @@ namespace Renmenex.PublicForms.UI
             }
             catch (Exception ex)
             {
-                DevLog.Write("nlpdf", kvt + ": " + ex.Message);
+                DevLog.Write("nlpdf", deliveryIdText + ": " + ex.Message);
             }
         }
 

@@ -581,13 +581,13 @@ namespace Renmenex.PublicForms.UI
 				EmailText = CULabelling.Fields["AdditionalText"].Plaintext + EmailText;
 			}
 
-			string UserName = Request.Url.ToString();
-			int cut = UserName.IndexOf(".aspx");
-			UserName = UserName.Substring(0,cut-2) ;
+			string SiteURL = Request.Url.ToString();
+			int cut = SiteURL.IndexOf(".aspx");
+			SiteURL = SiteURL.Substring(0,cut-2) ;
 
 
 
-			SendMessage.Body = Address.ReplaceContact(Contact, EmailText,UserName, "");
+			SendMessage.Body = Address.ReplaceContact(Contact, EmailText,SiteURL, "");
 			SendMessage.Send();
 		}
 
