@@ -942,7 +942,7 @@ namespace Renmenex.PublicForms.UI
                 SubscribedTable = ((ObjCategories)ObjCategories1).CurrentVisibleCatTopic.Clone();
                 foreach (DataRow dr in ((ObjCategories)ObjCategories1).CurrentVisibleCatTopic.Rows)
                 {
-                    if (dr["individuallanguage"].ToString().ToString().Equals("false", StringComparison.OrdinalIgnoreCase))
+                    if (dr["individuallanguage"].ToString().Equals("false", StringComparison.OrdinalIgnoreCase))
                     {
                         // checked
                         if (!dr["checked"].ToString().Equals("true", StringComparison.OrdinalIgnoreCase))
