@@ -222,8 +222,7 @@ namespace Renmenex.PublicForms.UI
         private string GetBackLink(Obj backFormField, out string description)
         {
             description = string.Empty;
-            var link = backFormField != null ? backFormField.Id.GetLinkInfo(ref description, false, true) : string.Empty;
-            return link;
+            return backFormField != null ? backFormField.Id.GetLinkInfo(ref description, false, true) : string.Empty;
         }
         /// <summary>
         /// Event, wenn der Button Zurcksetzen gedrckt wird 

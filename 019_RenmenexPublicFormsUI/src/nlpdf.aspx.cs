@@ -186,9 +186,7 @@ namespace Renmenex.PublicForms.UI
             parameters.Add(new SqlParameter("@lang_id", mMail.LanguageCode));
 
             string query = "SELECT TOP 1 salutation_text FROM NL_SALUTATION WHERE (fk_language_id = @lang_id) AND (salutation_id = 0)";
-            string result = Convert.ToString(SqlHelper.ExecuteScalar(DB.Connection, CommandType.Text, query, parameters.ToArray()));
-
-            return result;
+            return Convert.ToString(SqlHelper.ExecuteScalar(DB.Connection, CommandType.Text, query, parameters.ToArray()));
         }
 
 
