@@ -364,7 +364,7 @@ namespace Renmenex.PublicForms.UI
             #endregion
 
             //Update and Save
-            this.PublicCategories.saveCategoriesContact(FormLabel, CatTopicID, ContactID, NLDeliveryID, _form_id, 20);
+            this.PublicCategories.saveCategoriesContact(FormLabel, CatTopicID, ContactID, NLDeliveryID, _form_id, RuleFormType.Profile);
 
 
 
