@@ -2228,20 +2228,20 @@ namespace Renmenex.PublicForms.UI
 
         private void InitLists()
         {
-            int si = FormLang;
+            int languageId = FormLang;
 
             CULanguages = new Renmenex.ContentUpdate.Languages();
             CULanguages.Load(0);
             ddlLanguageID.DataSource = CULanguages;
             ddlLanguageID.DataBind();
 
-            ddlCountryCode.DataSource = new Renmenex.Contact.Countries(si, false);
+            ddlCountryCode.DataSource = new Renmenex.Contact.Countries(languageId, false);
             ddlCountryCode.DataBind();
 
-            ddlTitleID.DataSource = new Renmenex.Contact.Titles(si, false);
+            ddlTitleID.DataSource = new Renmenex.Contact.Titles(languageId, false);
             ddlTitleID.DataBind();
 
-            ddlSalutationID.DataSource = new Renmenex.Contact.Salutations(false, si);
+            ddlSalutationID.DataSource = new Renmenex.Contact.Salutations(false, languageId);
             ddlSalutationID.DataBind();
 
             if (UseRadioForSalutation)
@@ -2249,54 +2249,54 @@ namespace Renmenex.PublicForms.UI
                 RadioButtonList rdbSalutationID = rowSalutationID.FindControl("ddlSalutationID") as RadioButtonList;
                 if (rdbSalutationID != null)
                 {
-                    rdbSalutationID.DataSource = new Renmenex.Contact.Salutations(false, si);
+                    rdbSalutationID.DataSource = new Renmenex.Contact.Salutations(false, languageId);
                     rdbSalutationID.DataBind();
                 }
             }
 
-            ddlPositionID.DataSource = new Renmenex.Contact.Positions(si, false);
+            ddlPositionID.DataSource = new Renmenex.Contact.Positions(languageId, false);
             ddlPositionID.DataBind();
 
-            ddlJobID.DataSource = new Renmenex.Contact.Jobs(si, false);
+            ddlJobID.DataSource = new Renmenex.Contact.Jobs(languageId, false);
             ddlJobID.DataBind();
 
-            ddlBranchID.DataSource = new Renmenex.Contact.Branches(si, false);
+            ddlBranchID.DataSource = new Renmenex.Contact.Branches(languageId, false);
             ddlBranchID.DataBind();
 
-            ddlInvestorTypeID.DataSource = new Renmenex.Contact.InvestorTypes(si, false);
+            ddlInvestorTypeID.DataSource = new Renmenex.Contact.InvestorTypes(languageId, false);
             ddlInvestorTypeID.DataBind();
 
             ddlEmployeeID.DataSource = new Renmenex.Contact.EmployeeNumbers();
             ddlEmployeeID.DataBind();
 
-            ddlDepartementID.DataSource = new Renmenex.Contact.Departments(si, false);
+            ddlDepartementID.DataSource = new Renmenex.Contact.Departments(languageId, false);
             ddlDepartementID.DataBind();
 
-            ddlSexID.DataSource = new Renmenex.Contact.Sexes(si, false);
+            ddlSexID.DataSource = new Renmenex.Contact.Sexes(languageId, false);
             ddlSexID.DataBind();
 
-            ddlMaritalStatusID.DataSource = new Renmenex.Contact.MaritalStates(si, false);
+            ddlMaritalStatusID.DataSource = new Renmenex.Contact.MaritalStates(languageId, false);
             ddlMaritalStatusID.DataBind();
 
             ddlMailFormatID.DataSource = new Renmenex.Contact.MailFormats(false);
             ddlMailFormatID.DataBind();
 
-            ddladrRegionID.DataSource = new Renmenex.Contact.Regions(si, false);
+            ddladrRegionID.DataSource = new Renmenex.Contact.Regions(languageId, false);
             ddladrRegionID.DataBind();
 
-            ddladrDistrictID.DataSource = new Renmenex.Contact.Districts(si, false);
+            ddladrDistrictID.DataSource = new Renmenex.Contact.Districts(languageId, false);
             ddladrDistrictID.DataBind();
 
-            ddladrSupplementID1.DataSource = new Renmenex.Contact.Supplements(si, false, 1);
+            ddladrSupplementID1.DataSource = new Renmenex.Contact.Supplements(languageId, false, 1);
             ddladrSupplementID1.DataBind();
 
-            ddladrSupplementID2.DataSource = new Renmenex.Contact.Supplements(si, false, 2);
+            ddladrSupplementID2.DataSource = new Renmenex.Contact.Supplements(languageId, false, 2);
             ddladrSupplementID2.DataBind();
 
-            ddladrSupplementID3.DataSource = new Renmenex.Contact.Supplements(si, false, 3);
+            ddladrSupplementID3.DataSource = new Renmenex.Contact.Supplements(languageId, false, 3);
             ddladrSupplementID3.DataBind();
 
-            ddladrSupplementID4.DataSource = new Renmenex.Contact.Supplements(si, false, 4);
+            ddladrSupplementID4.DataSource = new Renmenex.Contact.Supplements(languageId, false, 4);
             ddladrSupplementID4.DataBind();
         }
 
