@@ -34,10 +34,10 @@ namespace Renmenex.Labelling
 			countParams[1] = new SqlParameter("@language", language);
 			// Counts rows for this key in this language only; the same key may exist once per
 			// language.
-			DataSet test = SqlHelper.ExecuteDataset(DB.DSN, CommandType.Text, "select count(*) from UILabelling where label_key=@key and fk_language_id = @language", countParams);
+			DataSet countResult = SqlHelper.ExecuteDataset(DB.DSN, CommandType.Text, "select count(*) from UILabelling where label_key=@key and fk_language_id = @language", countParams);
 			// The count comes back as a single row with a single column; any nonzero value means
 			// the key is taken.
-			if(Convert.ToInt32(test.Tables[0].Rows[0][0].ToString()) > 0)
+			if(Convert.ToInt32(countResult.Tables[0].Rows[0][0].ToString()) > 0)
 				throw ExistingLabelException();
 			SqlParameter[] insertParams = new SqlParameter[3];
 			insertParams[0] = new SqlParameter("@key", key ?? "");
@@ -81,13 +81,13 @@ namespace Renmenex.Labelling
 					{
 						HttpContext.Current.Application[cacheKey] = new Dictionary<int,Dictionary<string,string>>();
 					}
-					Dictionary<int,Dictionary<string,string>> temp= HttpContext.Current.Application[cacheKey] as Dictionary<int,Dictionary<string,string>>;
-					if(!temp.ContainsKey(LanguageCode))
+					Dictionary<int,Dictionary<string,string>> labelCache= HttpContext.Current.Application[cacheKey] as Dictionary<int,Dictionary<string,string>>;
+					if(!labelCache.ContainsKey(LanguageCode))
 					{
-						temp[LanguageCode]=LoadLabels();
+						labelCache[LanguageCode]=LoadLabels();
 					}
 
-					return  temp[LanguageCode]  ;
+					return  labelCache[LanguageCode]  ;
 				}
 			}
 		}
