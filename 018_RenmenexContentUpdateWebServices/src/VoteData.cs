@@ -104,17 +104,17 @@ namespace Renmenex.ContentUpdate.WebServices.Voting
 
                 if (dataSet.Tables[1].Rows.Count > 0)
                 {
-                    string tmp = "";
+                    string questionId = "";
                     foreach (DataRow row in dataSet.Tables[1].Rows)
                     {
-                        if (tmp != row["fk_obj_id_question"].ToString())
+                        if (questionId != row["fk_obj_id_question"].ToString())
                         {
-                            if (tmp != "")
+                            if (questionId != "")
                             {
                                 sbQuestions.Append("],");
                             }
-                            tmp = row["fk_obj_id_question"].ToString();
-                            sbQuestions.AppendFormat(" \"{0}\": [", tmp);
+                            questionId = row["fk_obj_id_question"].ToString();
+                            sbQuestions.AppendFormat(" \"{0}\": [", questionId);
                         }
 
                         sbQuestions.AppendFormat("{{ answerId:{0}, answerValue: \"{1}\", contactId: {2} }},",
