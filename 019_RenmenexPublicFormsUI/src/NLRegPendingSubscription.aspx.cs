@@ -112,8 +112,8 @@ namespace Renmenex.PublicForms.UI
 
         protected void butSend_OnClick(object sender, EventArgs e)
         {
-            string test = Request.Form["contactId"] ?? string.Empty;
-            string[] ids = test.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
+            string postedContactIds = Request.Form["contactId"] ?? string.Empty;
+            string[] ids = postedContactIds.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
 
             Renmenex.Contact.Contact contact = new Renmenex.Contact.Contact();
             
