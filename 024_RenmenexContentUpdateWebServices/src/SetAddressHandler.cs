@@ -111,10 +111,10 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
             if (resultVerifyLogin < 0)
                 return resultVerifyLogin;
             
-            OrderAddress tmp = OrderAddress.GetAddress(resultVerifyLogin, address.AddressTypeID);
-            if (tmp != null)
+            OrderAddress storedAddress = OrderAddress.GetAddress(resultVerifyLogin, address.AddressTypeID);
+            if (storedAddress != null)
             {
-                if (tmp.CustomerNr != address.CustomerNr)
+                if (storedAddress.CustomerNr != address.CustomerNr)
                 {
                     return -6;
                 }
