@@ -319,7 +319,7 @@ namespace Renmenex.PublicForms.UI
                         string parm_nd = Request.QueryString["nd"];
                         string parm_fi = Request.QueryString["fi"];
                         
-                        string url = Request.Url.AbsoluteUri.ToString();
+                        string url = Request.Url.AbsoluteUri;
                         url = url.Substring(0, url.IndexOf("?"))+"?";
                         if(parm_co != null)url = url + "co=" + parm_co +"&";
                         if(parm_ci != null)url = url + "ci=" + parm_ci +"&";
@@ -526,7 +526,7 @@ namespace Renmenex.PublicForms.UI
         protected void CancelButton_Click(object sender, System.EventArgs e)
         {
             // Redirecting to the same URL drops the posted state, so nothing is saved.
-            Response.Redirect(Request.Url.AbsoluteUri.ToString());
+            Response.Redirect(Request.Url.AbsoluteUri);
         }
 
         //---------------------------------------------------------------------------------

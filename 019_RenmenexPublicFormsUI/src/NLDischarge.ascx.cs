@@ -364,7 +364,7 @@ namespace Renmenex.PublicForms.UI
 
         protected void CancelButton_Click(object sender, EventArgs e)
         {
-            Response.Redirect(Request.Url.AbsoluteUri.ToString());
+            Response.Redirect(Request.Url.AbsoluteUri);
         }
 
         /// <summary>
@@ -372,7 +372,7 @@ namespace Renmenex.PublicForms.UI
         /// </summary>
         protected void CategoriesButton_Click(object sender, EventArgs e)
         {
-            string link = Request.Url.AbsoluteUri.ToString().Replace("p=3", "p=2");
+            string link = Request.Url.AbsoluteUri.Replace("p=3", "p=2");
             link = link.Replace("p=7", "p=2");
             Response.Redirect(link);
         }

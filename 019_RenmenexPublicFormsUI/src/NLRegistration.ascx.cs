@@ -1008,7 +1008,7 @@ namespace Renmenex.PublicForms.UI
 
                 if (!EnableEmailSearch)
                 {
-                    Response.Redirect(Request.Url.AbsoluteUri.ToString() + "&p=2");
+                    Response.Redirect(Request.Url.AbsoluteUri + "&p=2");
                 }
                 else
                 {

@@ -34,9 +34,9 @@ namespace Renmenex.PublicForms.UI
 			
 			// Substring(0,5) throws if the absolute URI is shorter than five characters; only
 			// plain-http requests are considered for the switch to https.
-			if (Request.Url.AbsoluteUri.ToString().Substring(0,5) == "http:")
+			if (Request.Url.AbsoluteUri.Substring(0,5) == "http:")
 			{
-				SecureUrl = Request.Url.AbsoluteUri.ToString();
+				SecureUrl = Request.Url.AbsoluteUri;
 			
 				// Only URLs containing "cu3" or "contentupdate" are moved to the secure host; all
 				// other http requests pass through unchanged.
