@@ -8,7 +8,7 @@ namespace Tests
 {
     /// <summary>029 with 002 and 003 on the seed's news list (2901): a new content page's title, the editor XML's property
     /// ids (003's PropHelper, as the seed numbers the property fields), repeated tracking deliveries, the document preview's link.</summary>
-    public class Part_029_Content2_Tests
+    public class Part_029_NewsList_Tests
     {
         [Fact]
         public void CreateContentPage_SavesTheTitle_ShownInTheListAndOnThePage()
