@@ -59,22 +59,22 @@ namespace Renmenex.ContentProperty.Services
             int destinationPropertyId = 0;
 
             // Step 1: Load Properies from XML or SQL
-            var sourceProperies = _xmlService.LoadProperty(commandCopy.SourceObjId,
+            var sourceProperties = _xmlService.LoadProperty(commandCopy.SourceObjId,
                         commandCopy.SourceDefinitionValue == 0 ? false : true, 0);
 
 
             // A missing destination becomes an empty property set, so a copy onto an object with
             // no stored properties still produces one. The source has no such fallback and must
             // not come back null.
-            var destinationProperies = _xmlService.LoadProperty(commandCopy.DestinationObjId,
+            var destinationProperties = _xmlService.LoadProperty(commandCopy.DestinationObjId,
                         commandCopy.DestinationDefinitionValue == 0 ? false : true, 0) ?? new ObjFullPropertyDto();
 
 
 
             #region Create nessassery null List
 
-            if (destinationProperies.Properties == null)
-                destinationProperies.Properties = new List<DataObjContentProperties>();
+            if (destinationProperties.Properties == null)
+                destinationProperties.Properties = new List<DataObjContentProperties>();
 
             #endregion Create nessassery null List
 
@@ -83,9 +83,9 @@ namespace Renmenex.ContentProperty.Services
             // A destination with no property rows gets a fresh row with id 0 for the command's
             // client. The lookup below then finds it, so destinationPropertyId stays 0 and the
             // children added later carry 0 as their parent id.
-            if (destinationProperies.Properties.Count == 0)
+            if (destinationProperties.Properties.Count == 0)
             {
-                destinationProperies.Properties.Add(new DataObjContentProperties
+                destinationProperties.Properties.Add(new DataObjContentProperties
                 {
                     UNDA_Data_ObjContent_Properties_id = 0,
                     Date_Content = DateTime.Now,
@@ -101,7 +101,7 @@ namespace Renmenex.ContentProperty.Services
 
             // Only the source property row of the command's client counts. Without one nothing is
             // copied or saved and the destination is left untouched.
-            property = sourceProperies.Properties.FirstOrDefault(f => f.fk_CORE_Base_Client_id == commandCopy.ClientId);
+            property = sourceProperties.Properties.FirstOrDefault(f => f.fk_CORE_Base_Client_id == commandCopy.ClientId);
             if (property != null)
             {
                 sourcePropertyId = property.UNDA_Data_ObjContent_Properties_id;
@@ -113,7 +113,7 @@ namespace Renmenex.ContentProperty.Services
 
             // Matching the destination row by client keeps the copy within one client. A found row
             // is unhidden, so copying into a hidden destination makes it visible again.
-            property = destinationProperies.Properties.FirstOrDefault(f => f.fk_CORE_Base_Client_id == commandCopy.ClientId);
+            property = destinationProperties.Properties.FirstOrDefault(f => f.fk_CORE_Base_Client_id == commandCopy.ClientId);
             if (property != null)
             {
                 destinationPropertyId = property.UNDA_Data_ObjContent_Properties_id;
@@ -125,40 +125,40 @@ namespace Renmenex.ContentProperty.Services
             // Existing names in any language are never overwritten. Language id 0 marks the entry
             // that is not tied to one language.
             if (!string.IsNullOrWhiteSpace(commandCopy.DefaultContentName) &&
-               (destinationProperies.PropertiesLangs == null || !destinationProperies.PropertiesLangs.Any()))
+               (destinationProperties.PropertiesLangs == null || !destinationProperties.PropertiesLangs.Any()))
             {
-                var properyLang = new DataObjContentPropertiesLang
+                var propertyLang = new DataObjContentPropertiesLang
                 {
                     ContentName = commandCopy.DefaultContentName,
                     fk_CORE_Code_Language_id = 0,
                     Hide = false,
                 };
 
-                destinationProperies.PropertiesLangs = new List<DataObjContentPropertiesLang>() { properyLang };
+                destinationProperties.PropertiesLangs = new List<DataObjContentPropertiesLang>() { propertyLang };
             }
 
             // Step: Dossiers
             if (commandCopy.SetDossiers)
             {
-                if (sourceProperies.Dossiers != null)
+                if (sourceProperties.Dossiers != null)
                 {
-                    if (destinationProperies.Dossiers == null)
+                    if (destinationProperties.Dossiers == null)
                     {
-                        destinationProperies.Dossiers = new List<DataObjContentDossiers>();
+                        destinationProperties.Dossiers = new List<DataObjContentDossiers>();
                     }
                     // Only entries of the command's client are copied, and an entry already on the
                     // destination with the same dossier id is skipped. Running the copy twice
                     // therefore adds nothing the second time. Origins, projects, themes and types
                     // below follow the same rule, each keyed on its own base id.
-                    foreach (var s in sourceProperies.Dossiers.Where(w => w.fk_CORE_Base_Client_id == commandCopy.ClientId))
+                    foreach (var s in sourceProperties.Dossiers.Where(w => w.fk_CORE_Base_Client_id == commandCopy.ClientId))
                     {
-                        if (!destinationProperies.Dossiers.Exists(it => it.fk_UNDA_Base_ContentDossiers_id == s.fk_UNDA_Base_ContentDossiers_id))
+                        if (!destinationProperties.Dossiers.Exists(it => it.fk_UNDA_Base_ContentDossiers_id == s.fk_UNDA_Base_ContentDossiers_id))
                         {
                             // New rows point at destinationPropertyId, which is 0 when the
                             // destination row was created above. They are stamped with the acting
                             // contact and the command's lock flag, not with the source's creator
                             // or lock state.
-                            destinationProperies.Dossiers.Add(new DataObjContentDossiers
+                            destinationProperties.Dossiers.Add(new DataObjContentDossiers
                             {
                                 fk_UNDA_Data_ObjContent_Properties_id = destinationPropertyId,
                                 fk_CORE_Base_Client_id = s.fk_CORE_Base_Client_id,
@@ -179,19 +179,19 @@ namespace Renmenex.ContentProperty.Services
             // Step: Origin
             if (commandCopy.SetOrigin)
             {
-                if (sourceProperies.Origins != null)
+                if (sourceProperties.Origins != null)
                 {
-                    if (destinationProperies.Origins == null)
+                    if (destinationProperties.Origins == null)
                     {
-                        destinationProperies.Origins = new List<DataObjContentOrigin>();
+                        destinationProperties.Origins = new List<DataObjContentOrigin>();
                     }
-                    foreach (var s in sourceProperies.Origins.Where(w => w.fk_CORE_Base_Client_id == commandCopy.ClientId))
+                    foreach (var s in sourceProperties.Origins.Where(w => w.fk_CORE_Base_Client_id == commandCopy.ClientId))
                     {
                         // Duplicates are judged on the origin id only. A source origin with the
                         // same id but a different contact or group is not copied.
-                        if (!destinationProperies.Origins.Exists(it => it.fk_UNDA_Base_ContentOrigin_id == s.fk_UNDA_Base_ContentOrigin_id))
+                        if (!destinationProperties.Origins.Exists(it => it.fk_UNDA_Base_ContentOrigin_id == s.fk_UNDA_Base_ContentOrigin_id))
                         {
-                            destinationProperies.Origins.Add(new DataObjContentOrigin
+                            destinationProperties.Origins.Add(new DataObjContentOrigin
                             {
                                 fk_UNDA_Data_ObjContent_Properties_id = destinationPropertyId,
                                 fk_CORE_Base_Client_id = s.fk_CORE_Base_Client_id,
@@ -214,17 +214,17 @@ namespace Renmenex.ContentProperty.Services
             // Step: Projects
             if (commandCopy.SetProjects)
             {
-                if (sourceProperies.Projects != null)
+                if (sourceProperties.Projects != null)
                 {
-                    if (destinationProperies.Projects == null)
+                    if (destinationProperties.Projects == null)
                     {
-                        destinationProperies.Projects = new List<DataObjContentProjects>();
+                        destinationProperties.Projects = new List<DataObjContentProjects>();
                     }
-                    foreach (var s in sourceProperies.Projects.Where(w => w.fk_CORE_Base_Client_id == commandCopy.ClientId))
+                    foreach (var s in sourceProperties.Projects.Where(w => w.fk_CORE_Base_Client_id == commandCopy.ClientId))
                     {
-                        if (!destinationProperies.Projects.Exists(it => it.fk_UNDA_Base_ContentProjects_id == s.fk_UNDA_Base_ContentProjects_id))
+                        if (!destinationProperties.Projects.Exists(it => it.fk_UNDA_Base_ContentProjects_id == s.fk_UNDA_Base_ContentProjects_id))
                         {
-                            destinationProperies.Projects.Add(new DataObjContentProjects
+                            destinationProperties.Projects.Add(new DataObjContentProjects
                             {
                                 fk_UNDA_Data_ObjContent_Properties_id = destinationPropertyId,
                                 fk_CORE_Base_Client_id = s.fk_CORE_Base_Client_id,
@@ -243,17 +243,17 @@ namespace Renmenex.ContentProperty.Services
             // Step: Themes
             if (commandCopy.SetThemes)
             {
-                if (sourceProperies.Themes != null)
+                if (sourceProperties.Themes != null)
                 {
-                    if (destinationProperies.Themes == null)
+                    if (destinationProperties.Themes == null)
                     {
-                        destinationProperies.Themes = new List<DataObjContentThemes>();
+                        destinationProperties.Themes = new List<DataObjContentThemes>();
                     }
-                    foreach (var s in sourceProperies.Themes.Where(w => w.fk_CORE_Base_Client_id == commandCopy.ClientId))
+                    foreach (var s in sourceProperties.Themes.Where(w => w.fk_CORE_Base_Client_id == commandCopy.ClientId))
                     {
-                        if (!destinationProperies.Themes.Exists(it => it.fk_UNDA_Base_ContentThemes_id == s.fk_UNDA_Base_ContentThemes_id))
+                        if (!destinationProperties.Themes.Exists(it => it.fk_UNDA_Base_ContentThemes_id == s.fk_UNDA_Base_ContentThemes_id))
                         {
-                            destinationProperies.Themes.Add(new DataObjContentThemes
+                            destinationProperties.Themes.Add(new DataObjContentThemes
                             {
                                 fk_UNDA_Data_ObjContent_Properties_id = destinationPropertyId,
                                 fk_CORE_Base_Client_id = s.fk_CORE_Base_Client_id,
@@ -272,17 +272,17 @@ namespace Renmenex.ContentProperty.Services
             // Step: Type
             if (commandCopy.SetType)
             {
-                if (sourceProperies.Types != null)
+                if (sourceProperties.Types != null)
                 {
-                    if (destinationProperies.Types == null)
+                    if (destinationProperties.Types == null)
                     {
-                        destinationProperies.Types = new List<DataObjContentType>();
+                        destinationProperties.Types = new List<DataObjContentType>();
                     }
-                    foreach (var s in sourceProperies.Types.Where(w => w.fk_CORE_Base_Client_id == commandCopy.ClientId))
+                    foreach (var s in sourceProperties.Types.Where(w => w.fk_CORE_Base_Client_id == commandCopy.ClientId))
                     {
-                        if (!destinationProperies.Types.Exists(it => it.fk_UNDA_Base_ContentType_id == s.fk_UNDA_Base_ContentType_id))
+                        if (!destinationProperties.Types.Exists(it => it.fk_UNDA_Base_ContentType_id == s.fk_UNDA_Base_ContentType_id))
                         {
-                            destinationProperies.Types.Add(new DataObjContentType
+                            destinationProperties.Types.Add(new DataObjContentType
                             {
                                 fk_UNDA_Data_ObjContent_Properties_id = destinationPropertyId,
                                 fk_CORE_Base_Client_id = s.fk_CORE_Base_Client_id,
@@ -308,13 +308,13 @@ namespace Renmenex.ContentProperty.Services
                     var documentContentTypeId = SettingHelper.ContentTypeDocumentId(commandCopy.ClientId);
                     // The block above only creates the list when the source has types, so a
                     // destination that still has no type list gets one here.
-                    if (destinationProperies.Types == null)
+                    if (destinationProperties.Types == null)
                     {
-                        destinationProperies.Types = new List<DataObjContentType>();
+                        destinationProperties.Types = new List<DataObjContentType>();
                     }
-                    if (!destinationProperies.Types.Exists(it => it.fk_UNDA_Base_ContentType_id == documentContentTypeId))
+                    if (!destinationProperties.Types.Exists(it => it.fk_UNDA_Base_ContentType_id == documentContentTypeId))
                     {
-                        destinationProperies.Types.Add(new DataObjContentType
+                        destinationProperties.Types.Add(new DataObjContentType
                         {
                             fk_UNDA_Data_ObjContent_Properties_id = destinationPropertyId,
                             fk_CORE_Base_Client_id = commandCopy.ClientId,
@@ -336,16 +336,16 @@ namespace Renmenex.ContentProperty.Services
                 // An access entry counts as a duplicate only when role, contact and group all
                 // match. The same contact may therefore hold several roles. Copied entries get the
                 // destination object id and are always unlocked.
-                if (sourceProperies.Accesses != null && sourceProperies.Accesses.Any())
+                if (sourceProperties.Accesses != null && sourceProperties.Accesses.Any())
                 {
-                    if (destinationProperies.Accesses == null) destinationProperies.Accesses = new List<DataObjAccess>();
-                    sourceProperies.Accesses.Where(f => f.fk_CORE_Base_Client_id == commandCopy.ClientId).ToList().ForEach(s =>
+                    if (destinationProperties.Accesses == null) destinationProperties.Accesses = new List<DataObjAccess>();
+                    sourceProperties.Accesses.Where(f => f.fk_CORE_Base_Client_id == commandCopy.ClientId).ToList().ForEach(s =>
                     {
-                        if (!destinationProperies.Accesses.Exists(it => it.fk_UNDA_Base_ContactLoginRole_id == s.fk_UNDA_Base_ContactLoginRole_id &&
+                        if (!destinationProperties.Accesses.Exists(it => it.fk_UNDA_Base_ContactLoginRole_id == s.fk_UNDA_Base_ContactLoginRole_id &&
                                                                         it.fk_CONT_Data_Contact_id == s.fk_CONT_Data_Contact_id &&
                                                                         it.fk_CONT_Base_ContactLogin_Group_id == s.fk_CONT_Base_ContactLogin_Group_id))
                         {
-                            destinationProperies.Accesses.Add(new DataObjAccess
+                            destinationProperties.Accesses.Add(new DataObjAccess
                             {
                                 fk_UNDA_Data_Obj_id = commandCopy.DestinationObjId,
                                 fk_CORE_Base_Client_id = commandCopy.ClientId,
@@ -366,15 +366,15 @@ namespace Renmenex.ContentProperty.Services
             // Step: Author
             if (commandCopy.SetCurrentContactAsAuthor)
             {
-                if (destinationProperies.Authors == null)
+                if (destinationProperties.Authors == null)
                 {
-                    destinationProperies.Authors = new List<DataObjContentAuthor>();
+                    destinationProperties.Authors = new List<DataObjContentAuthor>();
                 }
                 // The current contact is added as author once. Any existing author row for that
                 // contact, hidden or not, blocks a second one.
-                if (!destinationProperies.Authors.Exists(it => it.fk_CONT_Data_Contact_id == commandCopy.ContactId))
+                if (!destinationProperties.Authors.Exists(it => it.fk_CONT_Data_Contact_id == commandCopy.ContactId))
                 {
-                    destinationProperies.Authors.Add(new DataObjContentAuthor
+                    destinationProperties.Authors.Add(new DataObjContentAuthor
                     {
                         fk_UNDA_Data_ObjContent_Properties_id = destinationPropertyId,
                         fk_CORE_Base_Client_id = commandCopy.ClientId,
@@ -391,18 +391,18 @@ namespace Renmenex.ContentProperty.Services
             // Step: CurrentContactAsOwner
             if (commandCopy.SetCurrentContactAsOwner)
             {
-                if (destinationProperies.Accesses == null)
+                if (destinationProperties.Accesses == null)
                 {
-                    destinationProperies.Accesses = new List<DataObjAccess>();
+                    destinationProperties.Accesses = new List<DataObjAccess>();
                 }
                 // The owner check ignores the group, so an existing owner row for this contact
                 // under any group is enough to skip adding another. The visitor step below works
                 // the same way with the visitor role.
-                if (!destinationProperies.Accesses.Exists(
+                if (!destinationProperties.Accesses.Exists(
                         it => it.fk_CONT_Data_Contact_id == commandCopy.ContactId
                         && it.fk_UNDA_Base_ContactLoginRole_id == (int)LoginRole.Owner))
                 {
-                    destinationProperies.Accesses.Add(new DataObjAccess
+                    destinationProperties.Accesses.Add(new DataObjAccess
                     {
                         fk_UNDA_Data_Obj_id = commandCopy.DestinationObjId,
                         fk_CORE_Base_Client_id = commandCopy.ClientId,
@@ -420,15 +420,15 @@ namespace Renmenex.ContentProperty.Services
             // Step: CurrentContactAsVisitor
             if (commandCopy.SetCurrentContactAsVisitor)
             {
-                if (destinationProperies.Accesses == null)
+                if (destinationProperties.Accesses == null)
                 {
-                    destinationProperies.Accesses = new List<DataObjAccess>();
+                    destinationProperties.Accesses = new List<DataObjAccess>();
                 }
-                if (!destinationProperies.Accesses.Exists(
+                if (!destinationProperties.Accesses.Exists(
                         it => it.fk_CONT_Data_Contact_id == commandCopy.ContactId
                         && it.fk_UNDA_Base_ContactLoginRole_id == (int)LoginRole.Visitor))
                 {
-                    destinationProperies.Accesses.Add(new DataObjAccess
+                    destinationProperties.Accesses.Add(new DataObjAccess
                     {
                         fk_UNDA_Data_Obj_id = commandCopy.DestinationObjId,
                         fk_CORE_Base_Client_id = commandCopy.ClientId,
@@ -444,7 +444,7 @@ namespace Renmenex.ContentProperty.Services
             }
 
             // Step: Save
-            _xmlService.SavePropertyToXml(destinationProperies,
+            _xmlService.SavePropertyToXml(destinationProperties,
                                           commandCopy.DestinationDefinitionValue == 0 ? false : true,
                                           parentId);
         }

@@ -112,13 +112,13 @@ namespace Renmenex.ContentProperty.Services
                             // Plain content kinds call GetContentIds without a type and send one
                             // id list as @SelectedIds.
                             case FieldKey.CoFi_ContentType:
-                                var listCantentTypes = GetContentIds(field);
-                                param.Add("@SelectedIds", listCantentTypes);
+                                var listContentTypes = GetContentIds(field);
+                                param.Add("@SelectedIds", listContentTypes);
                                 sp = "udsp_UNDA_Save_Data_ObjContent_Type";
                                 break;
                             case FieldKey.CoFi_ContentType_Pending:
-                                var listCantentTypesPending = GetContentIds(field);
-                                param.Add("@SelectedIds", listCantentTypesPending);
+                                var listContentTypesPending = GetContentIds(field);
+                                param.Add("@SelectedIds", listContentTypesPending);
                                 sp = "udsp_UNDA_Save_Data_ObjContent_Type_Pending";
                                 break;
                             case FieldKey.CoFi_ContentTheme:
