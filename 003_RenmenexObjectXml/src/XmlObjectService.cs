@@ -703,11 +703,11 @@ namespace Renmenex.ObjectXml
 
         public bool DeleteObject(int objId, int parentId, ref string deleteFileIds)
         {
-            var objXml2 = Query("obj", "id", objId.ToString()).FirstOrDefault();
+            var objXml = Query("obj", "id", objId.ToString()).FirstOrDefault();
 
-            if (objXml2 != null)
+            if (objXml != null)
             {
-                var obj = objXml2.ParseObj();
+                var obj = objXml.ParseObj();
                 obj.Relations = LoadRelations(objId);
                 // Delete all relations where the object is included
                 var relations = Query("obj_relation", "parent_obj_id", objId.ToString()).ToList();
@@ -747,8 +747,8 @@ namespace Renmenex.ObjectXml
                 }
 
                 // Remove the object
-                objXml2.Remove();
-                RecycleBin.Add(objXml2);
+                objXml.Remove();
+                RecycleBin.Add(objXml);
             }
 
             return true;
