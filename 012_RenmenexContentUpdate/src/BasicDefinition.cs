@@ -107,7 +107,7 @@ namespace Renmenex.ContentUpdate
         /// <summary>
         /// This function returns the URL prefix according to the file location.
         /// </summary>
-        public static string GetImportPortocol()
+        public static string GetImportProtocol()
         {
             // Any value other than "1" to "3", including null, falls back to http.
             string strRetVal = "http://";

@@ -156,7 +156,7 @@ namespace Renmenex.ContentUpdate
                 strRet = strRet.Replace("//", "/");
                 // The protocol is prepended only after the replace, so a "//" it contains is not
                 // collapsed.
-                strRet = BasicDefinition.GetImportPortocol() + strRet;
+                strRet = BasicDefinition.GetImportProtocol() + strRet;
             }
             else if ("[ImportFileName]" == strKey)
                 strRet = BasicDefinition.FileName;

@@ -296,10 +296,10 @@ namespace Renmenex.ContentUpdate
             bool isDownLoadOk = true;
 
             string onlineFullPath = BasicDefinition.FilePathOnline + @"/" + BasicDefinition.FileName;
-            // This also collapses a "//" inside the path. GetImportPortocol is prefixed only after
+            // This also collapses a "//" inside the path. GetImportProtocol is prefixed only after
             // that, so its own "//" stays.
             onlineFullPath = onlineFullPath.Replace(@"//", @"/");
-            onlineFullPath = BasicDefinition.GetImportPortocol() + onlineFullPath;
+            onlineFullPath = BasicDefinition.GetImportProtocol() + onlineFullPath;
 
             string localFullPath = BasicDefinition.FilePath + @"\" + BasicDefinition.FileName;
             localFullPath = localFullPath.Replace(@"\\", @"\");

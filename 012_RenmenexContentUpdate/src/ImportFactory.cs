@@ -7,22 +7,22 @@ namespace Renmenex.ContentUpdate
     {
         public static ImportManager GetImportManager()
         {
-            ImportManager curretnImportManager = null;
+            ImportManager currentImportManager = null;
 
             // Every known file type currently returns ImportXML. Any other type returns null.
             if ("xml" == BasicDefinition.GetFileType())
-                curretnImportManager = new ImportXML();
+                currentImportManager = new ImportXML();
             
             if ("txt" == BasicDefinition.GetFileType())
-                curretnImportManager = new ImportXML();
+                currentImportManager = new ImportXML();
 
             if ("csv" == BasicDefinition.GetFileType())
-                curretnImportManager = new ImportXML();
+                currentImportManager = new ImportXML();
 
             if ("xls" == BasicDefinition.GetFileType())
-                curretnImportManager = new ImportXML();
+                currentImportManager = new ImportXML();
 
-            return curretnImportManager;
+            return currentImportManager;
         }
     }
 }
