@@ -53,15 +53,15 @@ namespace Renmenex.ContentUpdate {
                     string zipName = string.Format("{0}_{1:yyyyMMddhhmmss}{2}", web.ObjName, DateTime.Now, ".zip");
                     // Depends on HttpContext.Current, so this only works while the task runs
                     // inside a request context.
-                    string resPsysicalFolder = HttpContext.Current.Server.MapPath(resVirtualFolder);
-                    if (!Directory.Exists(resPsysicalFolder)) {
-                        Directory.CreateDirectory(resPsysicalFolder);
+                    string resPhysicalFolder = HttpContext.Current.Server.MapPath(resVirtualFolder);
+                    if (!Directory.Exists(resPhysicalFolder)) {
+                        Directory.CreateDirectory(resPhysicalFolder);
                     }
                     // The archive is written into the folder being zipped; it ends in ".zip" and
                     // so is not matched by the "*.json" filter.
-                    string zipFile = Path.Combine(resPsysicalFolder, zipName);
+                    string zipFile = Path.Combine(resPhysicalFolder, zipName);
 
-                    if (ZipFolder(resPsysicalFolder, zipFile, ".json")) {
+                    if (ZipFolder(resPhysicalFolder, zipFile, ".json")) {
                         string resTransferPath = web.Properties["DataResourcePath"].Value;
                         if (!string.IsNullOrEmpty(resTransferPath)) {
                             // Collapsing "//" covers an FtpPath ending in a slash, e.g. "/root/" +
@@ -151,7 +151,7 @@ namespace Renmenex.ContentUpdate {
             return false;
         }
 
-        public bool Openftpnection(string server, string user, string password, string connectionMode, int encryptionMode) {
+        public bool OpenFtpConnection(string server, string user, string password, string connectionMode, int encryptionMode) {
             return OpenSecureFtpConnection(server, user, password, connectionMode, encryptionMode, ref ftp);
         }
 
@@ -179,7 +179,7 @@ namespace Renmenex.ContentUpdate {
                 // The connection is reused if still open; CloseFtpConnection in the finally block
                 // nulls it, so each call normally opens a new one.
                 if (ftp == null) {
-                    Openftpnection(ftpServer, ftpUser, ftpPwd, ftpMode, ftpEncryptionMode);
+                    OpenFtpConnection(ftpServer, ftpUser, ftpPwd, ftpMode, ftpEncryptionMode);
                 }
                 if (ftp != null && !ftp.IsConnected) {
                     WriteMessage("Open Connection to " + ftpServer + " " + ftpUser);
