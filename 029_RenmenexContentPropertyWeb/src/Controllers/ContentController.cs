@@ -141,7 +141,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
                                                             {
                                                                 countDataRow++;
                                                                 numberNoAppointmentRow = 0;
-                                                                var nd = new ImportCalendar(_contentPropertyService, beginDate, beginTime,
+                                                                var calendarImport = new ImportCalendar(_contentPropertyService, beginDate, beginTime,
                                                                    endDate, endTime)
                                                                 {
                                                                     LanguageId = languageId,
@@ -158,12 +158,12 @@ namespace Renmenex.ContentProperty.Web.Controllers
 
                                                                 var checkExists = new CheckDuplicateContentPropertyCommand
                                                                 {
-                                                                    DateAppointmentFrom = nd.BeginDate,
-                                                                    DateAppointmentTo = nd.EndDate,
-                                                                    ContentName = nd.Title,
+                                                                    DateAppointmentFrom = calendarImport.BeginDate,
+                                                                    DateAppointmentTo = calendarImport.EndDate,
+                                                                    ContentName = calendarImport.Title,
                                                                     ClientId = 0,
                                                                     MeetingPlaceId = meetingPlaceId,
-                                                                    LanguageId = nd.LanguageId
+                                                                    LanguageId = calendarImport.LanguageId
                                                                 };
 
                                                                 var existedContentPropertyId = _contentPropertyService.CheckDuplicateContentProperty(checkExists);
@@ -171,7 +171,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
                                                                 {
                                                                     countExistsImports++;
                                                                 }
-                                                                else if (nd.Import()) {
+                                                                else if (calendarImport.Import()) {
                                                                     countSuccessImports++;
                                                                 }
                                                             }
@@ -420,17 +420,17 @@ namespace Renmenex.ContentProperty.Web.Controllers
                 if (System.IO.File.Exists(sourcePath) && !System.IO.File.Exists(destinationPath)) System.IO.File.Copy(sourcePath,destinationPath);
                 if (destinationClassId == 9)
                 {
-                    var fullPropertry = _xmlService.LoadProperty(destinationId, false, sourceId);
+                    var fullProperty = _xmlService.LoadProperty(destinationId, false, sourceId);
 
                     _logger.Debug("file {0}-{1}",sourceId,destinationId);
-                    fullPropertry.Properties[0].fk_UNDA_Data_Obj_id = destinationId;
+                    fullProperty.Properties[0].fk_UNDA_Data_Obj_id = destinationId;
 
                     var documentContentTypeId = SettingHelper.ContentTypeDocumentId(clientId);
-                    if (!fullPropertry.Types.Exists(d => d.fk_UNDA_Data_ObjContent_Properties_id == fullPropertry.Properties[0].UNDA_Data_ObjContent_Properties_id && d.fk_UNDA_Base_ContentType_id == documentContentTypeId && d.Hide == false))
+                    if (!fullProperty.Types.Exists(d => d.fk_UNDA_Data_ObjContent_Properties_id == fullProperty.Properties[0].UNDA_Data_ObjContent_Properties_id && d.fk_UNDA_Base_ContentType_id == documentContentTypeId && d.Hide == false))
                     {
-                        fullPropertry.Types.Add(new DataObjContentType
+                        fullProperty.Types.Add(new DataObjContentType
                         {
-                            fk_UNDA_Data_ObjContent_Properties_id = fullPropertry.Properties[0].UNDA_Data_ObjContent_Properties_id,
+                            fk_UNDA_Data_ObjContent_Properties_id = fullProperty.Properties[0].UNDA_Data_ObjContent_Properties_id,
                             fk_CORE_Base_Client_id = clientId,
                             fk_UNDA_Base_ContentType_id = documentContentTypeId,
                             UserID_Created = contactId,
@@ -441,7 +441,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
                     }
 
 
-                    _xmlService.SavePropertyToXml(fullPropertry, false, sourceId);
+                    _xmlService.SavePropertyToXml(fullProperty, false, sourceId);
                 }
 
                 return Json(result, JsonRequestBehavior.AllowGet);

@@ -247,12 +247,12 @@ namespace Renmenex.ContentProperty.Web.Controllers
                 var responseString = Encoding.UTF8.GetString(responseBytes);
                 _logger.Debug("response string: {0}", responseString);
 
-                var d2 = new JsonSerializerSettings
+                var jsonSettings = new JsonSerializerSettings
                 {
                     DateFormatHandling = DateFormatHandling.MicrosoftDateFormat,
                     DateTimeZoneHandling = DateTimeZoneHandling.Local
                 };
-                var adData = JsonConvert.DeserializeObject<AdSyncDto>(responseString, d2);
+                var adData = JsonConvert.DeserializeObject<AdSyncDto>(responseString, jsonSettings);
                 _logger.Info("Groups: {0} - Users: {1}", adData.Groups.Count, adData.Users.Count);
 
                 var dmId = _data.SaveGetAdDomain(0, 0, 1, adData.DomainName);
@@ -346,12 +346,12 @@ namespace Renmenex.ContentProperty.Web.Controllers
                 var jsonData = Request.Unvalidated.Form["data"];
                 if (!string.IsNullOrEmpty(jsonData))
                 {
-                    var d2 = new JsonSerializerSettings
+                    var jsonSettings = new JsonSerializerSettings
                     {
                         DateFormatHandling = DateFormatHandling.MicrosoftDateFormat,
                         DateTimeZoneHandling = DateTimeZoneHandling.Local
                     };
-                    var objUserAccess = JsonConvert.DeserializeObject<DataObjUserAccessDto>(jsonData, d2);
+                    var objUserAccess = JsonConvert.DeserializeObject<DataObjUserAccessDto>(jsonData, jsonSettings);
 
                     var isSuccess = _data.ImportObjUserAccessData(objUserAccess);
 
@@ -387,12 +387,12 @@ namespace Renmenex.ContentProperty.Web.Controllers
                 var jsonData = Request.Unvalidated.Form["data"];
                 if (!string.IsNullOrEmpty(jsonData))
                 {
-                    var d2 = new JsonSerializerSettings
+                    var jsonSettings = new JsonSerializerSettings
                     {
                         DateFormatHandling = DateFormatHandling.MicrosoftDateFormat,
                         DateTimeZoneHandling = DateTimeZoneHandling.Local
                     };
-                    var trackData = JsonConvert.DeserializeObject<TrackingDataDto>(jsonData, d2);
+                    var trackData = JsonConvert.DeserializeObject<TrackingDataDto>(jsonData, jsonSettings);
 
                     var isSuccess = _data.ImportTrackData(trackData);
 
