@@ -176,8 +176,7 @@ namespace Renmenex.ContentProperty.Services
                 LanguageId = command.LanguageId
             };
 
-            var dtos = _dbConnection.Query<ContactDto>(@"udsp_UNDA_Data_GetContacts", parameters, commandType: CommandType.StoredProcedure).ToList();
-            return dtos;
+            return _dbConnection.Query<ContactDto>(@"udsp_UNDA_Data_GetContacts", parameters, commandType: CommandType.StoredProcedure).ToList();
         }
 
         /// <summary>
@@ -191,8 +190,7 @@ namespace Renmenex.ContentProperty.Services
             parameters.Add("@ClientId", command.ClientId);
             parameters.Add("@ObjWebId", command.ObjWebId);
 
-            var dtos = _dbConnection.Query<ContactLoginDto>(@"udsp_UNDA_Data_GetContactLogins", parameters, commandType: CommandType.StoredProcedure).ToList();
-            return dtos;
+            return _dbConnection.Query<ContactLoginDto>(@"udsp_UNDA_Data_GetContactLogins", parameters, commandType: CommandType.StoredProcedure).ToList();
         }
 
         /// <summary>
@@ -209,8 +207,7 @@ namespace Renmenex.ContentProperty.Services
             parameters.Add("@LanguageId", command.LanguageId);
             parameters.Add("@IsActive", command.IsActive);
 
-            var dtos = _dbConnection.Query<ContactLoginGroupDto>(@"udsp_UNDA_Data_GetContactLoginGroups", parameters, commandType: CommandType.StoredProcedure).ToList();
-            return dtos;
+            return _dbConnection.Query<ContactLoginGroupDto>(@"udsp_UNDA_Data_GetContactLoginGroups", parameters, commandType: CommandType.StoredProcedure).ToList();
         }
 
         /// <summary>
@@ -384,8 +381,7 @@ namespace Renmenex.ContentProperty.Services
             parameters.Add("@ClientId", clientId);
             parameters.Add("@LanguageId", languageId);
 
-            var dtos = _dbConnection.Query<GroupTypeDto>(@"udsp_UNDA_Base_GetContactLogin_Group_Types", parameters, commandType: CommandType.StoredProcedure).ToList();
-            return dtos;
+            return _dbConnection.Query<GroupTypeDto>(@"udsp_UNDA_Base_GetContactLogin_Group_Types", parameters, commandType: CommandType.StoredProcedure).ToList();
         }
 
         /// <summary>
@@ -399,8 +395,7 @@ namespace Renmenex.ContentProperty.Services
             parameters.Add("@ClientId", clientId);
             parameters.Add("@LanguageId", languageId);
 
-            var dtos = _dbConnection.Query<RightDto>(@"udsp_UNDA_Code_Rights", parameters, commandType: CommandType.StoredProcedure).ToList();
-            return dtos;
+            return _dbConnection.Query<RightDto>(@"udsp_UNDA_Code_Rights", parameters, commandType: CommandType.StoredProcedure).ToList();
         }
 
         /// <summary>

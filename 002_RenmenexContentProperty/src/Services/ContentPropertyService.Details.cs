@@ -158,8 +158,7 @@ namespace Renmenex.ContentProperty.Services
         {
             try
             {
-                var result = _dbConnection.ExecuteScalar<Boolean>("udsp_UNDA_Log_CheckToAllowSync", null, commandType: CommandType.StoredProcedure);
-                return result;
+                return _dbConnection.ExecuteScalar<Boolean>("udsp_UNDA_Log_CheckToAllowSync", null, commandType: CommandType.StoredProcedure);
             }
             catch (Exception)
             {

@@ -144,8 +144,7 @@ namespace Renmenex.ContentProperty.Services
 
 			// Returns null when the procedure finds no document; if it returns several rows, only
 			// the first is used.
-			var result = _dbConnection.Query<PublishListDocumentDto>("udsp_UNDA_Data_Get_PublishListDocument_ByObjIdDocument", parameters, commandType: CommandType.StoredProcedure).FirstOrDefault();
-			return result;
+			return _dbConnection.Query<PublishListDocumentDto>("udsp_UNDA_Data_Get_PublishListDocument_ByObjIdDocument", parameters, commandType: CommandType.StoredProcedure).FirstOrDefault();
 		}
 		public int SaveObjContentProperties(SaveObjContentPropertiesCommand command, int historyLogId)
 		{

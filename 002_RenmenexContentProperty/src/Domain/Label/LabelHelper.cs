@@ -27,8 +27,7 @@ namespace Renmenex.ContentProperty.Domain.Label
         public static string Get(LabelProgramType labelProgramType, string labelKey, int languageId)
         {
             ILabellingService labellingService = DependencyResolver.Current.GetService<ILabellingService>();
-            string label = labellingService.GetLabelProgram(labelProgramType, labelKey, languageId);
-            return label;
+            return labellingService.GetLabelProgram(labelProgramType, labelKey, languageId);
         }
 
         private static string Raw(string label)
