@@ -331,8 +331,7 @@ namespace Renmenex.ObjectXml
             var list = GetList(elementName);
             if (list == null) return null;
 
-            var query = list.Elements(elementName).Where(el => (string)el.Attribute(attribute) != value);
-            return query;
+            return list.Elements(elementName).Where(el => (string)el.Attribute(attribute) != value);
         }
 
         /// <summary>
@@ -408,8 +407,7 @@ namespace Renmenex.ObjectXml
         public List<Obj_Prop_Value> LoadProperties(int objId)
         {
             var query = Query("obj_prop_value", "obj_id", objId.ToString()).Select(x => x.ParseProp());
-            var list = query.ToList();
-            return list;
+            return query.ToList();
         }
 
         public List<Obj> LoadFields(Obj container, bool liteMode = false)
@@ -456,15 +454,13 @@ namespace Renmenex.ObjectXml
         public List<Obj_Relation> LoadRelations(int containerId)
         {
             var xml = Query("obj_relation", "parent_obj_id", containerId.ToString());
-            var relations = xml.Select(r => r.ParseObjRelation()).OrderBy(r => r.position).ToList();
-            return relations;
+            return xml.Select(r => r.ParseObjRelation()).OrderBy(r => r.position).ToList();
         }
 
         public List<Obj_Relation> LoadParentRelations(int containerId)
         {
             var xml = Query("obj_relation", "child_obj_id", containerId.ToString());
-            var relations = xml.Select(r => r.ParseObjRelation()).ToList();
-            return relations;
+            return xml.Select(r => r.ParseObjRelation()).ToList();
         }
 
         private List<Obj> LoadObjectSetDataHeader(Obj obj)
@@ -836,8 +832,7 @@ namespace Renmenex.ObjectXml
             var objXml = Query("obj_relation", "child_obj_id", objId.ToString()).FirstOrDefault();
             // An object that has no parent relation reports position 1.
             if (objXml == null) return 1;
-            var pos = (int)objXml.Attribute("position");
-            return pos;
+            return (int)objXml.Attribute("position");
         }
 
         public void SaveLanguages(int objId, string languages)
