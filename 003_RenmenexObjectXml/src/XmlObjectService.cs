@@ -977,7 +977,7 @@ namespace Renmenex.ObjectXml
                 if (!isPart)
                 {
                     //page
-                    if (pages.Count(p => p.obj_class_id == 3) == 2)
+                    if (pages.Count(p => p.obj_class_id == (int) CuClass.Page) == 2)
                     {
                         //only one work page
                         return true;
