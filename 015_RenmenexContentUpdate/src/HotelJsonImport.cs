@@ -842,8 +842,7 @@ namespace Renmenex.ContentUpdate
         {
           _webClient = new System.Net.WebClient();
           _webClient.Encoding = System.Text.Encoding.UTF8;
-          var jsonContent = _webClient.DownloadString(new Uri(url));
-          return jsonContent;
+          return _webClient.DownloadString(new Uri(url));
         }
         else if (System.IO.File.Exists(url))
           return System.IO.File.ReadAllText(url);
@@ -1253,8 +1252,7 @@ namespace Renmenex.ContentUpdate
         _webClient.Credentials = this.CreateCredential(this._username, this._password);
         _webClient.Encoding = System.Text.Encoding.UTF8;
         var xml = _webClient.DownloadString(new Uri(url));
-        var results = this.ConvertXml<T>(xml);
-        return results;
+        return this.ConvertXml<T>(xml);
       }
       catch (Exception e)
       {
