@@ -359,8 +359,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
                 result.Message = "Saving data failure or You do not have sufficient permission to save data.";
                 _logger.Error(string.Format("ContentController.cs.[SaveProperties]: {0}", ex.Message));
             }
-            var json = Json(result, JsonRequestBehavior.AllowGet);
-            return json;
+            return Json(result, JsonRequestBehavior.AllowGet);
         }
         #endregion
 
