@@ -44,9 +44,7 @@ namespace Renmenex.ContentProperty.Services
         {
             var parameters = MakeBaseContentParameters(propertyCommand);
 
-            var dtos = _dbConnection.Query<BaseContentProperty>("udsp_UNDA_Base_GetContentTypes", parameters, commandType: CommandType.StoredProcedure).ToList();
-
-            return dtos;
+            return _dbConnection.Query<BaseContentProperty>("udsp_UNDA_Base_GetContentTypes", parameters, commandType: CommandType.StoredProcedure).ToList();
         }
 
         /// <summary>
@@ -58,9 +56,7 @@ namespace Renmenex.ContentProperty.Services
         {
             var parameters = MakeBaseContentParameters(propertyCommand);
 
-            var dtos = _dbConnection.Query<BaseContentProperty>("udsp_UNDA_Base_GetContentThemes", parameters, commandType: CommandType.StoredProcedure).ToList();
-
-            return dtos;
+            return _dbConnection.Query<BaseContentProperty>("udsp_UNDA_Base_GetContentThemes", parameters, commandType: CommandType.StoredProcedure).ToList();
         }
 
         /// <summary>
@@ -72,9 +68,7 @@ namespace Renmenex.ContentProperty.Services
         {
             var parameters = MakeBaseContentParameters(propertyCommand);
 
-            var dtos = _dbConnection.Query<BaseContentProperty>("udsp_UNDA_Base_GetContentMeetingPlace", parameters, commandType: CommandType.StoredProcedure).ToList();
-
-            return dtos;
+            return _dbConnection.Query<BaseContentProperty>("udsp_UNDA_Base_GetContentMeetingPlace", parameters, commandType: CommandType.StoredProcedure).ToList();
         }
 
         /// <summary>
@@ -86,9 +80,7 @@ namespace Renmenex.ContentProperty.Services
         {
             var parameters = MakeBaseContentParameters(propertyCommand);
 
-            var dtos = _dbConnection.Query<BaseContentProperty>("udsp_UNDA_Base_GetContentTags", parameters, commandType: CommandType.StoredProcedure).ToList();
-
-            return dtos;
+            return _dbConnection.Query<BaseContentProperty>("udsp_UNDA_Base_GetContentTags", parameters, commandType: CommandType.StoredProcedure).ToList();
         }
 
         /// <summary>
@@ -100,9 +92,7 @@ namespace Renmenex.ContentProperty.Services
         {
             var parameters = MakeBaseContentParameters(propertyCommand);
 
-            var dtos = _dbConnection.Query<BaseContentProperty>("udsp_UNDA_Base_GetContentProjects", parameters, commandType: CommandType.StoredProcedure).ToList();
-
-            return dtos;
+            return _dbConnection.Query<BaseContentProperty>("udsp_UNDA_Base_GetContentProjects", parameters, commandType: CommandType.StoredProcedure).ToList();
         }
 
         /// <summary>
@@ -114,9 +104,7 @@ namespace Renmenex.ContentProperty.Services
         {
             var parameters = MakeBaseContentParameters(propertyCommand);
 
-            var dtos = _dbConnection.Query<BaseContentProperty>("udsp_UNDA_Base_GetContentDossiers", parameters, commandType: CommandType.StoredProcedure).ToList();
-
-            return dtos;
+            return _dbConnection.Query<BaseContentProperty>("udsp_UNDA_Base_GetContentDossiers", parameters, commandType: CommandType.StoredProcedure).ToList();
         }
 
         /// <summary>
@@ -128,9 +116,7 @@ namespace Renmenex.ContentProperty.Services
         {
             var parameters = MakeBaseContentParameters(propertyCommand);
 
-            var dtos = _dbConnection.Query<BaseContentProperty>("udsp_UNDA_Base_GetContentOrigins", parameters, commandType: CommandType.StoredProcedure).ToList();
-
-            return dtos;
+            return _dbConnection.Query<BaseContentProperty>("udsp_UNDA_Base_GetContentOrigins", parameters, commandType: CommandType.StoredProcedure).ToList();
         }
 
         /// <summary>
@@ -142,9 +128,7 @@ namespace Renmenex.ContentProperty.Services
         {
             var parameters = MakeBaseContentExpressionParameters(command);
 
-            var dtos = _dbConnection.Query<BaseContentExpressionProperty>("udsp_UNDA_Base_GetContentExpressionLinks", parameters, commandType: CommandType.StoredProcedure).ToList();
-
-            return dtos;
+            return _dbConnection.Query<BaseContentExpressionProperty>("udsp_UNDA_Base_GetContentExpressionLinks", parameters, commandType: CommandType.StoredProcedure).ToList();
         }
 
         /// <summary>
@@ -156,9 +140,7 @@ namespace Renmenex.ContentProperty.Services
         {
             var parameters = MakeBaseContentExpressionParameters(command);
 
-            var dtos = _dbConnection.Query<BaseContentExpressionProperty>("udsp_UNDA_Base_GetContentExpressionGlossary", parameters, commandType: CommandType.StoredProcedure).ToList();
-
-            return dtos;
+            return _dbConnection.Query<BaseContentExpressionProperty>("udsp_UNDA_Base_GetContentExpressionGlossary", parameters, commandType: CommandType.StoredProcedure).ToList();
         }
 
         /// <summary>

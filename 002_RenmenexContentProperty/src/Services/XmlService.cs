@@ -319,9 +319,7 @@ namespace Renmenex.ContentProperty.Services
         public string GetXmlPropertyFileName(int objId, int parentPageId)
         {
             string seperator = objId > 0 && parentPageId != 0 ? "-" : "";
-            string fileName = parentPageId != 0 ? string.Format("{0}{1}{2}", parentPageId, seperator, objId) : string.Format("{0}", objId);
-
-            return fileName;
+            return parentPageId != 0 ? string.Format("{0}{1}{2}", parentPageId, seperator, objId) : string.Format("{0}", objId);
         }
 
         public T FromXml<T>(string name, string extendPath = null)
