@@ -91,9 +91,7 @@ namespace Renmenex.ContentProperty.Controls
                 IsSelectionDefinition = IsSelectionDefinition
             };
 
-            var contentProps = service.GetContentProperties(props);
-
-            return contentProps;
+            return service.GetContentProperties(props);
         }
         private static CUPage GetCuPage(Control parentControl)
         {
