@@ -1166,9 +1166,7 @@ namespace Renmenex.ContentUpdate
         }
       }
 
-      models.Hotel[] hotels = allHotels.ToArray();
-
-      return hotels;
+      return allHotels.ToArray();
     }
 
     /// <summary>
