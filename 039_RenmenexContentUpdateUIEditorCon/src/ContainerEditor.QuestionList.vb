@@ -54,7 +54,7 @@ Partial Public Class ContainerEditor
                 writer.Write(" <input type=""button"" name=""Delete"" OnClick=""sendButton('DeleteQuestion',this)"" value=""" & CULabelling.getString("DeleteButton") & """ class=""button"" /> ")
             End If
 
-            Dim information As String = CStr(q.Properties("Information").Value)
+            Dim information As String = q.Properties("Information").Value
 
             If information.Trim() <> String.Empty Then
                 writer.Write("<div class=""FieldInfo"">" & information & "</div>")
@@ -75,9 +75,9 @@ Partial Public Class ContainerEditor
 
                 writer.Write("<li><label>" & CULabelling.getString("PositionLabel") & "</label><input type=""text"" size=""4"" name=""" & selectID & "Pos""  value=""" & q.GetRelationTo(mContainer.Id).Position & """  class=""xs"" /></li>")
                 If q.Properties("QuestionType").Value <> "8" Then
-                    writer.Write("<li><label>{0}</label><input type=""text"" name=""{1}MaxLength"" size=""4""  value=""{2}"" class=""xs"" /></li>", CULabelling.getString("MaxLengthLabel"), selectID, CStr(q.Properties("MaxLength").Value))
+                    writer.Write("<li><label>{0}</label><input type=""text"" name=""{1}MaxLength"" size=""4""  value=""{2}"" class=""xs"" /></li>", CULabelling.getString("MaxLengthLabel"), selectID, q.Properties("MaxLength").Value)
 
-                    writer.Write("<li><label>{0}</label><textarea rows=""1"" name=""{1}ValidationMessage"" class=""triple"">{2}</textarea></li>", CULabelling.getString("IndividualValidateMessage"), selectID, CStr(q.Properties("ValidationMessage").Value))
+                    writer.Write("<li><label>{0}</label><textarea rows=""1"" name=""{1}ValidationMessage"" class=""triple"">{2}</textarea></li>", CULabelling.getString("IndividualValidateMessage"), selectID, q.Properties("ValidationMessage").Value)
                 End If
 
                 Select Case q.Properties("QuestionType").Value

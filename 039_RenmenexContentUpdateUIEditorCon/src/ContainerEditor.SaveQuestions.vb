@@ -40,7 +40,7 @@ Partial Public Class ContainerEditor
                     End If
                     OneQuestion.ObjName = QuestionCaption
                 End If
-                Dim eventName As String = CType(Current.Request.Form("Event"), String)
+                Dim eventName As String = Current.Request.Form("Event")
                 ' Only the active question gets its detail fields saved. Type 8 has no Name field,
                 ' so it qualifies only on a Save or SaveClose event instead.
                 If (HttpContext.Current.Request.Form("ActiveQuestion") = CStr(OneQuestion.Id) And (Not HttpContext.Current.Request.Form(FieldId & "Name") Is Nothing Or (OneQuestion.Properties("QuestionType").Value = "8" AndAlso (eventName.Equals("SaveClose", StringComparison.OrdinalIgnoreCase) OrElse eventName.Equals("Save", StringComparison.OrdinalIgnoreCase))))) Then
