@@ -278,7 +278,7 @@ Public Class CULink
                         writer.WriteAttribute("id", mHtmlID)
                     End If
                     If (mLink.Properties("Target").Value <> "") Then
-                        writer.WriteAttribute("target", CStr(mLink.Properties("Target").Value))
+                        writer.WriteAttribute("target", mLink.Properties("Target").Value)
                     End If
                     ' Title precedence is: explicit Title, then the Description property, then
                     ' Caption for internal links, then the URL without its scheme. For example,

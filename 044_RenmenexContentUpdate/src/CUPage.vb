@@ -44,14 +44,14 @@ Public Class CUPage
         Dim _CUControlId, _CUSourceId, _CUTargetId As Integer
         Dim _CUControl As Obj
 
-        If CStr(webpage.Request("CUControlId")) <> "" Then
+        If webpage.Request("CUControlId") <> "" Then
             _CUControlId = CInt(webpage.Request("CUControlId"))
             _CUControl = New Obj(_CUControlId)
 
-            If CStr(webpage.Request("CUSourceId")) <> "" Then
+            If webpage.Request("CUSourceId") <> "" Then
                 _CUSourceId = CInt(webpage.Request("CUSourceId"))
             End If
-            If CStr(webpage.Request("cutargetid")) <> "" Then
+            If webpage.Request("cutargetid") <> "" Then
                 _CUTargetId = CInt(webpage.Request("CUTargetId"))
             End If
 
