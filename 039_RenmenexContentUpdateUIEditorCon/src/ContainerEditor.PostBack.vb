@@ -459,7 +459,7 @@ Partial Public Class ContainerEditor
                 mObjectSetWebUI.ProcessPostBack(0)
 
                 If EntryID_Inserted = 0 AndAlso Not mObjectSetWebUI.ParentContainerUI Is Nothing AndAlso Not mObjectSetWebUI.ParentContainerUI.SubContainerUI Is Nothing AndAlso Not mObjectSetWebUI.ParentContainerUI.SubContainerUI.Container Is Nothing Then
-                    EntryID_Inserted = CInt(mObjectSetWebUI.ParentContainerUI.SubContainerUI.Container.Id)
+                    EntryID_Inserted = mObjectSetWebUI.ParentContainerUI.SubContainerUI.Container.Id
                 End If
 
             End If

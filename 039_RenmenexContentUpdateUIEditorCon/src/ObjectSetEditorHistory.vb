@@ -696,7 +696,7 @@ Private Sub MakeGrid(ByVal writer As HtmlTextWriter, ByVal objectsetID As Intege
                 timeStamp = CStr(row("status"))
 
                 Dim cont As New Container
-                cont.Id = CInt(id)
+                cont.Id = id
                 cont.TimestampId = TimestampId
                 If timeStamp.Equals("-9") Then cont.Deleted = True
 
