@@ -194,7 +194,7 @@ Public Class CUObjectSet
             ' Doppelreinträge entfernen
             Dim conts As New Containers
             Dim lst As New List(Of Integer)
-            For Each object2check As Container In CType(mContainers, Containers)
+            For Each object2check As Container In mContainers
                 If UtilCommon.CheckActiveLanguage(object2check) = True Then
                     If lst.Contains(object2check.Id) = False Then
                         lst.Add(object2check.Id)
