@@ -786,16 +786,16 @@ namespace Renmenex.MessageHandler
             // Any "L_" left in the string triggers the restore, even if the regex found no match.
             if (encryptEmail.IndexOf("L_") >= 0)
             {
-                string reslut = string.Empty;
-                reslut = encryptEmail.Replace("L_", "");
+                string result = string.Empty;
+                result = encryptEmail.Replace("L_", "");
                 // "__" must be replaced before "--". Changing the order, or the characters used,
                 // changes what these addresses decode to.
-                reslut = reslut.Replace("__", ".");
-                reslut = reslut.Replace("--", "@");
-                char[] chr = reslut.ToCharArray();
+                result = result.Replace("__", ".");
+                result = result.Replace("--", "@");
+                char[] chr = result.ToCharArray();
                 Array.Reverse(chr);
-                reslut = new string(chr);
-                return reslut;
+                result = new string(chr);
+                return result;
             }
             else
                 return encryptEmail;
