@@ -29,18 +29,18 @@ namespace Renmenex.CUManager
         public static string SQL_Insert(string tablename, string[] fields, string[] values)
         {
             string sql = "INSERT INTO {0} ({1}) VALUES({2})";
-            string fdelta = "";
-            string vdelta = "";
+            string fieldList = "";
+            string valueList = "";
 
             for(int i = 0; i < fields.Length; i++)
             {
                 if (i < fields.Length - 1)
                 {
-                    fdelta += fields[i] + ", ";
+                    fieldList += fields[i] + ", ";
                 }
                 else
                 {
-                    fdelta += fields[i];
+                    fieldList += fields[i];
                 }
             }
 
@@ -48,34 +48,34 @@ namespace Renmenex.CUManager
             {
                 if (j < values.Length - 1)
                 {
-                    vdelta += values[j] + ", ";
+                    valueList += values[j] + ", ";
                 }
                 else
                 {
-                    vdelta += values[j];
+                    valueList += values[j];
                 }
             }
 
-            return String.Format(sql, tablename, fdelta, vdelta);
+            return String.Format(sql, tablename, fieldList, valueList);
         }
 
         public static string SQL_Update(string tablename, string[] fields, string[] values, string whereclause)
         {
             string sql = "UPDATE {0} SET {1} WHERE {2}";
-            string delta = "";
+            string assignments = "";
             for (int i = 0; i < fields.Length; i++)
             {
                 if (i < fields.Length - 1)
                 {
-                    delta += fields[i] + " = " + values[i] + ", ";
+                    assignments += fields[i] + " = " + values[i] + ", ";
                 }
                 else
                 {
-                    delta += fields[i] + " = " + values[i];
+                    assignments += fields[i] + " = " + values[i];
                 }
             }
 
-            return String.Format(sql, tablename, delta, whereclause);
+            return String.Format(sql, tablename, assignments, whereclause);
         }
 
         public static string SQL_Update(string tablename, string setclause, string whereclause)
