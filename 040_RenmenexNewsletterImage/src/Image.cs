@@ -384,8 +384,8 @@ namespace Renmenex.NewsletterImage
                 TextAlignment = ToStringAlignment(Constants.TextAlignment, StringAlignment.Center),
                 VerticalAlignment = ToStringAlignment(Constants.VerticalAlignment, StringAlignment.Center),
                 Preview = Convert.ToBoolean(ToString(Constants.Preview, "false")),
-                PaddingLeft = Convert.ToInt32(ToInt(Constants.PaddingLeft, 0)),
-                PaddingTop = Convert.ToInt32(ToInt(Constants.PaddingTop, 0))
+                PaddingLeft = ToInt(Constants.PaddingLeft, 0),
+                PaddingTop = ToInt(Constants.PaddingTop, 0)
             };
 
             dto.Text = string.IsNullOrEmpty(dto.Text) ? Constants.DefaultBarcode : dto.Text;
