@@ -297,9 +297,9 @@ namespace Renmenex.NewsletterImage
         private void SetMargins(SalutationDto dto)
         {
             var align = "";
-            _parameters.TryGetValue("ta", out align);
+            _parameters.TryGetValue(Constants.TextAlignment, out align);
 
-            var margin = ToInt("ma", 0);
+            var margin = ToInt(Constants.Margin, 0);
             dto.MarginLeft = 0;
             dto.MarginRight = 0;
 
