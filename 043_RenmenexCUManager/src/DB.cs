@@ -508,9 +508,9 @@ FROM       dbo.SUPPORT LEFT OUTER JOIN
 
             using (SqlDataReader reader = SQLHelper.ExecuteReader(DB.RenmenexComConStr, SQL, param))
             {
-                Support_Project project0 = new Support_Project();
-                project0.ProjectID = -1;
-                Add(project0);
+                Support_Project blankProject = new Support_Project();
+                blankProject.ProjectID = -1;
+                Add(blankProject);
                 
                 while (reader.Read())
                 {

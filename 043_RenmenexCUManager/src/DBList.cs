@@ -191,10 +191,10 @@ namespace Renmenex.CUManager
             {
                 if (mAddBlank)
                 {
-                    Support_Area area0 = new Support_Area();
-                    area0.AreaID = -1;
-                    area0.AreaLabel = "Alle";
-                    Add(area0);
+                    Support_Area blankArea = new Support_Area();
+                    blankArea.AreaID = -1;
+                    blankArea.AreaLabel = "Alle";
+                    Add(blankArea);
                     mAddBlank = false;
                 }
 
@@ -229,9 +229,9 @@ namespace Renmenex.CUManager
             using (SqlDataReader reader = SQLHelper.ExecuteReader(DB.RenmenexComConStr, SQL))
             {
 
-                Supporter supporter0 = new Supporter();
-                supporter0.ResponsibilityTypeID = -1;
-                Add(supporter0);
+                Supporter blankSupporter = new Supporter();
+                blankSupporter.ResponsibilityTypeID = -1;
+                Add(blankSupporter);
                 
                 while (reader.Read())
                 {
