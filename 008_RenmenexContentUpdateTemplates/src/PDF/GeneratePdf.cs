@@ -48,7 +48,7 @@ namespace Renmenex.ContentUpdate.Templates.PDF
 
                 this.Task.Data = "";
 
-                //NSNEW-699: Generate for each language
+                //Generate for each language
                 foreach (Language lang in obj.Languages)
                 {
                     // Each language has its own try, so one failure does not stop the others; a
@@ -65,7 +65,7 @@ namespace Renmenex.ContentUpdate.Templates.PDF
 
                         var template = new PDFTemplate();
                         template.DocumentPath = templateUrl;
-                        //NSNEW-699: Load PDF setting from template
+                        //Load PDF setting from template
                         this.LoadPdfSetting(template, templateUrl);
                         template.Borders = this._pageBorders;
 
@@ -193,7 +193,7 @@ namespace Renmenex.ContentUpdate.Templates.PDF
                 .Replace(GeneratePdf.placeholderPageName, pageName)
                 .Replace(GeneratePdf.placeholderParentPageName, parentPageName);
 
-            //NSNEW-1006: Check setting language filename
+            //Check setting language filename
             Regex regexLotus = new Regex(@"\[DefinedFixParameter[^]]*\]", RegexOptions.IgnoreCase);
             // "[DefinedFixParameter#1:Report;2:Bericht]" with languageId 2 gives "Bericht"; a
             // language with no entry gives an empty string.
@@ -347,7 +347,6 @@ namespace Renmenex.ContentUpdate.Templates.PDF
                             int height = 0;
                             if (headerNode.Attributes != null) int.TryParse(headerNode.Attributes["height"].Value, out height);
                             //Set top padding
-                            //NSNEW-703
                             borders.TopBorder += height;
                             //Save header size
                             pdfTemplate.XmlSetting.HeaderHeight = height;
@@ -359,7 +358,6 @@ namespace Renmenex.ContentUpdate.Templates.PDF
                             int height = 0;
                             if (footerNode.Attributes != null) int.TryParse(footerNode.Attributes["height"].Value, out height);
                             //Set bottom padding
-                            //NSNEW-703
                             borders.BottomBorder += height;
                             //Save footer size
                             pdfTemplate.XmlSetting.FooterHeight = height;

@@ -37,7 +37,7 @@ namespace Renmenex.ContentUpdate.Templates.PDF
         /// Get the pdf body content from pathToTemplate
         /// </summary>
         /// <param name="pathToTemplate"></param>
-        /// <param name="OrderID">NSNEW-873: passed to the template as the OrderId query parameter</param>
+        /// <param name="OrderID">Passed to the template as the OrderId query parameter</param>
         /// <param name="LanguageId">Passed to the template as the LanguageId and Lang query parameters</param>
         /// <returns></returns>
         private static string GetTemplateContent(string pathToTemplate, int OrderID = 0, int LanguageId = 0)
@@ -46,7 +46,7 @@ namespace Renmenex.ContentUpdate.Templates.PDF
             try
             {
                 WebClient client = new WebClient();
-                //NSNEW-873: add order and language parameters to the template url
+                //add order and language parameters to the template url
                 result = client.DownloadString(pathToTemplate + (pathToTemplate.Contains("?") ? "&" : "?") + "OrderId=" + OrderID.ToString() + "&LanguageId=" + LanguageId.ToString() + "&Lang=" + LanguageId.ToString());
             }
             catch (Exception ex)
@@ -120,7 +120,6 @@ namespace Renmenex.ContentUpdate.Templates.PDF
         /// <summary>
         /// Get footer define in HTML and remove
         /// 
-        /// -NSNEW-703-Begin
         /// - Declare PDF footer content inside comment tag: 
         ///     <!--
         ///         <pdf:Footer height='25' top="790">
@@ -134,7 +133,6 @@ namespace Renmenex.ContentUpdate.Templates.PDF
         /// 
         /// - Get footer definition from HTML using reular exstession
         /// - remove footer definition tag inside comment regardless of condition
-        /// -NSNEW-703-End
         /// </summary>
         /// <param name="pdfHtmlBody">Current HTML</param>
         /// <returns>Footer inner html, or empty string if none exist</returns>
@@ -163,7 +161,7 @@ namespace Renmenex.ContentUpdate.Templates.PDF
         }
 
         /// <summary>
-        /// NSNEW-703-Get definiton of a template pdf file
+        /// Get definiton of a template pdf file
         /// Using regex to get footer definition
         /// -Make sure always exist <pdf:[name] said above block!
         /// </summary>
@@ -216,7 +214,7 @@ namespace Renmenex.ContentUpdate.Templates.PDF
         }
 
         /// <summary>
-        /// NSNEW-703-Parse a dimension from footer height=80/top=790
+        /// Parse a dimension from footer height=80/top=790
         /// </summary>
         /// <param name="dimension"></param>
         /// <returns></returns>
@@ -294,7 +292,6 @@ namespace Renmenex.ContentUpdate.Templates.PDF
             XmlDocument xml = new XmlDocument();
             xml.XmlResolver = null;
 
-            //NSNEW-703
             try
             {
                 //HttpContext.Current will equal null when run from Windows service
@@ -319,7 +316,7 @@ namespace Renmenex.ContentUpdate.Templates.PDF
 
             // This cast is overridden by the next line whenever XML settings were loaded.
             doc.Units = (WebSupergoo.ABCpdf8.UnitType)4;
-            //NSNEW-703, force set Unit is point if XML setting has
+            //force set Unit is point if XML setting has
             if (xmlSetting.HasXmlSetting)
                 doc.Units = WebSupergoo.ABCpdf8.UnitType.Point;
 
@@ -327,7 +324,6 @@ namespace Renmenex.ContentUpdate.Templates.PDF
             // footer has changed Rect.
             var top = doc.Rect.Top;
 
-            //NSNEW-703
             var effectiveFooterContent = "";
 
             var headerTemplateContent = "";
