@@ -117,14 +117,13 @@ Partial Public Class ContainerEditor
       sub_ceUI.IsActive = True
       sub_ceUI.Containers = c.Containers
       sub_ceUI.Container = c
-      'SS2TSO #2733: fix the level. If not done, save button on Blog Detail page does not work anymore
+      'fix the level. If not done, save button on Blog Detail page does not work anymore
       sub_ceUI.Level = mLevel + 1
-      'end of #2733
       sub_ceUI.OpenPath = mOpenPath
       sub_ceUI.CULabelling = Me.CULabelling
       sub_ceUI.ParentContainerUI = Me
 
-      'SS2TSO #2733:  Isform for the subcontainer is not set. Therefore it couldn't be synchronized. 
+      'Isform for the subcontainer is not set. Therefore it couldn't be synchronized. 
       sub_ceUI.isForm = Me.isForm
 
       ' Pager parameters and newsletter are shared references, not copies made here.
