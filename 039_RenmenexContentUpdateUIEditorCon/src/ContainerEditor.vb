@@ -239,8 +239,7 @@ Partial Public Class ContainerEditor
       ContainerBlog = p 'Get the BlogObject from the Current Container Object 
       Exit For
     Next
-    Dim blogOverviewUrl As String = String.Format("../tool/BlogOverview.aspx?obj_id={0}&Lang={1}&Mode=0", ContainerBlog.Id, mContainer.LanguageCode)
-    Return blogOverviewUrl
+    Return String.Format("../tool/BlogOverview.aspx?obj_id={0}&Lang={1}&Mode=0", ContainerBlog.Id, mContainer.LanguageCode)
   End Function
 
   Private Sub BlogSave(Optional isClose As Boolean = False)
