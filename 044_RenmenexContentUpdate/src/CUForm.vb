@@ -209,8 +209,7 @@ Public Class CUForm
 
     Private Function ValidationSummary(ByVal WebForm As String) As String
         ' For a form id "contact_12" this yields the id "Summarycontact_12".
-        Dim htmlCode As String = "<div id=""Summary" & WebForm & """ class=""ValidationSummary""></div>"
-        Return htmlCode
+        Return "<div id=""Summary" & WebForm & """ class=""ValidationSummary""></div>"
     End Function
 
     Protected Overrides Sub Render(ByVal writer As System.Web.UI.HtmlTextWriter)
