@@ -71,9 +71,9 @@ Public Class XMLExport
   End Function
   
   Public Sub AddInfo(ByVal xmlDoc As XmlDocument)
-    Dim nodeobj As XmlElement = CType(xmlDoc.CreateElement("info"), XmlElement)
-    Dim nodedesc As XmlElement = CType(xmlDoc.CreateElement("description"), XmlElement)
-    Dim nodename As XmlElement = CType(xmlDoc.CreateElement("name"), XmlElement)
+    Dim nodeobj As XmlElement = xmlDoc.CreateElement("info")
+    Dim nodedesc As XmlElement = xmlDoc.CreateElement("description")
+    Dim nodename As XmlElement = xmlDoc.CreateElement("name")
     Dim val As XmlNode = xmlDoc.CreateTextNode(mDescription)
     nodedesc.AppendChild(val)
     val = xmlDoc.CreateTextNode(mName)
@@ -108,7 +108,7 @@ Public Class XMLExport
     cnt += 1
     Dim objRelation As Relation
     Dim child, childobj As Obj
-    Dim newNode As XmlElement = CType(xmlDoc.CreateElement("obj"), XmlElement)
+    Dim newNode As XmlElement = xmlDoc.CreateElement("obj")
     newNode.SetAttribute("objname", Obj.ObjName)
     newNode.SetAttribute("classid", Obj.ClassId)
     newNode.SetAttribute("id", Obj.Id)
@@ -122,7 +122,7 @@ Public Class XMLExport
     ' The template element must come before the properties element, because the import passes the
     ' template path found first into SetProperties.
     Me.createTemplateXML(Obj, newNode)
-    Dim propertsNode As XmlElement = CType(xmlDoc.CreateElement("properties"), XmlElement)
+    Dim propertsNode As XmlElement = xmlDoc.CreateElement("properties")
     Dim pl As Language
     
     ' A single properties element collects every language. Each language reloads the object with
@@ -210,7 +210,7 @@ Public Class XMLExport
       If Not (ExportedFiles.Contains("?" & FullFilePath & "?")) Then
         ExportedFiles &= "?" & FullFilePath & "?"
         content = ""
-        NewNode = CType(ObjElem.OwnerDocument.CreateElement("template"), XmlElement)
+        NewNode = ObjElem.OwnerDocument.CreateElement("template")
         ' The site-specific template folder becomes a placeholder, which the import swaps for the
         ' target web's folder.
         NewNode.SetAttribute("path", Obj.Properties("template").Value.Replace(Obj.Web.TemplatePath, "[WebTemplatePath]"))
@@ -263,7 +263,7 @@ Public Class XMLExport
   ''' id is the export-time id; the import maps it to the new object through testObj.
   ''' </summary>
   Private Sub createRelationXML(ByVal Objid As Integer, ByVal intType As Integer, ByVal ParentElem As XmlElement, ByVal intMode As Integer, ByVal intPosition As Integer, ByVal intStatus As Integer)
-    Dim newNode As XmlElement = CType(xmlDoc.CreateElement("relation"), XmlElement)
+    Dim newNode As XmlElement = xmlDoc.CreateElement("relation")
     newNode.SetAttribute("id", Objid)
     newNode.SetAttribute("type", intType)
     newNode.SetAttribute("mode", intMode)
