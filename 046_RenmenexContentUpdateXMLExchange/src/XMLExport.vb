@@ -122,7 +122,7 @@ Public Class XMLExport
     ' The template element must come before the properties element, because the import passes the
     ' template path found first into SetProperties.
     Me.createTemplateXML(Obj, newNode)
-    Dim propertsNode As XmlElement = xmlDoc.CreateElement("properties")
+    Dim propertiesNode As XmlElement = xmlDoc.CreateElement("properties")
     Dim pl As Language
     
     ' A single properties element collects every language. Each language reloads the object with
@@ -130,10 +130,10 @@ Public Class XMLExport
     For Each pl In Obj.Languages
       childobj = New Obj(Obj.Id)
       childobj.LanguageCode = pl.Id
-      createPropertiesXML(childobj, propertsNode)
+      createPropertiesXML(childobj, propertiesNode)
     Next
     
-    newNode.AppendChild(propertsNode)
+    newNode.AppendChild(propertiesNode)
     
     
     ' Type 3 relations are written from this object's side using ParentId; WriteRelations swaps
