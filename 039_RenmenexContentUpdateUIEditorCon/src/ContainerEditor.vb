@@ -564,7 +564,7 @@ Partial Public Class ContainerEditor
         src = Me.CULabelling.getString("CUNoImage")
       End Try
     End If
-    Dim ImageCufilie As CubImage = UtilCommon.LoadCubImage(f.Properties("templatePath").Value, f.FileName)
+    Dim cubImg As CubImage = UtilCommon.LoadCubImage(f.Properties("templatePath").Value, f.FileName)
     imageControl.Append("<tr><td class=""FieldCaption"">")
     imageControl.Append(f.Caption & ":")
     imageControl.Append("</td><td style=""width:100%"">")
@@ -575,7 +575,7 @@ Partial Public Class ContainerEditor
       If Utility.AllowEditFieldOnShadowObject(f) Then
         imageControl.Append("<a href=javascript:imageWindow(")
         imageControl.Append(f.Id & "," & mContainer.LanguageCode & "," & mContainer.WebId)
-        imageControl.Append(") title=""" & HttpUtility.HtmlAttributeEncode(f.FileName & UtilCommon.DisplayReferFilename(f.FileName, ImageCufilie.ReferFileName)) & """>")
+        imageControl.Append(") title=""" & HttpUtility.HtmlAttributeEncode(f.FileName & UtilCommon.DisplayReferFilename(f.FileName, cubImg.ReferFileName)) & """>")
       Else
         imageControl.Append("<a href=""javascript:return false;"">")
       End If
@@ -599,8 +599,8 @@ Partial Public Class ContainerEditor
     f.LanguageCode = mContainer.LanguageCode
     f.Load(o.Id)
     Dim FileControl As StringBuilder = New StringBuilder()
-    Dim FileCufilie As CubFile
-    FileCufilie = UtilCommon.LoadCubFile(f.Properties("templatePath").Value, f.FileName, f.FileStore)
+    Dim cubFile As CubFile
+    cubFile = UtilCommon.LoadCubFile(f.Properties("templatePath").Value, f.FileName, f.FileStore)
     FileControl.Append("<tr><td class=""FieldCaption"">")
     FileControl.Append(f.Caption & ":</td><td style=""width:100%"">")
     ' The anchor is always written. Fields that may not be edited get a link that does nothing.
@@ -613,7 +613,7 @@ Partial Public Class ContainerEditor
     Else
       FileControl.Append("<a href=""javascript:return false;"">" & "<img style=""float: left;"" border=""0"" src=""img/class/class9.gif"" alt="""" />")
     End If
-    FileControl.Append("<span id=""" & HttpUtility.HtmlAttributeEncode(f.ObjName) & """ >" & HttpUtility.HtmlEncode(f.FileName & UtilCommon.DisplayReferFilename(f.FileName, FileCufilie.ReferFileName)) & "</span></a></li>")
+    FileControl.Append("<span id=""" & HttpUtility.HtmlAttributeEncode(f.ObjName) & """ >" & HttpUtility.HtmlEncode(f.FileName & UtilCommon.DisplayReferFilename(f.FileName, cubFile.ReferFileName)) & "</span></a></li>")
     If f.FileName <> String.Empty Then
       FileControl.Append(UtilCommon.RenderContentPropertySourcePage(f))
     End If
@@ -713,7 +713,7 @@ Partial Public Class ContainerEditor
           ' this function.
           src = f.ProcessedSrc
         End If
-        Dim ImageCufilie As CubImage = UtilCommon.LoadCubImage(f.Properties("templatePath").Value, f.FileName)
+        Dim cubImg As CubImage = UtilCommon.LoadCubImage(f.Properties("templatePath").Value, f.FileName)
         imageControl.Append("<li><p>")
         imageControl.Append(f.Caption)
         imageControl.Append(":</p>")
@@ -723,7 +723,7 @@ Partial Public Class ContainerEditor
         If userRole.ImageUpload Then
           imageControl.Append("<a href=javascript:imageWindow(")
           imageControl.Append(f.Id & "," & mContainer.LanguageCode & "," & mContainer.WebId)
-          imageControl.Append(") title=""" & HttpUtility.HtmlAttributeEncode(f.FileName & UtilCommon.DisplayReferFilename(f.FileName, ImageCufilie.ReferFileName)) & """>")
+          imageControl.Append(") title=""" & HttpUtility.HtmlAttributeEncode(f.FileName & UtilCommon.DisplayReferFilename(f.FileName, cubImg.ReferFileName)) & """>")
         End If
         imageControl.Append("<img border=0 src=""" & HttpUtility.HtmlAttributeEncode(src) & """ width=""90"" height=""70"" id=""" & HttpUtility.HtmlAttributeEncode(f.ObjName) & """ alt=""" & HttpUtility.HtmlAttributeEncode(f.FileName) & """ />")
         If userRole.ImageUpload Then
