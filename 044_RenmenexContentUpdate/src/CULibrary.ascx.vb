@@ -111,7 +111,7 @@ Public Class CULibrary
 	End Function
 
     Protected Overrides Sub Render(ByVal writer As System.Web.UI.HtmlTextWriter)
-		Dim pinCoef As String = "", pinCoef2 As String = ""
+		Dim pinTop As String = "", pinLeft As String = ""
 
 		If writer Is Nothing Then Throw New ArgumentNullException("writer")
 		If Show Then
@@ -119,10 +119,10 @@ Public Class CULibrary
 			writer.Write("<div id=""Library"" ")
 			If Me.Page.Request.Cookies("libraryY") IsNot Nothing AndAlso Me.Page.Request.Cookies("libraryY").Value <> "" Then
 
-				If Not CInt(Me.Page.Request.Cookies("libraryY").Value.ToLower.Replace("px", "")) < 0 Then pinCoef = ";top:" & Me.Page.Request.Cookies("libraryY").Value
-				If Not CInt(Me.Page.Request.Cookies("libraryX").Value.ToLower.Replace("px", "")) < 0 Then pinCoef2 = ";left:" & Me.Page.Request.Cookies("libraryX").Value
+				If Not CInt(Me.Page.Request.Cookies("libraryY").Value.ToLower.Replace("px", "")) < 0 Then pinTop = ";top:" & Me.Page.Request.Cookies("libraryY").Value
+				If Not CInt(Me.Page.Request.Cookies("libraryX").Value.ToLower.Replace("px", "")) < 0 Then pinLeft = ";left:" & Me.Page.Request.Cookies("libraryX").Value
 
-				writer.Write("style=""position:absolute;z-index:999" & pinCoef & pinCoef2 & """ ")
+				writer.Write("style=""position:absolute;z-index:999" & pinTop & pinLeft & """ ")
 			Else
 				writer.Write("style=""position:absolute;z-index:999"" ")
 			End If
