@@ -42,7 +42,7 @@ Public Class CUContainer
         Dim pc As Control = Me.Parent
         Dim pr As CUControl
         Dim cs As New Containers()
-        Dim GetCUPageContainer As Boolean = False
+        Dim pagePreview As Boolean = False
         Dim setPreview As Boolean = False
         Dim setLanguage As Boolean = False
         Dim lngCode As Integer = UtilCommon.GetDefaultLanguage()
@@ -67,7 +67,7 @@ Public Class CUContainer
                         Container.LanguageCode = pr.CUPage.LanguageCode
                         Container.IsMail = pr.CUPage.IsMail
                     Else
-                        GetCUPageContainer = pr.CUPage.Preview
+                        pagePreview = pr.CUPage.Preview
                         lngCode = pr.CUPage.LanguageCode
                         setIsMail = pr.CUPage.IsMail
                         setPreview = True
@@ -81,7 +81,7 @@ Public Class CUContainer
                     Container.Preview = prt.MyCUPage.Preview
                     Container.LanguageCode = prt.MyCUPage.LanguageCode
                     Container.IsMail = prt.MyCUPage.IsMail
-                    GetCUPageContainer = prt.MyCUPage.Preview
+                    pagePreview = prt.MyCUPage.Preview
                     lngCode = prt.MyCUPage.LanguageCode
                     setIsMail = prt.MyCUPage.IsMail
                     setPreview = True
@@ -131,7 +131,7 @@ Public Class CUContainer
             ' Applied after loading, so these page settings are the final Preview and language
             ' values.
             If setPreview Then
-                Container.Preview = GetCUPageContainer
+                Container.Preview = pagePreview
                 Container.LanguageCode = lngCode
             End If
 
