@@ -416,7 +416,7 @@ Public Class ObjectSetEditor
     End Sub
 
     Private Sub MakeGrid(ByVal writer As Global.System.Web.UI.HtmlTextWriter, ByVal objectsetID As Integer)
-        Dim strDummy As String = ""
+        Dim statusIcons As String = ""
         Dim containerID As Integer 'EntryID
         Dim i, cnt, rowCount As Integer
         Dim hiddenName, visibleName, sColValue, position As String
@@ -520,21 +520,21 @@ Public Class ObjectSetEditor
                     Next
                 Else
                     'Interface definiert
-                    strDummy = ""
+                    statusIcons = ""
                     containerID = CInt(row("ID"))
                     Dim acontainerstatus As String = CStr(row("status"))
                     If acontainerstatus.Equals("3") Then       'Container-Version
-                        strDummy = ""
+                        statusIcons = ""
                     ElseIf acontainerstatus.Equals("9") Then
                         If Utility.GetSettingValue("CUListEntryDeleteOnPublish").Equals("1") Or Utility.GetSettingValue("CUListEntryDeleteOnPublish").Equals("true", StringComparison.OrdinalIgnoreCase) Then
-                            strDummy = "<img height=""8"" width=""8"" src=""img/entry.deleted.gif"" />"
+                            statusIcons = "<img height=""8"" width=""8"" src=""img/entry.deleted.gif"" />"
                         End If
                     Else                     'Veroeffentlichtt Datum gesetzt oder gelockt (Status > 1)
                         If Not Utility.IsActiveEntry(containerID) Then
-                            strDummy = String.Format("<img height=""8"" width=""8"" src=""img/timer{0}.gif"" />", acontainerstatus)
+                            statusIcons = String.Format("<img height=""8"" width=""8"" src=""img/timer{0}.gif"" />", acontainerstatus)
                         End If
                         If Utility.GetSettingValue("CUEntryModificationIcon").Equals("1") Or Utility.GetSettingValue("CUEntryModificationIcon").Equals("true", StringComparison.OrdinalIgnoreCase) Then
-                            strDummy += "<img height=""8"" width=""8"" src=""img/entry.changed.gif"" />"
+                            statusIcons += "<img height=""8"" width=""8"" src=""img/entry.changed.gif"" />"
                         End If
                     End If
                     writer.WriteAttribute("id", "TD" & containerID)
@@ -572,7 +572,7 @@ Public Class ObjectSetEditor
 
                     End If
                     writer.WriteLine(HtmlTextWriter.TagRightChar)
-                    writer.WriteLine("<td>{0}</td>", strDummy)
+                    writer.WriteLine("<td>{0}</td>", statusIcons)
                     writer.WriteLine("<td>{0}</td>", position)
 
                     Dim isWysiwysg As Boolean
