@@ -540,7 +540,6 @@ Private Sub renderGrid(ByVal writer As HtmlTextWriter, ByVal objectsetID As Inte
             writer.WriteLine(HtmlTextWriter.TagRightChar)
 
             writer.WriteLine("<td>" & timer & "</td>")
-            Dim edits As Object = reader("pos").ToString
             writer.WriteLine("<td>" & reader("pos").ToString & "</td>")
 
             For colCount = 3 To colCountLast
