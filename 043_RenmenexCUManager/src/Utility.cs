@@ -145,9 +145,9 @@ namespace Renmenex.CUManager
             int Separator1 = FileNameWithoutExtension.IndexOf("_");
             int Separator2 = FileNameWithoutExtension.LastIndexOf("_");
 
-            string[] InsertFields1 = { "fk_support_id", "filename", "file_index", "fullname" };
-            string[] InsertFields2 = { "@fk_support_id", "@filename", "@file_index", "@fullname" };
-            string SQL = SQLHelper.SQL_Insert("dbo.SUPPORT_FILES", InsertFields1, InsertFields2);
+            string[] InsertFields = { "fk_support_id", "filename", "file_index", "fullname" };
+            string[] InsertParams = { "@fk_support_id", "@filename", "@file_index", "@fullname" };
+            string SQL = SQLHelper.SQL_Insert("dbo.SUPPORT_FILES", InsertFields, InsertParams);
             List<SqlParameter> paramList = new List<SqlParameter>();
             paramList.Add(Utility.CreateParam("@fk_support_id", SqlDbType.Int, DB.ToInt32(FileNameWithoutExtension.Substring(0, Separator1))));
             paramList.Add(Utility.CreateParam("@filename", SqlDbType.NVarChar, 255, FileNameWithoutExtension.Substring(Separator1 + 1, Separator2 - Separator1 - 1) + Extension));
@@ -260,9 +260,9 @@ namespace Renmenex.CUManager
             TimeSpan spanEndDate = new TimeSpan(dtEndDate.Hour, dtEndDate.Minute, dtEndDate.Second);
             int ReportedMinutes = (int) (spanEndDate.TotalMinutes - spanStartDate.TotalMinutes);
 
-            string[] InsertFields1 = { "fk_main_project_id", "fk_sub_project_id", "fk_service_type_id", "fk_support_id", "startdate", "enddate", "reporttext", "clearable", "fk_responsibility_typ_id", "reported_time" };
-            string[] InsertFields2 = { "@fk_main_project_id", "@fk_sub_project_id", "@fk_service_type_id", "@fk_support_id", "@startdate", "@enddate", "@reporttext", "@clearable", "@fk_responsibility_typ_id", "@reported_time" };
-            string SQL = SQLHelper.SQL_Insert("dbo.REPORT", InsertFields1, InsertFields2);
+            string[] InsertFields = { "fk_main_project_id", "fk_sub_project_id", "fk_service_type_id", "fk_support_id", "startdate", "enddate", "reporttext", "clearable", "fk_responsibility_typ_id", "reported_time" };
+            string[] InsertParams = { "@fk_main_project_id", "@fk_sub_project_id", "@fk_service_type_id", "@fk_support_id", "@startdate", "@enddate", "@reporttext", "@clearable", "@fk_responsibility_typ_id", "@reported_time" };
+            string SQL = SQLHelper.SQL_Insert("dbo.REPORT", InsertFields, InsertParams);
             List<SqlParameter> paramList = new List<SqlParameter>();
             paramList.Add(Utility.CreateParam("@fk_main_project_id", SqlDbType.Int, report.MainProjectID));
             paramList.Add(Utility.CreateParam("@fk_sub_project_id", SqlDbType.Int, report.SubProjectID));
@@ -322,10 +322,10 @@ namespace Renmenex.CUManager
         }
         public static void InsertProperty(ObjectClass CurrentClass, int PropertyID)
         {
-            string[] InsertFields1 = { "obj_class_id", "obj_prop_field_id", "inheritance_mode", "lang_type", "position" };
-            string[] InsertFields2 = { "@obj_class_id", "@obj_prop_field_id", "@inheritance_mode", "@lang_type", "@position" };
+            string[] InsertFields = { "obj_class_id", "obj_prop_field_id", "inheritance_mode", "lang_type", "position" };
+            string[] InsertParams = { "@obj_class_id", "@obj_prop_field_id", "@inheritance_mode", "@lang_type", "@position" };
             // Add new filed to class           
-            string SQL = SQLHelper.SQL_Insert("dbo.OBJ_CLASS_PROP_FIELD", InsertFields1, InsertFields2);
+            string SQL = SQLHelper.SQL_Insert("dbo.OBJ_CLASS_PROP_FIELD", InsertFields, InsertParams);
             SqlParameter[] paramList = new SqlParameter[5];
             paramList[0] = new SqlParameter("@obj_class_id", SqlDbType.Int);
             paramList[0].Value = CurrentClass.ClassID;
@@ -386,9 +386,9 @@ namespace Renmenex.CUManager
         }
         public static void AddClassRelation(ObjectClass CurrentClass, int ChildClassID)
         {
-            string[] InsertFields1 = { "parent_class_id", "child_class_id", "pos" };
-            string[] InsertFields2 = { "@parent_class_id", "@child_class_id", "@pos" };
-            string SQL = SQLHelper.SQL_Insert("dbo.CLASS_RELATION", InsertFields1, InsertFields2);
+            string[] InsertFields = { "parent_class_id", "child_class_id", "pos" };
+            string[] InsertParams = { "@parent_class_id", "@child_class_id", "@pos" };
+            string SQL = SQLHelper.SQL_Insert("dbo.CLASS_RELATION", InsertFields, InsertParams);
             SqlParameter[] paramList = new SqlParameter[3];
             paramList[0] = new SqlParameter("@parent_class_id", SqlDbType.Int);
             paramList[0].Value = CurrentClass.ClassID;
@@ -504,9 +504,9 @@ namespace Renmenex.CUManager
             
             if (mode == UpdateMode.CreateNew)
             {
-                string[] InsertFields1 = { "forward_id", "DBID", "forwardingmailimmediatly", "forwardingAsAttachment", "forwardMails", "forwardFolders", "senderDomain", "forwardingMail", "mailservice", "forwardingMailLanguage" };
-                string[] InsertFields2 = { "@forward_id", "@dbid", "@forwardingmailimmediatly", "@forwardingasattachment", "@forwardmails", "@forwardfolders", "@senderdomain", "@forwardingMail", "@mailservice", "@forwardingmaillanguage" };
-                SQL = SQLHelper.SQL_Insert("dbo.ForwardingReturnMails", InsertFields1, InsertFields2);
+                string[] InsertFields = { "forward_id", "DBID", "forwardingmailimmediatly", "forwardingAsAttachment", "forwardMails", "forwardFolders", "senderDomain", "forwardingMail", "mailservice", "forwardingMailLanguage" };
+                string[] InsertParams = { "@forward_id", "@dbid", "@forwardingmailimmediatly", "@forwardingasattachment", "@forwardmails", "@forwardfolders", "@senderdomain", "@forwardingMail", "@mailservice", "@forwardingmaillanguage" };
+                SQL = SQLHelper.SQL_Insert("dbo.ForwardingReturnMails", InsertFields, InsertParams);
             }
             else if (mode == UpdateMode.UpdateOnly)
             {
