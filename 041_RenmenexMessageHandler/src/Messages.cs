@@ -151,35 +151,35 @@ namespace Renmenex.MessageHandler
         /// </summary>
         public SqlDataReader Subjects()
         {
-            string mySQL2 = "";
+            string whereSQL = "";
             List<SqlParameter> myParams = new List<SqlParameter>();
             if (mOwner != String.Empty)
             {
-                mySQL2 += " WHERE (owner = @owner)";
+                whereSQL += " WHERE (owner = @owner)";
                 myParams.Add(new SqlParameter("@owner", SqlDbType.NVarChar) { Value = (object)mOwner ?? DBNull.Value });
             }
-            return SqlHelper.ExecuteReader(mConnString, System.Data.CommandType.Text, "SELECT subject AS text, subject AS value FROM FORM_SENT_MESSAGES " + mySQL2 + " GROUP BY subject ORDER BY subject", myParams.ToArray());
+            return SqlHelper.ExecuteReader(mConnString, System.Data.CommandType.Text, "SELECT subject AS text, subject AS value FROM FORM_SENT_MESSAGES " + whereSQL + " GROUP BY subject ORDER BY subject", myParams.ToArray());
         }
         #region Search
         public void Search()
         {
             SqlDataReader rs;
 
-            string mySQL1 = "";
-            string mySQL2 = "";
+            string whereSQL = "";
+            string orderSQL = "";
             List<SqlParameter> myParams = new List<SqlParameter>();
 
             // A nonzero ID overrides every other filter. Only the status > 0 condition and the
             // sorting still apply.
             if (mID != 0)
             {
-                mySQL1 += " AND email_id = " + mID;
+                whereSQL += " AND email_id = " + mID;
             }
             else
             {
                 if (mSender != "")
                 {
-                    mySQL1 += " AND sender like @sender ";
+                    whereSQL += " AND sender like @sender ";
                     // "*" works as a wildcard, and every term also matches as a prefix. For
                     // example "info*web" becomes "info%web%". A literal % or _ typed by the user
                     // also acts as a wildcard.
@@ -188,48 +188,48 @@ namespace Renmenex.MessageHandler
 
                 if (mRecipient != "")
                 {
-                    mySQL1 += " AND recipient like @recipient ";
+                    whereSQL += " AND recipient like @recipient ";
                     myParams.Add(new SqlParameter("@recipient", SqlDbType.NVarChar) { Value = mRecipient.Replace("*", "%") + "%" });
                 }
 
                 if (mSubject != "")
                 {
-                    mySQL1 += " AND subject like @subject ";
+                    whereSQL += " AND subject like @subject ";
                     myParams.Add(new SqlParameter("@subject", SqlDbType.NVarChar) { Value = mSubject.Replace("*", "%") + "%" });
                 }
 
                 if (mForm != "")
                 {
-                    mySQL1 += " AND form like @form ";
+                    whereSQL += " AND form like @form ";
                     myParams.Add(new SqlParameter("@form", SqlDbType.NVarChar) { Value = mForm.Replace("*", "%") + "%" });
                 }
 
                 if (mOwner != "")
                 {
-                    mySQL1 += " AND owner like @owner ";
+                    whereSQL += " AND owner like @owner ";
                     myParams.Add(new SqlParameter("@owner", SqlDbType.NVarChar) { Value = mOwner.Replace("*", "%") + "%" });
                 }
                 // A value of 0 turns off each numeric filter, so rows whose key really is 0 cannot
                 // be selected on their own.
                 if (mStatus != 0)
                 {
-                    mySQL1 += " AND status = " + mStatus;
+                    whereSQL += " AND status = " + mStatus;
                 }
                 if (mLanguageID != 0)
                 {
-                    mySQL1 += " AND fk_language_id = " + mLanguageID;
+                    whereSQL += " AND fk_language_id = " + mLanguageID;
                 }
                 if (mMailFormatID != 0)
                 {
-                    mySQL1 += " AND fk_mailformat_id = " + mMailFormatID;
+                    whereSQL += " AND fk_mailformat_id = " + mMailFormatID;
                 }
                 if (mContactID != 0)
                 {
-                    mySQL1 += " AND fk_contact_id = " + mContactID;
+                    whereSQL += " AND fk_contact_id = " + mContactID;
                 }
                 if (mObjID != 0)
                 {
-                    mySQL1 += " AND fk_obj_id = " + mObjID;
+                    whereSQL += " AND fk_obj_id = " + mObjID;
                 }
 
                 // Both date bounds keep only the date and compare strictly. DateFrom 05.03.2020
@@ -237,12 +237,12 @@ namespace Renmenex.MessageHandler
                 // whole day. Style 104 parses the dd.MM.yyyy string that is built here.
                 if (mDateFrom.Year > 1900)
                 {
-                    mySQL1 += " AND (created > CONVERT(DATETIME,'" + mDateFrom.ToString("dd.MM.yyyy") + "',104))";
+                    whereSQL += " AND (created > CONVERT(DATETIME,'" + mDateFrom.ToString("dd.MM.yyyy") + "',104))";
                 }
 
                 if (mDateTo.Year > 1900)
                 {
-                    mySQL1 += " AND (created < CONVERT(DATETIME,'" + mDateTo.AddDays(1).ToString("dd.MM.yyyy") + "',104))";
+                    whereSQL += " AND (created < CONVERT(DATETIME,'" + mDateTo.AddDays(1).ToString("dd.MM.yyyy") + "',104))";
                 }
 
             }
@@ -256,13 +256,13 @@ namespace Renmenex.MessageHandler
                 // default ascending order.
                 if (myDirection != "ASC" && myDirection != "DESC")
                     myDirection = "";
-                mySQL2 += " ORDER BY " + mSortingField + " " + myDirection;
+                orderSQL += " ORDER BY " + mSortingField + " " + myDirection;
             }
 
 
 
             // Rows with status 0 or below are never returned, whatever filters are set.
-            rs = SqlHelper.ExecuteReader(mConnString, System.Data.CommandType.Text, "SELECT * FROM FORM_SENT_MESSAGES WHERE (status > 0) " + mySQL1 + mySQL2, myParams.ToArray());
+            rs = SqlHelper.ExecuteReader(mConnString, System.Data.CommandType.Text, "SELECT * FROM FORM_SENT_MESSAGES WHERE (status > 0) " + whereSQL + orderSQL, myParams.ToArray());
 
             while (rs.Read())
             {
