@@ -83,7 +83,7 @@ Public Class XMLImport
       ChildNode = xmlRoot.GetElementsByTagName("info").Item(0)
       If ChildNode.Attributes("version") IsNot Nothing Then
         Dim version As String = Utility.GetSettingValue("version").Replace(".", "")
-        Dim exportversion As String = Convert.ToString(ChildNode.Attributes("version").Value)
+        Dim exportversion As String = ChildNode.Attributes("version").Value
         ' The comparison is textual, not numeric: "521" sorts below "60" and "100" below "99".
         If String.Compare(version, exportversion) < 0 Then
           strContinue = "<1>"
