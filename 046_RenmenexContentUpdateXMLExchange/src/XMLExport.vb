@@ -260,7 +260,7 @@ Public Class XMLExport
   End Sub
   
   ''' <summary>
-  ''' id is the export-time id; the import maps it to the new object through testObj.
+  ''' id is the export-time id; the import maps it to the new object through GetNewObjID.
   ''' </summary>
   Private Sub createRelationXML(ByVal Objid As Integer, ByVal intType As Integer, ByVal ParentElem As XmlElement, ByVal intMode As Integer, ByVal intPosition As Integer, ByVal intStatus As Integer)
     Dim newNode As XmlElement = xmlDoc.CreateElement("relation")

@@ -135,7 +135,7 @@ Public Class XMLImport
         positionAttr = ChildNode.Attributes("position")
         statusAttr = ChildNode.Attributes("status")
         cnt += 1
-        ' The new id and the id from the file are stored at the same index for testObj.
+        ' The new id and the id from the file are stored at the same index for GetNewObjID.
         intID = CUParent.CreateCUObject(CInt(classidAttr.Value), objnameAttr.Value, CInt(positionAttr.Value))
         newID(cnt) = intID
         oldID(cnt) = CInt(idAttr.Value)
@@ -187,15 +187,15 @@ Public Class XMLImport
         positionAttr = node.Attributes("position")
         ' Type 3 makes the referenced object the parent, mirroring how Export writes it.
         If typeAttr.Value = "3" Then
-          If testObj(idAttr.Value) > 0 Then
+          If GetNewObjID(idAttr.Value) > 0 Then
             ObjAdmin.InsertRelation( _
-              testObj(idAttr.Value), child.Key, modeAttr.Value, _
+              GetNewObjID(idAttr.Value), child.Key, modeAttr.Value, _
               typeAttr.Value, positionAttr.Value, 0, True)
           End If
         Else
-          If testObj(idAttr.Value) > 0 Then
+          If GetNewObjID(idAttr.Value) > 0 Then
             ObjAdmin.InsertRelation( _
-              child.Key, testObj(idAttr.Value), modeAttr.Value, _
+              child.Key, GetNewObjID(idAttr.Value), modeAttr.Value, _
               typeAttr.Value, positionAttr.Value, 0, True)
           End If
         End If
@@ -272,7 +272,7 @@ Public Class XMLImport
   ''' <summary>
   ''' Returns 0 for an id not in the file; slot 0 keeps an id of "0" mapping to 0 as well.
   ''' </summary>
-  Private Function testObj(ByVal objnr As String) As Integer
+  Private Function GetNewObjID(ByVal objnr As String) As Integer
     Dim i As Integer
     Dim newobjnr As Integer = 0
     For i = 0 To UBound(oldID)
