@@ -101,8 +101,7 @@ namespace Renmenex.CUManager
 
             cmd.CommandType = CommandType.Text;
 
-            SqlDataReader reader = cmd.ExecuteReader(CommandBehavior.CloseConnection);
-            return reader;
+            return cmd.ExecuteReader(CommandBehavior.CloseConnection);
         }
 
         public static SqlDataReader ExecuteReader(string ConStr, string SQL)
@@ -117,8 +116,7 @@ namespace Renmenex.CUManager
 
             cmd.CommandType = CommandType.Text;
 
-            SqlDataReader reader = cmd.ExecuteReader(CommandBehavior.CloseConnection);
-            return reader;            
+            return cmd.ExecuteReader(CommandBehavior.CloseConnection);
         }
 
         public static SqlDataReader ExecuteReader(string SQL, SqlParameter[] param)
@@ -135,8 +133,7 @@ namespace Renmenex.CUManager
 
             cmd.Parameters.AddRange(param);
 
-            SqlDataReader reader = cmd.ExecuteReader(CommandBehavior.CloseConnection);
-            return reader;
+            return cmd.ExecuteReader(CommandBehavior.CloseConnection);
         }
 
         public static SqlDataReader ExecuteReader(string Constr, string SQL, SqlParameter[] param)
@@ -153,8 +150,7 @@ namespace Renmenex.CUManager
 
             cmd.Parameters.AddRange(param);
 
-            SqlDataReader reader = cmd.ExecuteReader(CommandBehavior.CloseConnection);
-            return reader;
+            return cmd.ExecuteReader(CommandBehavior.CloseConnection);
         }
 
 
