@@ -482,12 +482,10 @@ Partial Public Class ContainerEditor
     End Sub
 
     Private Function IsShowPartLanguage(ByVal container As Container)
-        Dim ret As Boolean = False
         Dim value As String = container.Properties("EnablePartProperty").Value
         ' Both the global setting and the container's own property must be on. The property
         ' counts when it is "1" or "true" in any case.
-        ret = UtilCommon.IsSettingTrue("EnablePartProperty") And (value.Equals("1") Or value.Equals("true", StringComparison.OrdinalIgnoreCase))
-        Return ret
+        Return UtilCommon.IsSettingTrue("EnablePartProperty") And (value.Equals("1") Or value.Equals("true", StringComparison.OrdinalIgnoreCase))
     End Function
 
     Private Function IsExistLangDisabled(ByVal tLang As Languages) As Boolean

@@ -179,9 +179,7 @@ Public Class PagerEditor
         ' Builds "CuListID-PageIndex-SortField-SortDirection" with both sort values
         ' Base64-encoded. index is the 1-based number shown on the link, and the segment holds
         ' the 0-based index. Example: link 3 of list 12 starts "12-2-".
-        Dim result As String = String.Empty
-        result = String.Format("{0}-{1}-{2}-{3}", mCurrentPagerParameter.CuListID, index - 1, Utility.Base64Encode(mCurrentPagerParameter.SortField), Utility.Base64Encode(mCurrentPagerParameter.SortDirection))
-        Return result
+        Return String.Format("{0}-{1}-{2}-{3}", mCurrentPagerParameter.CuListID, index - 1, Utility.Base64Encode(mCurrentPagerParameter.SortField), Utility.Base64Encode(mCurrentPagerParameter.SortDirection))
     End Function
 
     ''' <summary>
