@@ -325,14 +325,14 @@ Public Class ObjectSetEditor
         mSubContainerUI.LoadData(False)
     End Sub
 
-    Private Function tableCell(ByVal strValue As String, ByVal isWysiwysg As Boolean) As String
+    Private Function tableCell(ByVal strValue As String, ByVal isWysiwyg As Boolean) As String
         If strValue <> "" Then
-            strValue = Utility.TableCellSafe(strValue, 30, isWysiwysg)
+            strValue = Utility.TableCellSafe(strValue, 30, isWysiwyg)
         End If
         Return "<td nowrap>" & strValue.Trim & "&nbsp;</td>"
     End Function
 
-    Private Function MakeTableCell(ByVal strValue As String, ByVal columnName As String, ByVal isWysiwysg As Boolean) As String
+    Private Function MakeTableCell(ByVal strValue As String, ByVal columnName As String, ByVal isWysiwyg As Boolean) As String
         Dim strDisplay As String = strValue
         Dim strTitle As String = " "
         If strValue <> "" Then
@@ -344,7 +344,7 @@ Public Class ObjectSetEditor
                 End If
                 strTitle = String.Format(" title=""{0}"" ", strValue.Trim())
             End If
-            strDisplay = Utility.TableCellSafe(strDisplay, 30, isWysiwysg)
+            strDisplay = Utility.TableCellSafe(strDisplay, 30, isWysiwyg)
         End If
         Return String.Format("<td {0} nowrap>{1}</td>", strTitle, strDisplay)
     End Function
@@ -462,7 +462,7 @@ Public Class ObjectSetEditor
         Dim cuList As DataTable = Me.mObjectSet.GetGridData(parameters.PageIndex, parameters.PageSize, parameters.SortField, parameters.SortDirection, totalRows, searchFields)
 
         ' Get the wysiwyg columns.
-        Dim wysisygColumns As StringCollection = Me.GetWysiwygColumns(objectsetID)
+        Dim wysiwygColumns As StringCollection = Me.GetWysiwygColumns(objectsetID)
         Dim dateFieldColumns As Dictionary(Of String, String) = Me.GetDateFieldColumns(objectsetID)
         Dim importExport As String = mObjectSet.Properties("AllowImportExport").Value.ToLower
 
@@ -575,7 +575,7 @@ Public Class ObjectSetEditor
                     writer.WriteLine("<td>{0}</td>", statusIcons)
                     writer.WriteLine("<td>{0}</td>", position)
 
-                    Dim isWysiwysg As Boolean
+                    Dim isWysiwyg As Boolean
                     Dim dateformat As Object = "dd.MM.yyyy HH:mm"
                     For i = 7 To cnt
                         If IsDBNull(row(i)) Then
@@ -606,8 +606,8 @@ Public Class ObjectSetEditor
 
 
 
-                            isWysiwysg = IsWysiwygField(visibleName, wysisygColumns)
-                            writer.WriteLine(MakeTableCell(hiddenName, visibleName, isWysiwysg))
+                            isWysiwyg = IsWysiwygField(visibleName, wysiwygColumns)
+                            writer.WriteLine(MakeTableCell(hiddenName, visibleName, isWysiwyg))
                         End If 'if dbnull
                     Next 'for
 

@@ -352,9 +352,9 @@ End Sub
 '//
 '// Neue Routine für View-Zellen, erkennt die Wysiwyg-Colums
 '//
-Private Function tableCell(ByVal strValue As String, ByVal isWysiwysg As Boolean) As String
+Private Function tableCell(ByVal strValue As String, ByVal isWysiwyg As Boolean) As String
     If strValue <> "" Then
-        strValue = Utility.TableCellSafe(strValue, 30, isWysiwysg)
+        strValue = Utility.TableCellSafe(strValue, 30, isWysiwyg)
     End If
     Return "<td nowrap>" & strValue.Trim & "&nbsp;</td>"
 End Function
@@ -363,7 +363,7 @@ End Function
 '// Funktion zum Erzeugen einer Tabellen-Zelle
 '// bei Bild- und Dateispalten wird die Endung entfernt und der volle Wert als Title gesetzt
 '//
-Private Function MakeTableCell(ByVal strValue As String, ByVal columnName As String, ByVal isWysiwysg As Boolean) As String
+Private Function MakeTableCell(ByVal strValue As String, ByVal columnName As String, ByVal isWysiwyg As Boolean) As String
 
     Dim newValue As String = strValue
     Dim title As String = " "
@@ -376,7 +376,7 @@ Private Function MakeTableCell(ByVal strValue As String, ByVal columnName As Str
             End If
             title = String.Format(" title=""{0}"" ", strValue.Trim)
         End If
-        newValue = Utility.TableCellSafe(newValue, 30, isWysiwysg)
+        newValue = Utility.TableCellSafe(newValue, 30, isWysiwyg)
     End If
     Return String.Format("<td {0} nowrap>{1}</td>", title, newValue)
 End Function
