@@ -709,15 +709,15 @@ Public Class ContainerEditorHistory
                            Else
                                writer.Write("<input type=""checkbox"" name=""" & Question_Id & "ValidateTextBox"" value=""" & "RequiredTextbox" & """ class=""checkbox"" />")
                            End If
-                           Dim validate_prepear As String = question.Properties("Validate").Value.Replace("1;2", "").Replace("1;", "").Replace("1", "").Replace("EmptyText", "").Replace("None;", "").Replace("RequiredTextbox;", "")
+                           Dim validatetxt As String = question.Properties("Validate").Value.Replace("1;2", "").Replace("1;", "").Replace("1", "").Replace("EmptyText", "").Replace("None;", "").Replace("RequiredTextbox;", "")
                            writer.Write("<Select Name=""" & Question_Id & "Validate"" class=""" & "m" & """ >")
-                           writer.Write(MakeOption(CULabelling.getString("NoneLabel"), "EmptyText", validate_prepear))
-                           writer.Write(MakeOption(CULabelling.getString("EMailAddressLabel"), "Email", validate_prepear))
-                           writer.Write(MakeOption(CULabelling.getString("DigitsLabel"), "Digits", validate_prepear))
-                           writer.Write(MakeOption(CULabelling.getString("IntegersLabel"), "Integers", validate_prepear))
-                           writer.Write(MakeOption(CULabelling.getString("DecimalLabel"), "Decimal", validate_prepear))
-                           writer.Write(MakeOption(CULabelling.getString("PhoneLabel"), "Phone", validate_prepear))
-                           writer.Write(MakeOption(CULabelling.getString("CurrencyLabel"), "Currency", validate_prepear))
+                           writer.Write(MakeOption(CULabelling.getString("NoneLabel"), "EmptyText", validatetxt))
+                           writer.Write(MakeOption(CULabelling.getString("EMailAddressLabel"), "Email", validatetxt))
+                           writer.Write(MakeOption(CULabelling.getString("DigitsLabel"), "Digits", validatetxt))
+                           writer.Write(MakeOption(CULabelling.getString("IntegersLabel"), "Integers", validatetxt))
+                           writer.Write(MakeOption(CULabelling.getString("DecimalLabel"), "Decimal", validatetxt))
+                           writer.Write(MakeOption(CULabelling.getString("PhoneLabel"), "Phone", validatetxt))
+                           writer.Write(MakeOption(CULabelling.getString("CurrencyLabel"), "Currency", validatetxt))
                            writer.Write("</Select></li>")
 
                        Case "4"
@@ -729,10 +729,10 @@ Public Class ContainerEditorHistory
                            Else
                                writer.Write("<input type=""checkbox"" name=""" & Question_Id & "ValidateTextBox"" value=""" & "RequiredTextbox" & """ class=""checkbox"" />")
                            End If
-                           Dim validate_prepear As String = question.Properties("Validate").Value.Replace("1;2", "").Replace("1;", "").Replace("1", "").Replace("EmptyText", "").Replace("None;", "").Replace("RequiredTextbox;", "")
+                           Dim validatetxt As String = question.Properties("Validate").Value.Replace("1;2", "").Replace("1;", "").Replace("1", "").Replace("EmptyText", "").Replace("None;", "").Replace("RequiredTextbox;", "")
                            writer.Write("<Select Name=""" & Question_Id & "Validate"" class=""" & "m" & """ >")
-                           writer.Write(MakeOption(CULabelling.getString("NoneLabel"), "EmptyText", validate_prepear))
-                           writer.Write(MakeOption(CULabelling.getString("DateLabel"), "Date", validate_prepear))
+                           writer.Write(MakeOption(CULabelling.getString("NoneLabel"), "EmptyText", validatetxt))
+                           writer.Write(MakeOption(CULabelling.getString("DateLabel"), "Date", validatetxt))
                            writer.Write("</Select></li>")
 
 
