@@ -473,7 +473,7 @@ Public Class CUPageLink
         ' without a colon, or with any other prefix, stay in the text.
         Dim linkTxt = pageLink.Caption.Trim
         Dim resultText As String = linkTxt
-        Dim defaulText As String = ""
+        Dim defaultText As String = ""
         Dim regex As New Regex("\[([^\]]*)\]", RegexOptions.IgnoreCase)
 
         ' Any exception, for example a page without containers, ends the substitution
@@ -486,7 +486,7 @@ Public Class CUPageLink
                 Dim name = parts(0).Trim
                 If Not parts Is Nothing AndAlso parts.Length > 1 Then
                     If name.Equals("Default", StringComparison.OrdinalIgnoreCase) Then
-                        defaulText = parts(1).Trim
+                        defaultText = parts(1).Trim
                         resultText = resultText.Replace(tag, "")
                     ElseIf name.Equals("Obj", StringComparison.OrdinalIgnoreCase) Then
                         Dim oname = parts(1).Trim
@@ -508,7 +508,7 @@ Public Class CUPageLink
         ' [Obj:Sub]" leaves a space and returns " ".
         If String.IsNullOrEmpty(resultText) Then
             'wenn nach obj Ersetzung der Text leer ist, wird der Default ausgeben
-            resultText = Utility.EditorReplaceUmlaut(defaulText)
+            resultText = Utility.EditorReplaceUmlaut(defaultText)
         Else
             resultText = Utility.EditorReplaceUmlaut(resultText)
         End If
