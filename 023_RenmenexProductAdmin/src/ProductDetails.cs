@@ -171,28 +171,28 @@ namespace Renmenex.ProductAdmin
             switch (subtab)
             {
                 case 0:
-                    subFunction = (Control)this.LoadControl("controls/pd_ProductDetails.ascx");
+                    subFunction = this.LoadControl("controls/pd_ProductDetails.ascx");
                     break;
                 case 1:
-                    subFunction = (Control)this.LoadControl("controls/pd_Specifications.ascx");
+                    subFunction = this.LoadControl("controls/pd_Specifications.ascx");
                     break;
                 case 2:
-                    subFunction = (Control)this.LoadControl("controls/pd_Accessories.ascx");
+                    subFunction = this.LoadControl("controls/pd_Accessories.ascx");
                     break;
                 case 3:
-                    subFunction = (Control)this.LoadControl("controls/pd_Articles.ascx");
+                    subFunction = this.LoadControl("controls/pd_Articles.ascx");
                     break;
                 case 4:
-                    subFunction = (Control)this.LoadControl("controls/pd_Images.ascx");
+                    subFunction = this.LoadControl("controls/pd_Images.ascx");
                     break;
                 case 5:
-                    subFunction = (Control)this.LoadControl("controls/pd_Download.ascx");
+                    subFunction = this.LoadControl("controls/pd_Download.ascx");
                     break;
                 case 6:
-                    subFunction = (Control)this.LoadControl("controls/pd_Certificates.ascx");
+                    subFunction = this.LoadControl("controls/pd_Certificates.ascx");
                     break;
                 case 7:
-                    subFunction = (Control)this.LoadControl("controls/pd_Categories.ascx");
+                    subFunction = this.LoadControl("controls/pd_Categories.ascx");
                     break;
             }
             phSubFunction.Controls.Clear();
