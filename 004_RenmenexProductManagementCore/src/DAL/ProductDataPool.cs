@@ -987,8 +987,8 @@ namespace Renmenex.ProductManagement.Core.DAL
                     },
                     commandType: CommandType.StoredProcedure)
                     .ToDictionary(
-                        kv => (int)int.Parse(kv["PageId"].ToString()),
-                        kv => (int)(!string.IsNullOrEmpty(kv["ProductId"].ToString())
+                        kv => int.Parse(kv["PageId"].ToString()),
+                        kv => (!string.IsNullOrEmpty(kv["ProductId"].ToString())
                             ? int.Parse(kv["ProductId"].ToString()) : 0)
                     );
         }
