@@ -165,10 +165,10 @@ namespace Renmenex.ProductControls
 
         protected void LoadDropdownData()
         {
-            // Both filter fields must exist on the container, or this cast and property access
+            // Both filter fields must exist on the container, or this property access
             // throws.
-            var producttypeFilterEnable = ((Obj)this.containerObj.Fields["showproducttypefilter"]).Properties["Value"].Value.ToLower();
-            var brandFilterEnable = ((Obj)this.containerObj.Fields["showproductbrandfilter"]).Properties["Value"].Value;
+            var producttypeFilterEnable = this.containerObj.Fields["showproducttypefilter"].Properties["Value"].Value.ToLower();
+            var brandFilterEnable = this.containerObj.Fields["showproductbrandfilter"].Properties["Value"].Value;
 
             int numberOfDropdownListHide = 0;
 
