@@ -100,13 +100,13 @@ namespace Renmenex.ProductControls
         {
             this.ParentPagesAsClass = "";
 			
-            var parentPgaesAsClass = this.FindControl("BindParentPagesAsClass") as Literal;
-            if (parentPgaesAsClass != null)
+            var parentPagesLiteral = this.FindControl("BindParentPagesAsClass") as Literal;
+            if (parentPagesLiteral != null)
             {
                 var parentPages = this.containerObj.GetParentObjects(3);
                 foreach (Obj row in parentPages)
                     this.ParentPagesAsClass += row.ObjName.Replace("-", "") + " ";
-                parentPgaesAsClass.Text = (this.ParentPagesAsClass.ToLower()).TrimEnd(' ');
+                parentPagesLiteral.Text = (this.ParentPagesAsClass.ToLower()).TrimEnd(' ');
             }
         }
 		
