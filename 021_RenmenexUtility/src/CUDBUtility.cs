@@ -37,8 +37,7 @@ namespace Renmenex.Utility
                 tSql = " SELECT FilePath, FileName, LanguagePath FROM _udvw__CUB_log_PublishedPages WHERE [ToDelete] = 1 AND [Deleted] = 0";
                 // If reading the DSN fails, the returned text is not a valid connection string, so
                 // the query throws and this returns null.
-                DataView tDataView = new DataView(SqlHelper.ExecuteDataset(__GetConnectionString(out _oErrorMessage), CommandType.Text, tSql).Tables[0]);
-                return tDataView;
+                return new DataView(SqlHelper.ExecuteDataset(__GetConnectionString(out _oErrorMessage), CommandType.Text, tSql).Tables[0]);
             }
             catch (Exception ex)
             {
@@ -62,8 +61,7 @@ namespace Renmenex.Utility
                     parms[0] = new SqlParameter("@_aObjectId", SqlDbType.Int);
                     parms[0].Value = _aObjectId;
                     tSql = " SELECT FilePath, FileName, LanguagePath FROM _udvw__CUB_log_PublishedPages WHERE [ToDelete] = 1 AND [Deleted] = 0 AND fk_Object_Id = @_aObjectId";
-                    DataView tDataView = new DataView(SqlHelper.ExecuteDataset(__GetConnectionString(out _oErrorMessage), CommandType.Text, tSql, parms).Tables[0]);
-                    return tDataView;
+                    return new DataView(SqlHelper.ExecuteDataset(__GetConnectionString(out _oErrorMessage), CommandType.Text, tSql, parms).Tables[0]);
                 }
                 catch (Exception ex)
                 {
@@ -173,8 +171,7 @@ namespace Renmenex.Utility
                                     [optIn],[optOut],[enabled],[OptInCat],[publicForm],[compareForm] 
                              FROM [NL_FORM] 
                              WHERE [form_id] = @_aFormularId";
-                DataView tDataView = new DataView(SqlHelper.ExecuteDataset(__GetConnectionString(out _oErrorMessage), CommandType.Text, tSql, parms).Tables[0]);
-                return tDataView;
+                return new DataView(SqlHelper.ExecuteDataset(__GetConnectionString(out _oErrorMessage), CommandType.Text, tSql, parms).Tables[0]);
             }
             catch (Exception ex)
             {
@@ -189,8 +186,7 @@ namespace Renmenex.Utility
             try
             {
                 string tSql = "[_udsp_GetWebProperties]";
-                DataView tDataView = new DataView(SqlHelper.ExecuteDataset(__GetConnectionString(out _oErrorMessage), CommandType.StoredProcedure, tSql).Tables[0]);
-                return tDataView;
+                return new DataView(SqlHelper.ExecuteDataset(__GetConnectionString(out _oErrorMessage), CommandType.StoredProcedure, tSql).Tables[0]);
             }
             catch (Exception ex)
             {
