@@ -360,8 +360,7 @@ namespace Renmenex.Product.Helper
         /// <returns></returns>
         public static string GetRequestUniqueKey()
         {
-            string key = Utility.GetQueryString("uniquekey", "");
-            return key;
+            return Utility.GetQueryString("uniquekey", "");
         }
 
         /// <summary>
