@@ -17,8 +17,7 @@ namespace Renmenex.ProductManagement.Core
                 if (index <= 0)
                     return "";
 
-                string ext = Filename.Substring(index + 1);
-                return ext;
+                return Filename.Substring(index + 1);
             }
         }
         public string DownloadTypeName { get; set; }
