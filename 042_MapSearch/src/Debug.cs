@@ -16,7 +16,7 @@ namespace MapSearch
         public Debug(TextBox textBox)
         {
             // 3-> set Debug Level to detail
-            mDebugLevel = 3;
+            mDebugLevel = (int)DebugLevel.Detail;
 
             // At Retail level the output box is hidden, so nothing shows on the page.
             if (((int)DebugLevel.Retail) == mDebugLevel)
