@@ -343,7 +343,7 @@ namespace Renmenex.Shop
 			int status;
 			// Payment method 3 starts the order in PaymentPending; every other payment method
 			// starts it in New.
-			status = PaymentID == 3 ? (int)OrderStatus.OrderStatusType.PaymentPending : (int) OrderStatus.OrderStatusType.New;
+			status = PaymentID == (int)Payment.PaymentType.PayByCreditCard ? (int)OrderStatus.OrderStatusType.PaymentPending : (int) OrderStatus.OrderStatusType.New;
 
 			CreateNewOrder(status);
 		}
