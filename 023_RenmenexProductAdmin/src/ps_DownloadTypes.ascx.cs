@@ -80,16 +80,16 @@ namespace Renmenex.ProductAdmin
                 bool isCreate = false;
                 bool isExist = false;
                 bool isDelete = false;
-                Model_PROD_code_Download_Type licenseModel = FillTextboxToObject();
+                Model_PROD_code_Download_Type downloadTypeModel = FillTextboxToObject();
                 // Runs before any create or update, so a duplicate name in the same language is
                 // reported as "exist" and nothing is written.
-                isExist = licenseModel._IsExist(licenseModel.__PROD_code_Download_Type_id, licenseModel.__fk_language_id, licenseModel.__downloadTypeName);
+                isExist = downloadTypeModel._IsExist(downloadTypeModel.__PROD_code_Download_Type_id, downloadTypeModel.__fk_language_id, downloadTypeModel.__downloadTypeName);
                 if (!isExist)
                 {
                     //Create
                     if (String.IsNullOrEmpty(hfDownloadTypeID.Value))
                     {
-                        isCreate = licenseModel._Create();
+                        isCreate = downloadTypeModel._Create();
                     }
                     //Update
                     else
@@ -98,10 +98,10 @@ namespace Renmenex.ProductAdmin
                         // The id in the hidden field may point to a row deleted since the form was
                         // loaded; a failed read is reported as "delete" instead of updating a
                         // missing row.
-                        isDelete = !modelTest._Read(licenseModel.__PROD_code_Download_Type_id);
+                        isDelete = !modelTest._Read(downloadTypeModel.__PROD_code_Download_Type_id);
                         if (!isDelete)
                         {
-                            isCreate = licenseModel._Update();
+                            isCreate = downloadTypeModel._Update();
                         }
                     }
                 }
@@ -111,19 +111,19 @@ namespace Renmenex.ProductAdmin
                 {
                     // A new entry's id is only known here if _Create writes it back into the
                     // model; if it does not, the id stays 0 and BindData shows no saved message.
-                    Utility.Redirect(this.Page, licenseModel.__PROD_code_Download_Type_id.ToString(), "ok");
+                    Utility.Redirect(this.Page, downloadTypeModel.__PROD_code_Download_Type_id.ToString(), "ok");
                 } 
                 else if (isExist)
                 {
-                    Utility.Redirect(this.Page, licenseModel.__PROD_code_Download_Type_id.ToString(), "exist");
+                    Utility.Redirect(this.Page, downloadTypeModel.__PROD_code_Download_Type_id.ToString(), "exist");
                 } 
                 else if (isDelete)
                 {
-                    Utility.Redirect(this.Page, licenseModel.__PROD_code_Download_Type_id.ToString(), "delete");
+                    Utility.Redirect(this.Page, downloadTypeModel.__PROD_code_Download_Type_id.ToString(), "delete");
                 } 
                 else
                 {
-                    Utility.Redirect(this.Page, licenseModel.__PROD_code_Download_Type_id.ToString(), "error");
+                    Utility.Redirect(this.Page, downloadTypeModel.__PROD_code_Download_Type_id.ToString(), "error");
                 }
             }
 

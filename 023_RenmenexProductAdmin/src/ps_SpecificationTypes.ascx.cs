@@ -76,16 +76,16 @@ namespace Renmenex.ProductAdmin
                 bool isCreate = false;
                 bool isExist = false;
                 bool isDelete = false;
-                Model_PROD_code_Specification_Type licenseModel = FillTextboxToObject();
+                Model_PROD_code_Specification_Type specificationTypeModel = FillTextboxToObject();
                 // Name uniqueness per language is checked first; the position is not part of this
                 // check.
-                isExist = licenseModel._IsExist(licenseModel.__PROD_code_Specification_Type_id, licenseModel.__fk_language_id, licenseModel.__specificationTypeName);
+                isExist = specificationTypeModel._IsExist(specificationTypeModel.__PROD_code_Specification_Type_id, specificationTypeModel.__fk_language_id, specificationTypeModel.__specificationTypeName);
                 if (!isExist)
                 {
                     //Create
                     if (String.IsNullOrEmpty(hfSpecificationTypeID.Value))
                     {
-                        isCreate = licenseModel._Create();
+                        isCreate = specificationTypeModel._Create();
                     }
                     //Update
                     else
@@ -93,29 +93,29 @@ namespace Renmenex.ProductAdmin
                         Model_PROD_code_Specification_Type modelTest = new Model_PROD_code_Specification_Type();
                         // An entry deleted since the form was loaded is reported as "delete"
                         // instead of being updated.
-                        isDelete = !modelTest._Read(licenseModel.__PROD_code_Specification_Type_id);
+                        isDelete = !modelTest._Read(specificationTypeModel.__PROD_code_Specification_Type_id);
                         if (!isDelete)
                         {
-                            isCreate = licenseModel._Update();
+                            isCreate = specificationTypeModel._Update();
                         }
                     }
                 }
                 // Also true after a successful update.
                 if (isCreate)
                 {
-                    Utility.Redirect(this.Page, licenseModel.__PROD_code_Specification_Type_id.ToString(), "ok");
+                    Utility.Redirect(this.Page, specificationTypeModel.__PROD_code_Specification_Type_id.ToString(), "ok");
                 } 
                 else if (isExist)
                 {
-                    Utility.Redirect(this.Page, licenseModel.__PROD_code_Specification_Type_id.ToString(), "exist");
+                    Utility.Redirect(this.Page, specificationTypeModel.__PROD_code_Specification_Type_id.ToString(), "exist");
                 } 
                 else if (isDelete)
                 {
-                    Utility.Redirect(this.Page, licenseModel.__PROD_code_Specification_Type_id.ToString(), "delete");
+                    Utility.Redirect(this.Page, specificationTypeModel.__PROD_code_Specification_Type_id.ToString(), "delete");
                 } 
                 else
                 {
-                    Utility.Redirect(this.Page, licenseModel.__PROD_code_Specification_Type_id.ToString(), "error");
+                    Utility.Redirect(this.Page, specificationTypeModel.__PROD_code_Specification_Type_id.ToString(), "error");
                 }
             }
 
