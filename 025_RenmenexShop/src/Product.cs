@@ -149,7 +149,7 @@ namespace Renmenex.Shop
             {
                 if (this.mCategoryID == 0)
                 {
-                    this.mCategoryID = this.LoadCategroyId();
+                    this.mCategoryID = this.LoadCategoryId();
                 }
                 return this.mCategoryID;
             }
@@ -590,7 +590,7 @@ namespace Renmenex.Shop
             }
         }
 
-        private int LoadCategroyId()
+        private int LoadCategoryId()
         {
             int return_value = 0;
             SqlParameter[] parameters = {new SqlParameter("ProductId", ID)};
