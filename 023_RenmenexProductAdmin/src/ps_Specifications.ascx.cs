@@ -322,11 +322,11 @@ public class ps_Specifications : System.Web.UI.UserControl {
         }
         
 
-        int helpMeId = Utility.GetLoginUserID(Request);
+        int loginUserId = Utility.GetLoginUserID(Request);
         // The same user is set as creator and modifier; which one is stored depends on whether the
         // entry is created or updated.
-        me.__fk_Contact_Id_Created = helpMeId;
-        me.__fk_Contact_Id_Modified = helpMeId;
+        me.__fk_Contact_Id_Created = loginUserId;
+        me.__fk_Contact_Id_Modified = loginUserId;
         me.__fk_language_id = ((ProductSettings)this.Page)._LanguageID;
 
         return me;
