@@ -122,14 +122,14 @@ namespace Renmenex.ProductManagement.Core.DAL
         /// <summary>
         /// Get PriceListID And CompanyName from the Client Ip
         /// </summary>
-        public ObjPriceListFinder GetPriceListWithCustomerIP(int customerInsideId, string clienIP)
+        public ObjPriceListFinder GetPriceListWithCustomerIP(int customerInsideId, string clientIP)
         {
             // Returns null when the procedure gives no row, so callers must check before reading
             // PriceListId or CompanyName.
             ObjPriceListFinder obj = new ObjPriceListFinder();
 
             var dbResult = Conn.Query("udsp_PROD_WS_Select_PriceList_By_ClientIP", new { pCustomerInsideID = customerInsideId,
-                pClientIP = clienIP }, commandType: CommandType.StoredProcedure).FirstOrDefault();
+                pClientIP = clientIP }, commandType: CommandType.StoredProcedure).FirstOrDefault();
             if (dbResult != null)
             {
                 obj.PriceListId = DatabaseHelper.ToInt32(dbResult["fk_PROD_Base_PriceList_id"]);
