@@ -175,8 +175,8 @@ namespace Renmenex.ProductControls
             }
 
             // Product Package Relation
-            List<Control> packageReContorl = FindControlByPrefix("BindPackageRelation");
-            foreach (var control in packageReContorl)
+            List<Control> packageRelationControls = FindControlByPrefix("BindPackageRelation");
+            foreach (var control in packageRelationControls)
             {
                 var r = control as Repeater;
                 if (r == null) continue;
