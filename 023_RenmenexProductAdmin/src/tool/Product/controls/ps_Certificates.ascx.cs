@@ -345,11 +345,11 @@ namespace Renmenex.ProductAdmin.tool.Product.controls
                 // editing.
                 int row = e.NewEditIndex;
 
-                HiddenField tmpHdpType_id = (HiddenField)gvCertificate.Rows[row].FindControl("hfPROD_code_Certificate_id");
+                HiddenField hfCertificateId = (HiddenField)gvCertificate.Rows[row].FindControl("hfPROD_code_Certificate_id");
 
                 // The redirect leaves this handler early. Any exception, such as a missing hidden
                 // field, is swallowed and the page simply stays as it is.
-                Utility.Redirect(this.Page, tmpHdpType_id.Value, "");
+                Utility.Redirect(this.Page, hfCertificateId.Value, "");
             }
             catch (Exception)
             {
