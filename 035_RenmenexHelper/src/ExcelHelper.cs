@@ -267,15 +267,15 @@ namespace Renmenex.Helper
         public static DataSet LoadDataFromExcel(string pathXls)
         {
             DataSet retValue = new DataSet();
-            using (var cnHoaDon = new OleDbConnection(@"Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" + pathXls + ";Extended Properties=" + '"' + "Excel 8.0;IMEX=0" + '"'))
+            using (var cnExcel = new OleDbConnection(@"Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" + pathXls + ";Extended Properties=" + '"' + "Excel 8.0;IMEX=0" + '"'))
             {
-                cnHoaDon.Open();
-                var schemaHoaDon = cnHoaDon.GetSchema("Tables");
-                var tblHoaDonCols = cnHoaDon.GetSchema("Columns");
+                cnExcel.Open();
+                var sheetSchema = cnExcel.GetSchema("Tables");
+                var columnSchema = cnExcel.GetSchema("Columns");
 
-                if (schemaHoaDon != null && schemaHoaDon.Rows.Count > 0)
+                if (sheetSchema != null && sheetSchema.Rows.Count > 0)
                 {
-                    foreach (DataRow item in schemaHoaDon.Rows)
+                    foreach (DataRow item in sheetSchema.Rows)
                     {
                         var sheetname = item["TABLE_NAME"].ToString();
                         if (!sheetname.EndsWith("$"))
@@ -285,15 +285,15 @@ namespace Renmenex.Helper
 
 
                         DataTable dt = new DataTable(sheetname);
-                        var rowHoaDonCols = tblHoaDonCols.Select(string.Format("TABLE_NAME = '{0}'", sheetname), "ORDINAL_POSITION");
-                        foreach (var row in rowHoaDonCols)
+                        var sheetColumns = columnSchema.Select(string.Format("TABLE_NAME = '{0}'", sheetname), "ORDINAL_POSITION");
+                        foreach (var row in sheetColumns)
                         {
                             DataColumn dc = new DataColumn(row["COLUMN_NAME"].ToString());
                             dt.Columns.Add(dc);
                         }
 
-                        OleDbCommand oconn = new OleDbCommand("SELECT * FROM [" + sheetname + "]", cnHoaDon);
-                        using (OleDbDataReader sdr = oconn.ExecuteReader())
+                        OleDbCommand cmd = new OleDbCommand("SELECT * FROM [" + sheetname + "]", cnExcel);
+                        using (OleDbDataReader sdr = cmd.ExecuteReader())
                         {
                             if (sdr != null)
                             {
