@@ -585,7 +585,7 @@ namespace Renmenex.ProductAdmin
             {
                 // currentLanguage is the product language set in Page_Load, so the pager text
                 // follows the product language.
-                this.CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(currentLanguage));
+                this.CULabelling = new Renmenex.Labelling.Labelling(currentLanguage);
                 Label l = new Label();
                 l.Text = this.CULabelling.getString("PageLabel");
                 l.CssClass = "GridPagerText";
@@ -647,7 +647,7 @@ namespace Renmenex.ProductAdmin
             // Loads the whole catalogue with no filter; the shown count is every row, not just the
             // current page.
             DataTable tab =  formats._ReadAll();
-            this.CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(currentLanguage));
+            this.CULabelling = new Renmenex.Labelling.Labelling(currentLanguage);
             this.lblAddCertificate_FoundEntries.Text = this.CULabelling.getString("PROD_FoundEntries") + ": " + tab.Rows.Count.ToString();
 
             this.gvAddCertificate.DataSource = tab;
