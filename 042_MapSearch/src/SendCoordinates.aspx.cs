@@ -55,13 +55,13 @@ namespace MapSearch
 				
 				// PLZ is an int, so putting it straight into the SQL adds only digits.
 				if(-1 !=  plz)
-					cmd = cmd + " AND t.PLZ = " + Convert.ToInt32(plz);
+					cmd = cmd + " AND t.PLZ = " + plz;
 			}
 			else if(-1 != plz)
 			{
 				// This branch runs only when Ort is "none", so the inner Ort check never adds
 				// anything.
-				cmd = cmd + "WHERE t.PLZ = " + Convert.ToInt32(plz);
+				cmd = cmd + "WHERE t.PLZ = " + plz;
 				
 				if("none" != Ort.ToLower())
 					cmd = cmd + " AND t.Ort LIKE @ort ";
