@@ -84,9 +84,7 @@ namespace Renmenex.ProductManagement.Core.DAL
             // Every matching id is fetched and then counted in memory. The result is 0 when the
             // customer has no usable range.
             var obj = Conn.Query<int>(sbSQL.ToString(), new { @BaseCustomerId = baseCustomerInsideId }, commandType: CommandType.Text);
-            int result = obj.Count();
-
-            return result;
+            return obj.Count();
         }
 
         #endregion

@@ -594,7 +594,7 @@ namespace Renmenex.ProductManagement.Core.DAL
                     },
                     commandType: CommandType.StoredProcedure);
 
-            var RetVal = sqlContainer.Select(s => new ProductDocument
+            return sqlContainer.Select(s => new ProductDocument
             {
                 Name = DatabaseHelper.ToString(s["Name"]),
                 Filename = DatabaseHelper.ToString(s["FileDownload"]),
@@ -603,8 +603,6 @@ namespace Renmenex.ProductManagement.Core.DAL
                 DownloadTypeId = DatabaseHelper.ToInt32(s["DownloadTypeId"]),
                 DownloadTypeName = DatabaseHelper.ToString(s["DownloadTypeName"])
             }).ToList();
-
-            return RetVal;
         }
 
         /// <summary>
@@ -633,7 +631,7 @@ namespace Renmenex.ProductManagement.Core.DAL
                     },
                     commandType: CommandType.StoredProcedure);
 
-            var RetVal = sqlContainer.Select(s => new ProductDocument
+            return sqlContainer.Select(s => new ProductDocument
             {
                 Name = DatabaseHelper.ToString(s["Name"]),
                 Filename = DatabaseHelper.ToString(s["FileDownload"]),
@@ -642,8 +640,6 @@ namespace Renmenex.ProductManagement.Core.DAL
                 DownloadTypeId = DatabaseHelper.ToInt32(s["DownloadTypeId"]),
                 DownloadTypeName = DatabaseHelper.ToString(s["DownloadTypeName"])
             }).ToList();
-
-            return RetVal;
         }
 
         public List<Pricelist> GetPriceLists(int priceListId)
@@ -959,11 +955,9 @@ namespace Renmenex.ProductManagement.Core.DAL
 
         public List<ProductVariantSpecificationItem> VariantListByType(int productVariantId, int langId)
         {
-            var data = Conn.Query<ProductVariantSpecificationItem>("udsp_PROD_List_SpecificationList_ByType",
+            return Conn.Query<ProductVariantSpecificationItem>("udsp_PROD_List_SpecificationList_ByType",
                            new { inProductVariantId = productVariantId, inLanguageId = langId },
                            commandType: CommandType.StoredProcedure).ToList();
-
-            return data;
         }
 
         public List<ProductPrice> GetPrices(int productId, int langId)
