@@ -1103,9 +1103,7 @@ Where oe.RowNbr Between (@Offset + 1) AND (@Offset + @OrdersToGet) ";
     /// <returns></returns>
     public int CountShopOrderProducts()
     {
-      var result = CountShopOrderProductsPerOrder(mID);
-
-      return result;
+      return CountShopOrderProductsPerOrder(mID);
     }
 
      public static void SetPdfPath(int orderId, string path)
