@@ -56,9 +56,7 @@ namespace Renmenex.Product.Helper.Sollatra
         /// <returns></returns>
         public static Order GetRequestOrder()
         {
-            Order order = new Order();
-       
-            return order;
+            return new Order();
         }
 
         /// <summary>
@@ -135,9 +133,7 @@ namespace Renmenex.Product.Helper.Sollatra
         /// <returns></returns>
         public static OrderDetail GetRequestOrderDetail()
         {
-            OrderDetail product = new OrderDetail();
-      
-            return product;
+            return new OrderDetail();
         }
 
 
@@ -182,9 +178,7 @@ namespace Renmenex.Product.Helper.Sollatra
         /// <returns></returns>
         public static Contact GetRequestContact()
         {
-            Contact contact = new Contact();
-     
-            return contact;
+            return new Contact();
         }
         #endregion
 
