@@ -320,10 +320,10 @@ namespace Renmenex.ProductAdmin.tool.Product.controls
                 // "active" column must format exactly that way or the lookup throws
                 // KeyNotFoundException. It is only filled on the first load and then comes back
                 // from ViewState on postbacks.
-                string strStatus2 = this.StatusList[rowView["active"].ToString()];
+                string strStatus = this.StatusList[rowView["active"].ToString()];
                 // Cells[4] is the status column whose header is set in initLabelling. Reordering
                 // the grid columns means changing this index as well.
-                e.Row.Cells[4].Text = strStatus2;
+                e.Row.Cells[4].Text = strStatus;
             }
         }
 
