@@ -103,7 +103,7 @@ namespace Renmenex.ProductManagement.Core
         public static List<SearchParamValue> GetProductAvailableSearch(int langId)
         {
             var datepool = new ProductDataPool();
-            return datepool.GetAvailableSeachParamValues(langId);
+            return datepool.GetAvailableSearchParamValues(langId);
         }
 
         public static List<ProductCategoryNav> GetCategoryNavs(int rootPageId, int langId, int webId = 0)

@@ -862,7 +862,7 @@ namespace Renmenex.ProductManagement.Core.DAL
             return Conn.Query<int>("udsp_PROD_Get_All_Products_Search", null, commandType: CommandType.StoredProcedure).ToList();
         }
 
-        public List<SearchParamValue> GetAvailableSeachParamValues(int languageId)
+        public List<SearchParamValue> GetAvailableSearchParamValues(int languageId)
         {
             return Conn.Query<SearchParamValue>("udsp_PROD_Get_Product_Available_SearchParamValue",
                     new { LanguageId = languageId },
