@@ -95,21 +95,21 @@ namespace Renmenex.ProductManagement.Core
         /// </summary>
         public static List<Product> GetProducts(int langId)
         {
-            var datepool = new ProductDataPool();
-            var productIds = datepool.GetAllProductIds();
-            return productIds.Select(pid => datepool.GetProduct(pid, langId, false, false, false, true, true, false, 0, false)).ToList();
+            var dataPool = new ProductDataPool();
+            var productIds = dataPool.GetAllProductIds();
+            return productIds.Select(pid => dataPool.GetProduct(pid, langId, false, false, false, true, true, false, 0, false)).ToList();
         }
 
         public static List<SearchParamValue> GetProductAvailableSearch(int langId)
         {
-            var datepool = new ProductDataPool();
-            return datepool.GetAvailableSearchParamValues(langId);
+            var dataPool = new ProductDataPool();
+            return dataPool.GetAvailableSearchParamValues(langId);
         }
 
         public static List<ProductCategoryNav> GetCategoryNavs(int rootPageId, int langId, int webId = 0)
         {
-            var datepool = new ProductDataPool();
-            return datepool.GetProductCategoryNavs(rootPageId, langId, webId);
+            var dataPool = new ProductDataPool();
+            return dataPool.GetProductCategoryNavs(rootPageId, langId, webId);
         }
 
         private List<ProductVariantSpecificationItem> _durations;
