@@ -476,19 +476,19 @@ namespace Renmenex.ProductAdmin
         protected void gvSearchAccessories_RowDataBound(object sender, GridViewRowEventArgs e)
         {
             GridViewRow row = e.Row;
-            string _descry = "";
+            string _description = "";
 
             if (e.Row.RowType == DataControlRowType.DataRow)
             {
                 DataRowView drv = e.Row.DataItem as DataRowView;
 
-                _descry = Utility.ToString(drv["description"]);
+                _description = Utility.ToString(drv["description"]);
 
                 // Descriptions are cut to 100 characters. The ellipsis is added to every row,
                 // including short ones.
-                if (_descry.Length > 100)
-                    _descry = _descry.Substring(0, 100);
-                e.Row.Cells[3].Text = _descry + "...";
+                if (_description.Length > 100)
+                    _description = _description.Substring(0, 100);
+                e.Row.Cells[3].Text = _description + "...";
 
                 row.Attributes.Add("OnClick", Page.ClientScript.GetPostBackClientHyperlink(gvSearchAccessories, "Select$" + e.Row.RowIndex.ToString()));
             }
