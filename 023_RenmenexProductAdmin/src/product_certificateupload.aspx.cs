@@ -499,20 +499,20 @@ namespace Renmenex.ProductAdmin
         protected void btnNewName_Click(object sender, EventArgs e)
         {
             string uploadName = ViewState["_UploadFileName"] != null ? ViewState["_UploadFileName"].ToString() : fuImageUpload.FileName;
-            string noOverwite = uploadName;
+            string noOverwrite = uploadName;
             string sourcePath = Utility.GetSettingValue("PROD_Certificate_Path_Origin");
             sourcePath = Utility.ConCatPath("~", sourcePath);
             string serverpath = "";
             int i = 1;
             do
             {
-                noOverwite = Utility.AddTailToFileName(uploadName, i.ToString());
-                serverpath = Server.MapPath(Utility.ConCatPath(sourcePath, noOverwite));
+                noOverwrite = Utility.AddTailToFileName(uploadName, i.ToString());
+                serverpath = Server.MapPath(Utility.ConCatPath(sourcePath, noOverwrite));
                 i++;
             } while (File.Exists(serverpath));
 
-            SaveFile(noOverwite);
-            SaveData(Renmenex.ContentUpdate.Utility.ReplaceCharacter(noOverwite));
+            SaveFile(noOverwrite);
+            SaveData(Renmenex.ContentUpdate.Utility.ReplaceCharacter(noOverwrite));
             divOverwrite.Style.Add("display", "none");
         }
         #endregion
