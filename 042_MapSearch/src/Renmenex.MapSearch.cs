@@ -191,15 +191,15 @@ namespace MapSearch
         {
             // Get absolute path of Value1 and Value2
             string pathRead = CUUtility.GetAbsolutePath(base.Task.Value1.Trim());
-            string pathArchieve = CUUtility.GetAbsolutePath(base.Task.Value2.Trim());
+            string pathArchive = CUUtility.GetAbsolutePath(base.Task.Value2.Trim());
 
             // Import file if the directory in value1 exists
             if (pathRead.Length > 0 && Directory.Exists(pathRead))
             {
                 // Create archive directory if it doesn't exist
-                if (pathArchieve.Length > 0)
-                    if (!Directory.Exists(pathArchieve))
-                        Directory.CreateDirectory(pathArchieve);
+                if (pathArchive.Length > 0)
+                    if (!Directory.Exists(pathArchive))
+                        Directory.CreateDirectory(pathArchive);
 
                 // Get instance of current  directory
                 DirectoryInfo dir = new DirectoryInfo(pathRead);
@@ -230,9 +230,9 @@ namespace MapSearch
                     // Archive
                     if (importfile)
                     {
-                        if (pathArchieve.Length > 0)
+                        if (pathArchive.Length > 0)
                             UtilCommon.ArchiveFile(file.FullName, file.Name,
-                                                            pathArchieve, true, true);
+                                                            pathArchive, true, true);
                     }
                 }
             }
