@@ -589,9 +589,9 @@ namespace Renmenex.Shop
 
 
 
-					var orderid = DBTools.ToInt32(cmd.Parameters["@orderproductid"].Value.ToString());
+					var orderProductId = DBTools.ToInt32(cmd.Parameters["@orderproductid"].Value.ToString());
 
-					product.ID = orderid;
+					product.ID = orderProductId;
 					product.ProductID = productID;
 					product.Load();
 					product.Status = status;
