@@ -421,8 +421,8 @@ namespace Renmenex.Reporting
                 {
                     // A NULL column reads as -1, so any value from 0 up counts as a subproject
                     // default.
-                    int sub = DB.ToInt32(dr["subprojectdefault"],(int) -1);
-                    int main = DB.ToInt32(dr["projectdefault"], (int)-1);
+                    int sub = DB.ToInt32(dr["subprojectdefault"],-1);
+                    int main = DB.ToInt32(dr["projectdefault"], -1);
                     if (sub > -1)
                         return sub;
 
@@ -455,8 +455,8 @@ namespace Renmenex.Reporting
             {
                 if (dr.Read())
                 {
-                    int sub = DB.ToInt32(dr["subprojectdefault"],(int) -1);
-                    int main = DB.ToInt32(dr["projectdefault"], (int)-1);
+                    int sub = DB.ToInt32(dr["subprojectdefault"],-1);
+                    int main = DB.ToInt32(dr["projectdefault"], -1);
                     if (sub > -1)
                         return sub;
 
