@@ -356,7 +356,7 @@ public class Project_Overview : System.Web.UI.Page
             {
                 // The search text is appended as typed; "0" is sent when the search is off or
                 // empty.
-                strUrl = strUrl + "&projsearch=" + ProjectSearchTextBox.Text.ToString();
+                strUrl = strUrl + "&projsearch=" + ProjectSearchTextBox.Text;
             }
             else
             {

@@ -129,17 +129,17 @@ public partial class Newsletter_Send : System.Web.UI.Page
             {
                 string Url = "nl_delivery_volume";
                 string par = "?report=" + Url;
-                par = par + "&obj_id=" + NLKatDropDownList.SelectedValue.ToString();
+                par = par + "&obj_id=" + NLKatDropDownList.SelectedValue;
                 par = par + "&archiv_id=1";
                 if (FromCheckBox.Checked && DateFromTxtBox.Text != null)
                 {
-                    par = par + "&from=" + DateFromTxtBox.Text.ToString();
+                    par = par + "&from=" + DateFromTxtBox.Text;
                 }
                 else { par = par + "&from=0"; }
 
                 if (ToCheckBox.Checked && DateToTxtBox.Text != null)
                 {
-                    par = par + "&to=" + DateToTxtBox.Text.ToString();
+                    par = par + "&to=" + DateToTxtBox.Text;
                 }
                 else { par = par + "&to=0"; }
                 Response.Redirect("showreport.aspx" + par);
@@ -148,17 +148,17 @@ public partial class Newsletter_Send : System.Web.UI.Page
             {
                 string Url = "nl_delivery_volume";
                 string par = "?report=" + Url;
-                par = par + "&obj_id=" + NLKatDropDownList.SelectedValue.ToString();
+                par = par + "&obj_id=" + NLKatDropDownList.SelectedValue;
                 par = par + "&archiv_id=0";
                 if (FromCheckBox.Checked && DateFromTxtBox.Text != null)
                 {
-                    par = par + "&from=" + DateFromTxtBox.Text.ToString();
+                    par = par + "&from=" + DateFromTxtBox.Text;
                 }
                 else { par = par + "&from=0"; }
 
                 if (ToCheckBox.Checked && DateToTxtBox.Text != null)
                 {
-                    par = par + "&to=" + DateToTxtBox.Text.ToString();
+                    par = par + "&to=" + DateToTxtBox.Text;
                 }
                 else { par = par + "&to=0"; }
 
