@@ -553,11 +553,11 @@ namespace Renmenex.Reporting.UI
         // time and the identity of the acting user.
         if (this.ExpenseId != "" && this.ExpenseId != "0")
         {
-          Renmenex.Reporting.Expenses.Update(this.ExpenseId, this.CU_Contact, this.CurrentReportDate, QuantityTextBox.Text, AmountTextBox.Text, DescriptionTextBox.Text, StatusDropDown.SelectedValue.ToString(), CompanySuggestionBox.HiddenField.Value, ProjectSuggestionBox.HiddenField.Value, ProfitableDropDown.SelectedValue, DateTime.Now, Renmenex.ContentUpdate.Identity.ContactId);
+          Renmenex.Reporting.Expenses.Update(this.ExpenseId, this.CU_Contact, this.CurrentReportDate, QuantityTextBox.Text, AmountTextBox.Text, DescriptionTextBox.Text, StatusDropDown.SelectedValue, CompanySuggestionBox.HiddenField.Value, ProjectSuggestionBox.HiddenField.Value, ProfitableDropDown.SelectedValue, DateTime.Now, Renmenex.ContentUpdate.Identity.ContactId);
         }
         else
         {
-          Renmenex.Reporting.Expenses.Insert(this.CU_Contact, this.CurrentReportDate, QuantityTextBox.Text, AmountTextBox.Text, DescriptionTextBox.Text, StatusDropDown.SelectedValue.ToString(), CompanySuggestionBox.HiddenField.Value, ProjectSuggestionBox.HiddenField.Value, ProfitableDropDown.SelectedValue, DateTime.Now, Renmenex.ContentUpdate.Identity.ContactId);
+          Renmenex.Reporting.Expenses.Insert(this.CU_Contact, this.CurrentReportDate, QuantityTextBox.Text, AmountTextBox.Text, DescriptionTextBox.Text, StatusDropDown.SelectedValue, CompanySuggestionBox.HiddenField.Value, ProjectSuggestionBox.HiddenField.Value, ProfitableDropDown.SelectedValue, DateTime.Now, Renmenex.ContentUpdate.Identity.ContactId);
         }
 
         // The form is reset before the subscribers are told, so they see an empty form ready for a
