@@ -175,8 +175,7 @@ namespace Renmenex.StatisticUI
 
         public static DataSet getLanguages()
         {
-            DataSet ds = DB.GetDataset("select name, language_id from LANGUAGE");
-            return ds;
+            return DB.GetDataset("select name, language_id from LANGUAGE");
         }
 
         public static void saveLabel(int languageID, String bezeichnung, String val)
