@@ -36,8 +36,7 @@ namespace Renmenex.SurveyManagement.UI.ApiControllers
         {
             var newId = AnswerRepository.InsertAnswerValue(languageId, answerValue, Identity.ContactId, surveyId);
 
-            var response = Request.CreateResponse(HttpStatusCode.Created, new { id = newId });
-            return response;
+            return Request.CreateResponse(HttpStatusCode.Created, new { id = newId });
         }
 
         /// <summary>

@@ -52,8 +52,7 @@ namespace Renmenex.SurveyManagement.UI.ApiControllers
             // without reloading.
             var newId = AnswerRepository.InsertAnswer(languageId, answer, Identity.ContactId, surveyId);
 
-            var response = Request.CreateResponse(HttpStatusCode.Created, new { id = newId });
-            return response;
+            return Request.CreateResponse(HttpStatusCode.Created, new { id = newId });
         }
 
         /// <summary>

@@ -62,8 +62,7 @@ namespace Renmenex.SurveyManagement.UI.ApiControllers
         {
             var newId = QuestionRepository.InsertQuestion(languageId, question, Identity.ContactId);
 
-            var response = Request.CreateResponse(HttpStatusCode.Created, new { id = newId });
-            return response;
+            return Request.CreateResponse(HttpStatusCode.Created, new { id = newId });
         }
 
         public void AssignAnswers(int questionId, [FromBody] List<int> answerIds)
@@ -96,8 +95,7 @@ namespace Renmenex.SurveyManagement.UI.ApiControllers
             var dependencies = QuestionRepository.LoadDependencies(questionId);
             // SingleOrDefault returns null when there are no dependencies and throws when
             // conversion yields more than one root.
-            var root = DependencyItem.ConvertDependencies(dependencies, null).SingleOrDefault();
-            return root;
+            return DependencyItem.ConvertDependencies(dependencies, null).SingleOrDefault();
         }
 
         public HttpResponseMessage CreateRootDependencyGroup(int questionId, DependencyGroup dependencyGroup)

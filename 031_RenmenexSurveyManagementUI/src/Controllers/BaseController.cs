@@ -117,8 +117,7 @@ namespace Renmenex.SurveyManagement.UI.Controllers
         /// </summary>
         public static int GetContactId(this Controller self)
         {
-            var identity = Identity.ContactId;
-            return identity;
+            return Identity.ContactId;
         }
 
         public static int GetSummaryId(this Controller self)

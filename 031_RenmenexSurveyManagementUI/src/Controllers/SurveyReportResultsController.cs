@@ -47,8 +47,7 @@ namespace Renmenex.SurveyManagement.UI.Controllers
                 [FromUriAttribute] DateTime? dateTo = null)
         {
 
-            var result = _service.GetParticipationBySurveyOnlineIds(surveyOnlineId, progressStateId, dateFrom, dateTo);
-            return result;
+            return _service.GetParticipationBySurveyOnlineIds(surveyOnlineId, progressStateId, dateFrom, dateTo);
         }
     }
 }

@@ -35,8 +35,7 @@ namespace Renmenex.SurveyManagement.UI.Controllers
         public IEnumerable<SurveyResult> GetList(int summaryId, int langId, [FromUri] DateTime? dateFrom = null, [FromUri] DateTime? dateTo = null)
         {
             var tmp = _service.GetContactReport(summaryId, langId, dateFrom, dateTo);
-            var datas = _service.AddDataToTree(tmp);
-            return datas;
+            return _service.AddDataToTree(tmp);
         }
 
         [HttpGet]
