@@ -149,8 +149,7 @@ namespace Renmenex.Reporting
             param[0] = new SqlParameter("@company", SqlDbType.Int);
             param[0].Value = kunden_id;
 
-            double dTotal = DB.ToDouble(SQLHelper.GetScalar(SQL, param));
-            return dTotal;
+            return DB.ToDouble(SQLHelper.GetScalar(SQL, param));
         }
 
         public static DataSet GetProjectsAndExpenses(string kunden_id, bool limited)
@@ -183,8 +182,7 @@ namespace Renmenex.Reporting
             param[0] = new SqlParameter("@company", SqlDbType.Int);
             param[0].Value = kunden_id;
 
-            DataSet ds = SQLHelper.ExecuteDataset(SQL, param);
-            return ds;
+            return SQLHelper.ExecuteDataset(SQL, param);
         }
     }
 }

@@ -215,8 +215,7 @@ namespace Renmenex.Reporting
 			// the day is not listed.
 			param[2] = new SqlParameter("@datebis", date + " 23:59:59");
 
-			DataSet ds = SQLHelper.ExecuteDataset(sqlStmnt, param);
-            return ds;
+			return SQLHelper.ExecuteDataset(sqlStmnt, param);
         }
 
         /// <summary>

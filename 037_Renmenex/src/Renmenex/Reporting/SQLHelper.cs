@@ -311,9 +311,7 @@ namespace Renmenex.Reporting
             SqlCommand cmd = new SqlCommand(SQL, cn);
             cmd.CommandType = CommandType.Text;
 
-            SqlDataReader dr;
-            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection);
-            return dr;
+            return cmd.ExecuteReader(CommandBehavior.CloseConnection);
         }
 
         public static SqlDataReader ExecuteReader(string SQL, SqlParameter[] param)
@@ -325,9 +323,7 @@ namespace Renmenex.Reporting
             cmd.CommandType = CommandType.Text;
             cmd.Parameters.AddRange(param);
 
-            SqlDataReader dr;
-            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection);
-            return dr;
+            return cmd.ExecuteReader(CommandBehavior.CloseConnection);
         }
 
         public static DataSet ExecuteDataset(string SQL)
@@ -383,8 +379,7 @@ namespace Renmenex.Reporting
             SqlCommand cmd = new SqlCommand(SQL, cn);
             cmd.CommandType = CommandType.Text;
 
-            SqlDataReader dr = cmd.ExecuteReader(CommandBehavior.SingleResult | CommandBehavior.CloseConnection);
-            return dr;
+            return cmd.ExecuteReader(CommandBehavior.SingleResult | CommandBehavior.CloseConnection);
         }
 
         public static SqlDataReader GetSingleResult(string SQL, SqlParameter[] param)
@@ -395,8 +390,7 @@ namespace Renmenex.Reporting
             SqlCommand cmd = new SqlCommand(SQL, cn);
             cmd.CommandType = CommandType.Text;
             cmd.Parameters.AddRange(param);
-            SqlDataReader dr = cmd.ExecuteReader(CommandBehavior.SingleResult | CommandBehavior.CloseConnection);
-            return dr;
+            return cmd.ExecuteReader(CommandBehavior.SingleResult | CommandBehavior.CloseConnection);
         }
 
         /// <summary>

@@ -295,8 +295,7 @@ namespace Renmenex.Reporting
             };
             parameters[0].Value = projectid;
 
-            DataSet ds = SQLHelper.ExecuteDataset(sql, parameters);
-            return ds;
+            return SQLHelper.ExecuteDataset(sql, parameters);
         }
 
         /// <summary>
