@@ -216,7 +216,7 @@ namespace Renmenex.Reporting.UI
             _params = new List<SqlParameter>();
             _params.Add(Utility.CreateParam("@parent_contact_id", SqlDbType.Int, company_id));
             _params.Add(Utility.CreateParam("@child_contact_id", SqlDbType.Int, id));
-            int id2 = Utility.InsertData("NL_RELATION", _params.ToArray());
+            Utility.InsertData("NL_RELATION", _params.ToArray());
 
             return strRet;
         }
