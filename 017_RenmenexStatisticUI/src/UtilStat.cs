@@ -48,8 +48,8 @@ namespace Renmenex.StatisticUI
             pars[1] = new SqlParameter("@aConditionField_id", "90");
 
             string count = DB.ExecuteScalarSP(spName, pars);
-            int intTempt = 0;
-            if (!string.IsNullOrEmpty(count) && int.TryParse(count, out intTempt) && intTempt > 0)
+            int intCount = 0;
+            if (!string.IsNullOrEmpty(count) && int.TryParse(count, out intCount) && intCount > 0)
             {
                 return false;
             }

@@ -298,8 +298,8 @@ namespace Renmenex.StatisticUI.Tools.STAT.controls
             {
                 if (ds.Tables[0].Rows.Count > 0)
                 {
-                    string totolRow = ds.Tables[0].Rows[0]["TotalRow"].ToString();
-                    InitPagingControl(int.Parse(totolRow), pageSize);
+                    string totalRow = ds.Tables[0].Rows[0]["TotalRow"].ToString();
+                    InitPagingControl(int.Parse(totalRow), pageSize);
                 }
                 divBottomSearch.Visible = ds.Tables[0].Rows.Count > 0;
                 return ds.Tables[0].DefaultView;
