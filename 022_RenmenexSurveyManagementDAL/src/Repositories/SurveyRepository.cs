@@ -112,8 +112,8 @@ namespace  Renmenex.SurveyManagement.DAL.Repositories
         {
             using (SurveyEntities _entities = new SurveyEntities())
             {
-                foreach(udsp_SURVEY_SurveySettings_Result settting in settings)
-                _entities.udsp_SURVEY_UpdateSurveySettings(surveyId, languageId,settting.Id,settting.Value, UserID);
+                foreach(udsp_SURVEY_SurveySettings_Result setting in settings)
+                _entities.udsp_SURVEY_UpdateSurveySettings(surveyId, languageId,setting.Id,setting.Value, UserID);
             }
         }
 
