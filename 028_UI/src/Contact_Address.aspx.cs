@@ -123,13 +123,13 @@ public partial class Contact_Address : System.Web.UI.Page
 		DateTypeDropDown.Items[1].Value = "2";
 
 
-		Renmenex.ContentUpdate.Languages Langauges = new Renmenex.ContentUpdate.Languages();
+		Renmenex.ContentUpdate.Languages languages = new Renmenex.ContentUpdate.Languages();
 		// The "All" item is inserted before DataBind; AppendDataBoundItems keeps it at the top
 		// when the languages are appended.
-		Langauges.Load(0);
+		languages.Load(0);
 		LanguageDropDown.Items.Clear();
 		LanguageDropDown.AppendDataBoundItems = true;
-		LanguageDropDown.DataSource = Langauges;
+		LanguageDropDown.DataSource = languages;
 		LanguageDropDown.DataTextField = "Name";
 		LanguageDropDown.DataValueField = "ID";
 		LanguageDropDown.Items.Insert(0, CULabelling.getString("AllLabel"));

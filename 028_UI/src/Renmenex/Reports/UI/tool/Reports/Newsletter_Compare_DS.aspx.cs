@@ -204,9 +204,9 @@ namespace Renmenex.Reports.UI.tool.Reports
     {
       if (Session["CheckedNL"] != null) CheckedObjID = (Dictionary<string, string>)Session["CheckedNL"];
 
-      // nv is the absolute row position across pages, for example row 3 on page 2 at 20 per page
+      // row is the absolute row position across pages, for example row 3 on page 2 at 20 per page
       // gives 43; it indexes RSSource, which holds every row, not only the current page.
-      int nv = e.Row.RowIndex + CompareGrid.PageSize * CompareGrid.PageIndex ;
+      int row = e.Row.RowIndex + CompareGrid.PageSize * CompareGrid.PageIndex ;
 
       if (e.Row.DataItemIndex > -1)
       {
@@ -215,29 +215,29 @@ namespace Renmenex.Reports.UI.tool.Reports
           string check = "" ;
           // Checkbox names are "nl" plus that absolute position, so ticks saved in session on
           // other pages are restored when the row shows again.
-          if (CheckedObjID.ContainsKey("nl" + nv)) check = " checked=\"true\"";
+          if (CheckedObjID.ContainsKey("nl" + row)) check = " checked=\"true\"";
                   
           SqlDataReader TestRS ;
           string test = "";
           SqlParameter[] param = new SqlParameter[1] ;
-          param[0] = new SqlParameter("@ni", RSSource.Tables[0].Rows[nv]["obj_id"]) ;
+          param[0] = new SqlParameter("@ni", RSSource.Tables[0].Rows[row]["obj_id"]) ;
           // One query per data row gathers the test deliveries of that newsletter, one preview
           // link per language.
           string sql = "SELECT newsletterdelivery_id, fk_language_id FROM NL_DELIVERY WHERE (newsletter_id = @ni) AND (obj_type = 23) AND (test = 1) AND (status > 2)" ;
           TestRS = SqlHelper.ExecuteReader(Renmenex.Contact.DB.Connection, CommandType.Text, sql, param) ;
 
-          string _url_ = UtilityReport.GetNewsletterPublicURL(RSSource.Tables[0].Rows[nv]["obj_id"].ToString()) ;
+          string _url_ = UtilityReport.GetNewsletterPublicURL(RSSource.Tables[0].Rows[row]["obj_id"].ToString()) ;
           while (TestRS.Read())
           { 
             test += "<a href=\"" + _url_ + "/cp.aspx?ln="+ TestRS["fk_language_id"] + "&ni=" + TestRS["newsletterdelivery_id"].ToString() + "\" target=\"_new\"><img src=\"../img/class/class23-L" + TestRS["fk_language_id"] + ".gif\" border=\"0\" /></a>" ;
           }
           TestRS.Close() ;
-          e.Row.Cells[0].Text = "<input id=\"NLID"+ nv + "\" type=\"checkbox\" name=\"nl" + nv + "\" class=\"checkbox\" value=\"" + RSSource.Tables[0].Rows[nv]["obj_id"].ToString() + "\"" + check + " /> " + HttpUtility.HtmlEncode(RSSource.Tables[0].Rows[nv]["newsletter_title"].ToString());
+          e.Row.Cells[0].Text = "<input id=\"NLID"+ row + "\" type=\"checkbox\" name=\"nl" + row + "\" class=\"checkbox\" value=\"" + RSSource.Tables[0].Rows[row]["obj_id"].ToString() + "\"" + check + " /> " + HttpUtility.HtmlEncode(RSSource.Tables[0].Rows[row]["newsletter_title"].ToString());
           e.Row.Cells[1].Text = test ;
           try
           { 
             // Unparseable or null dates leave the bound cell text unchanged.
-            e.Row.Cells[2].Text = Convert.ToDateTime(RSSource.Tables[0].Rows[nv]["delivery_date"]).ToShortDateString();
+            e.Row.Cells[2].Text = Convert.ToDateTime(RSSource.Tables[0].Rows[row]["delivery_date"]).ToShortDateString();
           }
           catch {}
         }
