@@ -90,7 +90,7 @@ namespace Renmenex.SurveyManagement.UI.Controllers
 
         public void PublishSurvey(int surveyId)
         {
-            var surverOnlineId = SurveyRepository.GenerateSurveyOnline(surveyId, Identity.ContactId);
+            var surveyOnlineId = SurveyRepository.GenerateSurveyOnline(surveyId, Identity.ContactId);
             Obj oCMS = new Obj();
             foreach (Language lang in oCMS.Languages)
             {
@@ -100,7 +100,7 @@ namespace Renmenex.SurveyManagement.UI.Controllers
                     if (lstSurveySettings.Count > 0)
                     {
                         string content = string.Empty;
-                        content = GenerateSurveyOnline(surverOnlineId, lang.Id, surveyId, false);
+                        content = GenerateSurveyOnline(surveyOnlineId, lang.Id, surveyId, false);
                         string deploymentTypeFile = lstSurveySettings.Where(x => x.Id == 4).Single().Value;
                         string fileName = lstSurveySettings.Where(x => x.Id == 5).Single().Value;
                         List<string> arrFolder = new List<string>();
