@@ -524,13 +524,13 @@ namespace Renmenex.Reporting
             {
                 while (dr.Read())
                 {
-                    CU_Contact b = new CU_Contact();
-                    b.ContactID = DB.ToInt32(dr["contact_id"]);
-                    b.RoleID = DB.ToInt32(dr["role_id"]);
-                    b.ReportRoleID = DB.ToInt32(dr["report_role_id"]);
-                    b.UserName = DB.ToString(dr["username"]).ToUpper();
+                    CU_Contact contact = new CU_Contact();
+                    contact.ContactID = DB.ToInt32(dr["contact_id"]);
+                    contact.RoleID = DB.ToInt32(dr["role_id"]);
+                    contact.ReportRoleID = DB.ToInt32(dr["report_role_id"]);
+                    contact.UserName = DB.ToString(dr["username"]).ToUpper();
 
-                    this.Add(b);
+                    this.Add(contact);
                 }
 
                 dr.Close();
