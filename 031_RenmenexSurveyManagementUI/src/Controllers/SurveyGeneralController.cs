@@ -1,5 +1,6 @@
 using Renmenex.ContentUpdate;
 using Renmenex.SurveyManagement.DAL;
+using Renmenex.SurveyManagement.DAL.Enums;
 using Renmenex.SurveyManagement.DAL.Repositories;
 using Renmenex.SurveyManagement.UI.BLL;
 using Renmenex.SurveyManagement.UI.DTO;
@@ -49,19 +50,19 @@ namespace Renmenex.SurveyManagement.UI.Controllers
         {
             var result = SurveyOnlineRepository.GetSurveyOnlineById(id, languageId);
             var lstSettings = SurveyRepository.GetSurveySettings(surveyId, languageId);
-            string uploadOption = lstSettings.Where(x => x.Id == 4).Single().Value;
+            string uploadOption = lstSettings.Where(x => x.Id == (int)SurveySettings.Protocol).Single().Value;
 
             string localImagePath = string.Empty;
             string localFilePath = string.Empty;
             if (string.Compare(uploadOption, "FTP", StringComparison.OrdinalIgnoreCase) == 0)
             {
-                localImagePath = lstSettings.Where(x => x.Id == 8).Single().Value;
-                localFilePath = lstSettings.Where(x => x.Id == 6).Single().Value;
+                localImagePath = lstSettings.Where(x => x.Id == (int)SurveySettings.FtpImageFolder).Single().Value;
+                localFilePath = lstSettings.Where(x => x.Id == (int)SurveySettings.FtpFolder).Single().Value;
             }
             else
             {
-                localImagePath = lstSettings.Where(x => x.Id == 9).Single().Value;
-                localFilePath = lstSettings.Where(x => x.Id == 7).Single().Value;
+                localImagePath = lstSettings.Where(x => x.Id == (int)SurveySettings.LocalImageFolder).Single().Value;
+                localFilePath = lstSettings.Where(x => x.Id == (int)SurveySettings.LocalFolder).Single().Value;
             }
 
             ViewBag.languageId = languageId;
@@ -101,25 +102,25 @@ namespace Renmenex.SurveyManagement.UI.Controllers
                     {
                         string content = string.Empty;
                         content = GenerateSurveyOnline(surveyOnlineId, lang.Id, surveyId, false);
-                        string deploymentTypeFile = lstSurveySettings.Where(x => x.Id == 4).Single().Value;
-                        string fileName = lstSurveySettings.Where(x => x.Id == 5).Single().Value;
+                        string deploymentTypeFile = lstSurveySettings.Where(x => x.Id == (int)SurveySettings.Protocol).Single().Value;
+                        string fileName = lstSurveySettings.Where(x => x.Id == (int)SurveySettings.FileName).Single().Value;
                         List<string> arrFolder = new List<string>();
                         #region If deployment type = FTP
                         //upload to ftp
                         if (string.Compare(deploymentTypeFile, "FTP", StringComparison.OrdinalIgnoreCase) == 0)
                         {
-                            string localPath = lstSurveySettings.Where(x => x.Id == 7).Single().Value;
-                            string localImagePath = lstSurveySettings.Where(x => x.Id == 9).Single().Value;
+                            string localPath = lstSurveySettings.Where(x => x.Id == (int)SurveySettings.LocalFolder).Single().Value;
+                            string localImagePath = lstSurveySettings.Where(x => x.Id == (int)SurveySettings.LocalImageFolder).Single().Value;
                             if (localPath != null && localImagePath != null)
                             {
                                 bool isWriteLocal = CreateFileInLocal(localPath, localImagePath, fileName, lang.Id, surveyId, content, arrFolder);
                                 if (!isWriteLocal) { continue; }
-                                string host = lstSurveySettings.Where(x => x.Id == 1).Single().Value;
-                                string user = lstSurveySettings.Where(x => x.Id == 2).Single().Value;
-                                string pass = lstSurveySettings.Where(x => x.Id == 3).Single().Value;
+                                string host = lstSurveySettings.Where(x => x.Id == (int)SurveySettings.FtpServer).Single().Value;
+                                string user = lstSurveySettings.Where(x => x.Id == (int)SurveySettings.FtpUser).Single().Value;
+                                string pass = lstSurveySettings.Where(x => x.Id == (int)SurveySettings.FtpPassword).Single().Value;
 
-                                string ftpVirtualPath = lstSurveySettings.Where(x => x.Id == 6).Single().Value;
-                                string ftpImagePath = lstSurveySettings.Where(x => x.Id == 8).Single().Value;
+                                string ftpVirtualPath = lstSurveySettings.Where(x => x.Id == (int)SurveySettings.FtpFolder).Single().Value;
+                                string ftpImagePath = lstSurveySettings.Where(x => x.Id == (int)SurveySettings.FtpImageFolder).Single().Value;
                                 string localFileName = Path.Combine(Server.MapPath(localPath), fileName);
                                 byte[] sourceFile = System.IO.File.ReadAllBytes(localFileName);
 
@@ -147,9 +148,9 @@ namespace Renmenex.SurveyManagement.UI.Controllers
                         #endregion
                         else if (string.Compare(deploymentTypeFile, "SMB", StringComparison.OrdinalIgnoreCase) == 0)
                         {
-                            string path = lstSurveySettings.Where(x => x.Id == 7).Single().Value;
+                            string path = lstSurveySettings.Where(x => x.Id == (int)SurveySettings.LocalFolder).Single().Value;
 
-                            var imagePath = lstSurveySettings.Where(x => x.Id == 9).Single().Value;
+                            var imagePath = lstSurveySettings.Where(x => x.Id == (int)SurveySettings.LocalImageFolder).Single().Value;
                             if (!CreateFileInLocal(path, imagePath, fileName, lang.Id, surveyId, content, arrFolder))
                             {
                                 throw new IOException("Could not write survey files to " + path);
