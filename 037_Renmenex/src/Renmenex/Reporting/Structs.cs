@@ -29,11 +29,7 @@ namespace Renmenex.Reporting
         {
             public const string CU_CONTACT = "CU_CONTACT";
             public const string CU_USER_SETTINGS = "CU_USER_SETTINGS";
-            /// <summary>
-            /// The member is spelled HOULRY_RATE while its value is the table name "HOURLY_RATE";
-            /// code must refer to the member as spelled.
-            /// </summary>
-            public const string HOULRY_RATE = "HOURLY_RATE";
+            public const string HOURLY_RATE = "HOURLY_RATE";
             public const string MAIN_PROJECT = "MAIN_PROJECT";
             public const string NL_CONTACT = "NL_CONTACT";
             public const string NL_RELATION = "NL_RELATION";
