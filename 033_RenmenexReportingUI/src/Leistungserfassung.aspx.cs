@@ -262,10 +262,10 @@ namespace Renmenex.Reporting.UI
             RightPanel.Update();
         }
 
-        protected void SearchProject(object sender, object e, object e2)
+        protected void SearchProject(object sender, object e, object companyId)
         {
             PSForm.Source = sender.ToString();
-            PSForm.CompanyId = e2.ToString();
+            PSForm.CompanyId = companyId.ToString();
             PSForm.InitialValue = e.ToString();
             PSForm.OnlyActive = "1";
             // Index 3 of the left MultiView is the project search view. Only active projects are

@@ -352,9 +352,9 @@ namespace Renmenex.Reporting.UI.tool.Reporting
             RightPanel.Update();
         }
 
-        protected void SearchProject(object sender, object e, Object e2)
+        protected void SearchProject(object sender, object e, Object companyId)
         {         
-            PSForm.CompanyId = e2.ToString();           
+            PSForm.CompanyId = companyId.ToString();           
             PSForm.Source = sender.ToString();
 
             PSForm.InitialValue = (e.ToString());
