@@ -45,9 +45,7 @@ namespace Renmenex.SurveyManagement.UI
             string binPath = ConfigurationManager.AppSettings["PathForCUBin"];
 
             // param : current folder or Bin folder path
-            Assembly MyAssembly = Assembly.LoadFrom(Path.Combine(binPath, args.Name.Split(',')[0] + ".dll"));
-
-            return MyAssembly;
+            return Assembly.LoadFrom(Path.Combine(binPath, args.Name.Split(',')[0] + ".dll"));
         }
 
         /// <summary>

@@ -21,9 +21,7 @@ namespace Renmenex.SurveyManagement.UI.Controllers
         {
 
             var tmp = _service.GetReport(surveyOnlineId, progressStateId, langId, dateFrom, dateTo);
-            var result = _service.AddDataToTree(tmp);
-
-            return result;
+            return _service.AddDataToTree(tmp);
 
         }
 
@@ -35,9 +33,7 @@ namespace Renmenex.SurveyManagement.UI.Controllers
                 [FromUriAttribute] DateTime? dateTo = null)
         {
 
-            var result = _service.GetReportSummary(surveyOnlineId, progressStateId, langId, dateFrom, dateTo);
-
-            return result;
+            return _service.GetReportSummary(surveyOnlineId, progressStateId, langId, dateFrom, dateTo);
         }
 
         [HttpGetAttribute]
