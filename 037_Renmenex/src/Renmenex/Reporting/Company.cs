@@ -108,9 +108,7 @@ namespace Renmenex.Reporting
             if (SQL.EndsWith("and "))
                 SQL = SQL.Substring(0, SQL.Length - 4);
 
-            DataSet ds = SQLHelper.ExecuteDataset(SQL + SQL_order, param.ToArray());
-
-            return ds;
+            return SQLHelper.ExecuteDataset(SQL + SQL_order, param.ToArray());
         }
 
         /// <summary>

@@ -243,9 +243,7 @@ namespace Renmenex.Reporting
             parameters[0].Value = date;
             parameters[1].Value = contact;
 
-            DataSet ds = SQLHelper.ExecuteDataset(strSql, parameters);
-
-            return ds;
+            return SQLHelper.ExecuteDataset(strSql, parameters);
 
         }
 

@@ -259,9 +259,7 @@ namespace Renmenex.Reporting
             SqlCommand cmd = new SqlCommand(SQL, cn);
             cmd.CommandType = CommandType.Text;
             // SchemaOnly returns column metadata and no rows.
-            SqlDataReader dr = cmd.ExecuteReader(CommandBehavior.SchemaOnly | CommandBehavior.CloseConnection);
-
-            return dr;
+            return cmd.ExecuteReader(CommandBehavior.SchemaOnly | CommandBehavior.CloseConnection);
         }
 
         /// <summary>
