@@ -240,14 +240,14 @@ namespace Renmenex.Reports.UI.tool.Reports
       {
         if (e.Row.RowType == DataControlRowType.DataRow)
         {
-          string FirstNotSelect = "";
+          string checkedAttribute = "";
           if (row == 0)
           {
-            FirstNotSelect = "checked=\"true\"";
+            checkedAttribute = "checked=\"true\"";
           }
 
           e.Row.Cells[0].Text = "<input id=\"NLID" + row + "\" type=\"radio\" name=\"report\" class=\"RadioButton\" value=\"" + (RSSource.Tables[0]).Rows[row]["survey_id"].ToString()
-              + "\"" + FirstNotSelect + " /> " + HttpUtility.HtmlEncode((RSSource.Tables[0]).Rows[row]["survey_caption"].ToString());
+              + "\"" + checkedAttribute + " /> " + HttpUtility.HtmlEncode((RSSource.Tables[0]).Rows[row]["survey_caption"].ToString());
         }
       }
     }
