@@ -188,9 +188,9 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
         {
             this.ResultGrid.SelectedIndex = e.NewSelectedIndex;
 
-            Project tmp = new Project(this.ResultGrid.DataKeys[e.NewSelectedIndex][0].ToString());
+            Project project = new Project(this.ResultGrid.DataKeys[e.NewSelectedIndex][0].ToString());
 
-            Session["reportSelectedCompany"] = tmp.ContactID;
+            Session["reportSelectedCompany"] = project.ContactID;
 
             ProjectSelected(Source, this.ResultGrid.DataKeys[e.NewSelectedIndex][0].ToString());
         }
