@@ -862,7 +862,7 @@ Public NotInheritable Class UtilCommon
     ''' <summary>
     ''' Update when change language
     ''' </summary>
-    Public Shared Sub RefresshDefaultLanguage()
+    Public Shared Sub RefreshDefaultLanguage()
         Try
             If HttpContext.Current Is Nothing Then Exit Sub
             Dim defaultLanguage As Integer = 0

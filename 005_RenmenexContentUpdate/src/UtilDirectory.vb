@@ -490,7 +490,7 @@ Public NotInheritable Class UtilDirectory
 #End Region
 
 #Region "Delete Child File Objects"
-    Public Shared Sub DeleteChilrenFileObjects(ByVal currentObject As Obj)
+    Public Shared Sub DeleteChildrenFileObjects(ByVal currentObject As Obj)
         If (currentObject.ClassId = 3) Then
             Dim directoryPage As New Page()
             directoryPage.Load(currentObject.Id)
@@ -1603,7 +1603,7 @@ Public NotInheritable Class UtilDirectory
     Public Shared Sub ClearDirectoryFiles(ByVal pageObject As Page)
         For Each partContainer As Obj In pageObject.GetDirectChildObjects(UtilCommon._PART_OBJECT_CLASS_ID)
             For Each childContainer As Container In partContainer.Containers
-                DeleteChilrenFileObjects(childContainer)
+                DeleteChildrenFileObjects(childContainer)
                 childContainer.Delete()
             Next
         Next

@@ -896,9 +896,9 @@ Public NotInheritable Class Utility
         Return value
     End Function
 
-    Public Shared Function TableCellSafe(str As String, len As Integer, isWysiwysg As Boolean) As String
+    Public Shared Function TableCellSafe(str As String, len As Integer, isWysiwyg As Boolean) As String
         str = EditorReplaceUmlaut(str, True)
-        If isWysiwysg Then
+        If isWysiwyg Then
             str = str.Replace("< ", "<")
             Dim re As New Regex("<[/]?[^>]+>")
             str = re.Replace(str, "")

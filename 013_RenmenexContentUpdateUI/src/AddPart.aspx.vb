@@ -392,7 +392,7 @@ Partial Public Class AddPart
         Dim ContainerToTrash As New Obj(containerId)
         Dim _resourceFilesDeleteQueue As DeleteResourceDto = UtilCommon.GetDeleteResourceFiles(ContainerToTrash)
         ObjAdmin.DeleteShadowObjectsForChildren(containerId)
-        UtilDirectory.DeleteChilrenFileObjects(ContainerToTrash)
+        UtilDirectory.DeleteChildrenFileObjects(ContainerToTrash)
 
         'Container is dropped onto trash
         'If it has more than 1 parent, it is simply removed from the Source PlaceHolder!

@@ -54,7 +54,7 @@ Public Class DragNDrop
     Private Function TrashDrop(ByVal container As Obj, ByVal sourcePlaceHolderId As Integer) As String
         ' delete shadow objects
         ObjAdmin.DeleteShadowObjectsForChildren(container.Id)
-        UtilDirectory.DeleteChilrenFileObjects(container)
+        UtilDirectory.DeleteChildrenFileObjects(container)
         If container.ParentRelations.Count > 1 Then
             container.DeleteRelationTo(sourcePlaceHolderId)
             ReorderPlaceHolder(sourcePlaceHolderId)

@@ -85,7 +85,7 @@ Public Class Login
         Renmenex.ContentUpdate.Security.Validate(Login1.UserName, Login1.Password)
 
         Renmenex.ContentUpdate.Security.Validate(Login1.UserName, Login1.Password)
-        UtilCommon.RefresshDefaultLanguage()
+        UtilCommon.RefreshDefaultLanguage()
 
         'ContactAccess Protokollierung
         If Me.User IsNot Nothing Then
