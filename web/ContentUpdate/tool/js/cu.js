@@ -188,7 +188,7 @@ function cuLoadList(objectSetId, url) {
     request.send(null);
 }
 
-// 039 ObjectSetEditor's rows and the editor of a blog entry's list row (ContainerEditor.6.vb): a searched list's row opens
+// 039 ObjectSetEditor's rows and the editor of a blog entry's list row (ContainerEditor.RenderLoadSave.vb): a searched list's row opens
 // its entry by a post of the page (Path, which page.aspx reads before its query string's)
 function OpenEntryPath(path) { var form = cuForm(); cuField(form, 'Path', path); cuSubmit(form); }
 // a blog entry's list row (data-open-async: its path, data-container-id: the entry) shows its editor from

@@ -2378,7 +2378,7 @@ namespace Renmenex.Contact.UI.Address.controls
                     searchField = "fk_contactstatus_id";
                     value = ddlContactStatus.SelectedItem.Value;
                     break;
-                case "imbCountryCode":    //Bug #1233
+                case "imbCountryCode":
                     searchField = "countrycode";
                     value = ddlCountryCode.SelectedItem.Value;
                     break;
