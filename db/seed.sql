@@ -3233,12 +3233,12 @@ INSERT INTO TASK (task_id, taskname, processname, param1caption, param2caption)
 INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES
     (5, 'wysiwyg'), (40, 'Options'), (6, 'TransferProtocol'), (8, 'FTPServer'), (9, 'FTPUser'), (10, 'FTPPassword'), (7, 'FtpEncryptionMode');
 INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT n FROM (SELECT 'DataResourceLocalPath' AS n UNION ALL SELECT 'DataResourcePath'
-        UNION ALL SELECT 'ftpnectionMode')
+        UNION ALL SELECT 'FtpConnectionMode')
     WHERE n NOT IN (SELECT propertyname FROM OBJ_PROP_FIELD);
 INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 5, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('wysiwyg', 'Options')
     UNION ALL SELECT 1, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('DataResourceLocalPath',
-        'DataResourcePath', 'TransferProtocol', 'FTPServer', 'FTPUser', 'FTPPassword', 'ftpnectionMode', 'FtpEncryptionMode');
+        'DataResourcePath', 'TransferProtocol', 'FTPServer', 'FTPUser', 'FTPPassword', 'FtpConnectionMode', 'FtpEncryptionMode');
 -- HotelJsonImport: a field of the list's master entry that marks the hotel's id (XmlInReference; XmlInNode names the
 -- hotel's property the field takes).
 INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (252, 'XmlInReference');

@@ -132,7 +132,7 @@ namespace Renmenex.ContentUpdate {
                     ftpServer = web.Properties["FTPServer"].Value;
                     ftpUser = web.Properties["FTPUser"].Value;
                     ftpPwd = web.Properties["FTPPassword"].Value;
-                    ftpMode = web.Properties["ftpnectionMode"].Value;
+                    ftpMode = web.Properties["FtpConnectionMode"].Value;
                     // A non-numeric value sets the encryption mode to 0.
                     int.TryParse(web.Properties["FtpEncryptionMode"].Value, out ftpEncryptionMode);
                     return true;
@@ -143,7 +143,7 @@ namespace Renmenex.ContentUpdate {
                     ftpServer = web.Properties["FTPServer2"].Value;
                     ftpUser = web.Properties["FTPUser2"].Value;
                     ftpPwd = web.Properties["FTPPassword2"].Value;
-                    ftpMode = web.Properties["ftpnectionMode2"].Value;
+                    ftpMode = web.Properties["FtpConnectionMode2"].Value;
                     int.TryParse(web.Properties["FtpEncryptionMode2"].Value, out ftpEncryptionMode);
                     return true;
                 }
