@@ -4,7 +4,7 @@
 ''' </summary>
 Public Class Answers
     Inherits CUCollection
-    Private Const classid As Integer = 45
+    Private Const classid As Integer = CUClass.Answer
     Private mParentObj As Obj
 
     Public Property ParentObj() As Obj

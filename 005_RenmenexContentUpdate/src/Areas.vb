@@ -3,7 +3,7 @@
 ''' </summary>
 Public Class Areas
     Inherits CUCollection
-    Private Const classid As Integer = 300
+    Private Const classid As Integer = CUClass.Area
     Private mParentObj As Obj
 
     Public Property ParentObj() As Obj

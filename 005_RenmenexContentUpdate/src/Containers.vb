@@ -24,7 +24,7 @@ Public Class Container
     End Sub
 
     Public Sub New()
-        ClassId = 4
+        ClassId = CUClass.Container
     End Sub
 
     Public Property IsActiveEntry() As Nullable(Of Boolean)
@@ -184,7 +184,7 @@ End Class
 
 Public Class Containers
     Inherits CUCollection
-    Private Const classid As Integer = 4
+    Private Const classid As Integer = CUClass.Container
     Private mParentObj As Obj
 
     Public Property ParentObj() As Obj
@@ -213,12 +213,12 @@ Public Class Containers
         While objectReader.Read()
             objContainer = Me.Add(objectReader("objName").ToString(), CInt(objectReader("obj_id")), CInt(objectReader("obj_class_id")))
             If objContainer.CategoryMatch Then
-                If objContainer.ClassId = 4 Then
+                If objContainer.ClassId = CUClass.Container Then
                     objContainer.LanguageCode = ParentObj.LanguageCode
                     ' Not binds tighter than Or, so the container is filled when the parent is not
                     ' class 7, when the parent shows all, or when the row's status is Online. A
                     ' container that fails all three stays in the collection unfilled.
-                    If Not ParentObj.ClassId = 7 Or ParentObj.ShowAll Or CInt(objectReader("Status")) = ObjAdmin.ObjectStatus.Online Then
+                    If Not ParentObj.ClassId = CUClass.ObjectSet Or ParentObj.ShowAll Or CInt(objectReader("Status")) = ObjAdmin.ObjectStatus.Online Then
                         ObjAdmin.fillChildObject(ParentObj, objContainer, objectReader, Me.Count)
                     End If
                 Else
@@ -244,7 +244,7 @@ Public Class Containers
             objContainer.LanguageCode = ParentObj.LanguageCode
 
             If objContainer.CategoryMatch Then
-                If Not ParentObj.ClassId = 7 Or ParentObj.ShowAll Or CInt(objectReader("Status")) = ObjAdmin.ObjectStatus.Online Then
+                If Not ParentObj.ClassId = CUClass.ObjectSet Or ParentObj.ShowAll Or CInt(objectReader("Status")) = ObjAdmin.ObjectStatus.Online Then
                     ObjAdmin.fillChildObject(ParentObj, objContainer, objectReader, Me.Count)
                 End If
             Else

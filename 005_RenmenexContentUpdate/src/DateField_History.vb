@@ -425,7 +425,7 @@ Public Class DateFields
     ''' <summary>
     ''' Class id of date field objects; only children of this class are read.
     ''' </summary>
-    Private Const classid As Int32 = 14
+    Private Const classid As Int32 = CUClass.DateField
     Private mParentObj As Obj
 
     Public Sub New()

@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 Public Class Fields
     Inherits CUCollection
 
-    Private Const classid As Integer = 5
+    Private Const classid As Integer = CUClass.Field
     Dim mParentObj As Obj
 
     ''' <summary>

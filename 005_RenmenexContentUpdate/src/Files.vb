@@ -1,7 +1,7 @@
 Public Class Files
 Inherits CUCollection
 
-Const classid As Int32 = 9
+Const classid As Int32 = CUClass.File
 
 Private mParentObj As Obj
 

@@ -1,7 +1,7 @@
 Public Class Forms
     Inherits CUCollection
 
-    Private Const classid As Integer = 54
+    Private Const classid As Integer = CUClass.Form
     Private mParentObj As Obj
 
 #Region "Properties"

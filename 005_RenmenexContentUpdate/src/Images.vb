@@ -5,7 +5,7 @@ Imports System.Runtime.CompilerServices
 ''' </summary>
 Public Class Images
     Inherits CUCollection
-    Private Const classid As Integer = 6
+    Private Const classid As Integer = CUClass.Image
     Private mParentObj As Obj
 
     Public Property ParentObj() As Obj

@@ -4,7 +4,7 @@
 Public Class Links
     Inherits CUCollection
 
-    Private Const classid As Integer = 12
+    Private Const classid As Integer = CUClass.Link
     Private mParentObj As Obj
     ''' <summary>
     ''' Setting the parent loads its children at once, so the value must not be Nothing.

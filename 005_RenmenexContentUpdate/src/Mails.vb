@@ -1,7 +1,7 @@
 Public Class Mails
     Inherits CUCollection
 
-    Private Const classid As Integer = 23
+    Private Const classid As Integer = CUClass.Mail
     Private mParentObj As Obj
     Public Property ParentObj() As Obj
         Get

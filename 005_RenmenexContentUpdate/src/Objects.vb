@@ -77,7 +77,7 @@ Public Class NaviObjects
         For Each Obj As Obj In objectCollection
             ' Keeps only navigable objects with ClassId 2 or 3 whose Status_Obj is not 0, in
             ' collection order.
-            If Obj.Navigable AndAlso (Obj.ClassId = 3 Or Obj.ClassId = 2) AndAlso Not Obj.Status_Obj.Equals(0) Then
+            If Obj.Navigable AndAlso (Obj.ClassId = CUClass.Page Or Obj.ClassId = CUClass.Rubric) AndAlso Not Obj.Status_Obj.Equals(0) Then
                 List.Add(Obj)
             End If
         Next
@@ -809,7 +809,7 @@ End Class
 Public Class ObjectSets
     Inherits CUCollection
 
-    Private Const classid As Int32 = 7
+    Private Const classid As Int32 = CUClass.ObjectSet
 
     Dim mParentObj As Obj
     Property ParentObj() As Obj
@@ -826,7 +826,7 @@ Public Class ObjectSets
 
     Private Sub loadChildren()
         Dim rdChildren As SqlClient.SqlDataReader
-        rdChildren = ObjAdmin.getChildObjectReader(mParentObj.Id, 7)
+        rdChildren = ObjAdmin.getChildObjectReader(mParentObj.Id, CUClass.ObjectSet)
         Do While rdChildren.Read
             ObjAdmin.fillChildObject(mParentObj, Me.Add(rdChildren.Item("objName").ToString, CType(rdChildren.Item("obj_id"), Integer)), rdChildren, Count)
         Loop
