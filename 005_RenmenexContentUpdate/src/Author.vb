@@ -59,7 +59,7 @@ Public Class Author
 
         'Check if Load autors on backend is allowed...
         Dim allowInitAuthor As Boolean = False
-        allowInitAuthor = CheckAllowInitSelectedAuthor(containerId, 91)
+        allowInitAuthor = CheckAllowInitSelectedAuthor(containerId, CUClass.BlogPage)
         Dim rd As SqlDataReader = SqlHelper.ExecuteReader(Utility.ConnString, _
                                                                     CommandType.Text, "udsp_BLOG_GetAuthors")
         ' The current contact's author is preselected only when the check allows it and no value

@@ -104,7 +104,7 @@ Public NotInheritable Class BlogUtil
     ''' <remarks></remarks>
     Public Shared Sub DeleteBlogPage(blogPageObj As Obj)
         ' Anything other than a class-91 object with a class-90 parent is ignored without error.
-        If blogPageObj IsNot Nothing AndAlso blogPageObj.ClassId = 91 Then
+        If blogPageObj IsNot Nothing AndAlso blogPageObj.ClassId = CUClass.BlogPage Then
             Dim blogObj As Obj = GetBlogObj(blogPageObj)
 
             If blogObj IsNot Nothing Then
@@ -136,7 +136,7 @@ Public NotInheritable Class BlogUtil
 
 
         Dim p As New Obj(objectIdBlogPage)
-        Dim parentObjs As Objects = p.GetParentObjects(90)
+        Dim parentObjs As Objects = p.GetParentObjects(CUClass.Blog)
 
         ' Without a class-90 parent no entry is created.
         If parentObjs IsNot Nothing AndAlso parentObjs.Count > 0 Then
@@ -159,12 +159,12 @@ Public NotInheritable Class BlogUtil
         If container IsNot Nothing Then
             'RENMENEX-867
             'Get Parent Object of container is Blog Page Object
-            Dim parentObjs As Objects = container.GetParentObjects(91)
+            Dim parentObjs As Objects = container.GetParentObjects(CUClass.BlogPage)
             If parentObjs IsNot Nothing AndAlso parentObjs.Count > 0 Then
                 Dim blogPageObj As Obj = parentObjs.Item(1)
                 'if the current object is Image then no need to update blog entry
                 'update blog entry if it only has blog content
-                Dim contentObjs As Objects = GetBlogContentTypeObjects(container.Id, container.LanguageCode, 5)
+                Dim contentObjs As Objects = GetBlogContentTypeObjects(container.Id, container.LanguageCode, CUClass.Field)
                 ' Only class-5 children with a BlogContentType count. A container without them is
                 ' handled as an image holder, and the method then returns False even after
                 ' updating the images.
@@ -243,7 +243,7 @@ Public NotInheritable Class BlogUtil
 
     Public Shared Sub UpdateBlogSettings(settingContainer As Obj)
 
-        Dim parentObjs As Objects = settingContainer.GetParentObjects(91)
+        Dim parentObjs As Objects = settingContainer.GetParentObjects(CUClass.BlogPage)
         If parentObjs IsNot Nothing AndAlso parentObjs.Count > 0 Then
             Dim blogPageObj As Obj = parentObjs.Item(1)
 
@@ -258,13 +258,13 @@ Public NotInheritable Class BlogUtil
                 ' Unmatched ones are ignored, and the last match of each kind wins.
                 For Each settingObj As Obj In settingContainer.Objects
                     Select Case settingObj.ClassId
-                        Case 92
+                        Case CUClass.Author
                             Dim authorId As Integer = 0
                             Integer.TryParse(settingObj.Properties("Value").Value, authorId)
                             dto.AuthorId = authorId
-                        Case 93
+                        Case CUClass.Theme
                             dto.ThemeIds = settingObj.Properties("Value").Value
-                        Case 5
+                        Case CUClass.Field
                             Dim value As String = settingObj.Properties("Value").Value
                             Select Case settingObj.Properties("BlogContentType").Value
                                 Case "4"
@@ -276,14 +276,14 @@ Public NotInheritable Class BlogUtil
                                 Case "7"
                                     dto.GuestAuthorDescription = value
                             End Select
-                        Case 6
+                        Case CUClass.Image
                             Select Case settingObj.Properties("BlogContentType").Value
                                 Case "31"
                                     dto.GuestAuthorImageSmall = GetImageFilePath(settingObj, String.Empty)
                                 Case "32"
                                     dto.GuestAuthorImageBig = GetImageFilePath(settingObj, String.Empty)
                             End Select
-                        Case 14
+                        Case CUClass.DateField
                             Dim blogDateTime As DateTime
                             ' Only date objects of content type 20 count. DateFormat tells
                             ' ParseDate how to read the text.
@@ -302,7 +302,7 @@ Public NotInheritable Class BlogUtil
 
                                 End If
                             End If
-                        Case 94
+                        Case CUClass.BlogTag
                             Dim tags As String = settingObj.Properties("Value").Value
                             ' The tag text is saved through SaveBulkTags, and the id list it
                             ' returns is what the entry keeps.
@@ -327,12 +327,12 @@ Public NotInheritable Class BlogUtil
 
     Public Shared Function GetBlogObj(childObj As Obj) As Obj
 
-        Dim blogObj As Obj = GetParentObj(childObj, 90)
+        Dim blogObj As Obj = GetParentObj(childObj, CUClass.Blog)
 
         Return blogObj
     End Function
     Public Shared Function GetBlogPageObj(childObj As Obj) As Obj
-        Dim blogPageObj As Obj = GetParentObj(childObj, 91)
+        Dim blogPageObj As Obj = GetParentObj(childObj, CUClass.BlogPage)
         Return blogPageObj
     End Function
     ''' <summary>
@@ -404,7 +404,7 @@ Public NotInheritable Class BlogUtil
             path.IndexOf("[", StringComparison.OrdinalIgnoreCase) >= 0) Then
             'find blog object and blog entry
             Dim blogPage As Obj = pageObj.Parent
-            If blogPage IsNot Nothing AndAlso blogPage.ClassId = 91 Then
+            If blogPage IsNot Nothing AndAlso blogPage.ClassId = CUClass.BlogPage Then
                 Dim blogObj As Obj = GetBlogObj(blogPage)
                 If blogObj IsNot Nothing Then
                     Dim dto As BlogDto = GetBlogEntry(blogObj.Id, blogPage.Id, pageObj.LanguageCode)
@@ -461,7 +461,7 @@ Public NotInheritable Class BlogUtil
         Dim blogPage As Obj = pageObj.Parent
 
         ' Only pages directly below a class-91 object are updated.
-        If blogPage IsNot Nothing AndAlso blogPage.ClassId = 91 Then
+        If blogPage IsNot Nothing AndAlso blogPage.ClassId = CUClass.BlogPage Then
             Dim sqlParams(0) As SqlParameter
 
             sqlParams(0) = New SqlParameter("@BlogPageObjId", SqlDbType.Int)
@@ -487,7 +487,7 @@ Public NotInheritable Class BlogUtil
         'Set Blog Date for the first Blog Date object of Blog Page object
         If blogPageObj IsNot Nothing Then
 
-            For Each obj As Obj In blogPageObj.GetChildObjects(14)
+            For Each obj As Obj In blogPageObj.GetChildObjects(CUClass.DateField)
                 ' Only the first child of content type 20 is considered. An existing value is
                 ' never overwritten, and later date objects are not touched.
                 If obj.Properties("BlogContentType").Value = "20" Then
@@ -505,9 +505,9 @@ Public NotInheritable Class BlogUtil
     Public Shared Sub UpdateBlogOverviewImage(imageObj As Obj)
         If imageObj IsNot Nothing AndAlso imageObj.Properties("BlogContentType").Value = "30" Then
             Dim blogPageObj As Obj = GetBlogPageObj(imageObj)
-            If blogPageObj IsNot Nothing AndAlso blogPageObj.ClassId = 91 Then
+            If blogPageObj IsNot Nothing AndAlso blogPageObj.ClassId = CUClass.BlogPage Then
                 Dim blogObj As Obj = GetBlogObj(blogPageObj)
-                If blogObj IsNot Nothing AndAlso blogObj.ClassId = 90 Then
+                If blogObj IsNot Nothing AndAlso blogObj.ClassId = CUClass.Blog Then
                     'update overview image into database
                     UpdateBlogOverviewImagePath(blogObj, blogPageObj, imageObj.LanguageCode)
                 End If
@@ -516,9 +516,9 @@ Public NotInheritable Class BlogUtil
     End Sub
 
     Public Shared Sub UpdateBlogOverviewImage(blogPageObj As Obj, languageId As Integer)
-        If blogPageObj IsNot Nothing AndAlso blogPageObj.ClassId = 91 Then
+        If blogPageObj IsNot Nothing AndAlso blogPageObj.ClassId = CUClass.BlogPage Then
             Dim blogObj As Obj = GetBlogObj(blogPageObj)
-            If blogObj IsNot Nothing AndAlso blogObj.ClassId = 90 Then
+            If blogObj IsNot Nothing AndAlso blogObj.ClassId = CUClass.Blog Then
                 'update overview image into database
                 UpdateBlogOverviewImagePath(blogObj, blogPageObj, languageId)
             End If
@@ -537,7 +537,7 @@ Public NotInheritable Class BlogUtil
     End Function
 
     Public Shared Function GetDefaultBlogContentText(parentId As Integer, languageId As Integer) As String
-        Dim contentObjs As Objects = GetBlogContentTypeObjects(parentId, languageId, 5)
+        Dim contentObjs As Objects = GetBlogContentTypeObjects(parentId, languageId, CUClass.Field)
         For Each contentObj As Obj In contentObjs
             If contentObj.Properties("BlogContentType").Value = "3" Then
                 Dim contentText As String = contentObj.Properties("Value").LongValue
@@ -796,7 +796,7 @@ Public NotInheritable Class BlogUtil
 
     Private Shared Function GetOverviewImage(parentId As Integer, languageId As Integer, livePath As String) As String
         Dim overviewImagePath As String = String.Empty
-        Dim imageObjs As Objects = GetBlogContentTypeObjects(parentId, languageId, 6)
+        Dim imageObjs As Objects = GetBlogContentTypeObjects(parentId, languageId, CUClass.Image)
         If imageObjs.Count > 0 Then
             For Each imageObj As Obj In imageObjs
                 ' The first class-6 object in position order with a filename and content type 30
@@ -976,7 +976,7 @@ Public NotInheritable Class BlogUtil
 
         If String.IsNullOrEmpty(publishWebObj) Then
             'if published web object of blog page is empty then take publish web object in the first page in blog page
-            Dim pageList As Objects = blogPage.GetDirectChildObjects(3)
+            Dim pageList As Objects = blogPage.GetDirectChildObjects(CUClass.Page)
             For Each pageObj As Obj In pageList
                 publishWebObj = pageObj.Properties("PublishWebObject").Value
                 If Not String.IsNullOrEmpty(publishWebObj) Then
@@ -999,7 +999,7 @@ Public NotInheritable Class BlogUtil
 
         Dim objContainer As Obj = New Obj()
         objContainer.Load(containerId)
-        Dim objs As Objects = objContainer.GetParentObjects(90)
+        Dim objs As Objects = objContainer.GetParentObjects(CUClass.Blog)
         Return String.Format("~/tool/BlogOverview.aspx?obj_id={0}&Lang={1}&Mode=0", objs.Item(1).Id, languageCode)
 
     End Function
