@@ -128,7 +128,7 @@ Public Class IndexTree
         Public ReadOnly Property ShowChildObjects() As Boolean
             Get
                 Select Case objClassId
-                    Case 0, 1, 2, 3, 21, 22, 25, 31, 41, 46, 47, 61
+                    Case 0, CUClass.Web, CUClass.Rubric, CUClass.Page, CUClass.Delivery, CUClass.Outbox, CUClass.Course, CUClass.Contact, 41, 46, 47, CUClass.Statistic
                         Return True
                 End Select
                 Return False

@@ -97,7 +97,7 @@ Public Class Obj
         If ClassId = 0 Then
             sql = "Select Distinct obj_id, ObjName, obj_class_id From udfnc_GetChildObjectsExcludedPage(" & mId & ") WHERE status < 9"
         Else
-            If Not ClassId = 3 Then
+            If Not ClassId = CUClass.Page Then
                 sql = "Select Distinct obj_id, ObjName, obj_class_id From udfnc_GetChildObjectsExcludedPage(" & mId & ") WHERE status < 9 and Obj_class_id = " & ClassId
             Else
                 sql = "select Distinct obj_id, ObjName, obj_class_id from obj_relations inner join obj on obj_relations.child_obj_id=obj.obj_id where parent_obj_id=" & mId & " and obj.obj_class_id=3 AND status<9 "
@@ -186,8 +186,8 @@ Public Class Obj
         Dim dcAllFiles As New Dictionary(Of String, KeyValuePair(Of String, String))
         Dim dcAllImages As New Dictionary(Of Integer, KeyValuePair(Of CubFile, FileStoreStatus))
 
-        Dim colFiles As Objects = delObject.GetChildObjects(6, True)
-        Dim colImages As Objects = delObject.GetChildObjects(9, True)
+        Dim colFiles As Objects = delObject.GetChildObjects(CUClass.Image, True)
+        Dim colImages As Objects = delObject.GetChildObjects(CUClass.File, True)
         Dim deletable As String = delObject.Properties("ShadowCopyDeletable").Value
         Dim isDeletableObject As Boolean = False
         isDeletableObject = deletable.Equals("1") Or deletable.Equals("true", StringComparison.OrdinalIgnoreCase)
@@ -197,16 +197,16 @@ Public Class Obj
             isDeletableObject = False
         End If
 
-        If Not isDeletableObject AndAlso Not hardDelete AndAlso delObject.ClassId = 4 _
+        If Not isDeletableObject AndAlso Not hardDelete AndAlso delObject.ClassId = CUClass.Container _
             AndAlso (delObject.HasShadowCopy Or delObject.IsShadowCopy) Then
             ObjAdmin.DeleteShadowObjects(delObject) 'save: deleted false
         Else
             Utility.DeleteShadowTask(delObject.ParentId, delObject.Id)
 
-            If delObject.ClassId = 6 Then
+            If delObject.ClassId = CUClass.Image Then
                 colFiles.Add(delObject)
             End If
-            If delObject.ClassId = 9 Then
+            If delObject.ClassId = CUClass.File Then
                 colImages.Add(delObject)
             End If
 
@@ -901,7 +901,7 @@ Public Class Obj
         Get
             If mWebs Is Nothing Then
                 mWebs = New Webs
-                For Each parentObj As Obj In GetParentObjects(1)
+                For Each parentObj As Obj In GetParentObjects(CUClass.Web)
                     mWebs.AddObj(New Web(parentObj))
                 Next
             End If
@@ -1312,7 +1312,7 @@ Public Class Obj
     Public Sub Delete()
         'delete any instances for personalised e-mailing and the corresponding results
         Try
-            If Me.ClassId.Equals(3) Then
+            If Me.ClassId.Equals(CUClass.Page) Then
                 EventFavoritesRemarks.Delete_EventObject(Me.ParentId, Me.Id)
             End If
         Catch ex As Exception
@@ -1322,7 +1322,7 @@ Public Class Obj
         UtilHistory.ObjHistory.DeleteObj(Id, True)
 
         'if the object is an entry also remove the corresponding entry in the search index, if AdvancedSearch is active
-        If Me.ClassId = 3 OrElse Me.ClassId = 9 Then
+        If Me.ClassId = CUClass.Page OrElse Me.ClassId = CUClass.File Then
             UtilCommon.UpdateSearchIndex(Me.Id.ToString, True, Identity.ContactId, 0)
         End If
 
@@ -1482,39 +1482,39 @@ Public Class Obj
             Select Case mClassId
                 Case 0
                     Return True
-                Case 1
+                Case CUClass.Web
                     Return True
-                Case 2
+                Case CUClass.Rubric
                     Return True
-                Case 3
+                Case CUClass.Page
                     Return True
-                Case 4
+                Case CUClass.Container
                     Return False
-                Case 5
+                Case CUClass.Field
                     Return False
-                Case 6
+                Case CUClass.Image
                     Return False
-                Case 7
+                Case CUClass.ObjectSet
                     Return False
-                Case 8
+                Case CUClass.Trash
                     Return False
-                Case 9
+                Case CUClass.File
                     Return False
-                Case 10
+                Case CUClass.Thread
                     Return False
-                Case 11
+                Case CUClass.Entry
                     Return False
-                Case 21
+                Case CUClass.Delivery
                     Return True
-                Case 22
+                Case CUClass.Outbox
                     Return True
-                Case 23
+                Case CUClass.Mail
                     Return False
-                Case 24
+                Case CUClass.Archiv
                     Return False
-                Case 25
+                Case CUClass.Course
                     Return True
-                Case 31
+                Case CUClass.Contact
                     Return True
                 Case 41
                     Return True
@@ -1522,7 +1522,7 @@ Public Class Obj
                     Return True
                 Case 47
                     Return True
-                Case 61
+                Case CUClass.Statistic
                     Return True
 
 
@@ -1623,7 +1623,7 @@ Public Class Obj
                     " obj.obj_id = obj_relations.child_obj_id Where  obj_relations.type <= " & MaxRelationType & _
                     " AND status < 9 AND obj_relations.parent_obj_id = " & mId & _
                     " Order by obj_relations.position"
-            Case 1
+            Case CUClass.Web
                 sql = " SELECT obj.obj_id, objname, obj.obj_class_id, created, modified FROM obj WHERE obj_class_id = 1 "
             Case 99
                 sql = "Select Distinct obj_id, ObjName, obj_class_id, created, modified From getChildObjects(0," & mId & ") WHERE type <= " & MaxRelationType & " and status < 9 "
@@ -1782,7 +1782,7 @@ Public Class Obj
 
         Dim safeFilterName As String = If(filterName, "").Replace("'", "''")
 
-        If mClassId = 9 Then
+        If mClassId = CUClass.File Then
             If UtilDirectory.IsNormalParentPage(mId) Then
                 sql = String.Format("[objectproperties] {0}, {1}, {2},'{3}'", mId, mClassId, mLanguageCode, safeFilterName)
             Else
@@ -2048,7 +2048,7 @@ Public Class Obj
         sql = " SELECT TOP 1 [Obj_Class_Id] FROM [udvw_GetParentObjectIdByChildObjectIdObjectClassId] WHERE [Parent_Obj_Id] = " & mId
         objclassId = SqlHelper.ExecuteScalar(ConnString, CommandType.Text, sql)
 
-        If Not objclassId.Equals(7) Then
+        If Not objclassId.Equals(CUClass.ObjectSet) Then
             Return False
         End If
         Return True

@@ -137,8 +137,8 @@ Public Class ObjAdmin
             ' For an object that is not class 3, the scope becomes the class-3 ancestor with
             ' the highest id. Example: ancestors 40 and 95 give 95. With no such ancestor,
             ' parentid is unchanged.
-            If parentObj.ClassId <> 3 Then
-                Dim parentPageObjs = parentObj.GetParentObjects(3)
+            If parentObj.ClassId <> CUClass.Page Then
+                Dim parentPageObjs = parentObj.GetParentObjects(CUClass.Page)
                 If parentPageObjs.Count > 0 Then
                     Dim maxObjId As Integer = 0
                     For Each parentPageObj As Obj In parentPageObjs
@@ -1564,7 +1564,7 @@ Public Class ObjAdmin
                     ' CU or master entry with other than exactly one detail page, only its
                     ' link to objId is removed and it is not deleted. Example: two detail
                     ' pages means the link is removed and the entry is kept.
-                    If (findedIndex = 0 And CInt(objectReader2("obj_class_id")) = 4) Then
+                    If (findedIndex = 0 And CInt(objectReader2("obj_class_id")) = CUClass.Container) Then
                         Dim subContainerEntryId = CInt(objectReader2("obj_id"))
                         If UtilCommon.IsCUEntry(subContainerEntryId) Or UtilCommon.IsMasterEntry(subContainerEntryId) Then
 
@@ -1765,7 +1765,7 @@ Public Class ObjAdmin
                 If reference Then
                     InsertRelation(subId, newSubId, RelationMode.None, RelationType.Inheriting)
 
-                    If (CInt(objectReader("obj_class_id")) = 3) Then   'CO_PAGE
+                    If (CInt(objectReader("obj_class_id")) = CUClass.Page) Then   'CO_PAGE
                         namePage(newSubId)
                     End If
 
