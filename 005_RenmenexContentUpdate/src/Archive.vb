@@ -59,7 +59,7 @@ Public Class Archive
                 ' Each hierarchical link to a class 7 parent is deleted. Each one also rewrites
                 ' "Archive" to From plus that parent id, so when there are several, the last one
                 ' wins.
-                If Rel.ParentObj.ClassId = 7 And Rel.RelationType = RelationType.Hierarchical Then
+                If Rel.ParentObj.ClassId = CUClass.ObjectSet And Rel.RelationType = RelationType.Hierarchical Then
                     If From <> "" Then
                         Obj.Properties.Item("Archive").Value = From & Rel.ParentId
                     End If
@@ -67,7 +67,7 @@ Public Class Archive
                 End If
                 ' A class 3 parent is detached from its own parent. It is then re-hung under the
                 ' target folder's parent in FromDetailPage mode.
-                If Rel.ParentObj.ClassId = 3 Then
+                If Rel.ParentObj.ClassId = CUClass.Page Then
                     Rel.ParentObj.DeleteRelationTo(Rel.ParentObj.ParentId)
                     ObjAdmin.InsertRelation(Parent.Parent.Id, Rel.ParentObj.Id, RelationMode.FromDetailPage, RelationType.Hierarchical)
                 End If

@@ -52,13 +52,13 @@ Public Class ArchiveByDate
         WriteMessage("Obj archived to " & Parent.Id)
         For Each Rel As Relation In Obj.Relations
             If Parent.Id <> Rel.ParentId Then
-                If Rel.ParentObj.ClassId = 7 And Rel.RelationType = RelationType.Hierarchical Then
+                If Rel.ParentObj.ClassId = CUClass.ObjectSet And Rel.RelationType = RelationType.Hierarchical Then
                     If From <> "" Then
                         Obj.Properties.Item("Archive").Value = From & Rel.ParentId
                     End If
                     Rel.Delete()
                 End If
-                If Rel.ParentObj.ClassId = 3 Then
+                If Rel.ParentObj.ClassId = CUClass.Page Then
                     Rel.ParentObj.DeleteRelationTo(Rel.ParentObj.ParentId)
                     ObjAdmin.InsertRelation(Parent.Parent.Id, Rel.ParentObj.Id, RelationMode.FromDetailPage, RelationType.Hierarchical)
                 End If

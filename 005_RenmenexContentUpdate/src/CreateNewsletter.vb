@@ -42,7 +42,7 @@ Public Class CreateNewsletter
                     WriteMessage("Newsletter Template laden")
 
                     ' Only class 23 objects are accepted as newsletter templates.
-                    If (NLTemplate.ClassId = 23) Then
+                    If (NLTemplate.ClassId = CUClass.Mail) Then
                         Try
                             '' get Newsletter Template Container
                             NLRubric = New Rubric()
@@ -137,7 +137,7 @@ Public Class CreateNewsletter
 
             If (OutBox.Properties.Item("NewsCopyMode").Value <> "") Then 'Only copy jobsets, if newscopymode is set in the template
                 Dim oObjSet As Obj = newsletter.FindObj(OutBox.ObjectSets(1).ObjName)
-                If oObjSet IsNot Nothing AndAlso oObjSet.ClassId = 7 Then
+                If oObjSet IsNot Nothing AndAlso oObjSet.ClassId = CUClass.ObjectSet Then
                     newsletterrubric = New ObjectSet
                     newsletterrubric.Load(oObjSet.Id)
                     For Each newscontainer As Container In OutBox.ObjectSets.Item(1).Containers
@@ -184,7 +184,7 @@ Public Class CreateNewsletter
     ''' </summary>
     Private Sub AutoLoadObjectSet(ByVal o As Obj, ByVal lang As Integer)
         WriteMessageDebug("[DEBUG] AutoLoadObjectSet() - internal")
-        If (o.ClassId = 7) Then
+        If (o.ClassId = CUClass.ObjectSet) Then
             WriteMessageDebug("[DEBUG] do Utility.ImportData()")
             Utility.ImportData(o.Parent, o.Id, lang, True)
         End If

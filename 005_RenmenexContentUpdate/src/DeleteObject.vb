@@ -90,9 +90,9 @@ Public Class DeleteObject
 
                 ' In this class combination the hierarchical parent is deleted too, and the
                 ' current id is passed on so that its recursion skips this object.
-                If curobj.ClassId = 4 Then
-                    If curobj.Parent.ClassId = 7 Then
-                        If r.ParentObj.ClassId = 3 Then
+                If curobj.ClassId = CUClass.Container Then
+                    If curobj.Parent.ClassId = CUClass.ObjectSet Then
+                        If r.ParentObj.ClassId = CUClass.Page Then
                             Dim lostid As Integer = r.ParentId
                             r.Delete()
                             DeletePermanently(r.ParentObj, curobj.Id)

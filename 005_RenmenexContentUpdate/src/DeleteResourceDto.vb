@@ -113,9 +113,9 @@ Public Class DeleteResourceDto
                 ' Only ClassId 3, 9 and 6 entries with a non-empty FileName are kept, in that
                 ' order. Classes 9 and 6 also need CheckStatus to return Status.None, while
                 ' class 3 skips that check.
-                _allResourcesPublishedToDelete.AddRange(deletePhysicalResources.Where(Function(page) page.ClassId = 3 AndAlso Not String.IsNullOrEmpty(page.FileName)))
-                _allResourcesPublishedToDelete.AddRange(deletePhysicalResources.Where(Function(file) file.ClassId = 9 AndAlso Not String.IsNullOrEmpty(file.FileName) AndAlso objCu.CheckStatus(file.TemplatePath, file.FileName) = Status.None))
-                _allResourcesPublishedToDelete.AddRange(deletePhysicalResources.Where(Function(image) image.ClassId = 6 AndAlso Not String.IsNullOrEmpty(image.FileName) AndAlso objCu.CheckStatus(image.TemplatePath, image.FileName) = Status.None))
+                _allResourcesPublishedToDelete.AddRange(deletePhysicalResources.Where(Function(page) page.ClassId = CUClass.Page AndAlso Not String.IsNullOrEmpty(page.FileName)))
+                _allResourcesPublishedToDelete.AddRange(deletePhysicalResources.Where(Function(file) file.ClassId = CUClass.File AndAlso Not String.IsNullOrEmpty(file.FileName) AndAlso objCu.CheckStatus(file.TemplatePath, file.FileName) = Status.None))
+                _allResourcesPublishedToDelete.AddRange(deletePhysicalResources.Where(Function(image) image.ClassId = CUClass.Image AndAlso Not String.IsNullOrEmpty(image.FileName) AndAlso objCu.CheckStatus(image.TemplatePath, image.FileName) = Status.None))
 
             End If
 

@@ -364,7 +364,7 @@ Public Class Delivery
         Dim Title As String = ""
 
         If GetSettingValue("NLSearchNews") = "everywhere" Then
-            Newsboxen = mMail.GetChildObjects(7)
+            Newsboxen = mMail.GetChildObjects(CUClass.ObjectSet)
         Else
             Newsboxen = New Objects
             If mMail.Containers.Count > 0 Then

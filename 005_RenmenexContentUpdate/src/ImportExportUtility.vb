@@ -94,7 +94,7 @@ Public Class XMLImportExportUtility
 	Public Shared Sub ChangeStatusForXMLImport(ByVal obj As Obj)
 		If Not obj Is Nothing Then
 			Dim sql As New StringBuilder
-			If obj.ClassId = 4 Then
+			If obj.ClassId = CUClass.Container Then
 				sql.Append("UPDATE OBJ_RELATIONS SET status = 1 ")
 				sql.AppendFormat("WHERE parent_obj_id IN (select obj_id from GetParentObjects(0, {0})", obj.Id)
 				sql.AppendFormat("						  where obj_class_id = 3 and child_ID = {0}) ", obj.Id)
@@ -103,7 +103,7 @@ Public Class XMLImportExportUtility
 
 				' Change the status of all relations of the parent objects to changed
 				Dim rel As Relation
-				For Each parent As Obj In obj.GetParentObjects(3)
+				For Each parent As Obj In obj.GetParentObjects(CUClass.Page)
 					For Each rel In parent.Relations
 						' Only relations not already Changed are assigned.
 						If rel.Status <> RelationStatus.Changed Then
@@ -111,7 +111,7 @@ Public Class XMLImportExportUtility
 						End If
 					Next
 				Next
-			ElseIf obj.ClassId = 7 Then
+			ElseIf obj.ClassId = CUClass.ObjectSet Then
 				sql.Append("UPDATE OBJ_RELATIONS SET status = 1 ")
 				sql.AppendFormat("WHERE child_obj_id IN (select obj_id from GetParentObjects(0, {0})", obj.Id)
 				sql.Append("							 where obj_class_id = 3)")

@@ -36,7 +36,7 @@ Public Class Newsletter
     ''' descends into their children.
     ''' </summary>
     Sub AutoLoadObjectSet(ByVal o As Obj, ByVal lang As Integer)
-        If (o.ClassId = 7) Then
+        If (o.ClassId = CUClass.ObjectSet) Then
             Utility.ImportData(o.Parent, o.Id, lang, True)
         End If
         Dim childs As Objects
@@ -59,7 +59,7 @@ Public Class Newsletter
         If OutBox.ObjectSets.Count > 0 Then
             If OutBox.Properties("NewsCopyMode").Value <> "" Then
                 NewOs = newsletter.FindObj(OutBox.ObjectSets(1).ObjName)
-                If NewOs IsNot Nothing AndAlso NewOs.ClassId = 7 Then
+                If NewOs IsNot Nothing AndAlso NewOs.ClassId = CUClass.ObjectSet Then
                     ObjOs = New ObjectSet
                     ObjOs.Load(NewOs.Id)
                     For Each c As Container In OutBox.ObjectSets(1).Containers
