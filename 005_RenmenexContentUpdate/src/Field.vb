@@ -161,7 +161,7 @@ Public Class Field
                 mValue = UtilWysiwyg.StandardizedTags(mValue)
                 'htmlEncode the whole text and show code more efficiently 
 
-                If ClassId = 5 And Me.Properties("wysiwyg").Value = Nothing Then
+                If ClassId = CUClass.Field And Me.Properties("wysiwyg").Value = Nothing Then
                     mValue = UtilCommon.ConvertSpecialCharacterToHtmlEntites(mValue, False)
                 End If
 
@@ -283,9 +283,9 @@ Public Class Field
                             tmpObj.Load(CInt(mValue))
                             tmpObj.LanguageCode = (LanguageCode)
 
-                            If tmpObj.ClassId = 5 Then
+                            If tmpObj.ClassId = CUClass.Field Then
                                 mValue = tmpObj.RawText()
-                            ElseIf tmpObj.ClassId = 3 Then
+                            ElseIf tmpObj.ClassId = CUClass.Page Then
                                 Dim pag As New Page
                                 pag.Load(tmpObj.Id)
                                 mValue = pag.Link
@@ -353,9 +353,9 @@ Public Class Field
                             tmpObj.Load(CInt(mValue))
                             tmpObj.LanguageCode = (LanguageCode)
 
-                            If tmpObj.ClassId = 5 Then
+                            If tmpObj.ClassId = CUClass.Field Then
                                 mValue = tmpObj.RawText()
-                            ElseIf tmpObj.ClassId = 3 Then
+                            ElseIf tmpObj.ClassId = CUClass.Page Then
                                 Dim pag As New Page
                                 pag.Load(tmpObj.Id)
                                 mValue = pag.Link
@@ -621,13 +621,13 @@ Public Class Field
                 oId = CInt(listid)
                 o.Load(oId)
                 o.LanguageCode = lang
-                If o.ClassId = 7 Then   ' objects referencing Excel files need special treatment
+                If o.ClassId = CUClass.ObjectSet Then   ' objects referencing Excel files need special treatment
                     OptionString = GetReferenceDataAsDropdown(o.Id, lang, sortAttr, sortField, sortOrder)
                 End If
-                If o.ClassId = 2 Or o.ClassId = 3 Then
+                If o.ClassId = CUClass.Rubric Or o.ClassId = CUClass.Page Then
                     myPosList.Load(o.Id)
                     myPosList.LanguageCode = lang
-                    For Each S1 In myPosList.GetChildObjects(3)
+                    For Each S1 In myPosList.GetChildObjects(CUClass.Page)
                         oCapt = S1.Caption()
                         oStId = S1.Id
                         OptionString = OptionString & "<option value='" & oStId & "' >" & oCapt & "</option>"

@@ -385,10 +385,10 @@ Public Class FieldHistory
 							' ClassId 5 yields that field's raw text and ClassId 3 that page's
 							' link. Any other class, or an exception (only logged), leaves
 							' mValue as the id.
-							If ObjSet.ClassId = 5 Then
+							If ObjSet.ClassId = CUClass.Field Then
 								mValue = ObjSet.RawText
 								ObjSet = Nothing
-							ElseIf ObjSet.ClassId = 3 Then
+							ElseIf ObjSet.ClassId = CUClass.Page Then
 
 								Dim oPage As New Page
 								oPage.Load(ObjSet.Id)
@@ -462,10 +462,10 @@ Public Class FieldHistory
 							Dim ObjSet As New FieldHistory
 							ObjSet.Load(CInt(mValue))
 							ObjSet.LanguageCode = Me.LanguageCode
-							If ObjSet.ClassId = 5 Then
+							If ObjSet.ClassId = CUClass.Field Then
 								mValue = ObjSet.RawText
 								ObjSet = Nothing
-							ElseIf ObjSet.ClassId = 3 Then
+							ElseIf ObjSet.ClassId = CUClass.Page Then
 
 								Dim oPage As New Page
 								oPage.Load(ObjSet.Id)
@@ -785,16 +785,16 @@ Public Class FieldHistory
 					' ClassId 7 takes reference data. ClassId 2 or 3 lists the captions of
 					' child objects of type 3, with their ids as values. Other classes give no
 					' options.
-					If p.ClassId = 7 Then
+					If p.ClassId = CUClass.ObjectSet Then
 						dd = Field.GetReferenceDataAsDropdown(p.Id, lang, orderBy,
 						 orderByOption, orderByDirection)
 					End If
 
-					If p.ClassId = 2 _
-					   Or p.ClassId = 3 Then
+					If p.ClassId = CUClass.Rubric _
+					   Or p.ClassId = CUClass.Page Then
 						t.Load(p.Id)
 						t.LanguageCode = lang
-						For Each valueobject As Obj In t.GetChildObjects(3)
+						For Each valueobject As Obj In t.GetChildObjects(CUClass.Page)
 							strItem = valueobject.Caption
 							cnt = valueobject.Id
 							dd &= "<option value='" & cnt & "' >" & strItem & "</option>"

@@ -157,7 +157,7 @@ Public Class Form
 
         ' Each child object here is one form field. Its ObjName is the form element name and
         ' is part of the generated function names.
-        Answers = GetChildObjects(44)
+        Answers = GetChildObjects(CUClass.Question)
         For Each answer As Obj In Answers
             fieldName = answer.ObjName
             AnswerId = answer.Id
@@ -744,7 +744,7 @@ Public Class Form
         vScript.Append("{" & vbCrLf)
         vScript.Append("var form = document.getElementById('" & webForm & "');")
 
-        Answers = GetChildObjects(44)
+        Answers = GetChildObjects(CUClass.Question)
         For Each answer As Obj In Answers
             fieldName = answer.ObjName
             AnswerId = answer.Id

@@ -76,8 +76,8 @@ Public Class Link
                         mTargetPage.LanguageCode = Me.LanguageCode
                         ' WebId comes from the first object returned by GetParentObjects(1)
                         ' and is left unset when that list is empty.
-                        If mTargetPage.GetParentObjects(1).Count > 0 Then
-                            mTargetPage.WebId = mTargetPage.GetParentObjects(1).Item(1).Id
+                        If mTargetPage.GetParentObjects(CUClass.Web).Count > 0 Then
+                            mTargetPage.WebId = mTargetPage.GetParentObjects(CUClass.Web).Item(1).Id
                         End If
                         mTargetPage.Preview = Me.Preview
                     End If

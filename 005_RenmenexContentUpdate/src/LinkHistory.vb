@@ -99,8 +99,8 @@ Public Class LinkHistory
                     If IsNumeric(Me.Properties("value").Value) Then
                         mTargetPage.Load(CType(Me.Properties("value").Value, Integer))
                         mTargetPage.LanguageCode = Me.LanguageCode
-                        If mTargetPage.GetParentObjects(1).Count > 0 Then
-                            mTargetPage.WebId = mTargetPage.GetParentObjects(1).Item(1).Id
+                        If mTargetPage.GetParentObjects(CUClass.Web).Count > 0 Then
+                            mTargetPage.WebId = mTargetPage.GetParentObjects(CUClass.Web).Item(1).Id
                         End If
                         mTargetPage.Preview = Me.Preview
                     End If
