@@ -643,7 +643,7 @@ Public Class Page
             ParentPage.Load(Id)
             ParentPage.Preview = Preview
 
-            While (ParentPage.Parent.ClassId = 3 Or ParentPage.ClassId = 3)
+            While (ParentPage.Parent.ClassId = CUClass.Page Or ParentPage.ClassId = CUClass.Page)
                 If Not String.IsNullOrEmpty(ParentPage.Caption) Then
                     ParentTitle = ParentPage.Caption & aSeperator & ParentTitle
                 End If
@@ -681,7 +681,7 @@ Public Class Page
                 closeTag = "</" & aTag & ">"
             End If
 
-            While (ParentPage.Parent.ClassId = 3)
+            While (ParentPage.Parent.ClassId = CUClass.Page)
                 If Not String.IsNullOrEmpty(ParentPage.Caption) Then
                     ParentTitle = openTag & "<a href=""" & ParentPage.Link & """>" & ParentPage.Caption & "</a>" & aSeperator & closeTag & ParentTitle
                 End If
@@ -710,7 +710,7 @@ End Class
 Public Class Pages
     Inherits CUCollection
 
-    Private Const classid As Integer = 3
+    Private Const classid As Integer = CUClass.Page
     Private mParentObj As Obj
 
     Public Sub New()

@@ -96,7 +96,7 @@ Public Class PageDelete
                     Try
                         ' Rows with ClassId 3 always go; other rows go only when
                         ' CheckDeleteFile allows the physical delete.
-                        Dim filterResource = (From resource In ListResources Where resource.ClassId = 3 OrElse (CheckDeleteFile(resource.ClassId, resource.FileName, resource.TemplatePath)) Select resource).ToList()
+                        Dim filterResource = (From resource In ListResources Where resource.ClassId = CUClass.Page OrElse (CheckDeleteFile(resource.ClassId, resource.FileName, resource.TemplatePath)) Select resource).ToList()
 
                         UtilCommon.DeletePhysicalFilesByWebService(0, filterResource)
                     Catch e As Exception

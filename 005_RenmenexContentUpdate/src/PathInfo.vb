@@ -273,7 +273,7 @@ Public Class PathInfo
         ' For class ids 6 and 9, and for class 5 with wysiwyg "5" or "6", the file sits under
         ' TemplatePath rather than under the web's TemplatePath. During a request, a missing
         ' file falls back to the MapPath of TemplatePath.
-        If mObj.ClassId = 6 Or mObj.ClassId = 9 Or (mObj.ClassId = 5 AndAlso (mObj.Properties("wysiwyg").Value = "5" Or mObj.Properties("wysiwyg").Value = "6")) Then
+        If mObj.ClassId = CUClass.Image Or mObj.ClassId = CUClass.File Or (mObj.ClassId = CUClass.Field AndAlso (mObj.Properties("wysiwyg").Value = "5" Or mObj.Properties("wysiwyg").Value = "6")) Then
             result = Utility.GetSettingValue("webpath") & Utility.AddLastSlash(mObj.Properties("TemplatePath").Value) & FileName
             If Not System.IO.File.Exists(result) AndAlso System.Web.HttpContext.Current IsNot Nothing Then result = Utility.AddLastSlash(System.Web.HttpContext.Current.Server.MapPath(mObj.Properties("templatepath").Value)) & FileName
         Else
@@ -290,8 +290,8 @@ Public Class PathInfo
         If mObj.EditMode Then
             ' Only class ids 5 and 6 in edit mode get an edit URL; every other case returns
             ' "".
-            If mObj.ClassId = 5 Then url = mObj.Web.TemplateServer & mObj.Web.ApplicationPath & "tool/editfield.aspx?Id=" & mObj.Id & "&Lang=" & mObj.LanguageCode
-            If mObj.ClassId = 6 Then url = mObj.Web.TemplateServer & mObj.Web.ApplicationPath & "tool/image.asp?image_id=" & mObj.Id & "&Lang=" & mObj.LanguageCode
+            If mObj.ClassId = CUClass.Field Then url = mObj.Web.TemplateServer & mObj.Web.ApplicationPath & "tool/editfield.aspx?Id=" & mObj.Id & "&Lang=" & mObj.LanguageCode
+            If mObj.ClassId = CUClass.Image Then url = mObj.Web.TemplateServer & mObj.Web.ApplicationPath & "tool/image.asp?image_id=" & mObj.Id & "&Lang=" & mObj.LanguageCode
         End If
         Return url
     End Function

@@ -231,7 +231,7 @@ Public Class PathInfoHistory
         Dim result As String
         ' For class ids 6 and 9, and for class 5 with wysiwyg "5" or "6", TemplatePath is
         ' used. Unlike PathInfo, this never checks the disk.
-        If mObj.ClassId = 6 Or mObj.ClassId = 9 Or (mObj.ClassId = 5 AndAlso (mObj.Properties("wysiwyg").Value = "5" Or mObj.Properties("wysiwyg").Value = "6")) Then
+        If mObj.ClassId = CUClass.Image Or mObj.ClassId = CUClass.File Or (mObj.ClassId = CUClass.Field AndAlso (mObj.Properties("wysiwyg").Value = "5" Or mObj.Properties("wysiwyg").Value = "6")) Then
             result = Utility.GetSettingValue("webpath") & Utility.AddLastSlash(mObj.Properties("TemplatePath").Value) & FileName
         Else
             result = Utility.GetSettingValue("webpath") & mObj.Web.TemplatePath & mObjPath & FileName
@@ -245,8 +245,8 @@ Public Class PathInfoHistory
     Private Function getEditUrl() As String
         Dim url As String = ""
         If mObj.EditMode Then
-            If mObj.ClassId = 5 Then url = mObj.Web.TemplateServer & mObj.Web.ApplicationPath & "tool/editfield.aspx?Id=" & mObj.Id & "&Lang=" & mObj.LanguageCode
-            If mObj.ClassId = 6 Then url = mObj.Web.TemplateServer & mObj.Web.ApplicationPath & "tool/image.asp?image_id=" & mObj.Id & "&Lang=" & mObj.LanguageCode
+            If mObj.ClassId = CUClass.Field Then url = mObj.Web.TemplateServer & mObj.Web.ApplicationPath & "tool/editfield.aspx?Id=" & mObj.Id & "&Lang=" & mObj.LanguageCode
+            If mObj.ClassId = CUClass.Image Then url = mObj.Web.TemplateServer & mObj.Web.ApplicationPath & "tool/image.asp?image_id=" & mObj.Id & "&Lang=" & mObj.LanguageCode
         End If
         Return url
     End Function

@@ -23,7 +23,7 @@ Public Class PhysicalFileDto
 
             ' Only ClassId 6 reads the large file name and the three size pairs. Every other
             ' class leaves them Nothing.
-            If _obj.ClassId = 6 Then
+            If _obj.ClassId = CUClass.Image Then
                 _largeFileName = _obj.Properties("L-Filename").Value
                 ' Heights and widths stay strings as read. Nothing here parses them, so
                 ' callers must handle empty or non-numeric text.

@@ -99,7 +99,7 @@ Public Class RunSQL
                     Else
                         sql_cmd.CommandType = CommandType.StoredProcedure
                     End If
-                ElseIf child_obj.ClassId = 7 And child_obj.ObjName.ToLower() = "parameters" Then
+                ElseIf child_obj.ClassId = CUClass.ObjectSet And child_obj.ObjName.ToLower() = "parameters" Then
                     params_obj = child_obj
 
                     For Each param_item_obj As Obj In child_obj.Objects

@@ -835,7 +835,7 @@ Public Class Publish
     ''' </summary>
     Private Sub MakeInactiveDetailPageList(ByVal rootPage As Obj)
         Try
-            If rootPage.ClassId = 3 Or rootPage.ClassId = 40 Then
+            If rootPage.ClassId = CUClass.Page Or rootPage.ClassId = CUClass.RSSFeed Then
                 InvalidDetailPages = Utility.GetInactiveDetailPages(rootPage.Id)
 
             End If
