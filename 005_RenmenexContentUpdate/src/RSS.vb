@@ -257,19 +257,19 @@ Public Class RSS
                             arrItemDescription = Me.Properties("itemDescription").Value.Split(chsep)
                             For i = 0 To arrItemDescription.Length - 1
                                 Select Case (objBuildObj.FindObj(arrItemDescription(i)).ClassId)
-                                    Case 6
+                                    Case CUClass.Image
                                         If (objBuildObj.Images(arrItemDescription(i)).Tag <> "") Then
                                             'Image
                                             Dim bild As Image = objBuildObj.Images(arrItemDescription(i))
                                             bild.Preview = Me.Preview
                                             objItem.Description &= " <p>" & bild.Tag & "</p>"
                                         End If
-                                    Case 9
+                                    Case CUClass.File
                                         If (objBuildObj.Files(arrItemDescription(i)).FileName <> "") Then
                                             'PDF
                                             objItem.Description &= " <p><a href=""" & objBuildObj.Files(arrItemDescription(i)).Src & """>" & objBuildObj.Files(arrItemDescription(i)).FileName & "</a></p>"
                                         End If
-                                    Case 12
+                                    Case CUClass.Link
                                         'mailadress
                                         If (objBuildObj.Links(arrItemDescription(i)).Properties("Value").Value <> "") Then
                                             objItem.Description &= " <p>" & objBuildObj.Links(arrItemDescription(i)).Tag & "</p>"

@@ -118,7 +118,7 @@ Public Class SendMessage
         pageObj.Load(Task.ObjId)
         ' ClassId 3 objects link by their own id. All others walk up to the nearest ancestor
         ' of ClassId 3 or 1.
-        If pageObj.ClassId = 3 Then
+        If pageObj.ClassId = CUClass.Page Then
             Link = pageObj.Web.AbsoluteApplicationPath & "?page_id=" & pageObj.Id & "&WebId=" & pageObj.Web.Id & "&Lang=" & pageObj.LanguageCode
             Link = "<a href=""" & Link & """ >" & Link & "</a>" & ControlChars.CrLf
         Else
@@ -126,7 +126,7 @@ Public Class SendMessage
             Dim parent As Obj = pageObj
             ' Assumes such an ancestor exists. Example: object 42 under 17 under page 5 gives
             ' page_id=5 and Path=5-17-42.
-            While Not parent.ClassId = 3 And Not parent.ClassId = 1
+            While Not parent.ClassId = CUClass.Page And Not parent.ClassId = CUClass.Web
                 path = "-" & parent.Id & path
                 parent = parent.Parent
             End While

@@ -354,7 +354,7 @@ Public Class ShadowCopy
 					' For class-5 fields with FileLinkSet "1", the object set is copied only
 					' when the source has exactly one and the shadow has none, so repeated
 					' updates add no duplicate. The WYSIWYG content is refreshed on every run.
-					If source.Objects(reference).ClassId = 5 And source.Objects(reference).Properties("FileLinkSet").Value = "1" Then
+					If source.Objects(reference).ClassId = CUClass.Field And source.Objects(reference).Properties("FileLinkSet").Value = "1" Then
 						If source.Objects(reference).ObjectSets.Count = 1 AndAlso field.ObjectSets.Count < 1 Then
 							source.Objects(reference).ObjectSets(1).Copy(field.Id)
 						End If
@@ -553,7 +553,7 @@ Public Class ShadowCopy
 			End If
 			ObjAdmin.CopyPropertyForShadowObject(sourceContainer.Objects(childName), newContainer.Objects(1), "Filename")
 			ObjAdmin.CopyPropertyForShadowObject(sourceContainer.Objects(childName), newContainer.Objects(1), "Value")
-			If newContainer.Objects(1).ClassId = 6 Then
+			If newContainer.Objects(1).ClassId = CUClass.Image Then
 				' Bild-Klasse.
 				Dim originalImage As Image = sourceContainer.Images(childName)
 				' Unlike copyImages, ProcessImage here runs only after a file copy.
@@ -561,7 +561,7 @@ Public Class ShadowCopy
 					IO.File.Copy(originalImage.PathInfo.LocalPath, newContainer.Images(1).PathInfo.LocalPath, True)
 					newContainer.Images(1).ProcessImage()
 				End If
-			ElseIf newContainer.Objects(1).ClassId = 9 Then
+			ElseIf newContainer.Objects(1).ClassId = CUClass.File Then
 				' File-Klasse.
 				Dim originalFile As File = sourceContainer.Files(childName)
 

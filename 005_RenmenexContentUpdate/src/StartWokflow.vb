@@ -41,7 +41,7 @@ Public Class StartWokflow
                     template = New Obj(CInt(Me.Task.Value1))
                     WriteMessage("Newsletter Template laden")
                     ' Prüfen ob Template richtig geladen ist
-                    If template.ClassId = 23 Then
+                    If template.ClassId = CUClass.Mail Then
 
 
                         Try

@@ -3,7 +3,7 @@ Imports Renmenex.Utility
 Public Class Surveys
     Inherits CUCollection
 
-    Private Const surveyClassId = 43
+    Private Const surveyClassId = CUClass.Survey
     Private mParentObj As Obj
 
     Public Property ParentObj() As Obj

@@ -20,7 +20,7 @@ Public Class Web : Inherits Obj
     ''' </summary>
     Public Sub New(ByVal obj As Obj)
         If obj IsNot Nothing Then
-            If obj.ClassId = 1 Or obj.ClassId = 90 Then
+            If obj.ClassId = CUClass.Web Or obj.ClassId = 90 Then
                 ' schon Web
                 InheritFrom(obj)
             Else
@@ -31,7 +31,7 @@ Public Class Web : Inherits Obj
                     Load(obj.WebId)
                 Else
                     ' otherwise look for a parent web obj
-                    Dim Webs As Objects = obj.GetParentObjects(1)
+                    Dim Webs As Objects = obj.GetParentObjects(CUClass.Web)
                     ' go up to article pool if we haven't found anything yet
                     If Webs.Count = 0 Then Webs = obj.GetParentObjects(21)
                     ' The order of these fallbacks decides which ancestor supplies the settings,

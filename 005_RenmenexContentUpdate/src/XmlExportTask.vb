@@ -343,7 +343,7 @@ Public Class XmlExportTask
                         tmp_objValue = [Obj].Properties("Value").Value
                     End If
                     ''write longvalue for longtext field to table (there are max 500 chars in Value, longer content go in LongValue)
-                    If [Obj].ClassId = 5 Then
+                    If [Obj].ClassId = CUClass.Field Then
                         ' Value holds at most 500 characters, so from 500 on the text comes
                         ' from LongValue instead. For example, 499 characters stay as read and
                         ' 500 switch.
@@ -460,7 +460,7 @@ Public Class XmlExportTask
             Dim isContainer As Boolean = False
             ' Only children of a class 7 object go through IsActiveRow. Deeper levels are
             ' checked again only below another class 7 object.
-            If ([Obj].ClassId = 7) Then
+            If ([Obj].ClassId = CUClass.ObjectSet) Then
                 isContainer = True
             End If
 

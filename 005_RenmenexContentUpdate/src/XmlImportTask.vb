@@ -396,7 +396,7 @@ Public Class XmlImportTask
                     ' becoming rows. Only this branch passes nodeCount on, so the caller's count
                     ' grows only when the object mapped at this level is itself a set. Exit Sub
                     ' leaves before the --END-- trace line.
-                    If curObj.ClassId = 7 Then
+                    If curObj.ClassId = CUClass.ObjectSet Then
                         updateContainerSet(_uXNode, curObj, nodeCount)
                         Exit Sub
                     Else
@@ -404,7 +404,7 @@ Public Class XmlImportTask
                         update = True
                         ' Objects of ClassId 5, 6, 9, 12 and 14 take their value from this node
                         ' alone. All other objects map each child element to a child object.
-                        If curObj.ClassId <> 5 And curObj.ClassId <> 6 And curObj.ClassId <> 9 And curObj.ClassId <> 12 And curObj.ClassId <> 14 Then
+                        If curObj.ClassId <> CUClass.Field And curObj.ClassId <> CUClass.Image And curObj.ClassId <> CUClass.File And curObj.ClassId <> CUClass.Link And curObj.ClassId <> CUClass.DateField Then
                             For Each XCNode As XmlNode In _uXNode.ChildNodes
                                 If XCNode.NodeType = XmlNodeType.Element Then
                                     Dim Obj_C As Obj = Find_Object(curObj, XCNode)
@@ -454,7 +454,7 @@ Public Class XmlImportTask
                 If Not String.IsNullOrEmpty(node_value) Then
                     Dim curNNode As XmlNode = Find_Node(curNode, node_value)
                     If curNNode IsNot Nothing Then
-                        If Obj_C.ClassId = 7 Then
+                        If Obj_C.ClassId = CUClass.ObjectSet Then
                             updateContainerSet(curNNode, Obj_C)
                         Else
                             If Not hasCheckedContainerStatus Then
@@ -782,7 +782,7 @@ Public Class XmlImportTask
                                     ' Parent relations are marked Changed once per call, using the
                                     ' parents of the first deleted row.
                                     If Not hasDeletedRelation Then
-                                        Dim parentcont As Objects = curObjItem.objItem.GetParentObjects(4)
+                                        Dim parentcont As Objects = curObjItem.objItem.GetParentObjects(CUClass.Container)
 
                                         For Each parContainer As Obj In parentcont
                                             If parContainer IsNot Nothing Then
@@ -862,7 +862,7 @@ Public Class XmlImportTask
                         If ReferencedObjectId > 0 Then
                             Dim refobj As Obj = New Obj
                             refobj.Load(ReferencedObjectId)
-                            If refobj.ClassId = 7 Then
+                            If refobj.ClassId = CUClass.ObjectSet Then
                                 For Each container As Obj In refobj.Objects
                                     If container.Objects.Count > 0 Then
                                         If container.Objects(1) IsNot Nothing Then
@@ -967,7 +967,7 @@ Public Class XmlImportTask
         Try
             ' Fields outside ClassId 5, 6, 9, 12 and 14 are imported only when their current Value
             ' is non-empty. Exit Function returns False and skips the parent marking below.
-            If (curObj.ClassId <> 5 And curObj.ClassId <> 6 And curObj.ClassId <> 9 And curObj.ClassId <> 12 And curObj.ClassId <> 14 And String.IsNullOrEmpty(curObj.Properties("Value").Value)) Then
+            If (curObj.ClassId <> CUClass.Field And curObj.ClassId <> CUClass.Image And curObj.ClassId <> CUClass.File And curObj.ClassId <> CUClass.Link And curObj.ClassId <> CUClass.DateField And String.IsNullOrEmpty(curObj.Properties("Value").Value)) Then
                 Exit Function
             End If
 
@@ -981,7 +981,7 @@ Public Class XmlImportTask
             ' the first pass always writes the default language.
             langArray = XMLImportExportUtility.MakeLanguageListStartWithDefault(LanguageList)
 
-            Dim isFile As Boolean = (curObj.ClassId = 9 Or curObj.ClassId = 6)
+            Dim isFile As Boolean = (curObj.ClassId = CUClass.File Or curObj.ClassId = CUClass.Image)
 
             For langCount As Integer = 0 To langArray.Length - 1
                 node_value_current = ""
@@ -1015,7 +1015,7 @@ Public Class XmlImportTask
                         If Not _uXNode.FirstChild Is Nothing Then
                             Dim value1 As String = ""
 
-                            If (curObj.ClassId = 9 Or curObj.ClassId = 6) Then
+                            If (curObj.ClassId = CUClass.File Or curObj.ClassId = CUClass.Image) Then
                                 Dim yXNode As XmlNode
                                 If curObj.LanguageCode = defaultLanguageCode Then
                                     yXNode = Find_Node(_uXNode, "Filename")
@@ -1051,7 +1051,7 @@ Public Class XmlImportTask
 
                             ' An empty XML value never clears a field; the stored value is kept.
                             If (value1 <> "") Then
-                                If (curObj.ClassId = 9 Or curObj.ClassId = 6) Then
+                                If (curObj.ClassId = CUClass.File Or curObj.ClassId = CUClass.Image) Then
                                     ' Comparisons ignore case, so a change only in letter case is
                                     ' written but not reported as an update.
                                     If (Not curObj.Properties("Filename").Value.Equals(value1, StringComparison.OrdinalIgnoreCase)) Then
@@ -1059,7 +1059,7 @@ Public Class XmlImportTask
                                     End If
                                     curObj.Properties("Filename").Value = value1
 
-                                    If curObj.ClassId = 9 And includingfilecopy Then
+                                    If curObj.ClassId = CUClass.File And includingfilecopy Then
                                         'File 
                                         Dim filename As String = curObj.Properties("Filename").Value
                                         ' The first field naming a file wins. The list maps the
@@ -1073,7 +1073,7 @@ Public Class XmlImportTask
                                             uploadFileList.Add(filename, pathinfo)
                                         End If
 
-                                    ElseIf curObj.ClassId = 6 And includingpicturecopy Then
+                                    ElseIf curObj.ClassId = CUClass.Image And includingpicturecopy Then
                                         'Image
                                         Dim filename As String = curObj.Properties("Filename").Value
                                         ' For images the object and language are stored, and the
@@ -1088,7 +1088,7 @@ Public Class XmlImportTask
                                     End If
                                 Else
                                     'Liest den Objekt Inhalt aus
-                                    If (curObj.ClassId = 12) Then
+                                    If (curObj.ClassId = CUClass.Link) Then
 
                                         If (Not curObj.Properties("Value").Value.Equals(value1, StringComparison.OrdinalIgnoreCase)) Then
                                             updated = True
@@ -1103,7 +1103,7 @@ Public Class XmlImportTask
                                         If Integer.TryParse(value1, objId) Then
                                             Dim ref_obj As New Obj
                                             ref_obj.Load(objId)
-                                            If ref_obj.ClassId = 3 Then
+                                            If ref_obj.ClassId = CUClass.Page Then
                                                 curObj.Properties("Intern").Value = "True"
                                             Else
                                                 curObj.Properties("Value").Value = ""
@@ -1142,7 +1142,7 @@ Public Class XmlImportTask
                                                 Else
                                                     Dim refobj As Obj = New Obj
                                                     refobj.Load(ReferencedObjectId)
-                                                    If refobj.ClassId = 7 Then
+                                                    If refobj.ClassId = CUClass.ObjectSet Then
                                                         Dim ReferenceTextAndIDList As New Dictionary(Of String, String)
                                                         If (Not ReferenceTextList.ContainsKey(ReferencedObjectId)) Then
                                                             ReferenceTextList.Add(ReferencedObjectId, ReferenceTextAndIDList)
@@ -1207,7 +1207,7 @@ Public Class XmlImportTask
         If updated AndAlso (Not isUpdatedContainerStatus) Then
             ' Row callers pass True after the first change, so the parent relations are marked
             ' once per row.
-            For Each parcont As Obj In curObj.GetParentObjects(4)
+            For Each parcont As Obj In curObj.GetParentObjects(CUClass.Container)
                 For Each rel As Relation In parcont.Relations
                     If rel.Status <> RelationStatus.Changed Then
                         rel.Status = RelationStatus.Changed
