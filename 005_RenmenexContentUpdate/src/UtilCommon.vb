@@ -585,7 +585,7 @@ Public NotInheritable Class UtilCommon
             For Each r As Relation In obj.InheritingRelations
                 ' The first inheriting parent of class 3 is the master. Without one an empty Obj
                 ' comes back.
-                If r.ParentObj.ClassId = 3 Then
+                If r.ParentObj.ClassId = CUClass.Page Then
                     masterPage = r.ParentObj
                     Exit For
                 End If
@@ -618,7 +618,7 @@ Public NotInheritable Class UtilCommon
         Dim parentObj As Obj = childObj.Parent
 
         Do While parentObj.ClassId <> 0
-            If parentObj.ClassId = 3 Then Return parentObj
+            If parentObj.ClassId = CUClass.Page Then Return parentObj
             parentObj = parentObj.Parent
         Loop
 
@@ -633,7 +633,7 @@ Public NotInheritable Class UtilCommon
         Dim parentContainer As Obj = childField.Parent
         ' Only a direct class-4 parent yields pages. Anything else gives an empty Pages
         ' collection.
-        If parentContainer.ClassId = 4 Then Return parentContainer.ParentPages
+        If parentContainer.ClassId = CUClass.Container Then Return parentContainer.ParentPages
 
         Return New Pages()
     End Function
@@ -1676,7 +1676,7 @@ Public NotInheritable Class UtilCommon
     ''' Check Obj has relation with CU Entry object
     ''' </summary>
     Public Shared Function IsCUEntry(container As Obj) As Boolean
-        If (container.ClassId = 4) Then
+        If (container.ClassId = CUClass.Container) Then
             Return IsCUEntry(container.Id)
         End If
         Return False
@@ -1754,7 +1754,7 @@ Public NotInheritable Class UtilCommon
     ''' </summary>
     ''' <param name="container">CUEntry object</param>
     Public Shared Function IsMasterEntry(container As Obj) As Boolean
-        If (container.ClassId = 4) Then
+        If (container.ClassId = CUClass.Container) Then
             For Each ri As Relation In container.ParentRelations
                 If (ri.RelationType = RelationType.Master) Then Return True
             Next
@@ -2811,10 +2811,10 @@ Public NotInheritable Class UtilCommon
         dto.Web = deleteObj.Web
         ' Pages are child pages plus the object itself (class 3), or for class 4 the detail pages
         ' that use it. Files are class 9 and images class 6. Each id list has no duplicates.
-        Dim childPages As Objects = deleteObj.GetChildObjects(3, False)
-        If deleteObj.ClassId = 3 Then
+        Dim childPages As Objects = deleteObj.GetChildObjects(CUClass.Page, False)
+        If deleteObj.ClassId = CUClass.Page Then
             childPages.Add(deleteObj)
-        ElseIf deleteObj.ClassId = 4 Then
+        ElseIf deleteObj.ClassId = CUClass.Container Then
             Dim parentDetailPages As List(Of Obj) = Utility.GetParentDetailPages(deleteObj.Id)
             For Each pga As Obj In parentDetailPages
                 childPages.Add(pga)
@@ -2826,19 +2826,19 @@ Public NotInheritable Class UtilCommon
         Next
 
         'Files
-        If deleteObj.ClassId = 9 Then
+        If deleteObj.ClassId = CUClass.File Then
             dto.FileIds.Add(deleteObj.Id)
         Else
-            Dim childFiles As Objects = deleteObj.GetChildObjects(9, False)
+            Dim childFiles As Objects = deleteObj.GetChildObjects(CUClass.File, False)
             For Each obj As Obj In childFiles
                 If Not dto.FileIds.Contains(obj.Id) Then dto.FileIds.Add(obj.Id)
             Next
         End If
         'Images
-        If deleteObj.ClassId = 6 Then
+        If deleteObj.ClassId = CUClass.Image Then
             dto.ImageIds.Add(deleteObj.Id)
         Else
-            Dim childImages As Objects = deleteObj.GetChildObjects(6, False)
+            Dim childImages As Objects = deleteObj.GetChildObjects(CUClass.Image, False)
             For Each obj As Obj In childImages
                 If Not dto.ImageIds.Contains(obj.Id) Then dto.ImageIds.Add(obj.Id)
             Next
@@ -2972,7 +2972,7 @@ Public NotInheritable Class UtilCommon
                 ' A non-image's old file is kept when another object still uses the same path and
                 ' name. FirstOrDefault gives 0 when no other id exists. Images run this check in
                 ' ChangePublishedImagesToDeleteStatus.
-                If classId <> 6 Then
+                If classId <> CUClass.Image Then
                     Dim objIds As List(Of Integer) = GetObjIdsByFilePath(classId, oldFileNameTmp, oldPathTmp)
                     If objIds IsNot Nothing AndAlso objIds.FirstOrDefault(Function(id) Not id = objId) > 0 Then 'ignore case of media type when rename image/file
                         nextDelete = False
@@ -2993,7 +2993,7 @@ Public NotInheritable Class UtilCommon
     Public Shared Sub ChangePublishedPagesToDeleteStatus(files As List(Of PhysicalFileDto), newFileName As String, newPath As String, languageCode As Integer)
         If files Is Nothing OrElse Not files.Any() Then Exit Sub
         For Each oldFileInfoDto As PhysicalFileDto In files
-            If oldFileInfoDto.ClassId = 6 Then
+            If oldFileInfoDto.ClassId = CUClass.Image Then
                 ChangePublishedImagesToDeleteStatus(oldFileInfoDto, languageCode)
             Else
                 Call ChangePublishedPagesToDeleteStatus(oldFileInfoDto.ObjId, oldFileInfoDto.ClassId, oldFileInfoDto.FileName, oldFileInfoDto.Path, newFileName, newPath)
@@ -3028,7 +3028,7 @@ Public NotInheritable Class UtilCommon
         Dim oldPath As String = image.PathInfo.GetTargetPathWithTemp(oldFileInfoDto.Path)
 
         'rename image
-        Dim objIds As List(Of Integer) = GetObjIdsByFilePath(6, oldFileInfoDto.FileName, oldFileInfoDto.Path)
+        Dim objIds As List(Of Integer) = GetObjIdsByFilePath(CUClass.Image, oldFileInfoDto.FileName, oldFileInfoDto.Path)
         ' If another image uses the old original file, none of its processed versions are queued
         ' for deletion.
         If objIds IsNot Nothing AndAlso objIds.FirstOrDefault(Function(id) Not id = oldFileInfoDto.ObjId) > 0 Then

@@ -384,7 +384,7 @@ Public NotInheritable Class UtilDirectory
         Next
     End Sub
     Public Shared Sub DeleteFileObject(ByVal fileObject As Obj)
-        If (fileObject.ClassId <> 9) Then
+        If (fileObject.ClassId <> CUClass.File) Then
             Return
         End If
 
@@ -491,19 +491,19 @@ Public NotInheritable Class UtilDirectory
 
 #Region "Delete Child File Objects"
     Public Shared Sub DeleteChildrenFileObjects(ByVal currentObject As Obj)
-        If (currentObject.ClassId = 3) Then
+        If (currentObject.ClassId = CUClass.Page) Then
             Dim directoryPage As New Page()
             directoryPage.Load(currentObject.Id)
             DeleteDirectoryPage(directoryPage)
             Return
         End If
 
-        If (currentObject.ClassId = 9) Then
+        If (currentObject.ClassId = CUClass.File) Then
             DeleteFileObject(currentObject)
             Return
         End If
 
-        Dim fileList As Objects = currentObject.GetChildObjects(9)
+        Dim fileList As Objects = currentObject.GetChildObjects(CUClass.File)
         For Each fileObject As Obj In fileList
             If (GetNumberOfParent(fileObject.Id, currentObject.Id) = 1) Then
                 DeleteFileObject(fileObject)
@@ -920,7 +920,7 @@ Public NotInheritable Class UtilDirectory
             For Each partContainer As Obj In fileContainer.ObjectSets
 
                 For Each objPage As Obj In partContainer.Objects
-                    If Not (objPage.GetChildObjects(9).Count > 0) Then
+                    If Not (objPage.GetChildObjects(CUClass.File).Count > 0) Then
                         Return
                     End If
 
@@ -1002,7 +1002,7 @@ Public NotInheritable Class UtilDirectory
         Dim defaultPartId As Integer = 0
         Dim defaultPageId As Integer = 0
 
-        For Each childCreationContainer As Obj In parentPage.GetChildObjects(7, False)
+        For Each childCreationContainer As Obj In parentPage.GetChildObjects(CUClass.ObjectSet, False)
 
             Int32.TryParse(childCreationContainer.Properties("FileDirectoryDefaultPage").Value, defaultPageId)
             Int32.TryParse(childCreationContainer.Properties("FileDefaultPart").Value, defaultPartId)
@@ -1026,7 +1026,7 @@ Public NotInheritable Class UtilDirectory
 
         Dim defaultPageId As Integer = 0
 
-        For Each childCreationContainer As Obj In directoryPage.GetChildObjects(7, False)
+        For Each childCreationContainer As Obj In directoryPage.GetChildObjects(CUClass.ObjectSet, False)
 
             Int32.TryParse(childCreationContainer.Properties("FileDirectoryDefaultPage").Value, defaultPageId)
 
@@ -1042,7 +1042,7 @@ Public NotInheritable Class UtilDirectory
 
         Dim defaultPartId As Integer = 0
 
-        For Each childCreationContainer As Obj In directoryPage.GetChildObjects(7, False)
+        For Each childCreationContainer As Obj In directoryPage.GetChildObjects(CUClass.ObjectSet, False)
 
             Int32.TryParse(childCreationContainer.Properties("FileDefaultPart").Value, defaultPartId)
 
@@ -1126,19 +1126,19 @@ Public NotInheritable Class UtilDirectory
         End If
 
         'create container file part,list directory,filepart
-        Dim partcontainer As Integer = ObjAdmin.CreateCUObject(4, "part_container", inhalt.Id)
+        Dim partcontainer As Integer = ObjAdmin.CreateCUObject(CUClass.Container, "part_container", inhalt.Id)
         Dim containerpart As Container = New Container(partcontainer)
 
-        Dim cuListID As Integer = ObjAdmin.CreateCUObject(7, "culist", partcontainer)
+        Dim cuListID As Integer = ObjAdmin.CreateCUObject(CUClass.ObjectSet, "culist", partcontainer)
         Dim cuList As ObjectSet = New ObjectSet()
         cuList.Load(cuListID)
         cuList.Properties("AllowFileUpload").Value = "2"
 
         'add file
-        Dim entryID As Integer = ObjAdmin.CreateCUObject(4, "entry", cuListID)
+        Dim entryID As Integer = ObjAdmin.CreateCUObject(CUClass.Container, "entry", cuListID)
         Dim entry As Container = New Container(entryID)
 
-        Dim filePartId As Integer = ObjAdmin.CreateCUObject(9, "file", entryID)
+        Dim filePartId As Integer = ObjAdmin.CreateCUObject(CUClass.File, "file", entryID)
         Dim partfile As File = New File()
         partfile.Load(filePartId)
         partfile.Properties("Path").Value = path
@@ -1504,7 +1504,7 @@ Public NotInheritable Class UtilDirectory
 
 
         If partContainer.Id <= 1 Then
-            Dim partContainerId As Integer = ObjAdmin.CreateCUObject(4, "inhalt", directoryPage.Id)
+            Dim partContainerId As Integer = ObjAdmin.CreateCUObject(CUClass.Container, "inhalt", directoryPage.Id)
             partContainer.Load(partContainerId)
             partContainer.Properties(UtilCommon.CONTAINER_TYPE_PROPERTY).Value = UtilCommon._CONTAINER_TYPE_PART_FILE_CONTAINER
         End If
@@ -1534,7 +1534,7 @@ Public NotInheritable Class UtilDirectory
     Private Shared Sub RepairPartFile(ByVal partFile As Obj, ByVal directoryPage As Obj)
         For Each contentSetPart As Obj In partFile.ObjectSets
             For Each objPart As Obj In contentSetPart.Objects
-                If Not (objPart.GetChildObjects(9).Count > 0) Then
+                If Not (objPart.GetChildObjects(CUClass.File).Count > 0) Then
                     Return
                 End If
 

@@ -31,7 +31,7 @@ Public NotInheritable Class UtilHistory
         ' A ClassId 4 object that is neither a CU entry nor a master entry, and whose
         ' ContainerType is not "1", is itself the container. Any other ClassId 4 object defers
         ' to its parent.
-        If value.ClassId = 4 Then
+        If value.ClassId = CUClass.Container Then
             If Not UtilCommon.IsCUEntry(value) AndAlso Not UtilCommon.IsMasterEntry(value) _
                     AndAlso value.Properties("ContainerType").Value <> "1" Then
                 Return New Container(value.Id)
@@ -524,7 +524,7 @@ Public NotInheritable Class UtilHistory
             ' object history is switched off. It applies only to ClassId 4 objects that have
             ' at least one child of class 75. Its failures are logged and swallowed like the
             ' batch call above.
-            If obj.ClassId = 4 AndAlso obj.GetChildObjects(75).Count > 0 Then
+            If obj.ClassId = CUClass.Container AndAlso obj.GetChildObjects(CUClass.ContactVoting).Count > 0 Then
                 Dim params(3) As SqlClient.SqlParameter
                 params(0) = New SqlClient.SqlParameter("@contactId", UtilHistory.GetCurrentContactId())
                 params(1) = New SqlClient.SqlParameter("@objId", obj.Id)

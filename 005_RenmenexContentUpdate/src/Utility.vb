@@ -1149,7 +1149,7 @@ Public NotInheritable Class Utility
 
         Dim labelSet As New Renmenex.Labelling.Labelling(uiLanguageId)
         For i As Integer = 1 To ContainerSetList.Count
-            If ContainerSetList(i).ClassId = 7 Then 'ContainerSet
+            If ContainerSetList(i).ClassId = CUClass.ObjectSet Then 'ContainerSet
                 If ContainerSetList(i).Id = containerSetID Then
                     ContainerSet = ContainerSetList(i)
                     LoadDataSettings = ContainerSet.Properties("Storeprocedure").LangType
@@ -1248,7 +1248,7 @@ Public NotInheritable Class Utility
                                         fieldObj.LanguageCode = fieldLanguageId
                                     End If
                                     fieldObj.Properties("Value").Value = RemoveHtmlInsTag(reader.GetValue(i).ToString())
-                                    If fieldObj.ClassId = 9 Then
+                                    If fieldObj.ClassId = CUClass.File Then
                                         fieldObj.Properties("filename").Value = reader.GetValue(i).ToString
                                     End If
                                 End If
@@ -1421,7 +1421,7 @@ Public NotInheritable Class Utility
 
                                     objInContentList.Properties("Value").Value = RemoveHtmlInsTag(sContent)
 
-                                    If objInContentList.ClassId = 9 Then
+                                    If objInContentList.ClassId = CUClass.File Then
                                         objInContentList.Properties("filename").Value = reader.GetValue(i).ToString
                                     End If
 
@@ -2186,7 +2186,7 @@ Public NotInheritable Class Utility
                 r.Status = RelationStatus.Changed
             End If
         Next
-        For Each p As Obj In obj.GetParentObjects(3)
+        For Each p As Obj In obj.GetParentObjects(CUClass.Page)
             For Each r As Relation In p.Relations
                 If r.Status <> RelationStatus.Changed And r.Status <> RelationStatus.Deleted Then
                     r.Status = RelationStatus.Changed
@@ -2194,7 +2194,7 @@ Public NotInheritable Class Utility
             Next
         Next
 
-        For Each p As Obj In obj.GetParentObjects(4)
+        For Each p As Obj In obj.GetParentObjects(CUClass.Container)
             If UtilCommon.IsCUEntry(obj) Then
                 For Each r As Relation In p.Relations
                     If r.Status <> RelationStatus.Changed And r.Status <> RelationStatus.Deleted Then
@@ -2206,7 +2206,7 @@ Public NotInheritable Class Utility
 
         Next
 
-        For Each p As Obj In obj.GetParentObjects(40)
+        For Each p As Obj In obj.GetParentObjects(CUClass.RSSFeed)
             For Each r As Relation In p.Relations
                 If r.Status <> RelationStatus.Changed And r.Status <> RelationStatus.Deleted Then
                     r.Status = RelationStatus.Changed
@@ -2241,7 +2241,7 @@ Public NotInheritable Class Utility
         If archive.StartsWith("CUEntry.", StringComparison.OrdinalIgnoreCase) Then archive = archive.Remove(0, 8)
         If archive.Length = 0 Then Return True
 
-        If fieldObject.Parent.ClassId = 4 Then
+        If fieldObject.Parent.ClassId = CUClass.Container Then
             For Each r As Relation In fieldObject.Parent.InheritingRelations
                 If r.Mode = RelationMode.ShadowCopy Then
                     If r.ParentId > 0 Then
@@ -2776,11 +2776,11 @@ Public NotInheritable Class Utility
             CopyCategoriesForPageContainer(cpObj)
         Next
 
-        If (pcObj.ClassId = 4) Then
-            Dim containerSetIdChildren = GetChildContainerIds(pcObj.Id, 7)
+        If (pcObj.ClassId = CUClass.Container) Then
+            Dim containerSetIdChildren = GetChildContainerIds(pcObj.Id, CUClass.ObjectSet)
             If (containerSetIdChildren IsNot Nothing AndAlso containerSetIdChildren.Count > 0) Then
                 For Each containerSetId In containerSetIdChildren
-                    Dim containerIdChildren = GetChildContainerIds(containerSetId, 4)
+                    Dim containerIdChildren = GetChildContainerIds(containerSetId, CUClass.Container)
                     If (containerIdChildren IsNot Nothing AndAlso containerIdChildren.Count > 0) Then
                         For Each containerId In containerIdChildren
                             Dim containerObj = New Obj(containerId)
