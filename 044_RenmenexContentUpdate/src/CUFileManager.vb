@@ -249,7 +249,7 @@ Public Class CUFileManager
 			Dim parentContainer As New Container(mObjectSet.ParentId)
 			' Renders nothing only when the parent container has ClassId 4 and has no content
 			' in the current language.
-			If parentContainer.ClassId = 4 And Not parentContainer.LanguageCheck(Me.LanguageID) Then
+			If parentContainer.ClassId = CUClass.Container And Not parentContainer.LanguageCheck(Me.LanguageID) Then
 				writer.Write("")  ' dont render objects which arent translated
 			Else
 

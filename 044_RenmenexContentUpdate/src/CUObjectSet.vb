@@ -175,7 +175,7 @@ Public Class CUObjectSet
                 If TypeOf ctl Is CUControl Then
                     Dim ctlcu As CUControl = CType(ctl, CUControl)
                     If ctlcu IsNot Nothing Then
-                        If CType(ctlcu.CUPage, Obj).ClassId = 3 Then
+                        If CType(ctlcu.CUPage, Obj).ClassId = CUClass.Page Then
                             RemoveHandler ItemDataBound, AddressOf Me.Idv_ItemDataBound
                         End If
                     End If

@@ -49,8 +49,8 @@ Public Class CUScore
             Dim mCUControl As CUControl = CType(mControl, CUControl)
 
             mScore = New Survey
-            mScore.Load(mCUControl.Container.GetParentObjects(43)(1).Id)
-            mScore.LanguageCode = mCUControl.Container.GetParentObjects(43)(1).LanguageCode
+            mScore.Load(mCUControl.Container.GetParentObjects(CUClass.Survey)(1).Id)
+            mScore.LanguageCode = mCUControl.Container.GetParentObjects(CUClass.Survey)(1).LanguageCode
 
         End If
     End Sub

@@ -491,7 +491,7 @@ Public Class CUPageLink
                     ElseIf name.Equals("Obj", StringComparison.OrdinalIgnoreCase) Then
                         Dim oname = parts(1).Trim
                         Dim value As String = ""
-                        Dim obj As Renmenex.ContentUpdate.Obj = Utility.GetObjectByParentAndName(pageLink.Containers(1).Id, oname, 5)
+                        Dim obj As Renmenex.ContentUpdate.Obj = Utility.GetObjectByParentAndName(pageLink.Containers(1).Id, oname, CUClass.Field)
                         If Not obj Is Nothing Then
                             value = obj.Properties("Value").Value.Trim
                         End If
