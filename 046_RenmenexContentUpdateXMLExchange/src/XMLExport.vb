@@ -161,7 +161,7 @@ Public Class XMLExport
     
     ' For class 4, pages that link here from outside the branch are exported as well, positioned
     ' 1, 2, ... in the order found.
-    If Obj.ClassId = 4 Then
+    If Obj.ClassId = CUClass.Container Then
       Dim intpagepos As Integer = 1
       For Each p As Page In Obj.ParentPages
         
@@ -171,7 +171,7 @@ Public Class XMLExport
           ' A class 1 or 2 root takes the extra pages under its own obj element, except pages
           ' directly under the root. Otherwise they go beside the root obj, under the document
           ' element.
-          If mObjRoot.ClassId = 1 Or mObjRoot.ClassId = 2 Then ' if this equals true, export only the linked pages
+          If mObjRoot.ClassId = CUClass.Web Or mObjRoot.ClassId = CUClass.Rubric Then ' if this equals true, export only the linked pages
             If p.Parent.Id <> mObjRoot.Id Then
               createObjXML(p, mObjRoot, 1, CType(newNode.OwnerDocument.DocumentElement.ChildNodes(1), XmlElement), 0, intpagepos, 1)
               intpagepos += 1
