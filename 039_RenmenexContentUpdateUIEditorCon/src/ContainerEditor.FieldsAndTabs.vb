@@ -80,7 +80,7 @@ Partial Public Class ContainerEditor
                         ' Only the first child with ContentPropertyId > 0 gets the legend. If
                         ' there is none, nothing is written. tValue is used as it stands after
                         ' the cleanup and shadow steps.
-                        Dim docFirst As Obj = ParentDocList.GetChildObjects(9).Cast(Of Obj).FirstOrDefault(Function(f As Obj) f.ContentPropertyId > 0)
+                        Dim docFirst As Obj = ParentDocList.GetChildObjects(CUClass.File).Cast(Of Obj).FirstOrDefault(Function(f As Obj) f.ContentPropertyId > 0)
 
                         If Not docFirst Is Nothing Then
                             docFirst.Properties("Legend").Value = Utility.EditorReplaceUmlaut(UtilCommon.ConvertSpecialCharacterToHtmlEntites(tValue, False), False)
@@ -107,7 +107,7 @@ Partial Public Class ContainerEditor
 
             End If
 
-            If tField.ClassId = 5 Then
+            If tField.ClassId = CUClass.Field Then
                 hasContainerUnda = True
                 ' parentPage comes from the first ClassId 5 field only. This block runs
                 ' whether or not the field was posted.
@@ -374,14 +374,14 @@ Partial Public Class ContainerEditor
         ' This requires mContainer to have three levels of parents, since Parent.Parent.Parent
         ' is read without a check.
         mTabBarTable.CssClass = "TabBar" & IIf(mContainer.Parent.Parent.Parent.IsBlogContentHolder AndAlso _
-                                                mContainer.Parent.ClassId = 7, " EntryTab", "")
+                                                mContainer.Parent.ClassId = CUClass.ObjectSet, " EntryTab", "")
         If mContainer.Parent.IsBlogContentHolder Then
             mTabBarTable.CssClass &= " conTabBarCU4"
         End If
 
         mTabBarTable.Rows.Add(New TableRow)
 
-        If mContainer.Parent.Parent.Parent.IsBlogContentHolder AndAlso mContainer.Parent.ClassId = 7 Then
+        If mContainer.Parent.Parent.Parent.IsBlogContentHolder AndAlso mContainer.Parent.ClassId = CUClass.ObjectSet Then
 
             mTabBarTable.Rows(0).Cells.Add(New TableCell With {.Text = "&nbsp;", .CssClass = "emptytab", .Width = 5})
         Else
@@ -400,7 +400,7 @@ Partial Public Class ContainerEditor
             If mContainers IsNot Nothing Then
 
                 selectedId = mContainer.Id
-                If mContainer.Parent.ClassId = 7 Then
+                If mContainer.Parent.ClassId = CUClass.ObjectSet Then
                     Dim cell As New TableCell
 
                     ' The first mLevel path segments are joined and the tab's id is appended.
@@ -425,7 +425,7 @@ Partial Public Class ContainerEditor
                             ' parent ClassId 7) Or parent ClassId not 7. Under a ClassId 7
                             ' parent only the selected container gets a tab; under any other
                             ' parent every visible container does.
-                            If tContainer.Id = selectedId And tContainer.Parent.ClassId = 7 Or Not tContainer.Parent.ClassId = 7 Then
+                            If tContainer.Id = selectedId And tContainer.Parent.ClassId = CUClass.ObjectSet Or Not tContainer.Parent.ClassId = CUClass.ObjectSet Then
                                 tHyperLink.NavigateUrl = uri
                                 tHyperLink.Text = tContainer.Properties("caption").Value
                                 tCell.Controls.Add(tHyperLink)
@@ -652,7 +652,7 @@ Partial Public Class ContainerEditor
 
     Private Sub UpdateSearchIndex()
         Dim objectId As Integer = mContainer.Id
-        Dim objs As Objects = mContainer.GetParentObjects(3)
+        Dim objs As Objects = mContainer.GetParentObjects(CUClass.Page)
         Dim tobj As Obj
         Dim strPages As String = ""
         For Each tobj In objs

@@ -341,7 +341,7 @@ Partial Public Class ContainerEditor
             If q.Properties("MatrixID").Value = MatrixQuestion.Properties("MatrixID").Value Then
 
                 If q.Answers.Count < MatrixQuestion.Answers.Count Then
-                    q.CreateCUObject(45, CheckObjName("Answer", q))
+                    q.CreateCUObject(CUClass.Answer, CheckObjName("Answer", q))
                 End If
 
             End If

@@ -123,14 +123,14 @@ Partial Public Class ContainerEditor
                 aktiverContainer = SaveContainerId.Trim(",".ToCharArray)
                 mContainer.Id = CType(aktiverContainer, Integer)
 
-                For Each containerParent As Obj In mContainer.GetParentObjects(54)
-                    If containerParent.ClassId = 54 Then
+                For Each containerParent As Obj In mContainer.GetParentObjects(CUClass.Form)
+                    If containerParent.ClassId = CUClass.Form Then
                         isForm = True
                         Exit For
                     End If
                 Next
 
-                If mContainer.Parent.ClassId = 7 Then
+                If mContainer.Parent.ClassId = CUClass.ObjectSet Then
                     isForm = False
                 End If
             End If
@@ -145,7 +145,7 @@ Partial Public Class ContainerEditor
                     Case "BlogSaveClose"
                         BlogSave(True)
                     Case "BlogDelete"
-                        Dim blogContainers As Objects = mContainer.GetParentObjects(91)
+                        Dim blogContainers As Objects = mContainer.GetParentObjects(CUClass.BlogPage)
                         Dim overviewUrl As String = BlogUtil.GetBlogOverviewUrlByContainer(mContainer.Id, mContainer.LanguageCode)
 
                         If blogContainers.Count > 0 Then
@@ -168,7 +168,7 @@ Partial Public Class ContainerEditor
                             HttpContext.Current.Response.Redirect(HttpContext.Current.Request.RawUrl)
                         End If
                     Case "BlogCancel"
-                        Dim blogContainers As Objects = mContainer.GetParentObjects(91)
+                        Dim blogContainers As Objects = mContainer.GetParentObjects(CUClass.BlogPage)
                         If blogContainers.Count > 0 Then
                             Dim overviewUrl As String = BlogUtil.GetBlogOverviewUrlByContainer(mContainer.Id, mContainer.LanguageCode)
                             Dim blogPageId As Integer = blogContainers.Item(1).Id
@@ -215,7 +215,7 @@ Partial Public Class ContainerEditor
                         Me.IsActive = False
                         If (ParentContainerUI IsNot Nothing) Then
                             ParentContainerUI.IsActive = True
-                            If Me.Container.Parent.ClassId = 7 Then
+                            If Me.Container.Parent.ClassId = CUClass.ObjectSet Then
                                 Me.GoBackAfterEditEntryOfContainerSet(1, True)
                             End If
                         End If
@@ -253,8 +253,8 @@ Partial Public Class ContainerEditor
                             End If
 
                         End If
-                        Dim NeueFrage As New Obj(mContainer.CreateCUObject(44, Me.CheckObjName("question", Me.mContainer)))
-                        Dim NeueAntwortID As Integer = NeueFrage.CreateCUObject(45, "Answer1")
+                        Dim NeueFrage As New Obj(mContainer.CreateCUObject(CUClass.Question, Me.CheckObjName("question", Me.mContainer)))
+                        Dim NeueAntwortID As Integer = NeueFrage.CreateCUObject(CUClass.Answer, "Answer1")
 
                         Dim NeueAntwort As New Answer()
                         NeueAntwort.Load(NeueAntwortID)
@@ -279,7 +279,7 @@ Partial Public Class ContainerEditor
                         End If
                         If HttpContext.Current.Request.Form("ActiveQuestion") <> "" Then
                             Dim aktiveFrage As New Obj(CInt(HttpContext.Current.Request.Form("ActiveQuestion")))
-                            Dim neueAntwortID As Integer = aktiveFrage.CreateCUObject(45, CheckObjName("Answer", aktiveFrage))
+                            Dim neueAntwortID As Integer = aktiveFrage.CreateCUObject(CUClass.Answer, CheckObjName("Answer", aktiveFrage))
                             Dim NeueAntwort As New Answer()
                             NeueAntwort.Load(neueAntwortID)
                             NeueAntwort.ObjName = "Answer" & neueAntwortID
@@ -404,7 +404,7 @@ Partial Public Class ContainerEditor
                         End If
 
                         If ParentContainerUI IsNot Nothing Then
-                            If Container.Parent.ClassId = 7 Then
+                            If Container.Parent.ClassId = CUClass.ObjectSet Then
                                 Me.GoBackAfterEditEntryOfContainerSet(1)
                             End If
                         End If
@@ -554,7 +554,7 @@ Partial Public Class ContainerEditor
             'CUEntries werden nicht direkt mit dem Container verbunden, 
             'sondern ?ber eine neue Struktur (<<EntriesContainer>> -> <<Entries>> 
             Dim parentObject As Obj
-            For Each parentObject In obj.GetParentObjects(7)
+            For Each parentObject In obj.GetParentObjects(CUClass.ObjectSet)
                 For Each parentRelations As Relation In parentObject.ChildRelations
                     If parentRelations.ChildId = obj.Id AndAlso parentRelations.Status <> RelationStatus.Modified Then
                         parentRelations.Status = RelationStatus.Modified
@@ -576,7 +576,7 @@ Partial Public Class ContainerEditor
     Public Sub SaveProduct()
         Dim sobj As Obj
         For Each sobj In mContainer.Objects
-            If sobj.ClassId = 71 Or sobj.ClassId = 73 Then
+            If sobj.ClassId = CUClass.Product Or sobj.ClassId = CUClass.ProductDownloadType Then
 
                 If Not HttpContext.Current.Request.Form("CT" & mContainer.Id & "XId" & sobj.Id) Is Nothing Then
                     sobj.Properties("Value").Value = HttpContext.Current.Request.Form("CT" & mContainer.Id & "XId" & sobj.Id)
@@ -594,9 +594,9 @@ Partial Public Class ContainerEditor
 
         For Each sobj As Obj In mContainer.Objects
 
-            If sobj.ClassId = 92 OrElse _
-                sobj.ClassId = 94 OrElse _
-                sobj.ClassId = 93 Then
+            If sobj.ClassId = CUClass.Author OrElse _
+                sobj.ClassId = CUClass.BlogTag OrElse _
+                sobj.ClassId = CUClass.Theme Then
 
                 Dim formBlogSettings As String = HttpContext.Current.Request.Form("CT" & mContainer.Id & "XId" & sobj.Id)
                 If Not formBlogSettings Is Nothing Then

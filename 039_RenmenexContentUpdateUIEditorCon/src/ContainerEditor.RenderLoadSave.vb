@@ -141,47 +141,47 @@ Partial Public Class ContainerEditor
                         ' A VB Select Case never falls through, so the Exit Select lines are
                         ' not needed for correctness.
                         Select Case elementObj.ClassId
-                            Case 5 ''Field
+                            Case CUClass.Field
                                 RenderFieldItem(writer, elementObj)
                                 Exit Select
-                            Case 14 ' Date
+                            Case CUClass.DateField ' Date
                                 RenderDateFieldItem(writer, elementObj)
                                 Exit Select
-                            Case 12 ' Link
+                            Case CUClass.Link
                                 RenderLinkItem(writer, elementObj)
                                 Exit Select
-                            Case 9 ' File
+                            Case CUClass.File
                                 RenderFileItem(writer, elementObj)
                                 Exit Select
-                            Case 6 ' Image
+                            Case CUClass.Image
                                 RenderImageItem(writer, elementObj)
                                 Exit Select
-                            Case 71 ' Product
+                            Case CUClass.Product
                                 RenderProductItem(writer, elementObj)
                                 Exit Select
-                            Case 72 ' Productcategory
+                            Case CUClass.ProductCategory
                                 RenderProductCategoryItem(writer, elementObj)
                                 Exit Select
-                            Case 73 ' ProductDownloadType
+                            Case CUClass.ProductDownloadType
                                 RenderProductDownloadType(writer, elementObj)
                                 Exit Select
-                            Case 75 ' ContactVoting
+                            Case CUClass.ContactVoting
                                 ' Only flags the voting object here. Its editor renders after
                                 ' the button panel.
                                 Me.hasContactVotingObject = True
                                 Exit Select
-                            Case 92 ' Author
+                            Case CUClass.Author
                                 RenderAuthorItem(writer, elementObj)
                                 Exit Select
-                            Case 94 ' Blog Tags
+                            Case CUClass.BlogTag ' Blog Tags
                                 RenderBlogTag(writer, elementObj)
-                            Case 93 ' Blog Themes
+                            Case CUClass.Theme ' Blog Themes
                                 RenderThemeItem(writer, elementObj)
                                 Exit Select
-                            Case 74
+                            Case CUClass.ProductList
                                 RenderProductList(writer, elementObj)
                                 Exit Select
-                            Case 7
+                            Case CUClass.ObjectSet
                                 ' Object sets render inline only in blog mode. Otherwise
                                 ' mObjectSetWebUI renders them after the button panel.
                                 If isBlogMode Then
@@ -215,7 +215,7 @@ Partial Public Class ContainerEditor
                                     writer.WriteEndTag("tr")
                                 End If
                                 Exit Select
-                            Case 95 'Bloglink
+                            Case CUClass.ContentPageList 'Bloglink
                                 RenderContentPageListItem(writer, elementObj)
                                 Exit Select
                             Case 8 ' Container
@@ -542,7 +542,7 @@ Partial Public Class ContainerEditor
                 ' When the second-to-last opened object is an object set, the container is an
                 ' object set entry, and the copy and delete newsletter buttons stay hidden. A
                 ' path with a single id keeps them shown.
-                If (New Obj(objID).ClassId = 7) Then ' ObjectSet
+                If (New Obj(objID).ClassId = CUClass.ObjectSet) Then
                     IsCopyOrDeleteNewsletter = False
                 End If
             End If
@@ -671,7 +671,7 @@ Partial Public Class ContainerEditor
         If Not Me.mContainer Is Nothing Then
 
             ' Class 54 marks a form.
-            If Me.mContainer.ClassId = 54 Then ' Form
+            If Me.mContainer.ClassId = CUClass.Form Then
                 Me.isForm = True
             End If
 
@@ -788,10 +788,10 @@ Partial Public Class ContainerEditor
 
 
         If Not ParentContainerUI Is Nothing Then
-            If Container.Parent.ClassId = 7 Then ' ObjectSet
+            If Container.Parent.ClassId = CUClass.ObjectSet Then
                 ' A container with class 44 children stays open after saving. Without them,
                 ' only SaveClose closes it and reactivates the parent.
-                If Me.mContainer.GetChildObjects(44).Count > 0 Then
+                If Me.mContainer.GetChildObjects(CUClass.Question).Count > 0 Then
                     ParentContainerUI.OpenPath = Me.mOpenPath
                     isVisible = True
                     Me.IsActive = True

@@ -205,7 +205,7 @@ Partial Public Class ContainerEditor
         .CommandName = "BlogDelete",
         .OnClientClick = String.Format("sendButton('BlogDelete', this, {0})", mContainer.Id)})
 
-      Dim container1 As Objects = mContainer.GetParentObjects(91)
+      Dim container1 As Objects = mContainer.GetParentObjects(CUClass.BlogPage)
       Dim BlogId As Integer = container1(1).Id
 
       Dim _result As Boolean = BlogUtil.CheckBlogIsSaved(BlogId)
@@ -235,7 +235,7 @@ Partial Public Class ContainerEditor
     Dim ContainerBlog As Obj = New Obj()
     ' Only the first parent with ClassId 90 is used. If there is none, ContainerBlog stays a
     ' freshly constructed Obj, and that object's Id goes into the URL.
-    For Each p As Obj In From parentObj As Obj In mContainer.GetParentObjects(90) Where parentObj.ClassId = 90
+    For Each p As Obj In From parentObj As Obj In mContainer.GetParentObjects(CUClass.Blog) Where parentObj.ClassId = CUClass.Blog
       ContainerBlog = p 'Get the BlogObject from the Current Container Object 
       Exit For
     Next

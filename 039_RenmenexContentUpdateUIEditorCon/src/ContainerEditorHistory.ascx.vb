@@ -237,17 +237,17 @@ Public Class ContainerEditorHistory
                        Next
                        For Each obj As Obj In sortChilds.Values
                            Select Case obj.ClassId
-                               Case 5
+                               Case CUClass.Field
                                    RenderFieldItem(writer, obj)
-                               Case 14
+                               Case CUClass.DateField
                                    RenderDateFieldItem(writer, obj)
-                               Case 12
+                               Case CUClass.Link
                                    RenderLinkItem(writer, obj)
-                               Case 9
+                               Case CUClass.File
                                    RenderFileItem(writer, obj)
-                               Case 6
+                               Case CUClass.Image
                                    RenderImageItem(writer, obj)
-                               Case 7, 8
+                               Case CUClass.ObjectSet, 8
                            End Select
                        Next
 
@@ -361,7 +361,7 @@ Public Class ContainerEditorHistory
                    Integer.TryParse(pathArray(UBound(pathArray) - 1), n)
                    Dim parent As New Obj(n)
 
-                   If parent.ClassId = 7 Then
+                   If parent.ClassId = CUClass.ObjectSet Then
                        Visible = False
                    End If
                End If
@@ -442,7 +442,7 @@ Public Class ContainerEditorHistory
 
            If Not mContainer Is Nothing Then
 
-               If mContainer.ClassId = 54 Then isForm = True
+               If mContainer.ClassId = CUClass.Form Then isForm = True
 
                If mContainer.Containers.Count > 0 Then
                    SubContainerUI = New ContainerEditorHistory
@@ -1203,7 +1203,7 @@ Public Class ContainerEditorHistory
                        writer.Write(" value=""1"" /></li>")
 
                        'GOTO
-                       Dim Containers As Objects = question.GetParentObjects(7)
+                       Dim Containers As Objects = question.GetParentObjects(CUClass.ObjectSet)
                        Dim ObjectSeite As String
                        Dim ObjectSet As ObjectSet
                        If Containers.Count > 0 Then
@@ -1272,7 +1272,7 @@ Public Class ContainerEditorHistory
 			Dim pathCon As Container
 			iActiveId = mContainer.Id
 
-			If mContainer.Parent.ClassId = 7 Then
+			If mContainer.Parent.ClassId = CUClass.ObjectSet Then
 				' Aktives parent objekt ist gelöscht.
 				pathCon = New Container(mContainer.Id)
 				If pathCon.Id = 0 Then
@@ -1295,7 +1295,7 @@ Public Class ContainerEditorHistory
 
 						Dim tabElement As New TableCell()
 						Dim oAnchor As New HyperLink
-						If (containerObj.Parent.ClassId = 7 And containerObj.Id = iActiveId) Or (Not containerObj.Parent.ClassId = 7) Then
+						If (containerObj.Parent.ClassId = CUClass.ObjectSet And containerObj.Id = iActiveId) Or (Not containerObj.Parent.ClassId = CUClass.ObjectSet) Then
 							oAnchor.NavigateUrl = sLink
 
 							oAnchor.Text = IIf(containerObj.Deleted, containerObj.Caption, containerObj.Properties("caption").Value)
@@ -1429,7 +1429,7 @@ Public Class ContainerEditorHistory
            For Each CUQuestion As Question In QuestionList
                If CUQuestion.Properties("MatrixID").Value = MatrixQuestion.Properties("MatrixID").Value Then
                    If CUQuestion.Answers.Count < MatrixQuestion.Answers.Count Then
-                       CUQuestion.CreateCUObject(45, CheckObjName("Answer", CUQuestion))
+                       CUQuestion.CreateCUObject(CUClass.Answer, CheckObjName("Answer", CUQuestion))
                    End If
                End If
            Next

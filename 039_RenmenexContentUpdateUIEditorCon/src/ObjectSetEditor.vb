@@ -179,7 +179,7 @@ Public Class ObjectSetEditor
                                 Dim fileUpload As String = ""
                                 Dim uploadlabel As Object
                                 If fileUploadSetting.Equals("2") Then
-                                    Dim pageObj As Obj = Utility.ParentClassObject(3, mObjectSet)
+                                    Dim pageObj As Obj = Utility.ParentClassObject(CUClass.Page, mObjectSet)
                                     Dim fileDirectoryDefaultPage As Object = mObjectSet.Properties("FileDirectoryDefaultPage").Value.Trim()
                                     Dim fileDefaultPart As Object = mObjectSet.Properties("FileDefaultPart").Value.Trim()
                                     If Not pageObj.Properties("PageAsFileDirectory").Value.Equals("0") Then
