@@ -113,9 +113,9 @@ Partial Public Class PageExplorer
                 [class] = tmpobj.ClassId
 
                 Select Case [class]
-                    Case 1, 2
+                    Case CUClass.Web, CUClass.Rubric
                         href = """Javascript:folder(" & objectID & ")"""
-                    Case 3 'page
+                    Case CUClass.Page
                         ' Caption and URL are JavaScript-encoded and then attribute-encoded,
                         ' because they sit inside a script call inside an HTML attribute.
                         href = """Javascript:page(" & objectID & ",'" + HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(tmpobj.Caption)) + "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode("http://" & mobj.Web.LiveServer & tmpobj.Link)) & "')"""

@@ -176,8 +176,8 @@ Partial Public Class adminIndex
                 Blattsymbol = "<img src=""img/node.gif"" alt="""" />"
                 strEinzugNeu = einzug & "<img src=""img/vertline.gif"" alt="""" />"
             End If
-            If childObj.ClassId <> 6 Then
-                If childObj.ClassId = 4 Then
+            If childObj.ClassId <> CUClass.Image Then
+                If childObj.ClassId = CUClass.Container Then
                     Relation.ParentId = parentid : Relation.ChildId = childObj.Id : Relation.Load()
                     intTyp = Relation.RelationType
                     If childObj.Properties("ContainerType").Value = "1" OrElse childObj.Properties("ContainerType").Value = "2" Then strMaster = "PH"
@@ -197,7 +197,7 @@ Partial Public Class adminIndex
                 If arrFolder(i) = CStr(childObj.Id) Then childs_list = childs_list & ObjList(childObj, strEinzugNeu, open, lokalflag)
             Next
 
-            If childObj.ClassId = 4 Then childs_list = childs_list & ListParentPages(childObj, mobj.Id, strEinzugNeu, lokalflag)
+            If childObj.ClassId = CUClass.Container Then childs_list = childs_list & ListParentPages(childObj, mobj.Id, strEinzugNeu, lokalflag)
 
             childs_liste = childs_list
 

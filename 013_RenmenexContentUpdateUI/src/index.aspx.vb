@@ -142,7 +142,7 @@ Public Class index
                         End If
                     End If
 
-                    If mWebObj.objClassId = 1 Then
+                    If mWebObj.objClassId = CUClass.Web Then
                         isDragNDrop = (isDragNDrop And ((mWebObj.allowDragNDrop IsNot Nothing AndAlso mWebObj.allowDragNDrop.Equals("1")) Or mWebObj.allowDragNDrop.ToLower.Equals("true")))
                     End If
 
@@ -188,7 +188,7 @@ Public Class index
                             myvar = True
                         End If
                     End If
-                    If web.ClassId = 1 Then
+                    If web.ClassId = CUClass.Web Then
                         isDragNDrop = (isDragNDrop And (web.Properties("AllowDragNDrop").Value = "1" Or web.Properties("AllowDragNDrop").Value.ToLower = "true"))
                     End If
                     strBdWebList.Append(TopLevel(web.Id, web.ParentId, web.ClassId, web.Properties("caption").Value))
@@ -265,7 +265,7 @@ Public Class index
 
             'Create Link
             Select Case obj.objClassId
-                Case 2
+                Case CUClass.Rubric
                     If type = 0 Then
                         'Spalte 3 Link
                         link = String.Format("""javascript:folder({0})"" ", objId)
@@ -281,7 +281,7 @@ Public Class index
                             End If
                         End If
                     End If
-                Case 3, 11, 23, 91
+                Case CUClass.Page, CUClass.Entry, CUClass.Mail, CUClass.BlogPage
                     If type = 0 Then
                         If obj.mask = "" Then
                             link = String.Format("""page.aspx?parent_id={0}&page_id={1}&WebID={2}&Lang={3}&Mode={4}"" target=""cu_main""", mobj.objId, objId, intWebID, intLanguageID, Mode)
@@ -308,7 +308,7 @@ Public Class index
                         type = obj.type
 
                     End If
-                Case 43
+                Case CUClass.Survey
                     If type = 0 Then
                         If obj.mask = "" Then
                             link = String.Format("""page.aspx?parent_id={0}&page_id={1}&WebID={2}&Lang={3}"" target=""cu_main""", mobj.objId, objId, intWebID, intLanguageID)
@@ -328,7 +328,7 @@ Public Class index
                     End If
                 'Disable sub-folders in newsletter
                 Case 8
-                Case 22
+                Case CUClass.Outbox
                     If type = 0 Then
                         If Not obj.mask = "" Then
                             If InStr(obj.mask, "?") > 0 Then
@@ -341,7 +341,7 @@ Public Class index
                             link = String.Format("""selectnewsletter.aspx?parent_id={0}&page_id={1}&WebID={2}&Lang={3}"" target=""cu_main"" onclick=""folder({1})""", mobj.objId, objId, intWebID, intLanguageID)
                         End If
                     End If
-                Case 4, 54
+                Case CUClass.Container, CUClass.Form
                     type = 2
                 Case Else
                     If type = 0 Then
@@ -377,7 +377,7 @@ Public Class index
                 End If
 
                 sb.AppendFormat("{0}<a href={1} title=""{2}"">", strNodeImg, link, obj.caption)
-                If obj.objClassId = 3 AndAlso obj.navigable = "false" Then
+                If obj.objClassId = CUClass.Page AndAlso obj.navigable = "false" Then
                     sb.AppendFormat("<img src=""img/class/class{0}-9{1}.gif"" alt="""" />{2}{3}</a>", obj.objClassId, strTmpStatus, obj.caption, obj.visible)
                 Else
                     sb.AppendFormat("<img src=""img/class/class{0}{1}{2}.gif"" alt=""{3}"" />{4}{5}</a>", obj.objClassId, subType, strTmpStatus, objObj.statusObj.ToString, obj.caption, obj.visible)
@@ -531,7 +531,7 @@ Public Class index
                 'Create Link
                 Select Case obj.ClassId
 
-                    Case 2
+                    Case CUClass.Rubric
                         If type = 0 Then
                             'Spalte 3 Link
                             link = """javascript:folder(" & objId & ")"" "
@@ -547,7 +547,7 @@ Public Class index
                                 End If
                             End If
                         End If
-                    Case 3, 11, 23, 91
+                    Case CUClass.Page, CUClass.Entry, CUClass.Mail, CUClass.BlogPage
                         If type = 0 Then
                             If obj.Properties("mask").Value = "" Then
                                 link = """page.aspx?parent_id=" & mobj.Id & "&page_id=" & objId & "&WebID=" & intWebID & "&Lang=" & intLanguageID & "&Mode=" & Mode & """ target=""cu_main"""
@@ -574,7 +574,7 @@ Public Class index
                             'check navi
                             type = Me.Relation.RelationType
                         End If
-                    Case 43
+                    Case CUClass.Survey
                         If type = 0 Then
                             If obj.Properties("mask").Value = "" Then
                                 link = """page.aspx?parent_id=" & mobj.Id & "&page_id=" & objId & "&WebID=" & intWebID & "&Lang=" & intLanguageID & """ target=""cu_main"""
@@ -594,7 +594,7 @@ Public Class index
                             type = Me.Relation.RelationType
                         End If
                     Case 8
-                    Case 22
+                    Case CUClass.Outbox
                         If type = 0 Then
                             'Spalte 3 Link
                             link = """javascript:folder(" & objId & ")"" "
@@ -608,7 +608,7 @@ Public Class index
                                 link = """selectnewsletter.aspx?parent_id=" & mobj.Id & "&page_id=" & objId & "&WebID=" & intWebID & "&Lang=" & intLanguageID & """ target=""cu_main"" onclick=""folder(" & objId & ")"""
                             End If
                         End If
-                    Case 4, 54
+                    Case CUClass.Container, CUClass.Form
                         type = 2
                     Case Else
                         If type = 0 Then
@@ -643,7 +643,7 @@ Public Class index
                     End If
 
                     sb.Append(strNodeImg & "<a href=" & link & " title=""" & obj.Properties("Caption").Value & """>")
-                    If obj.ClassId = 3 AndAlso obj.Properties("Navigable").Value = "false" Then
+                    If obj.ClassId = CUClass.Page AndAlso obj.Properties("Navigable").Value = "false" Then
                         sb.Append("<img src=""img/class/class" & obj.ClassId & "-9" & strTmpStatus & ".gif"" alt="""" />" & obj.Properties("Caption").Value & obj.Properties("Visible").Value & "</a>")
                     Else
                         sb.Append("<img src=""img/class/class" & obj.ClassId & subType & strTmpStatus & ".gif"" alt=""" & objObj.Status_Obj.ToString & """ />" & obj.Properties("Caption").Value & obj.Properties("Visible").Value & "</a>")
@@ -684,20 +684,20 @@ Public Class index
         Dim template As String
         Dim link As String = "#"
         Dim target As String = ""
-        If class_id = 90 Then
+        If class_id = CUClass.Blog Then
             link = String.Format("BlogOverview.aspx?obj_id={0}&Lang={1}&Mode=0", obj_id, intLanguageID)
             target = "target=""cu_main"""
         End If
 
-        If Not currentUser.DragNDropNavigation AndAlso class_id <> 90 AndAlso class_id <> 50 Then
+        If Not currentUser.DragNDropNavigation AndAlso class_id <> CUClass.Blog AndAlso class_id <> CUClass.HOPN Then
             template = "<li style='margin: 15px 0 0 0'><a href=""javascript: folder({0});"" title=""{3}""><img src=""img/class/class{2}.gif"" alt="""" />{3}</a></li>" & vbCrLf
         Else
             Dim hiddenAboveHelperLink As String = aboveHelperLink.Replace("display: block", "display: none")
             Dim hiddenBelowHelperLink As String = belowHelperLink.Replace("display: block", "display: none")
-            template = "<li class='class_toplevel " & IIf(class_id = 50, "hopn_toplevel", "") & " '>" & IIf(class_id = 50, hiddenAboveHelperLink, aboveHelperLink) & "<a href=""" & link & """ class=""ui_draggable droppable_toplevel toplevel_c{2} " & IIf(class_id = 50, "hopn", "") & " "" rel=""{0}|{1}"" title=""{3}""" & target & ">" & "<img src=""img/class/class{2}.gif"" alt="""" />{3}" & "</a>" & IIf(class_id = 50, hiddenBelowHelperLink, belowHelperLink) & "</li>" & vbCrLf
+            template = "<li class='class_toplevel " & IIf(class_id = CUClass.HOPN, "hopn_toplevel", "") & " '>" & IIf(class_id = CUClass.HOPN, hiddenAboveHelperLink, aboveHelperLink) & "<a href=""" & link & """ class=""ui_draggable droppable_toplevel toplevel_c{2} " & IIf(class_id = CUClass.HOPN, "hopn", "") & " "" rel=""{0}|{1}"" title=""{3}""" & target & ">" & "<img src=""img/class/class{2}.gif"" alt="""" />{3}" & "</a>" & IIf(class_id = CUClass.HOPN, hiddenBelowHelperLink, belowHelperLink) & "</li>" & vbCrLf
         End If
 
-        If class_id = 50 AndAlso obj_id = intobj_id.ToString Then
+        If class_id = CUClass.HOPN AndAlso obj_id = intobj_id.ToString Then
             template = template & InitLinkForHopn(Integer.Parse(obj_id))
         End If
         Return String.Format(template, obj_id, parent_id, class_id, caption)

@@ -38,7 +38,7 @@ Public Class SelectNewsletter
             Dim folder As Obj = TemplateFolder()
             If folder IsNot Nothing Then
                 For Each template As Obj In folder.GetChildObjects()
-                    If template.ClassId = 23 Then TemplateDropDown.Items.Add(New ListItem(template.Caption, template.Id.ToString()))
+                    If template.ClassId = CUClass.Mail Then TemplateDropDown.Items.Add(New ListItem(template.Caption, template.Id.ToString()))
                 Next
             End If
             NoTemplateLabel.Visible = TemplateDropDown.Items.Count = 1
@@ -48,7 +48,7 @@ Public Class SelectNewsletter
     Private Function TemplateFolder() As Obj
         If Request.QueryString("TempFolder") <> "" Then Return New Obj(CInt(Request.QueryString("TempFolder")))
         For Each child As Obj In CUObj.GetChildObjects()
-            If child.ClassId = 2 Then Return child
+            If child.ClassId = CUClass.Rubric Then Return child
         Next
         Return Nothing
     End Function

@@ -295,11 +295,11 @@ Public Class WysiwygPageExplorer
         cWeb = New Web(StartObj.WebId)
         Dim obj As Obj
 
-        If cWeb.ClassId <> 1 Then
+        If cWeb.ClassId <> CUClass.Web Then
             obj = New Obj(0)
 
             ' FOR now set StartObj = Web with No 1
-            StartObj.WebId = obj.GetChildObjects(1)(1).Id
+            StartObj.WebId = obj.GetChildObjects(CUClass.Web)(1).Id
         End If
 
         If Request.QueryString("currentObj") <> "" Then
@@ -372,9 +372,9 @@ Public Class WysiwygPageExplorer
                 Dim LinkObj As String = obj.Link
 
                 Select Case obj.ClassId
-                    Case 1, 2
+                    Case CUClass.Web, CUClass.Rubric
                         target = """Javascript:folder(" & index & ")"""
-                    Case 3
+                    Case CUClass.Page
                         target = """Javascript:page(" & index & ",'" & obj.Caption.Replace("'", "\'").Replace("""", "&Prime;") & "','" & PatList & "', '" & LinkObj & "')"""
                     Case Else
                         counter = 2
