@@ -137,7 +137,7 @@ Partial Public Class AddPart
 
             Dim CurrentWeb As New Obj(WebId)
 
-            BlogFile = (CurrentWeb.ClassId = 90)
+            BlogFile = (CurrentWeb.ClassId = CUClass.Blog)
 
         End If
 
@@ -508,7 +508,7 @@ Partial Public Class AddPart
         Dim objPage As New Obj
         objPage.Load(page_id)
 
-        If (objPage.ClassId = 3 Or objPage.ClassId = 23 Or objPage.ClassId = 91) Then
+        If (objPage.ClassId = CUClass.Page Or objPage.ClassId = CUClass.Mail Or objPage.ClassId = CUClass.BlogPage) Then
             Dim pageTemplatePath As String = objPage.Properties("Template").Value
             pageTemplatePath = Server.MapPath(pageTemplatePath)
             LoadContainersFromChild(holders, objPage, Nothing, pageTemplatePath)

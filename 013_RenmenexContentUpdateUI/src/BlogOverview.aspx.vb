@@ -112,7 +112,7 @@ Public Class BlogOverview
         Dim objectsPages As New Objects()
         ' Each child object becomes a template choice, with the page Id as the value that
         ' btnCopy_Click reads.
-        objectsPages = objLibrary.GetChildObjects(91)
+        objectsPages = objLibrary.GetChildObjects(CUClass.BlogPage)
 
         For Each pageObj As Obj In objectsPages
             ddlBlogPage.Items.Add(New ListItem(pageObj.Caption, CStr(pageObj.Id)))

@@ -88,7 +88,7 @@ Public Class DragNDrop
         newobj.GetRelationTo(placeHolderId).Position = position
         Try
             Dim toplevelId As Integer = 0
-            Dim parentobjects As Objects = newobj.GetParentObjects(3)
+            Dim parentobjects As Objects = newobj.GetParentObjects(CUClass.Page)
             If parentobjects.Count > 0 Then
                 toplevelId = parentobjects(parentobjects.Count).Id
             End If

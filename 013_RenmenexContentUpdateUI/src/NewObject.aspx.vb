@@ -103,7 +103,7 @@ Public Class NewObject
 
             ' For classes 3, 4 and 91, both objects are switched to each language in turn, so the
             ' category property is copied per language before the category relations are copied.
-            If NewObj.ClassId = 3 Or NewObj.ClassId = 4 OrElse NewObj.ClassId = 91 Then
+            If NewObj.ClassId = CUClass.Page Or NewObj.ClassId = CUClass.Container OrElse NewObj.ClassId = CUClass.BlogPage Then
                 For Each lang As Language In NewObj.Languages
                     NewObj.LanguageCode = lang.Id
                     Obj.LanguageCode = lang.Id

@@ -69,7 +69,7 @@ Partial Public Class PageEditor
                 CUPage.Properties("Navigable").Value = "false"
             End If
 
-            If CUPage.ClassId = 91 Then
+            If CUPage.ClassId = CUClass.BlogPage Then
                 ' save blog post UrlRewrite
                 UrlRewriteUtils.SaveBlogUrlRewrite(CUPage)
             Else

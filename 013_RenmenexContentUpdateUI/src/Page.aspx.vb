@@ -69,7 +69,7 @@ Partial Public Class PageEditor
             templateObject.Load(CInt(ObjIDBox.Value))
             For Each BRelation As Relation In templateObject.BequeathingRelations
                 Dim tmpObj As Obj = BRelation.ChildObj
-                Dim relOfBereaved = tmpObj.GetRelationTo(tmpObj.GetParentObjects(4)(tmpObj.GetParentObjects(4).Count).Id)
+                Dim relOfBereaved = tmpObj.GetRelationTo(tmpObj.GetParentObjects(CUClass.Container)(tmpObj.GetParentObjects(CUClass.Container).Count).Id)
                 relOfBereaved.Position = CInt(PositionBox.Text)
             Next
             ObjectsetColumn.Value = ""
@@ -217,7 +217,7 @@ Partial Public Class PageEditor
             BlogClientScript.Text = BlogJavaScript
         End If
 
-        btnNewsletterProperties.Visible = CUPage.ClassId = 23
+        btnNewsletterProperties.Visible = CUPage.ClassId = CUClass.Mail
 
         ' Prüfen ob Inhalt für aktuellen Redakteur gesperrt ist.
         Dim locked As String = CUPage.Properties("Locked").Value

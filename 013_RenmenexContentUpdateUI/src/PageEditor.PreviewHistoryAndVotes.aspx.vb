@@ -279,7 +279,7 @@ Partial Public Class PageEditor
         Dim entryID = GetCurrentEntryID()
         ' Votes are deleted for the object returned for class 3 above the entry, and flagged
         ' as a page object.
-        Dim votingPageID As Integer = Utility.ParentClassObjectId(3, entryID)
+        Dim votingPageID As Integer = Utility.ParentClassObjectId(CUClass.Page, entryID)
         DeleteVotes(votingPageID, True)
     End Sub
 

@@ -276,7 +276,7 @@ Public Class PartHistory
         ' A container of type "1" is replaced by its child at index 1 from GetChildObjects(4),
         ' when it has any children.
         If container.Properties("ContainerType").Value = "1" Then
-            Dim childContainers As Objects = container.GetChildObjects(4)
+            Dim childContainers As Objects = container.GetChildObjects(CUClass.Container)
             If childContainers.Count() > 0 Then
                 container.Load(childContainers(1).Id)
             End If

@@ -55,7 +55,7 @@ Public Class PlainText
             'Labelling
             Labelling()
 
-            CUDelivery = CUMail.GetParentObjects(21)(1)
+            CUDelivery = CUMail.GetParentObjects(CUClass.Delivery)(1)
             If CUDelivery.Properties("TemplateServer").Value = "" Then
                 Response.Write("TemplateServer nicht Angegeben")
                 ' Response.End stops the page here, so the code below always has a template

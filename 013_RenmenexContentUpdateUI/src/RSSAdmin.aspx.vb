@@ -118,7 +118,7 @@ Partial Class RSSAdmin
         Dim cpCategory As Integer = 0
         Dim cpAuthor As Integer = 0
         For Each listObj As Obj In CUObjContainer.Objects
-            If listObj.ClassId = 5 Then 'Textbox
+            If listObj.ClassId = CUClass.Field Then 'Textbox
                 ItemTitleDropDown.Items.Insert(cpTitle, new ListItem(listObj.Caption, listObj.ObjName))
                 If CUObj.Properties("ItemTitle").Value = listObj.ObjName Then
                     ItemTitleDropDown.SelectedIndex = cpTitle
@@ -149,14 +149,14 @@ Partial Class RSSAdmin
                     cpAuthor += 1
                 End If
             End If
-            If listObj.ClassId = 12 Then 'Link
+            If listObj.ClassId = CUClass.Link Then 'Link
                 ItemLinkDropDown.Items.Insert(cpLink, new ListItem(listObj.Caption, listObj.ObjName))
                 If CUObj.Properties("ItemLink").Value = listObj.ObjName Then
                     ItemLinkDropDown.SelectedIndex = cpLink
                 End If
                 cpLink += 1
             End If
-            If listObj.ClassId = 14 Or listObj.ClassId = 5 Then 'Date
+            If listObj.ClassId = CUClass.DateField Or listObj.ClassId = CUClass.Field Then 'Date
                 ItemDateDropDown.Items.Insert(cpDate, new ListItem(listObj.Caption, listObj.ObjName))
                 If CUObj.Properties("ItemDate").Value = listObj.ObjName Then
                     ItemDateDropDown.SelectedIndex = cpDate

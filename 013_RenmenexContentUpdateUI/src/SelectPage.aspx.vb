@@ -242,7 +242,7 @@ Partial Public Class SelectPage
                 NewPage.Events("create").Workflow.Start()
             End If
 
-            If NewPage.ClassId = 3 Then
+            If NewPage.ClassId = CUClass.Page Then
                 ' Categories are copied only when the parent's Categories property is "1".
                 ' Existing categories on the new page are kept.
                 If CUObj.Properties("Categories").Value.Trim() = "1" Then
@@ -269,7 +269,7 @@ Partial Public Class SelectPage
                 End If
             End If
             ' update content property selection for datasource
-            If CUObj.ClassId = 95 Then
+            If CUObj.ClassId = CUClass.ContentPageList Then
                 ' The selection group index is the value of the first parameter starting at
                 ' "page_id" in backUrl. "list.aspx?a=1&page_id=42&b=2" gives 42. A missing or
                 ' non-numeric value leaves 0.
@@ -291,7 +291,7 @@ Partial Public Class SelectPage
                 ObjAdmin.SetDefaultContentProperty(objTempTemplate.Id, CUObj.Id, 0, NewPage.Id, 0, Identity.ContactId, CUObj.ContentPropertyId)
             End If
 
-            If CUObj.ClassId = 95 OrElse NewPage.ContentPropertyId > 0 Then
+            If CUObj.ClassId = CUClass.ContentPageList OrElse NewPage.ContentPropertyId > 0 Then
                 Dim contentProperties = NewPage.ContentProperties
                 If contentProperties IsNot Nothing AndAlso contentProperties.Id > 0 Then
                     Dim changeDefaultCM As New SetDefaultValuesToObjContentCommand
@@ -335,11 +335,11 @@ Partial Public Class SelectPage
 
             ' Class 4 items also pass categories to the class 4 children of their class 7
             ' children.
-            If pcObj.ClassId = 4 Then
-                Dim pagereference As IList(Of Integer) = GetContainerIDs(pcObj.Id, 7)
+            If pcObj.ClassId = CUClass.Container Then
+                Dim pagereference As IList(Of Integer) = GetContainerIDs(pcObj.Id, CUClass.ObjectSet)
                 If pagereference IsNot Nothing AndAlso pagereference.Count > 0 Then
                     For Each pageRefID As Integer In pagereference
-                        Dim recipes As IList(Of Integer) = GetContainerIDs(pageRefID, 4)
+                        Dim recipes As IList(Of Integer) = GetContainerIDs(pageRefID, CUClass.Container)
                         If recipes IsNot Nothing AndAlso recipes.Count > 0 Then
                             For Each recipeID As Integer In recipes
                                 Dim cookBookPage As New Obj(recipeID)

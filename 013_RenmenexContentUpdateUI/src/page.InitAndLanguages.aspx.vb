@@ -19,7 +19,7 @@ Partial Public Class PageEditor
 
     Private Function GetFirstEnableContainer(ByVal currentActiveContainer As Container, ByVal parrentContainer As Container) As Container
 
-        If ((currentActiveContainer.ClassId <> 4) Or (currentActiveContainer.Properties("ContainerType").Value.Equals("1"))) And currentActiveContainer.ClassId <> 54 And currentActiveContainer.Containers.Count > 0 Then
+        If ((currentActiveContainer.ClassId <> CUClass.Container) Or (currentActiveContainer.Properties("ContainerType").Value.Equals("1"))) And currentActiveContainer.ClassId <> CUClass.Form And currentActiveContainer.Containers.Count > 0 Then
             Dim childContainer As Container = GetFirstEnableContainer(currentActiveContainer.Containers(1), currentActiveContainer)
             Dim enabled As String = childContainer.Properties("EnablePartProperty").Value
 
@@ -168,7 +168,7 @@ Partial Public Class PageEditor
 
         MaskContainer1.LoadData(False)
 
-        If CUPage.ClassId = 23 Then
+        If CUPage.ClassId = CUClass.Mail Then
             NewsletterObj = New Newsletter
             NewsletterObj.ParentID = intParentID
             MaskContainer1.Newsletter = NewsletterObj
@@ -209,7 +209,7 @@ Partial Public Class PageEditor
             End If
             CheckIndividualContent(currentDetatilPage)
         Else
-            If CUPage.ClassId = 3 Then
+            If CUPage.ClassId = CUClass.Page Then
                 If CUPage.Properties("Categories").Value <> "" Then
                     btnCategories.Visible = True
                     btnCategories.Attributes.Add("onclick", "CategoryWindow(" + CUPage.Id.ToString + "," + intLanguageID.ToString() + ")")
@@ -219,7 +219,7 @@ Partial Public Class PageEditor
             btnIndividualContent.Visible = False
         End If
 
-        If CUPage.ClassId = 23 Then
+        If CUPage.ClassId = CUClass.Mail Then
             btnPlainText.Visible = True
             If isEntryPage Then
                 Dim currentEntryId = Me.GetCurrentEntryID()
@@ -250,7 +250,7 @@ Partial Public Class PageEditor
             MailSubject.Visible = False
         End If
 
-        If CUPage.ClassId = 43 Then
+        If CUPage.ClassId = CUClass.Survey Then
             btnSurveyStatistic.Attributes.Add("onclick", "surveyStat('newsletter/STSROverview.aspx?obj_id=" + CUPage.Id.ToString() + "')")
             btnSurveyOptions.Visible = True
             btnSurveyOptions.Attributes.Add("onclick", String.Format("surveyOptions({0})", CUPage.Id))
@@ -265,8 +265,8 @@ Partial Public Class PageEditor
 
         ' To get the detail page id of list page
         Dim detailEntryIDs As Integer = getDetailEntry(strPath)
-        If CUPage.ClassId = 91 Then
-            Dim blogPages As Objects = CUPage.GetDirectChildObjects(3)
+        If CUPage.ClassId = CUClass.BlogPage Then
+            Dim blogPages As Objects = CUPage.GetDirectChildObjects(CUClass.Page)
 
             If blogPages.Count > 0 Then
                 Dim blogpage As Page = New Page(blogPages.Item(1).Id)
@@ -276,7 +276,7 @@ Partial Public Class PageEditor
 
             Dim pageId As Integer = CUPage.Id
             BlogJavaScript = BlogUtil.GenerateClientScript(pageId, CUPage.LanguageCode)
-        ElseIf (CUPage.ClassId = 23) Then
+        ElseIf (CUPage.ClassId = CUClass.Mail) Then
 
             Dim pageId As String = Request.QueryString("page_id")
 
@@ -505,7 +505,7 @@ Partial Public Class PageEditor
             cbHTML.Checked = True
         End If
 
-        If iLanguage.PublishAsChild = False AndAlso (targetedPageClass = 3 Or targetedPageClass = 91) Then
+        If iLanguage.PublishAsChild = False AndAlso (targetedPageClass = CUClass.Page Or targetedPageClass = CUClass.BlogPage) Then
             cbHTML.Checked = False
             cbHTML.Enabled = False
         End If
