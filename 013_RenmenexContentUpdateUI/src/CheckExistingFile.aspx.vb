@@ -59,13 +59,13 @@ Partial Class CheckExistingFile
 
         ' fn is used for the disk and disabled checks. filename stays as sent and is used for
         ' database lookups.
-        Dim fn As String = UtilCommon.GetValidFilename(filename, IIf(File.ClassId = 6, "img", "file"), True)
+        Dim fn As String = UtilCommon.GetValidFilename(filename, IIf(File.ClassId = CUClass.Image, "img", "file"), True)
         referFile = templatepath & filename
 
         Dim isDisabled As String = CheckDisabled(File.ClassId, fn, templatepath)
         ' Class 9 files kept in the database are looked up only by path and raw name. The disk is
         ' not checked for them.
-        If File.ClassId = 9 AndAlso File.FileStore = FileStoreStatus.Database Then
+        If File.ClassId = CUClass.File AndAlso File.FileStore = FileStoreStatus.Database Then
             Dim dbFile As New DBFile
             dbFile.Path = templatepath
             dbFile.Filename = filename
@@ -78,7 +78,7 @@ Partial Class CheckExistingFile
             End If
         ElseIf (System.IO.File.Exists(filepath & fn) Or CheckExistedReferFile(templatepath, filename, File.ClassId, File.FileStore)) Then 'If reference file is not defined in file property
             txtTrueFalse.Text = sep & "true" & sep
-            If File.ClassId = 6 Then
+            If File.ClassId = CUClass.Image Then
                 img = New Image
                 img.Load(FileID)
                 img.Width = 90
@@ -126,7 +126,7 @@ Partial Class CheckExistingFile
             Dim objCmd As SqlCommand
 
             ' Files need @FileStore. The images procedure takes only folder and name.
-            If type = 9 Then
+            If type = CUClass.File Then
                 objCmd = New SqlCommand("udsp_CU_Check_Cub_Files_Disabled", objconnection)
                 Dim param As New SqlParameter
                 param.ParameterName = "@FileStore"
@@ -175,13 +175,13 @@ Partial Class CheckExistingFile
     ''' </summary>
     Private Function CheckExistedReferFile(ByVal templatepath As String, ByVal referFilename As String, ByVal classId As Integer, ByVal fileStore As FileStoreStatus) As Boolean
         Dim result As Boolean = False
-        If classId = 6 Then
+        If classId = CUClass.Image Then
             Dim cubimage As New CubImage
             cubimage.LoadByReferFilePath(templatepath, referFilename)
             If cubimage.ImageID > 0 AndAlso cubimage.Hide = False Then
                 result = True
             End If
-        ElseIf classId = 9 Then
+        ElseIf classId = CUClass.File Then
             Dim cubFile As New CubFile
             cubFile.LoadByReferFilePath(templatepath, referFilename, fileStore)
             If cubFile.FileID > 0 AndAlso cubFile.Hide = False Then

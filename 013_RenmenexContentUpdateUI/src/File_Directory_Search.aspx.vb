@@ -241,7 +241,7 @@ Public Class FileDirectorySearch
                 Else
                     Dim fileId As Integer = -1
                     Integer.TryParse(CType(e.Row.FindControl("ID"), Label).Text, fileId)
-                    directoryPageId = Utility.ParentClassObjectId(3, fileId)
+                    directoryPageId = Utility.ParentClassObjectId(CUClass.Page, fileId)
                 End If
 
                 lblDirPath.Text = FullParentsCaption(directoryPageId)
@@ -498,7 +498,7 @@ Public Class FileDirectorySearch
             successObjectAmmount += 1
             If ExcutedFile.Contains(Id) Then Continue For
             ExcutedFile.Add(Id)
-            Dim pageObj As New Obj(Utility.ParentClassObjectId(3, Id))
+            Dim pageObj As New Obj(Utility.ParentClassObjectId(CUClass.Page, Id))
             If fileAction = ActionType.ADD Or fileAction = ActionType.ADD_FILE Then
                 If UploadedFile Is Nothing Then Me.errorScript.AppendFormat("</br> {0} ", CULabelling.getString("LblRequireSelectFile2Upload")) : ExcutedFile.Remove(Id) : isValidateInputFailed = True : Return
                 If Id.Equals(idArray.GetValue(1).ToString) Then
@@ -617,7 +617,7 @@ Public Class FileDirectorySearch
 
             Dim pageRoot As New Obj
             pageRoot.Load(rootObjId)
-            For Each child As Obj In pageRoot.GetDirectChildObjects(3)
+            For Each child As Obj In pageRoot.GetDirectChildObjects(CUClass.Page)
                 If realName.Trim.ToLower.Equals(child.Caption.Trim.ToLower) And Not child.Id.Equals(pageObj.Id) Then
                     otherPage = child
                     Exit For
@@ -710,7 +710,7 @@ Public Class FileDirectorySearch
             parentPageObj.Load(pageObj.ParentId)
 
             If Me.IsOptionChecked Then
-                For Each subChild As Obj In pageObj.GetDirectChildObjects(3)
+                For Each subChild As Obj In pageObj.GetDirectChildObjects(CUClass.Page)
                     Dim pageToDeleted As New Page
                     pageToDeleted.Load(subChild.Id)
                     pageToDeleted.Properties.Item("pagedeletetype").Value = "0"
@@ -850,7 +850,7 @@ Public Class FileDirectorySearch
         For Each Id As String In IdArray
             If Id.Trim().Length = 0 Then Continue For
             If fileAction = True Then
-                currentObj.Load(Utility.ParentClassObjectId(3, Id))
+                currentObj.Load(Utility.ParentClassObjectId(CUClass.Page, Id))
                 If Not UtilDirectory.getExistingFile(txtNewName.Text.Trim & lblExtension.Text, currentObj) Is Nothing Then
                     Me.errorScript.AppendFormat("</br> {0} </br>", CULabelling.getString("LblResultModification_NameExisting"))
                     isValidateInputFailed = True
@@ -859,7 +859,7 @@ Public Class FileDirectorySearch
             Else
                 currentObj.Load(Id)
                 parentObj.Load(currentObj.ParentId)
-                For Each child As Obj In parentObj.GetDirectChildObjects(3)
+                For Each child As Obj In parentObj.GetDirectChildObjects(CUClass.Page)
                     If child.Caption.Trim.ToLower.Equals(txtNewName.Text.Trim.ToLower) Then
                         Me.errorScript.AppendFormat("</br> {0} </br>", CULabelling.getString("LblResultModification_NameExisting"))
                         isValidateInputFailed = True
@@ -886,7 +886,7 @@ Public Class FileDirectorySearch
         For Each Id As String In IdArray
             If Id.Trim().Length = 0 Then Continue For
             If fileAction = True Then
-                parentId = Utility.ParentClassObjectId(3, Id)
+                parentId = Utility.ParentClassObjectId(CUClass.Page, Id)
             Else
                 currentObj = New Obj(Id)
                 parentId = currentObj.ParentId

@@ -76,7 +76,7 @@ Partial Public Class JavaMultiUpload
                 Integer.TryParse(Request.Params("pageId").ToString, pageId)
                 Dim objPage As Obj = New Obj
                 objPage.Load(pageId)
-                If objPage.ClassId = 3 Then
+                If objPage.ClassId = CUClass.Page Then
                     webFolder = objPage.Web.TemplatePath
                     webFolder = webFolder.Substring(webFolder.IndexOf("/web/") + 5)
                 End If

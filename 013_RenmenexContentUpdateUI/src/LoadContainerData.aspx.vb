@@ -793,13 +793,13 @@ Public Class LoadContainerData
 
                                 Dim fldValue As String = IIf(selectedRow.Cells(kvp.Key).Text.Trim.Equals("&nbsp;"), "", selectedRow.Cells(kvp.Key).Text)
 
-                                If fld.ClassId = 5 AndAlso Array.IndexOf("1,4,5,6".Split(","c), fld.Properties("wysiwyg").Value) >= 0 Then
+                                If fld.ClassId = CUClass.Field AndAlso Array.IndexOf("1,4,5,6".Split(","c), fld.Properties("wysiwyg").Value) >= 0 Then
                                     fldValue = DecodeText(fldValue)
                                 End If
 
                                 ' For ClassId 9 fields, the cell text is written to "filename"
                                 ' as well as to "Value".
-                                If fld.ClassId = 9 Then fld.Properties("filename").Value = fldValue
+                                If fld.ClassId = CUClass.File Then fld.Properties("filename").Value = fldValue
 
                                 ' Am Anfang der Textfelder kommt manchmal HTML code <img ..><p> --> löschen!
                                 fld.Properties("Value").Value = Utility.RemoveHtmlInsTag(fldValue)

@@ -697,11 +697,11 @@ Public Class LoadContentListData
                                 currentValue = Utility.EditorReplaceUmlaut(System.Web.HttpUtility.HtmlDecode(currentValue))
 
                                 'HTML only when class ID
-                                If entryField.ClassId = 5 AndAlso Array.IndexOf("1,4,5,6".Split(","c), entryField.Properties("wysiwyg").Value) >= 0 Then
+                                If entryField.ClassId = CUClass.Field AndAlso Array.IndexOf("1,4,5,6".Split(","c), entryField.Properties("wysiwyg").Value) >= 0 Then
                                     currentValue = DecodeText(currentValue)
                                 End If
 
-                                If entryField.ClassId = 9 Then
+                                If entryField.ClassId = CUClass.File Then
                                     entryField.Properties("filename").Value = currentValue
                                 End If
                                 entryField.Properties("Value").Value = Utility.RemoveHtmlInsTag(currentValue)

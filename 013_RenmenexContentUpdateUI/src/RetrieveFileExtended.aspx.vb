@@ -150,7 +150,7 @@ Partial Public Class RetrieveFileExtended
 
             For Each tmpObj In pageLib.Objects
                 If tmpObj.LanguageCheck(Request.QueryString("Lang")) Then
-                    If tmpObj.ClassId = 3 Then
+                    If tmpObj.ClassId = CUClass.Page Then
                         ddlDefaultPage.Items.Insert(i, New ListItem(tmpObj.Caption, tmpObj.Id))
                         i = i + 1
                     End If
@@ -175,7 +175,7 @@ Partial Public Class RetrieveFileExtended
 
             For Each tmpObj In containerLib.Objects
                 If tmpObj.LanguageCheck(Request.QueryString("Lang")) Then
-                    If tmpObj.ClassId = 4 Then
+                    If tmpObj.ClassId = CUClass.Container Then
                         Me.ddlDefaultPart.Items.Insert(i, New ListItem(tmpObj.Caption, tmpObj.Id))
                         i = i + 1
                     End If
