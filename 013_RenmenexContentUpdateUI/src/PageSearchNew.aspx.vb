@@ -377,7 +377,7 @@ Partial Public Class PageSearch
             If rdo1.Checked Then
                 ' sub directory
 
-                For Each child As Obj In newPage.GetDirectChildObjects(3)
+                For Each child As Obj In newPage.GetDirectChildObjects(CUClass.Page)
                     If (child.ObjName.Equals(newName)) Then
                         UpdateAddPannel()
                         Return
@@ -387,7 +387,7 @@ Partial Public Class PageSearch
                 newDirectory = UtilDirectory.CreateDirectoryPage(id, newName, pageDefault)
             ElseIf rdo2.Checked Then
                 'Same level
-                For Each child As Obj In newPage.Parent.GetDirectChildObjects(3)
+                For Each child As Obj In newPage.Parent.GetDirectChildObjects(CUClass.Page)
                     If (child.ObjName.Equals(newName)) Then
                         UpdateAddPannel()
                         Return
@@ -400,7 +400,7 @@ Partial Public Class PageSearch
                 ' get default
                 UtilDirectory.GetDefaultPageAndPart(newPage, pageDefault, partDefault)
                 Dim isFound As Boolean = False
-                For Each child As Obj In newPage.Parent.GetDirectChildObjects(3)
+                For Each child As Obj In newPage.Parent.GetDirectChildObjects(CUClass.Page)
                     If (child.ObjName.Equals(newName)) Then
                         newDirectory = child
                         Exit For
