@@ -208,7 +208,7 @@ namespace Renmenex.ContentProperty.Web.Lib
                     // exists, and removed only afterwards.
                     deleteResourceDto = UtilCommon.GetDeleteResourceFiles(dbObj);
 
-                    if (dbObj.ClassId == 3)
+                    if (dbObj.ClassId == (int)CuClass.Page)
                     {
                         _IsDeletePage = true;
                     }
@@ -231,7 +231,7 @@ namespace Renmenex.ContentProperty.Web.Lib
 
                     // Documents that are deleted are also hidden from published document lists;
                     // all updates run in one batch at the end.
-                    if (dbObj.ClassId == 9)
+                    if (dbObj.ClassId == (int)CuClass.File)
                     {
                         sqlDocPubList.AppendFormat(sqlTemplateDocPubList, dbObj.Id);
                     }
@@ -322,7 +322,7 @@ namespace Renmenex.ContentProperty.Web.Lib
 
                     // A changed document property may change the file, so conversion is requested
                     // again; TriggerPDFConvert skips ids it already handled.
-                    if (obj.ClassId == 9)
+                    if (obj.ClassId == (int)CuClass.File)
                     {
                         TriggerPDFConvert(obj.Id);
                     }
@@ -348,11 +348,11 @@ namespace Renmenex.ContentProperty.Web.Lib
 
             // A new object can have several parent relations. For page -1 the relation of type 3
             // is used, and for page -2 the relation to page -1, so the main parent is chosen.
-            if (obj.obj_id == -1 && obj.obj_class_id == 3)
+            if (obj.obj_id == -1 && obj.obj_class_id == (int)CuClass.Page)
             {
                 parentRelObj = parentRelations.FirstOrDefault(r => r.type == 3);
             }
-            else if (obj.obj_id == -2 && obj.obj_class_id == 3)
+            else if (obj.obj_id == -2 && obj.obj_class_id == (int)CuClass.Page)
             {
                 parentRelObj = parentRelations.FirstOrDefault(r => r.parent_obj_id == -1);
             }
@@ -387,7 +387,7 @@ namespace Renmenex.ContentProperty.Web.Lib
                 int createdObjId = ObjAdmin.CreateCUObject(obj.obj_class_id, obj.objname, parentId);
                 // Only a new top page below an existing parent copies template data and records
                 // the ids later used by SaveMapping.
-                if (obj.obj_id == -1 && obj.obj_class_id == 3 && parentRelObj.parent_obj_id > 0)
+                if (obj.obj_id == -1 && obj.obj_class_id == (int)CuClass.Page && parentRelObj.parent_obj_id > 0)
                 {
                     if (!string.IsNullOrEmpty(elm.Attribute("old_id").Value))
                     {
@@ -433,7 +433,7 @@ namespace Renmenex.ContentProperty.Web.Lib
                         }
                     }
                 }
-                else if (obj.obj_class_id == 6 || obj.obj_class_id == 9)
+                else if (obj.obj_class_id == (int)CuClass.Image || obj.obj_class_id == (int)CuClass.File)
                 {
                     // Files and images (classes 6 and 9) have their relation status set to 1 under
                     // the parent.
@@ -445,7 +445,7 @@ namespace Renmenex.ContentProperty.Web.Lib
                 {
                     _objIdMapping.Add(obj.obj_id, createdObjId);
 
-                    if (obj.obj_class_id == 3 || obj.obj_class_id == 9)
+                    if (obj.obj_class_id == (int)CuClass.Page || obj.obj_class_id == (int)CuClass.File)
                     {
                         _objIdMappingPageFile.Add(obj.obj_id, createdObjId);
                     }
@@ -453,7 +453,7 @@ namespace Renmenex.ContentProperty.Web.Lib
                 // Properties are looked up by the negative id from the file, since that is how
                 // their rows refer to the object.
                 SetProperties(createdObjId, obj.obj_id);
-                if (!PageListPublish.Contains(createdObjId) && obj.obj_class_id == 3)
+                if (!PageListPublish.Contains(createdObjId) && obj.obj_class_id == (int)CuClass.Page)
                 {
                     PageListPublish.Add(createdObjId);
                 }
@@ -505,7 +505,7 @@ namespace Renmenex.ContentProperty.Web.Lib
                     SetPropertyValue(newObj, prop);
                 }
 
-                if (newObj.ClassId == 9)
+                if (newObj.ClassId == (int)CuClass.File)
                 {
                     TriggerPDFConvert(objId);
                     // The file type is the extension without its dot, for example "report.PDF"
@@ -596,13 +596,13 @@ namespace Renmenex.ContentProperty.Web.Lib
                 try
                 {
                     var dbPage = new Renmenex.ContentUpdate.Page(pageId);
-                    if (dbPage.ClassId == 3)
+                    if (dbPage.ClassId == (int)CuClass.Page)
                     {
                         foreach (Renmenex.ContentUpdate.Relation relation in dbPage.ChildRelations)
                         {
                             // Marks the first child page named generateOnlyContent as good before
                             // publishing.
-                            if (relation.ChildObj.ClassId == 3 && relation.ChildObj.ObjName.Equals("generateOnlyContent", StringComparison.CurrentCultureIgnoreCase))
+                            if (relation.ChildObj.ClassId == (int)CuClass.Page && relation.ChildObj.ObjName.Equals("generateOnlyContent", StringComparison.CurrentCultureIgnoreCase))
                             {
                                 relation.Status = RelationStatus.Good;
                                 break;
@@ -660,7 +660,7 @@ namespace Renmenex.ContentProperty.Web.Lib
         private void CopyAdditionalPageData(int newObjId, string templateId, Obj_Relation parentRelObj)
         {
             var parentObj = new Renmenex.ContentUpdate.Obj(parentRelObj.parent_obj_id);
-            if (parentObj.ClassId == 3)
+            if (parentObj.ClassId == (int)CuClass.Page)
             {
                 _ParentObjIsPage = true;
                 int tplId;
@@ -679,7 +679,7 @@ namespace Renmenex.ContentProperty.Web.Lib
                     newObj.Properties["ContentPropertyFromParent"].Value = tplObj.Properties["ContentPropertyFromParent"].Value;
                 }
             }
-            if (parentObj.ClassId == 95)
+            if (parentObj.ClassId == (int)CuClass.PageContentList)
             {
                 int tplId;
                 if (int.TryParse(templateId, out tplId))
