@@ -340,7 +340,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
 
                     SetModifiedRelationStatus(command.ObjId ?? 0);
 
-                    if (command.ClassId == 3 && command.ObjId.HasValue)
+                    if (command.ClassId == (int)CUClass.Page && command.ObjId.HasValue)
                     {
                         var deField = command.Fields.FirstOrDefault(f => f.FieldKey == FieldKey.CoFi_ContentName);
                         if (deField != null) Renmenex.ContentUpdate.ContentPropertiesUtility.SaveCuContentTitle(command.ClientId, command.ObjId.Value, command.LanguageId, deField.StringValue);
@@ -370,7 +370,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
             {
                 var documentObjId = command.ObjId.HasValue ? command.ObjId.Value : 0;
 
-                if (documentObjId > 0 && command.ClassId == 9)
+                if (documentObjId > 0 && command.ClassId == (int)CUClass.File)
                 {
                     publishListDocument = new PublishListDocumentDto
                     {
@@ -407,7 +407,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
         #region "CopyProperties..."
 
         public JsonResult CopyFrontendProperties(int sourceId, int destinationId, int parentId,
-            int destinationClassId=3, int clientId = 0, int contactId=0, string title=null)
+            int destinationClassId=(int)CUClass.Page, int clientId = 0, int contactId=0, string title=null)
         {
             var result = new ResultDto {IsSuccess = true};
             contactId = SecurityHelper.GetContactId(clientId);
@@ -417,7 +417,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
                 var destinationPath = Server.MapPath(string.Format("~/xml/{0}{1}.xml", sourceId, destinationId));
                 //Copy draft property file from original to target just in order it loadable
                 if (System.IO.File.Exists(sourcePath) && !System.IO.File.Exists(destinationPath)) System.IO.File.Copy(sourcePath,destinationPath);
-                if (destinationClassId == 9)
+                if (destinationClassId == (int)CUClass.File)
                 {
                     var fullProperty = _xmlService.LoadProperty(destinationId, false, sourceId);
 
@@ -519,7 +519,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
             if (!SettingHelper.IsIntranetEnvironmentRunning(0))
             {
                 var page = new Page(pageId);
-                if (page.ClassId == 3)
+                if (page.ClassId == (int)CUClass.Page)
                 {
                     foreach (Relation pr in page.ParentRelations)
                     {
@@ -528,7 +528,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
 
                     foreach (Relation cr in page.ChildRelations)
                     {
-                        if (cr.ChildObj.ClassId == 3 && cr.ChildObj.ObjName.Equals("generateOnlyContent", StringComparison.CurrentCultureIgnoreCase))
+                        if (cr.ChildObj.ClassId == (int)CUClass.Page && cr.ChildObj.ObjName.Equals("generateOnlyContent", StringComparison.CurrentCultureIgnoreCase))
                         {
                             cr.Status = RelationStatus.WaitingForFirstPublish;
                             break;

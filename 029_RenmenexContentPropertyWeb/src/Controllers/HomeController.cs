@@ -76,7 +76,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
             if (objParentId.HasValue && objParentId.Value != 0)
                parentPageId = objParentId;
 
-            if (classId == 9 && uniqueId.HasValue && uniqueId.Value != 0)
+            if (classId == (int)CUClass.File && uniqueId.HasValue && uniqueId.Value != 0)
                parentPageId = uniqueId;
          }
 
@@ -88,7 +88,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
 
          //讀取負責人名單
          var isLoadContacts = false;
-         if (model.ObjClassId == 3)
+         if (model.ObjClassId == (int)CUClass.Page)
          {
             isLoadContacts = _contentPropertyService.AllowLoadPanelContacts(objId);
          }
@@ -119,7 +119,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
          if (id > 0)
          {
             var obj = new Obj(id.Value);
-            if (obj.ClassId == 3)
+            if (obj.ClassId == (int)CUClass.Page)
             {
                var list = _data.LoadRelatedPages(id.Value);
 
@@ -154,7 +154,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
             if (propObjParentId == 0)
                propObjParentId = command.ParentPageId;
 
-            if (command.ClassId == 9 && command.ObjId < 0 && command.ParentPageId < 0)
+            if (command.ClassId == (int)CUClass.File && command.ObjId < 0 && command.ParentPageId < 0)
             {
                propObjParentId = command.ParentPageId;
             }

@@ -35,7 +35,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
             if (!langId.HasValue)
                 langId = 0;
             var psList = _data.LoadContentPageListWithAllProperties(Id.Value, ContentUpdate.Utility.GetClientIdFromCuSetting(),
-                3, Identity.ContactId, langId.Value);
+                (int)CUClass.Page, Identity.ContactId, langId.Value);
 
             var model = new PageContentListItem()
             {
@@ -52,7 +52,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
             if (Id > 0)
             {
 
-                var children = currentObj.GetActiveDirectChildObjectsNotInAnyContentList(3);
+                var children = currentObj.GetActiveDirectChildObjectsNotInAnyContentList((int)CUClass.Page);
                 foreach (Obj item in children)
                 {
                     if (!psList.Exists(o => o.ObjId == item.Id))

@@ -69,7 +69,7 @@ namespace Renmenex.ContentProperty.Web.Controllers
                     }
                     var newPublishList = ContentController.MakePublishListDocument(property);
                     _contentPropertyService.SavePublishDocument(newPublishList);
-                    if (property.ClassId == 3 && property.ObjId.HasValue)
+                    if (property.ClassId == (int)CUClass.Page && property.ObjId.HasValue)
                     {
                         var titleField = property.Fields.FirstOrDefault(f => f.FieldKey == FieldKey.CoFi_ContentName);
                         if (titleField != null)
