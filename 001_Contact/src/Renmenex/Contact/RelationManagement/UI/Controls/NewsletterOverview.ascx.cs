@@ -301,7 +301,7 @@ namespace Renmenex.Contact.RelationManagement.UI.Controls
                 string BaseUrl = "";
                 // Only class 23 objects can supply their own PublicURL. Otherwise, or if that
                 // value is empty, the global public URL is used.
-                if (objNewsletter.ClassId == 23)
+                if (objNewsletter.ClassId == (int)CUClass.Mail)
                     BaseUrl = objNewsletter.Properties["PublicURL"].Value;
                 if (string.IsNullOrEmpty(BaseUrl))
                 {

@@ -968,7 +968,7 @@ namespace Renmenex.Contact.UI.Address.controls
 
             for (int i = 1; i <= clsObjectTree.Objects.Count; i++)
             {
-                if (clsObjectTree.Objects[i].ClassId == 31)
+                if (clsObjectTree.Objects[i].ClassId == (int)CUClass.Contact)
                 {
                     ObjContactForm = clsObjectTree.Objects[i];
                     break;
@@ -1635,7 +1635,7 @@ namespace Renmenex.Contact.UI.Address.controls
 
                     for (int i = 1; i <= clsObjectTree.Objects.Count; i++)
                     {
-                        if (clsObjectTree.Objects[i].ClassId == 31)
+                        if (clsObjectTree.Objects[i].ClassId == (int)CUClass.Contact)
                         {
                             ObjContactForm = clsObjectTree.Objects[i];
                             break;

@@ -530,7 +530,7 @@ namespace Renmenex.Contact.UI.Address.controls {
                     if (int.TryParse(this.ObjID, out actualObjId)) {
                         Renmenex.ContentUpdate.Obj actualObj = new Obj(actualObjId);
                         // Objects of class 3 or 4 show no date.
-                        if ((actualObj.ClassId == 3 || actualObj.ClassId == 4)) tmpDT = "";
+                        if ((actualObj.ClassId == (int)CUClass.Page || actualObj.ClassId == (int)CUClass.Container)) tmpDT = "";
                     }
                 
                 

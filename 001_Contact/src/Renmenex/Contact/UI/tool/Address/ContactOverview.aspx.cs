@@ -112,7 +112,7 @@ namespace Renmenex.Contact.UI.tool.Address
             this.lblHeaderDesciption.Visible = false;
             this.imgLogo.Visible = false;
 
-            if (formObj.ClassId == 4)
+            if (formObj.ClassId == (int)CUClass.Container)
             {
                 // Header
                 try

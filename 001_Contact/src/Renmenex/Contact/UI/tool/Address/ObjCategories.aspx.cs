@@ -91,7 +91,7 @@ namespace Renmenex.Contact.UI.tool.Address
 
             newsletter.Load(int.Parse(ObjID));
 
-            if (newsletter.ClassId == 23) // 23: NewsLetter
+            if (newsletter.ClassId == (int)TargetObject.Newsletter)
             {
                 #region 有個別化內容的電子報
                 // 有個別化內容的電子報
@@ -342,7 +342,7 @@ namespace Renmenex.Contact.UI.tool.Address
         /// </summary>
         private void loadNewsletterCategoryConditionLayout()
         {
-            if (newsletter.Parent.ClassId == 2)
+            if (newsletter.Parent.ClassId == (int)CUClass.Rubric)
             {
                 if (Utility.GetSettingValue("NLCategoryCondition") == "1")
                 {

@@ -114,7 +114,7 @@ namespace Renmenex.Contact.UI.tool.Address.infocontrols
                 {
                     TemplateField bfVisvl = new TemplateField();
                     bfVisvl.HeaderText = documenttypes[i].GridColumns[cols].Caption;
-                    if (documenttypes[i].GridColumns[cols].ClassId == 14)
+                    if (documenttypes[i].GridColumns[cols].ClassId == (int)CUClass.DateField)
                     {
                         bfVisvl.ItemStyle.CssClass = "GridDate";
                     }
@@ -184,14 +184,14 @@ namespace Renmenex.Contact.UI.tool.Address.infocontrols
 
                     Renmenex.ContentUpdate.Obj o = cont.Objects[int.Parse(gv.Columns[cl].SortExpression)];
 
-                    if (o.ClassId == 5)
+                    if (o.ClassId == (int)CUClass.Field)
                     {
                         Field f = new Field();
                         f.Load(o.Id);
 
                         lt.Text = HttpUtility.HtmlEncode(f.Value);
                     }
-                    if (o.ClassId == 14)
+                    if (o.ClassId == (int)CUClass.DateField)
                     {
                         DateField f = new DateField();
                         f.Load(o.Id);
@@ -209,7 +209,7 @@ namespace Renmenex.Contact.UI.tool.Address.infocontrols
                 if (file.FileName != "")
                 {
                     file.Preview = true;
-                    file.WebId = file.GetParentObjects(31)[1].Id;
+                    file.WebId = file.GetParentObjects((int)CUClass.Contact)[1].Id;
 
                     HyperLink hyp = new HyperLink();
                     hyp.ImageUrl = "../../img/filetype/" + file.Properties["Filetype"].Value.ToLower() + ".gif";
@@ -340,7 +340,7 @@ namespace Renmenex.Contact.UI.tool.Address.infocontrols
             foreach (Renmenex.ContentUpdate.Obj o in cont.Objects)
             {
 
-                if (o.ClassId == 5) // Field
+                if (o.ClassId == (int)CUClass.Field)
                 {
                     Field f = new Field();
                     f.Load(o.Id);
@@ -352,7 +352,7 @@ namespace Renmenex.Contact.UI.tool.Address.infocontrols
                         ScriptValidationLiteral.Text = ScriptValidationLiteral.Text + "textboxValidationArray[textboxValidationArray.length]='" + f.ObjName + "';\n\r";
                     }
                 }
-                if (o.ClassId == 14)
+                if (o.ClassId == (int)CUClass.DateField)
                 {
                     DateField f = new DateField();
                     f.Load(o.Id);
@@ -396,14 +396,14 @@ namespace Renmenex.Contact.UI.tool.Address.infocontrols
             // Saving fields...
             foreach (Renmenex.ContentUpdate.Obj o in cont.Objects)
             {
-                if (o.ClassId == 5) // Field
+                if (o.ClassId == (int)CUClass.Field)
                 {
                     Field f = new Field();
                     f.Load(o.Id);
 
                     f.Value = Request.Form[f.ObjName];
                 }
-                if (o.ClassId == 14)
+                if (o.ClassId == (int)CUClass.DateField)
                 {
                     DateField f = new DateField();
                     f.Load(o.Id);
