@@ -737,7 +737,7 @@ namespace Renmenex.ProductManagement.Core.DAL
                 pp.IsMail = true;
                 // URLs are built only for pages of class 3. Otherwise Url stays an empty
                 // dictionary.
-                if (pp.ClassId == 3)
+                if (pp.ClassId == (int)CUClass.Page)
                 {
                     foreach (Language ll in pp.Languages)
                     {
