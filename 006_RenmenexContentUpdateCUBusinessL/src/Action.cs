@@ -97,7 +97,7 @@ namespace Renmenex.ContentUpdate.CUBusinessLogic
 			Obj obj = new Obj();
 			obj.Load(objId);
 			// Check checkout state of file
-			if (obj.ClassId == 4)
+			if (obj.ClassId == (int)CUClass.Container)
 			{
 				File file = obj.Files[1];
 				if(DisallowedActionsBasedOnCheckOutState(file, userID).Contains((int)action))
@@ -105,7 +105,7 @@ namespace Renmenex.ContentUpdate.CUBusinessLogic
 					return false;
 				}
 			}
-			else if (obj.ClassId == 9) // need this check when there is a file that is not linked to any containers
+			else if (obj.ClassId == (int)CUClass.File) // need this check when there is a file that is not linked to any containers
 			{
 				File file = new File(); 
 				file.Load(obj.Id);
@@ -164,7 +164,7 @@ namespace Renmenex.ContentUpdate.CUBusinessLogic
 		{
 
 			// Check checkout state of file
-			if (file.ClassId == 9) // need this check when there is a file that is not linked to any containers
+			if (file.ClassId == (int)CUClass.File) // need this check when there is a file that is not linked to any containers
 			{
 				if (DisallowedActionsBasedOnCheckOutState(file, userID).Contains((int)action))
 				{
