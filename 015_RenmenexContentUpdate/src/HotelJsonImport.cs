@@ -388,7 +388,7 @@ namespace Renmenex.ContentUpdate
       this._culist = new ObjectSet();
       this._culist.Load(importSetting.Id);
 
-      if (_culist != null && _culist.ClassId == 7)
+      if (_culist != null && _culist.ClassId == (int)CUClass.ObjectSet)
       {
         //get master
         var containerSetting = this._culist.GetMaster();
