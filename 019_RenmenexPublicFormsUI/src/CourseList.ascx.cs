@@ -63,7 +63,7 @@ namespace Renmenex.PublicForms.UI
             CUObj = new Renmenex.ContentUpdate.Obj(Convert.ToInt32(this.Query.CourseID));
             foreach (Renmenex.ContentUpdate.Obj obj in CUObj.GetParentObjects()[1].Objects)
             {
-                if (Convert.ToInt32(obj.Relations[1].Status) == 3 && obj.ClassId == 25)  // Besuchter Kurs
+                if (Convert.ToInt32(obj.Relations[1].Status) == 3 && obj.ClassId == (int)CUClass.Course)  // Besuchter Kurs
                 {
                     ListElements = ListElements + @"<li><a href=""" + obj.Properties["PublicURL"].Value + @""" target=""_blank"" >" + obj.Caption + "</a></li>";   
                 }

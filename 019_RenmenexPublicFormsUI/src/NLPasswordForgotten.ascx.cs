@@ -180,7 +180,7 @@ namespace Renmenex.PublicForms.UI
                         // Save To DB (nl_forgot_password)
                         if (limitSend > 0) InsertForgotPassword(contactId);
                         clsCULabelling.LoadByName("nl_PasswordForgotten_B_" + FormLabel);
-                        var backFormField = clsCULabelling.GetDirectChildObjects(12).FindByObjName("BackToForm");
+                        var backFormField = clsCULabelling.GetDirectChildObjects((int)CUClass.Link).FindByObjName("BackToForm");
                         string backFormTitle;
                         var backLink = GetBackLink(backFormField, out backFormTitle);
                         string content = clsCULabelling.Fields["InformationEmailExistent"].Value;
@@ -189,7 +189,7 @@ namespace Renmenex.PublicForms.UI
                     else
                     {
                         clsCULabelling.LoadByName("nl_PasswordForgotten_B_" + FormLabel);
-                        var backFormField = clsCULabelling.GetDirectChildObjects(12).FindByObjName("BackToForm");
+                        var backFormField = clsCULabelling.GetDirectChildObjects((int)CUClass.Link).FindByObjName("BackToForm");
                         string backFormTitle;
                         var backLink = GetBackLink(backFormField, out backFormTitle);
                         string content = clsCULabelling.Fields["InformationPasswordForgotLimit"].Value;

@@ -49,7 +49,7 @@ namespace Renmenex.PublicForms.UI
 			Obj.LanguageCode = Convert.ToInt32(Contact.LanguageID);
 
 			// Nächste Lektion ermitteln
-			Renmenex.ContentUpdate.Objects objChild = Obj.GetParentObjects(25)[1].GetChildObjects(23);
+			Renmenex.ContentUpdate.Objects objChild = Obj.GetParentObjects((int)Renmenex.ContentUpdate.CUClass.Course)[1].GetChildObjects((int)Renmenex.ContentUpdate.CUClass.Mail);
 			for (int i = 1; i <= objChild.Count; i++)
 			{
 				if (objChild[i].Id == Obj.Id)
@@ -88,7 +88,7 @@ namespace Renmenex.PublicForms.UI
 			}
 
 			// Sofortversand für den Kurs setzen (nur Kontakte mit Status 3)
-			CourseID = Obj.GetParentObjects(25)[1].Id;
+			CourseID = Obj.GetParentObjects((int)Renmenex.ContentUpdate.CUClass.Course)[1].Id;
 
 		    sqlParams = new System.Collections.Generic.List<SqlParameter>();
             sqlParams.Add(new SqlParameter("@CourseID", CourseID));
