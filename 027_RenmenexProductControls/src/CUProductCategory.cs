@@ -103,7 +103,7 @@ namespace Renmenex.ProductControls
             var parentPagesLiteral = this.FindControl("BindParentPagesAsClass") as Literal;
             if (parentPagesLiteral != null)
             {
-                var parentPages = this.containerObj.GetParentObjects(3);
+                var parentPages = this.containerObj.GetParentObjects((int)CUClass.Page);
                 foreach (Obj row in parentPages)
                     this.ParentPagesAsClass += row.ObjName.Replace("-", "") + " ";
                 parentPagesLiteral.Text = (this.ParentPagesAsClass.ToLower()).TrimEnd(' ');
