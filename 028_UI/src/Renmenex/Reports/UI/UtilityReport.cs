@@ -221,7 +221,7 @@ namespace Renmenex.Reports.UI
                 {
                     Renmenex.ContentUpdate.Obj objNewsLetter = new Renmenex.ContentUpdate.Obj(intNewsletterId);
 
-                    if (objNewsLetter.ClassId == 23)
+                    if (objNewsLetter.ClassId == (int)CUClass.Mail)
                         baseURL = objNewsLetter.Properties["PublicURL"].Value;
                 }
 
