@@ -59,7 +59,7 @@ namespace Renmenex.Contact
 				int k =1;
 				for (int i = 1; i <= master.Objects.Count; i++)
 				{
-					if ((master.Objects[i].ClassId == 14 || master.Objects[i].ClassId == 5) && k<=VisibleColumns)
+					if ((master.Objects[i].ClassId == (int)ContentUpdate.CUClass.DateField || master.Objects[i].ClassId == (int)ContentUpdate.CUClass.Field) && k<=VisibleColumns)
 					{
 						GridColumns.Add(master.Objects[i]);
 						k++;

@@ -39,7 +39,7 @@ namespace Renmenex.Contact
 				int k = 1;
 				for (int i = 1; i <= master.Objects.Count; i++)
 				{
-					if ((master.Objects[i].ClassId == 14 || master.Objects[i].ClassId == 5) && k <= type.VisibleColumns)
+					if ((master.Objects[i].ClassId == (int)ContentUpdate.CUClass.DateField || master.Objects[i].ClassId == (int)ContentUpdate.CUClass.Field) && k <= type.VisibleColumns)
 					{
 						type.GridColumns.Add(master.Objects[i]);
 						k++;
