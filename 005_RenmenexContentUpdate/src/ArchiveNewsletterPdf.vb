@@ -350,8 +350,8 @@ Public Class ArchiveNewsletterPdf
     End Sub
 
     ''' <summary>
-    ''' Fallback that downloads the page's rendered template as UTF-8. On any failure it logs at
-    ''' debug level and returns an empty string.
+    ''' Fallback that downloads the page's rendered template as UTF-8. On any failure it logs the
+    ''' error and returns an empty string.
     ''' </summary>
     Private Function ReadNewsletterHtml() As String
         Dim html As String = String.Empty
@@ -361,12 +361,13 @@ Public Class ArchiveNewsletterPdf
             Dim p As New Renmenex.ContentUpdate.Page(_setting.ObjId)
             _url = p.GetTemplateUrl(False, False, False, True)
 
-            Dim wc As New WebClient()
-            wc.Encoding = System.Text.Encoding.UTF8
-            html = wc.DownloadString(_url)
+            Using wc As New WebClient()
+                wc.Encoding = System.Text.Encoding.UTF8
+                html = wc.DownloadString(_url)
+            End Using
         Catch ex As Exception
             WriteMessageDebug(String.Format("Can not call URL {0}", _url))
-            WriteMessageDebug(String.Format("Can not call URL {0}, error {1}", _url, ex.Message))
+            WriteMessage(String.Format("Can not call URL {0}, error {1}", _url, ex.Message))
         End Try
 
         Return html
