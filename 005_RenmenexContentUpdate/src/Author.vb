@@ -62,6 +62,7 @@ Public Class Author
         allowInitAuthor = CheckAllowInitSelectedAuthor(containerId, CUClass.BlogPage)
         Dim rd As SqlDataReader = SqlHelper.ExecuteReader(Utility.ConnString, _
                                                                     CommandType.Text, "udsp_BLOG_GetAuthors")
+        Try
         ' The current contact's author is preselected only when the check allows it and no value
         ' is stored yet. A contact with no visible author gets no option marked.
         If allowInitAuthor And String.IsNullOrEmpty(value) Then
@@ -82,8 +83,10 @@ Public Class Author
             sb.AppendLine(String.Format("<option value=""{0}"" {2}>{1}</option>", HttpUtility.HtmlEncode(authorId), HttpUtility.HtmlEncode(n2), selected))
         End While
         sb.AppendLine(String.Format("</select>"))
-        rd.Close()
         Return sb.ToString
+        Finally
+            rd.Close()
+        End Try
     End Function
 
     'check if page state is approved or online to get a default value for selected authors
