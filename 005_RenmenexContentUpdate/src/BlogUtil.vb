@@ -471,7 +471,7 @@ Public NotInheritable Class BlogUtil
                 SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.StoredProcedure, "udsp_BLOG_UpdateBlogPublishStatus", sqlParams)
 
             Catch ex As Exception
-
+                DevLog.Write("BlogUtil.UpdateBlogStatusAfterPublish", "BlogUtil.vb", String.Format("blogPageId={0}", blogPage.Id), ex.ToString())
             End Try
         End If
     End Sub
@@ -821,7 +821,7 @@ Public NotInheritable Class BlogUtil
 
         ' Dots are removed from the title so that GetExtension below finds only the extension from
         ' the template, not one inside the title.
-        blogTitle = blogTitle.Replace(".", "")
+        blogTitle = If(blogTitle, String.Empty).Replace(".", "")
 
         ' renaming is allowed only if the filename does not contain a reference
         ' to using the content object "[BlogTitle]"
@@ -887,7 +887,7 @@ Public NotInheritable Class BlogUtil
         Dim reg As New Regex("\[BlogTitleComplete\]", RegexOptions.IgnoreCase)
         ' Unlike MakeFileName, the title goes in unchanged, with no character clean-up. Only
         ' [BlogTitleComplete] is replaced, and [BlogTitle] is left alone.
-        fileName = reg.Replace(fileName, blogTitle)
+        fileName = reg.Replace(fileName, If(blogTitle, String.Empty))
 
         Return fileName
 
@@ -1079,7 +1079,7 @@ Public NotInheritable Class BlogUtil
         builder.AppendLine("} }); ")
 
         ' The returned text is what beforeunload hands the browser as its leave-page prompt.
-        builder.AppendLine("return '" & blogUnsaveMsg & "';  });")
+        builder.AppendLine("return '" & If(blogUnsaveMsg, String.Empty).Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n") & "';  });")
 
         builder.AppendLine()
         builder.AppendLine("});")
