@@ -61,7 +61,7 @@ Public Class CUCollectionOLD
 
         For Each de As DictionaryEntry In dictionary
             If Not Me.ContainsKey(de.Key) Then
-                MyBase.BaseAdd(de.Key, de.Value)
+                MyBase.BaseAdd(CStr(de.Key).ToLower(), de.Value)
             Else
                 Utility.LogDev("CUCollection", "new", "CUCollection.vb", "key:" & de.Key, "An entry with the same key already exists.")
             End If
@@ -150,7 +150,7 @@ Public Class CUCollectionOLD
         If array Is Nothing Then Exit Sub
 
         For i As Integer = index To array.Count - 1
-            Me.Add(array(i), array.Keys(i))
+            Me.Add(array(i + 1), array.Keys(i))
         Next i
     End Sub
 
@@ -167,6 +167,7 @@ Public Class CUCollection
     Implements IEnumerable
 
     Dim mcol As New Collection()
+    Private ReadOnly mSyncRoot As New Object()
 
     Public Sub CopyTo(array As System.Array, index As Integer) Implements System.Collections.ICollection.CopyTo
         Dim position As Integer = index
@@ -187,7 +188,7 @@ Public Class CUCollection
     End Property
     Public ReadOnly Property SyncRoot As Object Implements System.Collections.ICollection.SyncRoot
         Get
-            Return New Object()
+            Return mSyncRoot
         End Get
     End Property
     Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
@@ -350,7 +351,7 @@ Public Class CUEvent
                 mWorkflow.LanguageId = -1
                 mWorkflow.EventId = mId
                 mWorkflow.RoleId = RoleId
-                mWorkflow.ContactId = mContactId
+                mWorkflow.ContactId = ContactId
                 mWorkflow.Load()
             End If
             Return mWorkflow
