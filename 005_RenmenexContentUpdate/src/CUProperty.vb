@@ -251,14 +251,17 @@ Public Class CUProperty
 
                 sdr = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, strSQL)
 
-                If sdr.Read Then
-                    mPropId = propField
-                    mObjId = objId
-                    mLanguage = languageId
-                    mLangType = CType(sdr("lang_type"), Integer)
-                    mInheritanceMode = CType(sdr("inheritance_mode"), Integer)
-                End If
-                sdr.Close()
+                Try
+                    If sdr.Read Then
+                        mPropId = propField
+                        mObjId = objId
+                        mLanguage = languageId
+                        mLangType = CType(sdr("lang_type"), Integer)
+                        mInheritanceMode = CType(sdr("inheritance_mode"), Integer)
+                    End If
+                Finally
+                    sdr.Close()
+                End Try
             End If
 
             'GET ID + Name
@@ -371,7 +374,7 @@ Public Class CUProperty
             Dim colNames As List(Of String) = getColumnsName(sdrProp)
 
             If sdrProp.Read Then
-                If colNames.Contains("lang_type") AndAlso Not sdrProp.Item("lang_type") Is Nothing Then
+                If colNames.Contains("lang_type") AndAlso Not sdrProp.Item("lang_type") Is DBNull.Value Then
                     mLangType = CType(sdrProp.Item("lang_type"), Integer)
                 End If
 
@@ -384,20 +387,20 @@ Public Class CUProperty
                     mName = sdrProp.Item("propertyname").ToString
                 End If
 
-                If colNames.Contains("obj_prop_value_id") AndAlso Not sdrProp.Item("obj_prop_value_id") Is Nothing Then
+                If colNames.Contains("obj_prop_value_id") AndAlso Not sdrProp.Item("obj_prop_value_id") Is DBNull.Value Then
                     If CType(sdrProp.Item("obj_prop_value_id"), Integer) <> 0 Then
                         mId = CType(sdrProp.Item("obj_prop_value_id"), Integer)
                     End If
 
                 End If
-                If colNames.Contains("obj_prop_value_id") AndAlso Not sdrProp.Item("value") Is Nothing _
+                If colNames.Contains("value") AndAlso Not sdrProp.Item("value") Is Nothing _
                     AndAlso Not String.IsNullOrEmpty(sdrProp.Item("value").ToString) Then
 
                     mPropValue = If(sdrProp.Item("value").ToString(), "")
                 End If
 
                 If colNames.Contains("obj_prop_value_id") AndAlso colNames.Contains("obj_id") Then
-                    If Not sdrProp.Item("obj_id") Is Nothing Then
+                    If Not sdrProp.Item("obj_id") Is DBNull.Value Then
                         If CType(sdrProp.Item("obj_id"), Integer) <> 0 Then
                             Integer.TryParse(sdrProp.Item("obj_id").ToString, mLookupParent)
                         End If
@@ -506,7 +509,7 @@ Public Class CUProperty
             If Len(strValue) > maxLen Then
                 smallTextValue = strValue.Substring(0, maxLen)
             Else
-                smallTextValue = strValue
+                smallTextValue = longTextValue
             End If
         Else
             If Len(strValue) > maxLen Then
