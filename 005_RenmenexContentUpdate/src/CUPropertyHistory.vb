@@ -109,9 +109,9 @@ Public Class CUPropertyHistory
         ' fallback below may still query.
         If valueId <> -1 Then
             PropId = propField
-            ObjId = ObjId
+            Me.ObjId = objId
             Language = languageId
-            LangType = langType
+            Me.LangType = langType
             Name = nameText
             Id = valueId
             mPropValue = valueText
@@ -132,9 +132,10 @@ Public Class CUPropertyHistory
                 ' previous values.
                 If drOther.Read Then
                     PropId = propField
-                    ObjId = ObjId
+                    Me.ObjId = objId
                     Language = languageId
                     LangType = drOther("lang_type")
+                    Me.LangType = langType
                 End If
                 drOther.Close()
             End If
