@@ -101,7 +101,7 @@ Public Class Container
             mTblCatLanguages.DefaultView.RowFilter = "CategoryId = " & CatID.ToString
             Return mTblCatLanguages.DefaultView
         Else
-            Return mTblCatLanguages.DefaultView
+            Return Nothing
         End If
     End Function
 
