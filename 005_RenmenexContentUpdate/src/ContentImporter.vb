@@ -92,13 +92,13 @@ Public Class ContentImporter
     End Function
 
     ''' <summary>
-    ''' Pruning starts only when more than five files start with the list id. Then every file older
+    ''' Pruning starts only when more than five files start with the list id and "_". Then every file older
     ''' than 14 days is deleted, so fewer than five can remain.
     ''' </summary>
     Private Sub CleanupBackupfiles()
         Dim backups As String()
         Dim oneMonth As New TimeSpan(14, 0, 0, 0)
-        backups = Directory.GetFiles(PhysicalLocation, CUObjSet.Id.ToString & "*")
+        backups = Directory.GetFiles(PhysicalLocation, CUObjSet.Id.ToString & "_*")
 
         If backups.Length > 5 Then
             For Each file As String In backups
@@ -177,7 +177,7 @@ Public Class ContentImporter
         Dim CurrentSecond As Integer = Now.Second
         Dim backupFile As String = CUObjSet.Id.ToString
 
-        ' The name always starts with the list id, which the Id & "*" pattern in
+        ' The name always starts with the list id and "_", which the Id & "_*" pattern in
         ' CleanupBackupfiles relies on. If nothing is left after removing ~ @ $ ^ and trimming,
         ' the name part is dropped.
         If Not String.IsNullOrEmpty(backupFilename) Then
@@ -444,7 +444,7 @@ Public Class ContentImporter
                             Case ObjectClasses.AttribTextarea
                                 ' wysiwyg condition should be removed everywhere in this context, because for all usages applies to replace the umlauts
                                 Dim opt = Obj.Properties("Options").Value
-                                Dim clmnName As String = fieldOptionsPart(opt, "column")
+                                Dim clmnName As String = If(String.IsNullOrEmpty(opt), "", fieldOptionsPart(opt, "column"))
                                 ' Only wysiwyg "3" with non-empty Options is resolved against the
                                 ' options; any other textarea stores the text.
                                 If Obj.Properties("wysiwyg").Value = "3" AndAlso Not String.IsNullOrEmpty(opt) Then
@@ -546,7 +546,7 @@ Public Class ContentImporter
         Dim RowCounter As Integer
         Dim Obj As Obj
         Dim Objs As Objects
-        Dim StructuredDB As OleDb.OleDbConnection
+        Dim StructuredDB As OleDb.OleDbConnection = Nothing
         Dim myData As DataSet
         Dim excelAlphas As String = "ABCDEFGHIJKLMNOPQRSTUVWXYZ"
         Dim fieldColumn As Integer
@@ -560,10 +560,11 @@ Public Class ContentImporter
             Return
         End If
 
-        ' This extension test is case-sensitive, so ".CSV" goes to the Excel branch. The Jet text
+        Try
+        ' This extension test ignores case, like the one in ImportList. The Jet text
         ' driver treats the folder as the database and the file as a table, with "." written as
         ' "#", so "list.csv" becomes [list#csv].
-        If filepath.EndsWith(".csv") Then
+        If filepath.EndsWith(".csv", StringComparison.OrdinalIgnoreCase) Then
             If FileUpload Then
                 ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" + PhysicalUploadLocation + ";Extended Properties=""Text;HDR=YES"""
             Else
@@ -619,11 +620,11 @@ Public Class ContentImporter
                 If SearchString = String.Empty Then
                     ' Builds a DataTable.Select filter comparing sheet key column n (table index n
                     ' - 1) with child n of the entry, doubling single quotes for the filter
-                    ' syntax. For example, keys "1,3" give "Title = 'A' AND Code = 'x''y'". Every
+                    ' syntax. For example, keys "1,3" give "[Title] = 'A' AND [Code] = 'x''y'". Every
                     ' key must parse as an integer, or Int32.Parse throws.
-                    SearchString += String.Format("{0} = '{1}'", myData.Tables(0).Columns(Int32.Parse(keyCol) - 1).ToString, Utility.EditorReplaceUmlaut(cObjs(Int32.Parse(keyCol)).Properties("value").Value, True).Replace("'", "''"))
+                    SearchString += String.Format("[{0}] = '{1}'", myData.Tables(0).Columns(Int32.Parse(keyCol) - 1).ToString.Replace("\", "\\").Replace("]", "\]"), Utility.EditorReplaceUmlaut(cObjs(Int32.Parse(keyCol)).Properties("value").Value, True).Replace("'", "''"))
                 Else
-                    SearchString += String.Format(" AND {0} = '{1}'", myData.Tables(0).Columns(Int32.Parse(keyCol) - 1).ToString, Utility.EditorReplaceUmlaut(cObjs(Int32.Parse(keyCol)).Properties("value").Value, True).Replace("'", "''"))
+                    SearchString += String.Format(" AND [{0}] = '{1}'", myData.Tables(0).Columns(Int32.Parse(keyCol) - 1).ToString.Replace("\", "\\").Replace("]", "\]"), Utility.EditorReplaceUmlaut(cObjs(Int32.Parse(keyCol)).Properties("value").Value, True).Replace("'", "''"))
                 End If
             Next
             Dim rows As DataRow() = myData.Tables(0).Select(SearchString)
@@ -696,6 +697,9 @@ Public Class ContentImporter
         End If
         FileUpload = False
         StructuredDB.Close()
+        Finally
+            If StructuredDB IsNot Nothing Then StructuredDB.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -734,6 +738,7 @@ Public Class ContentImporter
             Dim utf8noBOM = New System.Text.UTF8Encoding(False)
             ' Encoding.UTF8 writes a byte order mark at the start of the file.
             StreamWr = New StreamWriter(mExportPath, False, Encoding.UTF8)
+            Try
             rootObjs = CUObjSet.GetChildObjects()
             Dim MasterObj As Obj = CUObjSet.GetMaster
             Dim position As Integer = 0
@@ -764,7 +769,7 @@ Public Class ContentImporter
                 q = 0
                 Dim m As Integer = ColumnId.Count
                 For Each PosF As Object In ColumnId
-                    ' A cell that throws is skipped, leaving that row one field short.
+                    ' A cell that throws is written as an empty field.
                     Try
                         SObj = rowObj.GetChildObjects()(CInt(PosF))
                         Select Case SObj.ClassId
@@ -799,13 +804,17 @@ Public Class ContentImporter
                         StreamWr.Write(ColProp)
 
                     Catch ex As Exception
+                        q += 1
+                        StreamWr.Write(If(q < m, ",", ""))
                     End Try
                 Next
 
                 StreamWr.Write(StreamWr.NewLine)
 
             Next
+            Finally
             StreamWr.Close()
+            End Try
             Return mFileName
         End If
 
@@ -877,7 +886,7 @@ Public Class ContentImporter
                 Dim j As Integer = tableData.Columns.Count - 1
                 sb1.AppendLine("<Row>")
                 For columnCount = startColumnIndex To j
-                    Dim ColProp As String = Utility.EditorReplaceUmlaut(tableData.Rows(0).Item(columnCount).ToString(), True)
+                    Dim ColProp As String = System.Security.SecurityElement.Escape(Utility.EditorReplaceUmlaut(tableData.Rows(0).Item(columnCount).ToString(), True))
                     sb1.AppendFormat("<Cell ss:StyleID=""s21""><Data ss:Type=""String"">{0}</Data></Cell>", ColProp)
                 Next
                 sb1.AppendLine("</Row>")
