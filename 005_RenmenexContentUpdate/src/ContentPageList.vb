@@ -18,6 +18,6 @@ Public Class ContentPageList
         ' Placeholder {4} is used twice, so the add-page link (empty without a page library)
         ' appears both before and after the iframe; {0}, the object id, sets the iframe id, the
         ' query id and data-objid.
-        Return String.Format("{1}{2}{3}{4}<iframe id=""{0}"" class=""content-property"" style=""border: none;"" src=""../ContentProperty/PageContentList?id={0}&WebId={5}&langId={6}&caption={7}"" data-objid=""{0}-content""></iframe>{4}", Me.Id, captionLabel, sourceLabel, vbCrLf, linkAddNewPage, Me.Web.Id, Me.LanguageCode, Me.Caption)
+        Return String.Format("{1}{2}{3}{4}<iframe id=""{0}"" class=""content-property"" style=""border: none;"" src=""../ContentProperty/PageContentList?id={0}&WebId={5}&langId={6}&caption={7}"" data-objid=""{0}-content""></iframe>{4}", Me.Id, captionLabel, sourceLabel, vbCrLf, linkAddNewPage, Me.Web.Id, Me.LanguageCode, Uri.EscapeDataString(If(Me.Caption, "")))
     End Function
 End Class
