@@ -144,7 +144,7 @@ Public Class ContentPropertiesUtility
             'update default value for ContentProperty
             Dim fi As New IO.FileInfo(file.Properties("filename").Value)
             ' File name without its extension, so "report.pdf" gives "report".
-            Dim fnWithoutExt As String = fi.Name.Replace(fi.Extension, "")
+            Dim fnWithoutExt As String = IO.Path.GetFileNameWithoutExtension(fi.Name)
             ' Defaults are written only when the stored name differs from the file name, ignoring
             ' case; otherwise DateContent keeps its value.
             If contentProperty IsNot Nothing AndAlso contentProperty.Id > 0 AndAlso Not contentProperty.ContentName.Equals(fnWithoutExt, StringComparison.OrdinalIgnoreCase) Then
