@@ -87,8 +87,8 @@ Public Class CreateContentTemplate
         writer.WriteBeginTag("input")
         writer.WriteAttribute("type", "text")
         writer.WriteAttribute("name", "Caption*" & Me.Task.ObjWorkflowTaskId)
-        ' The text box is prefilled with the object caption, not with the stored Caption item.
-        writer.WriteAttribute("value", Me.Task.Workflow.Obj.Caption)
+        ' The text box is prefilled with the stored Caption item.
+        writer.WriteAttribute("value", Me.Task.Item("Caption").Value)
         writer.Write(" />")
         writer.WriteEndTag("td")
         writer.WriteLine()
