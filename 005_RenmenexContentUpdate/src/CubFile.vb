@@ -364,6 +364,8 @@ Public Class CubFile
             Created = pFile.Created
             Modified = pFile.Modified
             Fk_DocumentStore_id = pFile.Fk_DocumentStore_id
+            LastCheck = pFile.LastCheck
+            UsageCount = pFile.UsageCount
             Date_Checkedout = pFile.Date_Checkedout
             FK_ContactIdCheckedout = pFile.FK_ContactIdCheckedout
             FK_ContactIdLastModified = pFile.FK_ContactIdLastModified
@@ -836,17 +838,17 @@ Public Class CubFile
                 Utility.AddInputParameter(cmd, "@dateCheckedout", Date_Checkedout)
             End If
 
-            ' Errors from the update are swallowed.
+            ' Errors from the update are passed to the caller.
             cmd.ExecuteNonQuery()
         Catch ex As Exception
-
+            Throw ex
         Finally
             If Not pConnection Is Nothing Then
                 pConnection.Close()
             End If
         End Try
 
-        ' This runs outside the Try, so the usage recount happens even when the update failed.
+        ' This runs after the Try, so the usage recount happens only when the update succeeded.
         UpdateUsageCount()
 
     End Sub
@@ -899,7 +901,7 @@ Public Class CubFile
             Utility.AddInputParameter(dataCommand, "@cub_file_id", Me.FileID)
             dataCommand.ExecuteNonQuery()
         Catch ex As Exception
-
+            Throw ex
         Finally
             If Not pConnection Is Nothing Then
                 pConnection.Close()
@@ -935,7 +937,7 @@ Public Class CubFile
                 Dim docFile As New DBFile()
                 docFile.ID = Me.Fk_DocumentStore_id
                 docFile.Load()
-                Dim fStream As New System.IO.FileStream(fileFullName, System.IO.FileMode.OpenOrCreate)
+                Dim fStream As New System.IO.FileStream(fileFullName, System.IO.FileMode.Create)
                 Dim bw As New System.IO.BinaryWriter(fStream)
                 Dim BytesLength As Integer = docFile.File.Length
                 bw.Write(docFile.File)
@@ -1007,8 +1009,8 @@ Public Class CubFile
     End Sub
 
     ''' <summary>
-    ''' The procedure returns the new id as a scalar. If it returns NULL or the insert fails, FileID
-    ''' keeps its previous value and nothing is thrown.
+    ''' The procedure returns the new id as a scalar. If it returns NULL, FileID keeps its previous
+    ''' value. If the insert fails, the error is thrown.
     ''' </summary>
     Public Sub Insert()
         Dim pConnection As SqlConnection = Nothing
@@ -1039,7 +1041,7 @@ Public Class CubFile
             End If
 
         Catch ex As Exception
-
+            Throw ex
         Finally
             If Not pConnection Is Nothing Then
                 pConnection.Close()
@@ -1332,7 +1334,7 @@ Public Class CubFile
 
         Try
             Dim strArchivalDir As String = UtilCommon.PrepareArchiveFileFolder()
-            Dim fStream As New System.IO.FileStream(strArchivalDir & filename, System.IO.FileMode.OpenOrCreate)
+            Dim fStream As New System.IO.FileStream(strArchivalDir & filename, System.IO.FileMode.Create)
             Dim bw As New System.IO.BinaryWriter(fStream)
             Dim BytesLength As Integer = binaries.Length
             bw.Write(binaries)
@@ -1368,6 +1370,8 @@ Public Class CubFile
             Dim tmp As Object = cmd.ExecuteScalar()
         Catch ex As Exception
             DevLog.Write("CubFile.UpdateAllFileName()", ex.Message)
+        Finally
+            pConnection.Close()
         End Try
     End Sub
 
