@@ -362,7 +362,7 @@ Public Class CubFileObject
                 Id = Convert.ToInt32(returnValue)
             End If
         Catch ex As Exception
-
+            Throw
         Finally
             If Not connection Is Nothing Then
                 connection.Close()
@@ -403,6 +403,7 @@ Public Class CubFileObject
                 Id = Convert.ToInt32(returnValue)
             End If
         Catch ex As Exception
+            Throw
 
         Finally
             If Not connection Is Nothing Then
@@ -439,6 +440,7 @@ Public Class CubFileObject
             command.ExecuteNonQuery()
 
         Catch ex As Exception
+            Throw
 
         Finally
             If Not connection Is Nothing Then
@@ -476,6 +478,7 @@ Public Class CubFileObject
 
             SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, sql, CommandParameters)
         Catch ex As Exception
+            Throw
 
         Finally
             If Not connection Is Nothing Then
@@ -519,6 +522,7 @@ Public Class CubFileObject
         Dim connection As SqlConnection = Nothing
 
         Dim fileId As Integer = -1
+        Dim reader As SqlDataReader = Nothing
 
         Try
             connection = New SqlConnection(Utility.ConnString)
@@ -536,7 +540,7 @@ Public Class CubFileObject
             CommandParameters(1) = New SqlParameter("@ObjectSetId", SqlDbType.Int)
             CommandParameters(1).Value = ObjectSetId
 
-            Dim reader As SqlDataReader = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, sql, CommandParameters)
+            reader = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, sql, CommandParameters)
 
             If reader.Read() Then
                 fileId = reader.GetInt32(reader.GetOrdinal("fk_obj_id"))
@@ -545,6 +549,9 @@ Public Class CubFileObject
         Catch ex As Exception
 
         Finally
+            If Not reader Is Nothing Then
+                reader.Close()
+            End If
             If Not connection Is Nothing Then
                 connection.Close()
             End If
