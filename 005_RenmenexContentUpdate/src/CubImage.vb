@@ -329,7 +329,7 @@ Public Class CubImage
             Dim dre As SqlDataReader = comm.ExecuteReader()
             Dim obj As CubImage = GetSingle(dre)
             ' GetSingle returns Nothing when the procedure yields no row.
-            If obj.UsageCount = 0 Then
+            If obj Is Nothing OrElse obj.UsageCount = 0 Then
                 Return True
             Else
                 Return False
@@ -487,6 +487,7 @@ Public Class CubImage
             Utility.AddInputParameter(comm, "@cub_image_id", ImageID)
             comm.ExecuteNonQuery()
         Catch ex As Exception
+            Throw ex
         Finally
             If Not conn Is Nothing Then conn.Close()
         End Try
