@@ -468,8 +468,8 @@ Public Class DBFile
 
 
   ''' <summary>
-  ''' Removes every row in DocumentStore, with an 1800-second command timeout. Errors are swallowed,
-  ''' so callers cannot tell whether anything was deleted.
+  ''' Removes every row in DocumentStore, with an 1800-second command timeout. Errors are passed on
+  ''' to the caller.
   ''' </summary>
   Sub DeleteAll()
     Dim connection As SqlConnection = Nothing
@@ -483,7 +483,7 @@ Public Class DBFile
       command = Utility.CreateSqlCommand(connection, strsql, 1800)
       command.ExecuteNonQuery()
     Catch ex As Exception
-      'do nothing
+      Throw
     Finally
       If connection IsNot Nothing Then
         connection.Close()
@@ -493,8 +493,8 @@ Public Class DBFile
   End Sub
 
   ''' <summary>
-  ''' Removes only the row with this ID, with a 300-second timeout. A missing row or any error goes
-  ''' unnoticed by the caller.
+  ''' Removes only the row with this ID, with a 300-second timeout. A missing row goes unnoticed by
+  ''' the caller; errors are passed on.
   ''' </summary>
   Sub DeleteFile()
     Dim connection As SqlConnection = Nothing
@@ -509,7 +509,7 @@ Public Class DBFile
       Utility.AddInputParameter(command, "@id", Me.mID)
       command.ExecuteNonQuery()
     Catch ex As Exception
-      'do nothing
+      Throw
     Finally
       If connection IsNot Nothing Then
         connection.Close()
