@@ -47,6 +47,7 @@ Public Class DBFiles
         Content = "select id, accesscounter, path, filename, deleted, size, contenttype, filetype, creationdate from documentstore where deleted='1'"
         r = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, Content)
 
+        Try
         Dim mFile As DBFile
         mFile = New DBFile()
         While (r.Read())
@@ -63,7 +64,9 @@ Public Class DBFiles
             mFile = New DBFile()
         End While
 
-        r.Close()
+        Finally
+            r.Close()
+        End Try
     End Sub
 
 
@@ -77,6 +80,7 @@ Public Class DBFiles
         Content = "select id, accesscounter, path, filename, deleted, size, contenttype, filetype, creationdate from documentstore where path=@path and deleted=@deleted order by filename ASC"
         r = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, Content, p)
 
+        Try
         Dim mFile As DBFile
         mFile = New DBFile()
         While (r.Read())
@@ -93,7 +97,9 @@ Public Class DBFiles
             mFile = New DBFile()
         End While
 
-        r.Close()
+        Finally
+            r.Close()
+        End Try
     End Sub
 
     Public Sub Load(ByVal filepath As String, ByVal sort As String)
@@ -142,6 +148,9 @@ Public Class DBFiles
         If pathCriterias.EndsWith("OR") Then
             pathCriterias = pathCriterias.Substring(0, pathCriterias.Length - 2)
         End If
+        If pathCriterias = "" Then
+            pathCriterias = " path = N''"
+        End If
         pathCriterias = "(" & pathCriterias & ") "
 
 
@@ -156,13 +165,17 @@ Public Class DBFiles
 
         If searchCriterias.Length > 0 Then
             Content = "select id, accesscounter, path, filename, deleted, size, contenttype, filetype, creationdate from documentstore where (" & _
-            searchCriterias & ") AND " & pathCriterias & " and deleted='0' " & filterExpression & " order by " & sort
+            searchCriterias & ") AND " & pathCriterias & " and deleted='0' " & filterExpression
         Else
-            Content = "select id, accesscounter, path, filename, deleted, size, contenttype, filetype, creationdate from documentstore where " & pathCriterias & " and deleted='0' " & filterExpression & " order by " & sort
+            Content = "select id, accesscounter, path, filename, deleted, size, contenttype, filetype, creationdate from documentstore where " & pathCriterias & " and deleted='0' " & filterExpression
+        End If
+        If sort <> "" Then
+            Content &= " order by " & sort
         End If
 
         r = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, Content, queryParameters.ToArray())
 
+        Try
         Dim mFile As DBFile
         mFile = New DBFile()
         While (r.Read())
@@ -179,7 +192,9 @@ Public Class DBFiles
             mFile = New DBFile()
         End While
 
-        r.Close()
+        Finally
+            r.Close()
+        End Try
     End Sub
 
     Public Sub Load(ByVal filepath() As String, ByVal sort As String, ByVal contactid As Integer, ByVal language_id As Integer, ByVal search As String)
@@ -218,7 +233,7 @@ Public Class DBFiles
 
         If search <> "" Then
             searchFilter = " and CONTAINS(fileobj, @search)"
-            queryParameters.Add(New SqlParameter("@search", search))
+            queryParameters.Add(New SqlParameter("@search", """" & search.Replace("""", "") & """"))
         End If
 
 
@@ -250,6 +265,7 @@ Public Class DBFiles
 
         r = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, Content, queryParameters.ToArray())
 
+        Try
         While r.Read()
 
             Dim fileID As Integer = CInt(r("id"))
@@ -281,12 +297,13 @@ Public Class DBFiles
                     Exit While
                 End If
             Else
-                Dim mFile As DBFile = Item(relationIDHashInt.IndexOf(fileID))
+                Dim mFile As DBFile = Item(Count - relationIDHashInt.Count + relationIDHashInt.IndexOf(fileID))
                 mFile.FileObjects.Add(r("obj_id").ToString(), CInt(r("obj_id")))
             End If
         End While
-
-        r.Close()
+        Finally
+            r.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -323,7 +340,7 @@ Public Class DBFiles
 
         If search <> "" Then
             searchFilter = " and CONTAINS(fileobj, @search)"
-            queryParameters.Add(New SqlParameter("@search", search))
+            queryParameters.Add(New SqlParameter("@search", """" & search.Replace("""", "") & """"))
         End If
 
 
@@ -392,6 +409,7 @@ WHERE  valid_relations_id > 0 "
 
         r = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, Content, queryParameters.ToArray())
 
+        Try
         While r.Read()
 
             Dim fileID As Integer = CInt(r("id"))
@@ -423,12 +441,13 @@ WHERE  valid_relations_id > 0 "
                     Exit While
                 End If
             Else
-                Dim mFile As DBFile = Item(relationIDHashInt.IndexOf(fileID))
+                Dim mFile As DBFile = Item(Count - relationIDHashInt.Count + relationIDHashInt.IndexOf(fileID))
                 mFile.FileObjects.Add(r("obj_id").ToString(), CInt(r("obj_id")))
             End If
         End While
-
-        r.Close()
+        Finally
+            r.Close()
+        End Try
 
 
     End Sub
