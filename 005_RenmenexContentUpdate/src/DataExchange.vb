@@ -38,8 +38,8 @@ Public Class DataExchange
                 If Not currentObj.Fields(chName) Is Nothing AndAlso currentObj.Fields(chName).Id > 0 Then
                     ' Checkbox value could be 1/0 or True/False
                     Dim actionType As ExchangeActionType
-                    ' Any value other than "1" or "true" turns the step into a delete.
-                    If currentObj.Fields(chName).Value.Equals("1") Or currentObj.Fields(chName).Value.Equals("true") Then
+                    ' Any value other than "1" or "true" (in any letter case) turns the step into a delete.
+                    If currentObj.Fields(chName).Value.Equals("1") Or currentObj.Fields(chName).Value.Equals("true", StringComparison.OrdinalIgnoreCase) Then
                         ' Value2 must be an ExchangeActionType member name. Otherwise Enum.Parse
                         ' throws and the outer Catch logs it.
                         actionType = [Enum].Parse(GetType(ExchangeActionType), Task.Value2)
