@@ -86,6 +86,7 @@ Public Class DateFieldHistory
                 mvarvalue = Properties("Value").Value
             Else
                 Properties("Value").Value = ""
+                mvarvalue = ""
             End If ' If Value <> "" Then
         End Set
     End Property
@@ -385,10 +386,10 @@ Public Class DateFieldHistory
         Try
             For Each e As String In elements
                 If Not e.IndexOf("hour") = -1 Then
-                    hour = Integer.Parse(e.Substring(0, 1) & e.Split(":"c).GetValue(1).ToString)
+                    hour = Integer.Parse(e.Substring(0, 1) & e.Split(":"c, "."c).GetValue(1).ToString)
                 Else
                     If Not e.IndexOf("min") = -1 Then
-                        min = Integer.Parse(e.Substring(0, 1) & e.Split(":"c).GetValue(1).ToString)
+                        min = Integer.Parse(e.Substring(0, 1) & e.Split(":"c, "."c).GetValue(1).ToString)
                     End If
                 End If
             Next
@@ -503,10 +504,13 @@ Public Class DatetimeStringComparer
         x1Date = New DateTime(Convert.ToInt32(x1.Substring(6, 4)), Convert.ToInt32(x1.Substring(3, 2)), Convert.ToInt32(x1.Substring(0, 2)), Convert.ToInt32(x1.Substring(11, 2)), Convert.ToInt32(x1.Substring(14, 2)), Convert.ToInt32(x1.Substring(17, 2)), 0)
         y1Date = New DateTime(Convert.ToInt32(y1.Substring(6, 4)), Convert.ToInt32(y1.Substring(3, 2)), Convert.ToInt32(y1.Substring(0, 2)), Convert.ToInt32(y1.Substring(11, 2)), Convert.ToInt32(y1.Substring(14, 2)), Convert.ToInt32(y1.Substring(17, 2)), 0)
         Dim diff As TimeSpan = x1Date.Subtract(y1Date)
-        ' Later timestamps sort first. Equal timestamps return 1 rather than 0, so their
-        ' relative order depends on the sort algorithm.
+        ' Later timestamps sort first. Equal timestamps return 0, so their relative order
+        ' depends on the sort algorithm.
         If diff.Ticks > 0 Then 'x1, y1, ... 
             Return -1
+        End If
+        If diff.Ticks = 0 Then
+            Return 0
         End If
         Return 1
     End Function
