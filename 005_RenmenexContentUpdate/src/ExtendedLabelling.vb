@@ -27,13 +27,22 @@ Public Class ExtendedLabelling
             ' One cache entry per module, such as "labelsNews" for module "News". It holds one
             ' dictionary per language code.
             Dim varName As String = String.Format("labels{0}", _moduleName)
-            If HttpContext.Current.Application(varName) Is Nothing Then
-                HttpContext.Current.Application(varName) = New Dictionary(Of Integer, Dictionary(Of String, String))
-            End If
             Dim _labels = DirectCast(HttpContext.Current.Application(varName), Dictionary(Of Integer, Dictionary(Of String, String)))
             ' Each language is loaded once and then kept for the life of the application.
-            If Not _labels.ContainsKey(_languageCode) Then
-                _labels(_languageCode) = LoadLabels()
+            If _labels Is Nothing OrElse Not _labels.ContainsKey(_languageCode) Then
+                HttpContext.Current.Application.Lock()
+                Try
+                    _labels = DirectCast(HttpContext.Current.Application(varName), Dictionary(Of Integer, Dictionary(Of String, String)))
+                    If _labels Is Nothing Then _labels = New Dictionary(Of Integer, Dictionary(Of String, String))
+                    If Not _labels.ContainsKey(_languageCode) Then
+                        Dim copy As New Dictionary(Of Integer, Dictionary(Of String, String))(_labels)
+                        copy(_languageCode) = LoadLabels()
+                        HttpContext.Current.Application(varName) = copy
+                        _labels = copy
+                    End If
+                Finally
+                    HttpContext.Current.Application.UnLock()
+                End Try
             End If
             Return _labels
         End Get
