@@ -92,19 +92,23 @@ Public Class FavoritesRemarks
 
     Private Sub UpdateSupplierNewsDocs()
         WriteMessage("Begin UpdateSupplierNewsDocs()")
+        Dim dbConnection As SqlClient.SqlConnection = Nothing
+        Dim command As SqlClient.SqlCommand = Nothing
         Try
-            Dim dbConnection As SqlClient.SqlConnection = Nothing
 
             dbConnection = New SqlClient.SqlConnection(Utility.ConnString)
             ' CreateCommand receives the connection before it is opened. Errors in this step are
-            ' caught here and reported without their details.
-            Dim command As SqlClient.SqlCommand = Utility.CreateCommand(dbConnection, "udsp_CONT_Even_Pages_Changed")
+            ' caught here and reported with their message.
+            command = Utility.CreateCommand(dbConnection, "udsp_CONT_Even_Pages_Changed")
 
             dbConnection.Open()
             Dim affectedRows As Integer = command.ExecuteNonQuery()
             WriteMessage("udsp_CONT_Even_Pages_Changed update " & affectedRows & " entries.")
         Catch exp As Exception
-            WriteMessage("UpdateSupplierNewsDocs() throw an error.")
+            WriteMessage("UpdateSupplierNewsDocs() throw an error: " & exp.Message)
+        Finally
+            If Not command Is Nothing Then command.Dispose()
+            If Not dbConnection Is Nothing Then dbConnection.Close()
         End Try
         WriteMessage("End UpdateSupplierNewsDocs()")
     End Sub
