@@ -356,9 +356,9 @@ Public Class FieldHistory
 				End If
 			Case "3"
 				'Auslesen für option und value
-				Dim ValueProp As New CUProperty
+				Dim ValueProp As New CUPropertyHistory
 				ValueProp.Language = Me.LanguageCode
-				ValueProp.Load(Me.Id, 1, Me.LanguageCode)
+				ValueProp.Load(Me.Id, 1, Me.LanguageCode, Me.TimestampId)
 				mValue = ValueProp.Value  'muss id sein
 
 				If Not mValue = "" Then
@@ -371,10 +371,12 @@ Public Class FieldHistory
 
 
 						'wenn opt code enthält
-						ind = InStr(opt, mValue & "#") + Len(mValue) + 1
-						mValue = Mid(opt, ind)
-						ind2 = InStr(mValue, ";")
-						If ind2 > 0 Then mValue = Left(mValue, ind2 - 1)
+						ind = InStr(opt, mValue & "#")
+						If ind > 0 Then
+							mValue = Mid(opt, ind + Len(mValue) + 1)
+							ind2 = InStr(mValue, ";")
+							If ind2 > 0 Then mValue = Left(mValue, ind2 - 1)
+						End If
 					Else
 						'für Pages die ID wird als Wert gesetzt, dann options ausgelesen
 						Try
@@ -452,10 +454,12 @@ Public Class FieldHistory
 
 
 						'wenn opt code enthält
-						ind = InStr(Options, mValue & "#") + Len(mValue) + 1
-						mValue = Mid(Options, ind)
-						ind2 = InStr(mValue, ";")
-						If ind2 > 0 Then mValue = Left(mValue, ind2 - 1)
+						ind = InStr(Options, mValue & "#")
+						If ind > 0 Then
+							mValue = Mid(Options, ind + Len(mValue) + 1)
+							ind2 = InStr(mValue, ";")
+							If ind2 > 0 Then mValue = Left(mValue, ind2 - 1)
+						End If
 					Else
 						'für Pages die ID wird als Wert gesetzt, dann options ausgelesen
 						Try
@@ -737,10 +741,13 @@ Public Class FieldHistory
 																		CommandType.Text, _
 																		dropDownOptions)
 
-				Do While ddreader.Read()
-					dd += "<option value=""" & ddreader(0).ToString & """ >" & ddreader(1).ToString & "</option>"
-				Loop
-				ddreader.Close()
+				Try
+					Do While ddreader.Read()
+						dd += "<option value=""" & ddreader(0).ToString & """ >" & ddreader(1).ToString & "</option>"
+					Loop
+				Finally
+					ddreader.Close()
+				End Try
 			Else
 				If InStr(dropDownOptions, "#") > 0 Then
 					'dropdown options as input from dropdown
@@ -929,7 +936,7 @@ Public Class FieldHistory
 				content &= "</ol>" & vbCrLf
 
 				'direkt den Editor laden
-				src = "wysiwyg10History.aspx?" & disabledEditor
+				src = "wysiwyg10History.aspx?timestampId=" & Me.TimestampId.ToString & "&" & disabledEditor
 				content &= "<iframe style=""margin-bottom: 0em"" width=""" & cols & """ height=""" & rows & """ id=""Editor" & name & """  src=""" & src & "reload=" & DateTime.Now.Ticks.ToString & "&Lang=" & LanguageCode & "&Field_id=" & ah & """ frameborder=""0""></iframe>" & vbCrLf
 				content &= "<script type=""text/javascript"">" & vbCr & " wysiwygArray[wysiwygArray.length]= '" & name & "'; " & vbCrLf
 				content &= "</script>" & vbCrLf
@@ -940,7 +947,8 @@ Public Class FieldHistory
 
 		Else
 			'Readonly
-			content &= "<iframe width=""" & cols & """ height=""" & rows & """ id=""Editor" & name & """  src=""" & src & "?Lang=" & LanguageCode & "&Field_id=" & ah & """ frameborder=""0""></iframe>" & vbCrLf
+			src = "wysiwyg10History.aspx?timestampId=" & Me.TimestampId.ToString & "&"
+			content &= "<iframe width=""" & cols & """ height=""" & rows & """ id=""Editor" & name & """  src=""" & src & "Lang=" & LanguageCode & "&Field_id=" & ah & """ frameborder=""0""></iframe>" & vbCrLf
 		End If
 
 		Return content
