@@ -116,7 +116,7 @@ Public Class File
             Return Convert.ToBoolean(lPmExists.Value)
 
         Catch ex As Exception
-
+            Throw
         Finally
             If lConnection IsNot Nothing Then
                 lConnection.Close()
