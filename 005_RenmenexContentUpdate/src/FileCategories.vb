@@ -202,6 +202,11 @@ Public Class FileCategories
             categorySQL &= " and path like '" & EscapeSql(templatepath) & "%'"
             categorySQL &= " group by path"
             categorySQL &= " Having count(path) = " & lFileCategories.Count
+        ElseIf andSearch.Length > 0 Then
+            whereclause &= " 1 = 0 and"
+        End If
+        If lFoundCategories.Count = 0 Then
+            whereclause &= " 1 = 0 and"
         End If
 
         Dim lSQL As String
@@ -268,6 +273,11 @@ Public Class FileCategories
 
             categorySQL &= " group by path"
             categorySQL &= " Having count(path) = " & lFileCategories.Count
+        ElseIf andSearch.Length > 0 Then
+            whereclause &= " 1 = 0 and"
+        End If
+        If lFoundCategories.Count = 0 Then
+            whereclause &= " 1 = 0 and"
         End If
 
         Dim lSQL As String
