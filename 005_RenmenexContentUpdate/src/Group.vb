@@ -166,6 +166,7 @@ Public Class Group
 		stSql = stSql & " FROM [USER] where user_id =" & userId
 
 		dr = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, stSql)
+		Try
 		' When no row matches, every field keeps its previous value, so a new Group keeps Id 0.
 		If dr.Read Then
 			mName = CType(dr("username").ToString, String)
@@ -181,7 +182,9 @@ Public Class Group
                 mNormalUser = False
             End If
         End If
-        dr.Close()
+        Finally
+            dr.Close()
+        End Try
     End Sub
 
     Public Sub CreateGroup(ByVal groupName As String)
