@@ -51,11 +51,13 @@ Public NotInheritable Class Identity
             Dim lang As Integer = 0
             If HttpContext.Current.Request.QueryString("hash") IsNot Nothing Then
                 If HttpContext.Current.Request.QueryString("lang") IsNot Nothing Then
-                    Return CInt(HttpContext.Current.Request.QueryString("lang"))
+                    Integer.TryParse(HttpContext.Current.Request.QueryString("lang"), lang)
+                    Return lang
                 End If
             Else
                 If HttpContext.Current.Request.Cookies("EditorLang") IsNot Nothing Then
-                    Return CInt(HttpContext.Current.Request.Cookies("EditorLang").Value)
+                    Integer.TryParse(HttpContext.Current.Request.Cookies("EditorLang").Value, lang)
+                    Return lang
                 End If
             End If
             Return lang
@@ -109,10 +111,13 @@ Public NotInheritable Class Identity
 
         Dim dr As SqlDataReader = ExecuteReader(Utility.ConnString, CommandType.Text, sql, param)
 
-        If dr.Read Then
-            foundRoleId = CInt(dr(0))
-        End If
-        dr.Close()
+        Try
+            If dr.Read Then
+                foundRoleId = CInt(dr(0))
+            End If
+        Finally
+            dr.Close()
+        End Try
         Return foundRoleId
 
     End Function
