@@ -380,7 +380,8 @@ Public Class Image
 
 
     If processFilename IsNot Nothing AndAlso Not processFilename.Equals("") Then
-      Dim name As String = processFilename.Replace(System.IO.Path.GetExtension(processFilename), "")
+      Dim name As String = processFilename
+      If System.IO.Path.GetExtension(processFilename) <> "" Then name = processFilename.Replace(System.IO.Path.GetExtension(processFilename), "")
       name = name & width & "x" & height & ProcessedFileExtension
 
       Dim p As String = String.Empty
@@ -410,7 +411,8 @@ Public Class Image
   Public Function MakeProcessedFileName(ByVal fName As String) As String
     Dim name As String = ""
     If Not String.IsNullOrEmpty(fName) AndAlso fName.Trim() <> "" Then
-      name = fName.Replace(System.IO.Path.GetExtension(fName), "")
+      name = fName
+      If System.IO.Path.GetExtension(fName) <> "" Then name = fName.Replace(System.IO.Path.GetExtension(fName), "")
       name = name & Width & "x" & Height & ProcessedFileExtension
     End If
     Return name
@@ -423,7 +425,8 @@ Public Class Image
   Public Function MakeAlternativeProcessedFileName(ByVal fName As String, ByVal lw As String, ByVal lh As String) As String
     Dim name As String = String.Empty
     If Not String.IsNullOrEmpty(fName) Then
-      name = fName.Replace(System.IO.Path.GetExtension(fName), "")
+      name = fName
+      If System.IO.Path.GetExtension(fName) <> "" Then name = fName.Replace(System.IO.Path.GetExtension(fName), "")
     End If
     If lw IsNot Nothing AndAlso lw.Trim() = "" Then lw = "0"
     If lh IsNot Nothing AndAlso lh.Trim() = "" Then lh = "0"
@@ -602,6 +605,13 @@ Public Class Image
         Return
       End If
 
+      ' With a watermark, a source narrower than the requested width writes no file at all, so no
+      ' watermarked copy exists afterwards.
+      If withWatermark AndAlso oldWidth < width Then
+        oldImage.Dispose()
+        Return
+      End If
+
       ' A zero side gets a large cap so that only the given side limits the size. After this step
       ' both bounds are non-zero. Example: width 0 and height 300 become 3840x300.
       If width = 0 Then
@@ -609,10 +619,6 @@ Public Class Image
       ElseIf height = 0 Then
         height = 2400
       End If
-
-      ' With a watermark, a source narrower than the requested width writes no file at all, so no
-      ' watermarked copy exists afterwards.
-      If withWatermark AndAlso oldWidth < width Then Return
 
       ' Images are only ever shrunk. A source that already fits both bounds keeps its own size.
       If width < oldWidth Or height < oldHeight Then
@@ -730,6 +736,8 @@ Public Class Image
         g2.DrawImageUnscaledAndClipped(newImage, New Rectangle(Point.Empty, newImage.Size))
         Dim jgpEncoder As System.Drawing.Imaging.ImageCodecInfo = FindEncoder(System.Drawing.Imaging.ImageFormat.Png)
         bmpQ2.Save(targetImage, jgpEncoder, Nothing)
+        g2.Dispose()
+        bmpQ2.Dispose()
 
       End If
 
