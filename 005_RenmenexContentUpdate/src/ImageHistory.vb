@@ -82,7 +82,7 @@ Public Class ImageHistory
                 val = "<a href=""" & PathInfo.EditPath & """ target=""edit"" ><img src=""" & Web.TemplateServer & "/contentupdate/tool/img/cu.gif"" border=""0"" /></a>"
             End If
             If Not (FileName = "") Then
-                val = val & "<img src=""" & Src & """ alt=""" & Properties.Item("Legend").Value & """  border=""0"" " & id & " />"
+                val = val & "<img src=""" & Src & """ alt=""" & System.Net.WebUtility.HtmlEncode(Properties.Item("Legend").Value) & """  border=""0"" " & id & " />"
             Else
                 val = ""
             End If
@@ -99,7 +99,7 @@ Public Class ImageHistory
                 val = "<a href=""" & PathInfo.EditPath & """ target=""edit"" ><img src=""" & Web.TemplateServer & "/contentupdate/tool/img/cu.gif"" border=""0"" /></a>"
             End If
             If Not (AlternativeFileName = "") Then
-                val = val & "<img src=""" & AlternativeSrc & """ alt=""" & Properties.Item("Legend").Value & """  border=""0"" " & id & " />"
+                val = val & "<img src=""" & AlternativeSrc & """ alt=""" & System.Net.WebUtility.HtmlEncode(Properties.Item("Legend").Value) & """  border=""0"" " & id & " />"
             Else
                 val = ""
             End If
@@ -257,7 +257,7 @@ Public Class ImageHistory
         Get
             Dim processfile As String = ""
             If Not FileName Is Nothing AndAlso Not FileName.Equals("") Then
-                processfile = FileName.Replace(IO.Path.GetExtension(FileName), "")
+                processfile = If(IO.Path.GetExtension(FileName) = "", FileName, FileName.Replace(IO.Path.GetExtension(FileName), ""))
                 processfile = processfile & Width & "x" & Height & ProcessedFileExtension
             End If
             Return processfile
@@ -295,7 +295,7 @@ Public Class ImageHistory
     ''' </summary>
     Public ReadOnly Property AlternativeProcessedFileName() As String
         Get
-            Dim Fn As String = FileName.Replace(IO.Path.GetExtension(FileName), "")
+            Dim Fn As String = If(IO.Path.GetExtension(FileName) = "", FileName, FileName.Replace(IO.Path.GetExtension(FileName), ""))
             Dim w As String = Properties.Item("l-width").Value
             If w IsNot Nothing AndAlso w.Trim() = "" Then w = "0"
             Dim h As String = Properties.Item("l-height").Value
@@ -332,7 +332,7 @@ Public Class ImageHistory
         Dim path As String = String.Empty
 
         If Not processFilename Is Nothing AndAlso Not processFilename.Equals("") Then
-            Dim processfile As String = processFilename.Replace(IO.Path.GetExtension(processFilename), "")
+            Dim processfile As String = If(IO.Path.GetExtension(processFilename) = "", processFilename, processFilename.Replace(IO.Path.GetExtension(processFilename), ""))
             processfile = processfile & width & "x" & height & ProcessedFileExtension
 
             Dim localPath As String = String.Empty
@@ -526,6 +526,8 @@ Public Class ImageHistory
                 graphics.DrawImageUnscaledAndClipped(convImg, New Drawing.Rectangle(System.Drawing.Point.Empty, convImg.Size))
                 Dim pngEncoder As Drawing.Imaging.ImageCodecInfo = FindEncoder(Drawing.Imaging.ImageFormat.Png)
                 oQuantizer.Save(targetImage, pngEncoder, Nothing)
+                graphics.Dispose()
+                oQuantizer.Dispose()
             End If
 
             If format Is Drawing.Imaging.ImageFormat.Jpeg Then
