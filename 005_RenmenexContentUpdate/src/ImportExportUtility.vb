@@ -150,7 +150,9 @@ Public Class XMLImportExportUtility
 		Dim body As String = ""
 		Dim msgPram As Obj = getSettingObject(mail_obj, "message")
 		' LongValue takes priority; Value is used only when LongValue is empty.
-		If Not String.IsNullOrEmpty(msgPram.Properties("Value").LongValue) Then
+		If msgPram Is Nothing Then
+			body = ""
+		ElseIf Not String.IsNullOrEmpty(msgPram.Properties("Value").LongValue) Then
 			body = msgPram.Properties("Value").LongValue
 		Else
 			body = msgPram.Properties("Value").Value
@@ -191,7 +193,7 @@ Public Class XMLImportExportUtility
 	Public Shared Function MakeLanguageListStartWithDefault(ByVal LanguageList As Languages) As Integer()
 		' Make new array with First Item = Default Language
 		If LanguageList.Count > 0 Then
-			Dim newLanguageList(LanguageList.Count - 1) As Integer
+			Dim newLanguageList(LanguageList.Count) As Integer
 			' Get default language
 			Dim defaultLanguageId As Integer = UtilCommon.GetDefaultLanguage()
 			newLanguageList(0) = defaultLanguageId
@@ -203,6 +205,7 @@ Public Class XMLImportExportUtility
 					newLanguageList(index) = language.Id
 				End If
 			Next
+			ReDim Preserve newLanguageList(index)
 			Return newLanguageList
 		Else
 			Dim result(0) As Integer
