@@ -96,7 +96,7 @@ Public Class IndexTree
             dt.Load(dr)
             Return dt
         Catch ex As Exception
-            Utility.LogDev("LoadChildsOfObj", "Classes", "IndexTree.vb", "DataTable", "Null")
+            Utility.LogDev("LoadChildsOfObj", "Classes", "IndexTree.vb", "DataTable", ex.Message)
         Finally
             If dr IsNot Nothing Then
                 dr.Close()
