@@ -91,6 +91,7 @@ Public Class Language
 
             sqlverify = "SELECT TOP 1 language_id FROM LANGUAGE WHERE(language_id = @LanguageID AND active = 1)"
             myLangReader = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, sqlverify, mySqlParams)
+            Try
 
             If myLangReader.Read() Then
                 defaultlanguage = myLangReader.Item("language_id").ToString
@@ -99,7 +100,9 @@ Public Class Language
                     defaultlanguage = Utility.GetSettingValue("DefaultLanguage")
                 End If
             End If
-            myLangReader.Close()
+            Finally
+                myLangReader.Close()
+            End Try
 
             Return defaultlanguage
         End If
