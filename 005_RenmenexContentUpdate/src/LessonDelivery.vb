@@ -65,7 +65,7 @@ Public Class LessonDelivery
     Public Sub CreateLessonDelivery(ByVal languageId As Integer)
         ' Set before DeliveryID is read below, because the lookup filters on the mail's
         ' language code.
-        mMail.LanguageCode = languageId
+        LanguageCode = languageId
         Caption = mMail.Properties("Subject").Value()
         ' 0 means no delivery is stored for this course, lesson and language, so a new one is
         ' inserted; otherwise the stored one is reused and reset.
