@@ -6,7 +6,7 @@ Public Class Lock
 
     ''' <summary>
     ''' Loads the task's object into the workflow object and sets its locked property to "1". Errors
-    ''' go only to DevLog.
+    ''' are written to DevLog and rethrown.
     ''' </summary>
     Public Overrides Sub OnStart()
         Try
@@ -16,6 +16,7 @@ Public Class Lock
             currentObj.Properties("locked").Value = "1"
         Catch ex As Exception
             DevLog.Write("ContentUpdate.Lock", ex.Message)
+            Throw
         End Try
     End Sub
 
