@@ -69,7 +69,7 @@ Public Class Newsletter
                         'copy state 
                         c.GetRelationTo(ObjOs.Id).Status = c.GetRelationTo(OutBox.ObjectSets(1).Id).Status
 
-                        If OutBox.Properties("NewsCopyMode").Value <> "Move" Then
+                        If OutBox.Properties("NewsCopyMode").Value = "Move" Then
                             c.DeleteRelationTo(OutBox.ObjectSets(1).Id)
 
                             UncheckAddRelationTask(OutBox.ObjectSets(1).Id, c)
