@@ -41,12 +41,15 @@ Public Class ObjAdmin
         Dim newSubObjId As Integer
         Dim objectReader As System.Data.SqlClient.SqlDataReader
         objectReader = getReader(strSQL)
-        Do While objectReader.Read()
-            subObjId = CInt(objectReader("obj_id"))
-            newSubObjId = MakeObject(subObjId, classID, objName)
-            InsertRelation(objId, newSubObjId, RelationMode.None, RelationType.Inheriting, position)
-        Loop
-        objectReader.Close()
+        Try
+            Do While objectReader.Read()
+                subObjId = CInt(objectReader("obj_id"))
+                newSubObjId = MakeObject(subObjId, classID, objName)
+                InsertRelation(objId, newSubObjId, RelationMode.None, RelationType.Inheriting, position)
+            Loop
+        Finally
+            objectReader.Close()
+        End Try
         ' History is written after all inheriting counterparts exist.
         UtilHistory.ObjHistory.MakeObj(objId, True)
         Return objId
@@ -68,7 +71,7 @@ Public Class ObjAdmin
 
             SqlHelper.ExecuteNonQuery(ConnString, CommandType.Text, strSQL)
         Catch ex As Exception
-
+            DevLog.Write("ObjAdmin.CopyCategories", ex.Message)
         End Try
 
     End Sub
@@ -92,7 +95,7 @@ Public Class ObjAdmin
                             "from NL_OBJ_CATEGORIES_TOPICS where fk_obj_id=" & sourceID
             SqlHelper.ExecuteNonQuery(ConnString, CommandType.Text, strSQL)
         Catch ex As Exception
-
+            DevLog.Write("ObjAdmin.CopyCategories", ex.Message)
         End Try
     End Sub
     Public Shared Sub CopyCategoriesWithoutDeletingExisting(ByVal sourceID As Integer, ByVal targetID As Integer)
@@ -107,7 +110,7 @@ Public Class ObjAdmin
             paras(1).Value = targetID
             SqlHelper.ExecuteNonQuery(ConnString, CommandType.StoredProcedure, strSQL, paras)
         Catch ex As Exception
-
+            DevLog.Write("ObjAdmin.CopyCategoriesWithoutDeletingExisting", ex.Message)
         End Try
     End Sub
 
@@ -161,7 +164,7 @@ Public Class ObjAdmin
             End If
 
         Catch ex As Exception
-
+            DevLog.Write("ObjAdmin.BequeathCategories", ex.Message)
         End Try
     End Sub
 
@@ -413,24 +416,27 @@ Public Class ObjAdmin
         strSQL = " SELECT child_obj_id as obj_id FROM obj_relations WHERE obj_relations.type = 3 AND obj_relations.parent_obj_id = " & childId
         Dim objectReader As System.Data.SqlClient.SqlDataReader
         objectReader = getReader(strSQL)
-        Do While objectReader.Read()
-            subObjId = CInt(objectReader("obj_id"))
-            newSubObjId = MakeObject(subObjId, classId, objName)
-            ' Remove old hierarchical parent
-            rl.ParentID = subObjId
-            rl.ChildId = newSubObjId
-            rl.Load()
-            rl.Delete()
+        Try
+            Do While objectReader.Read()
+                subObjId = CInt(objectReader("obj_id"))
+                newSubObjId = MakeObject(subObjId, classId, objName)
+                ' Remove old hierarchical parent
+                rl.ParentID = subObjId
+                rl.ChildId = newSubObjId
+                rl.Load()
+                rl.Delete()
 
 
-            AddParent(newSubObjId, subObjId)
-            ' The inheritor's new parent inherits from childId's new parent, mirroring the
-            ' relation between childId and the inheritor.
-            InsertRelation(parentId, newSubObjId, RelationMode.None, RelationType.Inheriting)
-        Loop
+                AddParent(newSubObjId, subObjId)
+                ' The inheritor's new parent inherits from childId's new parent, mirroring the
+                ' relation between childId and the inheritor.
+                InsertRelation(parentId, newSubObjId, RelationMode.None, RelationType.Inheriting)
+            Loop
 
 
-        objectReader.Close()
+        Finally
+            objectReader.Close()
+        End Try
         UtilHistory.ObjHistory.MakeObj(parentId, True)
 
         Return parentId
@@ -556,7 +562,7 @@ Public Class ObjAdmin
         Utility.DeleteShadowTask(parentId, deletedObject.Id)
         Dim shadowCopyDeletable As String = deletedObject.Properties("ShadowCopyDeletable").Value
 
-        If (String.IsNullOrEmpty(shadowCopyDeletable) Or shadowCopyDeletable = "0" Or shadowCopyDeletable.Equals("false", StringComparison.OrdinalIgnoreCase)) Then
+        If (String.IsNullOrEmpty(shadowCopyDeletable) OrElse shadowCopyDeletable = "0" OrElse shadowCopyDeletable.Equals("false", StringComparison.OrdinalIgnoreCase)) Then
 
             'Change Relation status to deleted
             For Each bequeathingRelation As Relation In deletedObject.ParentRelations
@@ -587,7 +593,7 @@ Public Class ObjAdmin
         For Each relation As Relation In bequeathingRelations
             If (relation.Mode = RelationMode.ShadowCopy And relation.RelationType = RelationType.Inheriting) Then
                 Dim shadowBequeathShadowCopyDeletable As String = relation.ChildObj.Properties("ShadowCopyDeletable").Value
-                If (String.IsNullOrEmpty(shadowBequeathShadowCopyDeletable) Or shadowBequeathShadowCopyDeletable = "0" Or shadowBequeathShadowCopyDeletable.Equals("false", StringComparison.OrdinalIgnoreCase)) Then
+                If (String.IsNullOrEmpty(shadowBequeathShadowCopyDeletable) OrElse shadowBequeathShadowCopyDeletable = "0" OrElse shadowBequeathShadowCopyDeletable.Equals("false", StringComparison.OrdinalIgnoreCase)) Then
                     ' ChangeAllStatusToModified runs once per parent relation of the shadow
                     ' copy, so it repeats when there are several.
                     For Each relationForShadow As Relation In relation.ChildObj.ParentRelations
@@ -713,6 +719,7 @@ Public Class ObjAdmin
 
             End If
         Catch ex As Exception
+            DevLog.Write("ObjAdmin.CopyPropertyForShadowObject", ex.Message)
         End Try
 
 
@@ -945,12 +952,15 @@ Public Class ObjAdmin
                         " WHERE user_id = " & groupId & " AND obj_id = " & mId
         End If
 
-        objCmd.CommandText = strSQL
-        objCmd.CommandTimeout = 300
-        objCmd.CommandType = CommandType.Text
-        objCmd.Connection = objCnn
-        objCmd.ExecuteNonQuery()
-        objCnn.Close()
+        Try
+            objCmd.CommandText = strSQL
+            objCmd.CommandTimeout = 300
+            objCmd.CommandType = CommandType.Text
+            objCmd.Connection = objCnn
+            objCmd.ExecuteNonQuery()
+        Finally
+            objCnn.Close()
+        End Try
         mObj.clearReferences()
     End Sub
 
@@ -989,12 +999,15 @@ Public Class ObjAdmin
                                     " AND OBJ_USER.user_id = " & groupId & ") = 0)"
         End If
 
-        objCmd.CommandText = strSQL
-        objCmd.CommandTimeout = 300
-        objCmd.CommandType = CommandType.Text
-        objCmd.Connection = objCnn
-        objCmd.ExecuteNonQuery()
-        objCnn.Close()
+        Try
+            objCmd.CommandText = strSQL
+            objCmd.CommandTimeout = 300
+            objCmd.CommandType = CommandType.Text
+            objCmd.Connection = objCnn
+            objCmd.ExecuteNonQuery()
+        Finally
+            objCnn.Close()
+        End Try
         mObj.clearReferences()
 
         UtilHistory.GroupHistory.MakeGroup(groupId, mId, applyToChildObjects)
@@ -1615,6 +1628,7 @@ Public Class ObjAdmin
             End If
 
         Catch ex As Exception
+            DevLog.Write("[ObjAdmin.vb].objDeleter", ex.Message)
         End Try
     End Sub
 
