@@ -164,7 +164,12 @@ Public Class ObjectSet
             cmd.Parameters.Add(prams(0))
             cmd.Parameters.Add(prams(1))
 
-            rd = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+            Try
+                rd = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+            Catch
+                conn.Close()
+                Throw
+            End Try
             Return rd
         End Get
     End Property
@@ -214,11 +219,14 @@ Public Class ObjectSet
         cmd.Parameters.Add(prams(7))
 
 
-        rd = cmd.ExecuteReader(CommandBehavior.CloseConnection)
-
         Dim retTable As New DataTable
-        retTable.Load(rd)
-        rd.Close()
+        Try
+            rd = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+            retTable.Load(rd)
+            rd.Close()
+        Finally
+            conn.Close()
+        End Try
 
         ' Index 6 is the position of @RowAffected among the added parameters, so reordering the
         ' Add calls means moving this index. DBNull or Nothing gives 0.
@@ -270,11 +278,14 @@ Public Class ObjectSet
         cmd.Parameters.Add(prams(7))
 
 
-        rd = cmd.ExecuteReader(CommandBehavior.CloseConnection)
-
         Dim retTable As New DataTable
-        retTable.Load(rd)
-        rd.Close()
+        Try
+            rd = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+            retTable.Load(rd)
+            rd.Close()
+        Finally
+            conn.Close()
+        End Try
 
         ' Index 7 is the position of @RowAffected here. DBNull or Nothing gives 0.
         Dim objRowAffected As Object = cmd.Parameters(7).Value
@@ -309,11 +320,14 @@ Public Class ObjectSet
         cmd.Parameters.Add(prams(1))
         cmd.Parameters.Add(prams(2))
 
-        rd = cmd.ExecuteReader(CommandBehavior.CloseConnection)
-
         Dim retTable As New DataTable
-        retTable.Load(rd)
-        rd.Close()
+        Try
+            rd = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+            retTable.Load(rd)
+            rd.Close()
+        Finally
+            conn.Close()
+        End Try
 
         Return retTable
     End Function
@@ -353,11 +367,14 @@ Public Class ObjectSet
         cmd.Parameters.Add(prams(6))
 
 
-        rd = cmd.ExecuteReader(CommandBehavior.CloseConnection)
-
         Dim retTable As New DataTable
-        retTable.Load(rd)
-        rd.Close()
+        Try
+            rd = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+            retTable.Load(rd)
+            rd.Close()
+        Finally
+            conn.Close()
+        End Try
 
         ' Index 6 is the position of @RowAffected among the added parameters. DBNull or Nothing
         ' gives 0.
@@ -699,6 +716,7 @@ Public Class ObjectSet
             Else
                 If mMaxRows > 0 Then
                     If mDataTable_withoutSort Is Nothing Then loadDataTable()
+                    mDataTable_withoutSort.DefaultView.RowFilter = ""
                     Return doAddDataToSortContainers(mDataTable_withoutSort.DefaultView)
                 End If
                 Return MyBase.Containers
@@ -827,10 +845,13 @@ Public Class ObjectSets
     Private Sub loadChildren()
         Dim rdChildren As SqlClient.SqlDataReader
         rdChildren = ObjAdmin.getChildObjectReader(mParentObj.Id, CUClass.ObjectSet)
-        Do While rdChildren.Read
-            ObjAdmin.fillChildObject(mParentObj, Me.Add(rdChildren.Item("objName").ToString, CType(rdChildren.Item("obj_id"), Integer)), rdChildren, Count)
-        Loop
-        rdChildren.Close()
+        Try
+            Do While rdChildren.Read
+                ObjAdmin.fillChildObject(mParentObj, Me.Add(rdChildren.Item("objName").ToString, CType(rdChildren.Item("obj_id"), Integer)), rdChildren, Count)
+            Loop
+        Finally
+            rdChildren.Close()
+        End Try
     End Sub
 
     Public Overloads Function Add(ByVal objName As String, ByVal id As Integer) As ObjectSet
