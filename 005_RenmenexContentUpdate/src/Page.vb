@@ -83,7 +83,9 @@ Public Class ObjFiles
 
             mDocumentStoreId = CInt(SqlHelper.ExecuteScalar(Utility.ConnString, CommandType.Text, "SELECT [fk_DocumentStore_Id] FROM [_CUB_FILES] WHERE [filename] = @_FileName AND [templatepath] = @_TemplatePath AND [Hide] = 0", params).ToString)
             Return True
-        Catch ex As Exception
+        Catch ex As NullReferenceException
+            Return False
+        Catch ex As InvalidCastException
             Return False
         End Try
 
@@ -255,7 +257,7 @@ Public Class Page
         If mail Then
             url &= "&mail=true"
         End If
-        url &= "&arrange=" & arrange
+        url &= "&arrange=" & arrange.ToString.ToLower
 
         Return url
     End Function
@@ -452,13 +454,13 @@ Public Class Page
                 Dim first As String = Left(path, 1)
                 Select Case first
                     Case "/"
-                        relativePath = includePath & relativePath & path
+                        relativePath = relativePath & path
                     Case "."
                         While Left(path, 3) = "../"
                             path = Microsoft.VisualBasic.Mid(path, 4)
                             If Len(absolutePath) > 1 Then
                                 absolutePath = Utility.RemoveLastSlash(absolutePath)
-                                absolutePath = Left(absolutePath, InStrRev(absolutePath, "/") - 1)
+                                absolutePath = Left(absolutePath, InStrRev(absolutePath, "/"))
                             End If
                         End While
                         relativePath = relativePath & absolutePath & path
@@ -515,17 +517,20 @@ Public Class Page
             Dim theRequest As System.Net.WebRequest = System.Net.WebRequest.Create(url + parameters)
             theRequest.Method = method
             theRequest.ContentType = "application/x-www-form-urlencoded"
-            Dim theResponse As System.Net.WebResponse = theRequest.GetResponse()
-            Dim theReader As New System.IO.StreamReader(theResponse.GetResponseStream())
-            strResults = theReader.ReadToEnd()
-            theReader.Close()
-            theResponse.Close()
+            Using theResponse As System.Net.WebResponse = theRequest.GetResponse()
+                Using theReader As New System.IO.StreamReader(theResponse.GetResponseStream())
+                    strResults = theReader.ReadToEnd()
+                End Using
+            End Using
         Catch ex As System.Net.WebException
             Dim errorResponse As System.Net.HttpWebResponse = TryCast(ex.Response, System.Net.HttpWebResponse)
             If errorResponse IsNot Nothing Then
                 strResults = CInt(errorResponse.StatusCode) & " URL:" & url
             Else
                 strResults = "Error URL:" & url
+            End If
+            If ex.Response IsNot Nothing Then
+                ex.Response.Close()
             End If
         Catch ex As Exception
             strResults = "Error URL:" & url
@@ -572,7 +577,7 @@ Public Class Page
             Return mTblCatLanguages.DefaultView
         End If
 
-        Return mTblCatLanguages.DefaultView
+        Return New DataTable().DefaultView
     End Function
 
     Private Sub loadObjCategories()
@@ -608,6 +613,8 @@ Public Class Page
             End While
             reader.Close()
         Catch ex As Exception
+            mObjList = Nothing
+            Throw
         End Try
 
     End Sub
@@ -688,7 +695,7 @@ Public Class Page
                 ParentPage.Load(ParentPage.ParentId)
             End While
             If ParentTitle.EndsWith(aSeperator) Then
-                ParentTitle = ParentTitle.Substring(0, ParentTitle.Length - 1)
+                ParentTitle = ParentTitle.Substring(0, ParentTitle.Length - aSeperator.Length)
             End If
 
             Return ParentTitle
