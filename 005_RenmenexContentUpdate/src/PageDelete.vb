@@ -150,7 +150,9 @@ Public Class PageDelete
                     Dim isDeletePhysicalFile As Boolean = CheckDeleteFile(classId, FileName, templatePath)
                     Dim throwException As Boolean = False
                     Try
-                        If FileName <> "" AndAlso isDeletePhysicalFile Then
+                        If FileName <> "" AndAlso isDeletePhysicalFile AndAlso ProtocolName = "SMB" Then
+                            Deleted = TransferFile(TargetPath, DestinationPath, FileName, ProtocolName)
+                        ElseIf FileName <> "" AndAlso isDeletePhysicalFile Then
                             If FTPCon Is Nothing Then
                                 ' The reconnect uses the server settings left in the fields by
                                 ' the most recently processed FTP web.
@@ -374,6 +376,8 @@ Public Class PageDelete
                 webs.Add(id)
             End While
         Catch ex As System.Exception
+            WriteMessage("GetWebs Error: " & ex.Message)
+            WriteMessage(ex.StackTrace)
         Finally
             If reader IsNot Nothing Then reader.Close()
             If connection IsNot Nothing Then connection.Close()
