@@ -27,7 +27,7 @@ Public Class PathInfoHistory
 
     Public ReadOnly Property LiveUrl() As String
         Get
-            Return Replace(Replace(mObj.Web.LiveServer & "/" & mObj.Web.LivePath, "//", "/"), "http:/", "http://")
+            Return Replace(Replace(Replace(mObj.Web.LiveServer & "/" & mObj.Web.LivePath, "//", "/"), "http:/", "http://"), "https:/", "https://")
         End Get
     End Property
 
@@ -103,7 +103,7 @@ Public Class PathInfoHistory
     Public Shared ReadOnly Property ApplicationPath() As String
         Get
             ' Requires a current HTTP request, and the result always ends in "/".
-            Return Utility.AddFirstSlash(System.Web.HttpContext.Current.Request.ApplicationPath) & "/"
+            Return Utility.AddLastSlash(Utility.AddFirstSlash(System.Web.HttpContext.Current.Request.ApplicationPath))
         End Get
     End Property
 
