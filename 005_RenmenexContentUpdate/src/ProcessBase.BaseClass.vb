@@ -48,8 +48,11 @@ Public Class ProcessBase
 
             If mStopWorkflow = True Then
                 If UtilCommon.IsSettingTrue("NewsletterStartControl") Then
-                    If Workflow.TasksNewsletterOrdered.Count > 0 AndAlso Not Nothing Is Task AndAlso Not NextTask.Id = 99 Then
-                        mStopWorkflow = False
+                    If Workflow.TasksNewsletterOrdered.Count > 0 AndAlso Not Nothing Is Task Then
+                        Dim nextTaskItem As Task = NextTask()
+                        If Not nextTaskItem Is Nothing AndAlso Not nextTaskItem.Id = 99 Then
+                            mStopWorkflow = False
+                        End If
                     End If
                 End If
             End If
@@ -80,7 +83,7 @@ Public Class ProcessBase
                 OnStart()
             End If
         Catch ex As Exception
-            OnError()
+            Failed = True
             DevLog.Write("_ProcessBase", "vb", String.Format("{0} - {1}", mWorkflow.Name, mWorkflow.Id), ex.Message)
             DevLog.Write("_ProcessBase", "vb", String.Format("{0} - {1}", mWorkflow.Name, mWorkflow.Id), ex.StackTrace)
             WriteMessageDebug("." & ex.Message)
@@ -252,7 +255,7 @@ Public Class ProcessBase
 
                 If TaskClientValue = "" Then
                     If Task.AddDays > 0 Then
-                        TaskClientValue = Now.AddDays(Task.AddDays).Date.ToShortDateString
+                        TaskClientValue = Now.AddDays(Task.AddDays).Date.ToString(DATE_FORMAT)
                     Else
                         TaskClientValue = Now.Date.ToString(DATE_FORMAT)
                     End If
