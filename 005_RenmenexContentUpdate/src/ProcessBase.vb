@@ -19,8 +19,8 @@ Public Class RunSQL
         task_value_is_obj_id = Integer.TryParse(Task.Value1, task_value_obj_id)
 
         Dim sql_query As String = Task.Value2.Trim()
-        sql_query = sql_query.ToLower().Replace("[obj-id]", Task.ObjId.ToString())
-        sql_query = sql_query.ToLower().Replace("[language-id]", Workflow.Obj.LanguageCode.ToString())
+        sql_query = Strings.Replace(sql_query, "[obj-id]", Task.ObjId.ToString(), 1, -1, CompareMethod.Text)
+        sql_query = Strings.Replace(sql_query, "[language-id]", Workflow.Obj.LanguageCode.ToString(), 1, -1, CompareMethod.Text)
 
         If task_value_is_obj_id Then ' run SQL in specific obj (include script and SQL parameters)
             Dim sql_obj As New Obj
@@ -104,8 +104,8 @@ Public Class RunSQL
 
                     For Each param_item_obj As Obj In child_obj.Objects
                         Dim rel As New Relation
-                        rel.ParentId = parent_obj.Id
-                        rel.ChildId = child_obj.Id
+                        rel.ParentId = child_obj.Id
+                        rel.ChildId = param_item_obj.Id
                         rel.Load()
 
                         If rel.RelationType <> RelationType.Master Then
@@ -301,7 +301,7 @@ Public Class SetCaption
         writer.WriteBeginTag("input")
         writer.WriteAttribute("type", "text")
         writer.WriteAttribute("name", "Caption*" & Task.ObjWorkflowTaskId)
-        writer.WriteAttribute("value", Me.Task.Workflow.Obj.Caption)
+        writer.WriteAttribute("value", Me.Task.Workflow.Obj.Caption, True)
         writer.Write(" />")
 
         writer.WriteEndTag("td")
