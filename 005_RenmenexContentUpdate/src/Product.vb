@@ -38,7 +38,7 @@ Public Function MaskBox(ByVal containerId As Integer) As String
                            "<tr><td class='FieldCaption'>Product-Nr.</td><td><input name='nr_{0}' type='text' size='50' class='x-product box' value='{2}' readonly='readonly' /></td></tr>" &
                             "<tr><td class='FieldCaption'>Product-Name</td><td><input name='name_{0}' type='text' size='50' class='x-product box' value='{3}' readonly='readonly' />" &
                            "<tr><td class='FieldCaption'></td><td><a data-target-id='{0}' class='x-product-select' href='javascript:void(0)'>Produkt auswählen</a></td></tr>" &
-                           "<input type='hidden' value='{2}|{3}' name='txt_{0}' /></td></tr>", name, Properties("Value").Value, product.Nr, product.Name)
+                           "<input type='hidden' value='{2}|{3}' name='txt_{0}' /></td></tr>", name, System.Net.WebUtility.HtmlEncode(Properties("Value").Value), System.Net.WebUtility.HtmlEncode(product.Nr), System.Net.WebUtility.HtmlEncode(product.Name))
 
   Else
       Dim reader As SqlClient.SqlDataReader = Utility.getReader(String.Format("udsp_PROD_Select_Product 0, {0}", LanguageCode))
