@@ -116,7 +116,7 @@ Public Class ProductData
         listParam(0).Value = productId
         listParam(1) = New SqlParameter("@langId ", SqlDbType.Int)
         listParam(1).Value = languageId
-        ' Any database error is swallowed here and an empty table is returned.
+        ' An empty table is returned when no result set comes back; database errors are rethrown.
         Try
             Dim ds As DataSet = SqlHelper.ExecuteDataset(Utility.ConnString,
                 CommandType.StoredProcedure, "udsp_PROD_Get_Product_Configuration_Detail", listParam)
@@ -125,6 +125,7 @@ Public Class ProductData
                 Return ds.Tables(0)
             End If
         Catch ex As Exception
+            Throw
 
         End Try
         Return New DataTable
