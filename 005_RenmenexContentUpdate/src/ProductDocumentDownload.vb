@@ -57,21 +57,23 @@ Public Class ProductDocumentDownload
     params(0).SqlValue = LanguageCode
 
     Dim reader As SqlClient.SqlDataReader = SqlHelper.ExecuteReader(Utility.ConnString, _
-                                                                              CommandType.Text, _
+                                                                              CommandType.StoredProcedure, _
                                                                               "udsp_PROD_Get_DownloadType", _
                                                                               params)
 
     Dim sb As New StringBuilder
     sb.AppendLine(String.Format("<select name=""{0}"" {1}>", objName, disabledFlag))
     sb.AppendLine("<option value=""""></option>")
+    Try
     Do While reader.Read
       item = reader(0).ToString
       text = reader(1).ToString
       sb.AppendLine(String.Format("<option value=""{0}"" {2}>{1}</option>", item, text, IIf(value = item, "selected=""selected""", "")))
     Loop
     sb.AppendLine(String.Format("</select>"))
-
-    reader.Close()
+    Finally
+      reader.Close()
+    End Try
 
     Return sb.ToString
   End Function
