@@ -101,10 +101,13 @@ Public Class PropertiesHistory
 
     ' Erzeugt eine Kopie vom übergebenen Properties-Objekt
     Public Function Clone() As PropertiesHistory
-        ' The copy holds the same CUPropertyHistory instances. ObjId, LanguageId and UserId stay
-        ' at their defaults.
+        ' The copy holds the same CUPropertyHistory instances. ObjId, LanguageId and UserId are
+        ' copied as well.
         Dim objOldProp As CUPropertyHistory
         Dim objNew As New PropertiesHistory
+        objNew.ObjId = mObjId
+        objNew.LanguageId = mLanguageId
+        objNew.UserId = mUserId
 
         For Each objOldProp In Me
             objNew.AddProperty(objOldProp, objOldProp.Name)
