@@ -1103,7 +1103,9 @@ Public Class Publish
                                         Dim deletedCount As Integer
                                         deletedCount = UtilCommon.UpdatePublishedPagesToDelete(firstInvalidField.PageId, firstInvalidField.LanguageId)
                                         If deletedCount > 0 Then
-                                            AddInvalidPublishedPagesId(deletedCount)
+                                            For Each logged As ResourceInfoDto In UtilCommon.GetLogPublishedPagesByObjId(firstInvalidField.PageId, Nothing, Nothing, Nothing)
+                                                If logged.LanguageId = firstInvalidField.LanguageId Then AddInvalidPublishedPagesId(logged.PublishedPageId)
+                                            Next
                                         End If
                                         WriteMessage(String.Format("Invalid PageId = {0} on LangId = {1} and Fields: {2}", pagetoPublishObj.Id, pagetoPublishObj.LanguageCode, firstInvalidField.InvalidFieldName))
                                         Continue For
@@ -1661,7 +1663,7 @@ Public Class Publish
                 If isFirstTry Then
                     WriteMessageDebug("************************************************************************")
                     WriteMessageDebug("Then resume transfer process")
-                    TransferFile(sourcePath, targetPath, fileName, protocol, isCloseConn, False, isNoTemp, _obj)
+                    Result = TransferFile(sourcePath, targetPath, fileName, protocol, isCloseConn, False, isNoTemp, _obj)
                 End If
             Finally
                 ' Callers that send many files pass isCloseConn False to keep one connection. The
@@ -2757,7 +2759,7 @@ Public Class Publish
                     Dim addItem As Boolean = False
                     WriteMessageDebug("publish for each web: " & _web.Id)
 
-
+                    protocol = _web.TransferProtocol
                     Select Case protocol
                         Case "FTP"
                             addItem = InitFTPSetting(_web)
