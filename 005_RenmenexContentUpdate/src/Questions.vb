@@ -16,6 +16,7 @@ Public Class Questions
 
     Private Sub loadChildren()
         Dim dr As Data.SqlClient.SqlDataReader = ObjAdmin.getChildObjectReader(mParentObj.Id, classid)
+        Try
         Do While dr.Read
             Dim lcObj As Question = Add(dr("objName").ToString, dr("obj_id"))
             ' Count already includes the question just added and is passed as its position.
@@ -26,7 +27,9 @@ Public Class Questions
                 lcObj.SurveyId = (CType(mParentObj, Survey)).Id
             End If
         Loop
+        Finally
         dr.Close()
+        End Try
     End Sub
 
     Public Overloads Function Add(ByVal objName As String, ByVal id As Integer) As Question
