@@ -362,7 +362,7 @@ Public Class RSS
 
                         ' add pagefilename to link as referrer
                         If (Not String.IsNullOrEmpty(objItem.Link.AbsoluteUri) AndAlso Not String.IsNullOrEmpty(pageFileName)) Then
-                            objItem.Link = New Uri(String.Format("{0}?referrer={1}", objItem.Link.AbsoluteUri, pageFileName))
+                            objItem.Link = New Uri(String.Format("{0}{1}referrer={2}", objItem.Link.AbsoluteUri, IIf(String.IsNullOrEmpty(objItem.Link.Query), "?", "&"), Uri.EscapeDataString(pageFileName)))
                         End If
                     End If
                 End If
@@ -381,12 +381,12 @@ Public Class RSS
     End Sub
 
     ''' <summary>
-    ''' Empty input returns Nothing. Values starting with "http:" are used as given; all others are
+    ''' Empty input returns Nothing. Values starting with "http:" or "https:" are used as given; all others are
     ''' appended to LiveServer &amp; LivePath.
     ''' </summary>
     Private Function buildUri(ByVal s As String) As Uri
         If (s <> "") Then
-            If s.StartsWith("http:") Then
+            If s.StartsWith("http:") OrElse s.StartsWith("https:") Then
                 Return New Uri(s)
             Else
                 Return New Uri(Me.Web.LiveServer & Me.Web.LivePath & s)
