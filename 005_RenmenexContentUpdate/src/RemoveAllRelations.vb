@@ -33,7 +33,7 @@ Public Class RemoveAllRelations
         objPath = Replace(objPath, "\", "/")
         Dim dirs() As String = Split(objPath, "/")
         Dim dirs2() As String = Split(objPath, "../")
-        Dim num As Integer = dirs2.Length
+        Dim num As Integer = dirs2.Length - 1
         Dim num1 As Integer
         For num1 = 0 To num - 1
             nextObj = nextObj.Parent
