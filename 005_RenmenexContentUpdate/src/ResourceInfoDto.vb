@@ -186,7 +186,8 @@ Public Class ResourceInfoDto
             End If
             ' "~" is removed anywhere in the string, so "~/x" becomes root-relative. The "//"
             ' replace runs once, so "///" only shrinks to "//".
-            str = str.Replace("~", "").Replace("//", "/")
+            str = str.Replace("~", "")
+            If str.IndexOf("http:", StringComparison.OrdinalIgnoreCase) < 0 AndAlso str.IndexOf("https:", StringComparison.OrdinalIgnoreCase) < 0 Then str = str.Replace("//", "/")
             ' A value containing "http:" or "https:" anywhere is returned unchanged. Any other
             ' value gets exactly one leading slash.
             Return IIf(str.IndexOf("http:", StringComparison.OrdinalIgnoreCase) >= 0 Or str.IndexOf("https:", StringComparison.OrdinalIgnoreCase) >= 0, str, String.Format("/{0}", str.TrimStart(cha)))
