@@ -98,7 +98,7 @@ Public Class RetrieveFileInformation : Inherits ProcessBase
                         If System.IO.File.Exists(filePath) Then
                             Dim newFileStream As IO.FileStream = New IO.FileStream(filePath, IO.FileMode.Open, IO.FileAccess.Read)
                             Dim fileLength As Integer = newFileStream.Length
-                            Dim fileBinary(fileLength) As Byte
+                            Dim fileBinary(fileLength - 1) As Byte
                             newFileStream.Read(fileBinary, 0, fileLength)
                             newFileStream.Flush()
                             newFileStream.Close()
@@ -160,10 +160,13 @@ Public Class RetrieveFileInformation : Inherits ProcessBase
                     ' from stopping the whole loop.
                     If Not System.IO.File.Exists(fName) Then
                         Dim fs As New System.IO.FileStream(fName, IO.FileMode.CreateNew)
-                        fs.Write(itm.File, 0, itm.File.Length)
+                        Try
+                            fs.Write(itm.File, 0, itm.File.Length)
 
-                        fs.Flush()
-                        fs.Close()
+                            fs.Flush()
+                        Finally
+                            fs.Close()
+                        End Try
                     End If
                     ' Clear stream in itm before deleting file.
                     itm.File = Nothing
