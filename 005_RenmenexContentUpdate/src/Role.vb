@@ -36,6 +36,7 @@ Public Class Role
 
         strSQL = "SELECT role_id, rolename, status, imageupload, EditLockedObjects FROM  ROLE WHERE (role_id = @role_id)"
         sdrRoles = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, strSQL, sqlParams)
+        Try
 
         If sdrRoles.Read Then
             mId = roleId
@@ -54,7 +55,9 @@ Public Class Role
                 Boolean.TryParse(sdrRoles("EditLockedObjects").ToString, mEditLockedObjects)
             End If
         End If
-        sdrRoles.Close()
+        Finally
+            sdrRoles.Close()
+        End Try
 
     End Sub
 
