@@ -51,7 +51,7 @@ Namespace SchedulerTaskUpdater
                             "WHERE dbo.WORKFLOW_TASK.task_id = 41 " &
                              " AND obj_workflow_id = @obj_workflow_id"
 
-            Dim l_cnDatabase As New SqlConnection(Settings.DSN)
+            Using l_cnDatabase As New SqlConnection(Settings.DSN)
             l_cnDatabase.Open()
             Dim l_cmdTasks As New SqlCommand(l_strSQL, l_cnDatabase)
 
@@ -61,6 +61,7 @@ Namespace SchedulerTaskUpdater
             Dim l_intFK_Schedule As Integer = 0
 
             l_rsTasks = l_cmdTasks.ExecuteReader
+            Using l_rsTasks
             If l_rsTasks.HasRows Then
 
                 l_rsTasks.Read()
@@ -74,6 +75,8 @@ Namespace SchedulerTaskUpdater
 
                 Return True
             End If
+            End Using
+            End Using
             Return False
         End Function
 
