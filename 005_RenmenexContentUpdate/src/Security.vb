@@ -77,7 +77,7 @@ Public NotInheritable Class Security
         Dim dr As SqlDataReader = SqlHelper.ExecuteReader(Utility.ConnString, System.Data.CommandType.Text, sql, parameters)
 
         If dr.Read Then
-            If dr("password").ToString = password Or HttpContext.Current.Request.ServerVariables("AUTH_TYPE") = "Negotiate" Then
+            If dr("password").ToString = password Or (HttpContext.Current.Request.ServerVariables("AUTH_TYPE") = "Negotiate" AndAlso isAuthenticatedWindowsUser(userName)) Then
                 valid = True
                 createTicket(dr("username").ToString, dr("user_id"), dr("fk_language_id").ToString, dr("fk_contentlanguage_id").ToString, "CUUser")
 
@@ -89,7 +89,7 @@ Public NotInheritable Class Security
             sql = "SELECT CU_CONTACT.username, CU_CONTACT.contact_id, CU_CONTACT.password, CU_CONTACT_USER.user_id, CU_CONTACT.UILanguage_id, CU_CONTACT.ContentLanguage_id FROM CU_CONTACT_USER INNER JOIN CU_CONTACT ON CU_CONTACT_USER.contact_id = CU_CONTACT.contact_id WHERE (CU_CONTACT_USER.status = 1) AND (CU_CONTACT.Active = 1) AND (CU_CONTACT.username = @username )"
             dr = SqlHelper.ExecuteReader(Utility.ConnString, System.Data.CommandType.Text, sql, parameters)
             If dr.Read Then
-                If dr("password").ToString = password Or (HttpContext.Current IsNot Nothing AndAlso HttpContext.Current.Request.ServerVariables("AUTH_USER") <> "") Then
+                If dr("password").ToString = password Or isAuthenticatedWindowsUser(userName) Then
                     valid = True
                     createTicket(userName, dr("contact_id"), dr("UILanguage_id").ToString, dr("ContentLanguage_id").ToString, "CUContact")
                 End If
@@ -97,6 +97,14 @@ Public NotInheritable Class Security
             dr.Close()
         End If
         Return valid
+    End Function
+
+    Private Shared Function isAuthenticatedWindowsUser(ByVal userName As String) As Boolean
+        If HttpContext.Current Is Nothing Then Return False
+        Dim authUser As String = HttpContext.Current.Request.ServerVariables("AUTH_USER")
+        If String.IsNullOrEmpty(authUser) Then Return False
+        Dim ar() As String = authUser.Split("\"c)
+        Return String.Equals(authUser, userName, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(ar(ar.Length - 1), userName, StringComparison.OrdinalIgnoreCase)
     End Function
 
     Public Shared Function LogIn() As Boolean
