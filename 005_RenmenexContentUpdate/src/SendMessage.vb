@@ -102,10 +102,9 @@ Public Class SendMessage
             roleId = params("RecipientRoleId*" & CStr(Task.ObjWorkflowTaskId))
         End If
 
-        ' The link is built at save time and stored in Mailtext, reflecting the object as it
-        ' is then.
-        mailtext = params("mailtext*" & CStr(Task.ObjWorkflowTaskId)) & ControlChars.CrLf
-        mailtext &= GenerateLink()
+        ' Only the posted text is stored in Mailtext. OnStart appends the link when the mail
+        ' is sent.
+        mailtext = params("mailtext*" & CStr(Task.ObjWorkflowTaskId))
 
         Task("RecipientRoleId").Value = roleId
         Task("Recipient").Value = recipient
