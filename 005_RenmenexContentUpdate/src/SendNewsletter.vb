@@ -124,8 +124,8 @@ Public Class SendNewsletter
             Dim pos As Integer = tracer.IndexOf("###")
             If pos > 0 Then
                 newsletterCaption = tracer.Substring(0, pos)
-                newsletterRecipients = tracer.Substring(pos, tracer.Length - pos)
-                newsletterRecipients = newsletterRecipients.Replace("###", "")
+                newsletterRecipients = tracer.Substring(pos + 3)
+                newsletterRecipients = newsletterRecipients.Split(New String() {"###"}, StringSplitOptions.None)(0)
             End If
 
             WriteMessage("Mail: " & newsletterCaption)
