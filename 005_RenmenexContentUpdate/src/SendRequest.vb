@@ -26,8 +26,9 @@ Public Class SendRequest
         Try
             If Not String.IsNullOrEmpty(url) Then
                 WriteMessage("Send request to " & url)
-                Dim wc As New System.Net.WebClient()
-                wc.DownloadString(url)
+                Using wc As New System.Net.WebClient()
+                    wc.DownloadString(url)
+                End Using
             Else
                 WriteMessage("Empty Url ")
             End If
