@@ -3,6 +3,7 @@ Imports System.Net.Sockets
 Imports System.IO
 Imports System.Xml
 Imports System.Text
+Imports System.Security
 Imports System.Collections.Generic
 Public Class SoapRequest
 
@@ -66,14 +67,14 @@ Public Class SoapRequest
         request.Method = "POST"
         Dim buffer As String = ""
         For Each de As KeyValuePair(Of String, String) In pars
-            buffer += String.Format("<{0}>{1}</{0}>", de.Key, de.Value)
+            buffer += String.Format("<{0}>{1}</{0}>", de.Key, SecurityElement.Escape(de.Value))
         Next
         If _mSoapHeader Then SoapHeader()
-        soap = String.Format(soap, Me.methodName, buffer, "http://contentupdate.example")
+        Dim envelope As String = String.Format(soap, Me.methodName, buffer, "http://contentupdate.example")
 
         Using requestStream As Stream = request.GetRequestStream()
             Using streamWriter As StreamWriter = New StreamWriter(requestStream)
-                streamWriter.Write(soap)
+                streamWriter.Write(envelope)
             End Using
         End Using
 
@@ -122,8 +123,8 @@ Public Class SoapRequest
         "<soap12:Envelope xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns:xsd=""http://www.w3.org/2001/XMLSchema"" xmlns:soap12=""http://www.w3.org/2003/05/soap-envelope"">" & vbCrLf & _
                " <soap12:Header>" & vbCrLf & _
                "  <WebServiceSoapHeader xmlns=""{2}"">" & vbCrLf & _
-               "   <Username>" & _mSoapHeaderUser & "</Username>" & vbCrLf & _
-               "   <Password>" & _mSoapHeaderPassword & "</Password>" & vbCrLf & _
+               "   <Username>" & EscapeHeaderValue(_mSoapHeaderUser) & "</Username>" & vbCrLf & _
+               "   <Password>" & EscapeHeaderValue(_mSoapHeaderPassword) & "</Password>" & vbCrLf & _
                "  </WebServiceSoapHeader>" & vbCrLf & _
                " </soap12:Header>" & vbCrLf & _
                " <soap12:Body>" & vbCrLf & _
@@ -134,5 +135,9 @@ Public Class SoapRequest
                "</soap12:Envelope>"
 
     End Sub
+
+    Private Function EscapeHeaderValue(ByVal value As String) As String
+        Return SecurityElement.Escape(If(value, "")).Replace("{", "{{").Replace("}", "}}")
+    End Function
 
 End Class
