@@ -24,18 +24,20 @@ Public Class Surveys
 
 
         dt = ObjAdmin.getChildObjectReader(mParentObj.Id, surveyClassId)
-
+        Try
         Do While dt.Read
             ObjAdmin.fillChildObject(mParentObj, Add(dt.Item("objName").ToString, dt.Item("obj_id")), dt, Count)
 
         Loop
+        Finally
         dt.Close()
+        End Try
 
 
     End Sub
 
     Public Overloads Function Add(ByVal objName As String, ByVal objId As Integer) As Survey
-        Return Add(objName, objId, 4)
+        Return Add(objName, objId, surveyClassId)
     End Function
 
 
