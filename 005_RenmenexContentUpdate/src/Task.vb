@@ -1,6 +1,7 @@
 Imports Renmenex.Labelling
 Imports System.Data.SqlClient
 Imports System.Text
+Imports System.Globalization
 Imports Microsoft.ApplicationBlocks.Data
 
 Public Class Task
@@ -1029,12 +1030,16 @@ Public Class Task
         Dim nextTask As New Renmenex.ContentUpdate.Task
         Using drWorkflowTask As SqlDataReader = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, sqlStatment)
             While drWorkflowTask.Read()
+                nextTask = New Renmenex.ContentUpdate.Task
                 nextTask.ObjId = mObjId
+                nextTask.ObjWorkflowId = mObjWorkflowId
                 nextTask.WorkflowTaskId = drWorkflowTask("workflow_task_id")
+                nextTask.Workflow = mWorkflow
+                nextTask.Load()
                 ' A dependant's date is this date plus its addDays, so addDays 3 lands three days
                 ' later. Setting it through a new Task runs that task's own PlannedDate setter. An
                 ' empty or unparsable dateValue throws here once any dependant row exists.
-                nextTask.PlannedDate = DateAdd(DateInterval.Day, Convert.ToDouble(drWorkflowTask("addDays")), Convert.ToDateTime(dateValue)).ToShortDateString()
+                nextTask.PlannedDate = DateAdd(DateInterval.Day, Convert.ToDouble(drWorkflowTask("addDays")), Convert.ToDateTime(dateValue)).ToString("dd.MM.yyyy", CultureInfo.InvariantCulture)
             End While
         End Using
         nextTask = Nothing
@@ -1046,9 +1051,8 @@ Public Class Task
     ''' </summary>
     Private Sub saveDone()
         Try
-            ' mDone takes the local time before the statement runs and keeps it even if the save
-            ' fails; the row itself gets the server's getdate().
-            mDone = DateTime.Now
+            ' mDone takes the local time only after the statement has run; the row itself gets
+            ' the server's getdate().
             Dim sql As String = "Declare @anz as Int, @resetDate as datetime; "
             sql = sql & " Select @anz = (SELECT COUNT(*) AS anz From obj_workflow_task WHERE obj_workflow_task_id = " & mObjWorkflowTaskId & "); "
 
@@ -1064,7 +1068,7 @@ Public Class Task
                 sql = sql & " BEGIN UPDATE obj_workflow_task SET done = getdate() WHERE obj_workflow_task_id = " & mObjWorkflowTaskId & " END; "
             Else
                 sql = sql & " IF (@anz > 0) BEGIN IF (@resetDate is not NULL AND @resetDate < getdate()) BEGIN "
-                sql = sql & " UPDATE obj_workflow_task SET plannedDate = NULL, done = getdate() WHERE obj_workflow_task_id = " & mObjWorkflowTaskId & " END; "
+                sql = sql & " UPDATE obj_workflow_task SET plannedDate = NULL, done = getdate() WHERE obj_workflow_task_id = " & mObjWorkflowTaskId & " END "
 
                 sql = sql & " ELSE BEGIN UPDATE obj_workflow_task SET done = getdate() WHERE obj_workflow_task_id = " & mObjWorkflowTaskId & " END; END;"
             End If
@@ -1072,6 +1076,7 @@ Public Class Task
 
 
             SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, sql)
+            mDone = DateTime.Now
         Catch ex As Exception
             mWorkflow.WorkflowInfo.WriteMessageDebug("Error happen at the [Task.vb].saveDone function:" & vbCrLf & ex.Message)
         End Try
