@@ -167,9 +167,7 @@ Public Class Tree
                     Tree.RenderLeaf(node, strTree, currentNodeIds)
 
                     strTree.AppendLine("<ul style='display: block;'>")
-                    For Each node2 In node.Children
-                        Tree.RenderTree(node2, strTree, currentNodeIds)
-                    Next
+                    Tree.RenderTree(node, strTree, currentNodeIds)
                     strTree.AppendLine("</ul>")
                 End If
                 strTree.AppendLine("</li>")
