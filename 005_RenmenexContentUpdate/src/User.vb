@@ -345,7 +345,7 @@ Public Class User
         sqlParams(0) = New SqlParameter("@contact_id", contactId)
         lsSQL = "SELECT * FROM CU_CONTACT WHERE contact_id = @contact_id"
         aoReader = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, lsSQL, sqlParams)
-
+        Try
         If aoReader.Read Then
             mUserName = aoReader.Item("username").ToString & ""
             mRoleId = aoReader("role_id")
@@ -468,7 +468,9 @@ Public Class User
 
             End Try
         End If
-        aoReader.Close()
+        Finally
+            aoReader.Close()
+        End Try
 
     End Sub
 
@@ -480,6 +482,7 @@ Public Class User
         sqlParams(0) = New SqlParameter("@username", userName)
         lsSQL = "SELECT * FROM CU_CONTACT WHERE username = @username"
         aoReader = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, lsSQL, sqlParams)
+        Try
         If aoReader.Read Then
             mUserName = aoReader.Item("username").ToString & ""
             mId = aoReader("contact_id")
@@ -489,22 +492,40 @@ Public Class User
             mStatus = aoReader("Status")
             mPassword = aoReader("password").ToString & ""
             mContact = New Renmenex.Contact.Contact(mId.ToString)
-            mPartAdmin = aoReader("partadmin")
-            mImageAdmin = aoReader("imageadmin")
-            mImageDisable = aoReader("pictureDisable")
-            mDeletePage = aoReader("deletePage")
-            mDeleteNewsletter = aoReader("DeleteNewsLetter")
-            mCopyNewsletter = aoReader("CopyNewsletter")
-            mExtranetUserAdmin = aoReader("ExtranetUserAdmin")
-            mActive = aoReader("Active")
+            mPartAdmin = readValue(aoReader, "partadmin", False)
+            mImageAdmin = readValue(aoReader, "imageadmin", False)
+            mImageDisable = readValue(aoReader, "pictureDisable", False)
+            mFileAdmin = readValue(aoReader, "fileadmin", False)
+            mFileDisable = readValue(aoReader, "fileDisable", False)
+            mSetExecutable = readValue(aoReader, "setExecutable", False)
+            mInternal = readValue(aoReader, "internal", False)
+            mDeletePage = readValue(aoReader, "deletePage", 0)
+            mDeleteNewsletter = readValue(aoReader, "DeleteNewsLetter", 0)
+            mCopyNewsletter = readValue(aoReader, "CopyNewsletter", False)
+            mNewsletterStatistic = readValue(aoReader, "NewsletterStatistic", False)
+            mNewsletterTestPersonSetting = readValue(aoReader, "NewsletterTestPersonSetting", False)
+            mDragNDropNavigation = readValue(aoReader, "DragNDropNavigation", False)
+            mSelectionDefinition = readValue(aoReader, "SelectionDefinition", False)
+            mObjectStatus = readValue(aoReader, "ObjectStatus", False)
+            mExtranetUserAdmin = readValue(aoReader, "ExtranetUserAdmin", False)
+            mActive = readValue(aoReader, "Active", False)
             If UtilCommon.IsExistedColumn(aoReader, "AdditionalSelection") Then
-                mAdditionalSelection = aoReader("AdditionalSelection")
+                mAdditionalSelection = readValue(aoReader, "AdditionalSelection", 0)
             Else
                 mAdditionalSelection = 0
             End If
         End If
-        aoReader.Close()
+        Finally
+            aoReader.Close()
+        End Try
     End Sub
+
+    Private Shared Function readValue(ByVal reader As SqlDataReader, ByVal column As String, ByVal defaultValue As Object) As Object
+        If Not UtilCommon.IsExistedColumn(reader, column) OrElse TypeOf reader(column) Is DBNull Then
+            Return defaultValue
+        End If
+        Return reader(column)
+    End Function
 
     Public Sub Delete()
         SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, "DELETE CU_CONTACT_USER WHERE contact_id =" & mId)
@@ -597,6 +618,7 @@ Public Class User
             lsSQL = "Update CU_CONTACT set CopyNewsletter ='" & mCopyNewsletter & "' where contact_id =" & mId
             SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, lsSQL)
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
@@ -607,6 +629,7 @@ Public Class User
             lsSQL = "Update CU_CONTACT set DeleteNewsLetter ='" & mDeleteNewsletter & "' where contact_id =" & mId
             SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, lsSQL)
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
@@ -617,6 +640,7 @@ Public Class User
             lsSQL = "Update CU_CONTACT set NewsletterStatistic ='" & mNewsletterStatistic & "' where contact_id =" & mId
             SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, lsSQL)
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
@@ -627,6 +651,7 @@ Public Class User
             lsSQL = "Update CU_CONTACT set NewsletterTestPersonSetting ='" & mNewsletterTestPersonSetting & "' where contact_id =" & mId
             SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, lsSQL)
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
@@ -637,6 +662,7 @@ Public Class User
             lsSQL = "Update CU_CONTACT set DragNDropNavigation ='" & mDragNDropNavigation & "' where contact_id =" & mId
             SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, lsSQL)
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
@@ -647,6 +673,7 @@ Public Class User
             lsSQL = "Update CU_CONTACT set SelectionDefinition ='" & mSelectionDefinition & "' where contact_id =" & mId
             SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, lsSQL)
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
@@ -657,6 +684,7 @@ Public Class User
             lsSQL = "Update CU_CONTACT set Active ='" & mActive & "' where contact_id =" & mId
             SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, lsSQL)
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
@@ -667,6 +695,7 @@ Public Class User
             lsSQL = "Update CU_CONTACT set AdditionalSelection =" & mAdditionalSelection.ToString() & " where contact_id =" & mId
             SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, lsSQL)
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
@@ -677,6 +706,7 @@ Public Class User
             lsSQL = "Update CU_CONTACT set ExtranetUserAdmin ='" & mExtranetUserAdmin & "' where contact_id =" & mId
             SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, lsSQL)
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
