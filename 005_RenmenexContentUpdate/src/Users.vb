@@ -73,6 +73,7 @@ Public Class Users
             SQL = " SELECT contact_id FROM CU_CONTACT WHERE (status = 1) "
             reader = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, SQL)
         End If
+        Try
         Do While reader.Read()
             Dim listingUser As New User(CInt(reader.Item("contact_id")))
             Try
@@ -83,7 +84,9 @@ Public Class Users
                 Utility.WriteApplicationLog(ex.Message)
             End Try
         Loop
+        Finally
         reader.Close()
+        End Try
 
     End Sub
     Private Sub loadRoleMembers(ByVal roleId As Integer)
@@ -91,6 +94,7 @@ Public Class Users
 
         SQL = " SELECT contact_id FROM CU_CONTACT WHERE (status = 1) AND role_id=" & roleId
         Dim reader As SqlDataReader = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, SQL)
+        Try
         Do While reader.Read()
             Dim listingUser As New User(CInt(reader.Item("contact_id")))
             Try
@@ -99,7 +103,9 @@ Public Class Users
                 Utility.WriteApplicationLog(ex.Message)
             End Try
         Loop
+        Finally
         reader.Close()
+        End Try
 
     End Sub
     ''' <summary>
