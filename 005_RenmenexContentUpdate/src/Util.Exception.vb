@@ -140,7 +140,7 @@ Public NotInheritable Class UtilExceptionHandler
 
                 For Each key As String In HttpContext.Current.Request.QueryString.Keys
                     If Not key.Equals("reloadOnError", StringComparison.OrdinalIgnoreCase) Then
-                        Dim value As String = parameters.Get(key)
+                        Dim value As String = HttpUtility.UrlEncode(parameters.Get(key))
                         If sb.Length = 0 Then
                             sb.AppendFormat("{0}={1}", key, value)
                         Else
