@@ -159,7 +159,7 @@ Public Class UtilFile
 
             If physicalFile.Exists Then
                 'LOCAL FILE_STORE
-                postDataString = String.Format("file_id={0}&pdfname={1}&path.source={2}\&path.dest={2}\&owner={3}&filestore=0&size={4}&creation={5}", File.Id, physicalFile.Name, physicalFile.DirectoryName, Utility.GetSettingValue("dbowner"), physicalFile.Length, physicalFile.CreationTime.ToString("yyyyMMddhhmmss"))
+                postDataString = String.Format("file_id={0}&pdfname={1}&path.source={2}\&path.dest={2}\&owner={3}&filestore=0&size={4}&creation={5}", File.Id, Uri.EscapeDataString(physicalFile.Name), Uri.EscapeDataString(physicalFile.DirectoryName), Utility.GetSettingValue("dbowner"), physicalFile.Length, physicalFile.CreationTime.ToString("yyyyMMddhhmmss"))
 
             ElseIf File.Properties("FileStore").Value = "1" Or (File.Properties("FileStore").Value = "" And Utility.GetSettingValue("FileStore").ToLower = "db") Then
                 'DB FILE_STORE
@@ -172,7 +172,7 @@ Public Class UtilFile
                 Dim outputFolder As String = Current.Server.MapPath("~/" & Utility.GetSettingValue("PDF_FileStore_Output") & _
                                                                     File.Properties("TemplatePath").Value)
                 postDataString = String.Format("file_id={0}&pdfname={1}&path.source={2}&path.dest={3}&owner={4}&filestore=1&size={5}&creation={6}", _
-                                               File.Id, physicalFile.Name, tmpFolder, outputFolder, Utility.GetSettingValue("dbowner"), _
+                                               File.Id, Uri.EscapeDataString(physicalFile.Name), Uri.EscapeDataString(tmpFolder), Uri.EscapeDataString(outputFolder), Utility.GetSettingValue("dbowner"), _
                                                dBFile.Size, dBFile.CreationDate.ToString("yyyyMMddhhmmss"))
 
             End If
@@ -182,8 +182,8 @@ Public Class UtilFile
             Dim dataStream As Stream = WebRequest.GetRequestStream()
             dataStream.Write(byteData, 0, byteData.Length)
             dataStream.Close()
-            ' RespCallback does nothing, so the response and any server-side error are never read
-            ' here.
+            ' RespCallback only ends and closes the response, so its content and any server-side
+            ' error are never read here.
             Dim AsyncOperation As IAsyncResult = WebRequest.BeginGetResponse(AddressOf RespCallback, WebRequest)
 
             DevLog.Write("UtilFile", "UtilFile.vb", "SendRequest", "PDF Convert server")
@@ -200,6 +200,13 @@ Public Class UtilFile
 
     Private Shared Sub RespCallback(ByVal asynchronousResult As System.IAsyncResult)
         ' State of request is asynchronous.
+        Try
+            Dim request As Net.HttpWebRequest = CType(asynchronousResult.AsyncState, Net.HttpWebRequest)
+            Using response As Net.WebResponse = request.EndGetResponse(asynchronousResult)
+            End Using
+        Catch ex As Exception
+            DevLog.Write("UtilFile", "RespCallback() error: " & ex.Message)
+        End Try
     End Sub
 
     ''' <summary>
