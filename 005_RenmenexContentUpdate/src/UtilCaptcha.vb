@@ -15,12 +15,14 @@ End Class
 Public Class UtilCaptcha
 
     Private Const CaptchaKeyApp As String = "CaptchaKeyApp_"
+    Private Shared ReadOnly CaptchaLock As New Object()
 
 #Region " Captcha for a forum (+) "
 
 #Region " Captcha array (+) "
 
     Public Shared Sub SetCaptcha(uniqueKey As String, val As String)
+        SyncLock CaptchaLock
 
         ' Expired entries are pruned only here. GetCaptcha can still return an expired code until
         ' the next SetCaptcha call.
@@ -48,6 +50,7 @@ Public Class UtilCaptcha
         newDto.Value = val
 
         captchas.Add(newDto)
+        End SyncLock
 
     End Sub
 
@@ -56,6 +59,7 @@ Public Class UtilCaptcha
     ''' </summary>
     Public Shared Function GetCaptcha(uniqueKey As String) As String
         Dim val As String = String.Empty
+        SyncLock CaptchaLock
 
         If HttpContext.Current.Application(CaptchaKeyApp) IsNot Nothing Then
 
@@ -67,6 +71,7 @@ Public Class UtilCaptcha
                 val = originalVal.Value
             End If
         End If
+        End SyncLock
 
         Return val
 
