@@ -456,8 +456,8 @@ Public NotInheritable Class UtilCommon
     Public Shared Sub UpdateObj_Prop_Value_FileName(ByVal templatepath As String, ByVal fileName As String, ByVal referFilename As String, ByVal class_id As Integer)
         Dim objConnection As SqlClient.SqlConnection = Nothing
         Dim file As CubFile = Nothing
-        ' Any failure, including a missing procedure, is swallowed. Callers get no signal that the
-        ' name was not stored.
+        ' Any failure, including a missing procedure, is logged and not passed on, so the
+        ' callers' runs go on with the next file.
         Try
             objConnection = New SqlClient.SqlConnection(Utility.ConnString)
             Dim objCommand As SqlClient.SqlCommand = Utility.CreateCommand(objConnection, "udsp_CU_Update_Obj_Prop_Value_FileName")
@@ -470,6 +470,7 @@ Public NotInheritable Class UtilCommon
             Utility.AddInputParameter(objCommand, "@class_id", class_id)
             objCommand.ExecuteNonQuery()
         Catch ex As Exception
+            DevLog.Write("UtilCommon.UpdateObj_Prop_Value_FileName", ex.Message)
         Finally
             If (objConnection IsNot Nothing) Then objConnection.Close()
         End Try
@@ -1033,13 +1034,13 @@ Public NotInheritable Class UtilCommon
                         If newCondValue.ToLower().IndexOf("'[value]'", StringComparison.CurrentCultureIgnoreCase) >= 0 Then
                             newCondValue = Replace(newCondValue, "'[value]'", "[value]", 1, -1, CompareMethod.Text)
                         End If
-                        newCondValue = Replace(newCondValue, "[value]", String.Format(" CONVERT(datetime, '{0}', 104)", condClause("ConditionValue").ToString()), 1, -1, CompareMethod.Text)
+                        newCondValue = Replace(newCondValue, "[value]", String.Format(" CONVERT(datetime, '{0}', 104)", condClause("ConditionValue").ToString().Replace("'", "''")), 1, -1, CompareMethod.Text)
                         conditionField = String.Format("CONVERT(DATETIME, {0}, 104)", conditionField)
                     ElseIf typeName = "number" Or typeName = "int" Then
                         If newCondValue.ToLower().IndexOf("'[value]'", StringComparison.CurrentCultureIgnoreCase) >= 0 Then
                             newCondValue = Replace(newCondValue, "'[value]'", "[value]", 1, -1, CompareMethod.Text)
                         End If
-                        newCondValue = Replace(newCondValue, "[value]", condClause("ConditionValue").ToString(), 1, -1, CompareMethod.Text)
+                        newCondValue = Replace(newCondValue, "[value]", condClause("ConditionValue").ToString().Replace("'", "''"), 1, -1, CompareMethod.Text)
 
                         If typeName = "number" Then
                             ' A stored value that is not numeric counts as 0 before the cast, so
@@ -1050,9 +1051,9 @@ Public NotInheritable Class UtilCommon
                             conditionField = String.Format("cast(IIF(ISNUMERIC({0})=1,{1},0) AS int)", conditionField, conditionField)
                         End If
                     Else
-                        ' Other types insert ConditionValue as it stands. Any quotes must come
-                        ' from SQLFunction.
-                        newCondValue = Replace(newCondValue, "[value]", condClause("ConditionValue").ToString(), 1, -1, CompareMethod.Text)
+                        ' Other types insert ConditionValue with single quotes doubled. Any quotes
+                        ' must come from SQLFunction.
+                        newCondValue = Replace(newCondValue, "[value]", condClause("ConditionValue").ToString().Replace("'", "''"), 1, -1, CompareMethod.Text)
                     End If
                     result.AppendFormat("{0} {1}", conditionField, newCondValue)
                     row = row + 1
@@ -1294,7 +1295,7 @@ Public NotInheritable Class UtilCommon
                     linkText = Mid(text, pos1, pos3 - pos1)
                     If linkText.Length > 150 Then linkText = Left(linkText, 150)
                     ' Image links have no readable text, so the URL itself is stored as link text.
-                    If linkText.IndexOf("<img") > 0 Then
+                    If linkText.IndexOf("<img") >= 0 Then
                         linkText = tmp
                     End If
                 Else
@@ -1488,6 +1489,7 @@ Public NotInheritable Class UtilCommon
                 Using zipFile As ZipFile = New ZipFile(fileName + ".zip")
                     zipFile.AddFile(fullPath, "")
                     zipFile.Save(destFileNameZip)
+                    result = True
                 End Using
             Catch ex As Exception
             End Try
@@ -1639,6 +1641,7 @@ Public NotInheritable Class UtilCommon
                 Using zipFile As ZipFile = New ZipFile(fileName + ".zip")
                     zipFile.AddFile(fullPath, "")
                     zipFile.Save(destFileNameZip)
+                    result = True
                 End Using
             Catch ex As Exception
             End Try
@@ -1835,7 +1838,7 @@ Public NotInheritable Class UtilCommon
     ''' <param name="Extension">File Extension</param>
     ''' <returns>Mime Type</returns>
     Public Shared Function MimeType(ByVal Extension As String) As String
-        Dim mime As String = "application/octetstream"
+        Dim mime As String = "application/octet-stream"
         If String.IsNullOrEmpty(Extension) Then
             Return mime
         End If
@@ -2119,7 +2122,7 @@ Public NotInheritable Class UtilCommon
         ' Example with width 7: "aaaa bbbb cccc" → "aaaa   " CRLF "bbbb   " CRLF "cccc".
         If input.Substring(searchIndex, 1) <> " " Then
             Dim hasSpace As Boolean = False
-            For index As Integer = searchIndex To 0 Step -1
+            For index As Integer = searchIndex To 1 Step -1
                 If input.Substring(index, 1) = " " Then
                     hasSpace = True
                     searchIndex = index 'Neu tim duoc space, ket thuc line ngay space
@@ -2131,7 +2134,7 @@ Public NotInheritable Class UtilCommon
                 'Neu chuoi ko co space
                 'Tim space ben phai (neu co)
                 searchIndex = 0
-                For index As Integer = searchIndex To input.Length - 1
+                For index As Integer = 1 To input.Length - 1
                     If input.Substring(index, 1) = " " Then
                         searchIndex = index
                         Exit For
@@ -2492,10 +2495,11 @@ Public NotInheritable Class UtilCommon
         Dim objSql As String = String.Format("SELECT DISTINCT fk_UNDA_Data_Obj_id_List FROM UNDA_Data_Publish_ListPage WHERE Hide = 0 AND fk_UNDA_Data_Obj_id_Page = {0}", pageId)
         Dim result As New List(Of Integer)
         Try
-            Dim dtr As SqlClient.SqlDataReader = Microsoft.ApplicationBlocks.Data.SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, objSql)
-            While dtr.Read
-                result.Add(CInt(dtr(0).ToString()))
-            End While
+            Using dtr As SqlClient.SqlDataReader = Microsoft.ApplicationBlocks.Data.SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, objSql)
+                While dtr.Read
+                    result.Add(CInt(dtr(0).ToString()))
+                End While
+            End Using
         Catch ex As Exception
             DevLog.Write("RelatedContentList", ex.Message)
         End Try
