@@ -33,11 +33,15 @@ Public NotInheritable Class UtilGraphic
         Dim stringFormat As New StringFormat()
         Dim rect As New RectangleF(0, 0, 1000, 1000)
         Dim ranges As [CharacterRange]() = New [CharacterRange](0) {}
-        ranges(0) = New [CharacterRange](0, 16)
+        ranges(0) = New [CharacterRange](0, Math.Min(16, text.Length))
         Dim regions As Region() = New [Region](ranges.Length) {}
         stringFormat.SetMeasurableCharacterRanges(ranges)
         regions = graphics.MeasureCharacterRanges(text, font, rect, stringFormat)
         rect = regions(0).GetBounds(graphics)
+        stringFormat.Dispose()
+        For Each r As Region In regions
+            r.Dispose()
+        Next
         Return CInt(rect.Right + 1.0F)
     End Function
 
