@@ -208,16 +208,16 @@ Public NotInheritable Class UtilHistory
                     If obj.Deleted And history = CInt(HistoryActivities.Deleted) Then
                         If row("fk_obj_hist_timestamp_id").ToString.Equals(obj.TimestampId.ToString) Then
                             textLabel = lng.getString("ElementWasDeletedTitle")
-                            Return String.Format("&nbsp;&nbsp;<img border=""0"" src=""img/icon-delete.gif"" title=""{0} {1}: {2} {3}: {4}"">&nbsp;", textLabel, dateLabel, row("date_history").ToString, userLabel, row("username").ToString)
+                            Return String.Format("&nbsp;&nbsp;<img border=""0"" src=""img/icon-delete.gif"" title=""{0} {1}: {2} {3}: {4}"">&nbsp;", textLabel, dateLabel, row("date_history").ToString, userLabel, System.Web.HttpUtility.HtmlEncode(row("username").ToString))
                         End If
                     Else
                         If history = CInt(HistoryActivities.Inserted) Then
                             textLabel = lng.getString("ElementWasCreatedTitle")
-                            Return String.Format("&nbsp;&nbsp;<img border=""0"" src=""img/plus.gif"" title=""{0} {1}: {2} {3}: {4}"">&nbsp;", textLabel, dateLabel, row("date_history").ToString, userLabel, row("username").ToString)
+                            Return String.Format("&nbsp;&nbsp;<img border=""0"" src=""img/plus.gif"" title=""{0} {1}: {2} {3}: {4}"">&nbsp;", textLabel, dateLabel, row("date_history").ToString, userLabel, System.Web.HttpUtility.HtmlEncode(row("username").ToString))
                         End If
                         If history = CInt(HistoryActivities.Updated) Then
                             textLabel = lng.getString("ElementWasChangedTitle")
-                            Return String.Format("&nbsp;&nbsp;<img border=""0"" src=""img/icon-pencil.gif"" title=""{0} {1}: {2} {3}: {4}"">&nbsp;", textLabel, dateLabel, row("date_history").ToString, userLabel, row("username").ToString)
+                            Return String.Format("&nbsp;&nbsp;<img border=""0"" src=""img/icon-pencil.gif"" title=""{0} {1}: {2} {3}: {4}"">&nbsp;", textLabel, dateLabel, row("date_history").ToString, userLabel, System.Web.HttpUtility.HtmlEncode(row("username").ToString))
                         End If
                     End If
                 End If
@@ -379,9 +379,9 @@ Public NotInheritable Class UtilHistory
                             Integer.TryParse(rowCategory("fk_categories_topics_id").ToString, catCategoryTopicId)
                             ' Integer arguments select the per-link overload below, not the
                             ' Boolean one, so changing a parameter type here changes which
-                            ' overload runs. Every link is recorded as Updated, whatever
-                            ' activity was passed in.
-                            MakeCategoryTopic(catObjId, catCategoryTopicId, HistoryActivities.Updated)
+                            ' overload runs. Every link is recorded with the activity
+                            ' passed in.
+                            MakeCategoryTopic(catObjId, catCategoryTopicId, historyActivity)
                         Next
                     End If
                 End If
