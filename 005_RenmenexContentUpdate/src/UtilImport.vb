@@ -21,8 +21,8 @@ Public NotInheritable Class UtilImport
 
         ' Each match is one field with its leading delimiter: a quoted field where "" stands for a
         ' quote, or a run of non-delimiter characters. The delimiter goes into the pattern
-        ' unescaped.
-        Dim pattern As String = "(?:^|" & delimiter & ")(\""(?:[^\""]+|\""\"")*\""|[^" & delimiter & "]*)"
+        ' escaped.
+        Dim pattern As String = "(?:^|" & Regex.Escape(delimiter) & ")(\""(?:[^\""]+|\""\"")*\""|[^" & Regex.Escape(delimiter) & "]*)"
         Dim options As RegexOptions = System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.Multiline Or System.Text.RegularExpressions.RegexOptions.IgnorePatternWhitespace
         Dim r As New Regex(pattern, options)
         Dim currentLine As String
