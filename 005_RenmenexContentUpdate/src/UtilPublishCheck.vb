@@ -194,10 +194,10 @@ Public Class UtilPublishCheck
                 End While
             End Using
         Catch ex As Exception
-
+            DevLog.Write("UtilPublishCheck.GetReferenceChildrenIdsForSync", ex.Message)
         End Try
 
-        ' Errors are swallowed without a log entry. Any IDs read before a failure are still
+        ' Errors are logged and not rethrown. Any IDs read before a failure are still
         ' returned, so a partial list looks the same as a complete one.
         Return referenceChildrenIds
     End Function
