@@ -158,8 +158,9 @@ Public NotInheritable Class UtilWysiwyg
         Dim openA As String = m.Groups("opena").Value
         ' Mid is 1-based and IndexOf 0-based, so +7 starts just past the six characters of href=".
         ' At most 100 characters are taken, and only double-quoted href values are read.
+        If openA.IndexOf("href=""") < 0 Then Return m.Groups("caption").Value.Replace("http://", "[-HTTP-]").Replace("https://", "[-HTTPS-]")
         openA = Mid(openA, openA.IndexOf("href=""") + 7, 100)
-        openA = Left(openA, openA.IndexOf(""""))
+        If openA.IndexOf("""") >= 0 Then openA = Left(openA, openA.IndexOf(""""))
         Dim htmlText As String = m.Groups("caption").Value
         htmlText = htmlText.Replace("http://", "[-HTTP-]").Replace("https://", "[-HTTPS-]")
         Dim strHrefText As String = openA.Replace("mailto:", "").Replace("http://", "").Replace("https://", "")
@@ -521,6 +522,7 @@ Public NotInheritable Class UtilWysiwyg
             'file link
             sSql = "exec udsp_Wysiwyg_FileLink " & PageID
             Dim drFilelink As SqlDataReader = Utility.getReader(sSql)
+            Try
             While drFilelink.Read
                 Try
                     ' A row that fails is logged and skipped; if the query fails, the objects read
@@ -530,7 +532,9 @@ Public NotInheritable Class UtilWysiwyg
                     Utility.WriteApplicationLog(ex.Message)
                 End Try
             End While
-            drFilelink.Close()
+            Finally
+                drFilelink.Close()
+            End Try
 
         Catch ex As Exception
             DevLog.Write("UtilWysiwyg.GetChildWysiwygObjects()", ex.Message)
@@ -873,6 +877,7 @@ Public NotInheritable Class UtilWysiwyg
             ' Takes the text after "##preview##:##" up to the next "##":
             ' rel="{##preview##:##/page.aspx?id=5##}" gives href="/page.aspx?id=5", and the rel
             ' goes with the match.
+            If relPart.IndexOf("##preview##:##") < 0 Then Return m.Value
             relPart = relPart.Substring(relPart.IndexOf("##preview##:##") + 14)
             relPart = relPart.Substring(0, relPart.IndexOf("##"))
             Dim fileIdRegex As New Regex("##,##file_obj_id(##)?:(##)?[0-9]+##", RegexOptions.IgnoreCase)
