@@ -109,7 +109,7 @@ Public Class WebProductOverviewDto
 
         ' Any failure is swallowed, and the rows read before it become the list, possibly none.
         Try
-            Dim reader As SqlDataReader = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.StoredProcedure, "udsp_PROD_Get_Data_WebProductOverview", params)
+            Using reader As SqlDataReader = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.StoredProcedure, "udsp_PROD_Get_Data_WebProductOverview", params)
 
             ' Columns are looked up by name, so the procedure must return all of them. ProductNr
             ' and ProductName must not be NULL, because GetString fails on DBNull.
@@ -129,6 +129,7 @@ Public Class WebProductOverviewDto
 
                 retVal.Add(tmpPos)
             End While
+            End Using
         Catch ex As Exception
         End Try
         ' Replaces any list assigned earlier.
