@@ -267,11 +267,11 @@ Public Class WorkflowInfo
                 'Remove temporary deliveries
                 If Not mDeliveryTracer Is Nothing Then
                     For Each _key As KeyValuePair(Of String, String) In mDeliveryTracer
-                        ' The test is > 0, so a message that begins with "DeliveryID=" is
-                        ' skipped. Example: "Sent DeliveryID=42" deletes delivery 42. Any text
+                        ' The test is >= 0, so a message that begins with "DeliveryID=" is
+                        ' included. Example: "Sent DeliveryID=42" deletes delivery 42. Any text
                         ' after the number makes CInt throw, which stops the remaining
                         ' deletes.
-                        If _key.Value.IndexOf("DeliveryID=") > 0 Then
+                        If _key.Value.IndexOf("DeliveryID=") >= 0 Then
                             Dim _tmp As String = _key.Value.Substring(_key.Value.IndexOf("DeliveryID="))
                             _tmp = _tmp.Replace("DeliveryID=", "")
                             Delivery.DeleteTemporaryDelivery(CInt(_tmp))
