@@ -330,6 +330,7 @@ Public Class Workflow
                     "(" & mObjId & ", " & mWorkflowId & ", " & mEventId & ", " & mRoleId & ", - 1, 1,'" & mDisableMonitoring.ToString() & "')"
             enm = UtilHistory.HistoryActivities.Inserted
         End If
+        dr.Close()
         ' A WorkflowId of 0 removes the assignment. Its object task rows are deleted before the
         ' obj_workflow row, and the history records Deleted.
         If mWorkflowId = 0 Then
@@ -506,8 +507,8 @@ Public Class Workflow
 
             ' The start task, the option messages and the task list are all loaded before this
             ' check, so they are read even when the run is refused.
-            Dim strSQL = " SELECT [Executable] FROM [Obj_Workflow] WHERE [Obj_Workflow_Id] = " & mObjWorkflowId
-            Dim executable As Boolean = SqlHelper.ExecuteScalar(ConnString, CommandType.Text, strSQL)
+            Dim strSQL = " UPDATE [Obj_Workflow] SET [Executable] = 0 WHERE [Obj_Workflow_Id] = " & mObjWorkflowId & " AND [Executable] <> 0"
+            Dim executable As Boolean = SqlHelper.ExecuteNonQuery(ConnString, CommandType.Text, strSQL) > 0
             If executable Then
                 strSQL = " UPDATE [Obj_Workflow] SET [Executable] = 0 WHERE [Obj_Workflow_Id] = " & mObjWorkflowId
                 SqlHelper.ExecuteNonQuery(ConnString, CommandType.Text, strSQL, sParameter)
