@@ -54,8 +54,8 @@ Public Class WorkflowAdmin
     ' returns active normal workflows
     Public ReadOnly Property ActiveWorkflows() As Workflows
         Get
-            ' This cache shares its field with HourlyWorkflows and MinuteWorkflows. After either
-            ' of those is read, this returns their result instead of the normal set.
+            ' This cache shares its field with HourlyWorkflows and MinuteWorkflows, which put
+            ' back its previous value after they load.
             If mvarActiveWorkflows Is Nothing Then
                 mvarActiveWorkflows = New Workflows()
                 loadActiveWorkflows()
@@ -67,25 +67,35 @@ Public Class WorkflowAdmin
     ' returns active hourly workflows
     Public ReadOnly Property HourlyWorkflows() As Workflows
         Get
-            ' Always queries again and replaces the shared field on every read.
+            ' Always queries again on every read; the shared field is put back afterwards.
+            Dim saved As Workflows = mvarActiveWorkflows
             mvarActiveWorkflows = New Workflows()
-            loadActiveWorkflows(1)
-            Return mvarActiveWorkflows
+            Try
+                loadActiveWorkflows(1)
+                Return mvarActiveWorkflows
+            Finally
+                mvarActiveWorkflows = saved
+            End Try
         End Get
     End Property
     ' returns active minutely workflows
     Public ReadOnly Property MinuteWorkflows() As Workflows
         Get
+            Dim saved As Workflows = mvarActiveWorkflows
             mvarActiveWorkflows = New Workflows()
-            loadActiveWorkflows(2)
-            Return mvarActiveWorkflows
+            Try
+                loadActiveWorkflows(2)
+                Return mvarActiveWorkflows
+            Finally
+                mvarActiveWorkflows = saved
+            End Try
         End Get
     End Property
 
 
     ''' <summary>
     ''' If rows with a matching name exist, their count is appended, e.g. a count of 2 turns "Name"
-    ''' into "Name2". An empty name makes the Substring call throw.
+    ''' into "Name2".
     ''' </summary>
     Public Shared Function NewWorkflow(ByVal workflowName As String) As Workflow
         Dim sql As String
@@ -97,7 +107,7 @@ Public Class WorkflowAdmin
         ' first check if workflow exists
         sql = " Select Count(*) as anz FROM workflow WHERE name =  @name "
 
-        Dim n As Int32 = CInt(SqlHelper.ExecuteScalar(Utility.ConnString, CommandType.Text, sql, New SqlParameter("@name", workflowName.Substring(0, workflowName.Length - 1))))
+        Dim n As Int32 = CInt(SqlHelper.ExecuteScalar(Utility.ConnString, CommandType.Text, sql, New SqlParameter("@name", workflowName)))
         If n > 0 Then workflowName = workflowName + n.ToString()
 
         ' The new id comes from @@identity in the same batch. If no row is read, a Workflow with
@@ -105,10 +115,15 @@ Public Class WorkflowAdmin
         sql = " Insert into workflow (Name) VALUES (@name) ; Select @@identity as id From workflow "
         Dim rdr As SqlDataReader
         rdr = SqlHelper.ExecuteReader(Utility.ConnString, CommandType.Text, sql, New SqlParameter("@name", workflowName))
-        If rdr.Read Then
-            workFlow.Id = CType(rdr("id"), Int32)
-            workFlow.Load()
-        End If
+        Try
+            If rdr.Read Then
+                workFlow.Id = CType(rdr("id"), Int32)
+                workFlow.Load()
+            End If
+        Finally
+            ' close the connection
+            rdr.Close()
+        End Try
         Return workFlow
 
     End Function
