@@ -270,6 +270,12 @@ Public Class XmlExportTask
             End If
         Catch ex As Exception
             WriteMessageDebug("Error happen at the [XmlExportTask.vb].ExportXML function:" + vbCrLf + ex.Message)
+            mailParam.XMLExport_Error = mailParam.XMLExport_Error & ex.Message & "<br>"
+            processrunsuccess = False
+        Finally
+            If FTPCon IsNot Nothing AndAlso FTPCon.IsConnected Then
+                FTPCon.Close()
+            End If
         End Try
         Return ""
     End Function
@@ -484,6 +490,8 @@ Public Class XmlExportTask
 
         Catch ex As Exception
             WriteMessageDebug("Error happen at the [XmlExportTask.vb].createObjXML function:" + vbCrLf + ex.Message)
+            mailParam.XMLExport_Error = mailParam.XMLExport_Error & ex.Message & "<br>"
+            processrunsuccess = False
         End Try
 
     End Sub
@@ -915,13 +923,13 @@ Public Class XmlExportTask
         Try
             For Each ftpEntry As FTPFile In ff
                 If ftpEntry.Dir Then
-                    Dim fi As FTPFile() = FTPCon.GetFileInfos(rootPath & "\" & ftpEntry.Name)
+                    Dim fi As FTPFile() = FTPCon.GetFileInfos(rootPath & ftpEntry.Name)
                     If fi.Length > 0 Then
-                        deleleFTPFolder(fi, rootPath & "\" & ftpEntry.Name)
+                        deleleFTPFolder(fi, rootPath & ftpEntry.Name & "/")
                     End If
-                    FTPCon.DeleteDirectory(rootPath & "\" & ftpEntry.Name)
+                    FTPCon.DeleteDirectory(rootPath & ftpEntry.Name)
                 Else
-                    FTPCon.DeleteFile(rootPath & "\" & ftpEntry.Name)
+                    FTPCon.DeleteFile(rootPath & ftpEntry.Name)
                 End If
             Next
         Catch ex As Exception
