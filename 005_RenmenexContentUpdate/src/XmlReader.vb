@@ -205,7 +205,9 @@ Public Class XmlReader
                     Catch
                     End Try
                 Finally
-                    Threading.Thread.ResetAbort()
+                    If (Threading.Thread.CurrentThread.ThreadState And Threading.ThreadState.AbortRequested) <> 0 Then
+                        Threading.Thread.ResetAbort()
+                    End If
                 End Try
             End While
             p.Dispose()
@@ -293,7 +295,9 @@ Public Class XmlReader
                     WriteMessage("Thread abort jumps to here.")
 
                     ' ResetAbort rescinds the abort request.
-                    System.Threading.Thread.ResetAbort()
+                    If (System.Threading.Thread.CurrentThread.ThreadState And System.Threading.ThreadState.AbortRequested) <> 0 Then
+                        System.Threading.Thread.ResetAbort()
+                    End If
                 End Try
             End While
             p.Dispose()
@@ -319,7 +323,9 @@ Public Class XmlReader
 
                     End Try
                 Finally
-                    System.Threading.Thread.ResetAbort()
+                    If (System.Threading.Thread.CurrentThread.ThreadState And System.Threading.ThreadState.AbortRequested) <> 0 Then
+                        System.Threading.Thread.ResetAbort()
+                    End If
                 End Try
             End While
             p.Dispose()
