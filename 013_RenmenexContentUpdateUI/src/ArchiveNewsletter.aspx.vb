@@ -139,6 +139,7 @@ Public Class ArchiveNewsletter
       ' Keeps the sort used for this bind so the next Sorting postback can compare against it.
       ViewState("_sortExpression_") = sortExpression
       ViewState("_sortDirection_") = sortDirection
+      ViewState("_sortIndex_") = sortIndex
 
       Dim nlaView As DataView = GetNewsletterArchive()
       NewsletterGrid.PageSize = 25
@@ -150,7 +151,18 @@ Public Class ArchiveNewsletter
     End Sub
 
     Protected Sub SearchButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles SearchButton.Click
+      RestoreSort()
       InitGrid()
+    End Sub
+
+    Private Sub RestoreSort()
+      If ViewState("_sortExpression_") IsNot Nothing Then
+        sortExpression = ViewState("_sortExpression_").ToString
+        sortDirection = ViewState("_sortDirection_").ToString
+      End If
+      If ViewState("_sortIndex_") IsNot Nothing Then
+        sortIndex = CInt(ViewState("_sortIndex_"))
+      End If
     End Sub
 
     Protected Sub NewsletterGrid_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles NewsletterGrid.RowDataBound
@@ -187,6 +199,7 @@ Public Class ArchiveNewsletter
     Protected Sub NewsletterGrid_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles NewsletterGrid.PageIndexChanging
       NewsletterGrid.PageIndex = e.NewPageIndex
 
+      RestoreSort()
       InitGrid()
     End Sub
 
