@@ -17,10 +17,10 @@ Public Class BlogDeleteAccess
                 If Not isContent Then
                     BlogUtil.DeleteBlogPage(blogPageId)
                 End If
+                isdeleted = "True"
 
             Catch ex As Exception
             End Try
-            isdeleted = "True"
         End If
         context.Response.ContentType = "application/json"
         context.Response.AppendHeader("Access-Control-Allow-Origin", "*")
