@@ -188,6 +188,7 @@ Public Class BlogOverview
         Integer.TryParse(hfSortField.Value, sortField)
 
         Dim dt As DataTable = LoadBlogData(ObjBlogId, language_id, pageIndex, pageSize, sortField, CBool(sortDirection), total, isPublished, blogDateTimeFrom, blogDateTimeTo, blogTitle, author, blogTheme, tag, language)
+        If dt Is Nothing Then dt = New DataTable()
 
         ' For "display more", the new page is merged into the table kept in ViewState, so the
         ' repeater shows all rows loaded so far.
@@ -230,7 +231,7 @@ Public Class BlogOverview
     ''' </summary>
     Public Function LoadBlogData(ByVal objBlogId As Integer, ByVal languageId As Integer, ByVal pageIndex As Integer, ByVal pageSize As Integer, ByVal sortField As Integer, ByVal sortDirection As Boolean, ByRef total As Integer,
                                  ByVal isPublished As Nullable(Of Boolean), ByVal blogDateTimeFrom As Nullable(Of DateTime), ByVal blogDateTimeTo As Nullable(Of DateTime), ByVal blogTitle As String, ByVal author As String, ByVal blogTheme As String, ByVal tag As String, ByVal language As String) As DataTable
-        Dim conn As SqlConnection
+        Dim conn As SqlConnection = Nothing
         Dim myReader As SqlDataReader = Nothing
         ' Fifteen parameters, indexes 0 to 14. Index 6 is the output @Total.
         Dim arrParams(14) As SqlParameter
@@ -269,6 +270,8 @@ Public Class BlogOverview
         Catch ex As Exception
             If Not myReader Is Nothing Then myReader.Close()
             Return Nothing
+        Finally
+            If conn IsNot Nothing Then conn.Dispose()
         End Try
 
     End Function
@@ -366,13 +369,15 @@ Public Class BlogOverview
     ''' <summary>
     ''' Expects day.month.year separated by dots, with the parts passed to DateTime in reverse
     ''' order. Any other number of parts gives DateTime.MinValue, which is still sent as a filter.
-    ''' Non-numeric parts make CInt throw.
+    ''' Non-numeric parts or an impossible date also give DateTime.MinValue.
     ''' </summary>
     Private Function ParseDatePicker(ByVal dpValue As String) As DateTime
         Dim splitValues As String() = dpValue.Split(New Char() {"."c})
         Dim result As DateTime = DateTime.MinValue
-        If (splitValues.Count = 3) Then
-            result = New DateTime(CInt(splitValues(2)), CInt(splitValues(1)), CInt(splitValues(0)), 0, 0, 0)
+        Dim year, month, day As Integer
+        If (splitValues.Count = 3) AndAlso Integer.TryParse(splitValues(2), year) AndAlso Integer.TryParse(splitValues(1), month) AndAlso Integer.TryParse(splitValues(0), day) _
+            AndAlso year >= 1 AndAlso year <= 9999 AndAlso month >= 1 AndAlso month <= 12 AndAlso day >= 1 AndAlso day <= DateTime.DaysInMonth(year, month) Then
+            result = New DateTime(year, month, day, 0, 0, 0)
         End If
 
         Return result
