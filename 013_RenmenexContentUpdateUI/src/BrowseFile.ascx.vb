@@ -79,7 +79,7 @@ Public Class BrowseFile
         Folder = New DirectoryInfo(strPath)
 
         'Get Absolute Path
-        strAbsoluteUri = Request.Url.PathAndQuery.ToString().Replace("imgName=", "")
+        strAbsoluteUri = ScriptArg(Request.Url.PathAndQuery.ToString().Replace("imgName=", ""))
 
         strList = "<br /><table class=""list"">"
         Dim strScript As String
@@ -127,12 +127,12 @@ Public Class BrowseFile
 
             For Each fileItem As DBFile In files
                 strList &= "<tr id=""trfl" & intfl & """ onmouseout=""changecolor('trfl" & intfl & "',color1)"" onmouseover=""changecolor('trfl" & intfl & "',color2)"" >"
-                strList &= "<td onClick=""changeURL('" & strAbsoluteUri & "&imgName=" & fileItem.Filename & "')""><img align=""bottom"" src=""img/filetype/" & FileIconTest(fileItem.Filetype) & ".gif""  border=""0"" class=""none"" /></td>"
-                strList &= "<td onClick=""changeURL('" & strAbsoluteUri & "&imgName=" & fileItem.Filename & "')"">" & fileItem.Filename & "</td>"
-                strList &= "<td onClick=""changeURL('" & strAbsoluteUri & "&imgName=" & fileItem.Filename & "')"">" & fileItem.CreationDate.ToString & "</td>"
-                strList &= "<td onClick=""changeURL('" & strAbsoluteUri & "&imgName=" & fileItem.Filename & "')"" class=""right"">" & CInt(fileItem.Size / 1000) & " kb</td>"
-                strList &= "<td><a href=""GetFile.ashx?obj=" & CUObj.Id & "&filename=" & fileItem.Filename & """>" & CULabelling.getString("DownloadLabel") & "</a></td>"
-                strList &= "<td><a href=""javascript:changeURL('" & strAbsoluteUri & "&imgName=" & fileItem.Filename & "&delete=true')"">" & CULabelling.getString("DeleteButton") & "</a></td></tr>" & vbCr
+                strList &= "<td onClick=""changeURL('" & strAbsoluteUri & "&imgName=" & ScriptArg(fileItem.Filename) & "')""><img align=""bottom"" src=""img/filetype/" & FileIconTest(fileItem.Filetype) & ".gif""  border=""0"" class=""none"" /></td>"
+                strList &= "<td onClick=""changeURL('" & strAbsoluteUri & "&imgName=" & ScriptArg(fileItem.Filename) & "')"">" & HttpUtility.HtmlEncode(fileItem.Filename) & "</td>"
+                strList &= "<td onClick=""changeURL('" & strAbsoluteUri & "&imgName=" & ScriptArg(fileItem.Filename) & "')"">" & fileItem.CreationDate.ToString & "</td>"
+                strList &= "<td onClick=""changeURL('" & strAbsoluteUri & "&imgName=" & ScriptArg(fileItem.Filename) & "')"" class=""right"">" & CInt(fileItem.Size / 1000) & " kb</td>"
+                strList &= "<td><a href=""GetFile.ashx?obj=" & CUObj.Id & "&filename=" & HttpUtility.UrlEncode(fileItem.Filename) & """>" & CULabelling.getString("DownloadLabel") & "</a></td>"
+                strList &= "<td><a href=""javascript:changeURL('" & strAbsoluteUri.Replace("%", "%25") & "&imgName=" & ScriptArg(fileItem.Filename).Replace("%", "%25") & "&delete=true')"">" & CULabelling.getString("DeleteButton") & "</a></td></tr>" & vbCr
                 intfl += 1
             Next
 
@@ -142,9 +142,9 @@ Public Class BrowseFile
             strList &= "<tr><th></th><th>" & CULabelling.getString("DocumentLabel") & "</th><th>" & CULabelling.getString("DateLabel") & "</th><th>" & CULabelling.getString("SizeLabel") & "</th></tr>"
             'For each FileInfoObject in Browseordner erstellen und in gefunden Liste zufügen
             For Each finfo As System.IO.FileInfo In Folder.GetFiles()
-                strList &= "<tr id=""trfl" & intfl & """ onmouseout=""changecolor('trfl" & intfl & "',color1)"" onmouseover=""changecolor('trfl" & intfl & "',color2)"" onClick=""changeURL('" & strAbsoluteUri & "&imgName=" & finfo.Name & "')"">"
+                strList &= "<tr id=""trfl" & intfl & """ onmouseout=""changecolor('trfl" & intfl & "',color1)"" onmouseover=""changecolor('trfl" & intfl & "',color2)"" onClick=""changeURL('" & strAbsoluteUri & "&imgName=" & ScriptArg(finfo.Name) & "')"">"
                 strList &= "<td><img align=""bottom"" src=""img/filetype/" & FileIconTest(finfo.Name.Substring(finfo.Name.LastIndexOf(".") + 1)) & ".gif""  border=""0"" class=""none"" /></td>"
-                strList &= "<td>" & finfo.Name & "</td>"
+                strList &= "<td>" & HttpUtility.HtmlEncode(finfo.Name) & "</td>"
                 strList &= "<td>" & finfo.CreationTime & "</td>"
                 strList &= "<td class=""right"">" & CInt(finfo.Length / 1000) & " kb</td></tr>" & vbCr
 
@@ -156,6 +156,10 @@ Public Class BrowseFile
         strList &= "</table>"
 
     End Sub
+
+    Private Function ScriptArg(ByVal value As String) As String
+        Return HttpUtility.HtmlAttributeEncode(value.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n"))
+    End Function
 
     Private Function IsValidSortExpression(ByVal sortExpression As String) As Boolean
         Dim parts() As String = sortExpression.Split(" "c)
@@ -174,7 +178,7 @@ Public Class BrowseFile
 
         If FileType <> "" Then
             arr = iconTypes.Split(",".ToCharArray)
-            For iWhile = 1 To UBound(arr)
+            For iWhile = 0 To UBound(arr)
                 If arr(iWhile) = LCase(FileType.Trim) Then
                     FileIconTest = arr(iWhile)
                     Exit For
