@@ -401,18 +401,18 @@ Partial Public Class BrowseFiles
             Dim dataRow As Data.DataRowView
 
             dataRow = e.Row.DataItem
-            e.Row.Cells(0).Attributes.Add("onclick", "changeURL('" + strAbsoluteUri + "&imgName=" & dataRow("Name") & "')")
+            e.Row.Cells(0).Attributes.Add("onclick", "changeURL('" + JsString(strAbsoluteUri + "&imgName=" & dataRow("Name").ToString) & "')")
             e.Row.Cells(0).Text = "<img align=""bottom"" src=""img/filetype/" & FileIconTest(dataRow("Name").ToString.Substring(dataRow("Name").ToString.LastIndexOf(".") + 1)) & ".gif""  border=""0"" class=""none"" />"
-            e.Row.Cells(1).Attributes.Add("onclick", "changeURL('" + strAbsoluteUri + "&imgName=" & dataRow("Name") & "')")
+            e.Row.Cells(1).Attributes.Add("onclick", "changeURL('" + JsString(strAbsoluteUri + "&imgName=" & dataRow("Name").ToString) & "')")
             If dataRow("Name").ToString.Length > 60 Then
-                e.Row.Cells(1).Text = dataRow("Name").ToString.Substring(0, 60) & "..."
+                e.Row.Cells(1).Text = Server.HtmlEncode(dataRow("Name").ToString.Substring(0, 60)) & "..."
             Else
-                e.Row.Cells(1).Text = dataRow("Name")
+                e.Row.Cells(1).Text = Server.HtmlEncode(dataRow("Name").ToString)
             End If
 
             e.Row.Cells(2).Text = Convert.ToDateTime(dataRow("CreationTime")).ToShortDateString()
             e.Row.Cells(3).Text = CInt(CInt(dataRow("Length")) / 1000) & " kb"
-            e.Row.Cells(4).Text = "<a href=""" & CUObj.Web.TemplateServer & CUObj.Properties("Templatepath").Value & dataRow("Name") & """ target=""_blank"">" & CULabelling.getString("DownloadLabel") & "</a>"
+            e.Row.Cells(4).Text = "<a href=""" & CUObj.Web.TemplateServer & CUObj.Properties("Templatepath").Value & Server.HtmlEncode(dataRow("Name").ToString) & """ target=""_blank"">" & CULabelling.getString("DownloadLabel") & "</a>"
         End If
     End Sub
 
@@ -422,19 +422,19 @@ Partial Public Class BrowseFiles
             Dim myDBFiles As DBFile
 
             myDBFiles = e.Row.DataItem
-            e.Row.Cells(0).Attributes.Add("onclick", "changeURL('" + strAbsoluteUri + "&imgName=" + myDBFiles.Filename + "')")
+            e.Row.Cells(0).Attributes.Add("onclick", "changeURL('" + JsString(strAbsoluteUri + "&imgName=" + myDBFiles.Filename) + "')")
             e.Row.Cells(0).Text = "<img align=""bottom"" src=""img/filetype/" & FileIconTest(myDBFiles.Filetype) & ".gif""  border=""0"" class=""none"" />"
-            e.Row.Cells(1).Attributes.Add("onclick", "changeURL('" + strAbsoluteUri + "&imgName=" + myDBFiles.Filename + "')")
+            e.Row.Cells(1).Attributes.Add("onclick", "changeURL('" + JsString(strAbsoluteUri + "&imgName=" + myDBFiles.Filename) + "')")
             If myDBFiles.Filename.Length > 60 Then
-                e.Row.Cells(1).Text = myDBFiles.Filename.Substring(0, 60) & "..."
+                e.Row.Cells(1).Text = Server.HtmlEncode(myDBFiles.Filename.Substring(0, 60)) & "..."
             Else
-                e.Row.Cells(1).Text = myDBFiles.Filename
+                e.Row.Cells(1).Text = Server.HtmlEncode(myDBFiles.Filename)
             End If
 
             e.Row.Cells(2).Text = myDBFiles.CreationDate.ToShortDateString()
             e.Row.Cells(3).Text = CInt(myDBFiles.Size / 1000) & " kb"
-            e.Row.Cells(4).Text = "<a href=""GetFile.ashx?obj=" & CUObj.Id & "&filename=" & myDBFiles.Filename & """" & " target=""_blank"">" & CULabelling.getString("DownloadLabel") & "</a>"
-            e.Row.Cells(5).Text = "<a href=""javascript:changeURL('" + strAbsoluteUri + "&imgName=" + myDBFiles.Filename + "&delete=true')"">" & CULabelling.getString("DeleteButton") & "</a>"
+            e.Row.Cells(4).Text = "<a href=""GetFile.ashx?obj=" & CUObj.Id & "&filename=" & Server.UrlEncode(myDBFiles.Filename) & """" & " target=""_blank"">" & CULabelling.getString("DownloadLabel") & "</a>"
+            e.Row.Cells(5).Text = "<a href=""javascript:changeURL('" + Server.HtmlEncode(JsString(strAbsoluteUri + "&imgName=" + myDBFiles.Filename + "&delete=true")) + "')"">" & CULabelling.getString("DeleteButton") & "</a>"
         End If
     End Sub
 
@@ -448,7 +448,7 @@ Partial Public Class BrowseFiles
             Dim i As Integer
             Dim StrString As String = "vcard,doc,dok,dot,eps,gif,jpg,pdf,ppt,tif,xls,xlt,mpt,xml,zip"
             Dim Tokens As String() = StrString.Split(",".ToCharArray())
-            For i = 1 To UBound(Tokens)
+            For i = 0 To UBound(Tokens)
                 If Tokens(i) = LCase(FileType.Trim()) Then
                     strIcon = Tokens(i)
                     Exit For
@@ -457,6 +457,10 @@ Partial Public Class BrowseFiles
         End If
 
         Return strIcon
+    End Function
+
+    Private Function JsString(ByVal value As String) As String
+        Return value.Replace("\", "\\").Replace("'", "\'").Replace("""", "\""").Replace("<", "\x3c").Replace(">", "\x3e").Replace("%", "\x25").Replace(vbCr, "\r").Replace(vbLf, "\n")
     End Function
 
 
@@ -509,11 +513,11 @@ Partial Public Class BrowseFiles
 
     Protected Sub DBDocumentGrid_Sorting(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewSortEventArgs) Handles DBDocumentGrid.Sorting
         sortIndex = Convert.ToInt32(e.SortExpression.Split(" "c)(0))
-        sortDBExpression = e.SortExpression.Split(" "c)(1)
+        Dim sort1 As String = e.SortExpression.Split(" "c)(1)
 
         If e.SortExpression <> String.Empty Then
-            If sortDBExpression = Me.ViewState("_sortDBExpression_").ToString Then
-                If Me.ViewState("_sortDirection_").ToString = "DESC" Then
+            If sort1 = sortDBExpression Then
+                If sortDirection = "DESC" Then
                     sortDirection = "ASC"
                 Else
                     sortDirection = "DESC"
@@ -522,6 +526,7 @@ Partial Public Class BrowseFiles
                 sortDirection = "ASC"
             End If
         End If
+        sortDBExpression = sort1
         InitGrid(False)
     End Sub
 
