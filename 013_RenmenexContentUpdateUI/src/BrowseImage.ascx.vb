@@ -117,7 +117,7 @@ Public Class BrowseImage
         Dim intCount As Integer = 0
         For Each Item As FileInfo In Folder.GetFiles
             If Item.Extension.ToLower() = ".jpg" Or Item.Extension.ToLower() = ".gif" Or Item.Extension.ToLower() = ".bmp" Or Item.Extension.ToLower() = ".jpeg" Or Item.Extension.ToLower() = ".png" Then
-                strList += "<tr id=""trfl" & intCount & """ onmouseout=""changecolor('trfl" & intCount & "',color1)"" onmouseover=""changecolor('trfl" & intCount & "',color2)"" onClick=""changeURL('" & strAbsoluteUri & "&type=nam&imgName=" & Item.Name & "')"">"
+                strList += "<tr id=""trfl" & intCount & """ onmouseout=""changecolor('trfl" & intCount & "',color1)"" onmouseover=""changecolor('trfl" & intCount & "',color2)"" onClick=""changeURL('" & Server.HtmlEncode(System.Web.HttpUtility.JavaScriptStringEncode(strAbsoluteUri & "&type=nam&imgName=" & Item.Name)) & "')"">"
                 strList += "<td><img align=""bottom"" src=""img/class/class6.gif""  border=""0"" class=""none"" /></td>"
                 strList += "<td>" + Item.Name + "</td>"
                 strList += "<td>" + CStr(Item.CreationTime) + "</td>"
