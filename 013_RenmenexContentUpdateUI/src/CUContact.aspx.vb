@@ -266,6 +266,7 @@ Public Class CUContact
         dgdRelation.DataBind()
         dgdRelation.Visible = True
         Reader.Close()
+        Con.Close()
 
     End Sub
 
@@ -428,7 +429,7 @@ Public Class CUContact
         txbDeleteItem.Text = usr.Id
         pnlDelete.Visible = True
         pnlDelete.Attributes("Style") = "Z-INDEX: 101; LEFT: 280px; POSITION: absolute; TOP: 300px"
-        lblDeleteContact.Text = usr.LastName & " " & usr.FirstName & "<br />" & usr.Email
+        lblDeleteContact.Text = Server.HtmlEncode(usr.LastName & " " & usr.FirstName) & "<br />" & Server.HtmlEncode(usr.Email)
 
     End Sub
 
