@@ -293,7 +293,7 @@ Partial Public Class CUSettings
             AddInputParameter(cmd, "@old_cu_settings_id", oldId)
             cmd.ExecuteNonQuery()
         Catch ex As Exception
-
+            Throw
         Finally
             If (con IsNot Nothing) Then
                 con.Close()
@@ -313,7 +313,7 @@ Partial Public Class CUSettings
             cmd.ExecuteNonQuery()
             ClearCurrentCUSetting()
         Catch ex As Exception
-
+            Throw
         Finally
             If (con IsNot Nothing) Then
                 con.Close()
@@ -344,7 +344,7 @@ Partial Public Class CUSettings
             dt.Load(rd)
             Return dt
         Catch ex As Exception
-
+            Throw
         Finally
             If rd IsNot Nothing Then
                 rd.Close()
@@ -371,12 +371,12 @@ Partial Public Class CUSettings
             Else
                 AddInputParameter(cmd, "@old_cu_settings_id", Nothing)
             End If
-            Dim res As String = CStr(cmd.ExecuteScalar())
+            Dim res As Object = cmd.ExecuteScalar()
             If Not (Convert.IsDBNull(res)) Then
                 result = Convert.ToString(res)
             End If
         Catch ex As Exception
-
+            Throw
         Finally
             If (con IsNot Nothing) Then
                 con.Close()
@@ -398,7 +398,7 @@ Partial Public Class CUSettings
             lblMessage.Text = CULabelling.getString("MessageDeleteLabel")
             BindGrid(CurrentSortExpression, CurrentSortDirection)
         Catch ex As Exception
-
+            Throw
         Finally
             If (con IsNot Nothing) Then
                 con.Close()
