@@ -196,6 +196,7 @@ Public Class CodeGen
             QuestionList = QuestionList & vbTab & Tab & vbTab & STag & "=Answer.InputBox " & ET & vbTab & STag & "=Answer.Value" & ETag
             QuestionList = QuestionList & vbTab & Tab & STag & "Next " & ETag
             QuestionList = QuestionList & vbTab & STag & "Next " & ETag
+            Exit For
         Next
 
     End Function
@@ -248,7 +249,7 @@ Public Class CodeGen
                 strContainer = d.ObjName
                 Select Case ProgLang
                     Case "VBScript"
-                        strCodeHead = strCodeHead & " Set " & strContainer & " = CUPage.Containers(" & QT & strContainer & QT & ") " & vbCr
+                        strCodeHead = strCodeHead & " Set " & strContainer & " = Page.Containers(" & QT & strContainer & QT & ") " & vbCr
                     Case "VB"
                         strCodeHead = strCodeHead & "Dim " & strContainer & " as ContentUpdate.Container" & vbCr
                         strPageLoad = strPageLoad & vbTab & strContainer & " = " & PageName & ".Containers(" & QT & strContainer & QT & ") " & vbCr
@@ -375,7 +376,7 @@ Public Class CodeGen
                     strCodeHead = strCodeHead & "Dim " & PageName & " as ContentUpdate.Page " & vbCr
                     strPageLoad = strPageLoad & vbTab & PageName & " = new ContentUpdate.Page()" & vbCr
                     If CUPage.Parent.ClassId = CUClass.Survey Then
-                        strCodeHead = strCodeHead & "Dim " & PageName & " as ContentUpdate.Survey " & vbCr
+                        strCodeHead = strCodeHead & "Dim Survey as ContentUpdate.Survey " & vbCr
 
                     End If
 
@@ -413,7 +414,7 @@ Public Class CodeGen
                     strPageLoad = strPageLoad & vbTab & PageName & " = new Renmenex.ContentUpdate.Page();" & vbCr
                     ' Webseite
                     If CUPage.Parent.ClassId = CUClass.Survey Then
-                        strCodeHead = strCodeHead & "Renmenex.ContentUpdate.Survey " & PageName & ";" & vbCr
+                        strCodeHead = strCodeHead & "Renmenex.ContentUpdate.Survey Survey;" & vbCr
                     End If
                 End If
                 strCode = ContainerList(CUPage, ProgLang, PageName)
