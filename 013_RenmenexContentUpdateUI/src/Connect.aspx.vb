@@ -79,7 +79,7 @@ Partial Public Class Connect
             End If
         End If
 
-        bm.Save(ms, Imaging.ImageFormat.Png)
+        bm.Save(ms, Imaging.ImageFormat.Gif)
 
         'now convert the true color bitmap into a
         'transparent bitmap
@@ -117,6 +117,8 @@ Partial Public Class Connect
         ' Unlock the bitmaps
         oBitmap.UnlockBits(tmpData)
         tmpBitmap.UnlockBits(imageData)
+        oBitmap.Dispose()
+        ms.SetLength(0)
         oBitmap = tmpBitmap
         oBitmap.Save(ms, Imaging.ImageFormat.Png)
 
