@@ -58,11 +58,11 @@ Partial Public Class CorrectAllInternalLinks
 
     Private Sub SetDataToList(ByVal lst As List(Of TempObj))
         Try
-            Dim conn As New SqlConnection(Utility.ConnString)
+            Using conn As New SqlConnection(Utility.ConnString)
             Dim cmd As New SqlCommand("select * from udvw_OBJ_PROP_VALUE_GetTextValue", conn)
 
             If conn.State = ConnectionState.Closed Then conn.Open()
-            Dim reader As SqlDataReader = cmd.ExecuteReader()
+            Using reader As SqlDataReader = cmd.ExecuteReader()
 
             'Populate the list
             While reader.Read()
@@ -75,6 +75,8 @@ Partial Public Class CorrectAllInternalLinks
 
                 lst.Add(obj)
             End While
+            End Using
+            End Using
         Catch ex As Exception
             Throw ex
         End Try
@@ -126,7 +128,7 @@ Partial Public Class CorrectAllInternalLinks
                     link_rel = String.Format("rel=""{{##obj_id##:##{0}##, ##internal##:##true##, ##preview##:##{1}&WebId={2}##}}"" ", o.Id, link, CType(o.Web, Obj).Id)
                     result = link_rel & "href=""" & v & """ " & link_other
                 Catch ex As Exception
-                    result = link_rel & link_href
+                    result = link_rel & link_other & link_href
 
                 End Try
             Else
