@@ -48,6 +48,7 @@ Partial Public Class CorrectContact
             Dim dt As DataTable
             dt = UtilImport.CsvToDataTable(filepath, delim, True, header)
             If dt.Columns.Contains(firstnameColumn) And dt.Columns.Contains(lastnameColumn) And dt.Columns.Contains(EMailColumn) Then
+                Dim failedRows As Integer = 0
                 For Each datarow As DataRow In dt.Rows
                     Try
                         Dim sql As String = String.Format("UPDATE NL_CONTACT SET surname = @surname, firstname = @firstname WHERE email = @email ", datarow(lastnameColumn), datarow(firstnameColumn), datarow(EMailColumn))
@@ -58,10 +59,15 @@ Partial Public Class CorrectContact
                         param(2) = New System.Data.SqlClient.SqlParameter("@email", datarow(EMailColumn))
                         Microsoft.ApplicationBlocks.Data.SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, sql, param)
                     Catch ex As Exception
-
+                        failedRows += 1
+                        Response.Write("Error: <b>" & Server.HtmlEncode(filepath) & "</b> (" & Server.HtmlEncode(ex.Message) & ")<br>")
                     End Try
                 Next datarow
-                Response.Write("Success: " & Server.HtmlEncode(filepath) & "<br>")
+                If failedRows = 0 Then
+                    Response.Write("Success: " & Server.HtmlEncode(filepath) & "<br>")
+                Else
+                    Response.Write("Error: <b>" & Server.HtmlEncode(filepath) & "</b> (" & failedRows & " rows failed)<br>")
+                End If
             Else
                 Response.Write("Error: <b>" & Server.HtmlEncode(filepath) & "</b><br>")
             End If
