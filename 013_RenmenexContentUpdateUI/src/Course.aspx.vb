@@ -118,10 +118,10 @@ Public Class Course
         fillDropDown(IntervalDropDown, "SELECT interval_id AS id, description AS text FROM NL_COURSE_INTERVAL WHERE (status = 1) AND (fk_language_id = " & CInt(MaskLanguage).ToString() & ") ORDER BY interval_id")
         fillDropDown(HoursDropDown, "SELECT hour_id AS id, description AS text FROM NL_COURSE_HOUR WHERE (status = 1) AND (fk_language_id = " & CInt(MaskLanguage).ToString() & ") ORDER BY hour_id")
         IntervalDropDown.SelectedIndex = -1
-        IntervalDropDown.Items.FindByValue(CStr(t.IntervalCourse)).Selected = True
+        If IntervalDropDown.Items.FindByValue(CStr(t.IntervalCourse)) IsNot Nothing Then IntervalDropDown.Items.FindByValue(CStr(t.IntervalCourse)).Selected = True
         IntervalCheckBox.Checked = t.IntervalVisible
         HoursDropDown.SelectedIndex = -1
-        HoursDropDown.Items.FindByValue(CStr(t.HourCourse)).Selected = True
+        If HoursDropDown.Items.FindByValue(CStr(t.HourCourse)) IsNot Nothing Then HoursDropDown.Items.FindByValue(CStr(t.HourCourse)).Selected = True
         HoursCheckBox.Checked = t.HourVisible
 
         FillCourseTotal()
