@@ -80,12 +80,12 @@ Public Class DirectoryBrowser
                         Exit Sub
                     End Try
 
-                    If (d0.Exists AndAlso (Not (onlyRootPath And isVirtual = False) OrElse IsInsideFolder(d0.FullName, rootDirectoryPath))) Then
+                    If (d0.Exists AndAlso (Not onlyRootPath OrElse IsInsideFolder(d0.FullName, rootDirectoryPath) OrElse (isVirtual AndAlso IsInsideVirtualDirectory(d0.FullName)))) Then
                         selectedFolder = strFolder
                         Call RenderAllSubDirectory(d0)
                     Else
                         'BUG REF #1783 : Treeview does not allow selecting the sub node on multiple clicks
-                        If (onlyRootPath And isVirtual = False) Then
+                        If onlyRootPath Then
                             Call RenderAllSubDirectory(rootDirectoryInfo)
                         Else
                             Call RenderAllDrives()
@@ -93,7 +93,7 @@ Public Class DirectoryBrowser
                     End If
                 Else
                     'BUG REF #1783 : Treeview does not allow selecting the sub node on multiple clicks
-                    If (onlyRootPath And isVirtual = False) Then
+                    If onlyRootPath Then
                         Call RenderAllSubDirectory(rootDirectoryInfo)
                     Else
                         Call RenderAllDrives()
@@ -101,7 +101,7 @@ Public Class DirectoryBrowser
                 End If
             Catch ex As Exception
                 'BUG REF #1783 : Treeview does not allow selecting the sub node on multiple clicks
-                If (onlyRootPath And isVirtual = False) Then
+                If onlyRootPath Then
                     Call RenderAllSubDirectory(rootDirectoryInfo)
                     Exit Sub
                 Else
@@ -119,6 +119,20 @@ Public Class DirectoryBrowser
         Dim basePath As String = System.IO.Path.GetFullPath(baseFolder).TrimEnd(System.IO.Path.DirectorySeparatorChar)
         Return fullPath.Equals(basePath, StringComparison.OrdinalIgnoreCase) OrElse
             fullPath.StartsWith(basePath & System.IO.Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase)
+    End Function
+
+    Private Function IsInsideVirtualDirectory(ByVal folderPath As String) As Boolean
+        Dim aPath As String() = Request.Url.AbsolutePath.Split("/".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
+        Dim dirName As String = ""
+        If aPath.Length > 0 Then
+            dirName = aPath(0)
+        End If
+        For Each vDir As DirectoryVO In GetVirtualDirectories(dirName)
+            If Not String.IsNullOrEmpty(vDir.DirectoryPath) AndAlso IsInsideFolder(folderPath, vDir.DirectoryPath) Then
+                Return True
+            End If
+        Next
+        Return False
     End Function
 
     Private Sub Labelling()
@@ -139,13 +153,13 @@ Public Class DirectoryBrowser
         Dim isDefault As Boolean = Request.Params("isDefault") Is Nothing
 
         If (Not onlyRootPath) Then
-            strBar += "<a href='DirectoryBrowser.aspx?folder=&field=" + formField + "' >&nbsp;<img src='img/class/class1.gif' border='0' alt='Driver list' title='Driver list'></a>&nbsp;"
+            strBar += "<a href='DirectoryBrowser.aspx?folder=&field=" + HttpUtility.UrlEncode(formField) + "' >&nbsp;<img src='img/class/class1.gif' border='0' alt='Driver list' title='Driver list'></a>&nbsp;"
         End If
 
         If (Not onlyRootPath AndAlso parentpath <> "") Then
-            strBar += "<a href='DirectoryBrowser.aspx?folder=" + Utility.Base64Encode(parentpath) + "&isvirtual=" + isVirtual.ToString() + "&field=" + formField + "' >&nbsp;<img src='img/file-up.gif' border='0' alt='Eine Ebene nach oben' title='Up'></a>"
+            strBar += "<a href='DirectoryBrowser.aspx?folder=" + Utility.Base64Encode(parentpath) + "&isvirtual=" + isVirtual.ToString() + "&field=" + HttpUtility.UrlEncode(formField) + "' >&nbsp;<img src='img/file-up.gif' border='0' alt='Eine Ebene nach oben' title='Up'></a>"
         ElseIf (onlyRootPath AndAlso Not Server.MapPath("~").Equals(parentDirectory.FullName, StringComparison.OrdinalIgnoreCase) AndAlso parentpath <> "") Then
-            strBar += "<a href='DirectoryBrowser.aspx?folder=" + Utility.Base64Encode(parentpath) + "&isvirtual=" + isVirtual.ToString() + "&field=" + formField + "' >&nbsp;<img src='img/file-up.gif' border='0' alt='Eine Ebene nach oben' title='Up'></a>"
+            strBar += "<a href='DirectoryBrowser.aspx?folder=" + Utility.Base64Encode(parentpath) + "&isvirtual=" + isVirtual.ToString() + "&field=" + HttpUtility.UrlEncode(formField) + "' >&nbsp;<img src='img/file-up.gif' border='0' alt='Eine Ebene nach oben' title='Up'></a>"
         End If
 
         Dim rowCount As Integer = 0
@@ -178,7 +192,7 @@ Public Class DirectoryBrowser
 
                     strList += "<div style='width:400px; height:30px; line-height:30px; vertical-align:middle;" + normalColor + "'>"
                     strList += "<div style='width:390px; float:left'>"
-                    strList += "<a href='DirectoryBrowser.aspx?folder=" + Utility.Base64Encode(vDir.DirectoryPath) + "&isvirtual=" + "true" + "&field=" + formField + "' class='actionbarlink'>"
+                    strList += "<a href='DirectoryBrowser.aspx?folder=" + Utility.Base64Encode(vDir.DirectoryPath) + "&isvirtual=" + "true" + "&field=" + HttpUtility.UrlEncode(formField) + "' class='actionbarlink'>"
                     strList += "<img align='bottom' src='img/class/class2.gif' border=0 />" + vDir.DirectoryName + "</a>"
                     strList += "</div>"
                     strList += "</div>" + vbCr
@@ -202,8 +216,8 @@ Public Class DirectoryBrowser
 
                 strList += "<div style='width:400px; height:30px; line-height:30px; vertical-align:middle;" + normalColor + "'>"
                 strList += "<div style='width:390px; float:left'>"
-                strList += "<a href='DirectoryBrowser.aspx?folder=" + Utility.Base64Encode(dir.FullName) + "&isvirtual=" + isVirtual.ToString() + "&field=" + formField + "' class='actionbarlink'>"
-                strList += "<img align='bottom' src='img/class/class2.gif' border=0 />" + dir.Name + "</a>"
+                strList += "<a href='DirectoryBrowser.aspx?folder=" + Utility.Base64Encode(dir.FullName) + "&isvirtual=" + isVirtual.ToString() + "&field=" + HttpUtility.UrlEncode(formField) + "' class='actionbarlink'>"
+                strList += "<img align='bottom' src='img/class/class2.gif' border=0 />" + HttpUtility.HtmlEncode(dir.Name) + "</a>"
                 strList += "</div>"
                 strList += "</div>" + vbCr
                 rowCount += 1
@@ -217,7 +231,7 @@ Public Class DirectoryBrowser
                 End If
                 strList += "<div style='width:400px; height:30px; line-height:30px; vertical-align:middle;" + normalColor + "'>"
                 strList += "<div style='width:390px; float:left;'>"
-                strList += "<span class='actionbarlink'><img align='bottom' src='img/filetype/" + GetImageTypeFilename(file.Extension) + "' border='0' >&nbsp;" + file.Name + "</span>"
+                strList += "<span class='actionbarlink'><img align='bottom' src='img/filetype/" + GetImageTypeFilename(file.Extension) + "' border='0' >&nbsp;" + HttpUtility.HtmlEncode(file.Name) + "</span>"
                 strList += "</div>"
                 strList += "</div>" + vbCr
                 rowCount += 1
@@ -255,7 +269,7 @@ Public Class DirectoryBrowser
                 End If
                 strList += "<div style='width:400px; height:30px; line-height:30px; vertical-align:middle;" + normalColor + "'>"
                 strList += "<div style='width:390px; float:left'>"
-                strList += "<a href='DirectoryBrowser.aspx?folder=" + Utility.Base64Encode(drive.RootDirectory.FullName) + "&field=" + formField + "' class='actionbarlink'>"
+                strList += "<a href='DirectoryBrowser.aspx?folder=" + Utility.Base64Encode(drive.RootDirectory.FullName) + "&field=" + HttpUtility.UrlEncode(formField) + "' class='actionbarlink'>"
                 strList += "<img align='bottom' src='img/class/class1.gif' border=0 />&nbsp;" + drive.Name + "</a>"
                 strList += "</div>"
                 strList += "</div>" + vbCr
