@@ -26,13 +26,14 @@ Public Class DownloadFile
     End Sub
 
     Public Shared Function MimeType(ByVal Extension As String) As String
-        Dim mime As String = "application/octetstream"
+        Dim mime As String = "application/octet-stream"
         If String.IsNullOrEmpty(Extension) Then Return mime
         Dim ext As String = Extension.ToLower()
         Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(ext)
         If rk IsNot Nothing AndAlso rk.GetValue("Content Type") IsNot Nothing Then
             mime = rk.GetValue("Content Type").ToString()
         End If
+        If rk IsNot Nothing Then rk.Close()
         Return mime
     End Function
 
