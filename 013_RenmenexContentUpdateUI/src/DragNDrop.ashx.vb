@@ -102,6 +102,7 @@ Public Class DragNDrop
             End If
 
         Catch ex As Exception
+            DevLog.Write("DragNDrop.ashx.[CopyToPlaceHolder]", ex.ToString)
         End Try
         If newobj.Events("create").Workflow.Id > 0 Then
             newobj.Events("create").Workflow.Start()
