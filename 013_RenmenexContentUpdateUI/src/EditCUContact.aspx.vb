@@ -109,6 +109,7 @@ Public Class EditCUContact
                 lstRoles.Add(newRole)
             End While
         Catch
+            Throw
 
         Finally
             If dataReader IsNot Nothing Then
@@ -183,6 +184,10 @@ Public Class EditCUContact
         Dim dataReader As SqlClient.SqlDataReader = Nothing
         Dim Result = New List(Of NameValueCollection)()
 
+        If String.IsNullOrEmpty(Columns) Then
+            Return Result
+        End If
+
         Try
             connection = New SqlClient.SqlConnection(Utility.ConnString)
             connection.Open()
@@ -228,6 +233,7 @@ Public Class EditCUContact
                 Next
             End While
         Catch
+            Throw
 
         Finally
             If dataReader IsNot Nothing Then
@@ -423,6 +429,10 @@ Public Class EditCUContact
             End If
         Next
 
+        If sbSql.Length = 0 Then
+            Return
+        End If
+
         sbSql.AppendFormat("WHERE contact_id=@contact_id")
         Utility.AddInputParameter(cmdSave, "@contact_id", ContactID)
 
@@ -434,6 +444,7 @@ Public Class EditCUContact
             cmdSave.Connection = conn
             cmdSave.ExecuteNonQuery()
         Catch ex As Exception
+            Throw
 
         Finally
             If conn IsNot Nothing Then
