@@ -90,7 +90,7 @@ Partial Public Class EditTextBox
 
 				Labelling()
 
-                Dim sr As New IO.StreamReader(Path)
+                Dim sr As New IO.StreamReader(Path, System.Text.Encoding.GetEncoding(Encoding))
                 strText &= sr.ReadToEnd
                 sr.Close()
 				strText = Replace(strText, "</textarea>", "</textareaend>")
@@ -106,7 +106,7 @@ Partial Public Class EditTextBox
 
 	Private Sub Labelling()
 		TitleLabel.Text = "Code Editor"
-		EditorLiteral.Text = " " & filePath
+		EditorLiteral.Text = " " & HttpUtility.HtmlEncode(filePath)
 
 
 		If Request.QueryString("path") = Nothing Then
@@ -115,9 +115,9 @@ Partial Public Class EditTextBox
 				PreviewSubmit.Visible = False
 			End If
             If PlainText <> "" Then
-                PreviewSubmit.Attributes.Add("onClick", "plainText(" & CUObj.Id & "," & LangID & ")")
+                PreviewSubmit.Attributes.Add("onClick", "plainText(" & CUObj.Id & "," & HttpUtility.JavaScriptStringEncode(LangID, True) & ")")
             Else
-                PreviewSubmit.Attributes.Add("onClick", "preview('" & filePath & "'," & CUObj.Id & "," & LangID & ")")
+                PreviewSubmit.Attributes.Add("onClick", "preview('" & HttpUtility.JavaScriptStringEncode(filePath) & "'," & CUObj.Id & "," & HttpUtility.JavaScriptStringEncode(LangID, True) & ")")
 			End If
 
 			PublishButton.Text = CULabelling.getString("PublishButton")
@@ -149,7 +149,7 @@ Partial Public Class EditTextBox
 
         If System.IO.File.Exists(Path) = True Then
             Dim sw As IO.StreamWriter
-            sw = New IO.StreamWriter(Path, False)
+            sw = New IO.StreamWriter(Path, False, System.Text.Encoding.GetEncoding(Encoding))
             sw.Write(strCUCode)
             sw.Close()
         End If
