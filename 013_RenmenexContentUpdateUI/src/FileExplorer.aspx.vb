@@ -89,13 +89,13 @@ Partial Class FileExplorer
             strBar += "|&nbsp;<a href='FileExplorer.aspx?root=toolpath'>Tool root</a>"
         End If
         strBar += "<br>"
-        strBar += "<a href='FileExplorer.aspx?root=" & Root & "&action=" & strAction & "&folder=" & backFolder & "'> <img src='img/up.gif' border=0 alt='Eine Ebene nach oben' title='Up'></a> "
-        strBar += "<a href='FileExplorer.aspx?root=" & Root & "&action=addnew&folder=" & strFolder & "&new=folder' ><img src='img/new_folder.gif' border=0 alt='Neuer Folder' title='New folder'></a> "
+        strBar += "<a href='FileExplorer.aspx?root=" & Server.HtmlEncode(Root) & "&action=" & Server.HtmlEncode(strAction) & "&folder=" & Server.HtmlEncode(backFolder) & "'> <img src='img/up.gif' border=0 alt='Eine Ebene nach oben' title='Up'></a> "
+        strBar += "<a href='FileExplorer.aspx?root=" & Server.HtmlEncode(Root) & "&action=addnew&folder=" & Server.HtmlEncode(strFolder) & "&new=folder' ><img src='img/new_folder.gif' border=0 alt='Neuer Folder' title='New folder'></a> "
 
         For Each d In di.GetDirectories
             strList += "<div style='width:300px; height:30px; line-height:30px; vertical-align:middle;'>"
-            strList += "<a href='FileExplorer.aspx?root=" & Root & "&action=" & strAction & "&folder=" & strFolder & d.Name & "' class='actionbarlink'>"
-            strList += "<img align='bottom' src='img/class/class2.gif' border=0 />" & d.Name & "</a>"
+            strList += "<a href='FileExplorer.aspx?root=" & Server.HtmlEncode(Root) & "&action=" & Server.HtmlEncode(strAction) & "&folder=" & Server.HtmlEncode(strFolder & d.Name) & "' class='actionbarlink'>"
+            strList += "<img align='bottom' src='img/class/class2.gif' border=0 />" & Server.HtmlEncode(d.Name) & "</a>"
             strList += "</div>" & vbCr
 
         Next
@@ -115,7 +115,7 @@ Partial Class FileExplorer
         If IsInsideFolder(Path, newPath) Then
             Directory.CreateDirectory(newPath)
         End If
-        Response.Redirect(Replace(Request.Url.AbsoluteUri.ToString, "new", ""))
+        Response.Redirect(Replace(Request.Url.AbsoluteUri.ToString, "&new=folder", ""))
     End Sub
 
     Private Shared Function IsInsideFolder(ByVal baseFolder As String, ByVal target As String) As Boolean
