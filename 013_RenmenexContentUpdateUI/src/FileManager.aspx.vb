@@ -87,6 +87,7 @@ Public Class FileManager
         Dim infoPath As String
 
         strFolder = Utility.AddLastSlash(Utility.AddFirstSlash(strFolder))
+        If Array.IndexOf(strFolder.Replace("\", "/").Split("/"c), "..") >= 0 Then strFolder = "/"
 
         If rootdir.ToLower = "publicpath" Then
             Path = (Utility.GetSettingValue("CUPublicPath") + strFolder).Replace("/", "\")
@@ -128,9 +129,9 @@ Public Class FileManager
         End If
 
         strBar &= "<br>"
-        strBar &= "<a href='FileManager.aspx?root=" & rootdir & "&action=" & action & "&folder=" & upLink & "' > <img src='img/file-up.gif' border='0' alt='Eine Ebene nach oben' title='Up'></a> "
-        strBar &= "<a href='FileManager.aspx?root=" & rootdir & "&action=addnew&folder=" & strFolder & "&new=folder' ><img src='img/file-newfolder.gif' border='0' alt='Neuer Folder' title='New folder'></a> "
-        strBar &= "<a href='FileManager.aspx?root=" & rootdir & "&action=addnew&folder=" & strFolder & "&new=file' ><img src='img/file-newfile.gif' border='0' alt='Neues File' title='New file'> </a>"
+        strBar &= "<a href='FileManager.aspx?root=" & EncodeQueryValue(rootdir) & "&action=" & EncodeQueryValue(action) & "&folder=" & EncodeQueryValue(upLink) & "' > <img src='img/file-up.gif' border='0' alt='Eine Ebene nach oben' title='Up'></a> "
+        strBar &= "<a href='FileManager.aspx?root=" & EncodeQueryValue(rootdir) & "&action=addnew&folder=" & EncodeQueryValue(strFolder) & "&new=folder' ><img src='img/file-newfolder.gif' border='0' alt='Neuer Folder' title='New folder'></a> "
+        strBar &= "<a href='FileManager.aspx?root=" & EncodeQueryValue(rootdir) & "&action=addnew&folder=" & EncodeQueryValue(strFolder) & "&new=file' ><img src='img/file-newfile.gif' border='0' alt='Neues File' title='New file'> </a>"
 
         Dim oFolder As New DirectoryInfo(Path)
         Dim odd As Integer = 0
@@ -149,9 +150,9 @@ Public Class FileManager
 
             strList &= "<div style='width:700px; height:30px; line-height:30px; vertical-align:middle;" & backgroundColor & "'>"
                 strList &= "<div style='width:350px; float:left'>"
-                    strList &= "<input type='checkbox' name='Selected' value='folder:" & oFile1.Name & "'" & strChecked & "/>"
-                    strList &= "<a href='FileManager.aspx?root=" & rootdir & "&action=" & action & "&folder=" & strFolder & oFile1.Name & "' class='actionbarlink'>"
-                    strList &= "<img align='bottom' src='img/class/class2.gif' border=0 />" & oFile1.Name & "</a>"
+                    strList &= "<input type='checkbox' name='Selected' value='folder:" & HtmlText(oFile1.Name) & "'" & strChecked & "/>"
+                    strList &= "<a href='FileManager.aspx?root=" & EncodeQueryValue(rootdir) & "&action=" & EncodeQueryValue(action) & "&folder=" & EncodeQueryValue(strFolder & oFile1.Name) & "' class='actionbarlink'>"
+                    strList &= "<img align='bottom' src='img/class/class2.gif' border=0 />" & HtmlText(oFile1.Name) & "</a>"
                 strList &= "</div>"
 
                 strList &= "<div style='width:100px; float:left; vertical-align:middle; text-align:right'>"
@@ -188,8 +189,8 @@ Public Class FileManager
 
             strList &= "<div style='width:700px; height:30px; line-height:30px; vertical-align:middle;" & backgroundColor & "'>"
                 strList &= "<div style='width:350px; float:left; height:30px; line-height:30px;'>"
-                    strList &= "<input type='checkbox' name='Selected' value='file:" & oFile2.Name & "'" & strChecked & "/>"
-                    strList &= "<span class='actionbarlink'><img align='bottom' src='img/filetype/" & GetImageTypeFilename(oFile2.Extension) & "' border='0' >" & oFile2.Name & "</span>"
+                    strList &= "<input type='checkbox' name='Selected' value='file:" & HtmlText(oFile2.Name) & "'" & strChecked & "/>"
+                    strList &= "<span class='actionbarlink'><img align='bottom' src='img/filetype/" & GetImageTypeFilename(oFile2.Extension) & "' border='0' >" & HtmlText(oFile2.Name) & "</span>"
                 strList &= "</div>"
 
                 strList &= "<div style='width:100px; float:left; text-align:right;'>"
@@ -246,20 +247,22 @@ Public Class FileManager
 
     Private Sub NewFolderButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NewFolderButton.Click
         Directory.CreateDirectory(Path & "\" & NewFolderTextBox.Text)
-        Response.Redirect(Replace(Request.Url.AbsoluteUri.ToString, "new", ""))
+        Response.Redirect("FileManager.aspx?root=" & Server.UrlEncode(Request.QueryString("root")) & "&folder=" & Server.UrlEncode(strFolder) & "&field=" & Server.UrlEncode(formField))
     End Sub
 
     Private Sub NewFileButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NewFileButton.Click
         Dim oFile As FileStream
+        If Not IsPlainName(NewFileTextBox.Text) Then Exit Sub
         oFile = System.IO.File.Create(Path & "\" & NewFileTextBox.Text)
         oFile.Close()
-        Response.Redirect(Replace(Request.Url.AbsoluteUri.ToString, "new", ""))
+        Response.Redirect("FileManager.aspx?root=" & Server.UrlEncode(Request.QueryString("root")) & "&folder=" & Server.UrlEncode(strFolder) & "&field=" & Server.UrlEncode(formField))
     End Sub
 
     Private Sub DeleteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DeleteButton.Click
-        Dim seleteds As String() = seleted.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
+        Dim seleteds As String() = GetSelectedItems()
         For Each s As String In seleteds
             Dim items As String() = s.Split(":".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
+            If Not IsPlainName(items(1)) Then Continue For
             If items(0) = "folder" Then
                 Directory.Delete(Utility.AddLastSlash(Path) & items(1), True)
             ElseIf items(0) = "file" Then
@@ -281,7 +284,7 @@ Public Class FileManager
                 Dim fi As New FileInfo(newName)
                 newName = fi.Name
             End If
-            If Not newName = "" Then
+            If Not newName = "" AndAlso IsPlainName(newName) Then
                 myFile.SaveAs(Utility.AddLastSlash(Path) + newName)
                 Response.Redirect(Request.Url.AbsoluteUri.ToString)
             End If
@@ -292,7 +295,7 @@ Public Class FileManager
         If seleted <> "" Then
             Me.ZipPanel.Visible = True
             Dim zipSize As Long = 0
-            Dim seleteds As String() = seleted.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
+            Dim seleteds As String() = GetSelectedItems()
             For Each s As String In seleteds
                 Dim items As String() = s.Split(":".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
                 If items(0) = "folder" Then
@@ -313,10 +316,10 @@ Public Class FileManager
 
     Protected Sub ZipButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ZipButton.Click
         Dim zipFileName As String = CStr(IIf(Request.Form("ZipFileName") = Nothing, "", Request.Form("ZipFileName")))
-        If seleted <> "" And zipFileName <> "" Then
+        If seleted <> "" And zipFileName <> "" AndAlso IsPlainName(zipFileName) Then
             Dim SerParentPath As String = IIf(Path.EndsWith("\"), Path, Path + "\")
             Using zip1 As ZipFile = New ZipFile(zipFileName)
-                Dim seleteds As String() = seleted.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
+                Dim seleteds As String() = GetSelectedItems()
                 For Each s As String In seleteds
                     Dim items As String() = s.Split(":".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
                     If items(0) = "folder" Then
@@ -339,7 +342,7 @@ Public Class FileManager
     Protected Sub UnZipButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles UnZipButton.Click
         If seleted <> "" Then
             Dim SerParentPath As String = IIf(Path.EndsWith("\"), Path, Path + "\")
-            Dim seleteds As String() = seleted.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
+            Dim seleteds As String() = GetSelectedItems()
             Dim overWriteOption As String = IIf(Request.Form("UnZipOption") = Nothing, "2", Request.Form("UnZipOption")).ToString
             For Each s As String In seleteds
                 Dim items As String() = s.Split(":".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
@@ -361,10 +364,10 @@ Public Class FileManager
     Protected Sub MoveButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MoveButton.Click
         Dim moveDestination As String = CStr(IIf(Request.Form("MoveDestination") = Nothing, "", Request.Form("MoveDestination")))
         moveDestination = Utility.Base64Decode2(moveDestination)
-        moveDestination = IIf(moveDestination.EndsWith("\"), moveDestination, moveDestination + "\")
+        moveDestination = IIf(moveDestination = "" OrElse moveDestination.EndsWith("\"), moveDestination, moveDestination + "\")
         If seleted <> "" And moveDestination <> "" Then
             Dim SerParentPath As String = IIf(Path.EndsWith("\"), Path, Path + "\")
-            Dim seleteds As String() = seleted.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
+            Dim seleteds As String() = GetSelectedItems()
             Dim overWriteOption As String = IIf(Request.Form("MoveOption") = Nothing, "2", Request.Form("MoveOption")).ToString
             For Each s As String In seleteds
                 Dim items As String() = s.Split(":".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
@@ -416,5 +419,23 @@ Public Class FileManager
         Else
             Return "else.gif"
         End If
+    End Function
+
+    Private Function HtmlText(ByVal value As String) As String
+        Return Server.HtmlEncode(value).Replace("'", "&#39;")
+    End Function
+
+    Private Function EncodeQueryValue(ByVal value As String) As String
+        Return HtmlText(Server.UrlEncode(value))
+    End Function
+
+    Private Function GetSelectedItems() As String()
+        Dim values As String() = Request.Form.GetValues("Selected")
+        If values Is Nothing Then Return New String() {}
+        Return values
+    End Function
+
+    Private Function IsPlainName(ByVal name As String) As Boolean
+        Return name = IO.Path.GetFileName(name) AndAlso name <> "." AndAlso name <> ".."
     End Function
 End Class

@@ -34,6 +34,14 @@ Public Class Part_013_FileManager_Tests
         Return name
     End Function
 
+    ''' <summary>The postback of form with each file of Selected (comma-separated here) as a field of its own, as a browser
+    ''' posts the list's checked boxes.</summary>
+    Private Shared Function PostSelected(client As HttpClient, page As String, form As Dictionary(Of String, String)) As HttpResponseMessage
+        Dim fields = form.Where(Function(f) f.Key <> "Selected").ToList()
+        fields.AddRange(form("Selected").Split(","c).Select(Function(v) New KeyValuePair(Of String, String)("Selected", v)))
+        Return client.PostAsync(Tool & page, New FormUrlEncodedContent(fields)).Result
+    End Function
+
     ''' <summary>The index of the data row of the grid (client id grid) that holds text.</summary>
     Private Shared Function Row(page As String, grid As String, text As String) As Integer
         Return Regex.Matches(page.Substring(page.IndexOf("id=""" & grid & """")), "<tr[^>]*>.*?</tr>", RegexOptions.Singleline).Cast(Of Match).Skip(1).ToList().FindIndex(Function(m) m.Value.Contains(text))
@@ -56,14 +64,14 @@ Public Class Part_013_FileManager_Tests
         Assert.Contains("b.bin</span>", page)
 
         ' the zip icon shows the size of the chosen files, the zip button packs them
-        page = Html(Send(client, url, Form(page, "Selected", "file:a.txt,file:b.bin", "ShowZip.x", "3", "ShowZip.y", "3")))
+        page = Html(PostSelected(client, url, Form(page, "Selected", "file:a.txt,file:b.bin", "ShowZip.x", "3", "ShowZip.y", "3")))
         Assert.Matches("2[.,]94 KB", page)
-        Send(client, url, Form(page, "Selected", "file:a.txt,file:b.bin", "ZipFileName", "ab.zip", "ZipButton", "x"))
+        PostSelected(client, url, Form(page, "Selected", "file:a.txt,file:b.bin", "ZipFileName", "ab.zip", "ZipButton", "x"))
         Assert.True(IO.File.Exists(IO.Path.Combine(folder, "ab.zip")))
 
         ' deleted, then unpacked again from the zip
         page = Html(Send(client, url))
-        Send(client, url, Form(page, "Selected", "file:a.txt,file:b.bin", "DeleteButton", "x"))
+        PostSelected(client, url, Form(page, "Selected", "file:a.txt,file:b.bin", "DeleteButton", "x"))
         Assert.False(IO.File.Exists(IO.Path.Combine(folder, "a.txt")))
         Send(client, url, Form(Html(Send(client, url)), "Selected", "file:ab.zip", "UnZipButton", "x"))
         Assert.Equal(second, IO.File.ReadAllBytes(IO.Path.Combine(folder, "b.bin")))
