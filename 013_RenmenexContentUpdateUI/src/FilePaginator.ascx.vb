@@ -309,7 +309,7 @@ Public Class FilePaginator
 			Dim lit As Literal
 			If _TotalPage >= 1 Then
 				lit = New Literal()
-				lit.Text = "<table border='0' cellspacing='2' cellspadding='2'><tr class='paging'>"
+				lit.Text = "<table border='0' cellspacing='2' cellpadding='2'><tr class='paging'>"
 				Me.Controls.AddAt(0, lit)
 			End If
 			If _CurrentPage >= group Then
@@ -333,7 +333,7 @@ Public Class FilePaginator
 					from = 0
 					_to = group - 1
 				Else
-					from = _CurrentPage - (currentPage Mod group)
+					from = _CurrentPage - (_CurrentPage Mod group)
 					If (from + group) <= _TotalPage Then
 						_to = (from + group) - 1
 					Else
