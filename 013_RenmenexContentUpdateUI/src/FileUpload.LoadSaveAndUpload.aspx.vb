@@ -161,8 +161,8 @@ Partial Public Class fileupload
 
 
         If Request.QueryString("filecomponent") <> "" Then
-            ScriptLiteral1.Text = Request.QueryString("filecomponent")
-            ScriptLiteral2.Text = Request.QueryString("filecomponent")
+            ScriptLiteral1.Text = HttpUtility.JavaScriptStringEncode(Request.QueryString("filecomponent"))
+            ScriptLiteral2.Text = HttpUtility.JavaScriptStringEncode(Request.QueryString("filecomponent"))
             ReloadLiteral.Text = "true"
         Else
             If IsFromWysiwyg Then
@@ -216,7 +216,7 @@ Partial Public Class fileupload
                 Else
                     DeleteOKButton.CommandArgument = fileName
                     DeleteDiv.Visible = True
-                    DeleteQuestionLabel.Text = CULabelling.getString("DeleteFileMessage").Replace("[anz]", DBFile.Number_of_Links(fileName, File.Properties("templatepath").Value).ToString()).Replace("[filename]", fileName)
+                    DeleteQuestionLabel.Text = CULabelling.getString("DeleteFileMessage").Replace("[anz]", DBFile.Number_of_Links(fileName, File.Properties("templatepath").Value).ToString()).Replace("[filename]", Server.HtmlEncode(fileName))
                     updDeleteView.Update()
                 End If
             End If
@@ -241,7 +241,7 @@ Partial Public Class fileupload
                     DefaultCheckedPdfCheckboxes()
                 Else
 
-                    Dim fileNmae As String = Request.Params("fileName").ToString
+                    Dim fileNmae As String = If(Request.Params("fileName"), String.Empty)
                     If fileNmae.Length > 0 Then
                         FilenameBox.Text = fileNmae.Substring(0, fileNmae.LastIndexOf("."))
                         selectedFileType = fileNmae.Substring(fileNmae.LastIndexOf(".") + 1)
@@ -427,10 +427,10 @@ Partial Public Class fileupload
             bl.UpdateUsageCount()
 
 
-            If Not (Single_filename.Equals(Single_NewFileName)) Then
+            If Not (Single_filename.Equals(CStr(Single_NewFileName) & Single_filetype)) Then
                 Dim bl1 As CubFile = New CubFile
 
-                bl1.LoadByFilePath(Single_template, CStr(Single_NewFileName), File.FileStore)
+                bl1.LoadByFilePath(Single_template, CStr(Single_NewFileName) & Single_filetype, File.FileStore)
                 bl1.UpdateUsageCount()
             End If
 
