@@ -94,6 +94,7 @@ Public Class FileDirectorySearch
 
     Public CULabelling As Labelling.Labelling
     Private MaskLanguage As String
+    Private isAdminUser As Boolean = False
 
     Public ReadOnly Property IsSearchFile() As Boolean
         Get
@@ -181,7 +182,8 @@ Public Class FileDirectorySearch
             UserIdInt = Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value
         End If
         Dim currentUser As New User(UserIdInt)
-        If currentUser.Role.IsAdministrator And currentUser.Internal Then
+        isAdminUser = currentUser.Role.IsAdministrator And currentUser.Internal
+        If isAdminUser Then
             grdFileDirectorySearch.Columns(0).Visible = True
             grdFileDirectorySearch.Columns(1).Visible = True
             btnSearch.Visible = True
@@ -316,6 +318,7 @@ Public Class FileDirectorySearch
     Public confirmScript As New StringBuilder("")
 
     Private Sub btnApply_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnApply.ServerClick
+        If Not isAdminUser Then Return
         If IsSearchFile Then
             DoFiles()
         Else
@@ -373,6 +376,7 @@ Public Class FileDirectorySearch
             dr = cmd.ExecuteReader
             seachResult.Load(dr)
         Catch ex As Exception
+            lblMessage.Text = CULabelling.getString("LblUnknownError")
         Finally
             If dr Is Nothing = False Then dr.Close()
             If cn Is Nothing = False Then cn.Close()
@@ -424,7 +428,7 @@ Public Class FileDirectorySearch
         If Request.Params("idColection") Is Nothing Then Me.errorScript.AppendFormat(" Please choose a directory ") : isValidateInputFailed = True : Return
         If fileAction = ActionType.ADD_FILE Then DoFiles() : Return
 
-        If TempUploadedPath.Length = 0 Then
+        If TempUploadedPath.Length = 0 OrElse Not IsInsideTempArea(TempUploadedPath) Then
             errorScript.AppendFormat("</br><span style='color:red;'>{0}</span>", CULabelling.getString("LblUnknownError"))
             isValidateInputFailed = True
             Return
@@ -643,7 +647,7 @@ Public Class FileDirectorySearch
 
             Return True
         Catch ex As Exception
-            Return False
+            Throw
         End Try
 
     End Function
@@ -776,6 +780,17 @@ Public Class FileDirectorySearch
         Dim targetPath As String = Server.MapPath(String.Format("{0}{1}", webObj.Web.TemplatePath, temporaryPath).Replace("\\", "\"))
         retreivePath.Value = targetPath
     End Sub
+    Private Function IsInsideTempArea(ByVal folderPath As String) As Boolean
+        Try
+            Dim webObj As New Obj(RootID)
+            Dim tempRoot As String = Path.GetFullPath(Server.MapPath(String.Format("{0}{1}", webObj.Web.TemplatePath, "/Temp4FileDirectorySearch/").Replace("\\", "\")))
+            If Not tempRoot.EndsWith(Path.DirectorySeparatorChar) Then tempRoot &= Path.DirectorySeparatorChar
+            Dim fullPath As String = Path.GetFullPath(folderPath)
+            Return fullPath.Length > tempRoot.Length AndAlso fullPath.StartsWith(tempRoot, StringComparison.OrdinalIgnoreCase)
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
     Private Sub startRetreiveProcess(ByVal pageObj As Page, ByVal retreivePath As String, ByVal isReplaceFileIfExist As Boolean)
         startRetreiveProcess(pageObj, retreivePath, -1, isReplaceFileIfExist)
     End Sub
