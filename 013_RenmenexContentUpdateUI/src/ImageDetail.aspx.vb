@@ -110,6 +110,7 @@ Public Class ImageDetail
             LoadData()
         End If
 
+        If CULabelling Is Nothing Then CULabelling = New Renmenex.Labelling.Labelling(Me.Language)
         Labelling()
     End Sub
 
@@ -176,6 +177,7 @@ Public Class ImageDetail
                 dt.Load(drResult)
             End With
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
 
         Finally
             If drResult IsNot Nothing Then drResult.Close()
@@ -228,6 +230,7 @@ Public Class ImageDetail
             language_id = Convert.ToInt32(cmd.Parameters(2).Value)
 
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
 
         Finally
             If cn IsNot Nothing And cn.State = ConnectionState.Open Then
@@ -250,8 +253,8 @@ Public Class ImageDetail
 
         If currentObj IsNot Nothing Then
             Dim filenm As String = Server.MapPath(currentObj.Properties("templatepath").Value) & FileName
-            If System.IO.File.Exists(filenm) Then
-                Dim bmp As Bitmap
+            If System.IO.File.Exists(filenm) AndAlso IsUnderFolder(Server.MapPath(currentObj.Properties("templatepath").Value), filenm) Then
+                Dim bmp As Bitmap = Nothing
                 Try
                     bmp = New Bitmap(filenm)
                     Dim fl As New System.IO.FileInfo(filenm)
@@ -264,8 +267,9 @@ Public Class ImageDetail
 
                     imgPreview.ImageUrl = currentObj.ProcessImage(FileName, 90, 70)
                 Catch ex As Exception
-
+                    System.Diagnostics.Trace.TraceError(ex.ToString())
                 Finally
+                    If bmp IsNot Nothing Then bmp.Dispose()
                     bmp = Nothing
                 End Try
             Else
@@ -312,6 +316,11 @@ Public Class ImageDetail
             End If
         End If
     End Sub
+
+    Private Function IsUnderFolder(ByVal basePath As String, ByVal fullPath As String) As Boolean
+        Dim root As String = System.IO.Path.GetFullPath(basePath).TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar
+        Return System.IO.Path.GetFullPath(fullPath).StartsWith(root, StringComparison.OrdinalIgnoreCase)
+    End Function
 
     Private Sub LoadPath()
         Dim dt As DataTable = GetInfos()
