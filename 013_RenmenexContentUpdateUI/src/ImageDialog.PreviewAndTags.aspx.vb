@@ -167,6 +167,7 @@ Partial Public Class ImageDialog
             End If
 
         Catch ex As Exception
+            Throw
         Finally
             If conn.State = ConnectionState.Open Then
                 conn.Close()
@@ -222,7 +223,7 @@ Partial Public Class ImageDialog
             Dim temFilename As String = oImage.FileName
             Dim referFilename As String = UtilCommon.DisplayReferFilename(temFilename, oImage.ReferFileName)
             ImagenameLiteral.Text = temFilename & referFilename
-            DateLiteral.Text = oImage.Modified.ToString("dd.MM.yyyy hh:mm:ss")
+            DateLiteral.Text = oImage.Modified.ToString("dd.MM.yyyy HH:mm:ss")
             SizeLiteral.Text = oImage.FileSize.ToString("N2") + " kb"
 
             Dim SelectButton As ImageButton = e.Item.FindControl("SelectButton")
@@ -296,7 +297,7 @@ Partial Public Class ImageDialog
                 PreviewSize.Text = (myFile.Length / 1000).ToString() + " kb"
                 PreviewResolution.Text = myImage.Size.Width & " x " & myImage.Size.Height
                 PreviewDPI.Text = myImage.HorizontalResolution.ToString() + " dpi"
-                PreviewDownloadButton.NavigateUrl = "filedownload.ashx?file=" & myFile.FullName
+                PreviewDownloadButton.NavigateUrl = "filedownload.ashx?file=" & HttpUtility.UrlEncode(myFile.FullName)
                 myImage.Dispose()
             Catch ex As Exception
             End Try
