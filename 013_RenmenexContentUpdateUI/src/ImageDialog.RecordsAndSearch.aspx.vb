@@ -87,6 +87,7 @@ Partial Public Class ImageDialog
                 newSize = thumbSize
             End If
         End If
+        If String.IsNullOrEmpty(newSize) Then Return sizes
         If Not String.IsNullOrEmpty(sizes) AndAlso sizes.IndexOf(newSize) < 0 Then
             newSize = sizes & "," & newSize
         End If
@@ -637,8 +638,11 @@ Public Class img
         Dim sourceImage As System.Drawing.Image = System.Drawing.Image.FromFile(filename)
 
         ' Create bitmap for Thumbnail
-        Dim bm As System.Drawing.Image = New System.Drawing.Bitmap(width, height)
-        Dim gr As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bm)
+        Dim bm As System.Drawing.Image = Nothing
+        Dim gr As System.Drawing.Graphics = Nothing
+        Try
+        bm = New System.Drawing.Bitmap(width, height)
+        gr = System.Drawing.Graphics.FromImage(bm)
 
         ' Set quality settings
         gr.CompositingQuality = System.Drawing.Drawing2D.CompositingQuality.HighQuality
@@ -652,10 +656,12 @@ Public Class img
         'Save file to stream
         bm.Save(Response.OutputStream, System.Drawing.Imaging.ImageFormat.Jpeg)
 
+        Finally
         'Release image in cache
-        gr.Dispose()
+        If gr IsNot Nothing Then gr.Dispose()
         sourceImage.Dispose()
-        bm.Dispose()
+        If bm IsNot Nothing Then bm.Dispose()
+        End Try
     End Sub
 
 End Class
