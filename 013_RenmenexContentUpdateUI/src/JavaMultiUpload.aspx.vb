@@ -37,7 +37,7 @@ Partial Public Class JavaMultiUpload
             End If
 
             If Renmenex.ContentUpdate.Security.IsNLContactUser Or Request.QueryString("token") IsNot Nothing Then
-                Dim token As String = Request.QueryString("token")
+                Dim token As String = Uri.EscapeDataString(If(Request.QueryString("token"), String.Empty))
                 Dim webServiceUrl As String = System.Configuration.ConfigurationManager.AppSettings("WebServiceDocumentManagerRoot") & "/document/IsAllowedToDoAction/"
                 'ACTION UPLOAD: iActionId = 7
                 Dim myWebRequest As Net.WebRequest = Net.WebRequest.Create(webServiceUrl & token & "/" & CType(objCugroup.GetMaster(), Obj).Id.ToString() & "/" & 7.ToString)
