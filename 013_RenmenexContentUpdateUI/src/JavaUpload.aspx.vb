@@ -68,7 +68,7 @@ Partial Class JavaUpload
             DevLog.Write("JavaUpload.aspx", String.Format("Create temp directory failed! currentPageDirectory.Web.TemplatePath={0}", currentPageDirectory.Web.TemplatePath))
         End If
 
-        Dim fileName As String = Request.QueryString("fileName")
+        Dim fileName As String = If(Request.QueryString("fileName"), String.Empty)
         fileName = fileName.Substring(fileName.LastIndexOf("/") + 1)
         If (Not String.IsNullOrEmpty(fileName)) Then
             'file name was empty when creating local files on the client on the URL you type in to upload 
@@ -81,7 +81,7 @@ Partial Class JavaUpload
         Dim isUploadAction As Boolean = If(String.IsNullOrEmpty(Request.QueryString("action")), False, Request.QueryString("action").ToLower.Equals("upload"))
         Dim fileSize As Long = If(String.IsNullOrEmpty(Request.QueryString("totalSize")), 0, Long.Parse(Request.QueryString("totalSize")))
 
-        Dim fid As String = If(String.IsNullOrEmpty(Request.QueryString("fid")), String.Empty, HttpUtility.UrlDecode(Request.QueryString("fid")))
+        Dim fid As String = If(String.IsNullOrEmpty(Request.QueryString("fid")), String.Empty, Path.GetFileName(HttpUtility.UrlDecode(Request.QueryString("fid"))))
         If String.IsNullOrEmpty(fileName) OrElse String.IsNullOrEmpty(tempPath) Then
             Return
         End If
@@ -241,6 +241,7 @@ Partial Class JavaUpload
                         Else
                             newFile = Nothing
                             DevLog.Write("JavaUpload", "JavaUpload.aspx.vb", "-", "newEntry.GetChildObjects(CUClass.File)(1) does not exist")
+                            Continue For
                         End If
                         If newFile.Properties("PathSetting").Value.Equals("1") Then
                             newFile.Properties("path").Value = directoryPage.Properties("filepath").Value
@@ -256,7 +257,7 @@ Partial Class JavaUpload
                         newFile.Properties("FileStore").Value = CStr(directoryPage.FileStore)
 
                         If isFileStoreDocument Then
-                            UtilDirectory.InsertDocumentStore(fi, directoryPage, ContentType)
+                            UtilDirectory.InsertDocumentStore(fi, directoryPage, UtilCommon.MimeType(fi.Extension))
                             fi.Delete()
                         End If
                         UtilDirectory.InsertCUBFile(newFile, langID)
