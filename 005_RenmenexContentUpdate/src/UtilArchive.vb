@@ -165,7 +165,7 @@ Public Class UtilArchive
 
             ' Document store files land directly in the temp folder, with no subfolder.
             Dim localTempPathAndFile As String = tempPath & docStore.Filename
-            Dim FSO As New FileStream(localTempPathAndFile, FileMode.OpenOrCreate)
+            Dim FSO As New FileStream(localTempPathAndFile, FileMode.Create)
             Dim BINFSO As New BinaryWriter(FSO)
 
             Dim iLen As Integer = docStore.File.Length ' The original file length
