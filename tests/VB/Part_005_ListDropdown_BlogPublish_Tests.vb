@@ -43,6 +43,20 @@ Public Class Part_005_ListDropdown_BlogPublish_Tests
                         fields(0) & "' >Bern</option><option value='" & fields(2) & "' >Chur</option></select>", editor)
     End Sub
 
+    ''' <summary>A page list in the page editor opens the content list under its whole caption, "&amp;" and all.</summary>
+    <Fact>
+    Public Sub Page_list_frame_opens_the_content_list_under_the_lists_caption()
+        Dim client = Admin()
+        Dim pageId = Part_013_Editing_Tests.NewPageFromTemplate(client, "Seitenliste05")
+        Dim content = Part_013_Editing_Tests.Part(pageId, "content")
+        Dim list = NewObj("berichte", 95, content, 3)
+        Part_005_Tasks_Tests.SetProp(list, "Caption", "Berichte & Co")
+        Dim editor = Html(Send(client, "page.aspx?page_id=" & pageId & "&parent_id=3&WebID=2&Lang=0&Path=" & pageId & "-" & content))
+        Dim src = Net.WebUtility.HtmlDecode(Regex.Match(editor, "<iframe id=""" & list & """[^>]* src=""([^""]+)""").Groups(1).Value)
+        Dim frame = Html(client.GetAsync(New Uri(New Uri(client.BaseAddress, Tool & "page.aspx"), src)).Result)
+        Assert.Contains("<caption>Berichte &amp; Co</caption>", frame)
+    End Sub
+
     <Fact>
     Public Sub Publish_writes_a_blog_page_under_its_entrys_title_and_BlogOverview_counts_it_published()
         Dim live = IO.Path.Combine(Environment.GetEnvironmentVariable("CU_RUN"), "data", "blog" & Now.Ticks) & "/"
