@@ -273,10 +273,12 @@ Public Class Field
                 If Not (mValue = "") Then
                     mDelim = Me.Properties("Options").Value
                     If InStr(mDelim, "#") > 0 Then
-                        i = InStr(mDelim, mValue & "#") + Len(mValue) + 1
-                        mValue = Mid(mDelim, i)
-                        j = InStr(mValue, ";")
-                        If j > 0 Then mValue = Left(mValue, j - 1)
+                        i = InStr(mDelim, mValue & "#")
+                        If i > 0 Then
+                            mValue = Mid(mDelim, i + Len(mValue) + 1)
+                            j = InStr(mValue, ";")
+                            If j > 0 Then mValue = Left(mValue, j - 1)
+                        End If
                     Else
                         Try
                             Dim tmpObj As New Field
@@ -343,10 +345,12 @@ Public Class Field
                 If Not (mValue = "") Then
                     mDelim = Me.Properties("Options").Value
                     If InStr(mDelim, "#") > 0 Then
-                        i = InStr(mDelim, mValue & "#") + Len(mValue) + 1
-                        mValue = Mid(mDelim, i)
-                        j = InStr(mValue, ";")
-                        If j > 0 Then mValue = Left(mValue, j - 1)
+                        i = InStr(mDelim, mValue & "#")
+                        If i > 0 Then
+                            mValue = Mid(mDelim, i + Len(mValue) + 1)
+                            j = InStr(mValue, ";")
+                            If j > 0 Then mValue = Left(mValue, j - 1)
+                        End If
                     Else
                         Try
                             Dim tmpObj As New Field
