@@ -591,10 +591,10 @@ Public Class DateField
                     For Each def As String In DefValues
 
                         If def.IndexOf("hour") <> -1 Then
-                            hourDiff = Integer.Parse(def.Substring(0, 1) & def.Split(":"c).GetValue(1).ToString())
+                            hourDiff = Integer.Parse(def.Substring(0, 1) & def.Split(":"c, "."c).GetValue(1).ToString())
 
                         ElseIf def.IndexOf("min") <> -1 Then
-                            minuteDiff = Integer.Parse(def.Substring(0, 1) & def.Split(":"c).GetValue(1).ToString())
+                            minuteDiff = Integer.Parse(def.Substring(0, 1) & def.Split(":"c, "."c).GetValue(1).ToString())
 
                         End If
                     Next
