@@ -146,10 +146,10 @@ Public Class CreateNewsletter
                         ' exist before its status is set. The status is taken over from the outbox
                         ' relation.
                         newscontainer.GetRelationTo(newsletterrubric.Id).Status = newscontainer.GetRelationTo(OutBox.ObjectSets.Item(1).Id).Status
-                        ' With any mode other than "Move", the container loses its outbox relation
-                        ' and its matching AddRelation tasks are unchecked. With "Move", it stays
-                        ' linked to both sets.
-                        If OutBox.Properties("NewsCopyMode").Value <> "Move" Then
+                        ' With "Move", the container loses its outbox relation and its matching
+                        ' AddRelation tasks are unchecked. With any other mode, it stays linked to
+                        ' both sets.
+                        If OutBox.Properties("NewsCopyMode").Value = "Move" Then
                             newscontainer.DeleteRelationTo(OutBox.ObjectSets.Item(1).Id)
                             UncheckAddRelationTask(OutBox.ObjectSets.Item(1).Id, newscontainer)
                         End If
