@@ -211,6 +211,28 @@ Public Class Part_005_ObjectFileNewsletterTasks_Tests
     End Sub
 
     ''' <summary>
+    ''' With the outbox's NewsCopyMode "Copy", CreateNewsletter puts the news of the outbox's object set into the
+    ''' newsletter's object set of that name and leaves them in the outbox's set too.
+    ''' </summary>
+    <Fact>
+    Public Sub CreateNewsletter_in_copy_mode_keeps_the_news_in_the_outbox()
+        Scalar("INSERT OR IGNORE INTO OBJ_PROP_FIELD (obj_prop_field_id, propertyname) VALUES (77, 'NewsCopyMode')")
+        Scalar("INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) VALUES (22, 77, 1, 1)")
+        Dim outbox = NewObj("outbox", 22, 3)
+        T.SetProp(outbox, "NewsCopyMode", "Copy")
+        Dim news = NewObj("news", 7, outbox)
+        Dim item = NewObj("item", 4, news)
+        Dim template = NewObj("template", 23, NewObj("templates", 2, outbox))
+        NewObj("news", 7, template)
+
+        T.RunTask(T.NewPage(), 35, value1:=CStr(template), value2:="NL")
+
+        ' the news are in the newsletter's set and still in the outbox's
+        Assert.Equal(2L, Count("SELECT COUNT(*) FROM OBJ_RELATIONS WHERE child_obj_id = @o", item))
+        Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM OBJ_RELATIONS WHERE child_obj_id = @o AND parent_obj_id = @n", New SqlParameter("@o", item), New SqlParameter("@n", news))))
+    End Sub
+
+    ''' <summary>
     ''' ArchiveNewsletterPdf writes a PDF for each recipient (Value2 1) of the newsletter's deliveries into the back
     ''' end's folder Value3, named after Value4; the recipient of a test delivery is left out (Value1 1: real ones only).
     ''' </summary>
