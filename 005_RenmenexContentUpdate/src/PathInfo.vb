@@ -29,7 +29,7 @@ Public Class PathInfo
 
     Public ReadOnly Property LiveUrl() As String
         Get
-            Return Replace(Replace(mObj.Web.LiveServer & "/" & mObj.Web.LivePath, "//", "/"), "http:/", "http://")
+            Return Replace(Replace(Replace(mObj.Web.LiveServer & "/" & mObj.Web.LivePath, "//", "/"), "http:/", "http://"), "https:/", "https://")
         End Get
     End Property
 
