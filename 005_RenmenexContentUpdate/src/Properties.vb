@@ -120,10 +120,13 @@ Public Class Properties
 
     ' Erzeugt eine Kopie vom übergebenen Properties-Objekt
     Public Function Clone() As Properties
-        ' The copy holds the same CUProperty instances. ObjId, LanguageId, UserId and
-        ' cachedSqlStatement are not carried over.
+        ' The copy holds the same CUProperty instances. ObjId, LanguageId and UserId are copied as
+        ' well; cachedSqlStatement is not carried over.
         Dim objOldProp As CUProperty
         Dim objNew As New Properties
+        objNew.ObjId = mObjId
+        objNew.LanguageId = mLanguageId
+        objNew.UserId = mUserId
 
         For Each objOldProp In Me
             objNew.AddProperty(objOldProp, objOldProp.Name)
