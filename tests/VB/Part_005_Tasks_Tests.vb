@@ -169,6 +169,16 @@ Public Class Part_005_Tasks_Tests
         Assert.Contains("To: lead@example.com", Assert.Single(NewMails(before)))
     End Sub
 
+    ''' <summary>RunSQL runs the query of Value2 with the page's id for [obj-id] (in any case), its text as written.</summary>
+    <Fact>
+    Public Sub RunSQL_runs_the_query_of_Value2_as_written()
+        Dim objId = NewPage()
+
+        RunTask(objId, 47, value2:="UPDATE OBJ SET caption = 'Nach RunSQL' WHERE obj_id = [OBJ-ID]")
+
+        Assert.Equal("Nach RunSQL", Scalar("SELECT caption FROM OBJ WHERE obj_id = @o", New SqlParameter("@o", objId)))
+    End Sub
+
     Friend Shared Function Relations(objId As Integer) As String
         Return Convert.ToString(Scalar("SELECT group_concat(parent_obj_id || ':' || status, ' ') FROM OBJ_RELATIONS WHERE child_obj_id = @o", New SqlParameter("@o", objId)))
     End Function
