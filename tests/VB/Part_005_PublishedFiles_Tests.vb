@@ -225,4 +225,30 @@ Public Class Part_005_PublishedFiles_Tests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' PageDelete takes a deleted page's file off a web published by SMB (its Path a folder of this machine) and
+    ''' marks its log row deleted (3).
+    ''' </summary>
+    <Fact>
+    Public Sub PageDelete_takes_a_pages_file_off_an_SMB_web()
+        Dim root = IO.Path.Combine(Run, "data", "smb005" & Now.Ticks) & "/"
+        Dim name = "gone" & Now.Ticks & ".html"
+        IO.Directory.CreateDirectory(root)
+        IO.File.WriteAllText(root & name, "gone")
+        Dim web = NewObj("smbweb", 1, 1)
+        Try
+            T.SetProp(web, "TransferProtocol", "SMB")
+            T.SetProp(web, "Path", root)
+            Dim gone = NewObj("gone", 3, web, 9)
+            Logged(3, gone, web, name, toDelete:=1)
+
+            T.RunTask(NewObj("wf", 3, web), 25, viaScheduler:=True)
+
+            Assert.False(IO.File.Exists(root & name))
+            Assert.Equal("1 3", Scalar("SELECT Deleted || ' ' || Status FROM _CUB_log_PublishedPages WHERE fk_Object_Id = @g", New SqlParameter("@g", gone)))
+        Finally
+            Scalar("DELETE FROM OBJ_RELATIONS WHERE parent_obj_id = 1 AND child_obj_id = @w", New SqlParameter("@w", web))
+        End Try
+    End Sub
+
 End Class
