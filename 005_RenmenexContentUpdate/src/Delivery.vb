@@ -859,7 +859,7 @@ Public Class Delivery
                     ' NL_SHORTURL. An image link stores the URL instead.
                     linktext = Mid(text, quote, brPos - quote)
                     If linktext.Length > 150 Then linktext = Left(linktext, 150)
-                    If linktext.IndexOf("<img") > 0 Then linktext = href
+                    If linktext.IndexOf("<img") >= 0 Then linktext = href
 
                 Else
                     linktext = href
