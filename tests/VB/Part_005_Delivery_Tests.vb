@@ -69,4 +69,17 @@ Public Class Part_005_Delivery_Tests
             Scalar("DELETE FROM OBJ_RELATIONS WHERE parent_obj_id = 1 AND child_obj_id = @w", New SqlParameter("@w", web))
         End Try
     End Sub
+
+    ''' <summary>The mail's plain text (a page rendered with mail=true and PlainText=true) writes a link as its caption and
+    ''' address, also after a link whose address is not in double quotes.</summary>
+    <Fact>
+    Public Sub Plain_text_mail_writes_a_link_with_its_address_after_a_single_quoted_one()
+        Dim pageId = Part_013_Editing_Tests.NewPageFromTemplate(Admin(), "Klartext005")
+        Dim title = Part_013_Editing_Tests.Part(Part_013_Editing_Tests.Part(pageId, "content"), "title")
+        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@f, 5, 0, '1'); UPDATE LONGTEXT SET [value] = @t " &
+               "WHERE obj_prop_value_id = (SELECT obj_prop_value_id FROM OBJ_PROP_VALUE WHERE obj_id = @f AND obj_prop_field_id = 1 AND language_id = 0)",
+               New SqlParameter("@f", title), New SqlParameter("@t", "<p><a href='http://www.example.com/alt'>Alt</a> Siehe <a href=""http://www.example.com/katalog"">Katalog</a></p>"))
+        Dim plain = Html(Site.Client().GetAsync("templates/start.aspx?Page_id=" & pageId & "&Lang=0&mail=true&PlainText=true").Result)
+        Assert.Contains("Katalog [http://www.example.com/katalog]", plain)
+    End Sub
 End Class
