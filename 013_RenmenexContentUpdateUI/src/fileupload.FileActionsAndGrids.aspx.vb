@@ -285,7 +285,7 @@ Partial Public Class fileupload
         Else
             Erlaubt = "vcard,doc,dok,dot,eps,gif,jpg,pdf,ppt,tif,xls,xlt,mpt,xml,zip"
             ErlaubteArray = Erlaubt.Split(",".ToCharArray)
-            For ErlaubterTypeLvP = 1 To UBound(ErlaubteArray)
+            For ErlaubterTypeLvP = 0 To UBound(ErlaubteArray)
                 If ErlaubteArray(ErlaubterTypeLvP) = LCase(FileType) Then
                     returnValue = ErlaubteArray(ErlaubterTypeLvP)
                     Exit For
