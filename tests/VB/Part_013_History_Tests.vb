@@ -131,4 +131,11 @@ Public Class Part_013_History_Tests
         Assert.Equal(before + 1, CInt(Regex.Match(listed, found).Groups(1).Value))
         Assert.Contains("editBlog(1365, " & entryPage & ", 1362, 0)", listed)
     End Sub
+
+    <Fact>
+    Public Sub BlogOverview_filtered_by_a_date_written_otherwise_answers_and_finds_none()
+        Dim client = Admin(), url = "BlogOverview.aspx?obj_id=1362&Lang=0&Mode=0"
+        Dim filtered = Html(Send(client, url, Form(Html(Send(client, url)), "txtDateFromFilter", "2024-03-17", "__EVENTTARGET", "lbkExcuteFilter")))
+        Assert.Equal("0", Regex.Match(filtered, "id=""lblTotalFound"">(\d+)<").Groups(1).Value)
+    End Sub
 End Class
