@@ -236,4 +236,12 @@ Public Class Part_013_Tests
             Html(Send(client, opened))
         Next
     End Sub
+
+    <Fact>
+    Public Sub CodeGen_writes_a_pages_VBScript_on_the_object_the_script_creates()
+        Dim client = Admin(), url = "CodeGen.aspx?Page_id=3"
+        Dim code = WebUtility.HtmlDecode(Html(Send(client, url, Form(Html(Send(client, url)), "LanguageDropDown", "VBScript", "ScriptCheckbox", "on"))))
+        Assert.Contains("Set Page = Server.CreateObject(""ContentUpdate.Page"")", code)
+        Assert.Contains("Set content = Page.Containers(""content"")", code)
+    End Sub
 End Class
