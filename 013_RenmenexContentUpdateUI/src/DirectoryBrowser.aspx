@@ -8,7 +8,7 @@
 <div id="MainPanel" runat="server">
 <%= strBar %>
 <%= strList %>
-<input type="button" value="OK" onclick="window.opener.document.getElementById('<%= formField %>').value='<%= selectedFolder.Replace("\\", "\\\\") %>';window.close();" />
+<input type="button" value="OK" onclick="window.opener.document.getElementById('<%= HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(formField)) %>').value='<%= selectedFolder.Replace("\\", "\\\\") %>';window.close();" />
 <div id="ContainerInfoPanel" runat="server"></div>
 </div>
 </form>
