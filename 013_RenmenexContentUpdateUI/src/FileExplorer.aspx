@@ -8,7 +8,7 @@
 <div id="NewFolderDiv" runat="server"><asp:TextBox ID="NewFolderTextBox" runat="server" /><asp:Button ID="NewFolderButton" runat="server" /></div>
 <%= strList %>
 </fieldset>
-<input type="button" value="OK" onclick="window.opener.document.getElementById('<%= formField %>').value='<%= EncryptPath %>';window.close();" />
+<input type="button" value="OK" onclick="window.opener.document.getElementById('<%= HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(formField)) %>').value='<%= EncryptPath %>';window.close();" />
 </form>
 </body>
 </html>
