@@ -111,13 +111,13 @@ Public Class browse
     Private Sub NewFolderButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles NewFolderButton.Click
         Dim target As String = ResolveInBrowsePath(NewFolderTextBox.Text)
         If target IsNot Nothing Then IO.Directory.CreateDirectory(target)
-        Response.Redirect(Replace(Request.Url.AbsoluteUri.ToString(), "new", ""))
+        Response.Redirect(Replace(Request.Url.AbsoluteUri.ToString(), "&new=folder", ""))
     End Sub
 
     Private Sub NewTemplateButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles NewTemplateButton.Click
         Dim target As String = ResolveInBrowsePath(NewTemplateTextBox.Text)
         If target IsNot Nothing Then IO.File.Create(target).Close()
-        Response.Redirect(Replace(Request.Url.AbsoluteUri.ToString(), "new", ""))
+        Response.Redirect(Replace(Request.Url.AbsoluteUri.ToString(), "&new=template", ""))
     End Sub
 
     Private Function ResolveInBrowsePath(ByVal name As String) As String
