@@ -91,6 +91,20 @@ Public Class Part_013_FileManager_Tests
         Assert.Empty(Send(client, "DownloadFile.aspx?filename=" & WebUtility.UrlEncode(IO.Path.Combine(folder, "none.bin"))).Content.ReadAsByteArrayAsync().Result)
     End Sub
 
+    ''' <summary>The file manager's editor (editor.aspx?path=) shows and saves a file in its encoding, ISO-8859-1.</summary>
+    <Fact>
+    Public Sub The_editor_keeps_the_umlauts_of_an_ISO_8859_1_file()
+        Dim client = Admin()
+        Dim file = IO.Path.Combine(AppFolder, NewFolder(client, "/"), "latin1.txt")
+        Dim latin1 = Text.Encoding.GetEncoding("iso-8859-1")
+        IO.File.WriteAllBytes(file, latin1.GetBytes("Grüße aus Köln"))
+        Dim url = "editor.aspx?path=" & WebUtility.UrlEncode(Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(file)))
+        Dim page = Html(Send(client, url))
+        Assert.Contains("Grüße aus Köln", WebUtility.HtmlDecode(page))
+        Send(client, url, Form(page, "EditorTextBox", "Grüße aus Köln!", "SaveButton", "x"))
+        Assert.Equal(latin1.GetBytes("Grüße aus Köln!"), IO.File.ReadAllBytes(file))
+    End Sub
+
     <Fact>
     Public Sub An_uploaded_image_gets_a_thumbnail_and_its_details_and_filedownload_sends_it_or_fails_on_a_missing_file()
         Dim client = Admin()
