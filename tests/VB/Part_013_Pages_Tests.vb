@@ -153,6 +153,17 @@ Public Class Part_013_Pages_Tests
         Assert.Equal("http://127.0.0.1/kurs013", Form(Html(Send(client, url)))("PublicURLTextBox"))
     End Sub
 
+    ''' <summary>A course whose send interval and hour are no longer offered opens, with the offered ones to choose from.</summary>
+    <Fact>
+    Public Sub Course_opens_with_an_interval_and_hour_no_longer_offered()
+        Dim client = Admin()
+        Dim course = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('kurs013b', 25, 'Kurs013b')")
+        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2, @o, 1, 3, 9)", New SqlParameter("@o", course))
+        Scalar("INSERT INTO NL_COURSE (course_id, fk_interval_id, fk_hour_id, status) VALUES (@o, 9, 9, 3)", New SqlParameter("@o", course))
+        Dim page = Html(Send(client, "Course.aspx?page_id=" & course & "&lang=0&WebID=2"))
+        Assert.Contains("wöchentlich", WebUtility.HtmlDecode(page))
+    End Sub
+
     ''' <summary>The course's "Neue Lektion" opens selectNewsletter.aspx with the templates of its template library (seeded:
     ''' Vorlagen, 19901): with no template chosen its button makes nothing; Vorlage and a name make a lesson under the course
     ''' as the page editor's Copy makes a newsletter, which opens in the page editor and which the course's lesson grid lists.
