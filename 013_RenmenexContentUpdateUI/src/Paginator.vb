@@ -338,7 +338,7 @@ Public Class Paginator
 
             If Me._TotalPage >= 1 Then
                 Dim litblank As Literal = New Literal
-                litblank.Text = "<table border='0' cellspacing='2' cellspadding='2'><tr class='paging'>"
+                litblank.Text = "<table border='0' cellspacing='2' cellpadding='2'><tr class='paging'>"
                 Me.Controls.AddAt(0, litblank)
             End If
 
