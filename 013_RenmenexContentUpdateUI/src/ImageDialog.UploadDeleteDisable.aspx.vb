@@ -383,7 +383,7 @@ Partial Class ImageDialog
             Dim imageName As String = img.FileName
             Dim referFileName = UtilCommon.DisplayReferFilename(imageName, img.ReferFileName)
             imageNameLiteral.Text = imageName + referFileName
-            dateLiteral.Text = img.Modified.ToString("dd.MM.yyyy hh:mm:ss")
+            dateLiteral.Text = img.Modified.ToString("dd.MM.yyyy HH:mm:ss")
             sizeLiteral.Text = img.FileSize.ToString("N2") + " kb"
 
             Dim selectButton As ImageButton = DirectCast(e.Item.FindControl("SelectButton"), ImageButton)
@@ -451,7 +451,7 @@ Partial Class ImageDialog
             Dim imageName As String = img.FileName
             Dim referFileName = UtilCommon.DisplayReferFilename(imageName, img.ReferFileName)
             imageNameLiteral.Text = imageName + referFileName
-            dateLiteral.Text = img.Modified.ToString("dd.MM.yyyy hh:mm:ss")
+            dateLiteral.Text = img.Modified.ToString("dd.MM.yyyy HH:mm:ss")
             sizeLiteral.Text = img.FileSize.ToString("N2") + " kb"
 
             If img.Disabled Then
