@@ -291,7 +291,7 @@ Partial Class fileupload
 
               Dim filename As String = finfo.FileName
               ltrFileName.Text = filename & UtilCommon.DisplayReferFilename(filename, finfo.ReferFileName)
-              ltrDate.Text = finfo.Modified.ToString("dd.MM.yyyy hh:mm")
+              ltrDate.Text = finfo.Modified.ToString("dd.MM.yyyy HH:mm")
               ltrSize.Text = finfo.FileSize.ToString("N2") & " kb"
 
               If finfo.Inused Then
@@ -351,7 +351,7 @@ Partial Class fileupload
 
               Dim filename As String = finfo.FileName
               ltrFileName.Text = filename & UtilCommon.DisplayReferFilename(filename, finfo.ReferFileName)
-              ltrDate.Text = finfo.Modified.ToString("dd.MM.yyyy hh:mm:ss")
+              ltrDate.Text = finfo.Modified.ToString("dd.MM.yyyy HH:mm:ss")
               ltrSize.Text = finfo.FileSize.ToString("N2") & " kb"
               MakeDownloadUrl(finfo, lnkDownLoad)
 
@@ -429,7 +429,7 @@ Partial Class fileupload
               Dim filename As String = finfo.FileName
               Dim ref As String = UtilCommon.DisplayReferFilename(filename, finfo.ReferFileName)
               ltrFileName.Text = filename & ref
-              ltrDate.Text = finfo.Modified.ToString("dd.MM.yyyy hh:mm:ss")
+              ltrDate.Text = finfo.Modified.ToString("dd.MM.yyyy HH:mm:ss")
               ltrSize.Text = finfo.FileSize.ToString("N2") & " kb"
 
               MakeDownloadUrl(finfo, lnkDownLoad)
