@@ -126,6 +126,19 @@ Public Class Part_013_FileDialogs_Tests
         Assert.Equal("", boxes(Html(Send(client, url))))
     End Sub
 
+    ''' <summary>Opened from a wysiwyg field (link_file) whose file list already holds a file, the file dialog shows
+    ''' that file's name box on its first load, with no file name given.</summary>
+    <Fact>
+    Public Sub From_a_wysiwyg_with_a_linked_file_the_dialog_opens_on_its_first_load()
+        Dim client = Admin()
+        Dim ids = {5, 7, 4, 9}.Select(Function(c) NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('link', @c, 'link')", P("@c", c))).ToArray()
+        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (3, @w, 1, 1, 1), (@w, @l, 1, 1, 1), (@l, @e, 1, 1, 1), (@e, @f, 1, 1, 1)",
+               P("@w", ids(0)), P("@l", ids(1)), P("@e", ids(2)), P("@f", ids(3)))
+        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@f, 20, 0, 'link.pdf'), (@f, 25, 0, '/ContentUpdate/')", P("@f", ids(3)))
+        Dim page = Html(Send(client, "fileupload.aspx?image_id=" & ids(0) & "&link_file=1"))
+        Assert.Contains("id=""FilenameBox""", page)
+    End Sub
+
     ''' <summary>With FileCategories 1 the Ändern tab offers the tags beside the mandatory categories: a new one is
     ''' linked to the file and shown ticked.</summary>
     <Fact>
