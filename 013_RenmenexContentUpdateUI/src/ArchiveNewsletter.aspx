@@ -21,8 +21,8 @@
     <asp:Literal ID="ResultValueLiteral" runat="server" />
     <asp:GridView ID="NewsletterGrid" runat="server" AutoGenerateColumns="false" AllowPaging="true" AllowSorting="true">
         <Columns>
-            <asp:BoundField SortExpression="Caption" />
-            <asp:BoundField SortExpression="CreateDate" />
+            <asp:BoundField SortExpression="0 Caption" />
+            <asp:BoundField SortExpression="1 CreateDate" />
             <asp:BoundField />
         </Columns>
     </asp:GridView>
