@@ -67,7 +67,7 @@ namespace Renmenex.ContentUpdate.CUBusinessLogic
 		static string MimeType(string Extension)
 		{
 
-			string mime = "application/octetstream";
+			string mime = "application/octet-stream";
 			if (string.IsNullOrEmpty(Extension))
 			{
 				return mime;
