@@ -258,7 +258,7 @@ namespace Renmenex.StatisticUI
 
         public static string MimeType(string Extension)
         {
-            string mime = @"application/octetstream";
+            string mime = @"application/octet-stream";
             if (string.IsNullOrEmpty(Extension))
                 return mime;
 
