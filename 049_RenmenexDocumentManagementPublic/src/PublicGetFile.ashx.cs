@@ -200,7 +200,7 @@ namespace Renmenex.DocumentManagement.Public
         /// </summary>
         private static string MimeType(string Extension)
         {
-            string mime = @"application/octetstream";
+            string mime = @"application/octet-stream";
 
             if (string.IsNullOrEmpty(Extension))
                 return mime;
