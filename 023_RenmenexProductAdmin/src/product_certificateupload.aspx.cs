@@ -384,7 +384,7 @@ namespace Renmenex.ProductAdmin
                 HtmlTableRow imagerow = (HtmlTableRow)e.Item.FindControl("imagerow");
 
                 ltImagename.Text = fi.Name;
-                ltDate.Text = fi.CreationTime.ToString("dd.MM.yyyy hh:mm:ss");
+                ltDate.Text = fi.CreationTime.ToString("dd.MM.yyyy HH:mm:ss");
                 ltSize.Text = (fi.Length / 1000).ToString() + " kb";
                 btnPreview.CommandArgument = fi.Name;
                 imagerow.Attributes.Add("onclick", ClientScript.GetPostBackClientHyperlink(btnPreview, "click"));

@@ -736,7 +736,7 @@ if (opener && !opener.closed)
                 HtmlTableRow row = (HtmlTableRow)e.Item.FindControl("imagerow");
 
                 ltName.Text = fileInfo.Name;
-                ltDate.Text = fileInfo.CreationTime.ToString("dd.MM.yyyy hh:mm:ss");
+                ltDate.Text = fileInfo.CreationTime.ToString("dd.MM.yyyy HH:mm:ss");
                 ltSize.Text = (fileInfo.Length / 1000) + " kb";
                 btn.CommandArgument = fileInfo.Name;
                 row.Attributes.Add("onclick", ClientScript.GetPostBackClientHyperlink(btn, "click"));
