@@ -265,7 +265,7 @@ namespace Renmenex.SurveyManagement.UI.Controllers
             {
                 // Write metadata StartDate and ContactId
                 var cell = row.CreateCell(0);
-                cell.SetCellValue("[ " + Convert.ToDateTime(contactInfo.FinishDate).ToString("dd.MM.yyyy hh:mm") + " ]");
+                cell.SetCellValue("[ " + Convert.ToDateTime(contactInfo.FinishDate).ToString("dd.MM.yyyy HH:mm") + " ]");
                 cell = row.CreateCell(1);
                 cell.SetCellValue(contactInfo.ContactId);
 
