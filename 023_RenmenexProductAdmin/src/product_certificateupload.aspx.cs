@@ -329,7 +329,7 @@ namespace Renmenex.ProductAdmin
                 ltPreviewSize.Text = (fi.Length / 1000).ToString() + " kb";
                 ltPreviewResolution.Text = img.Size.Width + " x " + img.Size.Height;
                 ltPreviewDPI.Text = img.HorizontalResolution.ToString() + " dpi";
-                lnkPreviewDownload.NavigateUrl = "filedownload.ashx?file=" + fi.FullName;
+                lnkPreviewDownload.NavigateUrl = "filedownload.ashx?file=" + Server.UrlEncode(fi.FullName);
                 btnPreviewDelete.Visible = true;
                 btnPreviewDelete.CommandArgument = noTailName;
 

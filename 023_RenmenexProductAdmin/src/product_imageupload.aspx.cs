@@ -689,7 +689,7 @@ if (opener && !opener.closed)
                 ltPreviewSize.Text = (finfo.Length / 1000).ToString() + " kb";
                 ltPreviewResolution.Text = bmp.Size.Width + " x " + bmp.Size.Height;
                 ltPreviewDPI.Text = bmp.HorizontalResolution.ToString() + " dpi";
-                lnkPreviewDownload.NavigateUrl = "filedownload.ashx?file=" + finfo.FullName;
+                lnkPreviewDownload.NavigateUrl = "filedownload.ashx?file=" + Server.UrlEncode(finfo.FullName);
                 btnPreviewDelete.Visible = true;
                 btnPreviewDelete.CommandArgument = filename;
                 btnPreviewChoose.CommandArgument = filename;
