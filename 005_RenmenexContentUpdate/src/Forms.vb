@@ -40,8 +40,7 @@ Public Class Forms
     ''' create new class with parameters and then Adds to collection
     ''' <returns>Returns the added form.</returns>
     Public Function Add(ByVal objName As String, ByVal objId As Integer) As Form
-        ' Without a class id, forms are loaded with class 4.
-        Return Add(objName, objId, 4)
+        Return Add(objName, objId, classid)
     End Function
 
     ''' Adds a form to the collection with class
