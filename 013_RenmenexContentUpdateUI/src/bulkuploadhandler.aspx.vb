@@ -119,7 +119,7 @@ Public Class bulkuploadhandler
                                 strFileType = strFileType
                             End If
 
-                            Dim buffer() As Byte = New Byte(intFileSize) {}
+                            Dim buffer() As Byte = New Byte(intFileSize - 1) {}
 
                             cuFile.Filename = strFileName
                             cuFile.Path = cur_FileName
