@@ -1360,10 +1360,10 @@ Public Class Properties
             End If
             Dim fullFileName As String = Path & "/" & objDBFile.Filename
             If (Not IO.File.Exists(fullFileName)) Then
-                Dim fs = New IO.FileStream(fullFileName, IO.FileMode.CreateNew)
+                Using fs = New IO.FileStream(fullFileName, IO.FileMode.CreateNew)
                 fs.Write(objDBFile.File, 0, objDBFile.File.Length)
                 fs.Flush()
-                fs.Close()
+                End Using
             End If
 
             Dim objCubFile As Object = New CubFile()
