@@ -165,14 +165,14 @@ Public Class UtilArchive
 
             ' Document store files land directly in the temp folder, with no subfolder.
             Dim localTempPathAndFile As String = tempPath & docStore.Filename
-            Dim FSO As New FileStream(localTempPathAndFile, FileMode.Create)
+            Using FSO As New FileStream(localTempPathAndFile, FileMode.Create)
             Dim BINFSO As New BinaryWriter(FSO)
 
             Dim iLen As Integer = docStore.File.Length ' The original file length
 
             BINFSO.Write(docStore.File)    ' Write to new file
             BINFSO.Close()      ' Close the BinaryWriter
-            FSO.Close()     ' Close the FileStream
+            End Using     ' Close the FileStream
 
             If Not fileList.Contains(localTempPathAndFile) Then
                 fileList.Add(localTempPathAndFile)
