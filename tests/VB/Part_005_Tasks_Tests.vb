@@ -203,6 +203,23 @@ Public Class Part_005_Tasks_Tests
     End Sub
 
     ''' <summary>
+    ''' RemoveAllRelations keeps the page's relation to the parent its path Value2 names ("../keep": the page's parent's
+    ''' child "keep") and deletes its other hierarchical relation.
+    ''' </summary>
+    <Fact>
+    Public Sub RemoveAllRelations_keeps_the_parent_that_Value2_names()
+        Dim name = "keep" & Now.Ticks
+        Dim keep = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, 3, @n)", New SqlParameter("@n", name))
+        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status) VALUES (3, @k, 1, 1)", New SqlParameter("@k", keep))
+        Dim page = NewPage()
+        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status) VALUES (@k, @o, 1, 1)", New SqlParameter("@k", keep), New SqlParameter("@o", page))
+
+        RunTask(page, 7, value2:="../" & name)
+
+        Assert.Equal(keep & ":1", Relations(page))
+    End Sub
+
+    ''' <summary>
     ''' Archive moves an entry of the list "list" to the archive list its property Archive names and notes where it
     ''' came from ("archive{archive}from{list}"); run again (unchecked) it restores the entry to its list. An entry
     ''' that names no archive list stays.
