@@ -156,7 +156,7 @@ Public Partial Class ListImportExport
     End Sub
 
     Private Function FileLocation() As String
-        Return Request.Url.Scheme & "://" & Request.Url.Host & Request.ApplicationPath & _
+        Return Request.Url.Scheme & "://" & Request.Url.Authority & Request.ApplicationPath & _
                 "/ListBackup/"
     End Function
 
@@ -194,7 +194,7 @@ Public Partial Class ListImportExport
         Dim AddSign As String = "_"
         FileTable.Rows.Clear()
 
-        Files = Directory.GetFiles(PhysicalLocation(), CUObjSet.Id & "*")
+        Files = Directory.GetFiles(PhysicalLocation(), CUObjSet.Id & AddSign & "*")
         Array.Sort(Files, comparer)
 
         If Files.Length > 0 Then
@@ -331,7 +331,7 @@ Public Partial Class ListImportExport
                 Importer.ClearList()
                 ScriptLiteral.Text = "<script language=""JavaScript"">closeImportExportWindow();</script>"
             Case "2" 'Button import
-                If Not FileField.PostedFile Is Nothing Then
+                If Not FileField.PostedFile Is Nothing AndAlso IsImportFileType(FileField.PostedFile.FileName) Then
                     FileUpload = True
                     FileName = Path.GetFileName(FileField.PostedFile.FileName.Substring(FileField.PostedFile.FileName.LastIndexOf("\") + 1))
                     FileField.PostedFile.SaveAs(PhysicalUploadLocation() & FileName)
@@ -339,7 +339,7 @@ Public Partial Class ListImportExport
                     ScriptLiteral.Text = "<script language=""JavaScript"">closeImportExportWindow();</script>"
                 End If
             Case "3" 'Button update
-                If Not FileField.PostedFile Is Nothing Then
+                If Not FileField.PostedFile Is Nothing AndAlso IsImportFileType(FileField.PostedFile.FileName) Then
                     FileUpload = True
                     FileName = Path.GetFileName(FileField.PostedFile.FileName.Substring(FileField.PostedFile.FileName.LastIndexOf("\") + 1))
                     FileField.PostedFile.SaveAs(PhysicalUploadLocation() & FileName)
@@ -362,10 +362,15 @@ Public Partial Class ListImportExport
         Return name <> "." AndAlso name <> ".."
     End Function
 
+    Private Function IsImportFileType(name As String) As Boolean
+        Dim ext As String = Path.GetExtension(name).ToLowerInvariant()
+        Return Array.IndexOf({".csv", ".xls", ".xlsx", ".xlsm", ".xlsb"}, ext) >= 0
+    End Function
+
 
     Private Sub ImportPostBackButton_Click(sender As System.Object, e As System.EventArgs) Handles ImportPostBackButton.Click
 
-        If Not FileField.PostedFile Is Nothing Then
+        If Not FileField.PostedFile Is Nothing AndAlso IsImportFileType(FileField.PostedFile.FileName) Then
             FileUpload = True
             FileName = Path.GetFileName(FileField.PostedFile.FileName.Substring(FileField.PostedFile.FileName.LastIndexOf("\") + 1))
             FileField.PostedFile.SaveAs(PhysicalUploadLocation() & FileName)
