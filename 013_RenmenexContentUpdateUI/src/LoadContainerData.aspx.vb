@@ -108,7 +108,7 @@ Public Class LoadContainerData
 
     Public Property TableWithUnmodifiedValues() As DataTable
         Get
-            Return Me.Page.Cache(str_TableWithUnmodifiedValues)
+            Return Me.Page.Session(str_TableWithUnmodifiedValues & "_" & CUListId)
 
         End Get
         Set(ByVal value As DataTable)
@@ -121,7 +121,7 @@ Public Class LoadContainerData
                 copy.ImportRow(r)
             Next
 
-            Page.Cache(str_TableWithUnmodifiedValues) = copy
+            Page.Session(str_TableWithUnmodifiedValues & "_" & CUListId) = copy
         End Set
     End Property
 
@@ -449,7 +449,7 @@ Public Class LoadContainerData
                 grdData.DataSource = Nothing
                 grdData.DataBind()
             Catch ex1 As Exception
-                DevLog.Write("LoadContainerData", "LoadContainerData.aspx.vb", "BindGrid -cuListId=" & CUListId & " : bind to nothing failed too!", ex.ToString)
+                DevLog.Write("LoadContainerData", "LoadContainerData.aspx.vb", "BindGrid -cuListId=" & CUListId & " : bind to nothing failed too!", ex1.ToString)
             End Try
         End Try
 
@@ -563,7 +563,7 @@ Public Class LoadContainerData
 
             Dim lngkey As String = String.Format("(ln={0})", contentLanguage)
             Dim lnRegExpr As New Regex(Regex.Escape(lngkey))
-            Dim lnAllRegExpr As New Regex("\(ln=[0-9]\)")
+            Dim lnAllRegExpr As New Regex("\(ln=(?!0\))[0-9]+\)")
             Dim addedClassIds As New List(Of String)
 
             ' Cells without controls are skipped. A header whose text starts with a child
@@ -697,10 +697,10 @@ Public Class LoadContainerData
 
         Catch ex As SqlException
             ' A SqlException reaches BindGrid, which shows its message in the page. Other
-            ' errors are swallowed and Nothing is returned, and BindGrid's general handler
-            ' then logs the resulting failure.
+            ' errors are passed on as well, and BindGrid's general handler logs them.
             Throw ex
         Catch ex As Exception
+            Throw
         Finally
             If (dr IsNot Nothing) Then dr.Close()
             If (dbcon IsNot Nothing) Then dbcon.Close()
