@@ -25,7 +25,7 @@ Public Class LoadContentListData
 
     Public Property TableWithUnmodifiedValues() As DataTable
         Get
-            Return DirectCast(Page.Cache(Me.str_TableWithUnmodifiedValues), DataTable)
+            Return DirectCast(ViewState(Me.str_TableWithUnmodifiedValues), DataTable)
         End Get
         Set(ByVal value As DataTable)
             'Because there seems to be a problem with the order of the diffgram columns, reorder it here
@@ -33,7 +33,7 @@ Public Class LoadContentListData
             For Each row As DataRow In value.Rows
                 clonedTable.ImportRow(row)
             Next
-            Page.Cache(Me.str_TableWithUnmodifiedValues) = clonedTable
+            ViewState(Me.str_TableWithUnmodifiedValues) = clonedTable
         End Set
     End Property
 
@@ -160,7 +160,7 @@ Public Class LoadContentListData
         btnCheckAll.Visible = True
         btnRemoveAll.Visible = True
         btnLoad.Visible = True
-        btnSearch.Visible = True
+        btnSearch.Visible = ShowFilter
         btnAutoImport.Visible = True
         btnRefresh.Visible = True
         grdData.Visible = True
@@ -401,7 +401,7 @@ Public Class LoadContentListData
                 End Try
             End If
 
-            'save the datatable to the cache
+            'save the datatable to the view state
             'in the cached table different values are searched
             Me.TableWithUnmodifiedValues = dtChecked
 
@@ -610,6 +610,7 @@ Public Class LoadContentListData
         Catch sqlEx As SqlClient.SqlException
             Throw (sqlEx)
         Catch ex As Exception
+            Throw
         Finally
             If Not myReader Is Nothing Then
                 myReader.Close()
