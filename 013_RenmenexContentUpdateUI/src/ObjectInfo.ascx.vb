@@ -181,6 +181,10 @@ Public Class ObjectInfo
         Dim setting = GetSettingValue("NLAdditionalSelection").Trim()
         If setting = "1" AndAlso Identity.IsAdmin() AndAlso Obj.Properties("Categories") IsNot Nothing AndAlso Obj.Properties("Categories").Value = "1" Then
 
+            If Obj.Properties("SelectDefReference") Is Nothing Then
+                Return
+            End If
+
             Dim definitionID = Obj.Properties("SelectDefReference").Value.Trim()
 
             ' An empty or unknown definition ID adds no tab.
