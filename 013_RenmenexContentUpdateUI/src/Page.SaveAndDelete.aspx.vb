@@ -503,7 +503,7 @@ Partial Public Class PageEditor
     Private Function GetPartAdmin() As Boolean
         Dim r As Boolean = False
         'Get ID from current user
-        Dim intUser As Integer = Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value
+        Dim intUser As Integer = Identity.ContactId
         Dim con As New SqlConnection(Utility.ConnString)
         Dim com As New SqlCommand("select partadmin from CU_CONTACT WHERE contact_id=@contact_id", con)
         Dim paramContactId As New SqlParameter
@@ -610,7 +610,7 @@ Partial Public Class PageEditor
 
     Protected Sub btnDeleteNewsletter_Click(ByVal sender As Object, ByVal e As EventArgs)
         Dim isDeleted As Boolean
-        Dim outBoxId As Integer = NewsletterObj.ParentID
+        Dim outBoxId As Integer = If(NewsletterObj IsNot Nothing, NewsletterObj.ParentID, 0)
         If NewsletterObj IsNot Nothing AndAlso NewsletterObj.ParentID > 0 Then
             Select Case CurrentUser.DeleteNewsletter
                 Case 0
