@@ -299,6 +299,7 @@ Partial Public Class PageEditor
             End If
 
             Dim ddl As DropDownList = PageStatusDropDown
+            ddl.ClearSelection()
             For i As Integer = 0 To ddl.Items.Count - 1
                 ' Items are matched by numeric value, and CDbl throws if an item value is not a
                 ' number. Captions come from "Status" plus the value, so value 2 reads key
@@ -309,6 +310,7 @@ Partial Public Class PageEditor
                 ddl.Items(i).Text = CULabelling.getString("Status" & ddl.Items(i).Value)
             Next
             Dim ddl1 As DropDownList = PageStatusDropDown1
+            ddl1.ClearSelection()
             For i As Integer = 0 To ddl1.Items.Count - 1
                 ' This comparison is on strings, so an item value of "1.0" would not match a
                 ' status of 1.
@@ -530,6 +532,7 @@ Partial Public Class PageEditor
         ' single-page branch uses PageRelation.
         Dim parentRelation As Relation = parentDetailPage.GetRelationTo(parentDetailPage.ParentId)
         Dim ddl As DropDownList = pageStatusDropDownControl
+        ddl.ClearSelection()
         For i As Integer = 0 To ddl.Items.Count - 1
             If CDbl(ddl.Items(i).Value) = parentRelation.Status Then
                 ddl.Items(i).Selected = True
@@ -537,6 +540,7 @@ Partial Public Class PageEditor
             ddl.Items(i).Text = CULabelling.getString("Status" & ddl.Items(i).Value)
         Next
         Dim ddl1 As DropDownList = pageStatusDropDown1Control
+        ddl1.ClearSelection()
         For i As Integer = 0 To ddl1.Items.Count - 1
             ' Status_Obj is compared numerically here, while the single-page branch compares it as
             ' a string.
