@@ -512,6 +512,7 @@ Partial Public Class PageSearch
             Return dt
 
         Catch ex As Exception
+            ErrorID = ex.Message
         Finally
             If Not reader Is Nothing Then
                 reader.Close()
@@ -539,6 +540,7 @@ Partial Public Class PageSearch
             lblMessage.Text = CULabelling.getString("MessageDeleteLabel")
             BindGrid(CurrentSortExpression, CurrentSortDirection)
         Catch ex As Exception
+            ErrorID = ex.Message
         End Try
         pnlDelete.Visible = False
         btnDeleteDirectory.Enabled = True
