@@ -160,12 +160,14 @@ Public Class PartHistory
 
     Public Sub btnBack_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
-            Dim backUrl As String = Utility.Base64Decode2(Request.QueryString("previous").ToString()).ToLower()
-            ' This takes "&lang=" plus the one character after it, e.g. "&lang=2", and swaps in
+            Dim backUrl As String = Utility.Base64Decode2(Request.QueryString("previous").ToString())
+            ' This takes "&lang=" plus its whole value up to the next "&", e.g. "&lang=12", and swaps in
             ' the current language. If "&lang=" is absent, IndexOf returns -1, Substring throws,
             ' and the catch logs the error without redirecting.
-            Dim subString As String = backUrl.Substring(backUrl.IndexOf("&lang="), 7)
-            backUrl = backUrl.Replace(subString, "&lang=" + intLanguageID.ToString())
+            Dim langStart As Integer = backUrl.IndexOf("&lang=", StringComparison.OrdinalIgnoreCase)
+            Dim langEnd As Integer = backUrl.IndexOf("&", langStart + 1)
+            If langEnd < 0 Then langEnd = backUrl.Length
+            backUrl = backUrl.Substring(0, langStart) + "&lang=" + intLanguageID.ToString() + backUrl.Substring(langEnd)
             backUrl = backUrl.Replace("path", "Path")
             If Not IsLocalRedirectTarget(backUrl) Then
                 Exit Sub
