@@ -628,7 +628,7 @@ Public Class Properties
         End If
 
         Me.Obj.ObjName = ObjNameTextBox.Text
-        If mUser.ObjectStatus Then Me.Obj.Status_Obj = PageStatusDropDown1.SelectedValue
+        If mUser.ObjectStatus AndAlso Me.Obj.ClassId.Equals(3) Then Me.Obj.Status_Obj = PageStatusDropDown1.SelectedValue
 
         ObjNameTextBox.Text = Me.Obj.ObjName
         PropertyRepeater.DataSource = Me.Obj.Properties
@@ -848,7 +848,7 @@ Public Class Properties
                 End If
             End If
         End If
-        If Not String.IsNullOrEmpty(sizes) Then result = sizes & "," & result
+        If Not String.IsNullOrEmpty(sizes) Then result = If(String.IsNullOrEmpty(result), sizes, sizes & "," & result)
         Return result
     End Function
 
@@ -1049,7 +1049,7 @@ Public Class Properties
             End If
         End If
 
-        UpdateFileStatus(New CubFile().LoadByFilePath(oldTempPath, oldFileName, Me.Obj.FileStore), Me.Obj.FileStore)
+        UpdateFileStatus(New CubFile().LoadByFilePath(oldTempPath, oldFileName, oldFileStore), oldFileStore)
     End Sub
 
     Private Sub UpdateFileStatus(ByVal tempPath As String, ByVal fileName As String)
