@@ -189,13 +189,13 @@ Partial Class RSSAdmin
             strDescription = strDescription & "<select name=""ItemDescriptionDropDown" & i & """ class=""m"">"
             strDescription = strDescription & "<option value="""">none</option>"
             For Each listObj As Obj In CUObjContainer.Objects
-                strDescription = strDescription & "<option value=""" & listObj.ObjName & """"
+                strDescription = strDescription & "<option value=""" & System.Web.HttpUtility.HtmlAttributeEncode(listObj.ObjName) & """"
                 If arrDescription.Length > i Then
                     If arrDescription(i) = listObj.ObjName Then
                         strDescription &= "selected=""selected"""
                     End If
                 End If
-                strDescription = strDescription & ">" & listObj.Caption & "</option>"
+                strDescription = strDescription & ">" & System.Web.HttpUtility.HtmlEncode(listObj.Caption) & "</option>"
             Next
             strDescription = strDescription & "</select></div>"
         Next i
@@ -212,13 +212,13 @@ Partial Class RSSAdmin
             strOutputCategory = strOutputCategory & "<select name=""ItemOutputCategoryDropDown" & i & """ class=""m"">"
             strOutputCategory = strOutputCategory & "<option value="""">none</option>"
             For Each listObj As Obj In CUObjContainer.Objects
-                strOutputCategory = strOutputCategory & "<option value=""" & listObj.ObjName & """"
+                strOutputCategory = strOutputCategory & "<option value=""" & System.Web.HttpUtility.HtmlAttributeEncode(listObj.ObjName) & """"
                 If arrDescription.Length > i Then
                     If arrDescription(i) = listObj.ObjName Then
                         strOutputCategory &= "selected=""selected"""
                     End If
                 End If
-                strOutputCategory = strOutputCategory & ">" & listObj.Caption & "</option>"
+                strOutputCategory = strOutputCategory & ">" & System.Web.HttpUtility.HtmlEncode(listObj.Caption) & "</option>"
             Next
             strOutputCategory = strOutputCategory & "</select></div>"
         Next i
