@@ -66,8 +66,8 @@ Public Class RelationInspector
             Dim strSQL As String = String.Format("DELETE OBJ_RELATIONS WHERE obj_relations_id ={0}", relationid)
             Try
                 SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.Text, strSQL)
-                lblObjChain.Text = String.Format("Relation <strong> {0} </strong>was deleted successfully.", relationid)
                 Inspect()
+                lblObjChain.Text = String.Format("<p>Relation <strong> {0} </strong>was deleted successfully.</p>", relationid) + lblObjChain.Text
             Catch ex As Exception
                 lblObjChain.Text = "Error: " + ex.Message
             End Try
