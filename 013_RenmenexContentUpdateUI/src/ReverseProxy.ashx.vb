@@ -10,7 +10,7 @@ Public Class ReverseProxy : Implements System.Web.IHttpHandler
     Sub ProcessRequest(ByVal context As HttpContext) Implements IHttpHandler.ProcessRequest
         Dim isAuthenticated As Boolean = False
 
-        isAuthenticated = Not String.IsNullOrEmpty(context.Request.Params("ASP.NET_SessionId"))
+        isAuthenticated = context.Request.IsAuthenticated
         If isAuthenticated Then
             Dim targetBaseUrl As String = ConfigurationManager.AppSettings("WebServiceDocumentManagerRoot")
             Dim WebServiceUrl As String = targetBaseUrl & "/" & context.Request("parameter")
@@ -26,7 +26,13 @@ Public Class ReverseProxy : Implements System.Web.IHttpHandler
                 End Using
             End If
 
-            Using Response As HttpWebResponse = Request.GetResponse()
+            Dim backendResponse As HttpWebResponse
+            Try
+                backendResponse = Request.GetResponse()
+            Catch ex As WebException When ex.Response IsNot Nothing
+                backendResponse = CType(ex.Response, HttpWebResponse)
+            End Try
+            Using Response As HttpWebResponse = backendResponse
                 Using reader As StreamReader = New StreamReader(Response.GetResponseStream())
                     Dim responseText As String = reader.ReadToEnd()
                     context.Response.Write(responseText)
