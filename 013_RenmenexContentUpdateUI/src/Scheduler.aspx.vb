@@ -103,6 +103,8 @@ Public Class Scheduler
         Next
     End Sub
 
+    Private ReadOnly _responseLock As New Object()
+
     Private Sub AsyncScheduler(activeWorkflows As Workflows)
         Dim ThreadList As New List(Of Threading.Thread)()
 
@@ -110,7 +112,9 @@ Public Class Scheduler
         For Each wf As Workflow In activeWorkflows
 
             DevLog.Write("Scheduler", String.Format("Start workflow '{0}': ObjId={1}, WorkflowId={2}, IsAsync={3}, at {4:dd/MM/yyyy hhmmss} ", wf.Name, wf.ObjId, wf.Id, IsAsync.ToString(), DateTime.Now))
-            Response.Write(String.Format("<br/> objid: {0} , workflowid : {1}  , isAsync :  {2} , at: {3:dd/MM/yyyy hhmmss} <br/>", wf.ObjId, wf.Id, "True", DateTime.Now))
+            SyncLock _responseLock
+                Response.Write(String.Format("<br/> objid: {0} , workflowid : {1}  , isAsync :  {2} , at: {3:dd/MM/yyyy hhmmss} <br/>", wf.ObjId, wf.Id, "True", DateTime.Now))
+            End SyncLock
 
             Dim aThread As New Threading.Thread(New Threading.ThreadStart(Sub() ExecuteWorkflow(wf, True)))
             aThread.Name = wf.Name
@@ -126,7 +130,7 @@ Public Class Scheduler
             Dim isAllCompleted As Boolean = True
 
             For Each oneThread As Threading.Thread In ThreadList
-                If oneThread.IsAlive And oneThread.ThreadState = Threading.ThreadState.Running Then
+                If oneThread.IsAlive Then
                     ''check if any thread still running then wait completed
                     Dim isStop As Boolean = False
 
@@ -157,7 +161,9 @@ Public Class Scheduler
             Next
 
             If isAllCompleted Then
-                Response.Write(String.Format("<br/> IsAllCompleted :  at {0:dd/MM/yyyy hh:mm:ss}", DateTime.Now))
+                SyncLock _responseLock
+                    Response.Write(String.Format("<br/> IsAllCompleted :  at {0:dd/MM/yyyy hh:mm:ss}", DateTime.Now))
+                End SyncLock
                 ''exit "do while"
                 Exit Do
             End If
@@ -172,8 +178,10 @@ Public Class Scheduler
             End If
         Loop
 
-        Response.Write("<br/> End process Workflows scheduler ")
-        FlushResponse()
+        SyncLock _responseLock
+            Response.Write("<br/> End process Workflows scheduler ")
+            FlushResponse()
+        End SyncLock
     End Sub
 
     Private Sub FlushResponse()
@@ -210,25 +218,33 @@ Public Class Scheduler
         Try
             ' first level
             Try
-                Response.Write(String.Format("<br/>Start execute workflow '{0}': ObjId={1}, WorkflowId={2} <br/>", currentWorkflow.Name, currentWorkflow.ObjId, currentWorkflow.Id))
-                FlushResponse()
+                SyncLock _responseLock
+                    Response.Write(String.Format("<br/>Start execute workflow '{0}': ObjId={1}, WorkflowId={2} <br/>", currentWorkflow.Name, currentWorkflow.ObjId, currentWorkflow.Id))
+                    FlushResponse()
+                End SyncLock
                 currentWorkflow.Execute()
                 ' success
-                Response.Write(String.Format("<br/>Execute success workflow '{0}': ObjId={1}, WorkflowId={2} <br/>", currentWorkflow.Name, currentWorkflow.ObjId, currentWorkflow.Id))
-                Response.Write(currentWorkflow.WorkflowInfo.Info)
-                Response.Write("<br/>")
+                SyncLock _responseLock
+                    Response.Write(String.Format("<br/>Execute success workflow '{0}': ObjId={1}, WorkflowId={2} <br/>", currentWorkflow.Name, currentWorkflow.ObjId, currentWorkflow.Id))
+                    Response.Write(currentWorkflow.WorkflowInfo.Info)
+                    Response.Write("<br/>")
+                End SyncLock
             Catch ex As Exception
                 DevLog.Write("Error [Scheduler.ExecuteWorkflow]", String.Format(" workflow '{0}': ObjId={1}, WorkflowId={2}, IsAsync={3} ", currentWorkflow.Name, currentWorkflow.ObjId, currentWorkflow.Id, isAsyncScheduler.ToString()))
                 DevLog.WriteException(ex, "Scheduler")
-                Response.Write(String.Format("<br/>Execute fail workflow '{0}': ObjId={1}, WorkflowId={2} <br/>", currentWorkflow.Name, currentWorkflow.ObjId, currentWorkflow.Id))
-                Response.Write(ex.Message & "<br/>")
+                SyncLock _responseLock
+                    Response.Write(String.Format("<br/>Execute fail workflow '{0}': ObjId={1}, WorkflowId={2} <br/>", currentWorkflow.Name, currentWorkflow.ObjId, currentWorkflow.Id))
+                    Response.Write(ex.Message & "<br/>")
+                End SyncLock
             End Try
         Finally
             DevLog.Write("Scheduler", String.Format("End workflow '{0}': ObjId={1}, WorkflowId={2} ", currentWorkflow.Name, currentWorkflow.ObjId, currentWorkflow.Id))
         End Try
         ' flush response after execute each workflow
         Try
-            Response.Flush()
+            SyncLock _responseLock
+                Response.Flush()
+            End SyncLock
         Catch ex As Exception
             DevLog.Write("Scheduler", String.Format("Response.Flush(): {0}", ex.Message))
         End Try
