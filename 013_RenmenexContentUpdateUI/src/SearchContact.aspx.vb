@@ -153,10 +153,10 @@ Public Class SearchContact
             ' Each value is placed inside a double-quoted JavaScript argument in the href and must
             ' go through JsStringArgument first.
             Dim lb As LinkButton = CType(e.Row.FindControl("lnkImport"), LinkButton)
-            Dim contactID As String = CType(e.Row.DataItem, DataRowView).Row("contact_id")
-            Dim nachname As String = CType(e.Row.DataItem, DataRowView).Row("surname")
-            Dim vorname As String = CType(e.Row.DataItem, DataRowView).Row("firstname")
-            Dim email As String = CType(e.Row.DataItem, DataRowView).Row("email")
+            Dim contactID As String = Convert.ToString(CType(e.Row.DataItem, DataRowView).Row("contact_id"))
+            Dim nachname As String = Convert.ToString(CType(e.Row.DataItem, DataRowView).Row("surname"))
+            Dim vorname As String = Convert.ToString(CType(e.Row.DataItem, DataRowView).Row("firstname"))
+            Dim email As String = Convert.ToString(CType(e.Row.DataItem, DataRowView).Row("email"))
             ' Link auf übernehmen neu setzen
             lb.Attributes.Add("href", String.Format("javascript:window.close();getWin().individualContentContacts.SelectContact(""{0}"", ""{1}"", ""{2}"", ""{3}"");", JsStringArgument(contactID), JsStringArgument(nachname), JsStringArgument(vorname), JsStringArgument(email)))
         End If
