@@ -79,11 +79,13 @@ Public Class SecureFileAccess
         Dim intLanguageId As Integer = GetLanguage(context)
 
 
-        If (CDbl(serviceDefinitionId) > 0) Then
+        Dim intServiceDefinitionId As Integer = 0
+        Dim intBaseClientId As Integer = 0
+        If (Integer.TryParse(serviceDefinitionId, intServiceDefinitionId) AndAlso Integer.TryParse(baseClientId, intBaseClientId) AndAlso intServiceDefinitionId > 0) Then
             Dim generatedLink As String = ""
 
             '' some value store name differrnce from store proc
-            Dim checkRet As Boolean = CheckServiceDefinition(CInt(serviceDefinitionId), CInt(baseClientId), fileName, email, websiteUrl, clientIp, 0, intLanguageId, generatedLink)
+            Dim checkRet As Boolean = CheckServiceDefinition(intServiceDefinitionId, intBaseClientId, fileName, email, websiteUrl, clientIp, 0, intLanguageId, generatedLink)
             If (checkRet) Then
                 Dim json As String = String.Format("{{ReturnValue :""{0}""}}", generatedLink)
                 ResponseJson(json, context)
@@ -116,7 +118,8 @@ Public Class SecureFileAccess
 
         If (Not String.IsNullOrEmpty(hash)) Then
             Dim returnUrl As String = ""
-            Dim checkRet As Boolean = ValidateDownloadRequest(hash, CInt(baseClientId), clientIp, 0, intLanguageId, returnUrl)
+            Dim intBaseClientId As Integer = 0
+            Dim checkRet As Boolean = Integer.TryParse(baseClientId, intBaseClientId) AndAlso ValidateDownloadRequest(hash, intBaseClientId, clientIp, 0, intLanguageId, returnUrl)
             If (checkRet) Then
                 ' download is allowed
                 downloadUrl = String.Format("true|{0}", returnUrl)
@@ -142,7 +145,12 @@ Public Class SecureFileAccess
         context.Response.AppendHeader("Access-Control-Allow-Origin", "*")
         context.Response.ContentEncoding = Encoding.UTF8
 
-        context.Response.Write(String.Format("{0}({1});", GetCallbackName(context), text))
+        Dim callbackName As String = GetCallbackName(context)
+        If (String.IsNullOrEmpty(callbackName)) Then
+            context.Response.Write(text)
+        Else
+            context.Response.Write(String.Format("{0}({1});", callbackName, text))
+        End If
     End Sub
 
     Private Function GetCallbackName(ByVal context As HttpContext) As String
@@ -188,7 +196,7 @@ Public Class SecureFileAccess
         '' if clientIp have port number then remove
         If (Not String.IsNullOrEmpty(ipAddress)) Then
             Dim portIdx As Integer = ipAddress.IndexOf(":", StringComparison.InvariantCultureIgnoreCase)
-            If (portIdx > 0) Then
+            If (portIdx > 0 AndAlso ipAddress.IndexOf(":", portIdx + 1, StringComparison.InvariantCultureIgnoreCase) < 0) Then
                 ipAddress = ipAddress.Substring(0, portIdx)
             End If
         End If
@@ -272,6 +280,7 @@ Public Class SecureFileAccess
             '' send email
             SendDownloadLink(email, generateLink, languageId)
         Catch ex As Exception
+            DevLog.Write("SECURE-REQUEST", ex.Message)
             Return checkReturn
         End Try
 
@@ -316,6 +325,7 @@ Public Class SecureFileAccess
             retVal = param(3).Value
             returnUrl = param(5).Value
         Catch ex As Exception
+            DevLog.Write("SECURE-REQUEST", ex.Message)
             Return False
         End Try
 
