@@ -276,7 +276,7 @@ Partial Public Class SelectPage
                 Dim selectionGroupIdx As Integer = 0
                 Dim backUrl = HttpUtility.UrlDecode(Request.QueryString("backUrl"))
 
-                If backUrl.IndexOf("page_id", StringComparison.CurrentCultureIgnoreCase) >= 0 Then
+                If Not String.IsNullOrEmpty(backUrl) AndAlso backUrl.IndexOf("page_id", StringComparison.CurrentCultureIgnoreCase) >= 0 Then
                     backUrl = backUrl.Substring(backUrl.IndexOf("page_id", StringComparison.CurrentCultureIgnoreCase))
 
                     Dim parameters As String() = backUrl.Split("&".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
