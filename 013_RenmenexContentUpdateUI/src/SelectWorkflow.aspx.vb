@@ -234,6 +234,7 @@ Public Class SelectWorkflow
             Dim s As String
             s = e.Item.ClientID.Replace("_", "$") & "$" & "wf" & d
             If Request.Form.Item(s) <> "" Then
+                cuWorkflow.ObjId = obj.Id
                 cuWorkflow.EventId = CInt(EventRoleGrid.Items(0).Cells(d).Text)
                 cuWorkflow.Id = CInt(Request.Form.Item(s))
 
