@@ -61,8 +61,8 @@ Public Class WorkflowDetail
     End Sub
 
     ''' <summary>
-    ''' Returns Nothing when the connection or command throws before the table is created; LoadData
-    ''' then treats it like an empty result.
+    ''' Exceptions from the connection or command are traced and passed on to the caller; LoadData
+    ''' treats an empty table as no record.
     ''' </summary>
     Private Function GetWorkflowInfo(ByVal workflowInfo_id As Integer) As DataTable
         Dim conn As SqlConnection = Nothing, reader As IDataReader = Nothing, dt As DataTable = Nothing
@@ -81,6 +81,8 @@ Public Class WorkflowDetail
 
             dt.Load(reader)
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("udsp_CU_Get_WORKFLOWINFO_By_ID failed for workflowInfo_id {0}: {1}", workflowInfo_id, ex)
+            Throw
         Finally
             If reader IsNot Nothing Then
                 reader.Close()
