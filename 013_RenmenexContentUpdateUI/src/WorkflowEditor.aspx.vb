@@ -115,7 +115,7 @@ Public Class WorkflowEditor
                 Dim c1 As New HtmlGenericControl("div")
                 con0.Attributes.Add("class", "LeftConnector")
                 c1.Attributes.Add("class", "RightConnector")
-                t.InnerText = myElement.InnerHtml
+                t.InnerText = myElement.InnerText
                 t.Attributes.Add("class", "Text")
 
 
@@ -172,7 +172,7 @@ Public Class WorkflowEditor
         rr = nexttask.Left + 60
         mm = nexttask.Top + 3
         myControl.Src = String.Format("connect.aspx?hh&sx={0}&sy={1}&ex={2}&ey={3}", r, m, rr, mm)
-        myControl.ID = "con" & nexttask.Id
+        myControl.ID = "con" & nexttask.Id & "_" & startleft
         myControl.Attributes.Add("class", "connector0")
         If rr < r Then
             r = r - (r - rr)
