@@ -397,7 +397,7 @@ Public Class WorkflowOverviewUserControl
             ' Reaching here with no value leaves the total at 0.
             Dim rowsAffected As Object = sqlcmd.Parameters("@RowAffected").Value
             Dim totalNumberOfRecords As Integer = 0
-            If rowsAffected IsNot Nothing Then
+            If rowsAffected IsNot Nothing AndAlso Not Convert.IsDBNull(rowsAffected) Then
                 totalNumberOfRecords = Convert.ToInt32(rowsAffected)
             End If
 
@@ -415,6 +415,7 @@ Public Class WorkflowOverviewUserControl
             pagWorkflowList.Refresh(pageIndex)
 
         Catch ex As Exception
+            Throw
         Finally
             ' Closing the reader again here covers a failure after ExecuteReader. Close on an
             ' already closed reader has no effect.
@@ -444,6 +445,7 @@ Public Class WorkflowOverviewUserControl
             dt.Load(rdr)
 
         Catch ex As Exception
+            DevLog.WriteException(ex, "GetWorkflows")
         Finally
             If (rdr IsNot Nothing) Then
                 rdr.Close()
@@ -480,6 +482,7 @@ Public Class WorkflowOverviewUserControl
             dt.Load(rdr)
 
         Catch ex As Exception
+            DevLog.WriteException(ex, "GetContacts")
         Finally
             If (rdr IsNot Nothing) Then
                 rdr.Close()
