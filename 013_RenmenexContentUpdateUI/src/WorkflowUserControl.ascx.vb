@@ -319,7 +319,7 @@ Public Class WorkflowUserControl
 
             Dim objCount As Object = myCommand.Parameters("@RowAffected").Value
             Dim totRows As Integer = 0
-            If objCount IsNot Nothing Then
+            If objCount IsNot Nothing AndAlso Not Convert.IsDBNull(objCount) Then
                 totRows = Convert.ToInt32(objCount)
             End If
 
@@ -331,6 +331,7 @@ Public Class WorkflowUserControl
             repWorkFlow.DataBind()
             InitPager(totRows)
         Catch ex As Exception
+            Throw
         Finally
             If Not myReader Is Nothing Then
                 myReader.Close()
@@ -384,6 +385,7 @@ Public Class WorkflowUserControl
             Utility.UpdateWorkflowInfoFromWorkflowInfoDetail(workflowInfo_id)
 
         Catch ex As Exception
+            Throw
         Finally
             If Not myConnection Is Nothing Then
                 myConnection.Close()
@@ -401,6 +403,7 @@ Public Class WorkflowUserControl
             Utility.AddInputParameter(myCommand, "@obj_workflow_id", obj_workflow_id)
             myCommand.ExecuteNonQuery()
         Catch ex As Exception
+            Throw
         Finally
             If Not myConnection Is Nothing Then
                 myConnection.Close()
