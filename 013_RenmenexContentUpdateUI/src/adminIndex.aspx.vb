@@ -44,7 +44,7 @@ Partial Public Class adminIndex
         If Request.QueryString("Lang") <> "" Then
             intLanguageID = Request.QueryString("Lang")
         Else
-            If Request.Cookies("Lang").Value <> "" Then
+            If Not Request.Cookies("Lang") Is Nothing AndAlso Request.Cookies("Lang").Value <> "" Then
                 intLanguageID = Request.Cookies("Lang").Value
             Else
                 intLanguageID = UtilCommon.GetDefaultLanguage
@@ -103,7 +103,7 @@ Partial Public Class adminIndex
                     If i1 = 1 Then ifoldermatch = True
                 End If
 
-                strWebList &= "<li><a href=""properties.aspx?parent_id=0&obj_id=" & webObj.Id & "&Lang=" & webObj.LanguageCode & """ target=""cu_main"" onclick=""folder(" & webObj.Id & ",'')"" title=""" & webObj.ObjName & """><img src=""img/class/class" & webObj.ClassId & ".gif"" alt="""" />" & webObj.ObjName & "</a></li>" & vbNewLine
+                strWebList &= "<li><a href=""properties.aspx?parent_id=0&obj_id=" & webObj.Id & "&Lang=" & webObj.LanguageCode & """ target=""cu_main"" onclick=""folder(" & webObj.Id & ",'')"" title=""" & Server.HtmlEncode(webObj.ObjName) & """><img src=""img/class/class" & webObj.ClassId & ".gif"" alt="""" />" & Server.HtmlEncode(webObj.ObjName) & "</a></li>" & vbNewLine
                 If ifoldermatch Then
                     strWebList &= ObjList(webObj, "", False, "") & "<li>&nbsp;</li>"
                 Else
@@ -185,13 +185,13 @@ Partial Public Class adminIndex
 
                 If intTyp = 2 Then strMaster = "M"
 
-                link = "<a href=""properties.aspx?parent_id=" & parentid & "&obj_id=" & childObj.Id & "&WebID=" & intWebID & "&Lang=" & intLanguageID & """ target=""cu_main"" Onclick=""folder(" & childObj.Id & ",'" & lokalflag & "')"" name=""" & lokalflag & """ title=""" & childObj.ObjName & """>"
+                link = "<a href=""properties.aspx?parent_id=" & parentid & "&obj_id=" & childObj.Id & "&WebID=" & intWebID & "&Lang=" & intLanguageID & """ target=""cu_main"" Onclick=""folder(" & childObj.Id & ",'" & lokalflag & "')"" name=""" & lokalflag & """ title=""" & Server.HtmlEncode(childObj.ObjName) & """>"
             Else
-                link = "<a href=""properties.aspx?parent_id=" & parentid & "&obj_id=" & childObj.Id & "&WebID=" & intWebID & "&Lang=" & intLanguageID & """ target=""cu_main"" oncopy=""alert('" & childObj.Id & "')"" name=""" & lokalflag & """ title=""" & childObj.ObjName & """>"
+                link = "<a href=""properties.aspx?parent_id=" & parentid & "&obj_id=" & childObj.Id & "&WebID=" & intWebID & "&Lang=" & intLanguageID & """ target=""cu_main"" oncopy=""alert('" & childObj.Id & "')"" name=""" & lokalflag & """ title=""" & Server.HtmlEncode(childObj.ObjName) & """>"
             End If
 
             childs_list = childs_list & Blattsymbol & link & _
-                    "<img src=""img/class/class" & childObj.ClassId & strMaster & strStatusIcon & ".gif"" alt="""" />" & childObj.ObjName & "</a></li>" & Chr(13)
+                    "<img src=""img/class/class" & childObj.ClassId & strMaster & strStatusIcon & ".gif"" alt="""" />" & Server.HtmlEncode(childObj.ObjName) & "</a></li>" & Chr(13)
 
             For i = 0 To UBound(arrFolder)
                 If arrFolder(i) = CStr(childObj.Id) Then childs_list = childs_list & ObjList(childObj, strEinzugNeu, open, lokalflag)
@@ -217,9 +217,9 @@ Partial Public Class adminIndex
 
         For Each mPage As Page In mobj.ParentPages
             If mPage.Id <> parentID Then
-                link = "<a href=""properties.aspx?parent_id=" & parentID & "&obj_id=" & mPage.Id & "&Lang=" & intLanguageID & """ target=""cu_main"" name=""" & strFlag & "-" & mPage.Id & """ title=""" & mPage.ObjName & """>"
+                link = "<a href=""properties.aspx?parent_id=" & parentID & "&obj_id=" & mPage.Id & "&Lang=" & intLanguageID & """ target=""cu_main"" name=""" & strFlag & "-" & mPage.Id & """ title=""" & Server.HtmlEncode(mPage.ObjName) & """>"
                 strChildList = strChildList & "<li>" & strEinzug & strBlattsymbol & link & _
-                                "<img src=""img/class/class3.gif"" alt="""" />" & mPage.ObjName & "</a></li>" & Chr(13)
+                                "<img src=""img/class/class3.gif"" alt="""" />" & Server.HtmlEncode(mPage.ObjName) & "</a></li>" & Chr(13)
             End If
         Next
         ListParentPages = strChildList
