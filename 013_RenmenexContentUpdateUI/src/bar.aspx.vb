@@ -99,7 +99,7 @@ Public Class bar
         For Each Language As Language In Obj.Languages
 
             strSelected = ""
-            If Request.Cookies("Lang").Value = CStr(Language.Id) Then strSelected = "selected"
+            If Not Request.Cookies("Lang") Is Nothing AndAlso Request.Cookies("Lang").Value = CStr(Language.Id) Then strSelected = "selected"
             strOption = strOption & "<option value=" & Language.Id & " " & strSelected & " >" & Language.Name & "</option>"
 
         Next
