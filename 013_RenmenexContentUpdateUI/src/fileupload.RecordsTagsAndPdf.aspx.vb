@@ -490,7 +490,7 @@ Partial Public Class fileupload
             ' Every dot gets the counter, so "report.pdf" becomes "report1.pdf", then
             ' "report2.pdf", and "a.b.pdf" becomes "a1.b1.pdf". Because the counter starts at 1,
             ' the result always carries a number.
-            uniqueReferFilename = validFilename.Replace(".", i & ".")
+            uniqueReferFilename = If(validFilename.Contains("."), validFilename.Replace(".", i & "."), validFilename & i)
             i += 1
         Loop While (cubFileObj.IsExistedReferFile(templatepath, uniqueReferFilename))
         Return uniqueReferFilename
@@ -530,6 +530,7 @@ Partial Public Class fileupload
                 End If
             End If
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         End Try
     End Sub
 
