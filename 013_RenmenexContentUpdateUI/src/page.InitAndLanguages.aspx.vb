@@ -308,8 +308,8 @@ Partial Public Class PageEditor
         Integer.TryParse(urlArray(urlArray.Length - 1), objID)
 
         If detailEntryIDs <> Nothing AndAlso Utility.isPublishSingleEntry(objID, True) Then
-            btnPublish.Attributes.Add("onclick", String.Format("openworkflow('Publish',{0},{1})", detailEntryIDs, MaskLanguage))
-            btnNotification.Attributes.Add("onclick", String.Format("openworkflow('Notification',{0},{1})", detailEntryIDs, MaskLanguage))
+            btnPublish.Attributes.Add("onclick", String.Format("openworkflow('Publish',{0},{1})", detailEntryIDs, CUPage.LanguageCode))
+            btnNotification.Attributes.Add("onclick", String.Format("openworkflow('Notification',{0},{1})", detailEntryIDs, CUPage.LanguageCode))
         Else
             btnPublish.Attributes.Add("onclick", String.Format("openworkflow('Publish',{0},{1})", CUPage.Id, CUPage.LanguageCode))
             btnNotification.Attributes.Add("onclick", String.Format("openworkflow('Notification',{0},{1})", CUPage.Id, CUPage.LanguageCode))
@@ -567,6 +567,7 @@ Partial Public Class PageEditor
                 End If
             Next
         Catch ex As Exception
+            Throw
         End Try
         LanguagesExists()
     End Sub
