@@ -189,6 +189,7 @@ Public Class ProductCategories
         Try
             SqlHelper.ExecuteNonQuery(Utility.ConnString, CommandType.StoredProcedure, "udsp_PROD_Update_Data_WebProductOverview_WhenPartChangeCategory", prms)
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("udsp_PROD_Update_Data_WebProductOverview_WhenPartChangeCategory failed for object part {0}: {1}", objPartId, ex.ToString())
         End Try
     End Sub
 End Class
