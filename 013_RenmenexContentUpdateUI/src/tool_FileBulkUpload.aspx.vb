@@ -39,7 +39,8 @@ Partial Public Class tool_FileBulkUpload
 			Catch
 			End Try
 			CULabelling = New Renmenex.Labelling.Labelling(MaskLanguage)
-			CloseButtonLiteral.Text = "<button onclick=closeBulkWindow('page.aspx?parent_id=" + parentID + "&page_id=" + curObjID + "&WebID=" + Request.QueryString("webid") + "&lang=" + Request.QueryString("lang") + "&mode=0&Path=" + curObjID + "-" + childID + "');>" + CULabelling.getString("Close2Button") + "</button>"
+			Dim closeUrl As String = "page.aspx?parent_id=" + HttpUtility.UrlEncode(parentID) + "&page_id=" + HttpUtility.UrlEncode(curObjID) + "&WebID=" + HttpUtility.UrlEncode(Request.QueryString("webid")) + "&lang=" + HttpUtility.UrlEncode(Request.QueryString("lang")) + "&mode=0&Path=" + HttpUtility.UrlEncode(curObjID) + "-" + HttpUtility.UrlEncode(childID)
+			CloseButtonLiteral.Text = "<button onclick=""closeBulkWindow('" + HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(closeUrl)) + "');"">" + CULabelling.getString("Close2Button") + "</button>"
 
 			Dim webID As String
 			Dim CUObj As Obj = New Obj
@@ -74,7 +75,7 @@ Partial Public Class tool_FileBulkUpload
 			Dim authCookie As String = If(Request.Cookies(FormsAuthentication.FormsCookieName) Is Nothing, String.Empty, Request.Cookies(FormsAuthentication.FormsCookieName).Value)
 			Dim aspSessionID As String = Session.SessionID
 			Dim paramString = String.Format("%26ASPSESSID={0}%26AUTHID={1}%26", aspSessionID, authCookie)
-			strFlashVars = ("uploadUrl: ""bulkuploadhandler.aspx?lang=" + Request.QueryString("lang")) & paramString & "%26listid=" & Request.QueryString("listid") & "%26mode=" & Request.QueryString("mode") & "%26bulkid=" & sessionID & """, " & vbNewLine
+			strFlashVars = ("uploadUrl: ""bulkuploadhandler.aspx?lang=" + HttpUtility.JavaScriptStringEncode(Request.QueryString("lang"))) & paramString & "%26listid=" & HttpUtility.JavaScriptStringEncode(Request.QueryString("listid")) & "%26mode=" & HttpUtility.JavaScriptStringEncode(Request.QueryString("mode")) & "%26bulkid=" & sessionID & """, " & vbNewLine
 			strFlashVars += "browseButtonText: """ & CULabelling.getString("BrowseButton") & """, " & vbNewLine
 			strFlashVars += "uploadButtonText: """ & CULabelling.getString("UploadButton") & """, " & vbNewLine
 			strFlashVars += "clearListButtonText: """ & CULabelling.getString("ClearListButton") & """, " & vbNewLine
