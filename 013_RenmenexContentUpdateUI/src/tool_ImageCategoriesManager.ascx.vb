@@ -328,6 +328,7 @@ Partial Public Class tool_ImageCategoriesManager
             Next
             ' The image checkboxes are shown again after saving.
             ClearSelection(True)
+            SelectedImage.Text = ""
         Else
             ' With no single selection, the checked categories are added to every checked image
             ' and its existing categories are kept.
