@@ -194,7 +194,7 @@ Partial Public Class ContainerEditor
                             OneQuestion.Answers(1).Properties("Cols").Value = HttpContext.Current.Request.Form(FieldId & "Cols")
                             OneQuestion.Properties("MultipleAnswer").Value = ""
                             ' Type 7 is always stored as required, whatever the required box says.
-                            Dim CheckBoxesValue As String = "RequiredTextbox"
+                            Dim CheckBoxesValue As String = "RequiredTextbox;"
                             OneQuestion.Properties("Validate").Value = CheckBoxesValue & HttpContext.Current.Request.Form(FieldId & "Validate")
                         Case "8"
                             ' Type 8 keeps its spacing and title format on the first answer.
