@@ -153,7 +153,7 @@ Partial Public Class ContainerEditor
 
                         Case 0, 5
 
-                            If Not surveyQuestion.Properties("MultipleAnswers").Value = "" Then
+                            If Not surveyQuestion.Properties("MultipleAnswer").Value = "" Then
                                 writer.Write("<li><label>" & CULabelling.getString("MinAnswersLabel") & ":</label>")
                                 writer.Write("<input type=""text"" name=""" & ControlId & "MinAnswers""  value=""" & HttpUtility.HtmlAttributeEncode(surveyQuestion.Properties("MinAnswers").Value) & """ class=""xs"" /></li>")
 
