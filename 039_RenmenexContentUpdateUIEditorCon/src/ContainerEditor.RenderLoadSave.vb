@@ -800,7 +800,7 @@ Partial Public Class ContainerEditor
                         ' Cuts the path just before "-" followed by this container's id, so
                         ' "3-17-42" for container 42 becomes "3-17". The path must contain
                         ' that segment, or Substring throws.
-                        ParentContainerUI.OpenPath = Me.mOpenPath.Substring(0, Me.mOpenPath.IndexOf("-" & Me.mContainer.Id))
+                        ParentContainerUI.OpenPath = Me.mOpenPath.Substring(0, (Me.mOpenPath & "-").IndexOf("-" & Me.mContainer.Id & "-"))
                         System.Diagnostics.Trace.WriteLine("Save() - set isVisible to false")
                         Me.isVisible = False
                         Me.IsActive = False
