@@ -175,7 +175,8 @@ Partial Public Class ContainerEditor
                             Try
                                 BlogUtil.DeleteBlogPage(blogPageId)
                             Catch ex As Exception
-
+                                DevLog.Write("ContainerEditor.ProcessPostBack", ex.ToString)
+                                Exit Select
                             End Try
 
                             HttpContext.Current.Response.Redirect(overviewUrl)
