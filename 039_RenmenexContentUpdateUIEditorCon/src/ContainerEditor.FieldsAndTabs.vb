@@ -577,7 +577,7 @@ Partial Public Class ContainerEditor
 
         Catch ex As Exception
         Finally
-            If oConn IsNot Nothing And oConn.State = ConnectionState.Open Then
+            If oConn IsNot Nothing AndAlso oConn.State = ConnectionState.Open Then
                 oConn.Close()
             End If
             oConn = Nothing
