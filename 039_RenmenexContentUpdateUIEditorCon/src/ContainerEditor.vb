@@ -133,9 +133,8 @@ Partial Public Class ContainerEditor
 
       Trace.WriteLine("mContainer.LoadData: " & c.Id & ", Name: " & c.ObjName)
 
-      ' Any exception while loading an entry is only traced. If LoadData throws, the entry is
-      ' never added to SubContainerUIList, so BlogSave skips it. If the object set part throws,
-      ' the entry stays in the list without an object set editor.
+      ' Any exception while loading an entry is traced and then passed on to the caller, so an
+      ' entry is never left out of SubContainerUIList or without its object set editor unnoticed.
       Try
         sub_ceUI.LoadData(True)
         sub_ceUI.IsActive = True
@@ -175,7 +174,8 @@ Partial Public Class ContainerEditor
         End If
 
       Catch ex As Exception
-        Trace.WriteLine("error from loaddata()")
+        Trace.WriteLine("error from loaddata(): " & ex.Message)
+        Throw
       End Try
 
     Next
