@@ -346,7 +346,7 @@ Public Class ContainerEditorHistory
                End If
 
            Catch ex As Exception
-               Utility.LogDev("EditorControls.ContainerEditor", "Render.Catch", "ContainerEidtor.vb", "", "Key alredy exists")
+               Utility.LogDev("EditorControls.ContainerEditor", "Render.Catch", "ContainerEidtor.vb", "", ex.ToString())
            End Try
        End Sub
 
@@ -398,7 +398,7 @@ Public Class ContainerEditorHistory
                blnisLoaded = True
            End If
 
-           If Not blnisLoaded And mContainers.Count > 0 Then
+           If Not blnisLoaded AndAlso mContainers.Count > 0 Then
                mContainer = mContainers(1)
 
                If mContainers.Count > 1 AndAlso mContainer.Properties("ContainerType").Value = "1" AndAlso mContainer.Containers.Count = 0 Then
@@ -423,7 +423,7 @@ Public Class ContainerEditorHistory
 
                mPathArray = mOpenPath.Split(cSeparator)
 
-               If Array.IndexOf(mPathArray, mContainer.Id) < 0 Then
+               If Array.IndexOf(mPathArray, mContainer.Id.ToString) < 0 Then
                    mOpenPath = mOpenPath + "-" + mContainer.Id.ToString
                    mPathArray = mOpenPath.Split(cSeparator)
                End If
@@ -477,7 +477,8 @@ Public Class ContainerEditorHistory
                    mObjectSetWebUI.LoadData()
                End If
            End If
-           If (mContainer Is Nothing Or mContainer.Id = 0) And mPathArray.Length > 0 Then
+           If (mContainer Is Nothing OrElse mContainer.Id = 0) And mPathArray.Length > 0 Then
+               If mContainer Is Nothing Then mContainer = New Container
                mContainer.LoadDeleted(CType(mPathArray(mPathArray.Length - 1), Integer), TimestampId)
            End If
        End Sub
@@ -612,7 +613,7 @@ Public Class ContainerEditorHistory
                displayInfo.AppendFormat("              <h2 id=""ContactTitleLabel"">{0}</h2>", objLab.GetString("pnlContact"))
                displayInfo.AppendLine("                <table class=""InfoTable"" cellpadding=""0"" cellspacing=""0"" border=""0"">")
                If Not String.IsNullOrEmpty(objContact.Phone) Then displayInfo.AppendLine(WriteContactProperty(objLab.GetString("Phone"), objContact.Phone))
-               If Not String.IsNullOrEmpty(objContact.Email) Then displayInfo.AppendLine(WriteContactProperty(objLab.GetString("Email"), String.Format("<a href=""mailto:{0}"">{0}</a>", objContact.Email)))
+               If Not String.IsNullOrEmpty(objContact.Email) Then displayInfo.AppendLine(String.Format("<tr><td width=""110"">{0}</td><td><a href=""mailto:{1}"">{1}</a></td></tr>", objLab.GetString("Email"), HttpUtility.HtmlEncode(objContact.Email)))
                displayInfo.AppendLine("                </table>")
                displayInfo.AppendLine("            </div>")
            End If
@@ -622,8 +623,13 @@ Public Class ContainerEditorHistory
        End Function
 
        Private Function WriteContactProperty(ByVal label As String, ByVal value As String) As String
-           Return String.Format("<tr><td width=""110"">{0}</td><td>{1}</td></tr>", label, value)
+           Return String.Format("<tr><td width=""110"">{0}</td><td>{1}</td></tr>", label, HttpUtility.HtmlEncode(value))
 
+       End Function
+
+       Private Function EncodeJsAttributeValue(ByVal value As String) As String
+           If value Is Nothing Then Return ""
+           Return HttpUtility.HtmlEncode(value.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n"))
        End Function
 
 	Public Sub QuestionList(ByVal questions As Questions, ByVal writer As System.Web.UI.HtmlTextWriter)
@@ -685,7 +691,7 @@ Public Class ContainerEditorHistory
 				writer.Write("<li class=""detail""><ul>")
 				Question_Id = "CT" & mContainer.Id & "QId" & question.Id
 				'Fragentext
-				writer.Write("<li><label>" & CULabelling.getString("FormFieldNameLabel") & "</label><input type=""text"" name=""" & Question_Id & "Name""  value=""" & question.Caption & """ /></li>")
+				writer.Write("<li><label>" & CULabelling.getString("FormFieldNameLabel") & "</label><input type=""text"" name=""" & Question_Id & "Name""  value=""" & HttpUtility.HtmlEncode(question.Caption) & """ /></li>")
 
 				'Position
 				writer.Write("<li><label>" & CULabelling.getString("PositionLabel") & "</label><input type=""text"" size=""4"" name=""" & Question_Id & "Pos""  value=""" & question.GetRelationTo(mContainer.Id).Position & """  class=""xs"" /></li>")
@@ -780,8 +786,8 @@ Public Class ContainerEditorHistory
                                Else
                                    writer.Write("<input type=""checkbox"" name=""" & Question_Id & "BId" & answer.Id & """  value=""1"" class=""checkbox"" />")
                                End If
-                               writer.Write("<input type=""text"" class=""TxtCaptionInput"" onchange=""check_TxtInputValue(this,'" & answer.Caption & "' );"" name=""" & Question_Id & "AId" & answer.Id & "Caption"" " & " value=""" & answer.Caption & """ />")
-                               writer.Write("<input type=""text"" class=""TxtAnswerInput"" " & CheckedStyle & " onchange=""check_TxtInputValue(this,'" & answer.Value & "' );"" name=""" & Question_Id & "AId" & answer.Id & """ " & " value=""" & answer.Value & """ /><input type=""button"" name=""DeleteAnswer"" OnClick=""deleteAnswer(" & answer.Id & ",this)""  value=""" & CULabelling.getString("DeleteButton") & """ class=""" & "button" & """ /></li>")
+                               writer.Write("<input type=""text"" class=""TxtCaptionInput"" onchange=""check_TxtInputValue(this,'" & EncodeJsAttributeValue(answer.Caption) & "' );"" name=""" & Question_Id & "AId" & answer.Id & "Caption"" " & " value=""" & HttpUtility.HtmlEncode(answer.Caption) & """ />")
+                               writer.Write("<input type=""text"" class=""TxtAnswerInput"" " & CheckedStyle & " onchange=""check_TxtInputValue(this,'" & EncodeJsAttributeValue(answer.Value) & "' );"" name=""" & Question_Id & "AId" & answer.Id & """ " & " value=""" & HttpUtility.HtmlEncode(answer.Value) & """ /><input type=""button"" name=""DeleteAnswer"" OnClick=""deleteAnswer(" & answer.Id & ",this)""  value=""" & CULabelling.getString("DeleteButton") & """ class=""" & "button" & """ /></li>")
 
 
                            Next
@@ -958,8 +964,8 @@ Public Class ContainerEditorHistory
 		writer.Write("<legend>" & CULabelling.getString("FormPropertiesLabel") & "</legend>")
 		writer.Write("<ol>")
 
-		writer.Write("<li><label>" & CULabelling.getString("SenderLabel") & "</label><input type=""text"" name=""FormSenderBox""  value=""" & ContainerObj.Properties("sender").Value & """ class=""" & "xl" & """ /></li>")
-		writer.Write("<li><label>" & CULabelling.getString("RecipientLabel") & "</label><input type=""text"" name=""FormRecipientBox""  value=""" & ContainerObj.Properties("Recipient").Value & """ class=""" & "xl" & """ /></li>")
+		writer.Write("<li><label>" & CULabelling.getString("SenderLabel") & "</label><input type=""text"" name=""FormSenderBox""  value=""" & HttpUtility.HtmlEncode(ContainerObj.Properties("sender").Value) & """ class=""" & "xl" & """ /></li>")
+		writer.Write("<li><label>" & CULabelling.getString("RecipientLabel") & "</label><input type=""text"" name=""FormRecipientBox""  value=""" & HttpUtility.HtmlEncode(ContainerObj.Properties("Recipient").Value) & """ class=""" & "xl" & """ /></li>")
 		writer.Write("<li><label>" & CULabelling.getString("SubjectLabel") & "</label><input type=""text"" name=""FormSubjectBox""  value=""" & HttpUtility.HtmlEncode(ContainerObj.Properties("Subject").Value) & """ class=""" & "xl" & """ /></li>")
 		writer.Write("<li><label>" & CULabelling.getString("SendButtonLabel") & "</label><input type=""text"" name=""FormButtonBox""  value=""" & HttpUtility.HtmlEncode(ContainerObj.Properties("ButtonLabelling").Value) & """ class=""" & "xl" & """ /></li>")
 
@@ -1666,7 +1672,7 @@ Public Class ContainerEditorHistory
            Dim cubFile As CubFile = UtilCommon.LoadCubFile(fh.Properties("templatePath").Value, fh.FileName, fh.FileStore)
            str.Append("<tr><td class=""FieldCaption"">")
            str.Append(fh.Caption & ": " & UtilHistory.GetEditedInformation(fh) & "</td><td>")
-           str.Append("<span id=""" & fh.ObjName & """ >" & fh.FileName & UtilCommon.DisplayReferFilename(fh.FileName, cubFile.ReferFileName) & "</span></a></li>")
+           str.Append("<span id=""" & fh.ObjName & """ >" & fh.FileName & UtilCommon.DisplayReferFilename(fh.FileName, cubFile.ReferFileName) & "</span>")
            str.Append("</td></tr>")
 
            writer.Write(str.ToString())
