@@ -163,6 +163,7 @@ Public Class FieldEditor
         Dim rowclass As String
         Dim state As String
         Dim myReader As System.Data.SqlClient.SqlDataReader = mObjectSet.GridData
+        Try
         Dim id, i, r, fieldcount As Integer
         Dim strRowValue As String
         Dim strValue As String
@@ -224,7 +225,9 @@ Public Class FieldEditor
             r += 1
 
         End While
-        myReader.Close()
+        Finally
+            myReader.Close()
+        End Try
         writer.Indent -= 1
         writer.WriteEndTag("table")
 
