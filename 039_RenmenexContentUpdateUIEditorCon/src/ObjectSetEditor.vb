@@ -129,7 +129,7 @@ Public Class ObjectSetEditor
                             Else
                                 pathstr = String.Join("-", mPathArray) & "-" & mObjectSet.Parent.Id
                             End If
-                            If pathstr.IndexOf(mObjectSet.Parent.Id.ToString()) < 0 Then
+                            If Array.IndexOf(pathstr.Split("-"c), mObjectSet.Parent.Id.ToString()) < 0 Then
                                 pathstr = pathstr & "-" & mObjectSet.Parent.Id
                             End If
                             pathstr = pathstr + "-" & mObjectSet.Id
@@ -278,10 +278,10 @@ Public Class ObjectSetEditor
 
                 End If
 
-                If mOpenPath.IndexOf(CStr(mObjectSet.ParentId)) < 0 Then
+                If Array.IndexOf(mOpenPath.Split("-"c), CStr(mObjectSet.ParentId)) < 0 Then
                     mOpenPath &= "-" & mObjectSet.ParentId
                 End If
-                If mOpenPath.IndexOf(CStr(mObjectSet.Id)) < 0 Then
+                If Array.IndexOf(mOpenPath.Split("-"c), CStr(mObjectSet.Id)) < 0 Then
                     mOpenPath &= "-" & mObjectSet.Id
                 End If
 
@@ -550,7 +550,7 @@ Public Class ObjectSetEditor
                         Else
                             currentPath = String.Format("{0}-{1}-{2}", String.Join("-", mPathArray), mObjectSet.Id, containerID)
                         End If
-                        If IsBlogMode AndAlso currentPath.IndexOf(mObjectSet.Parent.Id.ToString()) < 0 Then
+                        If IsBlogMode AndAlso Array.IndexOf(currentPath.Split("-"c), mObjectSet.Parent.Id.ToString()) < 0 Then
                             currentPath = CleanupPath(String.Join("-", mPathArray))
                             currentPath = String.Format("{0}-{1}-{2}-{3}", currentPath, mObjectSet.Parent.Id, mObjectSet.Id, containerID)
                         End If
@@ -655,7 +655,7 @@ Public Class ObjectSetEditor
             pager.IsAsync = Me.IsAsync
             pager.RenderControl(writer)
         Catch ex As Exception
-            Return Nothing
+            DevLog.Write("ObjectSetEditor.RenderPager", ex.Message)
         End Try
         Return pager
     End Function
@@ -750,7 +750,7 @@ Public Class ObjectSetEditor
                 Dim formData As Collections.Specialized.NameValueCollection = HttpContext.Current.Session(SearchSessionName)
                 If formData.Item(fieldname) IsNot Nothing Then searchvalue = formData.Item(fieldname).ToString
             End If
-            search = String.Format("<br/><input type=""text"" name = ""{0}"" value =""{1}"" {2} style=""width:95%""/>", fieldname, searchvalue, SubmitOnEnterScript)
+            search = String.Format("<br/><input type=""text"" name = ""{0}"" value =""{1}"" {2} style=""width:95%""/>", fieldname, HttpUtility.HtmlAttributeEncode(searchvalue), SubmitOnEnterScript)
 
             Return search
         Else
@@ -816,7 +816,7 @@ Public Class ObjectSetEditor
 
             Dim parentPathArray As String() = Utility.CleanupPath(openPath)
 
-            Dim legitPathElements As IEnumerable(Of String) = From element As String In parentPathArray Where parentPath.IndexOf(element) >= 0
+            Dim legitPathElements As IEnumerable(Of String) = From element As String In parentPathArray Where parentPath.Split("-"c).Contains(element)
 
             Dim cleanPath As String = legitPathElements.Aggregate("", Function(current, p) current + p + "-")
 
