@@ -374,7 +374,7 @@ Private Function MakeTableCell(ByVal strValue As String, ByVal columnName As Str
                 '// die Endung weg
                 newValue = strValue.Substring(0, ix)
             End If
-            title = String.Format(" title=""{0}"" ", strValue.Trim)
+            title = String.Format(" title=""{0}"" ", HttpUtility.HtmlAttributeEncode(strValue.Trim))
         End If
         newValue = Utility.TableCellSafe(newValue, 30, isWysiwyg)
     End If
@@ -386,7 +386,7 @@ Private Function headerCell(ByVal name As String, ByVal objectsetID As Integer, 
     If cssClass <> "" Then attrClass = " class=""" & cssClass & """"
 
     If objectColId > -1 Then
-        Return "<th style=""cursor:pointer"" ondblclick=""sendClick('" & objectsetID.ToString & "§" & objectColId.ToString & "§" & name & "');"" " & attrClass & ">" & name & "&nbsp</th>"
+        Return "<th style=""cursor:pointer"" ondblclick=""sendClick('" & objectsetID.ToString & "§" & objectColId.ToString & "§" & ScriptArg(name) & "');"" " & attrClass & ">" & HttpUtility.HtmlEncode(name) & "&nbsp</th>"
     Else
         Return "<th " & attrClass & ">" & name & "&nbsp;</th>"
     End If
@@ -406,7 +406,7 @@ Private Function MakeHeaderCell(ByVal pager As PagerEditor, ByVal sortField As S
 
 
     If objectColId > -1 Then
-        cell = "<th style=""cursor:pointer"" ondblclick=""sendClick('" & objectsetID.ToString & "§" & objectColId.ToString & "§" & name & "');"" " & attrClass & ">" & sortLink & "&nbsp</th>"
+        cell = "<th style=""cursor:pointer"" ondblclick=""sendClick('" & objectsetID.ToString & "§" & objectColId.ToString & "§" & ScriptArg(name) & "');"" " & attrClass & ">" & sortLink & "&nbsp</th>"
     Else
         cell = "<th " & attrClass & ">" & sortLink & "&nbsp;</th>"
 
@@ -764,6 +764,8 @@ Private Sub MakeGrid(ByVal writer As HtmlTextWriter, ByVal objectsetID As Intege
 
                 Next
 
+            Else
+                writer.WriteLine(HtmlTextWriter.TagRightChar)
             End If
         End If
         writer.Indent -= 1
