@@ -45,10 +45,12 @@ Public Class TabBar
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
 
         ' The OnLoad logic that was OK to move to OnPreRender was moved to OnPreRender, and redundant logic was removed
+        MyBase.OnLoad(e)
 
     End Sub
 
     Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
+        MyBase.OnPreRender(e)
 
         Me.Width = Unit.Percentage(100)
         Me.CellPadding = 0
