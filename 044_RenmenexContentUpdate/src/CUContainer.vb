@@ -143,6 +143,7 @@ Public Class CUContainer
     End Sub
 
     Protected Overrides Sub OnInit(ByVal e As System.EventArgs)
+        MyBase.OnInit(e)
     End Sub
 
     ''' <summary>
@@ -151,5 +152,6 @@ Public Class CUContainer
     ''' </summary>
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
         getParentContainer()
+        MyBase.OnLoad(e)
     End Sub
 End Class
