@@ -82,6 +82,7 @@ Public Class CUControl
     Private mObjName As String
     Public Property ObjName() As String
         Get
+            If mContainer Is Nothing Then Return mObjName
             Return mContainer.ObjName
         End Get
         Set(ByVal Value As String)
@@ -100,12 +101,11 @@ Public Class CUControl
             End If
             If Not mContainer Is Nothing Then templateName = mContainer.Properties("Template").Value
 
-            If Not Me.CUPage.Preview And Not Me.CUPage.Arrange And Not Me.CUPage.EditMode And mContainer.Properties("Filename").Value <> "" Then
+            If Not mContainer Is Nothing AndAlso (Not Me.CUPage.Preview And Not Me.CUPage.Arrange And Not Me.CUPage.EditMode And mContainer.Properties("Filename").Value <> "") Then
                 templateName = Me.CUPage.Web.LivePath & mContainer.Properties("Path").Value & mContainer.Properties("Filename").Value
             End If
-            If templateName <> "" Then
-                Me.LoadControl(templateName)
-            End If
+            If templateName = "" Then Exit Sub
+            Me.LoadControl(templateName)
             Dim newControl As System.Web.UI.Control = Me.Page.LoadControl(templateName)
             Try
                 With CType(newControl, CUControl)
