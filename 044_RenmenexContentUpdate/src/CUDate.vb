@@ -30,7 +30,7 @@ Public Class CUDate
     End Sub
 
     ''' <summary>
-    ''' Takes the date field from the nearest CUControl or CUObjectSet item; in a repeater item a
+    ''' Takes the date field from the nearest CUContainer, CUControl or CUObjectSet item; in a repeater item a
     ''' non-numeric name with no match keeps walking up. If nothing usable is found (Nothing or
     ''' empty ObjName), it is loaded directly by id or name.
     ''' </summary>
@@ -45,6 +45,13 @@ Public Class CUDate
                 If TypeOf pc Is CUContainer Then
                     Dim prt As CUContainer = CType(pc, CUContainer)
                     dfs = prt.Container.DateFields
+                    If dfs IsNot Nothing Then
+                        If IsNumeric(mName) Then
+                            mDateField = dfs(CInt(mName))
+                        Else
+                            mDateField = dfs(mName)
+                        End If
+                    End If
                     Exit Do
                 ElseIf TypeOf pc Is CUControl Then
                     pr = CType(pc, CUControl)
