@@ -100,7 +100,7 @@ Public Class CUField
                             End If
                             ' A repeater match ends the walk only when the found field has an
                             ' Id above zero; otherwise the search climbs on.
-                            If mField.Id > 0 Then Exit While
+                            If mField IsNot Nothing AndAlso mField.Id > 0 Then Exit While
                         End If
                     End If
                 End If
