@@ -560,7 +560,7 @@ Public Class CUFile
             ' Preview uses pdfpreview.aspx under the application path. Live uses pdfviewer.aspx,
             ' or Filehandler, under AbsoluteLivePath.
             If mFile.Preview Then
-                Return String.Format("{2}/tool/pdfpreview.aspx?id={0}&langid={1}", mFile.Id, mFile.LanguageCode, HttpContext.Current.Request.ApplicationPath)
+                Return String.Format("{2}/tool/pdfpreview.aspx?id={0}&langid={1}", mFile.Id, mFile.LanguageCode, HttpContext.Current.Request.ApplicationPath.TrimEnd("/"c))
             Else
                 ' With NoEncrypt the plain path is passed without URL encoding and without
                 ' hashlog.
@@ -585,7 +585,7 @@ Public Class CUFile
                 pdfViewer = String.Format("{0}{1}", mFile.Web.AbsoluteLivePath, Filehandler)
             End If
             If mFile.Preview Then
-                Return String.Format("{2}/tool/pdfpreview.aspx?id={0}&langid={1}", mFile.Id, mFile.LanguageCode, System.Web.HttpContext.Current.Request.ApplicationPath)
+                Return String.Format("{2}/tool/pdfpreview.aspx?id={0}&langid={1}", mFile.Id, mFile.LanguageCode, System.Web.HttpContext.Current.Request.ApplicationPath.TrimEnd("/"c))
             Else
                 ' Unlike GetFileHref, the NoEncrypt link here is URL-encoded and carries hashlog.
                 If mNoEncrypt Then
