@@ -384,7 +384,7 @@ Public Class CUFileManager
 
 		' The master entry needs at least one File. Otherwise rendering stops with the message
 		' below.
-		If masterEntry.Files IsNot Nothing And masterEntry.Files.Count > 0 Then
+		If masterEntry.Files IsNot Nothing AndAlso masterEntry.Files.Count > 0 Then
 
 			Try
 				' If a field lookup fails, its list falls back to empty. The JavaScript arrays
@@ -631,7 +631,7 @@ Public Class CUFileManager
 			' This builds a JavaScript array literal. With two fields the result is "[ {
 			' Description:"A",Name: "a" }, { Description:"B",Name: "b" } ];". The trailing
 			' comma is trimmed, and an empty list gives "[ ];".
-			returnValue.Append(" { Description:""" + listItem.TitleCaption + """,Name: """ + listItem.FieldName + """ },")
+			returnValue.Append(" { Description:""" + HttpUtility.JavaScriptStringEncode(listItem.TitleCaption) + """,Name: """ + HttpUtility.JavaScriptStringEncode(listItem.FieldName) + """ },")
 		Next
 
 		returnValue = New StringBuilder(returnValue.ToString.TrimEnd(","c) & " ];")
@@ -642,7 +642,7 @@ Public Class CUFileManager
 		Dim returnValue As New StringBuilder("[")
 
 		For Each listItem As Renmenex.ContentUpdate.CUBusinessLogic.DocumentManager_FieldToDisplay In infoFields
-			returnValue.Append(" { Description:""" + listItem.TitleCaption + """,Name: """ + listItem.FieldName + """ },")
+			returnValue.Append(" { Description:""" + HttpUtility.JavaScriptStringEncode(listItem.TitleCaption) + """,Name: """ + HttpUtility.JavaScriptStringEncode(listItem.FieldName) + """ },")
 		Next
 
 		' Unlike the other two arrays, this one ends without a semicolon.
@@ -671,7 +671,7 @@ Public Class CUFileManager
 			End If
 
 			' Type is written unquoted as the enum's number.
-			returnValue.Append(" { Rows:""" & listItem.FieldRowsCount & """,Description:""" & FieldValue & """,Name: """ & listItem.FieldName & """, Type: " & listItem.FieldType & " },")
+			returnValue.Append(" { Rows:""" & listItem.FieldRowsCount & """,Description:""" & HttpUtility.JavaScriptStringEncode(CStr(FieldValue)) & """,Name: """ & HttpUtility.JavaScriptStringEncode(listItem.FieldName) & """, Type: " & listItem.FieldType & " },")
 		Next
 
 		returnValue = New StringBuilder(returnValue.ToString.TrimEnd(","c) & " ];")
