@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 
-<ToolboxData("<{0}:CUObjectSet runat=server></{0}:CUObjectSet>"), _
+<ToolboxData("<{0}:CUFormFields runat=server></{0}:CUFormFields>"), _
  DefaultProperty("Text")> _
 Public Class CUFormFields
     Inherits System.Web.UI.WebControls.Repeater
@@ -45,8 +45,13 @@ Public Class CUFormFields
                 mQuestions = mContainer.Questions
             End If
         Else
-            Dim cuCtl As CUControl = CType(ctl, CUControl)
-            mQuestions = cuCtl.Container.Questions
+            Do While (Not ctl Is Nothing) AndAlso Not TypeOf ctl Is CUControl
+                ctl = ctl.Parent
+            Loop
+            If Not ctl Is Nothing Then
+                Dim cuCtl As CUControl = CType(ctl, CUControl)
+                mQuestions = cuCtl.Container.Questions
+            End If
         End If
 
     End Sub
@@ -85,6 +90,7 @@ Public Class CUFormFields
             Me.DataSource = mQuestions
             Me.DataBind()
         End If
+        MyBase.OnPreRender(e)
     End Sub
 
 End Class
