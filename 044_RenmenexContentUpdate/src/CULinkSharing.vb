@@ -70,17 +70,20 @@ Public Class CULinkSharing
     End Property
 
     ''' <summary>
-    ''' The object set is resolved before the mail. The mail's MailLink and Preview are read inside
+    ''' The mail is resolved before the object set. The mail's MailLink and Preview are read inside
     ''' the loop.
     ''' </summary>
     Protected Overrides Sub Render(ByVal writer As System.Web.UI.HtmlTextWriter)
-        getParentObjectSet()
         getParentContainer()
+        getParentObjectSet()
+        If Not Me.Visible Then
+            Exit Sub
+        End If
 
         Dim s As New Text.StringBuilder
         Dim sClass As String = String.Empty
         If Not String.IsNullOrEmpty(Me.CssClass) Then
-            sClass = String.Format("class={0}", Me.CssClass)
+            sClass = String.Format("class='{0}'", Me.CssClass)
         End If
 
         s.AppendLine(String.Format("<ul {0}>", sClass))
@@ -110,9 +113,9 @@ Public Class CULinkSharing
                     Dim sTitle As String = c.FindObj("title").LoadProperties("Value")(1).Value
                     ' The template may hold [url] and [title]. For example,
                     ' "share?u=[url]&t=[title]" with url "A" and title "B" gives "share?u=A&t=B".
-                    Dim sLinkUrl As String = sLink.Replace("[url]", sUrl)
+                    Dim sLinkUrl As String = sLink.Replace("[url]", HttpUtility.UrlEncode(sUrl))
                     If sLinkUrl.Contains("[title]") Then
-                        sLinkUrl = sLinkUrl.Replace("[title]", sTitle)
+                        sLinkUrl = sLinkUrl.Replace("[title]", HttpUtility.UrlEncode(sTitle))
                     End If
                     Dim oSocialImage As New Image
                     oSocialImage.Load(c.FindObj("image").Id)
@@ -217,6 +220,7 @@ Public Class CULinkSharing
                 If IsNumeric(mName) Then
                     mObjectSet = New ObjectSet
                     mObjectSet.Load(CInt(mName))
+                    mObjectSet.LanguageCode = Me.LanguageID
                 Else
                     mObjectSet = ObjectSets(mName)
                 End If
