@@ -75,7 +75,7 @@ Public Class CUNavigation
 
     Public Property OpenObjects() As Objects
         Get
-            If mOpenObjects Is Nothing Then
+            If mOpenObjects Is Nothing AndAlso Not mCurrentPage Is Nothing Then
                 mOpenObjects = CType(mCurrentPage, Obj).GetParentObjects(99)
             End If
             Return mOpenObjects
@@ -142,7 +142,7 @@ Public Class CUNavigation
                             If e.Item.Controls(i).GetType Is helper.GetType Then
                                 helper = CType(e.Item.Controls(i), CUNavigation)
                                 helper.OpenObjects = Me.OpenObjects
-                                helper.CurrentPage = Me.mCurrentPage
+                                If Not mCurrentPage Is Nothing Then helper.CurrentPage = Me.mCurrentPage
                                 helper.RootObject = mObjects(e.Item.ItemIndex)
                                 helper.DataBind()
                             End If
@@ -171,7 +171,7 @@ Public Class CUNavigation
                                 If e.Item.Controls(i).GetType Is helper.GetType Then
                                     helper = CType(e.Item.Controls(i), CUNavigation)
                                     helper.OpenObjects = Me.OpenObjects
-                                    helper.CurrentPage = Me.mCurrentPage
+                                    If Not mCurrentPage Is Nothing Then helper.CurrentPage = Me.mCurrentPage
                                     helper.NaviPages = CType(mPages(e.Item.ItemIndex), Obj).Pages.NaviPages
                                 End If
                             Next
@@ -199,7 +199,7 @@ Public Class CUNavigation
                                 If e.Item.Controls(i).GetType Is helper.GetType Then
                                     helper = CType(e.Item.Controls(i), CUNavigation)
                                     helper.OpenObjects = Me.OpenObjects
-                                    helper.CurrentPage = Me.mCurrentPage
+                                    If Not mCurrentPage Is Nothing Then helper.CurrentPage = Me.mCurrentPage
                                     helper.NaviPages = CType(mRubrics(e.Item.ItemIndex), Obj).Pages.NaviPages
                                     helper.DataBind()
                                 End If
