@@ -276,10 +276,11 @@ Public Class CUObjectSet
                     e.Item.RenderControl(writer)
                 End If
 
-                If Not Me.Page.Request.QueryString("delivery_id") Is Nothing AndAlso Me.Page.Request.QueryString("delivery_id").Trim <> String.Empty Then
+                If sIstr <> String.Empty AndAlso Not Me.Page.Request.QueryString("delivery_id") Is Nothing AndAlso Me.Page.Request.QueryString("delivery_id").Trim <> String.Empty Then
                     Dim delivery_id As Integer = 0
                     If Integer.TryParse(Me.Page.Request.QueryString("delivery_id").Trim, delivery_id) Then
-                        Dim sHtml As String = sw.ToString().Replace(sIstr, String.Empty).Trim
+                        Dim sHtml As String = sw.ToString().Trim
+                        If Me.Page.Request.QueryString("option") Is Nothing Then sHtml = sw.ToString().Replace(sIstr, String.Empty).Trim
 
                         Dim lang, objid As Integer
                         Integer.TryParse(Me.Page.Request.QueryString("lang").Trim, lang)
