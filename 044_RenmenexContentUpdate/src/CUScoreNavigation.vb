@@ -68,8 +68,9 @@ Public Class CUScoreNavigation
             If mClass <> "" Then writer.WriteAttribute("class", mClass)
             writer.Write(System.Web.UI.HtmlTextWriter.TagRightChar)
             Dim mString As String = ""
+            Dim blnLimited As Boolean = mQuantity > 0
             mString = mString & Surveys(mSurveyRubricID)
-            mString = mString & Surveys(mArchiveID)
+            If Not blnLimited OrElse mQuantity > 0 Then mString = mString & Surveys(mArchiveID)
             writer.Write(mString)
             writer.WriteEndTag("ul")
 
@@ -83,7 +84,7 @@ Public Class CUScoreNavigation
         Dim colSurvey As Surveys = oRubric.Surveys
         For rCount = colSurvey.Count To 1 Step -1
             If colSurvey(rCount).Properties("ShowScore").Value = "1" Then
-                strHTML = strHTML & "<li>" & "<a href=" & """" & HttpUtility.HtmlAttributeEncode(mTargetURL & "&surveyid=" & colSurvey(rCount).Id.ToString) & """" & " title=" & """" & colSurvey(rCount).Caption & """ >" & CType(colSurvey(rCount).Questions(1), Field).Value & "</a>" & "</li>"
+                strHTML = strHTML & "<li>" & "<a href=" & """" & HttpUtility.HtmlAttributeEncode(mTargetURL & "&surveyid=" & colSurvey(rCount).Id.ToString) & """" & " title=" & """" & HttpUtility.HtmlAttributeEncode(CStr(colSurvey(rCount).Caption)) & """ >" & CType(colSurvey(rCount).Questions(1), Field).Value & "</a>" & "</li>"
                 mQuantity = mQuantity - 1
 
             End If
