@@ -31,8 +31,17 @@ Public Class CUSurvey
         If FindControl("Ticket") IsNot Nothing Then
 
             CType(FindControl("Ticket"), HtmlInputHidden).Value = mSurvey.Ticket
-            If CType(FindControl("ContactID"), HtmlInputHidden).Value <> "0" Then
-                SaveSurveyContact(CType(FindControl("ContactID"), HtmlInputHidden).Value, Request.Form("Ticket"), mSurvey.Id)
+            Dim strCheckedID As String = "0"
+            If Request.QueryString("ci") <> "" And Request.QueryString("co") <> "" Then
+                strCheckedID = Contact.checkPermission(Request.QueryString("ci"), Request.QueryString("co"))
+            End If
+            Dim hidContact As HtmlInputHidden = CType(FindControl("ContactID"), HtmlInputHidden)
+            ' trusted: the contact of the link, the one saved before, or one the page's own step set in this request
+            If hidContact.Value <> "0" And (hidContact.Value = strCheckedID Or hidContact.Value = CStr(ViewState("SurveyContactSaved")) Or hidContact.Value <> Request.Form(hidContact.UniqueID)) Then
+                If hidContact.Value <> CStr(ViewState("SurveyContactSaved")) Then
+                    SaveSurveyContact(hidContact.Value, Request.Form("Ticket"), mSurvey.Id)
+                    ViewState("SurveyContactSaved") = hidContact.Value
+                End If
             Else
                 CType(FindControl("ContactID"), HtmlInputHidden).Value = "0"
             End If
@@ -84,7 +93,7 @@ Public Class CUSurvey
             Catch ex As Exception
             End Try
             If skipValidation Or pageIsValid Then
-                If mCurrentContainer <> Placeholder.Controls.Count - 1 Then
+                If mCurrentContainer <> Placeholder.Controls.Count - 1 Or mNextStep = "2" Then
 
                     If mNextStep = "1" Then 'go to next
                         If CType(Placeholder.Controls(mCurrentContainer), CUControl).WarningIsDisplayed = False Then
