@@ -30,6 +30,13 @@ Public Class CUTime
                 oCUContainer = CType(p, CUContainer)
                 Dim o As DateFields
                 o = oCUContainer.Container.DateFields
+                If Not o Is Nothing Then
+                    If IsNumeric(mName) Then
+                        mDateField = o.Item(CInt(mName))
+                    Else
+                        mDateField = o.Item(mName)
+                    End If
+                End If
                 Exit Do
             ElseIf TypeOf p Is CUControl Then
                 oControl = CType(p, CUControl)
