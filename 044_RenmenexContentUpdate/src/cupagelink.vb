@@ -349,12 +349,13 @@ Public Class CUPageLink
             ' external address, optionally followed by a space and a target.
             If mPagelink.Properties("RedirectPage").Value <> "" Then
                 Dim redirectPage As String = mPagelink.Properties("RedirectPage").Value
-                mRedirectedPagelink = New Page
+                mRedirectedPagelink = Nothing
                 If redirectPage.IndexOf("[") > -1 Then
                     redirectPage = redirectPage.Replace("[", "").Replace("]", "")
                     mRedirectedPagelink = mPagelink.Pages.NaviPages(CInt(redirectPage) - 1)
                 Else
                     If IsNumeric(redirectPage) Then
+                        mRedirectedPagelink = New Page
                         mRedirectedPagelink.Load(CInt(redirectPage))
                     ElseIf redirectPage.IndexOf("http") > -1 Then
                         redirectURL = redirectPage
