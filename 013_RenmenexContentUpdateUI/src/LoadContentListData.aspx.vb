@@ -363,11 +363,11 @@ Public Class LoadContentListData
             Try
                 grdData.DataSource = Nothing
                 grdData.DataBind()
-            Catch
+            Catch ex1 As Exception
                 DevLog.Write("LoadContentListData", _
                 "LoadContentListData.aspx.vb", _
                 "BindGrid -cuListId=" & CUListId & " : bind to nothing failed too!", _
-                ex.ToString())
+                ex1.ToString())
             End Try
         End Try
     End Sub
@@ -468,7 +468,7 @@ Public Class LoadContentListData
 
             Dim languageExpression As String = String.Format("(ln={0})", displayLanguageId)
             Dim languageRegex As New Text.RegularExpressions.Regex(Text.RegularExpressions.Regex.Escape(languageExpression))
-            Dim langRegexMatcher As New Text.RegularExpressions.Regex("\(ln=[0-9]\)")
+            Dim langRegexMatcher As New Text.RegularExpressions.Regex("\(ln=[0-9]+\)")
             Dim languageDisplayed As New List(Of String)
             Dim columnList As New List(Of String)
 
