@@ -21,7 +21,7 @@ Public Class Properties
         'Hinweis: Die folgende Methode ist für den Web Form Designer erforderlich
         'Nehmen Sie keine Änderungen daran mit dem Code-Editor vor.
         InitializeComponent()
-        If Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")) IsNot Nothing Then userID = CType(Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value, Integer)
+        userID = Identity.ContactId
         mUser.Load(userID)
     End Sub
 
