@@ -99,11 +99,7 @@ Partial Public Class PageSearch
         End If
 
         'Show hide checkbox
-        Dim UserId As Integer = 0
-        If Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")) IsNot Nothing Then
-            UserId = CInt(Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value)
-        End If
-        Dim currentUser As User = New User(UserId)
+        Dim currentUser As User = New User(Identity.ContactId)
         If currentUser.Role.IsAdministrator And currentUser.Internal Then
             grdPageSearch.Columns(0).Visible = True
             grdPageSearch.Columns(1).Visible = True
