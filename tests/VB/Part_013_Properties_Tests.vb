@@ -68,6 +68,22 @@ Public Class Part_013_Properties_Tests
     End Sub
 
     <Fact>
+    Public Sub Saving_a_parts_properties_keeps_its_status_for_a_user_with_the_status_right()
+        Dim part = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('teil013', 4, 'Teil013')")
+        Dim o As New SqlParameter("@o", part)
+        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (3, @o, 1, 1, 99); " &
+               "INSERT INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (@o, 0); INSERT INTO OBJ_USER (user_id, obj_id, mode) VALUES (1, @o, 2)", o)
+        Scalar("UPDATE CU_CONTACT SET ObjectStatus = 1 WHERE contact_id = 1")
+        Try
+            Dim client = Admin(), url = "properties.aspx?parent_id=3&obj_id=" & part & "&Lang=0"
+            Html(Send(client, url, Form(Html(Send(client, url)), "SaveButton", "x")))
+            Assert.Equal(1, CInt(Scalar("SELECT Status_Obj FROM OBJ WHERE obj_id = @o", New SqlParameter("@o", part))))
+        Finally
+            Scalar("UPDATE CU_CONTACT SET ObjectStatus = NULL WHERE contact_id = 1")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Properties_of_an_unknown_object_shows_none_and_offers_no_delete()
         Dim page = Html(Send(Admin(), "properties.aspx?parent_id=2&obj_id=987654&Reload=1&Lang=0"))
         Assert.Contains("<span id=""ObjectInfo1_IdLabel"">0</span>", page)
