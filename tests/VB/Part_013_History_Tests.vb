@@ -58,6 +58,17 @@ Public Class Part_013_History_Tests
     End Sub
 
     <Fact>
+    Public Sub PartHistory_back_returns_to_the_editors_address_as_it_was_in_the_language_shown()
+        Dim editor = BaseUrl & "/ContentUpdate/tool/page.aspx?page_id=3&parent_id=2&WebID=2&Lang=0&Path=3-4401"
+        Dim url = "PartHistory.aspx?page_id=3&timestampId=" & Integer.MaxValue & "&lang=3&Path=3-4401&previous=" &
+                  WebUtility.UrlEncode(Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(editor)))
+        Dim client = Admin()
+        Dim back = Send(client, url, Form(Html(Send(client, url)), "btnBack", "x"))
+        Assert.Equal(HttpStatusCode.Redirect, back.StatusCode)
+        Assert.Equal(editor.Replace("&Lang=0", "&lang=3"), back.Headers.Location.OriginalString)
+    End Sub
+
+    <Fact>
     Public Sub PartHistory_of_an_unknown_page_goes_to_the_start_page()
         Dim unknown = Send(Admin(), "PartHistory.aspx?page_id=999999&timestampId=1&previous=eA==&lang=0")
         Assert.Equal(HttpStatusCode.Redirect, unknown.StatusCode)
