@@ -73,6 +73,23 @@ Public Class Part_013_ContentList_Tests
     End Sub
 
     <Fact>
+    Public Sub List_history_offers_only_the_lists_own_backups_at_the_sites_address()
+        Dim client = Admin()
+        Dim url = "ListImportExport.aspx?List_ID=4406&lang=0&button=both"
+        Send(client, url, Form(Html(Send(client, url)), "FileType", "CSVRadio", "ExportButton", "x"))
+        ' a backup of list 44061, whose id begins with this list's
+        Dim other = IO.Path.Combine(If(Environment.GetEnvironmentVariable("CU_RUN"), "run"), "sites", "ContentUpdate", "ListBackup", "44061_01-01-2020_00-00-00.csv")
+        IO.File.WriteAllText(other, "Schlagzeile")
+        Try
+            Dim history = Html(Send(client, url))
+            Assert.Contains("<a href=""" & BaseUrl & "/ContentUpdate/ListBackup/", history)
+            Assert.DoesNotContain("44061_", history)
+        Finally
+            IO.File.Delete(other)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Delete_votes_removes_the_users_votes_on_the_agenda_item_then_on_the_voting_page()
         Dim client = Admin()
         Dim pageId = Part_013_Editing_Tests.NewPageFromTemplate(client, "Abstimmung38")
