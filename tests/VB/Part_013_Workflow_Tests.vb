@@ -112,6 +112,26 @@ Public Class Part_013_Workflow_Tests
         Assert.Contains("function DisplayDebugInfo(isAdmin)", detail)
     End Sub
 
+    ''' <summary>Chosen for two events of a page with inheritance, a workflow goes to the page and to its child page.</summary>
+    <Fact>
+    Public Sub Workflow_tab_gives_each_chosen_event_to_the_page_and_its_children()
+        Dim client = Admin()
+        Dim wf = NewId("INSERT INTO WORKFLOW (name) VALUES (@n)", New SqlParameter("@n", "wf" & Guid.NewGuid().ToString("N").Substring(0, 8)))
+        Dim parent = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('erbe013', 3, 'erbe013')")
+        Dim child = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('kind013', 3, 'kind013')")
+        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2, @p, 1, 1, 99), (@p, @c, 1, 1, 1)",
+               New SqlParameter("@p", parent), New SqlParameter("@c", child))
+        Dim tab = "workflow.aspx?parent_id=2&obj_id=" & parent & "&WebID=2&Lang=0"
+        Dim edit = Html(Send(client, tab, Form(Html(Send(client, tab)), "__EVENTTARGET", "EventRoleGrid$ctl02$ctl00", "__EVENTARGUMENT", "")))
+        ' Save (column 3) and Publish (column 4) of the Standard role
+        Html(Send(client, tab, Form(edit, "__EVENTTARGET", "EventRoleGrid$ctl02$ctl00", "__EVENTARGUMENT", "", "InheritanceCheckBox", "on",
+                                    "EventRoleGrid$ctl02$wf3", CStr(wf), "EventRoleGrid$ctl02$wf4", CStr(wf))))
+        For Each o In {parent, child}
+            Assert.Equal(2, CInt(Scalar("SELECT COUNT(*) FROM OBJ_WORKFLOW WHERE obj_id = @o AND workflow_id = @w AND role_id = -1",
+                                        New SqlParameter("@o", o), New SqlParameter("@w", wf))))
+        Next
+    End Sub
+
     ''' <summary>An empty name makes no workflow; the control screen without a page sends to the start page; an
     ''' unknown run shows nothing.</summary>
     <Fact>
