@@ -61,6 +61,18 @@ Public Class Part_013_ContentList_Tests
     End Sub
 
     <Fact>
+    Public Sub Page_is_added_to_a_content_list_opened_without_a_return_address()
+        Dim client = Admin()
+        Dim folder As Integer, list = ContentList(folder)
+        Scalar("UPDATE OBJ SET obj_class_id = 95 WHERE obj_id = @l", New SqlParameter("@l", list))
+        Dim url = "SelectPage.aspx?TempFolder=" & folder & "&Page_id=" & list & "&parent_id=2&WebID=2&Lang=0"
+        Dim page = Html(Send(client, url))
+        Dim template = Regex.Match(page, "<option value=""(\d+)"">Meldung38</option>").Groups(1).Value
+        Dim created = Send(client, url, Form(page, "AddDropDown", template, "AddTextBox", "Eintrag38", "AddButton", "x"))
+        Assert.Equal(HttpStatusCode.Redirect, created.StatusCode)
+    End Sub
+
+    <Fact>
     Public Sub List_is_exported_as_an_Excel_workbook_with_its_entries()
         Dim client = Admin()
         Dim url = "ListImportExport.aspx?List_ID=4406&lang=0&button=both"
