@@ -108,6 +108,17 @@ Public Class Part_013_Users_Tests
         Assert.Contains("SelectContact(", search)
     End Sub
 
+    ''' <summary>SearchContact also lists a contact stored without first name and e-mail.</summary>
+    <Fact>
+    Public Sub SearchContact_lists_a_contact_without_first_name_and_email()
+        Dim client = Admin()
+        Dim surname = "Ohne" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        NewId("INSERT INTO NL_CONTACT (surname, fk_contactstatus_id, fk_contacttype_id, fk_language_id) VALUES (@s, 3, 1, 0)", P("@s", surname))
+        Dim search = Html(Send(client, "SearchContact.aspx"))
+        search = Html(Send(client, "SearchContact.aspx", Form(search, "txbRelationSurName", surname, "butRelationSearch", "x")))
+        Assert.Contains("SelectContact(", search)
+    End Sub
+
     ''' <summary>NewsletterForwarding saves where the return mails go and asks for them to be forwarded; mailer sends
     ''' a form's mail into the mail folder and goes on to the redirect.</summary>
     <Fact>
