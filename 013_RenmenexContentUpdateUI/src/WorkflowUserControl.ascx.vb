@@ -470,6 +470,7 @@ Public Class WorkflowUserControl
             infoTable = New DataTable
             infoTable.Load(myReader)
         Catch ex As Exception
+            DevLog.WriteException(ex, "GetWorkflows")
         Finally
             If Not myReader Is Nothing Then
                 myReader.Close()
@@ -512,6 +513,7 @@ Public Class WorkflowUserControl
             infoTable = New DataTable
             infoTable.Load(myReader)
         Catch ex As Exception
+            DevLog.WriteException(ex, "GetContacts")
         Finally
             If Not myReader Is Nothing Then
                 myReader.Close()
