@@ -213,7 +213,7 @@ Partial Class ImageDialog
                         Dim physicalPath As String = Server.MapPath(templatePath)
                         Dim cnt As Integer = 1
                         Do
-                            tmpFileName = fileNameOnlyNoneUnicode.Replace(".", cnt & ".")
+                            tmpFileName = If(fileNameOnlyNoneUnicode.Contains("."), fileNameOnlyNoneUnicode.Replace(".", cnt & "."), fileNameOnlyNoneUnicode & cnt)
                             cnt = cnt + 1
                         Loop While System.IO.File.Exists(physicalPath & tmpFileName)
 
@@ -226,7 +226,7 @@ Partial Class ImageDialog
                             Dim cubImg As New CubImage
                             cnt = 1
                             Do
-                                newRefFile = strTmp.Replace(".", cnt & ".")
+                                newRefFile = If(strTmp.Contains("."), strTmp.Replace(".", cnt & "."), strTmp & cnt)
                                 cnt = cnt + 1
                             Loop While cubImg.IsExistedReferFile(Me.templatePath, newRefFile)
 
