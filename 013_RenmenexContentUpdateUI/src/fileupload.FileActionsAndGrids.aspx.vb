@@ -52,7 +52,7 @@ Partial Public Class fileupload
                     fileName = DBFile.GetNewFileName(CType(path, String), uploadingFileName, fileType)
                 Else
                     Do
-                        fileName = uploadingFileName.Replace(".", count & ".")
+                        fileName = If(uploadingFileName.Contains("."), uploadingFileName.Replace(".", count & "."), uploadingFileName & count)
                         count = count + 1
                     Loop While IO.File.Exists(fpath & fileName)
                 End If
