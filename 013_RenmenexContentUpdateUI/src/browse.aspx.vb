@@ -84,13 +84,13 @@ Public Class browse
             If Request.QueryString("new") = "folder" And Request.Form("newfolder") = "" Then NewFolderDiv.Visible = True
             If Request.QueryString("new") = "template" And Request.Form("newtemplate") = "" Then NewTemplateDiv.Visible = True
             For Each dra As IO.DirectoryInfo In di.GetDirectories()
-                strList = strList & "<a href='browse.aspx?field=" & formField & "&obj_id=" & CStr(CuObj.Id()) & "&type=" & origType & "&folder=" & strFolder & dra.Name & "' class='actionbarlink'><img align='bottom' src='img/class/class2.gif'  border=0 >" & dra.Name & "</a><br>" & Chr(13)
+                strList = strList & "<a href='browse.aspx?field=" & QueryValue(formField) & "&obj_id=" & CStr(CuObj.Id()) & "&type=" & QueryValue(origType) & "&folder=" & QueryValue(strFolder & dra.Name) & "' class='actionbarlink'><img align='bottom' src='img/class/class2.gif'  border=0 >" & dra.Name & "</a><br>" & Chr(13)
             Next
             If UCase(origType) = "TEMPLATE" Or UCase(origType) = "PLAINTEXTTEMPLATE" Then
                 strFileType = ".as"
-                strBar = strBar & "<a href='browse.aspx?field=" & formField & "&obj_id=" & CStr(CuObj.Id()) & "&type=" & origType & "&folder=" & Left(strFolder, InStrRev(strFolder, "/", Len(strFolder) - 1)) & "' > <img src='img/up.gif' border=0 alt='Eine Ebene nach oben'></a> "
-                strBar = strBar & "<a href='browse.aspx?field=" & formField & "&obj_id=" & CStr(CuObj.Id()) & "&type=" & origType & "&folder=" & strFolder & "&new=folder' ><img src='img/new_folder.gif' border=0 alt='Neuer Folder'></a> "
-                strBar = strBar & "<a href='browse.aspx?field=" & formField & "&obj_id=" & CStr(CuObj.Id()) & "&type=" & origType & "&folder=" & strFolder & "&new=template' ><img src='img/new_template.gif' border=0 alt='Neues Template'> </a>"
+                strBar = strBar & "<a href='browse.aspx?field=" & QueryValue(formField) & "&obj_id=" & CStr(CuObj.Id()) & "&type=" & QueryValue(origType) & "&folder=" & QueryValue(Left(strFolder, InStrRev(strFolder, "/", Len(strFolder) - 1))) & "' > <img src='img/up.gif' border=0 alt='Eine Ebene nach oben'></a> "
+                strBar = strBar & "<a href='browse.aspx?field=" & QueryValue(formField) & "&obj_id=" & CStr(CuObj.Id()) & "&type=" & QueryValue(origType) & "&folder=" & QueryValue(strFolder) & "&new=folder' ><img src='img/new_folder.gif' border=0 alt='Neuer Folder'></a> "
+                strBar = strBar & "<a href='browse.aspx?field=" & QueryValue(formField) & "&obj_id=" & CStr(CuObj.Id()) & "&type=" & QueryValue(origType) & "&folder=" & QueryValue(strFolder) & "&new=template' ><img src='img/new_template.gif' border=0 alt='Neues Template'> </a>"
             End If
             If origType = "CSS" Then strFileType = ".css"
             For Each dra As IO.FileInfo In di.GetFiles()
@@ -125,6 +125,10 @@ Public Class browse
         Dim target As String = IO.Path.GetFullPath(Path & "\" & name)
         If target.StartsWith(baseDir, StringComparison.OrdinalIgnoreCase) Then Return target
         Return Nothing
+    End Function
+
+    Private Function QueryValue(ByVal value As String) As String
+        Return Replace(Server.UrlEncode(value), "'", "%27")
     End Function
 
 End Class
