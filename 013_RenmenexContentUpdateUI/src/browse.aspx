@@ -1,7 +1,7 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="Renmenex.ContentUpdate.UI.browse" %>
 <html>
 <head runat="server"><title></title>
-<script>function fillvalue(v) { window.opener.document.getElementById('<%= formField %>').value = '<%= strFolder %>' + v; window.close(); }</script>
+<script>function fillvalue(v) { window.opener.document.getElementById('<%= HttpUtility.JavaScriptStringEncode(formField) %>').value = '<%= HttpUtility.JavaScriptStringEncode(strFolder) %>' + v; window.close(); }</script>
 </head>
 <body>
 <form id="Form1" runat="server">
