@@ -5,7 +5,7 @@ Public Class bulkuploadhandler
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        Dim strExceptions As String = "asa,asax,asp,aspx,ade,adp,bas,bat,chm,cfm,cmd,com,cpl,crt,exe,hlp,hta,inf,ins,isp,js,jse,jsp,lnk,mda,mde,mdz,msc,msi,msp,mst,pcd,php,php3,pif,reg,scr,sct,shs,url,vb,vbe,vbs,wsc,wsf,wsh,"
+        Dim strExceptions As String = "asa,asax,ascx,ashx,asmx,asp,aspx,axd,ade,adp,bas,bat,cer,chm,cfm,cmd,com,config,cpl,crt,cshtml,exe,hlp,hta,inf,ins,isp,js,jse,jsp,lnk,mda,mde,mdz,msc,msi,msp,mst,pcd,php,php3,pif,reg,scr,sct,shs,shtml,stm,svc,url,vb,vbe,vbhtml,vbs,wsc,wsf,wsh,"
         Dim CUObj As New Renmenex.ContentUpdate.ObjectSet
         Dim util As New UtilityUI
         Dim strUserID As String
@@ -140,7 +140,7 @@ Public Class bulkuploadhandler
                                 CUfileList.Properties("Date").Value = cuFile.CreationDate.ToString()
 
                             Catch ex As Exception
-
+                                Throw
                             End Try
 
 
@@ -213,6 +213,6 @@ Public Class bulkuploadhandler
 
     Private Shared Function IsExcludedExtension(ByVal strExceptions As String, ByVal strFileName As String) As Boolean
         Dim strExtension As String = System.IO.Path.GetExtension(strFileName.Trim()).Replace(".", "").Trim().ToLowerInvariant()
-        Return strExceptions.IndexOf(strExtension & ",") <> -1
+        Return ("," & strExceptions).IndexOf("," & strExtension & ",") <> -1
     End Function
 End Class
