@@ -262,7 +262,7 @@ Partial Public Class fileupload
 
         If fileType = "" Then
         Else
-            verboten = "asa,asax,asp,aspx,ade,adp,bas,bat,chm,cfm,cmd,com,cpl,crt,exe,hlp,hta,inf,ins,isp,js,jse,jsp,lnk,mda,mde,mdz,msc,msi,msp,mst,pcd,php,php3,pif,reg,scr,sct,shs,url,vb,vbe,vbs,wsc,wsf,wsh"
+            verboten = "asa,asax,ascx,ashx,asmx,asp,aspx,axd,ade,adp,bas,bat,cer,chm,cfm,cmd,com,config,cpl,crt,cshtml,exe,hlp,hta,inf,ins,isp,js,jse,jsp,lnk,mda,mde,mdz,msc,msi,msp,mst,pcd,php,php3,pif,reg,scr,sct,shs,shtml,stm,svc,url,vb,vbe,vbhtml,vbs,wsc,wsf,wsh"
             verboteneArray = verboten.Split(",".ToCharArray)
             For verbotenerTypeLvP = 0 To UBound(verboteneArray)
                 If verboteneArray(verbotenerTypeLvP) = LCase(fileType.TrimStart("."c)) Then
