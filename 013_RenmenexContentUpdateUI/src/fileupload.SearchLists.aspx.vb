@@ -41,7 +41,7 @@ Partial Class fileupload
               End If
 
           Catch ex As Exception
-
+              DevLog.WriteException(ex, "IsDisabledFile")
           Finally
               If conn.State = ConnectionState.Open Then
                   conn.Close()
@@ -87,7 +87,9 @@ Partial Class fileupload
       End Sub
 
       Private Sub CheckDeletePermission()
-          Dim contactID As Integer = CInt(Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value)
+          Dim contactID As Integer = 0
+          Dim userCookie As HttpCookie = Request.Cookies("UserID" & Utility.GetSettingValue("serialnr"))
+          If userCookie IsNot Nothing Then Integer.TryParse(userCookie.Value, contactID)
           Dim command As New SqlCommand("select fileadmin from CU_CONTACT WHERE contact_id=@contact_id", conn)
           Dim param As New SqlParameter
           param.ParameterName = "@contact_id"
@@ -247,7 +249,7 @@ Partial Class fileupload
               Dim c As New CubFile
               c.LoadByFilePath(File.Properties("templatepath").Value, Me.File.FileName, File.FileStore)
               Legend.Text = UtilCommon.RevertToSpecialCharacter(File.Properties("Legend").Value)
-              FilenameBox.Text = Me.File.FileName.Substring(0, Me.File.FileName.LastIndexOf("."))
+              FilenameBox.Text = If(Me.File.FileName.LastIndexOf(".") >= 0, Me.File.FileName.Substring(0, Me.File.FileName.LastIndexOf(".")), Me.File.FileName)
               FiletypeLiteral.Text = "." & File.Properties("filetype").Value & UtilCommon.DisplayReferFilename(c.FileName, c.ReferFileName)
               Validation.Visible = True
               If File.FileStore = FileStoreStatus.Database Then
