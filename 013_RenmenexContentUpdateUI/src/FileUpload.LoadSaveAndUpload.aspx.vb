@@ -235,7 +235,7 @@ Partial Public Class fileupload
             UploadProperties.Visible = True
             If Not IsPostBack Then
                 If IsFromWysiwyg = False Then
-                    FilenameBox.Text = File.FileName.Substring(0, File.FileName.LastIndexOf("."))
+                    FilenameBox.Text = If(File.FileName.LastIndexOf(".") >= 0, File.FileName.Substring(0, File.FileName.LastIndexOf(".")), File.FileName)
 
                     ShowHidePdfCheckboxes()
                     DefaultCheckedPdfCheckboxes()
@@ -243,7 +243,7 @@ Partial Public Class fileupload
 
                     Dim fileNmae As String = If(Request.Params("fileName"), String.Empty)
                     If fileNmae.Length > 0 Then
-                        FilenameBox.Text = fileNmae.Substring(0, fileNmae.LastIndexOf("."))
+                        FilenameBox.Text = If(fileNmae.LastIndexOf(".") >= 0, fileNmae.Substring(0, fileNmae.LastIndexOf(".")), fileNmae)
                         selectedFileType = fileNmae.Substring(fileNmae.LastIndexOf(".") + 1)
                     End If
                 End If
