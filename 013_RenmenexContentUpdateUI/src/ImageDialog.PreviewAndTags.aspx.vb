@@ -61,7 +61,9 @@ Partial Public Class ImageDialog
         updDisable.Update()
     End Sub
     Private Sub CheckDeletePermission()
-        Dim contactId As Integer = CInt(Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value)
+        Dim contactId As Integer = 0
+        Dim userCookie As HttpCookie = Request.Cookies("UserID" & Utility.GetSettingValue("serialnr"))
+        If userCookie IsNot Nothing Then Integer.TryParse(userCookie.Value, contactId)
         Dim cmd As New SqlCommand("select imageadmin from CU_CONTACT WHERE contact_id=@contact_id", conn)
         Dim oParam As SqlParameter
         oParam = New SqlParameter()
