@@ -322,6 +322,39 @@ Public Class Part_013_FileManager_Tests
             End Try
         End Using
     End Sub
+    ''' <summary>After one image's categories are saved, the images then ticked in the list get the ticked category and the
+    ''' first image keeps its own.</summary>
+    <Fact>
+    Public Sub ImageCategoriesManager_gives_the_ticked_images_the_category_after_one_image_was_saved()
+        Dim client = Admin()
+        Dim tag = Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim images = IO.Path.Combine(CStr(Scalar("SELECT cu_value FROM CU_SETTINGS WHERE cu_key = 'webpath'")), "templates", "images")
+        IO.Directory.CreateDirectory(images)
+        For Each name In {"one", "two"}
+            Using bitmap As New Drawing.Bitmap(30, 20)
+                bitmap.Save(IO.Path.Combine(images, name & tag & ".png"), Drawing.Imaging.ImageFormat.Png)
+            End Using
+        Next
+        Dim ids = {3, 4, 6}.Select(Function(c) NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES (@n, @c, @n)", New SqlParameter("@n", "ic" & tag), New SqlParameter("@c", c))).ToArray()
+        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (2, @p, 1, 3, 9), (@p, @k, 1, 3, 1), (@k, @i, 1, 3, 1)",
+               New SqlParameter("@p", ids(0)), New SqlParameter("@k", ids(1)), New SqlParameter("@i", ids(2)))
+        Dim category = NewId("INSERT INTO FILECATEGORIES (category_name) VALUES (@n)", New SqlParameter("@n", "ic" & tag))
+        Dim tagged = Function(name As String) CInt(Scalar("SELECT COUNT(*) FROM FILECATEGORIES_CATEGORIES WHERE fk_category_id = @c AND path = @p",
+                                                          New SqlParameter("@c", category), New SqlParameter("@p", "/templates/images/" & name & tag & ".png")))
+
+        Dim url = "FileCategoriesForm.aspx?tb=1&webid=2&page_id=" & ids(0)
+        Dim page = Html(Send(client, url, Form(Html(Send(client, url)), "__EVENTTARGET", "imagecategories1$DirectoriesTreeView", "__EVENTARGUMENT", "sel|0")))
+        page = Html(Send(client, url, Form(page, "imagecategories1$ShowImagesButton", "x")))
+        Dim item = Function(name As String) Regex.Match(page, "__doPostBack\(&#39;([^&]+)\$linkbutton1&#39;,&#39;&#39;\)""><img[^>]*src=""/templates/images/" & name & tag).Groups(1).Value
+        Dim one = item("one"), two = item("two")
+        page = Html(Send(client, url, Form(page, "__EVENTTARGET", one & "$linkbutton1")))
+        Dim box = Regex.Match(page, "name=""([^""]+CategoriesList\$ctl\d+\$CategoriesBox)""[^>]*value=""" & category & """").Groups(1).Value
+        page = Html(Send(client, url, Form(page, box, "on", "imagecategories1$SaveButton", "x")))
+        Assert.Equal(1, tagged("one"))
+        Send(client, url, Form(page, box, "on", two & "$ImageBox", "on", "imagecategories1$SaveButton", "x"))
+        Assert.Equal(1, tagged("two"))
+        Assert.Equal(1, tagged("one"))
+    End Sub
     <Fact>
     Public Sub ProductCategories_gives_an_object_the_ticked_product_categories_and_takes_the_others_away()
         Dim client = Admin()
