@@ -159,7 +159,7 @@ Partial Public Class ContainerEditor
                         Save(HttpContext.Current.Request.Form("Event"))
                         Me.updatePosition()
                         If isBlogMode AndAlso Not isAsync Then
-                            HttpContext.Current.Response.Redirect(HttpContext.Current.Request.RawUrl.Replace("-" & aktiverContainer, ""))
+                            HttpContext.Current.Response.Redirect(System.Text.RegularExpressions.Regex.Replace(HttpContext.Current.Request.RawUrl, "-" & aktiverContainer & "(?![0-9])", ""))
                         End If
                     Case "Save"
                         Save(HttpContext.Current.Request.Form("Event"))
@@ -187,7 +187,7 @@ Partial Public Class ContainerEditor
                         Me.mOpenPath = Me.GetCleanPath
 
                         If (ParentContainerUI IsNot Nothing) Then
-                            ParentContainerUI.OpenPath = Me.mOpenPath.Substring(0, Me.mOpenPath.IndexOf("-" & mContainer.Id))
+                            ParentContainerUI.OpenPath = Me.mOpenPath.Substring(0, (Me.mOpenPath & "-").IndexOf("-" & mContainer.Id & "-"))
                         End If
 
 
@@ -221,7 +221,7 @@ Partial Public Class ContainerEditor
                             End If
                         End If
                         If isBlogMode AndAlso Not isAsync Then
-                            HttpContext.Current.Response.Redirect(HttpContext.Current.Request.RawUrl.Replace("-" & aktiverContainer, ""))
+                            HttpContext.Current.Response.Redirect(System.Text.RegularExpressions.Regex.Replace(HttpContext.Current.Request.RawUrl, "-" & aktiverContainer & "(?![0-9])", ""))
                         End If
 
                     Case "QuestionDetail"
