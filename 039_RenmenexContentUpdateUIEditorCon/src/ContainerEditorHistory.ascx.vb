@@ -1085,7 +1085,7 @@ Public Class ContainerEditorHistory
 
                            Case 0, 5
                                'Check-Option Box und Dropdown
-                               If Question.Properties("MultipleAnswers").Value <> "" Then
+                               If Question.Properties("MultipleAnswer").Value <> "" Then
                                    writer.Write("<li><label>" & CULabelling.getString("MinAnswersLabel") & ":</label>")
                                    writer.Write("<input type=""text"" name=""" & Question_Id & "MinAnswers""  value=""" & Question.Properties("MinAnswers").Value & """ class=""xs"" /></li>")
 
