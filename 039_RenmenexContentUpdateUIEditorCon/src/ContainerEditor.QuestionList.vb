@@ -69,7 +69,7 @@ Partial Public Class ContainerEditor
                 selectID = "CT" & mContainer.Id & "QId" & q.Id
                 'detail fields codes
                 If q.Properties("QuestionType").Value <> "8" Then
-                    writer.Write("<li><label>{0}</label><input type=""text"" class=""double"" name=""{1}Name""  value=""{2}"" /></li>", CULabelling.getString("FormFieldNameLabel"), selectID, q.Caption)
+                    writer.Write("<li><label>{0}</label><input type=""text"" class=""double"" name=""{1}Name""  value=""{2}"" /></li>", CULabelling.getString("FormFieldNameLabel"), selectID, HttpUtility.HtmlEncode(q.Caption))
                     writer.Write("<li><label>{0}</label><input type=""text"" name=""{1}Placeholder"" value=""{2}"" class=""double"" /></li>", CULabelling.getString("PlaceholderLabel"), selectID, q.Properties("Placeholder").Value)
                 End If
 
@@ -173,9 +173,9 @@ Partial Public Class ContainerEditor
                                 writer.Write("<input type=""checkbox"" name=""" & selectID & "BId" & ans.Id & """  value=""1"" class=""checkbox"" />")
                             End If
                             'text
-                            writer.Write("<input type=""text"" class=""TxtCaptionInput"" onchange=""check_TxtInputValue(this,'" & ans.Caption & "' );"" name=""" & selectID & "AId" & ans.Id & "Caption""  value=""" & ans.Caption & """ />")
+                            writer.Write("<input type=""text"" class=""TxtCaptionInput"" onchange=""check_TxtInputValue(this,'" & ScriptArg(ans.Caption) & "' );"" name=""" & selectID & "AId" & ans.Id & "Caption""  value=""" & HttpUtility.HtmlEncode(ans.Caption) & """ />")
 
-                            writer.Write("<input type=""text"" class=""TxtAnswerInput"" " & hide & " onchange=""check_TxtInputValue(this,'" & ans.Value & "' );"" name=""" & selectID & "AId" & ans.Id & """  value=""" & ans.Value & """ />")
+                            writer.Write("<input type=""text"" class=""TxtAnswerInput"" " & hide & " onchange=""check_TxtInputValue(this,'" & ScriptArg(ans.Value) & "' );"" name=""" & selectID & "AId" & ans.Id & """  value=""" & HttpUtility.HtmlEncode(ans.Value) & """ />")
                             writer.Write("<input type=""button"" name=""DeleteAnswer"" OnClick=""deleteAnswer(" & ans.Id & ",this)""  value=""" & CULabelling.getString("DeleteButton") & """ class=""button"" /></li>")
 
                         Next
@@ -215,9 +215,9 @@ Partial Public Class ContainerEditor
                             End If
 
                             'text
-                            writer.Write("<input type=""text"" class=""TxtCaptionInput"" onchange=""check_TxtInputValue(this,'" & ans.Caption & "' );"" name=""" & selectID & "AId" & ans.Id & "Caption""  value=""" & ans.Caption & """ /> ")
+                            writer.Write("<input type=""text"" class=""TxtCaptionInput"" onchange=""check_TxtInputValue(this,'" & ScriptArg(ans.Caption) & "' );"" name=""" & selectID & "AId" & ans.Id & "Caption""  value=""" & HttpUtility.HtmlEncode(ans.Caption) & """ /> ")
 
-                            writer.Write("<input type=""text"" class=""TxtAnswerInput"" " & hide & "onchange=""check_TxtInputValue(this,'" & ans.Value & "' );"" name=""" & selectID & "AId" & ans.Id & """  value=""" & ans.Value & """ >")
+                            writer.Write("<input type=""text"" class=""TxtAnswerInput"" " & hide & "onchange=""check_TxtInputValue(this,'" & ScriptArg(ans.Value) & "' );"" name=""" & selectID & "AId" & ans.Id & """  value=""" & HttpUtility.HtmlEncode(ans.Value) & """ >")
 
                             'value delete button
                             writer.Write("<input type=""button"" name=""DeleteAnswer"" OnClick=""deleteAnswer(" & ans.Id & ",this)""  value=""" & CULabelling.getString("DeleteButton") & """ class=""button"" /> </li>")
@@ -258,9 +258,9 @@ Partial Public Class ContainerEditor
                             End If
                             'text
 
-                            writer.Write("<input type=""text"" class=""TxtCaptionInput"" onchange=""check_TxtInputValue(this,'" & ans.Caption & "' );"" name=""" & selectID & "AId" & ans.Id & "Caption""  value=""" & ans.Caption & """ /> ")
+                            writer.Write("<input type=""text"" class=""TxtCaptionInput"" onchange=""check_TxtInputValue(this,'" & ScriptArg(ans.Caption) & "' );"" name=""" & selectID & "AId" & ans.Id & "Caption""  value=""" & HttpUtility.HtmlEncode(ans.Caption) & """ /> ")
 
-                            writer.Write("<input type=""text"" " & hide & " class=""TxtAnswerInput""  onchange=""check_TxtInputValue(this,'" & ans.Value & "' );"" name=""" & selectID & "AId" & ans.Id & """  value=""" & ans.Value & """ >")
+                            writer.Write("<input type=""text"" " & hide & " class=""TxtAnswerInput""  onchange=""check_TxtInputValue(this,'" & ScriptArg(ans.Value) & "' );"" name=""" & selectID & "AId" & ans.Id & """  value=""" & HttpUtility.HtmlEncode(ans.Value) & """ >")
 
                             'value delete button
                             writer.Write("<input type=""button"" name=""DeleteAnswer"" OnClick=""deleteAnswer(" & ans.Id & ",this)""  value=""" & CULabelling.getString("DeleteButton") & """ class=""button"" /> </li>")
@@ -326,9 +326,9 @@ Partial Public Class ContainerEditor
                                 writer.Write("<input type=""checkbox"" name=""" & selectID & "BId" & ans.Id & """  value=""1"" class=""checkbox"" />")
                             End If
 
-                            writer.Write("<input type=""text"" class=""TxtCaptionInput"" onchange=""check_TxtInputValue(this,'" & ans.Caption & "' );"" name=""" & selectID & "AId" & ans.Id & "Caption""  value=""" & ans.Caption & """ />")
+                            writer.Write("<input type=""text"" class=""TxtCaptionInput"" onchange=""check_TxtInputValue(this,'" & ScriptArg(ans.Caption) & "' );"" name=""" & selectID & "AId" & ans.Id & "Caption""  value=""" & HttpUtility.HtmlEncode(ans.Caption) & """ />")
 
-                            writer.Write("<input type=""text"" class=""TxtAnswerInput"" " & hide & " onchange=""check_TxtInputValue(this,'" & ans.Value & "' );"" name=""" & selectID & "AId" & ans.Id & """  value=""" & ans.Value & """ />")
+                            writer.Write("<input type=""text"" class=""TxtAnswerInput"" " & hide & " onchange=""check_TxtInputValue(this,'" & ScriptArg(ans.Value) & "' );"" name=""" & selectID & "AId" & ans.Id & """  value=""" & HttpUtility.HtmlEncode(ans.Value) & """ />")
 
                             writer.Write("<input type=""button"" name=""DeleteAnswer"" OnClick=""deleteAnswer(" & ans.Id & ",this)""  value=""" & CULabelling.getString("DeleteButton") & """ class=""button"" /></li>")
                             writer.Write("<li><label style=""text-align: right;"">" & CULabelling.getString("FF_Sendto") & "</label><input type=""text"" name=""" & selectID & "AId" & ans.Id & "Email""  value=""" & ans.Properties("TextAnswer").Value & """ style=""width: 284px; margin-left: 20px;""/></li>")
@@ -383,9 +383,9 @@ Partial Public Class ContainerEditor
         writer.Write("<fieldset class=""FormProperties"">")
         writer.Write("<legend>" & CULabelling.getString("FormPropertiesLabel") & "</legend>")
         writer.Write("<ol>")
-        writer.Write("<li><label>" & CULabelling.getString("SenderLabel") & "</label><input type=""text"" name=""FormSenderBox"" " & " value=""" & FormList.Properties("sender").Value & """ class=""xl"" /></li>")
+        writer.Write("<li><label>" & CULabelling.getString("SenderLabel") & "</label><input type=""text"" name=""FormSenderBox"" " & " value=""" & HttpUtility.HtmlEncode(FormList.Properties("sender").Value) & """ class=""xl"" /></li>")
 
-        writer.Write("<li><label>" & CULabelling.getString("RecipientLabel") & "</label><input type=""text"" name=""FormRecipientBox"" " & " value=""" & FormList.Properties("Recipient").Value & """ class=""xl"" /></li>")
+        writer.Write("<li><label>" & CULabelling.getString("RecipientLabel") & "</label><input type=""text"" name=""FormRecipientBox"" " & " value=""" & HttpUtility.HtmlEncode(FormList.Properties("Recipient").Value) & """ class=""xl"" /></li>")
 
         writer.Write("<li><label>" & CULabelling.getString("SubjectLabel") & "</label><input type=""text"" name=""FormSubjectBox"" " & " value=""" & HttpUtility.HtmlEncode(FormList.Properties("Subject").Value) & """ class=""xl"" /></li>")
 
@@ -395,5 +395,9 @@ Partial Public Class ContainerEditor
         writer.Write("</td></tr>")
 
     End Sub
+
+    Private Shared Function ScriptArg(ByVal value As String) As String
+        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(value))
+    End Function
 
 End Class
