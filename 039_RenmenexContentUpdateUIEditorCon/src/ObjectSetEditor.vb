@@ -342,7 +342,7 @@ Public Class ObjectSetEditor
                 If pos > 0 Then
                     strDisplay = strValue.Substring(0, pos)
                 End If
-                strTitle = String.Format(" title=""{0}"" ", strValue.Trim())
+                strTitle = String.Format(" title=""{0}"" ", HttpUtility.HtmlAttributeEncode(strValue.Trim()))
             End If
             strDisplay = Utility.TableCellSafe(strDisplay, 30, isWysiwyg)
         End If
@@ -358,9 +358,9 @@ Public Class ObjectSetEditor
         If objectColId > -1 Then
             Dim ondblclick As String = String.Empty
             If Not IsSetListSearch(mObjectSet) Then
-                ondblclick = String.Format(" ondblclick=""sendClick('{0}§{1}§{2}');"" ", objectsetID.ToString(), objectColId.ToString(), name)
+                ondblclick = String.Format(" ondblclick=""sendClick('{0}§{1}§{2}');"" ", objectsetID.ToString(), objectColId.ToString(), ScriptAttributeEncode(name))
             End If
-            Return "<th style=""cursor:pointer"" " & ondblclick & htmlClass & ">" & name & "&nbsp</th>"
+            Return "<th style=""cursor:pointer"" " & ondblclick & htmlClass & ">" & HttpUtility.HtmlEncode(name) & "&nbsp</th>"
         Else
             Return "<th " & htmlClass & ">" & name & "&nbsp;</th>"
         End If
@@ -384,7 +384,7 @@ Public Class ObjectSetEditor
         If objectColId > -1 Then
             Dim ondblclick As String = String.Empty
             If Not IsSetListSearch(mObjectSet) Then
-                ondblclick = String.Format(" ondblclick=""sendClick('{0}§{1}§{2}');"" ", objectsetID.ToString(), objectColId.ToString(), caption)
+                ondblclick = String.Format(" ondblclick=""sendClick('{0}§{1}§{2}');"" ", objectsetID.ToString(), objectColId.ToString(), ScriptAttributeEncode(caption))
             End If
             th = String.Format("<th style=""cursor:pointer"" {0} {1}>{2}&nbsp{3}</th>", ondblclick, htmlClass, sortLink, GenerateInputSearchTextbox(searchFieldname))
         Else
