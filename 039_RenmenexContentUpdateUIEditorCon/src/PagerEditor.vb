@@ -310,7 +310,7 @@ Public Class PagerEditor
         Dim rawQuery As String = String.Format("pager={0}&{1}", sortPara, mQueryOfPage)
         Dim url As String = String.Format("http://{0}{1}?{2}", uri.Authority, uri.AbsolutePath, rawQuery)
 
-        Return String.Format("<a href=""{0}"">{1}{2}</a>", HtmlAttributeEncode(url), headerName, arrow)
+        Return String.Format("<a href=""{0}"">{1}{2}</a>", HtmlAttributeEncode(url), HtmlEncode(headerName), arrow)
 
     End Function
 
@@ -342,7 +342,7 @@ Public Class PagerEditor
         Dim url As String = String.Format("http://{0}{1}?{2}", uri.Authority, uri.AbsolutePath, rawQuery)
 
         ' § separates the three values that sendClick receives in one string.
-        Dim newWindowAttr As String = String.Format("ondblclick=""sendClick('{0}§{1}§{2}');"" ", objSetID, position, headerName)
+        Dim newWindowAttr As String = String.Format("ondblclick=""sendClick('{0}§{1}§{2}');"" ", objSetID, position, HtmlAttributeEncode(JavaScriptStringEncode(headerName)))
 
         Dim onclickAttr As String = ""
         If Me.IsAsync Then
@@ -357,7 +357,7 @@ Public Class PagerEditor
 
         ' href="#" together with "return false" keeps the browser on the page and leaves the
         ' request to the script.
-        Return String.Format("<a href=""#"" {0} {3}>{1}{2}</a>", onclickAttr, headerName, arrow, newWindowAttr)
+        Return String.Format("<a href=""#"" {0} {3}>{1}{2}</a>", onclickAttr, HtmlEncode(headerName), arrow, newWindowAttr)
 
     End Function
 
