@@ -47,6 +47,21 @@ Public Class Part_039_ListHistory_Blog_Tests
         Assert.DoesNotContain("Weg39", latest)
     End Sub
 
+    ''' <summary>A page's only part, deleted in the page editor, opens in the part history at the version of its
+    ''' deletion: with no part left on the page, the history editor loads it from the history.</summary>
+    <Fact>
+    Public Sub Part_history_opens_the_deleted_only_part_of_a_page()
+        Dim client = Admin(), url = "SelectPage.aspx?TempFolder=1351&Page_id=3&parent_id=2&WebID=2&Lang=0"
+        Dim created = Send(client, url, Form(Html(Send(client, url)), "AddDropDown", "1352", "AddTextBox", "Geloescht39", "AddButton", "x"))
+        Dim page = CInt(Regex.Match(created.Headers.Location.OriginalString, "page_id=(\d+)").Groups(1).Value)
+        Dim part = Part_013_Editing_Tests.Part(page, "content")
+        Dim editor = "page.aspx?page_id=" & page & "&parent_id=2&WebID=2&Lang=0&Path=" & page & "-" & part
+        Html(Send(client, editor, Form(Html(Send(client, editor)), "Event", "Delete", "ActiveContainer", part.ToString())))
+        Dim deleted = CStr(Scalar("SELECT fk_obj_hist_timestamp_id FROM OBJ_HIST WHERE obj_id = @p AND activity_history = 3", New SqlParameter("@p", part)))
+        Dim history = "PartHistory.aspx?page_id=" & page & "&previous=eA==&lang=0&Path=" & page & "-" & part & "&timestampId=" & deleted
+        Assert.Contains("id=""Container" & part & """", Html(Send(client, history)))
+    End Sub
+
     <Fact>
     Public Sub Blog_entry_saves_its_settings_part_and_opens_saves_and_deletes_the_rows_of_its_list()
         Dim client = Admin(), url = "BlogOverview.aspx?obj_id=1362&Lang=0&Mode=0"
