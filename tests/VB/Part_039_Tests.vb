@@ -75,4 +75,27 @@ Public Class Part_039_Tests
             Assert.Contains(expected, block)
         Next
     End Sub
+
+    ''' <summary>A form field's answer whose caption holds quotes (a form part from the library's "formular" on the start
+    ''' page's placeholder, AddPart.aspx) keeps it when the page editor's form, as it shows the field, is saved again.</summary>
+    <Fact>
+    Public Sub FormAnswerCaptionWithQuotesSurvivesSavingTheEditorAgain()
+        Dim client = Admin(), url = "AddPart.aspx?lang=0&page_id=3&container=4411&WebID=2"
+        Send(client, url, Form(Html(Send(client, url)), "objNew", "4411,4496,9,-2", "btnSave", "x"))
+        Dim part = CInt(Scalar("SELECT MAX(r.child_obj_id) FROM OBJ_RELATIONS r JOIN OBJ o ON o.obj_id = r.child_obj_id WHERE r.parent_obj_id = 4411 AND o.objname = 'formular'"))
+        Try
+            Dim fields = CInt(Scalar("SELECT child_obj_id FROM OBJ_RELATIONS WHERE parent_obj_id = @p", New SqlParameter("@p", part))).ToString()
+            Dim editor = "page.aspx?page_id=3&parent_id=2&WebID=2&Lang=0&Path=3-4411-" & part & "-" & fields
+            Dim page = Html(Send(client, editor, Form(Html(Send(client, editor)), "Event", "AddQuestion", "ActiveContainer", fields)))
+            Dim question = Regex.Match(page, "name=""(CT" & fields & "QId(\d+))QuestionType""").Groups
+            Dim box = question(1).Value, answer = CInt(Scalar("SELECT child_obj_id FROM OBJ_RELATIONS WHERE parent_obj_id = @q", New SqlParameter("@q", CInt(question(2).Value))))
+            Dim save = Function(shown As String, changes() As String) Html(Send(client, editor, Form(shown, {"Event", "Save", "ActiveContainer", fields, "SaveContainerId", fields, "ActiveQuestion", question(2).Value}.Concat(changes).ToArray())))
+            ' a check box field whose answer's text is its value (DetailQuestion)
+            page = save(page, {box, "Groesse", box & "Name", "Groesse", box & "QuestionType", "0", box & "DetailQuestion", "1", box & "AId" & answer & "Caption", "Gross ""XL"""})
+            save(page, {})
+            Assert.Equal("Gross ""XL""", Caption(answer))
+        Finally
+            Scalar("DELETE FROM OBJ_RELATIONS WHERE parent_obj_id = 4411 AND child_obj_id = @p", New SqlParameter("@p", part))
+        End Try
+    End Sub
 End Class
