@@ -56,7 +56,7 @@ Public Class CUContainerLibrary
 			Dim folderId As Integer
 			If Me.Page.Request("LibraryFolderId") <> "" Then folderId = CInt(Me.Page.Request("LibraryFolderId"))
             Dim trash As String = "<div id=""LibraryTrash"" height=""50"" width=""60"" onDragEnter=""PlaceHolder_DragEnter(this)"" onDragOver=""PlaceHolder_DragOver(this)"" onDragLeave=""PlaceHolder_DragLeave(this)""  onDrop=""PlaceHolder_Drop(-1,this)"" >"
-			trash &= "<img src=""" & Me.Page.Request.ApplicationPath & "/tool/images/trash.gif"" /> " & TrashCaption & "</div>"
+			trash &= "<img src=""" & Me.Page.Request.ApplicationPath.TrimEnd("/"c) & "/tool/images/trash.gif"" /> " & TrashCaption & "</div>"
 			If String.Compare(TrashPosition, "top", True) = 0 Then
 				writer.Write(trash)
 			End If
