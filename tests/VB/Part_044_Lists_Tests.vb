@@ -34,6 +34,16 @@ Public Class Part_044_Lists_Tests
         Assert.Equal({"Neue Produkte im Herbst"}, Entries(Render(3)))
     End Sub
 
+    ''' <summary>A field of the entries named by a number past their fields (each has one) shows nothing; the list still shows.</summary>
+    <Fact>
+    Public Sub Entry_field_numbered_past_the_entrys_fields_leaves_the_list_showing()
+        Dim file = IO.Path.Combine(Environment.GetEnvironmentVariable("CU_RUN"), "sites", "root", "templates", "fields044.aspx")
+        IO.File.WriteAllText(file, Markup.Replace("Name=""headline"" />", "Name=""headline"" /><cu:CUField runat=""server"" Name=""2"" />"))
+        Using c = Site.Client()
+            Assert.Equal({"Neue Produkte im Herbst"}, Entries(Html(c.GetAsync("templates/fields044.aspx?Page_id=3&Lang=0").Result)))
+        End Using
+    End Sub
+
     ''' <summary>The seeded pages that had no caption in German show theirs in the start page's navigation.</summary>
     <Fact>
     Public Sub Start_page_navigation_shows_the_captions_of_the_seeded_pages()
