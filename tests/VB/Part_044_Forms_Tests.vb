@@ -106,6 +106,19 @@ Public Class Part_044_Forms_Tests
         End Using
     End Sub
 
+    ''' <summary>A part whose template lists its questions through form fields without a Name inside a panel: they are
+    ''' the questions of the part above the panel.</summary>
+    <Fact>
+    Public Sub Form_fields_without_a_name_inside_a_panel_list_their_parts_questions()
+        IO.File.WriteAllText(IO.Path.Combine(Environment.GetEnvironmentVariable("CU_RUN"), "sites", "root", "templates", "fields044.ascx"),
+            "<%@ Control AutoEventWireup=""false"" Inherits=""Renmenex.ContentUpdate.CUControl"" %><asp:Panel runat=""server""><cu:CUFormFields runat=""server"">" &
+            "<ItemTemplate><p class=""question""><cu:CUFormField runat=""server"" Property=""caption"" /></p></ItemTemplate></cu:CUFormFields></asp:Panel>")
+        Dim page = NewObj("fragen44", 3, 2, 14, "templates/start.aspx")
+        NewObj("wohnort", 44, NewObj("teil", 4, NewObj("main", 4, page, 46, "1"), 14, "/templates/fields044.ascx"), 0, "Ihr Wohnort")
+        Dim html = Site.Html(Site.Client().GetAsync("templates/start.aspx?Page_id=" & page).Result)
+        Assert.Contains("<p class=""question"">Ihr Wohnort", html)
+    End Sub
+
     ''' <summary>A form part (044's form.ascx: CUForm over 005's Form): the library's "formular" added to the start page's
     ''' placeholder (AddPart.aspx), its fields made in the page editor (a mandatory text box, a captcha) with its mail
     ''' settings. The start page loads jQuery and jQuery UI once each and shows the form with its checks before it posts
