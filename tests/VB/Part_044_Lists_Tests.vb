@@ -52,4 +52,17 @@ Public Class Part_044_Lists_Tests
             Assert.Contains("title=""" & name & """>" & name & "</a>", html)
         Next
     End Sub
+
+    ''' <summary>A page that is no content page (a plain ASP.NET page, no current page) shows the web's open navigation.</summary>
+    <Fact>
+    Public Sub Open_navigation_on_a_page_that_is_no_content_page_shows_the_webs_pages()
+        Dim file = IO.Path.Combine(Environment.GetEnvironmentVariable("CU_RUN"), "sites", "root", "templates", "plain044.aspx")
+        Dim navi = Markup.Substring(Markup.IndexOf("<html>"), Markup.IndexOf("<cu:CUContainer") - Markup.IndexOf("<html>"))
+        IO.File.WriteAllText(file, "<%@ Page AutoEventWireup=""false"" %>" & navi & "</form></body></html>")
+        Using c = Site.Client()
+            Dim r = c.GetAsync("templates/plain044.aspx").Result
+            Assert.Equal(Net.HttpStatusCode.OK, r.StatusCode)
+            Assert.Contains("title=""Bestellung"">Bestellung</a>", Html(r))
+        End Using
+    End Sub
 End Class
