@@ -55,6 +55,27 @@ Public Class Part_044_Forms_Tests
         End Using
     End Sub
 
+    ''' <summary>A survey of two question steps (019's surveyquestion.ascx): on the last step the Back button (its
+    ''' NextContainer('2') sets NextStep 2) shows the first step again.</summary>
+    <Fact>
+    Public Sub Back_button_on_the_last_step_of_a_survey_shows_the_step_before()
+        Dim survey = NewObj("umfrage44", 43, 2, 313, "0")
+        Dim steps = NewObj("SurveyPlaceholder", 4, survey, 46, "1")
+        For Each name In {"schritt1", "schritt2"}
+            Dim question = NewObj("frage", 44, NewObj("seite", 4, NewObj("SurveyQuestionList", 7, NewObj(name, 4, steps, 14, "/surveyquestion.ascx"))), 1, "Frage " & name)
+            NewObj("gut", 45, question, 1, "gut", 0, "gut")
+        Next
+        Using client = Site.Client()
+            Dim url = "SurveyPage.aspx?si=" & survey
+            Dim first = Site.Html(client.GetAsync(url).Result)
+            Dim last = Site.Html(client.PostAsync(url, New FormUrlEncodedContent(Site.Form(first, "ctl00$ForwardButton", "", "NextStep", "1"))).Result)
+            Assert.Contains("name=""ctl01$BackButton""", last)
+            Dim back = Site.Html(client.PostAsync(url, New FormUrlEncodedContent(Site.Form(last, "ctl01$BackButton", "", "NextStep", "2"))).Result)
+            Assert.Contains("name=""ctl00$ForwardButton""", back)
+            Assert.DoesNotContain("name=""ctl01$BackButton""", back)
+        End Using
+    End Sub
+
     ''' <summary>An object under parentId, online and in German, with its property values (field id, value; field 1's
     ''' text in LONGTEXT, where Field.Value reads it).</summary>
     Private Shared Function NewObj(name As String, classId As Integer, parentId As Integer, ParamArray props() As Object) As Integer
