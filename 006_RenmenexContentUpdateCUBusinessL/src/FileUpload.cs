@@ -273,7 +273,7 @@ namespace Renmenex.ContentUpdate.CUBusinessLogic
 				if (File.FileStore == FileStoreStatus.Database)
 				{
 					DBFile objDBFile = new DBFile();
-					byte[] FileData = new byte[FileSize+1];
+					byte[] FileData = new byte[FileSize];
 					objDBFile.Filename = filename;
 					objDBFile.Path = File.Properties["templatepath"].Value;
 					objDBFile.Filetype = FileType.Replace(".","").Trim();
@@ -295,6 +295,7 @@ namespace Renmenex.ContentUpdate.CUBusinessLogic
 					}
 					catch (Exception)
 					{
+						throw;
 					}
 				}
 					// If File type save in file
@@ -567,8 +568,8 @@ namespace Renmenex.ContentUpdate.CUBusinessLogic
 			if(!string.IsNullOrEmpty(fileType))
 			{
 
-				buffer = "asa,asax,asp,aspx,ade,adp,bas,bat,chm,cfm,cmd,com,cpl,crt,exe,hlp,hta,inf,ins,isp,js," +
-					"jse,jsp,lnk,mda,mde,mdz,msc,msi,msp,mst,pcd,php,php3,pif,reg,scr,sct,shs,url,vb,vbe,vbs,wsc,wsf,wsh";
+				buffer = "asa,asax,ascx,ashx,asmx,asp,aspx,axd,ade,adp,bas,bat,cer,chm,cfm,cmd,com,config,cpl,crt,cshtml,exe,hlp,hta,inf,ins,isp,js," +
+					"jse,jsp,lnk,mda,mde,mdz,msc,msi,msp,mst,pcd,php,php3,pif,reg,scr,sct,shs,shtml,stm,svc,url,vb,vbe,vbhtml,vbs,wsc,wsf,wsh";
 
 
 				deny = buffer.Split(',');
