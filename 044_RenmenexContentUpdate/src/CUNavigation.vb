@@ -233,6 +233,7 @@ Public Class CUNavigation
         If IsNumeric(mRootObjectId) Then
             Me.RootObject = New Obj(CInt(mRootObjectId))
         End If
+        MyBase.OnPreRender(e)
     End Sub
 
 
