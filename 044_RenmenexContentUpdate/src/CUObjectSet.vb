@@ -209,6 +209,7 @@ Public Class CUObjectSet
             DataBind()
         End If
         Page.Trace.Write("End objset")
+        MyBase.OnPreRender(e)
     End Sub
 
     Protected Overrides Sub Render(ByVal writer As System.Web.UI.HtmlTextWriter)
