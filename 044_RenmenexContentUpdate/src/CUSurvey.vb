@@ -59,6 +59,7 @@ Public Class CUSurvey
             End If
         End If
         VisibleContainer()
+        MyBase.OnPreRender(e)
     End Sub
 
     Protected Sub VisibleContainer()
