@@ -185,6 +185,21 @@ namespace Tests
         }
 
         [Fact]
+        public void UploadIntoTheDatabaseStoreKeepsTheFilesBytes()
+        {
+            var doc = Document();
+            SetProperty(doc.Item2, "FileStore", "1");
+            string name = "stored" + Guid.NewGuid().ToString("N").Substring(0, 6) + ".pdf";
+            byte[] content = new byte[3000];
+            new Random(7).NextBytes(content);
+
+            var file = LoadFile(doc.Item2);
+            InRequest(() => new FileUpload().NewUpdateFile(false, 0, file, Posted(name, content, content.Length), 1));
+
+            Assert.Equal(content, (byte[])Scalar("SELECT fileobj FROM documentstore WHERE filename = @n", "@n", name));
+        }
+
+        [Fact]
         public void UploadOverTheSizeLimitStoresNothing()
         {
             var doc = Document();
