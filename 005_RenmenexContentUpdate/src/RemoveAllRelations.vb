@@ -33,14 +33,14 @@ Public Class RemoveAllRelations
         objPath = Replace(objPath, "\", "/")
         Dim dirs() As String = Split(objPath, "/")
         Dim dirs2() As String = Split(objPath, "../")
-        Dim num As Integer = dirs2.Length - 1
-        Dim num1 As Integer
-        For num1 = 0 To num - 1
+        Dim levelsUp As Integer = dirs2.Length - 1
+        Dim i As Integer
+        For i = 0 To levelsUp - 1
             nextObj = nextObj.Parent
             If nextObj Is Nothing Then Throw New ArgumentNullException("nextObj")
         Next
-        For num1 = num To dirs.Length - 1
-            nextObj = nextObj.Objects(dirs(num1))
+        For i = levelsUp To dirs.Length - 1
+            nextObj = nextObj.Objects(dirs(i))
             If nextObj Is Nothing Then Throw New ArgumentNullException("nextObj")
         Next
         Return nextObj
