@@ -142,8 +142,8 @@ Public NotInheritable Class CommentUtil
 
         Dim lst As New List(Of CommentDto)
 
-        Dim obj1 As New CommentDto
-        With obj1
+        Dim comment1 As New CommentDto
+        With comment1
             .CommentId = 1
             .CommentParentId = 0
             .CommentLevel = 1
@@ -154,10 +154,10 @@ Public NotInheritable Class CommentUtil
             .ContactName = "Max Muster"
             .ContactTypeId = 0
         End With
-        lst.Add(obj1)
+        lst.Add(comment1)
 
-        Dim obj2 As New CommentDto
-        With obj2
+        Dim comment2 As New CommentDto
+        With comment2
             .CommentId = 2
             .CommentParentId = 0
             .CommentLevel = 1
@@ -168,10 +168,10 @@ Public NotInheritable Class CommentUtil
             .ContactName = "Anna Beispiel"
             .ContactTypeId = 0
         End With
-        lst.Add(obj2)
+        lst.Add(comment2)
 
-        Dim obj3 As New CommentDto
-        With obj3
+        Dim comment3 As New CommentDto
+        With comment3
             .CommentId = 3
             ' This must match the CommentId of comment 2 above; changing either id breaks the
             ' reply link.
@@ -184,7 +184,7 @@ Public NotInheritable Class CommentUtil
             .ContactName = "Hans Probst"
             .ContactTypeId = 0
         End With
-        lst.Add(obj3)
+        lst.Add(comment3)
 
         Return lst
 
