@@ -1013,7 +1013,7 @@ Public Class XmlImportTask
                     If _uXNode IsNot Nothing Then
 
                         If Not _uXNode.FirstChild Is Nothing Then
-                            Dim value1 As String = ""
+                            Dim xmlValue As String = ""
 
                             If (curObj.ClassId = CUClass.File Or curObj.ClassId = CUClass.Image) Then
                                 Dim yXNode As XmlNode
@@ -1029,35 +1029,35 @@ Public Class XmlImportTask
 
                                 If yXNode IsNot Nothing AndAlso yXNode.FirstChild.Value IsNot Nothing Then
 
-                                    value1 = yXNode.FirstChild.Value.Trim
+                                    xmlValue = yXNode.FirstChild.Value.Trim
                                 Else
                                     ' Without a Filename node, the mapped node's own text is used
                                     ' as the file name.
                                     If _uXNode.FirstChild.Value IsNot Nothing Then
-                                        value1 = _uXNode.FirstChild.Value.Trim.ToString
+                                        xmlValue = _uXNode.FirstChild.Value.Trim.ToString
                                     Else
-                                        value1 = ""
+                                        xmlValue = ""
                                         'file uploaded later on
                                     End If
                                 End If
                             Else
                                 If _uXNode.FirstChild.Value IsNot Nothing Then
-                                    value1 = _uXNode.FirstChild.Value.Trim.ToString
+                                    xmlValue = _uXNode.FirstChild.Value.Trim.ToString
                                 Else
-                                    value1 = ""
+                                    xmlValue = ""
                                 End If
 
                             End If
 
                             ' An empty XML value never clears a field; the stored value is kept.
-                            If (value1 <> "") Then
+                            If (xmlValue <> "") Then
                                 If (curObj.ClassId = CUClass.File Or curObj.ClassId = CUClass.Image) Then
                                     ' Comparisons ignore case, so a change only in letter case is
                                     ' written but not reported as an update.
-                                    If (Not curObj.Properties("Filename").Value.Equals(value1, StringComparison.OrdinalIgnoreCase)) Then
+                                    If (Not curObj.Properties("Filename").Value.Equals(xmlValue, StringComparison.OrdinalIgnoreCase)) Then
                                         updated = True
                                     End If
-                                    curObj.Properties("Filename").Value = value1
+                                    curObj.Properties("Filename").Value = xmlValue
 
                                     If curObj.ClassId = CUClass.File And includingfilecopy Then
                                         'File 
@@ -1090,17 +1090,17 @@ Public Class XmlImportTask
                                     'Liest den Objekt Inhalt aus
                                     If (curObj.ClassId = CUClass.Link) Then
 
-                                        If (Not curObj.Properties("Value").Value.Equals(value1, StringComparison.OrdinalIgnoreCase)) Then
+                                        If (Not curObj.Properties("Value").Value.Equals(xmlValue, StringComparison.OrdinalIgnoreCase)) Then
                                             updated = True
                                         End If
-                                        curObj.Properties("Value").Value = value1
+                                        curObj.Properties("Value").Value = xmlValue
                                         curObj.Properties("Intern").Value = "False"
                                         ' A numeric value is taken as an object id. If it loads as
                                         ' ClassId 3 the field is marked Intern, otherwise the
                                         ' value is cleared. Non-numeric text stays, with Intern
                                         ' "False".
                                         Dim objId As Integer = 0
-                                        If Integer.TryParse(value1, objId) Then
+                                        If Integer.TryParse(xmlValue, objId) Then
                                             Dim ref_obj As New Obj
                                             ref_obj.Load(objId)
                                             If ref_obj.ClassId = CUClass.Page Then
@@ -1110,8 +1110,8 @@ Public Class XmlImportTask
                                             End If
                                         End If
                                     Else
-                                        If (curObj.Properties("wysiwyg").Value.Equals("2") And value1.Equals("1")) Then
-                                            If (Not value1.Equals(curObj.Properties("Options").Value, StringComparison.OrdinalIgnoreCase)) Then
+                                        If (curObj.Properties("wysiwyg").Value.Equals("2") And xmlValue.Equals("1")) Then
+                                            If (Not xmlValue.Equals(curObj.Properties("Options").Value, StringComparison.OrdinalIgnoreCase)) Then
                                                 updated = True
                                             End If
                                             curObj.Properties("Value").Value = curObj.Properties("Options").Value
@@ -1119,7 +1119,7 @@ Public Class XmlImportTask
                                         End If
                                         If curObj.Properties("XMLObjRef").Value = "1" Then
                                             Dim ReferencedObjectId As Integer = 0
-                                            Dim ReferenceText As String = value1
+                                            Dim ReferenceText As String = xmlValue
                                             ' Options holds the id of the container set searched.
                                             ' Each text maps to the id of the row whose first
                                             ' field has that Value, and the first row wins when
@@ -1169,17 +1169,17 @@ Public Class XmlImportTask
                                             ' LongValue and shorter ones with Value, so a
                                             ' 600-character text is checked against LongValue.
                                             ' Both are assigned through Value.
-                                            If value1.Length <= 500 Then
-                                                If (Not curObj.Properties("Value").Value.Equals(value1, StringComparison.OrdinalIgnoreCase)) Then
+                                            If xmlValue.Length <= 500 Then
+                                                If (Not curObj.Properties("Value").Value.Equals(xmlValue, StringComparison.OrdinalIgnoreCase)) Then
                                                     updated = True
                                                 End If
                                             Else
-                                                If (Not curObj.Properties("Value").LongValue.Equals(value1, StringComparison.OrdinalIgnoreCase)) Then
+                                                If (Not curObj.Properties("Value").LongValue.Equals(xmlValue, StringComparison.OrdinalIgnoreCase)) Then
                                                     updated = True
                                                 End If
                                             End If
 
-                                            curObj.Properties("Value").Value = value1
+                                            curObj.Properties("Value").Value = xmlValue
                                         End If
                                     End If
                                 End If
