@@ -1034,7 +1034,7 @@ Public Class XmlImportTask
                                     ' Without a Filename node, the mapped node's own text is used
                                     ' as the file name.
                                     If _uXNode.FirstChild.Value IsNot Nothing Then
-                                        xmlValue = _uXNode.FirstChild.Value.Trim.ToString
+                                        xmlValue = _uXNode.FirstChild.Value.Trim
                                     Else
                                         xmlValue = ""
                                         'file uploaded later on
@@ -1042,7 +1042,7 @@ Public Class XmlImportTask
                                 End If
                             Else
                                 If _uXNode.FirstChild.Value IsNot Nothing Then
-                                    xmlValue = _uXNode.FirstChild.Value.Trim.ToString
+                                    xmlValue = _uXNode.FirstChild.Value.Trim
                                 Else
                                     xmlValue = ""
                                 End If
