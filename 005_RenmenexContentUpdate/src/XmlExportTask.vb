@@ -557,19 +557,19 @@ Public Class XmlExportTask
                 Dim numProperties As Integer = [Obj].Properties.Count
                 ' Properties is indexed from 1 here, as is LanguageList below.
                 For i As Integer = 1 To numProperties
-                    Dim property1 As CUProperty = DirectCast([Obj].Properties(i), CUProperty)
-                    If property1.Name = "Filename" Or property1.Name = "Legend" Then
+                    Dim prop As CUProperty = DirectCast([Obj].Properties(i), CUProperty)
+                    If prop.Name = "Filename" Or prop.Name = "Legend" Then
                         Dim numLanguage As Integer = LanguageList.Count
 
                         For j As Integer = 1 To numLanguage
                             [Obj].LanguageCode = LanguageList(j).Id
-                            property1 = DirectCast([Obj].Properties(i), CUProperty)
+                            prop = DirectCast([Obj].Properties(i), CUProperty)
 
-                            If Not String.IsNullOrEmpty(property1.Value) Then
+                            If Not String.IsNullOrEmpty(prop.Value) Then
                                 Dim xmlElemlang As XmlElement
                                 If [Obj].LanguageCode = Me.defaultLanguageCode Then
-                                    xmlElemlang = xmlElem.OwnerDocument.CreateElement(property1.Name)
-                                    xmlElemlang.InnerText = property1.Value
+                                    xmlElemlang = xmlElem.OwnerDocument.CreateElement(prop.Name)
+                                    xmlElemlang.InnerText = prop.Value
                                     xmlElem.AppendChild(xmlElemlang)
                                 Else
                                     ' Non-default languages get the first two characters of
@@ -577,8 +577,8 @@ Public Class XmlExportTask
                                     ' language named "Deutsch" becomes "LegendDe". A language
                                     ' name shorter than two characters throws and ends this
                                     ' method through the Catch.
-                                    xmlElemlang = xmlElem.OwnerDocument.CreateElement(property1.Name & LanguageList(j).Name.Substring(0, 2))
-                                    xmlElemlang.InnerText = property1.Value
+                                    xmlElemlang = xmlElem.OwnerDocument.CreateElement(prop.Name & LanguageList(j).Name.Substring(0, 2))
+                                    xmlElemlang.InnerText = prop.Value
                                     xmlElem.AppendChild(xmlElemlang)
                                 End If
                             End If
