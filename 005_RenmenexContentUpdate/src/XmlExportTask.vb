@@ -557,13 +557,13 @@ Public Class XmlExportTask
                 Dim numProperties As Integer = [Obj].Properties.Count
                 ' Properties is indexed from 1 here, as is LanguageList below.
                 For i As Integer = 1 To numProperties
-                    Dim prop As CUProperty = DirectCast([Obj].Properties(i), CUProperty)
+                    Dim prop As CUProperty = [Obj].Properties(i)
                     If prop.Name = "Filename" Or prop.Name = "Legend" Then
                         Dim numLanguage As Integer = LanguageList.Count
 
                         For j As Integer = 1 To numLanguage
                             [Obj].LanguageCode = LanguageList(j).Id
-                            prop = DirectCast([Obj].Properties(i), CUProperty)
+                            prop = [Obj].Properties(i)
 
                             If Not String.IsNullOrEmpty(prop.Value) Then
                                 Dim xmlElemlang As XmlElement
