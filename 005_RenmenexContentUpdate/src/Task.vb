@@ -1260,11 +1260,11 @@ Public Class Task
             Return val
         End If
         ' Convert to character array.
-        Dim array() As Char = val.ToCharArray
+        Dim chars() As Char = val.ToCharArray
         ' Uppercase first character.
-        array(0) = Char.ToUpper(array(0))
+        chars(0) = Char.ToUpper(chars(0))
         ' Return new string.
-        Return New String(array)
+        Return New String(chars)
     End Function
 
 End Class
