@@ -299,7 +299,7 @@ Public Class CubImageCategory
     ''' all gives Nothing, which Convert.ToInt32 turns into 0, so that is also False.
     ''' </summary>
     Public Function IsAssignedToCubImage(ByVal cubImageID As Integer) As Boolean
-        Dim flag As Boolean = False
+        Dim isAssigned As Boolean = False
 
         Dim oConn As SqlClient.SqlConnection = Nothing
         Try
@@ -314,7 +314,7 @@ Public Class CubImageCategory
             If Not Convert.IsDBNull(obj) Then
                 Dim val As Integer = Convert.ToInt32(obj)
                 If val > 0 Then
-                    flag = True
+                    isAssigned = True
                 End If
             End If
         Catch ex As Exception
@@ -325,7 +325,7 @@ Public Class CubImageCategory
             End If
         End Try
 
-        Return flag
+        Return isAssigned
     End Function
 
     ''' <summary>
