@@ -647,10 +647,10 @@ Public Class Delivery
         End If
 
         url = url & "&" & DateAndTime.Now.Ticks.ToString
-        Dim error1 As String = ""
-        Renmenex.Utility.CUWebPage.__GetString(url, True, Result, error1)
-        If Not String.IsNullOrEmpty(error1) Then
-            Throw New Exception(String.Format("Delivery.Parse ({0}) error: {1}", url, error1))
+        Dim errorMessage As String = ""
+        Renmenex.Utility.CUWebPage.__GetString(url, True, Result, errorMessage)
+        If Not String.IsNullOrEmpty(errorMessage) Then
+            Throw New Exception(String.Format("Delivery.Parse ({0}) error: {1}", url, errorMessage))
         End If
 
         Return Result
