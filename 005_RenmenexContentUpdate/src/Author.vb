@@ -78,9 +78,9 @@ Public Class Author
             ' Column 0 is the author id compared with the value, and column 1 is the display name.
             ' Both are HTML-encoded.
             Dim authorId As String = rd.Item(0).ToString
-            Dim n2 As String = rd.Item(1).ToString
+            Dim authorName As String = rd.Item(1).ToString
             Dim selected As String = IIf(value = authorId, "selected=""selected""", "")
-            sb.AppendLine(String.Format("<option value=""{0}"" {2}>{1}</option>", HttpUtility.HtmlEncode(authorId), HttpUtility.HtmlEncode(n2), selected))
+            sb.AppendLine(String.Format("<option value=""{0}"" {2}>{1}</option>", HttpUtility.HtmlEncode(authorId), HttpUtility.HtmlEncode(authorName), selected))
         End While
         sb.AppendLine(String.Format("</select>"))
         Return sb.ToString
