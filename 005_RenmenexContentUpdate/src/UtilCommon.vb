@@ -166,8 +166,7 @@ Public NotInheritable Class UtilCommon
 
             Dim ver = Microsoft.ApplicationBlocks.Data.SqlHelper.ExecuteScalar(Utility.ConnString, CommandType.Text, sql)
             If ver IsNot Nothing Then
-                Dim num As Integer = CInt(ver)
-                _NumberPropertyUpdate = num
+                _NumberPropertyUpdate = CInt(ver)
             End If
         End If
 
