@@ -3690,7 +3690,7 @@ Public NotInheritable Class UtilCommon
                 NewsletterDelivery.LanguageID = languageId
                 Delivery.InsertDeliveryContact(NewsletterDelivery.DeliveryID, contactId, DeliveryStatus.ReadyToSend)
                 NewsletterDelivery.CreateMailTemplate()
-                NewsletterDelivery.Status = 2
+                NewsletterDelivery.Status = DeliveryStatus.ReadyToSend
             End If
         End If
     End Sub
