@@ -939,8 +939,7 @@ Public Class ContentImporter
             Dim utf8noBOM As New System.Text.UTF8Encoding(False)
             StreamWr = New StreamWriter(filePath, False, utf8noBOM)
             Try
-                Dim SB1 As String = GetGeneratedExcelString(tableData)
-                StreamWr.Write(SB1.ToString)
+                StreamWr.Write(GetGeneratedExcelString(tableData))
 
             Catch ex As Exception
 
