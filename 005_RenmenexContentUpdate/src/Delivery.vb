@@ -722,7 +722,7 @@ Public Class Delivery
                 Dim cProjDur As Objects = mMail.GetParentObjects(21)
                 If (cProjDur.Count > 0) Then cProj = cProjDur(1) 'Projekt auslesen
                 If (cProj IsNot Nothing) Then
-                    PdfSavePath = CType(cProj.Properties("NLArPath").Value, String)
+                    PdfSavePath = cProj.Properties("NLArPath").Value
                     Dim ConvertUrl As String = String.Format("{0}/nlpdf.aspx?nl={1}", mMail.Properties("PublicURL").Value, mDeliveryID).Replace("http://", "").Replace("https://", "").Replace("//", "/")
                     result = result.Replace("[PdfDownload]", ConvertUrl)
                     resultPDF = result.Replace("[Particulars]", GetCommonSalutation)
