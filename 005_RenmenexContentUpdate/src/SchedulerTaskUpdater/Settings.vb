@@ -35,7 +35,7 @@ Public Module Settings
             ' Each container holds the day name in field 1 and the time, such as "14:30", in field
             ' 2.
             dtItem.Tag = ParseDayToInt(itm.Fields(1).Value)
-            dtItem.Time = CType(itm.Fields(2).Value, String)
+            dtItem.Time = itm.Fields(2).Value
             dtItem.DateAll = PrepareDateTime(dtItem.Tag, dtItem.Time)
 
             SchedulerList.Add(dtItem)
