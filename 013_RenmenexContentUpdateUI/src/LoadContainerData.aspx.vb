@@ -428,16 +428,16 @@ Public Class LoadContainerData
     Private Sub DoSomeTrickToAlwaysDisplayHeader(ByVal tblData As DataTable)
         Try
 
-            Dim user3 As New DataTable
+            Dim dt As New DataTable
 
-            user3 = tblData.Clone()
-            For Each f As DataColumn In user3.Columns
+            dt = tblData.Clone()
+            For Each f As DataColumn In dt.Columns
                 ' Columns from a clone may disallow nulls, which would reject the blank row.
                 f.AllowDBNull = True
             Next
-            user3.Rows.Add(user3.NewRow())
+            dt.Rows.Add(dt.NewRow())
 
-            grdData.DataSource = user3
+            grdData.DataSource = dt
             grdData.DataBind()
 
             If grdData.Rows.Count > 0 Then
