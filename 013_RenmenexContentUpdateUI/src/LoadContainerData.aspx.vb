@@ -914,23 +914,23 @@ Public Class LoadContainerData
             If str.IndexOf("[HTMLins]", StringComparison.OrdinalIgnoreCase) >= 0 Then
                 str = Utility.EditorReplaceUmlaut(str, True)
 
-                Dim str1 As Integer = str.IndexOf("[HTMLins]", StringComparison.OrdinalIgnoreCase)
-                Dim str2 As Integer = str.IndexOf("[/HTMLins]", StringComparison.OrdinalIgnoreCase)
+                Dim pos As Integer = str.IndexOf("[HTMLins]", StringComparison.OrdinalIgnoreCase)
+                Dim pos2 As Integer = str.IndexOf("[/HTMLins]", StringComparison.OrdinalIgnoreCase)
 
                 ' The loop stops when a closing tag is missing or comes before the next
                 ' opening tag, and that text is left as it is.
-                While str1 >= 0 AndAlso str2 > str1
-                    Dim wysiwygCode As String = str.Substring(str1, str2 - str1)
+                While pos >= 0 AndAlso pos2 > pos
+                    Dim wysiwygCode As String = str.Substring(pos, pos2 - pos)
                     wysiwygCode = wysiwygCode.Replace("< ", "<").Replace("&amp;", "&").Replace("&gt;", ">").Replace("&quot;", """").Replace("[HTMLins]", "").Replace("[/HTMLins]", "")
                     ' 10 is the length of "[/HTMLins]", so the closing tag is removed along
-                    ' with the block. For example, "x[HTMLins]&gt;b[/HTMLins]" gives str1 = 1
-                    ' and str2 = 15, removes 24 characters from position 1 and inserts ">b",
+                    ' with the block. For example, "x[HTMLins]&gt;b[/HTMLins]" gives pos = 1
+                    ' and pos2 = 15, removes 24 characters from position 1 and inserts ">b",
                     ' which yields "x>b".
-                    str = str.Remove(str1, str2 - str1 + 10)
-                    str = str.Insert(str1, wysiwygCode)
+                    str = str.Remove(pos, pos2 - pos + 10)
+                    str = str.Insert(pos, wysiwygCode)
 
-                    str1 = str.IndexOf("[HTMLins]", StringComparison.OrdinalIgnoreCase)
-                    str2 = str.IndexOf("[/HTMLins]", StringComparison.OrdinalIgnoreCase)
+                    pos = str.IndexOf("[HTMLins]", StringComparison.OrdinalIgnoreCase)
+                    pos2 = str.IndexOf("[/HTMLins]", StringComparison.OrdinalIgnoreCase)
                 End While
             End If
         Catch ex As Exception
