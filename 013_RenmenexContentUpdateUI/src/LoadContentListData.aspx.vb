@@ -818,12 +818,12 @@ Public Class LoadContentListData
                 Dim pos2 As Integer = str.IndexOf("[/HTMLins]", StringComparison.OrdinalIgnoreCase)
 
                 While pos >= 0 AndAlso pos2 > pos
-                    Dim str2 As String = str.Substring(pos, pos2 - pos)
+                    Dim wysiwygCode As String = str.Substring(pos, pos2 - pos)
 
-                    str2 = str2.Replace("< ", "<").Replace("&amp;", "&").Replace("&gt;", ">").Replace("&quot;", """").Replace("[HTMLins]", "").Replace("[/HTMLins]", "")
+                    wysiwygCode = wysiwygCode.Replace("< ", "<").Replace("&amp;", "&").Replace("&gt;", ">").Replace("&quot;", """").Replace("[HTMLins]", "").Replace("[/HTMLins]", "")
 
                     str = str.Remove(pos, pos2 - pos + 10)
-                    str = str.Insert(pos, str2)
+                    str = str.Insert(pos, wysiwygCode)
 
                     pos = str.IndexOf("[HTMLins]", StringComparison.OrdinalIgnoreCase)
                     pos2 = str.IndexOf("[/HTMLins]", StringComparison.OrdinalIgnoreCase)
