@@ -459,7 +459,7 @@ Public Class LoadContentListData
 
             'Make sure the languages are showed in the correct order
             Dim tLink As New System.Web.UI.WebControls.LinkButton
-            Dim cu1 As New Obj(CUListId)
+            Dim listObj As New Obj(CUListId)
             Dim displayLanguageId As Integer = Identity.ContentLanguageId
 
             If Not Request.QueryString("langid") Is Nothing Then
@@ -485,7 +485,7 @@ Public Class LoadContentListData
                 Else
 
                     tLink.Text = CULabelling.getString("Content" & tLink.Text.Replace("_", String.Empty))
-                    For Each item As Obj In cu1.Objects(1).GetChildObjects
+                    For Each item As Obj In listObj.Objects(1).GetChildObjects
                         'If the content field name where the cell belongs to is equal to the like member of the obj
                         If tLink.Text.ToLower().StartsWith(item.ObjName.ToLower()) Then
                             tLink.ToolTip = tLink.Text
@@ -523,7 +523,7 @@ Public Class LoadContentListData
 
                     tLink = CType(subCellItem.Controls(0), LinkButton)
 
-                    For Each item As Obj In cu1.Objects(1).GetChildObjects
+                    For Each item As Obj In listObj.Objects(1).GetChildObjects
                         If tLink.ToolTip.ToLower().Equals(item.Caption.ToLower()) Then
                             If tLink.CssClass = "hide" AndAlso Not languageDisplayed.Contains(item.Caption.ToLower()) Then
                                 tLink.CssClass = ""
