@@ -112,9 +112,9 @@ Public Class WorkflowEditor
             If task.Name = "switch" Or task.Name.ToUpper = "DATACHECK" Then
                 Dim con0 As New HtmlGenericControl("div")
                 Dim t As New HtmlGenericControl("div")
-                Dim c1 As New HtmlGenericControl("div")
+                Dim con1 As New HtmlGenericControl("div")
                 con0.Attributes.Add("class", "LeftConnector")
-                c1.Attributes.Add("class", "RightConnector")
+                con1.Attributes.Add("class", "RightConnector")
                 t.InnerText = myElement.InnerText
                 t.Attributes.Add("class", "Text")
 
@@ -123,12 +123,12 @@ Public Class WorkflowEditor
                 con0.ID = "con0"
                 con0.InnerText = "No"
                 con0.Attributes.Add("taskid", task.WorkflowTaskId)
-                c1.Attributes.Add("taskid", task.WorkflowTaskId)
-                c1.InnerText = "Yes"
-                c1.ID = "con1"
+                con1.Attributes.Add("taskid", task.WorkflowTaskId)
+                con1.InnerText = "Yes"
+                con1.ID = "con1"
                 myElement.Controls.AddAt(0, con0)
                 myElement.Controls.Add(t)
-                myElement.Controls.Add(c1)
+                myElement.Controls.Add(con1)
 
                 If task.Connector0 <> 0 Then
                     newcontrol = TaskConnector(task, task.Connector0, 10)
@@ -142,7 +142,7 @@ Public Class WorkflowEditor
                     e.Item.Controls.Add(newcontrol)
                     clientscript1 &= "new Draggable('" & newcontrol.ClientID & "', {revert:revresult}); //2  " & vbCrLf
                 Else
-                    clientscript1 &= "Droppables.add('" & c1.ClientID & "', {hoverclass:'TaskHover',onDrop:TaskDrop})  " & "; //b" & vbCrLf
+                    clientscript1 &= "Droppables.add('" & con1.ClientID & "', {hoverclass:'TaskHover',onDrop:TaskDrop})  " & "; //b" & vbCrLf
                 End If
             Else
                 If task.Connector0 <> 0 Then
