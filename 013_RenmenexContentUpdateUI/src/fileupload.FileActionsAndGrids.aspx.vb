@@ -136,7 +136,7 @@ Partial Public Class fileupload
                 Dim mBuffer(uploadFileLength - 1) As Byte
 
                 DBFile.Filename = filename
-                DBFile.Path = CType(File.Properties.Item("templatepath").Value, String)
+                DBFile.Path = File.Properties.Item("templatepath").Value
                 DBFile.Filetype = fileExt.Replace(".", "").Trim
                 DBFile.Size = uploadFileLength
                 DBFile.Counter = 0
