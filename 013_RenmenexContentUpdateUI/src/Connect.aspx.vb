@@ -109,7 +109,7 @@ Partial Public Class Connect
             For x As Integer = 0 To oBitmap.Width - 1
 
 
-                System.Runtime.InteropServices.Marshal.WriteByte(imageData.Scan0, CInt(imageData.Stride * y + x), System.Runtime.InteropServices.Marshal.ReadByte(tmpData.Scan0, CInt(tmpData.Stride * y + x)))
+                System.Runtime.InteropServices.Marshal.WriteByte(imageData.Scan0, imageData.Stride * y + x, System.Runtime.InteropServices.Marshal.ReadByte(tmpData.Scan0, tmpData.Stride * y + x))
 
             Next
         Next
