@@ -327,7 +327,7 @@ Public Class BlogOverview
     End Function
 
     Public Function ParseBlogDateOnList(ByVal blogDateStr As String) As String
-        If blogDateStr Is Nothing OrElse blogDateStr.ToString = "" Then
+        If blogDateStr Is Nothing OrElse blogDateStr = "" Then
             Return String.Empty
         Else
             Dim blogDate As DateTime
