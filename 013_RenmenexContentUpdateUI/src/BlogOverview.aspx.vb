@@ -333,9 +333,7 @@ Public Class BlogOverview
             Dim blogDate As DateTime
             ' If parsing fails, blogDate stays DateTime.MinValue and shows as "01.01.0001 00:00".
             DateTime.TryParse(blogDateStr, blogDate)
-            Dim result As String = blogDate.ToString("dd.MM.yyyy HH:mm")
-
-            Return result
+            Return blogDate.ToString("dd.MM.yyyy HH:mm")
         End If
     End Function
 
