@@ -1388,9 +1388,7 @@ Public Class Properties
     Public Function GetTextLoading() As String
         Dim MaskLanguageInt As Integer = Identity.UILanguageId
         Dim CULabel As New Labelling.Labelling(MaskLanguageInt)
-        Dim Loading As String = Utility.Base64Encode(CULabel.getString("PreviewLoadingText"))
-
-        Return Loading
+        Return Utility.Base64Encode(CULabel.getString("PreviewLoadingText"))
     End Function
 
     Private Sub CheckCreateProperty(ByVal prop As CUProperty, ByVal newValue As String)
