@@ -313,8 +313,8 @@ Partial Public Class AddPart
         Dim strData As String
 
         'Get parent of the Mail 
-        If ParentMail.ClassId = 23 Then 'Blog Entry
-            pageParent = ParentMail.GetParentObjects(21) 'Blog entries
+        If ParentMail.ClassId = CUClass.Mail Then 'Blog Entry
+            pageParent = ParentMail.GetParentObjects(CUClass.Delivery) 'Blog entries
             LibraryObj.Load(CType(pageParent(1).Properties(libraryType & "LibraryId").Value, Integer))
             LibraryObj.LanguageCode = CurrentPage.LanguageCode
             writer.AppendLine("<div>" & LibraryObj.Caption & "</div>")
