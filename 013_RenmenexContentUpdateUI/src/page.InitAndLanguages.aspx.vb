@@ -93,7 +93,7 @@ Partial Public Class PageEditor
         End If
 
         For Each entryId As Integer In listEntryIds
-            ' Only buttons for pages with template or masterpage visible, include pages were excluded #14263
+            ' Only buttons for pages with template or masterpage visible, include pages were excluded
             Dim pageTemp As Obj = New Obj(entryId)
             If ((pageTemp.Properties("Template").Value <> "" Or pageTemp.Properties("MasterPageId").Value <> "") And Not UtilCommon.IsTrue(pageTemp.Properties("IsInclude").Value)) Then
                 Return True
@@ -302,7 +302,6 @@ Partial Public Class PageEditor
             End If
         End If
 
-        ' bugfix #6954 
         Dim urlArray As String() = Split(strPath, "-")
         Dim objID As Integer
         Integer.TryParse(urlArray(urlArray.Length - 1), objID)
@@ -315,8 +314,6 @@ Partial Public Class PageEditor
             btnNotification.Attributes.Add("onclick", String.Format("openworkflow('Notification',{0},{1})", CUPage.Id, CUPage.LanguageCode))
         End If
 
-        ' fix bug #8758
-        ' bugfix #6954 & #7378
         If CUPage.Properties("Deletable").Value <> "" Then
             If CBool(IsShowPagePropertiesButton()) Then
                 btnPageProperties.Visible = True
@@ -350,7 +347,6 @@ Partial Public Class PageEditor
             btnPreview.Visible = False
         End If
 
-        ' fix bug #9169
         If CUPage.Properties("PageLibraryID").Value <> "" Then
             Dim NewFile As New Rubric
             NewFile.Load(CUPage.Properties("PageLibraryID").Value)
@@ -373,7 +369,7 @@ Partial Public Class PageEditor
         End If
 
         CurrentUser.Load(userID)
-        ' hide delete page button when the user doesn't have the delete permission #12274
+        ' hide delete page button when the user doesn't have the delete permission
         If CurrentUser.DeletePage = 0 Then
             btnDeletePage.Attributes.add("disabled", "disabled")
             btnDeletePage.Attributes.add("style", "color: #B6A8A8;")
@@ -616,7 +612,7 @@ Partial Public Class PageEditor
 
             Dim objLanguage As Language = FindPageLanguage(newlanguage.Id, cuPageLanguages)
             If Not (objLanguage Is Nothing) Then
-                ' to disable the unpublish language check box #10207
+                ' to disable the unpublish language check box
                 If (objLanguage.Publish = False) Then
                     cbHTML.Enabled = False
                 End If
