@@ -31,7 +31,7 @@ Public Class DirectoryBrowser
 #End Region
 
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        'BUG REF #1783 : Treeview does not allow selecting the sub node on multiple clicks
+        'Treeview does not allow selecting the sub node on multiple clicks
         Dim onlyRootPath As Boolean = Utility.GetSettingValue("OnlyRootFolderWhenRetrieve").Equals("1")
         Dim rootDirectoryPath As String = Server.MapPath("~")
         Dim rootDirectoryInfo As DirectoryInfo = New DirectoryInfo(rootDirectoryPath)
@@ -84,7 +84,7 @@ Public Class DirectoryBrowser
                         selectedFolder = strFolder
                         Call RenderAllSubDirectory(d0)
                     Else
-                        'BUG REF #1783 : Treeview does not allow selecting the sub node on multiple clicks
+                        'Treeview does not allow selecting the sub node on multiple clicks
                         If onlyRootPath Then
                             Call RenderAllSubDirectory(rootDirectoryInfo)
                         Else
@@ -92,7 +92,7 @@ Public Class DirectoryBrowser
                         End If
                     End If
                 Else
-                    'BUG REF #1783 : Treeview does not allow selecting the sub node on multiple clicks
+                    'Treeview does not allow selecting the sub node on multiple clicks
                     If onlyRootPath Then
                         Call RenderAllSubDirectory(rootDirectoryInfo)
                     Else
@@ -100,7 +100,7 @@ Public Class DirectoryBrowser
                     End If
                 End If
             Catch ex As Exception
-                'BUG REF #1783 : Treeview does not allow selecting the sub node on multiple clicks
+                'Treeview does not allow selecting the sub node on multiple clicks
                 If onlyRootPath Then
                     Call RenderAllSubDirectory(rootDirectoryInfo)
                     Exit Sub
@@ -141,7 +141,7 @@ Public Class DirectoryBrowser
     End Sub
 
     Private Sub RenderAllSubDirectory(ByVal parentDirectory As DirectoryInfo)
-        'BUG REF #1783 : Treeview does not allow selecting the sub node on multiple clicks
+        'Treeview does not allow selecting the sub node on multiple clicks
         Dim onlyRootPath As Boolean = Utility.GetSettingValue("OnlyRootFolderWhenRetrieve").Equals("1")
         Dim parentpath As String = ""
 
