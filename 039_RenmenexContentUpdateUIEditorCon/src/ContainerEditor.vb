@@ -205,8 +205,8 @@ Partial Public Class ContainerEditor
         .CommandName = "BlogDelete",
         .OnClientClick = String.Format("sendButton('BlogDelete', this, {0})", mContainer.Id)})
 
-      Dim container1 As Objects = mContainer.GetParentObjects(CUClass.BlogPage)
-      Dim BlogId As Integer = container1(1).Id
+      Dim blogContainers As Objects = mContainer.GetParentObjects(CUClass.BlogPage)
+      Dim BlogId As Integer = blogContainers(1).Id
 
       Dim _result As Boolean = BlogUtil.CheckBlogIsSaved(BlogId)
       ' If the blog is already saved, cancel only navigates to the overview in the browser and
