@@ -690,7 +690,7 @@ Partial Public Class ContainerEditor
     Dim f As Image
     Dim src As String
 
-    Dim num As Integer = 0
+    Dim imageCount As Integer = 0
 
     If images Is Nothing Then
       Throw New ArgumentNullException("images")
@@ -704,7 +704,7 @@ Partial Public Class ContainerEditor
         f.Height = 70
         f.Preview = True
 
-        num += 1
+        imageCount += 1
 
         If f.FileName = "" Then
           src = Me.CULabelling.getString("CUNoImage")
