@@ -431,7 +431,6 @@ Partial Public Class ContainerEditor
                                 tCell.Controls.Add(tHyperLink)
                                 tCell.Controls.Add(New Literal With {.Text = String.Format("<a name='anchor-{0}'></a>", tContainer.Id)})
 
-                                'added for CU673
                                 Dim tLangList As New Languages
                                 tLangList.Load(tContainer.Id)
                                 Dim blnLangDisabled As Boolean = IsExistLangDisabled(tLangList)
