@@ -185,9 +185,9 @@ Public Class ObjectSetEditor
                                     If Not pageObj.Properties("PageAsFileDirectory").Value.Equals("0") Then
 
                                         uploadlabel = CULabelling.getString("FileDirectoryUploadButton")
-                                        Dim fileupload2 As Object = "Upload|" & pageObj.Id & "|" & fileDirectoryDefaultPage & "|" & fileDefaultPart & "|" & mObjectSet.LanguageCode & "|" & mObjectSet.WebId
+                                        Dim uploadEvent As Object = "Upload|" & pageObj.Id & "|" & fileDirectoryDefaultPage & "|" & fileDefaultPart & "|" & mObjectSet.LanguageCode & "|" & mObjectSet.WebId
 
-                                        fileUpload = "<input type=""button"" name=""uploadbutton"" id=""uploadbutton"" value=""" & uploadlabel & """ onclick=""sendButton('" & fileupload2 & "',this)"">"
+                                        fileUpload = "<input type=""button"" name=""uploadbutton"" id=""uploadbutton"" value=""" & uploadlabel & """ onclick=""sendButton('" & uploadEvent & "',this)"">"
                                     End If
                                 Else
                                     uploadlabel = CULabelling.getString("FileUploadButton")
