@@ -120,7 +120,7 @@ Public Class ObjectSetEditor
                             writer.Write("<div class=""action"">")
                             Dim libraryId As Integer
                             If Integer.TryParse(mObjectSet.Properties("ContainerLibraryID").Value, libraryId) Then
-                                renderLibraryDropDown(writer, CInt(libraryId))
+                                renderLibraryDropDown(writer, libraryId)
                             End If
 
                             Dim pathstr As String = ""
