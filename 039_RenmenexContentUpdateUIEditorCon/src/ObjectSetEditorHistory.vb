@@ -181,8 +181,8 @@ Protected Overrides Sub Render(ByVal writer As System.Web.UI.HtmlTextWriter)
                                 Dim fileDefaultPart As Object = mObjectSet.Properties("FileDefaultPart").Value.Trim
                                 If Not hist.Properties("PageAsFileDirectory").Value.Equals("0") Then
                                     uploadFileValue = CULabelling.getString("FileDirectoryUploadButton")
-                                    Dim utype As Object = "Upload|" & hist.Id & "|" & defaultPart & "|" & fileDefaultPart & "|" & mObjectSet.LanguageCode & "|" & mObjectSet.WebId
-                                    uploadFileButton = "<input type=""button"" name=""uploadbutton"" id=""uploadbutton"" value=""" & uploadFileValue & """ onclick=""sendButton('" & utype & "',this)"">"
+                                    Dim uploadEvent As Object = "Upload|" & hist.Id & "|" & defaultPart & "|" & fileDefaultPart & "|" & mObjectSet.LanguageCode & "|" & mObjectSet.WebId
+                                    uploadFileButton = "<input type=""button"" name=""uploadbutton"" id=""uploadbutton"" value=""" & uploadFileValue & """ onclick=""sendButton('" & uploadEvent & "',this)"">"
                                 End If
                             Else
                                 uploadFileValue = CULabelling.getString("FileUploadButton")
