@@ -621,9 +621,9 @@ Private Sub MakeGrid(ByVal writer As HtmlTextWriter, ByVal objectsetID As Intege
     If dd.Rows.Count > 1 Then
         For c As Integer = 1 To dd.Rows.Count - 1
             dt.ImportRow(dd.Rows(c))
-            Dim id2 As Integer = 0
-            If Int32.TryParse(dd.Rows(c).Item("Id").ToString, id2) Then
-                If Not childCotID.Contains(id2) Then childCotID.Add(id2)
+            Dim deletedId As Integer = 0
+            If Int32.TryParse(dd.Rows(c).Item("Id").ToString, deletedId) Then
+                If Not childCotID.Contains(deletedId) Then childCotID.Add(deletedId)
             End If
         Next
     End If
