@@ -274,13 +274,13 @@ Public Class XMLExport
   
   Private Function Exist(ByVal id As Integer) As Boolean
     Dim counter As Integer
-    Dim flag As Boolean = False
+    Dim found As Boolean = False
     For counter = 0 To UBound(ObjectArr)
       If ObjectArr(counter) = id Then
-        flag = True
+        found = True
         Exit For
       End If
     Next
-    Return flag
+    Return found
   End Function
 End Class
