@@ -86,7 +86,7 @@ Public Class CUField
                     Dim objItem As RepeaterItem = objCtl
                     If TypeOf objItem.Parent Is CUObjectSet Then
                         If objItem.ItemType = ListItemType.Header Or objItem.ItemType = ListItemType.Footer Then
-                            objFields = CType(CType(CType(objItem.Parent, CUObjectSet).ObjectSet, ObjectSet).GetMaster, Obj).Fields
+                            objFields = CType(CType(objItem.Parent, CUObjectSet).ObjectSet.GetMaster, Obj).Fields
                         Else
                             objFields = CType(CType(objItem.Parent, CUObjectSet).Containers(objItem.ItemIndex + 1), Obj).Fields
                         End If
