@@ -60,7 +60,7 @@ Public Class CUImage
                         ' Header and footer items have no data item of their own, so they read
                         ' the images of the set's master object.
                         If objItem.ItemType = ListItemType.Header Or objItem.ItemType = ListItemType.Footer Then
-                            objImages = CType(CType(CType(objItem.Parent, CUObjectSet).ObjectSet, ObjectSet).GetMaster, Obj).Images
+                            objImages = CType(CType(objItem.Parent, CUObjectSet).ObjectSet.GetMaster, Obj).Images
                             IsMasterContainer = True
                         Else
                             ' ItemIndex counts from zero while Containers is read one higher,
