@@ -69,7 +69,7 @@ Public Class CULink
                         ' Header and footer rows belong to no single container, so they use the
                         ' links of the set's master.
                         If RepeaterItem.ItemType = ListItemType.Header Or RepeaterItem.ItemType = ListItemType.Footer Then
-                            Links = CType(CType(RepeaterItem.Parent, CUObjectSet).ObjectSet, ObjectSet).GetMaster.Links
+                            Links = CType(RepeaterItem.Parent, CUObjectSet).ObjectSet.GetMaster.Links
                         Else
                             ' ItemIndex is zero-based but Containers is indexed from 1. Item 0
                             ' therefore reads Containers(1).
