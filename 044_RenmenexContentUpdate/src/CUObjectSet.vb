@@ -57,7 +57,7 @@ Public Class CUObjectSet
                 ElseIf TypeOf ctl Is System.Web.UI.WebControls.RepeaterItem Then
                     Dim tmp As System.Web.UI.WebControls.RepeaterItem = CType(ctl, System.Web.UI.WebControls.RepeaterItem)
                     If TypeOf tmp.Parent Is CUObjectSet Then
-                        os = CType(CType(CType(tmp.Parent, CUObjectSet).Containers(tmp.ItemIndex + 1), Obj).ObjectSets, ObjectSets)
+                        os = CType(CType(tmp.Parent, CUObjectSet).Containers(tmp.ItemIndex + 1), Obj).ObjectSets
                         Exit While
                     End If
                 End If
