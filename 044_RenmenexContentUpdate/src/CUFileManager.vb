@@ -483,13 +483,13 @@ Public Class CUFileManager
 					Dim parentItem = CType(currentControl, RepeaterItem)
 					If TypeOf parentItem.Parent Is CUObjectSet Then
 						If parentItem.ItemType = ListItemType.Header Or parentItem.ItemType = ListItemType.Footer Then
-							parentFiles = CType(CType(parentItem.Parent, CUObjectSet).ObjectSet.GetMaster(), Container).Files
+							parentFiles = CType(parentItem.Parent, CUObjectSet).ObjectSet.GetMaster().Files
 							Me.IsMasterContainer = True
 						Else
 							' Repeater item index 0 maps to Containers(1), so every item reads
 							' the container one position above its index. Header and footer
 							' items read the master entry instead.
-							parentFiles = CType(CType(parentItem.Parent, CUObjectSet).Containers(parentItem.ItemIndex + 1), Container).Files
+							parentFiles = CType(parentItem.Parent, CUObjectSet).Containers(parentItem.ItemIndex + 1).Files
 						End If
 						Exit While
 					End If
@@ -564,7 +564,7 @@ Public Class CUFileManager
 					If TypeOf parentItem.Parent Is CUObjectSet Then
 						' Same item-to-container mapping as in getParentContainer: ItemIndex +
 						' 1.
-						parentObjectSets = CType(CType(parentItem.Parent, CUObjectSet).Containers(parentItem.ItemIndex + 1), Container).ObjectSets
+						parentObjectSets = CType(parentItem.Parent, CUObjectSet).Containers(parentItem.ItemIndex + 1).ObjectSets
 						Exit While
 					End If
 				End If
