@@ -26,7 +26,7 @@ Public Class CUFormField
             If TypeOf ctl Is CUControl Then
                 Dim cuCtl As CUControl = CType(ctl, CUControl)
                 If mContainer <> "" Then
-                    mQuestions = CType(cuCtl.Container.Containers(mContainer), Container).Questions
+                    mQuestions = cuCtl.Container.Containers(mContainer).Questions
                 Else
                     mQuestions = cuCtl.Container.Questions
                 End If
