@@ -29,7 +29,7 @@ Public Class CUFormFields
                     Dim itm As RepeaterItem = CType(ctl, RepeaterItem)
                     If TypeOf itm.Parent Is CUObjectSet Then
                         Dim objSet As CUObjectSet = CType(itm.Parent, CUObjectSet)
-                        conts = CType(objSet.Containers(itm.ItemIndex + 1), Container).Containers
+                        conts = objSet.Containers(itm.ItemIndex + 1).Containers
                         Exit Do
                     End If
                 End If
