@@ -333,32 +333,32 @@ namespace Renmenex.ContentUpdate.Templates.PDF
 
             if(footer != null || !string.IsNullOrEmpty(pdfHtmlFooter))
             {
-                double top2 = 0; double height2 = 0;
+                double topFooter = 0; double heightFooter = 0;
 
                 //Check footer from template html
                 if (!string.IsNullOrEmpty(pdfHtmlFooter))
                 {
-                    effectiveFooterContent = ParseFooter(pdfHtmlFooter, out height2, out top2);
+                    effectiveFooterContent = ParseFooter(pdfHtmlFooter, out heightFooter, out topFooter);
                 }
                 //Check footer from XML setting
                 else if (footer != null)
                 {
-                    if (footer.Attributes != null && footer.Attributes["top"] != null) double.TryParse(footer.Attributes["top"].Value, out top2);
-                    if (footer.Attributes != null && footer.Attributes["height"] != null) double.TryParse(footer.Attributes["height"].Value, out height2);
+                    if (footer.Attributes != null && footer.Attributes["top"] != null) double.TryParse(footer.Attributes["top"].Value, out topFooter);
+                    if (footer.Attributes != null && footer.Attributes["height"] != null) double.TryParse(footer.Attributes["height"].Value, out heightFooter);
                     effectiveFooterContent = footer.InnerText;
                 }
 
-                // With XML settings the footer box ends at top2 with the height from the settings,
-                // for example bottom 50, top2 790 and height 25 give y 815 and height 25.
+                // With XML settings the footer box ends at topFooter with the height from the settings,
+                // for example bottom 50, topFooter 790 and height 25 give y 815 and height 25.
                 if (xmlSetting.HasXmlSetting)
                 {
-                    doc.Rect.SetRect(doc.Rect.Left, doc.Rect.Bottom + top2 - xmlSetting.FooterHeight,
+                    doc.Rect.SetRect(doc.Rect.Left, doc.Rect.Bottom + topFooter - xmlSetting.FooterHeight,
                     doc.Rect.Width, xmlSetting.FooterHeight);
                 }
                 else
                 {
-                    doc.Rect.SetRect(doc.Rect.Left, doc.Rect.Bottom + top2,
-                   doc.Rect.Width, height2);
+                    doc.Rect.SetRect(doc.Rect.Left, doc.Rect.Bottom + topFooter,
+                   doc.Rect.Width, heightFooter);
                 }
 
                 for (int pageNum = 1; pageNum <= doc.PageCount; pageNum++)
