@@ -26,7 +26,7 @@ Public Class CULandingPage
         param(2) = New SqlParameter("@newsletterdelivery_id", SqlDbType.Int)
         param(2).Value = Convert.ToInt32(NewsletterDeliveryID)
         param(3) = New SqlParameter("@target", SqlDbType.NVarChar, 1024)
-        param(3).Value = Convert.ToString(TargetURL)
+        param(3).Value = TargetURL
         param(4) = New SqlParameter("@obj_type", SqlDbType.Int)
         param(4).Value = Convert.ToInt32(ObjektType)
         cmd_ID = "NL_SaveDeliveryClickAction"
