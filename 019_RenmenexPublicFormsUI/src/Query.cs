@@ -131,35 +131,35 @@ namespace Renmenex.PublicForms.UI
         /// </summary>
         public string CourseSettingsQuery(string Query)
 		{
-			// Parts beyond the slots of array2 throw IndexOutOfRangeException; missing parts
+			// Parts beyond the Slots throw IndexOutOfRangeException; missing parts
 			// default to "0".
-			string[] array = Query.Split('-');
-			string[] array2 = new string[5]; 
-			array2[0] = "0";
-			array2[1] = "0";
-			array2[2] = "0";
-			array2[3] = "0";
-			array2[4] = "0";
-			for (int i = 0; i < array.Length; i++)
+			string[] QueryParts = Query.Split('-');
+			string[] Slots = new string[5]; 
+			Slots[0] = "0";
+			Slots[1] = "0";
+			Slots[2] = "0";
+			Slots[3] = "0";
+			Slots[4] = "0";
+			for (int i = 0; i < QueryParts.Length; i++)
 			{
-				array2[i] = array[i];
+				Slots[i] = QueryParts[i];
 			}
 
-            this.mPart = array2[0];
+            this.mPart = Slots[0];
             // Slot 3 is the course id and must be numeric or Convert.ToInt32 throws; checkCourse
             // decides the id that is loaded.
-            this.mCourseID = this.Course.checkCourse(Convert.ToInt32(array2[3]));
+            this.mCourseID = this.Course.checkCourse(Convert.ToInt32(Slots[3]));
             this.LoadCourse(Convert.ToInt32(this.mCourseID));
 
 			// The delivery id is taken only when the check accepts it; otherwise the default "0"
 			// or an earlier value stays.
-			if (this.UtilityCheck.CheckNewsletterDeliveryID(array2[4]) == true)
+			if (this.UtilityCheck.CheckNewsletterDeliveryID(Slots[4]) == true)
 			{
-                this.mNLDeliveryID = array2[4];
+                this.mNLDeliveryID = Slots[4];
 			}
 			// Slots 1 and 2 go to the permission check with the fixed mode 3, and its result is
 			// returned.
-			return UtilityCheck.CheckContactPermission(array2[1], array2[2], 3);
+			return UtilityCheck.CheckContactPermission(Slots[1], Slots[2], 3);
 		}
 
 
@@ -168,22 +168,22 @@ namespace Renmenex.PublicForms.UI
 		/// </summary>
 		public string CourseRegistrationQuery(string Query)
 		{
-			string[] array = Query.Split('-');
-			string[] array2 = new string[4]; 
-			array2[0] = "0";
-			array2[1] = "0";
-			array2[2] = "0";
-			array2[3] = "0";
-			for (int i = 0; i < array.Length; i++)
+			string[] QueryParts = Query.Split('-');
+			string[] Slots = new string[4]; 
+			Slots[0] = "0";
+			Slots[1] = "0";
+			Slots[2] = "0";
+			Slots[3] = "0";
+			for (int i = 0; i < QueryParts.Length; i++)
 			{
-				array2[i] = array[i];
+				Slots[i] = QueryParts[i];
 			}
 
-			mPart = array2[0];
-            mLabellingID = array2[1];
-			mCourseID = Convert.ToString(Course.checkCourse(Convert.ToInt32(array2[3])));
+			mPart = Slots[0];
+            mLabellingID = Slots[1];
+			mCourseID = Convert.ToString(Course.checkCourse(Convert.ToInt32(Slots[3])));
             LoadCourse(Convert.ToInt32(this.mCourseID));
-            return array2[2];
+            return Slots[2];
 		}
 
 
@@ -192,18 +192,18 @@ namespace Renmenex.PublicForms.UI
         /// </summary>
         public string CourseMailQuery(string Query)
         {
-            string[] array = Query.Split('-');
-            string[] array2 = new string[3];
-            array2[0] = "0";
-            array2[1] = "0";
-            array2[2] = "0";
-            for (int i = 0; i < array.Length; i++)
+            string[] QueryParts = Query.Split('-');
+            string[] Slots = new string[3];
+            Slots[0] = "0";
+            Slots[1] = "0";
+            Slots[2] = "0";
+            for (int i = 0; i < QueryParts.Length; i++)
             {
-                array2[i] = array[i];
+                Slots[i] = QueryParts[i];
             }
 
-            mObjID = array2[2];
-            return UtilityCheck.CheckContactPermission(array2[0], array2[1], 3);
+            mObjID = Slots[2];
+            return UtilityCheck.CheckContactPermission(Slots[0], Slots[1], 3);
         }
       
 
@@ -215,16 +215,16 @@ namespace Renmenex.PublicForms.UI
 		{
 
             string LanguageID = "0";
-            string[] array = Query.Split('-');
-            string[] array2 = new string[3];
-            array2[0] = "0";
-            array2[1] = "0";
-            array2[2] = "0";
+            string[] QueryParts = Query.Split('-');
+            string[] Slots = new string[3];
+            Slots[0] = "0";
+            Slots[1] = "0";
+            Slots[2] = "0";
             try
             {
-                for (int i = 0; i < array.Length; i++)
+                for (int i = 0; i < QueryParts.Length; i++)
                 {
-                    array2[i] = array[i];
+                    Slots[i] = QueryParts[i];
                 }
             }
             catch
@@ -233,9 +233,9 @@ namespace Renmenex.PublicForms.UI
 
                 try
                 {
-                    mObjID = array2[0];
-                    mNLDeliveryID = array2[2];
-                    LanguageID = array2[1];
+                    mObjID = Slots[0];
+                    mNLDeliveryID = Slots[2];
+                    LanguageID = Slots[1];
                 }
                 catch
                 {
