@@ -181,7 +181,7 @@ namespace Renmenex.PublicForms.UI
 
 			mPart = Slots[0];
             mLabellingID = Slots[1];
-			mCourseID = Convert.ToString(Course.checkCourse(Convert.ToInt32(Slots[3])));
+			mCourseID = Course.checkCourse(Convert.ToInt32(Slots[3]));
             LoadCourse(Convert.ToInt32(this.mCourseID));
             return Slots[2];
 		}
