@@ -27,7 +27,7 @@ namespace Renmenex.PublicForms.UI
             ContactID = UtilityCheck.CheckContactPermission(
                     Utility.GetQueryString("ci", "0"),
                     Utility.GetQueryString("co", ""),
-                    3
+                    Permission.read
                 );
             Contact.Load(ContactID);
 

@@ -383,7 +383,7 @@ namespace Renmenex.PublicForms.UI
             // and "co" query values, and it is written into txbCID on every request, so a
             // posted-back value in that box is always overwritten before Contact.Load and before
             // butSave_Click reads it.
-            txbCID.Text = UtilityCheck.CheckContactPermission(Utility.GetQueryString("ci", "0"), Utility.GetQueryString("co", ""), 3);
+            txbCID.Text = UtilityCheck.CheckContactPermission(Utility.GetQueryString("ci", "0"), Utility.GetQueryString("co", ""), Permission.read);
       
             Contact.Load(txbCID.Text);
 

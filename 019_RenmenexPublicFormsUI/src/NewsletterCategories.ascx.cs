@@ -53,7 +53,7 @@ namespace Renmenex.PublicForms.UI
             // The contact id from the link is used only after CheckContactPermission has checked
             // it against the "co" code; every later load uses the returned value, not the raw
             // query string.
-            ContactIDTextBox.Text = this.UtilityCheck.CheckContactPermission(this.Utility.GetQueryString("ci", "0"), this.Utility.GetQueryString("co", ""), 3);
+            ContactIDTextBox.Text = this.UtilityCheck.CheckContactPermission(this.Utility.GetQueryString("ci", "0"), this.Utility.GetQueryString("co", ""), Permission.read);
             ContactID = ContactIDTextBox.Text;
             this.Contact.Load(ContactIDTextBox.Text);
 

@@ -59,7 +59,7 @@ namespace Renmenex.PublicForms.UI
             Code = this.Utility.GetQueryString("co", "");
             // The id is replaced by the result of CheckContactPermission, and that value is what
             // the redirect and the unsubscribe use.
-            ContactIDTextBox.Text = this.UtilityCheck.CheckContactPermission(ContactIDTextBox.Text, Code, 3);
+            ContactIDTextBox.Text = this.UtilityCheck.CheckContactPermission(ContactIDTextBox.Text, Code, Permission.read);
             this.Contact.Load(ContactIDTextBox.Text);
 
             CULabelling.LanguageCode = Convert.ToInt32(CULanguage.GetActiveLanguage(this.Contact.LanguageID));

@@ -34,7 +34,7 @@ namespace Renmenex.PublicForms.UI
 
             // The contact is loaded only after the link's code has been checked, and the language
             // is taken from that contact.
-            ContactID = this.UtilityCheck.CheckContactPermission(this.Utility.GetQueryString("ci", "0"), this.Utility.GetQueryString("co", ""), 3);
+            ContactID = this.UtilityCheck.CheckContactPermission(this.Utility.GetQueryString("ci", "0"), this.Utility.GetQueryString("co", ""), Permission.read);
 
             this.Contact.Load(ContactID);
             CULabelling.LanguageCode = Convert.ToInt32(CULanguage.GetActiveLanguage(this.Contact.LanguageID));

@@ -38,7 +38,7 @@ namespace Renmenex.PublicForms.UI
 
             UtilityCheck.CheckURL();
 
-            ContactID = UtilityCheck.CheckContactPermission(Utility.GetQueryString("ci", "0"), Utility.GetQueryString("co", ""), 3);
+            ContactID = UtilityCheck.CheckContactPermission(Utility.GetQueryString("ci", "0"), Utility.GetQueryString("co", ""), Permission.read);
             Contact.Load(ContactID);
 
             CULabelling.LanguageCode = Convert.ToInt32(CULanguage.GetActiveLanguage(Contact.LanguageID));

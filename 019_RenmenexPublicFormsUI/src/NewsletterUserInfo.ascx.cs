@@ -34,7 +34,7 @@ namespace Renmenex.PublicForms.UI
             CULanguage = new Renmenex.ContentUpdate.Language();
             CULabelling = new Renmenex.ContentUpdate.Field();
 
-            ContactID = UtilityCheck.CheckContactPermission(Utility.GetQueryString("ci", "0"), Utility.GetQueryString("co", ""), 3);
+            ContactID = UtilityCheck.CheckContactPermission(Utility.GetQueryString("ci", "0"), Utility.GetQueryString("co", ""), Permission.read);
             Contact.Load(ContactID);
             NewsletterDeliveryID = Utility.GetQueryString("nd", "0");
             if (!UtilityCheck.CheckNewsletterDeliveryID(NewsletterDeliveryID))

@@ -159,7 +159,7 @@ namespace Renmenex.PublicForms.UI
 			}
 			// Slots 1 and 2 go to the permission check with the fixed mode 3, and its result is
 			// returned.
-			return UtilityCheck.CheckContactPermission(Slots[1], Slots[2], 3);
+			return UtilityCheck.CheckContactPermission(Slots[1], Slots[2], Permission.read);
 		}
 
 
@@ -203,7 +203,7 @@ namespace Renmenex.PublicForms.UI
             }
 
             mObjID = Slots[2];
-            return UtilityCheck.CheckContactPermission(Slots[0], Slots[1], 3);
+            return UtilityCheck.CheckContactPermission(Slots[0], Slots[1], Permission.read);
         }
       
 

@@ -51,7 +51,7 @@ namespace Renmenex.PublicForms.UI
 
             if ((this.CUObj.Properties["ContactRequired"].Value == "1") && this.PublicUtility.GetQueryString("Preview", "") == "")
             {
-                this.PublicUtilityCheck.CheckContactPermission(this.PublicUtility.GetQueryString("ci", "0"), this.PublicUtility.GetQueryString("co", ""), 3);
+                this.PublicUtilityCheck.CheckContactPermission(this.PublicUtility.GetQueryString("ci", "0"), this.PublicUtility.GetQueryString("co", ""), Permission.read);
             }
         }
 	}

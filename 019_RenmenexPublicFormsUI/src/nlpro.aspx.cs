@@ -134,7 +134,7 @@ namespace Renmenex.PublicForms.UI
 
             if (!Page.Equals("9") && !Page.Equals("11"))
             {
-                ContactID = UtilityCheck.CheckContactPermission(Utility.GetQueryString("ci", "0"), Utility.GetQueryString("co", ""), 3, FormIDLabel);
+                ContactID = UtilityCheck.CheckContactPermission(Utility.GetQueryString("ci", "0"), Utility.GetQueryString("co", ""), Permission.read, FormIDLabel);
                 Contact.Load(ContactID);
 
                 CULabelling.LanguageCode = Convert.ToInt32(CULanguage.GetActiveLanguage(Contact.LanguageID));
