@@ -533,10 +533,10 @@ namespace Renmenex.PublicForms.UI
 			Match mMatchFirst = Regex.Match(str, @"(\d+)([dwm])");
 			if (mMatchFirst.Success)
 			{
-				int num = 0;
-				// TryParse leaves num at 0 when the digits overflow int, so a huge value yields 0
+				int count = 0;
+				// TryParse leaves count at 0 when the digits overflow int, so a huge value yields 0
 				// days.
-				int.TryParse(mMatchFirst.Groups[1].Value, out num);
+				int.TryParse(mMatchFirst.Groups[1].Value, out count);
 
 				//m,w,d
 				int factor = 1;
@@ -554,7 +554,7 @@ namespace Renmenex.PublicForms.UI
 				}
 
 				// Large counts can overflow silently, e.g. 100000000m times 30 exceeds int range.
-				return num * factor;
+				return count * factor;
 			}
 			else return 0;
 		}
