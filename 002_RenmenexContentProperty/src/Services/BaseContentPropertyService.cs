@@ -666,8 +666,7 @@ namespace Renmenex.ContentProperty.Services
             string tableName = XmlContentHelper.GetBaseContentTableName(fieldKey);
             // A missing XML file for this table is not an error. The method falls through and
             // returns null.
-            bool flag = _xmlService.ExistPropertyXmlFile(tableName, "Base");
-            if (flag)
+            if (_xmlService.ExistPropertyXmlFile(tableName, "Base"))
             {
                 // Only these seven keys have an XML form. Any other key finds the file check done
                 // but returns null.
