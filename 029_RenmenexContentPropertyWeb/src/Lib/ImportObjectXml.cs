@@ -410,7 +410,7 @@ namespace Renmenex.ContentProperty.Web.Lib
 
                 // Entries (class 4) get their other parent links as well; a new parent that is not
                 // yet in the mapping is created first.
-                if (obj.obj_class_id == 4)
+                if (obj.obj_class_id == (int)CuClass.Container)
                 {
                     var entryObj = new Renmenex.ContentUpdate.Obj(createdObjId);
                     CorrectEntryRelation(createdObjId, parentId);
