@@ -85,16 +85,16 @@ namespace Renmenex.ContentProperty.Web.Controllers
                 Sync(DateTime.Now.ToString(), "both");
             }
 
-            var obj = JsonConvert.SerializeObject(dto);
+            var json = JsonConvert.SerializeObject(dto);
 
             var folderName = Server.MapPath(string.Format("~/DataTransfer/Backend/{0:yyyyMMdd_HHmm}_obj-{1}/", DateTime.Now, objId));
             if (!System.IO.Directory.Exists(folderName))
             {
                 System.IO.Directory.CreateDirectory(folderName);
             }
-            System.IO.File.WriteAllText(string.Format("{0}{1}.json", folderName, objId), obj);
+            System.IO.File.WriteAllText(string.Format("{0}{1}.json", folderName, objId), json);
 
-            return Content(obj);
+            return Content(json);
         }
 
         public ActionResult PublishDocumentList(int objId, int clientId)
