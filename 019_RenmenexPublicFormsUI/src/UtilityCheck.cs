@@ -91,8 +91,8 @@ namespace Renmenex.PublicForms.UI
 		}
 
 		/// <summary>
-		/// Returns the contact id as a string (the variable name says Email, but the column read is
-		/// contact_id), or an empty string when no match and no redirect.
+		/// Returns the contact id (the contact_id column) as a string, or an empty string when no
+		/// match and no redirect.
 		/// </summary>
 		public string CheckContactPermission(string ContactID, string Code, bool redirectWhenInvalid)
 		{
@@ -100,7 +100,7 @@ namespace Renmenex.PublicForms.UI
 			SqlDataReader dr;
 
 			int Result = 0;
-			string Email = "";
+			string FoundContactID = "";
 			
 			SqlParameter[] aParam = new SqlParameter[2];
 			aParam[0] = new SqlParameter("@Code", Code);
@@ -115,7 +115,7 @@ namespace Renmenex.PublicForms.UI
 			if (dr.Read())
 			{
 				Result++;
-				Email = dr["contact_id"].ToString();
+				FoundContactID = dr["contact_id"].ToString();
 			}
 			else if (redirectWhenInvalid)
 			{
@@ -124,7 +124,7 @@ namespace Renmenex.PublicForms.UI
 			}
 			dr.Close();
 
-			return Email;
+			return FoundContactID;
 
 		}
 
@@ -138,7 +138,7 @@ namespace Renmenex.PublicForms.UI
 			SqlDataReader dr;
 
 			int Result = 0;
-			string Email = "";
+			string FoundContactID = "";
 			
 			SqlParameter[] aParam = new SqlParameter[3];
 			aParam[0] = new SqlParameter("@Code", Code);
@@ -154,7 +154,7 @@ namespace Renmenex.PublicForms.UI
 			if (dr.Read())
 			{
 				Result++;
-				Email = dr["contact_id"].ToString();
+				FoundContactID = dr["contact_id"].ToString();
 			}
 			else
 			{
@@ -163,7 +163,7 @@ namespace Renmenex.PublicForms.UI
 			}
 			dr.Close();
 
-			return Email;
+			return FoundContactID;
 
 		}
 
@@ -177,7 +177,7 @@ namespace Renmenex.PublicForms.UI
 			SqlDataReader dr;
 
 			int Result = 0;
-			string Email = "";
+			string FoundContactID = "";
 			
 			SqlParameter[] aParam = new SqlParameter[3];
 			aParam[0] = new SqlParameter("@Code", Code);
@@ -193,7 +193,7 @@ namespace Renmenex.PublicForms.UI
 			if (dr.Read())
 			{
 				Result++;
-				Email = dr["contact_id"].ToString();
+				FoundContactID = dr["contact_id"].ToString();
 			}
 			else
 			{
@@ -202,7 +202,7 @@ namespace Renmenex.PublicForms.UI
 			}
 			dr.Close();
 
-			return Email;
+			return FoundContactID;
 
 		}
 
@@ -216,7 +216,7 @@ namespace Renmenex.PublicForms.UI
 			SqlDataReader dr;
 
 			int Result = 0;
-			string Email = "";
+			string FoundContactID = "";
 			
 			SqlParameter[] aParam = new SqlParameter[2];
 			aParam[0] = new SqlParameter("@Code", Code);
@@ -231,7 +231,7 @@ namespace Renmenex.PublicForms.UI
 			if (dr.Read())
 			{
 				Result++;
-				Email = dr["contact_id"].ToString();
+				FoundContactID = dr["contact_id"].ToString();
 			}
 			else
 			{
@@ -240,7 +240,7 @@ namespace Renmenex.PublicForms.UI
 			}
 			dr.Close();
 
-			return Email;
+			return FoundContactID;
 
 		}
 
