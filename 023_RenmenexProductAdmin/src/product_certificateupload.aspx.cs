@@ -563,7 +563,7 @@ namespace Renmenex.ProductAdmin
             string ServerPath = "";
 
             string sourcePath = Utility.GetSettingValue("PROD_Certificate_Path_Origin");
-            string sourcePath2 = "";
+            string editingImagePath = "";
             int h = 0;
             int w = 0;
 
@@ -583,8 +583,8 @@ namespace Renmenex.ProductAdmin
                 ChosenDPI.Text = img.HorizontalResolution.ToString() + " dpi";
 
                 Utility.GetHeightWidth("PROD_Certificate_Size_ProductMnt", ref h, ref w);
-                sourcePath2 = Utility.ConCatPath(_DefaultImagePath, Utility.AddHeightWidthToFileName(FileName, h, w));
-                imgCurrentImage.ImageUrl = sourcePath2.Replace('\\', '/');
+                editingImagePath = Utility.ConCatPath(_DefaultImagePath, Utility.AddHeightWidthToFileName(FileName, h, w));
+                imgCurrentImage.ImageUrl = editingImagePath.Replace('\\', '/');
 
             }
         }
@@ -637,9 +637,9 @@ namespace Renmenex.ProductAdmin
                 filename = Renmenex.ContentUpdate.Utility.ReplaceCharacter(filename);
                 string ServerPath = "";
                 string sourcePath = Utility.GetSettingValue("PROD_Certificate_Path_Origin");
-                string sourcePath2 = Utility.GetSettingValue("PROD_Certificate_Path_ProductMnt");
-                string sourcePath3 = Utility.GetSettingValue("PROD_Certificate_Path_Size1");
-                string sourcePath4 = Utility.GetSettingValue("PROD_Certificate_Path_Size2");
+                string editingImagePath = Utility.GetSettingValue("PROD_Certificate_Path_ProductMnt");
+                string imageSize1Path = Utility.GetSettingValue("PROD_Certificate_Path_Size1");
+                string imageSize2Path = Utility.GetSettingValue("PROD_Certificate_Path_Size2");
                 int h = 0;
                 int w = 0;
                 ImageFormat format = ImageFormat.Jpeg;
@@ -671,38 +671,38 @@ namespace Renmenex.ProductAdmin
                 }
 
                 Utility.GetHeightWidth("PROD_Certificate_Size_ProductMnt", ref h, ref w);
-                sourcePath2 = Utility.ConCatPath("~", sourcePath2);
-                sourcePath2 = Utility.ConCatPath(sourcePath2, Utility.AddHeightWidthToFileName(filename, h, w));
-                sourcePath2 = Server.MapPath(sourcePath2);
-                serverDir = Utility.GetDirectoryPath(sourcePath2);
+                editingImagePath = Utility.ConCatPath("~", editingImagePath);
+                editingImagePath = Utility.ConCatPath(editingImagePath, Utility.AddHeightWidthToFileName(filename, h, w));
+                editingImagePath = Server.MapPath(editingImagePath);
+                serverDir = Utility.GetDirectoryPath(editingImagePath);
                 if (!Directory.Exists(serverDir))
                 {
                     Directory.CreateDirectory(serverDir);
                 }
-                Utility.CreateImage(ServerPath, sourcePath2, format, w, h, true);
+                Utility.CreateImage(ServerPath, editingImagePath, format, w, h, true);
 
                 Utility.GetHeightWidth("PROD_Certificate_Size_Size1", ref h, ref w);
-                sourcePath3 = Utility.ConCatPath("~", sourcePath3);
-                sourcePath3 = Utility.ConCatPath(sourcePath3, Utility.AddHeightWidthToFileName(filename, h, w));
-                sourcePath3 = Server.MapPath(sourcePath3);
-                serverDir = Utility.GetDirectoryPath(sourcePath3);
+                imageSize1Path = Utility.ConCatPath("~", imageSize1Path);
+                imageSize1Path = Utility.ConCatPath(imageSize1Path, Utility.AddHeightWidthToFileName(filename, h, w));
+                imageSize1Path = Server.MapPath(imageSize1Path);
+                serverDir = Utility.GetDirectoryPath(imageSize1Path);
                 if (!Directory.Exists(serverDir))
                 {
                     Directory.CreateDirectory(serverDir);
                 }
-                Utility.CreateImage(ServerPath, sourcePath3, format, w, h, true);
+                Utility.CreateImage(ServerPath, imageSize1Path, format, w, h, true);
 
                 Utility.GetHeightWidth("PROD_Certificate_Size_Size2", ref h, ref w);
-                sourcePath4 = Utility.ConCatPath("~", sourcePath4);
-                sourcePath4 = Utility.ConCatPath(sourcePath4, Utility.AddHeightWidthToFileName(filename, h, w));
-                sourcePath4 = Server.MapPath(sourcePath4);
-                serverDir = Utility.GetDirectoryPath(sourcePath4);
+                imageSize2Path = Utility.ConCatPath("~", imageSize2Path);
+                imageSize2Path = Utility.ConCatPath(imageSize2Path, Utility.AddHeightWidthToFileName(filename, h, w));
+                imageSize2Path = Server.MapPath(imageSize2Path);
+                serverDir = Utility.GetDirectoryPath(imageSize2Path);
                 if (!Directory.Exists(serverDir))
                 {
                     Directory.CreateDirectory(serverDir);
                 }
 
-                Utility.CreateImage(ServerPath, sourcePath4, format, w, h, true);
+                Utility.CreateImage(ServerPath, imageSize2Path, format, w, h, true);
             }
             catch (Exception ex)
             {
@@ -724,9 +724,9 @@ namespace Renmenex.ProductAdmin
                 filename = Renmenex.ContentUpdate.Utility.ReplaceCharacter(filename);
                 string sourcePath = Utility.GetSettingValue("PROD_Certificate_Path_Origin");
                 string ServerPath = "";
-                string sourcePath2 = Utility.GetSettingValue("PROD_Certificate_Path_ProductMnt");
-                string sourcePath3 = Utility.GetSettingValue("PROD_Certificate_Path_Size1");
-                string sourcePath4 = Utility.GetSettingValue("PROD_Certificate_Path_Size2");
+                string editingImagePath = Utility.GetSettingValue("PROD_Certificate_Path_ProductMnt");
+                string imageSize1Path = Utility.GetSettingValue("PROD_Certificate_Path_Size1");
+                string imageSize2Path = Utility.GetSettingValue("PROD_Certificate_Path_Size2");
 
                 int h = 0;
                 int w = 0;
@@ -745,30 +745,30 @@ namespace Renmenex.ProductAdmin
                 }
 
                 Utility.GetHeightWidth("PROD_Certificate_Size_ProductMnt", ref h, ref w);
-                sourcePath2 = Utility.ConCatPath("~", sourcePath2);
-                sourcePath2 = Utility.ConCatPath(sourcePath2, Utility.AddHeightWidthToFileName(filename, h, w));
-                sourcePath2 = Server.MapPath(sourcePath2);
-                if (File.Exists(sourcePath2))
+                editingImagePath = Utility.ConCatPath("~", editingImagePath);
+                editingImagePath = Utility.ConCatPath(editingImagePath, Utility.AddHeightWidthToFileName(filename, h, w));
+                editingImagePath = Server.MapPath(editingImagePath);
+                if (File.Exists(editingImagePath))
                 {
-                    File.Delete(sourcePath2);
+                    File.Delete(editingImagePath);
                 }
 
                 Utility.GetHeightWidth("PROD_Certificate_Size_Size1", ref h, ref w);
-                sourcePath3 = Utility.ConCatPath("~", sourcePath3);
-                sourcePath3 = Utility.ConCatPath(sourcePath3, Utility.AddHeightWidthToFileName(filename, h, w));
-                sourcePath3 = Server.MapPath(sourcePath3);
-                if (File.Exists(sourcePath3))
+                imageSize1Path = Utility.ConCatPath("~", imageSize1Path);
+                imageSize1Path = Utility.ConCatPath(imageSize1Path, Utility.AddHeightWidthToFileName(filename, h, w));
+                imageSize1Path = Server.MapPath(imageSize1Path);
+                if (File.Exists(imageSize1Path))
                 {
-                    File.Delete(sourcePath3);
+                    File.Delete(imageSize1Path);
                 }
 
                 Utility.GetHeightWidth("PROD_Certificate_Size_Size2", ref h, ref w);
-                sourcePath4 = Utility.ConCatPath("~", sourcePath4);
-                sourcePath4 = Utility.ConCatPath(sourcePath4, Utility.AddHeightWidthToFileName(filename, h, w));
-                sourcePath4 = Server.MapPath(sourcePath4);
-                if (File.Exists(sourcePath4))
+                imageSize2Path = Utility.ConCatPath("~", imageSize2Path);
+                imageSize2Path = Utility.ConCatPath(imageSize2Path, Utility.AddHeightWidthToFileName(filename, h, w));
+                imageSize2Path = Server.MapPath(imageSize2Path);
+                if (File.Exists(imageSize2Path))
                 {
-                    File.Delete(sourcePath4);
+                    File.Delete(imageSize2Path);
                 }
             
             }
