@@ -456,22 +456,22 @@ public class Project_Overview : System.Web.UI.Page
         ProjekteDropDown.Items.Clear();
         if (CompanyDropDown.SelectedItem.Value != "0")
         {
-            string strQuery2;
-            DataSet myDataSet2;
+            string strQuery;
+            DataSet myDataSet;
             // The company ID is parsed to long before going into the SQL text. Anything that is
             // not a number throws here and never reaches the query.
             long companyId = long.Parse(CompanyDropDown.SelectedItem.Value);
 
-            strQuery2 = @"SELECT" +
+            strQuery = @"SELECT" +
                         " project_name AS text, " +
                         " main_project_id AS id" +
                         " FROM MAIN_PROJECT WHERE (fk_company_id = " + companyId + ")" +
                         " ORDER BY text";
 
-            myDataSet2 = Renmenex.Contact.DB.GetDataset(strQuery2);
+            myDataSet = Renmenex.Contact.DB.GetDataset(strQuery);
 
             ProjekteDropDown.AppendDataBoundItems = true;
-            ProjekteDropDown.DataSource = myDataSet2;
+            ProjekteDropDown.DataSource = myDataSet;
             ProjekteDropDown.DataTextField = "text";
             ProjekteDropDown.DataValueField = "id";
             ProjekteDropDown.DataBind();
@@ -500,20 +500,20 @@ public class Project_Overview : System.Web.UI.Page
         SubProjekteDropDown.Items.Clear();
         if (ProjekteDropDown.SelectedItem.Value != "0")
         {
-            string strQuery2;
-            DataSet myDataSet2;
+            string strQuery;
+            DataSet myDataSet;
             long projectId = long.Parse(ProjekteDropDown.SelectedItem.Value);
 
-            strQuery2 = @"SELECT" +
+            strQuery = @"SELECT" +
                         " sub_project_name AS text, " +
                         " sub_project_id AS id" +
                         " FROM SUB_PROJECT WHERE (fk_main_project_id = " + projectId + ")" +
                         " ORDER BY text";
 
-            myDataSet2 = Renmenex.Contact.DB.GetDataset(strQuery2);
+            myDataSet = Renmenex.Contact.DB.GetDataset(strQuery);
 
             SubProjekteDropDown.AppendDataBoundItems = true;
-            SubProjekteDropDown.DataSource = myDataSet2;
+            SubProjekteDropDown.DataSource = myDataSet;
             SubProjekteDropDown.DataTextField = "text";
             SubProjekteDropDown.DataValueField = "id";
             SubProjekteDropDown.DataBind();
