@@ -396,8 +396,8 @@ namespace Renmenex.ProductAdmin
         {
             // Selecting a row does not edit in place but redirects with that row's link id, so the
             // page reloads in edit mode through initAll.
-            HiddenField hidValue1 = (HiddenField)gvCertificates.Rows[e.NewSelectedIndex].FindControl("hfPROD_base_Product_Certificate_id");
-            Utility.Redirect(this.Page, hidValue1.Value, "");
+            HiddenField hidValue = (HiddenField)gvCertificates.Rows[e.NewSelectedIndex].FindControl("hfPROD_base_Product_Certificate_id");
+            Utility.Redirect(this.Page, hidValue.Value, "");
         }
 
         //--------  Validate ---------//
