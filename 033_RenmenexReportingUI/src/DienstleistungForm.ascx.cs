@@ -42,7 +42,7 @@
                 {
                 }
                 CULabelling = new Renmenex.Labelling.Labelling(
-                            System.Convert.ToInt32(MaskLanguage));
+                            MaskLanguage);
 
                 if (!IsPostBack)
                 {

@@ -79,7 +79,7 @@ namespace Renmenex.Reporting.UI
       }
 
       // Language 0 is used if reading the identity failed.
-      this.CULabelling = new Renmenex.Labelling.Labelling(System.Convert.ToInt32(this.MaskLanguage));
+      this.CULabelling = new Renmenex.Labelling.Labelling(this.MaskLanguage);
 
       // Labels and the grid are set only on the first request. After that, the grid rebuilds from
       // ViewState until BindGrid is called again.

@@ -358,7 +358,7 @@ namespace Renmenex.Reporting.UI
       {
       }
 
-      this.CULabelling = new Renmenex.Labelling.Labelling(System.Convert.ToInt32(this.MaskLanguage));
+      this.CULabelling = new Renmenex.Labelling.Labelling(this.MaskLanguage);
 
       // The client script attributes and the dropdown contents are set only on the first request
       // and are kept in ViewState after that. Setting them again on postback would reset the

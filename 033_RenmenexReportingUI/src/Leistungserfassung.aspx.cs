@@ -79,7 +79,7 @@ namespace Renmenex.Reporting.UI
             catch
             {
             }
-            CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(MaskLanguage));
+            CULabelling = new Renmenex.Labelling.Labelling(MaskLanguage);
 
             if (!IsPostBack)
             {

@@ -195,7 +195,7 @@ namespace Renmenex.Reporting.UI
             {
             }
 
-            this.CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(this.MaskLanguage));
+            this.CULabelling = new Renmenex.Labelling.Labelling(this.MaskLanguage);
 
             if (!IsPostBack)
 			{

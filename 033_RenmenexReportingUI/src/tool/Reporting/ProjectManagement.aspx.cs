@@ -33,7 +33,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting
             catch
             {
             }
-            CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(MaskLanguage));
+            CULabelling = new Renmenex.Labelling.Labelling(MaskLanguage);
 
             if (!IsPostBack)
             {

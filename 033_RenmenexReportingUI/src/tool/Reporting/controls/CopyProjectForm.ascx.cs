@@ -54,7 +54,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
             }
             catch{}
 
-            CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(MaskLanguage));
+            CULabelling = new Renmenex.Labelling.Labelling(MaskLanguage);
             // Client handlers and labels are set only on the first request. On postbacks,
             // ViewState and the extenders' own state keep them.
             if (!IsPostBack) {

@@ -111,7 +111,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
             {
             }
             CULabelling = new Renmenex.Labelling.Labelling(
-                        System.Convert.ToInt32(MaskLanguage));
+                        MaskLanguage);
         }
 
         /// <summary>

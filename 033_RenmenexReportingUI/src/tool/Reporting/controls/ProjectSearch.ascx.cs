@@ -65,7 +65,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
             {
             };
 
-            CULabelling = new Renmenex.Labelling.Labelling(System.Convert.ToInt32(this.MaskLanguage));
+            CULabelling = new Renmenex.Labelling.Labelling(this.MaskLanguage);
 
             if (!IsPostBack)
             {

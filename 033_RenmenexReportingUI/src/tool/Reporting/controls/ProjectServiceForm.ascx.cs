@@ -47,7 +47,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
             {
             }
 
-            CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(MaskLanguage));
+            CULabelling = new Renmenex.Labelling.Labelling(MaskLanguage);
 
             if (!IsPostBack)
             {

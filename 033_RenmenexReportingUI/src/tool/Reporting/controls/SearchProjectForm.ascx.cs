@@ -25,7 +25,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls {
             try {
                 MaskLanguage = Identity.UILanguageId;
             } catch { }
-            CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(MaskLanguage));
+            CULabelling = new Renmenex.Labelling.Labelling(MaskLanguage);
 
             if (!IsPostBack) {
                 Labelling();

@@ -110,7 +110,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
             {
             }
 
-            CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(MaskLanguage));
+            CULabelling = new Renmenex.Labelling.Labelling(MaskLanguage);
 
             //Wenn noch nicht geladen
             if (!IsPostBack)

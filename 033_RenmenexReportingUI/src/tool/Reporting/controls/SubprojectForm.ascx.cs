@@ -51,7 +51,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
             catch
             {
             }
-            this.CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(this.MaskLanguage));	
+            this.CULabelling = new Renmenex.Labelling.Labelling(this.MaskLanguage);	
             if (!IsPostBack)
             {
                 Labelling();

@@ -44,7 +44,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
             {   
             };
 
-            CULabelling = new Renmenex.Labelling.Labelling(System.Convert.ToInt32(MaskLanguage));
+            CULabelling = new Renmenex.Labelling.Labelling(MaskLanguage);
         
         }
 

@@ -88,7 +88,7 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
             //Request the language label via language identification 
             try {MaskLanguage=Renmenex.ContentUpdate.Identity.UILanguageId;}
             catch{}
-            CULabelling = new Renmenex.Labelling.Labelling(Convert.ToInt32(this.MaskLanguage));
+            CULabelling = new Renmenex.Labelling.Labelling(this.MaskLanguage);
 
             if (!this.IsPostBack)
             {
