@@ -1071,10 +1071,10 @@ Where oe.RowNbr Between (@Offset + 1) AND (@Offset + @OrdersToGet) ";
         // null address changes nothing.
         switch (orderAddress.AddressTypeID)
         {
-          case 0:
+          case (int)OrderAddress.OrderAddress_Type.Billing:
             mBillingAddress = orderAddress;
             break;
-          case 1:
+          case (int)OrderAddress.OrderAddress_Type.Shipping:
             mShippingAddress = orderAddress;
             break;
         }
