@@ -212,32 +212,32 @@ namespace Renmenex.Reporting.UI.tool.Reporting.controls
 
             if (e.Row.RowType == DataControlRowType.Pager)
             {
-                ImageButton button1 = (ImageButton)e.Row.FindControl("BackButton");
-                ImageButton button2 = (ImageButton)e.Row.FindControl("NextButton");
+                ImageButton Back = (ImageButton)e.Row.FindControl("BackButton");
+                ImageButton Next = (ImageButton)e.Row.FindControl("NextButton");
 
-                button1.AlternateText = CULabelling.getString("PreviousPageButton");
-                button2.AlternateText = CULabelling.getString("NextPageButton");
+                Back.AlternateText = CULabelling.getString("PreviousPageButton");
+                Next.AlternateText = CULabelling.getString("NextPageButton");
 
                 if (this.ResultGrid.PageIndex == this.ResultGrid.PageCount - 1)
                 {
-                    button2.ImageUrl = "~/tool/img/leistungserfassung/cu_icon_next_12px_hellblau.gif";
-                    button2.Enabled = false;
+                    Next.ImageUrl = "~/tool/img/leistungserfassung/cu_icon_next_12px_hellblau.gif";
+                    Next.Enabled = false;
                 }
                 else
                 {
-                    button2.ImageUrl = "~/tool/img/leistungserfassung/cu_icon_next_12px_blau.gif";
-                    button2.Enabled = true;
+                    Next.ImageUrl = "~/tool/img/leistungserfassung/cu_icon_next_12px_blau.gif";
+                    Next.Enabled = true;
                 }
 
                 if (this.ResultGrid.PageIndex == 0)
                 {
-                    button1.Enabled = false;
-                    button1.ImageUrl = "~/tool/img/leistungserfassung/cu_icon_back_12px_hellblau.gif";
+                    Back.Enabled = false;
+                    Back.ImageUrl = "~/tool/img/leistungserfassung/cu_icon_back_12px_hellblau.gif";
                 }
                 else
                 {
-                    button1.Enabled = true;
-                    button1.ImageUrl = "~/tool/img/leistungserfassung/cu_icon_back_12px_blau.gif";
+                    Back.Enabled = true;
+                    Back.ImageUrl = "~/tool/img/leistungserfassung/cu_icon_back_12px_blau.gif";
                 }
             }
         }
