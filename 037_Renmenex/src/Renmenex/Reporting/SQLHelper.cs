@@ -438,8 +438,7 @@ namespace Renmenex.Reporting
 
         public static object[] GetData(string SQL, SqlParameter[] param, string[] fields)
         {
-            object[] returnvalue = new object[fields.Length];
-            return returnvalue;
+            return new object[fields.Length];
         }
     }
 }
