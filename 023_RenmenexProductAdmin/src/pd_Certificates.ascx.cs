@@ -299,8 +299,7 @@ namespace Renmenex.ProductAdmin
             // resized variant of the image, not the raw upload.
             imgpath = Utility.ConCatPath(imgpath, Utility.AddHeightWidthToFileName(realFileName,this._DefaultHeight, this._DefaultWidth));
 
-            string checkfront = imgpath;
-            string checkpath = Server.MapPath(checkfront);
+            string checkpath = Server.MapPath(imgpath);
             // If that resized file is missing on disk the placeholder is shown in its place, so
             // the image is never left broken.
             if (File.Exists(checkpath))
