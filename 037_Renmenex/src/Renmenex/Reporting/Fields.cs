@@ -36,10 +36,8 @@ namespace Renmenex.Reporting
 
             Clear();
 
-            string SQL = SelectQry;
-
             DataTable schemaTable;
-            using (SqlDataReader rdr = SQLHelper.GetSchemaOnly(SQL))
+            using (SqlDataReader rdr = SQLHelper.GetSchemaOnly(SelectQry))
             {
                 schemaTable = rdr.GetSchemaTable();
 
