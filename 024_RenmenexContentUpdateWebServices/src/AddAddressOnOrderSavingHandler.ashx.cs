@@ -33,7 +33,7 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
                     string address = context.Request["address"];
                     Renmenex.Shop.OrderAddress orderAddress = serializer.Deserialize<Renmenex.Shop.OrderAddress>(address);
 
-                    if (orderAddress.AddressTypeID == 1)
+                    if (orderAddress.AddressTypeID == (int)OrderAddress.OrderAddress_Type.Shipping)
                     {
                         Helper.TemporarySaveOrderDtoInSession.ShippingAddress = orderAddress;
                     }
