@@ -100,7 +100,7 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
                 emailTemplate = emailTemplate.Replace("[PaymentMethodValue]", paymentName);
 
                 string bankAccountForPayinadvance = string.Empty;
-                if (dto.PaymentID != null && dto.PaymentID == 1)
+                if (dto.PaymentID != null && dto.PaymentID == (int)Payment.PaymentType.PayInAdvance)
                 {
                     bankAccountForPayinadvance = orderConfirmationContainer.Fields["email_bankaccountforpayinadvance"].Value;
                 }
@@ -465,7 +465,7 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
                         orderNr = OrderProcessing.DoOrder(dto);
 
                         // Handle payment
-                        if (dto.PaymentID == 3)
+                        if (dto.PaymentID == (int)Payment.PaymentType.PayByCreditCard)
                         {
 
                             // encode the parameter values so the payment service can read the strings correctly
@@ -515,7 +515,7 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
                 // serialize the return value
                 JavaScriptSerializer ser = new JavaScriptSerializer();
                 orderNr = string.Empty;
-                if (dto != null && dto.PaymentID == 3)
+                if (dto != null && dto.PaymentID == (int)Payment.PaymentType.PayByCreditCard)
                 {
                     orderNr = ser.Serialize(new { Dto = dto, Hash = hash, AcceptUrl = accept_url, DeclineUrl = decline_url});
                 }
