@@ -30,9 +30,7 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
             {
                 if (Helper.TemporarySaveOrderDtoInSession != null)
                 {
-                    Renmenex.Shop.SaveOrderDTO saveOrderDto  = Helper.TemporarySaveOrderDtoInSession;
-
-                    returnValue = OrderProcessing.DoOrder(saveOrderDto);
+                    returnValue = OrderProcessing.DoOrder(Helper.TemporarySaveOrderDtoInSession);
                 }
             }
             catch (Exception ex)
