@@ -161,9 +161,9 @@ namespace Renmenex.StatisticUI
 
                 spParams[0] = new SqlParameter("@aDefStatID", DefStatID);
 
-                SqlParameter oParamBuy = new SqlParameter("@oStatID", SqlDbType.BigInt);
-                oParamBuy.Direction = ParameterDirection.Output;
-                spParams[1] = oParamBuy;
+                SqlParameter oParamStatID = new SqlParameter("@oStatID", SqlDbType.BigInt);
+                oParamStatID.Direction = ParameterDirection.Output;
+                spParams[1] = oParamStatID;
 
                 int creatorID = 0;
                 if (Identity.ContactId != 0)
