@@ -98,9 +98,7 @@ namespace Renmenex.StatisticUI
 
             if (e.Row.RowType == DataControlRowType.DataRow)
             {
-                string t = string.Format("__doPostBack('StartStats1$gvStatsDef', 'Select${0}')", e.Row.RowIndex);
-
-                e.Row.Attributes.Add("onclick", t);
+                e.Row.Attributes.Add("onclick", string.Format("__doPostBack('StartStats1$gvStatsDef', 'Select${0}')", e.Row.RowIndex));
                 DataRowView mDataRowView = (DataRowView)e.Row.DataItem;
                 e.Row.Attributes.Add("data-id", mDataRowView.Row["StatID"].ToString());
             }
