@@ -17,8 +17,8 @@ public class GetUnzip : IHttpHandler
             {
                 string downloadFilename = stat["Output_FileName"].ToString() + ".xls";
 
-                string Owner_Path = OutputManager.GetOutputFullPath(context.Server.MapPath("~/"), stat);
-                string Zip_Filename = Owner_Path + ".zip";
+                string Output_Path = OutputManager.GetOutputFullPath(context.Server.MapPath("~/"), stat);
+                string Zip_Filename = Output_Path + ".zip";
 
                 if (File.Exists(Zip_Filename))
                 {
