@@ -54,8 +54,8 @@ namespace Renmenex.StatisticUI.Tools.STAT.controls
                 }
                 if (_dataRow.Row["Date_End"] != DBNull.Value)
                 {
-                    DateTime d1 = DateTime.Parse(_dataRow.Row["Date_End"].ToString());
-                    if (d1.Year > 1900)
+                    DateTime dateEnd = DateTime.Parse(_dataRow.Row["Date_End"].ToString());
+                    if (dateEnd.Year > 1900)
                     {
                         liEndDate.InnerHtml = _dataRow.Row["Date_End"].ToString();
                     }
