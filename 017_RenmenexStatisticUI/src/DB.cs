@@ -41,7 +41,7 @@ namespace Renmenex.StatisticUI
 
         public static System.Data.DataSet ExecuteDataset(string cmdText, System.Data.SqlClient.SqlParameter[] spParams)
         {
-            return (System.Data.DataSet)SqlHelper.ExecuteDataset(Connection, System.Data.CommandType.Text, cmdText, spParams);
+            return SqlHelper.ExecuteDataset(Connection, System.Data.CommandType.Text, cmdText, spParams);
 
         }
 
