@@ -13,9 +13,8 @@ namespace Renmenex.StatisticUI
         {
             get
             {
-                string connection = ConfigurationManager.AppSettings["DSN"]
+                return ConfigurationManager.AppSettings["DSN"]
                             + "; ";
-                return connection;
             }
         }
 
