@@ -335,7 +335,7 @@ public class _Default : System.Web.UI.Page
 	protected void AddressGridView_Sorting(object sender, GridViewSortEventArgs e)
 	{
 		// The current filter is passed back unchanged so that only the sorting changes.
-		SetSessionVariables( Session["clauselKey"].ToString() , Session["clauselValue"].ToString(), e.SortExpression.ToString());
+		SetSessionVariables( Session["clauselKey"].ToString() , Session["clauselValue"].ToString(), e.SortExpression);
 		FillGrid();
 	}
 	//--------------------------------------------------------------------
