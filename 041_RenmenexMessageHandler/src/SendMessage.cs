@@ -48,71 +48,71 @@ namespace Renmenex.MessageHandler
             #region SMTP config
             if (ConfigurationManager.AppSettings["SmtpBodyEncoding"] != null)
             {
-                SmtpBodyEncoding = ConfigurationManager.AppSettings["SmtpBodyEncoding"].ToString();
+                SmtpBodyEncoding = ConfigurationManager.AppSettings["SmtpBodyEncoding"];
             }
             if (ConfigurationManager.AppSettings["SmtpBodyFormat"] != null)
             {
-                SmtpBodyFormat = ConfigurationManager.AppSettings["SmtpBodyFormat"].ToString();
+                SmtpBodyFormat = ConfigurationManager.AppSettings["SmtpBodyFormat"];
             }
             if (ConfigurationManager.AppSettings["SmtpUrlContentBase"] != null)
             {
-                SmtpUrlContentBase = ConfigurationManager.AppSettings["SmtpUrlContentBase"].ToString();
+                SmtpUrlContentBase = ConfigurationManager.AppSettings["SmtpUrlContentBase"];
             }
             if (ConfigurationManager.AppSettings["SmtpUrlContentLocation"] != null)
             {
-                SmtpUrlContentLocation = ConfigurationManager.AppSettings["SmtpUrlContentLocation"].ToString();
+                SmtpUrlContentLocation = ConfigurationManager.AppSettings["SmtpUrlContentLocation"];
             }
             if (ConfigurationManager.AppSettings["SmtpAuthenticate"] != null)
             {
-                SmtpAuthenticate = ConfigurationManager.AppSettings["SmtpAuthenticate"].ToString();
+                SmtpAuthenticate = ConfigurationManager.AppSettings["SmtpAuthenticate"];
             }
             if (ConfigurationManager.AppSettings["SmtpUsername"] != null)
             {
-                SmtpUsername = ConfigurationManager.AppSettings["SmtpUsername"].ToString();
+                SmtpUsername = ConfigurationManager.AppSettings["SmtpUsername"];
             }
             if (ConfigurationManager.AppSettings["SmtpPassword"] != null)
             {
-                SmtpPassword = ConfigurationManager.AppSettings["SmtpPassword"].ToString();
+                SmtpPassword = ConfigurationManager.AppSettings["SmtpPassword"];
             }
             if (ConfigurationManager.AppSettings["SmtpServerPort"] != null)
             {
                 int serverport;
-                if (int.TryParse(ConfigurationManager.AppSettings["SmtpServerPort"].ToString(), out serverport))
+                if (int.TryParse(ConfigurationManager.AppSettings["SmtpServerPort"], out serverport))
                     SmtpServerPort = serverport;
             }
             if (ConfigurationManager.AppSettings["SmtpServer"] != null)
             {
-                SmtpServer = ConfigurationManager.AppSettings["SmtpServer"].ToString();
+                SmtpServer = ConfigurationManager.AppSettings["SmtpServer"];
             }
             if (ConfigurationManager.AppSettings["SmtpPriority"] != null)
             {
-                SmtpPriority = ConfigurationManager.AppSettings["SmtpPriority"].ToString();
+                SmtpPriority = ConfigurationManager.AppSettings["SmtpPriority"];
             }
             if (ConfigurationManager.AppSettings["SmtpIsUsingSsl"] != null)
             {
                 bool isssl;
-                if (bool.TryParse(ConfigurationManager.AppSettings["SmtpIsUsingSsl"].ToString(), out isssl))
+                if (bool.TryParse(ConfigurationManager.AppSettings["SmtpIsUsingSsl"], out isssl))
                     SmtpIsUsingSsl = isssl;
             }
             if (ConfigurationManager.AppSettings["DSNSmtp"] != null)
             {
-                ConnString = ConfigurationManager.AppSettings["DSNSmtp"].ToString();
+                ConnString = ConfigurationManager.AppSettings["DSNSmtp"];
             }
             if (ConfigurationManager.AppSettings["SmtpIsSavedToDB"] != null)
             {
                 bool issaved;
-                if (bool.TryParse(ConfigurationManager.AppSettings["SmtpIsSavedToDB"].ToString(), out issaved))
+                if (bool.TryParse(ConfigurationManager.AppSettings["SmtpIsSavedToDB"], out issaved))
                     IsSavedToDB = issaved;
             }
             if (ConfigurationManager.AppSettings["SmtpIsSavedToDebugFile"] != null)
             {
                 bool issavedDebugFile;
-                if (bool.TryParse(ConfigurationManager.AppSettings["SmtpIsSavedToDebugFile"].ToString(), out issavedDebugFile))
+                if (bool.TryParse(ConfigurationManager.AppSettings["SmtpIsSavedToDebugFile"], out issavedDebugFile))
                     IsSaveToDebugFile = issavedDebugFile;
             }
             if (ConfigurationManager.AppSettings["SmtpIsSavedToDebugFilePath"] != null)
             {
-                IsSaveToDebugFilePath = ConfigurationManager.AppSettings["SmtpIsSavedToDebugFilePath"].ToString();
+                IsSaveToDebugFilePath = ConfigurationManager.AppSettings["SmtpIsSavedToDebugFilePath"];
             }
             #endregion
         }
