@@ -30,7 +30,7 @@ namespace Renmenex.Helper
                 // returned when it is absent.
                 if (ConfigurationManager.AppSettings["DSN"] != null)
                 {
-                    return ConfigurationManager.AppSettings["DSN"].ToString();
+                    return ConfigurationManager.AppSettings["DSN"];
                 }
                 else
                 {
