@@ -713,8 +713,8 @@ namespace Renmenex.MessageHandler
                     {
                         // Attachment paths are separated by ";", and each one is passed to
                         // AddAttachment as it is.
-                        string[] parths = message.AttachementPath.Split(';');
-                        foreach (string path in parths)
+                        string[] paths = message.AttachementPath.Split(';');
+                        foreach (string path in paths)
                         {
                             emailMessage.AddAttachment(path);
                         }
