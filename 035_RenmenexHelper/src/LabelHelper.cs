@@ -213,7 +213,7 @@ WHERE " + projectPrefix.ToUpper() + @"_Code_LabelForm_Lang.fk_language_id=@fk_la
                         // A NULL Formatted column counts as not formatted, so the label will be
                         // entity-encoded.
                         bool Formatted = DatabaseHelper.ToBoolean(reader["Formatted"]);
-                        labels.Add(DatabaseHelper.ToString(DatabaseHelper.ToString(reader["Label_Key"])), new LabelStructure(DatabaseHelper.ToString(reader["Label"]), Formatted));
+                        labels.Add(DatabaseHelper.ToString(reader["Label_Key"]), new LabelStructure(DatabaseHelper.ToString(reader["Label"]), Formatted));
                     }
                 }
                 reader.Close();
