@@ -194,13 +194,12 @@ namespace Renmenex.MessageHandler.UI.Controls
                         {
                             if (messages[e.Row.DataItemIndex].LanguageID != 99)
                             {
-                                string _lang = SqlHelper.ExecuteScalar(DBTools.DSN, CommandType.Text,
+                                e.Row.Cells[3].Text = SqlHelper.ExecuteScalar(DBTools.DSN, CommandType.Text,
                                                                      "SELECT TOP 1 name FROM LANGUAGE " +
                                                                      "WHERE " +
                                                                      "language_id = @language_id",
                                                                      new SqlParameter("@language_id", messages[e.Row.DataItemIndex].LanguageID)
                                                                      ).ToString();
-                                e.Row.Cells[3].Text = _lang;
                             }
                         }
                     }
