@@ -7,7 +7,7 @@ Public Class CreateNewsletter
 
     Public Overrides Sub OnStart()
 
-        '' Reset Result Task 5431
+        '' Reset Result
         Me.Task.Result = String.Empty
 
         If Me.Task.CheckBox = False Or Me.Task.Checked = True Then

@@ -1264,12 +1264,12 @@ Public Class Obj
         Return Admin.AddEntry(targetParentId, isNotDeleteParentRelation)
     End Function
 
-    'START CATALOG #1420 2011-02-21
+    'START CATALOG 2011-02-21
     Public Sub AddChild(ByVal childId As Integer)
         ObjAdmin.InsertRelation(Me.mId, childId, RelationMode.Normal, RelationType.Hierarchical)
         UtilHistory.RelationHistory.MakeRelation(Me.mId, childId)
     End Sub
-    'STOP CATALOG #1420
+    'STOP CATALOG
 
     Public Function CreateCUObject(ByVal classId As Integer, ByVal objName As String) As Integer
         Return ObjAdmin.CreateCUObject(classId, objName, mId, 0)
@@ -1643,7 +1643,7 @@ Public Class Obj
                     cuObj = resultObjects.Add(CInt(Reader("obj_id")), Reader("objName").ToString, CInt(Reader("obj_class_id")), Reader.GetDateTime(Reader.GetOrdinal("created")), Reader.GetDateTime(Reader.GetOrdinal("modified")))
                 End If
                 cuObj.InheritSettings(Me)
-                'FS#431 New method to add a Web;
+                'New method to add a Web;
                 cuObj.Web() = Me.Web
 
             Catch ex As Exception
@@ -1693,7 +1693,7 @@ Public Class Obj
                         cuObj = resultObjects.Add(CInt(Reader("obj_id")), Reader("objName").ToString, CInt(Reader("obj_class_id")), Reader.GetDateTime(Reader.GetOrdinal("created")), Reader.GetDateTime(Reader.GetOrdinal("modified")))
                     End If
                     cuObj.InheritSettings(Me)
-                    'FS#431 New method to add a Web;
+                    'New method to add a Web;
                     cuObj.Web() = Me.Web
                 End If
 
@@ -2165,7 +2165,7 @@ Public Class Obj
     End Function
 
     Public Sub UpdateImageStatus(folderName As String, imageName As String, status As String)
-        'FS#1093 - Dispose Methods
+        'Dispose Methods
         Dim _objSqlCon As SqlClient.SqlConnection = Nothing
 
         Try
@@ -2202,7 +2202,7 @@ Public Class Obj
     End Sub
 
     Public Sub UpdateFileStatus(folderName As String, fileName As String, status As String)
-        'FS#1093 - Dispose Methods
+        'Dispose Methods
         Dim _objSqlCon As SqlClient.SqlConnection = Nothing
 
         Try
@@ -2239,7 +2239,7 @@ Public Class Obj
     End Sub
 
     Public Sub UpdateFileStatus(folderName As String, fileName As String, status As String, fileStore As FileStoreStatus)
-        'FS#1093 - Dispose Methods
+        'Dispose Methods
         Dim _objSqlCon As SqlClient.SqlConnection = Nothing
 
         Try
@@ -2283,7 +2283,7 @@ Public Class Obj
     Public Function GetPropertyByFileName(templatePath As String, filename As String, property_id As Integer) As String
         GetPropertyByFileName = ""
 
-        'FS#1093 - Dispose Methods
+        'Dispose Methods
         Dim _objSqlCon As SqlClient.SqlConnection = Nothing
 
         Try
@@ -2338,7 +2338,7 @@ Public Class Obj
 
     Public Function CheckStatus(tempPath As String, filename As String) As Status
         CheckStatus = -1
-        'FS#1093 - Dispose Methods
+        'Dispose Methods
         Dim _objSqlCon As SqlClient.SqlConnection = Nothing
 
         Try
@@ -2388,7 +2388,7 @@ Public Class Obj
 
     Public Function CheckFileStatus(tempPath As String, filename As String) As Status
         CheckFileStatus = -1
-        'FS#1093 - Dispose Methods
+        'Dispose Methods
         Dim _objSqlCon As SqlClient.SqlConnection = Nothing
 
         Try
@@ -2431,7 +2431,7 @@ Public Class Obj
 
     Public Function CheckFileStatus(tempPath As String, filename As String, fileStore As FileStoreStatus) As Status
         CheckFileStatus = -1
-        'FS#1093 - Dispose Methods
+        'Dispose Methods
         Dim _objSqlCon As SqlClient.SqlConnection = Nothing
 
         Try
@@ -2596,7 +2596,6 @@ Public Class Obj
     Private _contentProperties As ContentPropertiesDto
 
 
-    ' #11029:
     ' caching of record ContentProperties
     ' use of record_id only as a real content-id could be very intricate here (e.g. we might need a date-range 
     'Caching only works correctly if:

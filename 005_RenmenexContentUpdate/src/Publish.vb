@@ -40,7 +40,6 @@ Public Class Publish
     Protected TargetWebs As Webs
     Protected SelectedFTPServer As FTPServerOption = FTPServerOption.Main
     Protected PageGenerated As Boolean = False
-    'Fix bug dc0003591
     Protected filesToZip As New List(Of WsPublishFileDTO)
     Protected isPublishViaWebService As Boolean = False
     Protected ProductResourcesToUpload As New Dictionary(Of String, ProductResourceDTO)
@@ -124,7 +123,6 @@ Public Class Publish
             End Try
             'end parse contentListId
 
-            ' fix dc0003591
             If _obj.Web.Properties("TransferProtocol").Value.Equals("WS", StringComparison.InvariantCultureIgnoreCase) Then
                 isPublishViaWebService = True
             End If
@@ -224,7 +222,6 @@ Public Class Publish
                 DevLog.Append(logStart, "End Case when Task.Value1 is empty")
             End If
 
-            ' Fix bug dc0003621
             Select Case Task("PublishFTPServer").Value.ToLower()
                 Case "main", ""
                     SelectedFTPServer = FTPServerOption.Main
@@ -295,7 +292,6 @@ Public Class Publish
                 For Each p As Obj In PagesToPublish
                     WriteMessage("Id:" & p.Id & "#parentId:" & p.ParentId & "#objName:" & p.ObjName & "#classId" & p.ClassId)
                 Next
-                'End fix DC:0001890: can load slowly
                 LoadProductResourcesToPublish()
                 Dim isContainAspx As Boolean = False
                 ' Only .aspx pages get the content list, document and user access syncs below.
@@ -1031,7 +1027,7 @@ Public Class Publish
                         addItem = Directory.Exists(_web.FileSystemPath) And SelectedFTPServer = FTPServerOption.Main
                         WriteMessage("Path found:" & addItem)
                     Case "WS"
-                        ' Fix bug dc0003591 bypass createDirectory config
+                        ' bypass createDirectory config
                         addItem = True
                 End Select
 
@@ -1207,7 +1203,7 @@ Public Class Publish
                         ' publish webLink
                         ContentPropertiesUtility.SetPlannedDateWhenContentPropertyExpired(pagetoPublishObj.Id)
                         ContentPropertiesUtility.ArchiveContentPropertyPage(pagetoPublishObj.Id)
-                        'DC:B00001947 Fix error Path not found' when publish schedule test.
+                        'Fix error Path not found' when publish schedule test.
                         'Change status here,
                         '   + from condition allow to transfer file to temp folder (2) or both.
                         '   + public=3 Content data status
@@ -1321,7 +1317,7 @@ Public Class Publish
                     Case "SMB"
                         addItem = Directory.Exists(_web.FtpPath) And SelectedFTPServer = FTPServerOption.Main
                     Case "WS"
-                        ' Fix bug dc0003591 bypass createDirectory config
+                        ' bypass createDirectory config
                         addItem = True
                 End Select
 
@@ -1555,7 +1551,6 @@ Public Class Publish
         ' Over the web service nothing is sent here. The file is only queued in filesToZip for the
         ' zip that OnStart builds after all uploads, and the call always counts as success.
         If protocol = "WS" Then
-            ' Fix bug dc0003591
             If _obj Is Nothing Then
                 ' Without an object only source and destination are known. ObjId 0 is later
                 ' skipped by SaveLog and by AddTransferedObjId.

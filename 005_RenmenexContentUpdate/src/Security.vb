@@ -68,7 +68,7 @@ Public NotInheritable Class Security
         Dim sql As String
         Dim parameters() As SqlParameter = New SqlParameter(0) {}
 
-        'CR 240108: Sql Injection
+        'Sql Injection
         userName = userName.Replace("--", "").Replace(";", "").Replace("'", "")
         password = password.Replace("--", "").Replace(";", "").Replace("'", "")
 

@@ -1397,7 +1397,7 @@ Public NotInheritable Class Utility
                             Dim newEntry As Container = ContainerSet.AddEntry()
 
                             For i = 0 To reader.FieldCount - 1
-                                '#3222 modified the access to CU LIST's content
+                                'modified the access to CU LIST's content
                                 ImportData_getNameAndLanguage(_Fields(i), FieldNameInLabel, fieldLanguageId)
 
                                 Dim objInContentList = New Obj
@@ -1505,7 +1505,7 @@ Public NotInheritable Class Utility
     ''' </summary>
     ''' <param name="page"></param>
     ''' <returns></returns>
-    ''' <remarks>#2545 Detailpage from CU List shows a white page in SingleView</remarks>
+    ''' <remarks>Detailpage from CU List shows a white page in SingleView</remarks>
     Public Shared Function IsContainPlaceHolderControl(page As Obj, placeHolderId As Integer, templateFullPath As String) As Boolean
         Dim result As Boolean = False
         If Not String.IsNullOrEmpty(templateFullPath) Then
@@ -2590,7 +2590,7 @@ Public NotInheritable Class Utility
     ''' </summary>
     ''' <param name="pageID"></param>
     ''' <returns></returns>
-    ''' <remarks>#2280 Error page if detail page is not published</remarks>
+    ''' <remarks>Error page if detail page is not published</remarks>
     Public Shared Function IsDetailPageActive(pageID As Integer) As Boolean
         Dim params(0) As SqlClient.SqlParameter
         params(0) = New SqlClient.SqlParameter("@detail_page_id", pageID)
@@ -2720,7 +2720,6 @@ Public NotInheritable Class Utility
     ''' </summary>
     ''' <param name="strPath">path like D~E-5514,2451-F,G</param>
     ''' <returns>list of pagePaths like D, E, 5514, 2451, F, G</returns>
-    ''' <remarks>#762</remarks>
     Public Shared Function CleanupPath(strPath As String) As String()
         If strPath.IndexOf(","c) > 0 Then Return strPath.Substring(strPath.LastIndexOf(","c) + 1).Split("-"c)
         Return strPath.Split("-"c)
@@ -2914,7 +2913,7 @@ Public NotInheritable Class Utility
     End Function
 
     ''' <summary>
-    ''' #1308 get webIds of publishing pages
+    ''' get webIds of publishing pages
     ''' </summary>
     ''' <param name="container"></param>
     ''' <returns></returns>
