@@ -53,11 +53,11 @@ namespace Renmenex.Contact.RelationManagement.UI
 
 		#region "Variables"
 		//Controller Variable
-		private int CompanyID = (int)0;
-		private int ActivityID = (int)0;
-		private int ContactID = (int)0;
-		private int LanguageID = (int)0;
-		private int IndexID = (int)-1;
+		private int CompanyID = 0;
+		private int ActivityID = 0;
+		private int ContactID = 0;
+		private int LanguageID = 0;
+		private int IndexID = -1;
 		#endregion
 
 		#region "Server UI Elements"
