@@ -422,13 +422,11 @@ namespace Renmenex.Contact.UI.Controls
                     Checked = Checked.Replace("disabled=\"disabled\"", "");
                 }
 
-                //[start](fix bug: 20110608 #4563)
                 string labelItemsString = string.Empty;
                 if (CUTopicsLevel1.IsMandatoryCategoryTopic(CUTopicsLevel1[i].CategoryTopicID))
                 {
                     labelItemsString = "<span class=\"category-validation\">*</span>";
                 }
-                //[end](fix bug: 20110608 #4563)
 
                 if (IsParentDependence() && CUTopicsLevel1[i].CategoryID == ParentCategoryId)
                 {
@@ -598,13 +596,11 @@ namespace Renmenex.Contact.UI.Controls
                     }
                 }
 
-                //[start](fix bug: 20110608 #4563)
                 string labelItemsString = string.Empty;
                 if (CUTopicsLevel2.IsMandatoryCategoryTopic(CUTopicsLevel2[i].CategoryTopicID))
                 {
                     labelItemsString = "<span class=\"category-validation\">*</span>";
                 }
-                //[end](fix bug: 20110608 #4563)
 
                 Topic2.Text = "<input type=\"checkbox\" id=\"cat" + CUTopicsLevel2[i].CategoryTopicID.ToString()
                               + "\" value=\"" + CUTopicsLevel2[i].CategoryTopicID.ToString() + "\" name=\"CatTopicID\" "
