@@ -105,7 +105,7 @@ namespace Renmenex.Contact.UI.Controls
             var categoryName = (string) DataBinder.Eval(currentListItem.DataItem, "Category");
             var topicName = (string) DataBinder.Eval(currentListItem.DataItem, "Topic");   
             // The flag is inverted: entries marked as category titles get no checkbox.
-            var categoryTitle = !((bool)DataBinder.Eval(currentListItem.DataItem, "CategoryTitle"));
+            var showCheckbox = !((bool)DataBinder.Eval(currentListItem.DataItem, "CategoryTitle"));
             var checkedValue = ((bool)DataBinder.Eval(currentListItem.DataItem, "Checked"));
 
             // A null id becomes an empty string.
@@ -113,7 +113,7 @@ namespace Renmenex.Contact.UI.Controls
 			hfTopicId.Value = topicId.ToString();
             lblCategoryName.Text = categoryName;
             lblTopicName.Text = topicName;
-            checkboxToUse.Visible = categoryTitle;
+            checkboxToUse.Visible = showCheckbox;
             checkboxToUse.Checked = checkedValue;
 
             // Only one name is shown: the topic name if there is one, otherwise the category name.
