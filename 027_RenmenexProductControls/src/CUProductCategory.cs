@@ -131,9 +131,9 @@ namespace Renmenex.ProductControls
                 this.WebId = limitResult;
 
             Obj productContainerWebSettingObj = null;
-            // Only the first child of type 74 is used as the settings object; with none, default
+            // Only the first ProductList child is used as the settings object; with none, default
             // ordering is kept.
-            var containerChildObj = productContainerObj.GetChildObjects(74); // product website settings
+            var containerChildObj = productContainerObj.GetChildObjects((int)CUClass.ProductList); // product website settings
             if (containerChildObj.Count > 0) foreach (Obj row in containerChildObj){ productContainerWebSettingObj = row; break;}
             if (productContainerWebSettingObj != null) {
                 if (!string.IsNullOrEmpty(productContainerWebSettingObj.Properties["AllowPositionSetting"].Value)) {
