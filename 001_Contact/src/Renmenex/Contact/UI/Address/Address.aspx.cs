@@ -79,7 +79,7 @@ namespace Renmenex.Contact.UI.Address
                 User user = new User();
                 // Loads the signed-in user, not the contact being shown, because the extranet tab
                 // depends on the viewer's rights.
-                user.Load(Convert.ToInt32(Identity.ContactId));
+                user.Load(Identity.ContactId);
 
                 Renmenex.ContentUpdate.Obj infoObjDisplayConditional = new Renmenex.ContentUpdate.Obj();
                 // A positive Id means a "ContactInfo" object exists; its Id goes into the Info tab
