@@ -255,7 +255,7 @@ namespace Renmenex.Contact.UI.Address.controls
             if (TestPersonSetting != "1" &&
                 TestPersonSetting != "2")
             {
-                bool blChebx = Convert.ToBoolean(((CheckBox)dgiEditRow.FindControl("ckbTestRecipient")).Checked);
+                bool blChebx = ((CheckBox)dgiEditRow.FindControl("ckbTestRecipient")).Checked;
 
 
                 if (Convert.ToInt32(blChebx) == 0)
