@@ -1436,7 +1436,7 @@ namespace Renmenex.Contact {
 
             // @test_recipient
             sqlparam = new SqlParameter("@test_recipient", SqlDbType.Bit);
-            sqlparam.Value = Convert.ToBoolean(TestRecipient);
+            sqlparam.Value = TestRecipient;
             sqlparams.Add(sqlparam);
 
             // @code
@@ -1614,7 +1614,7 @@ namespace Renmenex.Contact {
 
             // @partner
             sqlparam = new SqlParameter("@partner", SqlDbType.Bit);
-            sqlparam.Value = Convert.ToBoolean(Partner);
+            sqlparam.Value = Partner;
             sqlparams.Add(sqlparam);
 
             sqlparam = new SqlParameter("@status_change_date", SqlDbType.DateTime);
@@ -3755,10 +3755,10 @@ namespace Renmenex.Contact {
             SqlParameter[] sqlparams = new SqlParameter[10];
 
             sqlparams[0] = new SqlParameter("@contact_id", SqlDbType.Int);
-            sqlparams[0].Value = System.Convert.ToInt32(contact_id);
+            sqlparams[0].Value = contact_id;
 
             sqlparams[1] = new SqlParameter("@language_id", SqlDbType.Int);
-            sqlparams[1].Value = System.Convert.ToInt32(language_id);
+            sqlparams[1].Value = language_id;
 
             sqlparams[2] = new SqlParameter("@ip", SqlDbType.VarChar, 50);
             sqlparams[2].Value = ip;
@@ -4480,7 +4480,7 @@ namespace Renmenex.Contact {
             sqlparams.Add(new SqlParameter("@fk_contacttype_id", SqlDbType.Int) { Value = ((object)contact.ContactTypeID != null && int.TryParse(contact.ContactTypeID, out outInt)) ? Renmenex.Utility.CUDBUtility.__EncodeValue(Convert.ToInt32(contact.ContactTypeID)) : Renmenex.Utility.CUDBUtility.__EncodeValue(1) });
 
             // @test_recipient
-            sqlparams.Add(new SqlParameter("@test_recipient", SqlDbType.Bit) { Value = Convert.ToBoolean(contact.TestRecipient) });
+            sqlparams.Add(new SqlParameter("@test_recipient", SqlDbType.Bit) { Value = contact.TestRecipient });
 
             // @code
             sqlparams.Add(new SqlParameter("@code", SqlDbType.NVarChar, 50) { Value = Renmenex.Utility.CUDBUtility.__EncodeValue(contact.Code ?? string.Empty) });
@@ -4558,7 +4558,7 @@ namespace Renmenex.Contact {
             sqlparams.Add(new SqlParameter("@username", SqlDbType.VarChar, 50) { Value = Renmenex.Utility.CUDBUtility.__EncodeValue(contact.Username ?? string.Empty) });
 
             // @partner
-            sqlparams.Add(new SqlParameter("@partner", SqlDbType.Bit) { Value = Convert.ToBoolean(contact.Partner) });
+            sqlparams.Add(new SqlParameter("@partner", SqlDbType.Bit) { Value = contact.Partner });
 
             sqlparams.Add(new SqlParameter("@status_change_date", SqlDbType.DateTime) { Value = Renmenex.Utility.CUDBUtility.__EncodeValue(Convert.ToDateTime(contact.Status_Change_Date)) });
 
