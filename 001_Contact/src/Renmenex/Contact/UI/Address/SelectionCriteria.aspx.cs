@@ -1531,12 +1531,7 @@ namespace Renmenex.Contact.UI.Address
         private void CheckPermission()
         {
             // AdditionalSelection : (0)No, (1)View  > BASE, NEW; (2)Change > BAS, NEW, DEL, SAVE
-            string strUserID = "0";
-            if (Request.Cookies["UserID" + Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")] != null)
-            {
-                strUserID = Request.Cookies["UserID"+ Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")].Value;
-            }
-            User cuUser = new User(int.Parse(strUserID));
+            User cuUser = new User(Renmenex.ContentUpdate.Identity.ContactId);
 
             if(cuUser.AdditionalSelection == 1 || cuUser.AdditionalSelection == 2)
             {
