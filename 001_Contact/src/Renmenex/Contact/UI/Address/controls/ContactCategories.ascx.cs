@@ -114,9 +114,7 @@ namespace Renmenex.Contact.UI.Address.controls
             {
                 contactCategories.ObjID = ObjID;
             }
-            int LoginUserID = 0;
-            if (Request.Cookies["UserID" + Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")] != null)
-                LoginUserID = Convert.ToInt32(Request.Cookies["UserID" + Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")].Value);
+            int LoginUserID = Renmenex.ContentUpdate.Identity.ContactId;
             LoginUser.Load(LoginUserID);
             if (!LoginUser.Internal)
             {
