@@ -86,11 +86,8 @@ namespace Renmenex.Contact.UI.Address
             LocRM = new Labelling(MaskLanguage.ToString());
             Labelling();
             
-            // Get the User's ID from the cookie
-            if (Request.Cookies["UserID" + Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")] != null)
-            {
-                userID = Convert.ToInt32(Request.Cookies["UserID" + Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")].Value);
-            }
+            // Get the User's ID from the login
+            userID = Renmenex.ContentUpdate.Identity.ContactId;
             Renmenex.ContentUpdate.User user = new Renmenex.ContentUpdate.User();
             user.Load(userID.GetValueOrDefault(0));
             Address.AddressTabBar(this.BarWithTabs, this.CULabelling, Request.QueryString["ContactID"]);
