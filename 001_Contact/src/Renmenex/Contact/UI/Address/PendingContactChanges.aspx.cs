@@ -55,10 +55,7 @@ namespace Renmenex.Contact.UI.Address
             Labelling();
 
             //Getting the user id from the last login
-            if (Request.Cookies["UserID" + Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")] != null)
-            {
-                userID = Convert.ToInt32(Request.Cookies["UserID" + Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")].Value);
-            }
+            userID = Renmenex.ContentUpdate.Identity.ContactId;
             User user = new User();
             user.Load(userID.GetValueOrDefault(0));
 
