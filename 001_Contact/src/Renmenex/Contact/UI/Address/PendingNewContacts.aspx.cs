@@ -69,9 +69,7 @@ namespace Renmenex.Contact.UI.Address
             LocRM = new Labelling(MaskLanguage.ToString());
             Labelling();
 
-            if (Request.Cookies["UserID" + Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")] != null)
-                userID =
-                    Convert.ToInt32(Request.Cookies["UserID" + Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")].Value);
+            userID = Identity.ContactId;
 
             User thisUser = new User();
             thisUser.Load(userID ?? 0);
