@@ -61,8 +61,7 @@ namespace Renmenex.Contact.UI.Address
             LocRM = new Labelling(MaskLanguage.ToString());
             Labelling();
 
-            if (Request.Cookies["UserID" + Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")] != null)
-                userID = Convert.ToInt32(Request.Cookies["UserID" + Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")].Value);
+            userID = Renmenex.ContentUpdate.Identity.ContactId;
 
             Renmenex.ContentUpdate.User user = new Renmenex.ContentUpdate.User();
             user.Load(userID.GetValueOrDefault(0));
