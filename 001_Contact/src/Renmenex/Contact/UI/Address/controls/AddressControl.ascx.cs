@@ -797,13 +797,7 @@ namespace Renmenex.Contact.UI.Address.controls
 
             if (testContactSetting == "1" || testContactSetting == "2")
             {
-                string userId = "0";
-                if (Request.Cookies["UserID" + Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")] != null)
-                {
-                    userId = Request.Cookies["UserID" + Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")].Value;
-                }
-
-                LoginUser.Load(Int32.Parse(userId));
+                LoginUser.Load(Renmenex.ContentUpdate.Identity.ContactId);
 
                 if (!LoginUser.NewsletterTestPersonSetting)
                 {
