@@ -88,10 +88,7 @@ namespace Renmenex.Contact.UI.Address.controls
                 this.dgdBind("surname", "ASC");
             }
 
-            string strUserSerial = "0";
-            if (Request.Cookies["UserID" + Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")] != null)
-                strUserSerial = Request.Cookies["UserID" + Renmenex.ContentUpdate.Utility.GetSettingValue("serialnr")].Value;
-            LoginUser = new User(Int32.Parse(strUserSerial));
+            LoginUser = new User(Renmenex.ContentUpdate.Identity.ContactId);
 
             //Grid
             TestRecipientGrid.Columns[7].Visible = false;
