@@ -41,9 +41,7 @@ Partial Public Class CUSettings
             txtInsValue.Text = ""
         End If
         Dim UserID As Integer = 0
-        If Not (Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")) Is Nothing) Then
-            UserID = CType(Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value, Integer)
-        End If
+        UserID = Identity.ContactId
         Dim currentUser As User = New User(UserID)
 
         If (currentUser.Role.IsAdministrator And currentUser.Internal) Then
