@@ -44,9 +44,7 @@ Public Class DirectoryBrowser
 
         Dim u As New User
         Dim userid As Integer
-        If Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")) IsNot Nothing Then
-            userid = Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value
-        End If
+        userid = Identity.ContactId
         u.Load(userid)
         If Not u.Internal Then
             MainPanel.Visible = False
