@@ -36,9 +36,7 @@ Public Class FileManager
         Dim CurUser As New User
         Dim UserID As Integer
 
-        If Not Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")) Is Nothing Then
-            UserID = Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value
-        End If
+        UserID = Identity.ContactId
         CurUser.Load(UserID)
 
         If CurUser.Internal = False Then
