@@ -719,9 +719,7 @@ Partial Class ImageDialog
     Private Sub CheckDisablePermission()
         Dim userId As Int32 = 0
         Dim isImageAccessable As Boolean = False
-        If Not Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")) Is Nothing Then
-            userId = Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value
-        End If
+        userId = Identity.ContactId
 
         Dim connection As New SqlClient.SqlConnection
         If userId > 0 Then
