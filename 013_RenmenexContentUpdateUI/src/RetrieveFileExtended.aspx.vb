@@ -45,7 +45,7 @@ Partial Public Class RetrieveFileExtended
         Me.intLanguageID = Request.QueryString("Lang")
         Me.intParentID = Request.QueryString("parent_id")
         Me.intWebID = Request.QueryString("WebID")
-        If (Not Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")) Is Nothing) Then Me.userID = Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value
+        Me.userID = Identity.ContactId
         If Me.userID = 0 Then
             'Zugriff nicht erlaubt
             Response.Redirect("Login.asp?tg=" & Replace(Request.RawUrl, "&", "|"))
