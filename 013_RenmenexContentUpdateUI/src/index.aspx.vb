@@ -59,7 +59,7 @@ Public Class index
         Relation = New Relation
         mUtilObjClass = New UtilObjClass
         userid = 0
-        If (Not Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")) Is Nothing) Then userid = Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value
+        userid = Identity.ContactId
         currentUser = New User()
         currentUser.Load(userid)
 
