@@ -124,9 +124,7 @@ Partial Public Class PageEditor
 
         CUPage = New Page()
 
-        If Not (Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")) Is Nothing) Then
-            userID = CInt(Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value)
-        End If
+        userID = Identity.ContactId
 
         If userID = 0 Then
             Response.Redirect("Login.asp?tg=" & Replace(Request.RawUrl, "&", "|"))
