@@ -35,9 +35,7 @@ Partial Public Class adminIndex
 
         '*** UserID ***
         Dim intUser_Id As Integer = -1
-        If Not Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")) Is Nothing Then
-            intUser_Id = Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value
-        End If
+        intUser_Id = Identity.ContactId
         mUser.Load(intUser_Id)
 
         'languagecode
