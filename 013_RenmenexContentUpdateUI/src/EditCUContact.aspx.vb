@@ -24,9 +24,7 @@ Public Class EditCUContact
         Int32.TryParse(Request.QueryString("ContactID"), ContactID)
 
         Dim FromCookie As String = "0"
-        If Not Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")) Is Nothing Then
-            FromCookie = Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value
-        End If
+        FromCookie = Identity.ContactId
 
         Dim IsInternal = New User(CInt(FromCookie))
         Dim TabID As Integer = 2
