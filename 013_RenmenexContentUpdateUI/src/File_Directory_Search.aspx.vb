@@ -178,9 +178,7 @@ Public Class FileDirectorySearch
         End If
 
         Dim UserIdInt As Integer = 0 'default for visitor
-        If Not Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")) Is Nothing Then
-            UserIdInt = Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value
-        End If
+        UserIdInt = Identity.ContactId
         Dim currentUser As New User(UserIdInt)
         isAdminUser = currentUser.Role.IsAdministrator And currentUser.Internal
         If isAdminUser Then
