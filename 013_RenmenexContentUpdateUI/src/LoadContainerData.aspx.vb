@@ -258,9 +258,7 @@ Public Class LoadContainerData
         Dim userId As Integer = 0
 
 
-        If Me.Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")) IsNot Nothing Then
-            userId = Me.Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value
-        End If
+        userId = Identity.ContactId
 
     End Sub
 
