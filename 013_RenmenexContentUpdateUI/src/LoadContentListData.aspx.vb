@@ -194,9 +194,7 @@ Public Class LoadContentListData
         MaskTabbar1.SelectedTab = 0
 
         Dim userId As Integer = 0
-        If Not Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")) Is Nothing Then
-            userId = Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value
-        End If
+        userId = Identity.ContactId
 
 
     End Sub
