@@ -110,9 +110,7 @@ Public Class CUContact
 
         Labelling()
 
-        If Not Request.Cookies("UserID" + Utility.GetSettingValue("serialnr")) Is Nothing Then
-            userID = Request.Cookies("UserID" + Utility.GetSettingValue("serialnr")).Value
-        End If
+        userID = Identity.ContactId
 
         If Not Page.IsPostBack Then
             ClearTemporaryUser()
