@@ -37,9 +37,7 @@ Public Class AdminGroups
         Dim UserID As String
         UserID = "0"
 
-        If Not Request.Cookies.Item("UserID" & Utility.GetSettingValue("serialnr")) Is Nothing Then
-            UserID = CStr(CType(Request.Cookies.Item("UserID" & Utility.GetSettingValue("serialnr")).Value, Integer))
-        End If
+        UserID = CStr(Identity.ContactId)
         CUContact.InitCUContactTabs(TabBar1, CULabelling, Request.QueryString("ContactID"), 1, UserID)
 
         ValidateMessageLabel.Text = ""
