@@ -62,8 +62,7 @@ Partial Public Class ImageDialog
     End Sub
     Private Sub CheckDeletePermission()
         Dim contactId As Integer = 0
-        Dim userCookie As HttpCookie = Request.Cookies("UserID" & Utility.GetSettingValue("serialnr"))
-        If userCookie IsNot Nothing Then Integer.TryParse(userCookie.Value, contactId)
+        contactId = Identity.ContactId
         Dim cmd As New SqlCommand("select imageadmin from CU_CONTACT WHERE contact_id=@contact_id", conn)
         Dim oParam As SqlParameter
         oParam = New SqlParameter()
