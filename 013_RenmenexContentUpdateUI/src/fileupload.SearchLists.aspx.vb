@@ -88,8 +88,7 @@ Partial Class fileupload
 
       Private Sub CheckDeletePermission()
           Dim contactID As Integer = 0
-          Dim userCookie As HttpCookie = Request.Cookies("UserID" & Utility.GetSettingValue("serialnr"))
-          If userCookie IsNot Nothing Then Integer.TryParse(userCookie.Value, contactID)
+          contactID = Identity.ContactId
           Dim command As New SqlCommand("select fileadmin from CU_CONTACT WHERE contact_id=@contact_id", conn)
           Dim param As New SqlParameter
           param.ParameterName = "@contact_id"
@@ -111,9 +110,7 @@ Partial Class fileupload
       Private Sub CheckDisablePermission()
           Dim contactID As Integer = 0
           Dim canDisable As Boolean = False
-          If Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")) IsNot Nothing Then
-              contactID = CInt(Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value)
-          End If
+          contactID = Identity.ContactId
           Dim cn As New SqlConnection
           If contactID > 0 Then
               cn = New SqlConnection(Utility.ConnString)
