@@ -13,11 +13,7 @@ Public Class bulkuploadhandler
         CUObj.LanguageCode = Integer.Parse(Request.QueryString("lang"))
         CUObj.Load(Request.QueryString("listid"))
 
-        If Not Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")) Is Nothing Then
-            strUserID = Request.Cookies("UserID" & Utility.GetSettingValue("serialnr")).Value
-        Else
-            strUserID = "0"
-        End If
+        strUserID = CStr(Identity.ContactId)
 
 
         Dim counter As Integer
