@@ -861,7 +861,7 @@ Public NotInheritable Class Utility
     End Function
 
     Public Overloads Shared Function UserID(ByVal request As HttpRequest) As Integer
-        Return CInt(request.Cookies("UserID" & GetSettingValue("serialnr")).Value)
+        Return Identity.ContactId
     End Function
 
 #Region "Html Helper"
