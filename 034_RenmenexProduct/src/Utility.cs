@@ -179,11 +179,7 @@ namespace Renmenex.Product
         {
             int userID = int.MinValue;
 
-            if (request.Cookies["UserID" + GetSettingValue("serialnr")] != null)
-
-                userID = Convert.ToInt32(request.Cookies["UserID" + GetSettingValue("serialnr")].Value);
-            else
-                return 0;
+            userID = Renmenex.ContentUpdate.Identity.ContactId;
 
             return userID;
 
