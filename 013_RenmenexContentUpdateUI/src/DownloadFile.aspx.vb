@@ -12,7 +12,7 @@ Public Class DownloadFile
         End If
         If Request.QueryString("encode") = "1" Then file = Utility.Base64Decode2(file)
         Dim fi As FileInfo = New FileInfo(file)
-        If fi.Exists Then
+        If fi.Exists AndAlso IsInFolder(file, Server.MapPath("~/"), Utility.GetSettingValue("CUPublicPath"), Utility.GetSettingValue("ToolPath")) Then
             Dim length As Long = fi.Length
             Response.ClearContent()
             Response.ContentType = MimeType(Path.GetExtension(file))
@@ -24,6 +24,14 @@ Public Class DownloadFile
             Response.End()
         End If
     End Sub
+
+    ''' <summary>Whether file lies inside one of the folders (empty ones skipped).</summary>
+    Public Shared Function IsInFolder(ByVal file As String, ByVal ParamArray folders As String()) As Boolean
+        For Each folder As String In folders
+            If folder <> "" AndAlso Path.GetFullPath(file).StartsWith(Path.GetFullPath(folder).TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar) & Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) Then Return True
+        Next
+        Return False
+    End Function
 
     Public Shared Function MimeType(ByVal Extension As String) As String
         Dim mime As String = "application/octet-stream"
