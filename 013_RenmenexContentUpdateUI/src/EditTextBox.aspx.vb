@@ -73,6 +73,7 @@ Partial Public Class EditTextBox
 			End If
 		Else
 			filePath = Utility.Base64Decode2(Request.QueryString("path"))
+			If Not DownloadFile.IsInFolder(filePath, Server.MapPath("~/"), Utility.GetSettingValue("CUPublicPath"), Utility.GetSettingValue("ToolPath")) Then filePath = ""
             Path = filePath
         End If
 
