@@ -7,6 +7,7 @@ Public Class filedownload
     Sub ProcessRequest(ByVal context As HttpContext) Implements IHttpHandler.ProcessRequest
         Dim P_file As String = context.Request.QueryString("file")
         Dim P_filename As String = P_file.Substring(P_file.LastIndexOf("\") + 1)
+        If Not DownloadFile.IsInFolder(P_file, context.Server.MapPath("~/"), Utility.GetSettingValue("webpath")) Then Throw New IO.FileNotFoundException(Nothing, P_file)
         context.Response.AppendHeader("Content-disposition", "attachment;filename=" & P_filename)
         context.Response.WriteFile(context.Request.QueryString("file"))
     End Sub
