@@ -134,6 +134,11 @@ public class NLProfilLogin : System.Web.UI.UserControl
         txbInputAdviceCaptcha.CssClass = "validation";
         if (vldPasswordRequired != null)
             vldPasswordRequired.Validate();
+        if (this.rowCaptcha.Visible && (Session["CUCaptchaText"] == null || !txbInputAdviceCaptcha.Text.Equals(Session["CUCaptchaText"].ToString())))
+        {
+            vldCaptcha.IsValid = false;
+            txbInputAdviceCaptcha.Text = string.Empty;
+        }
     }    
 
     private void __HandleLabels()
