@@ -375,7 +375,7 @@ public class surveycontact : Renmenex.ContentUpdate.CUControl
                 try
                 {
                     int contactId = -1;
-                    string strId = Utility.GetQueryString("ci", "0");
+                    string strId = UtilityCheck.CheckContactPermission(Utility.GetQueryString("ci", "0"), Utility.GetQueryString("co", ""), false);
 
                     if(int.TryParse(strId, out contactId))
                     {
