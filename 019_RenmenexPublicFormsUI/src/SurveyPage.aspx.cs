@@ -49,7 +49,7 @@ namespace Renmenex.PublicForms.UI
             this.RenderedURL.HRef = this.CULabelling.getString("RenmenexURLLabel");
             this.RenderedURL.InnerText = this.CULabelling.getString("SurveyRenderedByLabel");
 
-            if ((this.CUObj.Properties["ContactRequired"].Value == "1") && this.PublicUtility.GetQueryString("Preview", "") == "")
+            if ((this.CUObj.Properties["ContactRequired"].Value == "1") && (this.PublicUtility.GetQueryString("Preview", "") == "" || Renmenex.ContentUpdate.Identity.ContactId == 0))
             {
                 this.PublicUtilityCheck.CheckContactPermission(this.PublicUtility.GetQueryString("ci", "0"), this.PublicUtility.GetQueryString("co", ""), Permission.read);
             }
