@@ -78,7 +78,7 @@ public class NLProfilLogin : System.Web.UI.UserControl
                 if (clsSessionStates.__LoginByEmail())
                 {
                     Session["CUSessionState"] = clsSessionStates;
-                    Response.Redirect(Request.Url.ToString());
+                    Response.Redirect(Request.Url.ToString(), false);
                 }
                 else
                 {
