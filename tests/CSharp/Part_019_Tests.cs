@@ -336,6 +336,33 @@ namespace Tests
         }
 
         [Fact]
+        public void ProfileLoginTakesThePasswordWithTheCodeOfItsImageOnly()
+        {
+            // with NL_FORM password on, form 1's profile (nlpro.aspx) asks for the login first: NLProfilLogin, whose captcha
+            // row shows captcha.aspx
+            string email = Unique("profillogin");
+            Site.Scalar("UPDATE NL_FORM SET password = 1 WHERE form_id = 1");
+            try
+            {
+                using (var client = Site.Client())
+                {
+                    Assert.Equal(HttpStatusCode.Found, Register(client, 1, "Lore", email, "1").StatusCode);
+                    Scalar("UPDATE NL_CONTACT SET password = 'Profil2024' WHERE email = @value", email);
+                    string url = "nlpro.aspx?fi=1&ci=" + Scalar("SELECT contact_id FROM NL_CONTACT WHERE email = @value", email) +
+                        "&co=" + Scalar("SELECT code FROM NL_CONTACT WHERE email = @value", email);
+                    Func<string> image = () => ReadCaptcha(client.GetAsync("captcha.aspx").Result.Content.ReadAsByteArrayAsync().Result);
+                    Func<string, HttpResponseMessage> login = code => Postback(client, url, "NLProfilLogin1$txbPassword", "Profil2024",
+                        "NLProfilLogin1$txbCaptcha", code, "NLProfilLogin1$butSave", "Anmelden");
+                    Assert.Contains("<img src=\"captcha.aspx\"", Site.Html(client.GetAsync(url).Result));
+                    string refused = Site.Html(login(image() + "X"));
+                    Assert.Contains("class=\"validation\" style=\"color:Red;\">Bitte geben Sie den Code ein.</span>", refused);
+                    Assert.Equal(HttpStatusCode.Found, login(image()).StatusCode);
+                }
+            }
+            finally { Site.Scalar("UPDATE NL_FORM SET password = 0 WHERE form_id = 1"); }
+        }
+
+        [Fact]
         public void TopicWithAConfirmationIsStoredOnlyWhenItIsConfirmed()
         {
             // form 1's topic 3 asks for a confirmation (nl_categories_B_1, 19619: CountryConfirmCatId), whose row the page's
