@@ -3000,10 +3000,8 @@ namespace Renmenex.Contact {
         /// <returns>DataSet with the search result</returns>
         public DataSet SearchField(string searchField, string searchValue)
         {
-            DataSet dsResult = new DataSet();
-            SQLString = string.Format("Select * From NL_Contact Where {0} like '{1}' And fk_contacttype_id = {2} AND fk_contactstatus_id < 99 ORDER BY surname, firstname, company", searchField, (searchValue ?? string.Empty).Replace("'", "''"), this.ContactTypeID);
-            DB.FillDataset(SQLString, ref dsResult);
-            return dsResult;
+            SQLString = string.Format("Select * From NL_Contact Where {0} like @SearchValue And fk_contacttype_id = @ContactTypeID AND fk_contactstatus_id < 99 ORDER BY surname, firstname, company", searchField);
+            return DB.GetDataset(SQLString, new SqlParameter("@SearchValue", searchValue ?? string.Empty), new SqlParameter("@ContactTypeID", (object)this.ContactTypeID ?? DBNull.Value));
         }
 
         /// <summary>
