@@ -402,7 +402,9 @@ public class infocontrols_ActivityInfo : System.Web.UI.UserControl
     {
         Activity tempActivity= new Activity();
         tempActivity.ActivityID = Convert.ToInt32(DeleteItemTextBox.Text);
-        tempActivity.Delete();
+        tempActivity.Load();
+        if (Renmenex.ContentUpdate.Identity.RoleId > 4 || tempActivity.OwnerID == Identity.ContactId || tempActivity.ResponsibleID == Identity.ContactId)
+            tempActivity.Delete();
         DeletePanel.Visible = false;
         FillActivites(-1);
 
