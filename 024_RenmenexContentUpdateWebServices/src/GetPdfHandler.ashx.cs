@@ -67,6 +67,10 @@ namespace Renmenex.ContentUpdate.WebServices.Public.Shop
             }
 
             Order order = new Order(orderId.Value);
+            if (order.ContactID != loginCode)
+            {
+                return null;
+            }
             return order.PDFPath;
         }
     }
