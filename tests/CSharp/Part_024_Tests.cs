@@ -223,6 +223,8 @@ namespace Tests
 
                 Assert.Equal(Json(pdf), Call(client, "GetPdfHandler.ashx", "email", "anna.muster@example.com", "password", "Anna2024", "orderId", id.ToString()));
                 Assert.Equal("\"-4\"", Call(client, "GetPdfHandler.ashx", "email", "anna.muster@example.com", "password", "x", "orderId", id.ToString()));
+                // another customer's login gets no document of an order that is not theirs
+                Assert.Equal("\"-5\"", Call(client, "GetPdfHandler.ashx", "email", "extranet@example.com", "password", "Extranet2024", "orderId", id.ToString()));
                 Assert.Equal("\"-6\"", Call(client, "GetPdfHandler.ashx", "email", "anna.muster@example.com", "password", "Anna2024", "orderId", "x"));
                 Assert.Equal("\"-2\"", Call(client, "GetPdfHandler.ashx", "email", "anna.muster@example.com", "password", "Anna2024"));
             }
