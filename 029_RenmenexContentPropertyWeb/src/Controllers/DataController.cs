@@ -164,6 +164,10 @@ namespace Renmenex.ContentProperty.Web.Controllers
             var key = ConfigurationManager.AppSettings["HashKey"];
             var decodeStr = CUSecurity.__Decrypt(hash, key);
             _logger.Debug("type: {1}, hash: {0}", hash, dataType);
+            ExportSecureDto secure = null;
+            try { secure = JsonConvert.DeserializeObject<ExportSecureDto>(decodeStr); } catch (JsonException) { }
+            if (secure == null || !Request.Url.Host.Equals(secure.Host, StringComparison.OrdinalIgnoreCase))
+                return new HttpStatusCodeResult(HttpStatusCode.Forbidden);
 
             var commands = new List<SyncDto>();
 
