@@ -31,12 +31,15 @@ namespace Tests
         [Fact]
         public void Export_GivesTheRowsOfEachTableOfTheKind()
         {
-            string bases = Get("Data/Export?dataType=base");
+            // the intranet's hash: its ExportSecureDto (the host it asks, the time) encrypted with the HashKey of /ContentProperty
+            string hash = "&hash=" + Uri.EscapeDataString(Renmenex.Utility.CUSecurity.__Encrypt("{\"Host\":\"" + new Uri(Site.BaseUrl).Host + "\",\"Timestamp\":\"" + DateTime.Now.ToString("s") + "\"}", "renmenex-export"));
+            string bases = Get("Data/Export?dataType=base" + hash);
             Assert.Contains("\"TableName\":\"UNDA_Base_ContentThemes_Lang\",\"Data\":[{", bases);
             Assert.Contains("\"Research\"", bases);
-            Assert.Contains("\"TableName\":\"UNDA_Code_Rights\"", Get("Data/Export?dataType=code"));
-            Assert.Contains("\"TableName\":\"CONT_Data_ADUsers\"", Get("Data/Export?dataType=contact"));
-            Assert.Equal("[]", Get("Data/Export?dataType=unknown"));
+            Assert.Contains("\"TableName\":\"UNDA_Code_Rights\"", Get("Data/Export?dataType=code" + hash));
+            Assert.Contains("\"TableName\":\"CONT_Data_ADUsers\"", Get("Data/Export?dataType=contact" + hash));
+            Assert.Equal("[]", Get("Data/Export?dataType=unknown" + hash));
+            Assert.DoesNotContain("TableName", Get("Data/Export?dataType=contact"));
         }
 
         [Fact]
