@@ -20,6 +20,9 @@ namespace Renmenex.ContentProperty.Web.Controllers
 
         public ActionResult GetUrlContent(string url, bool removeHtmlTag)
         {
+            Uri uri;
+            if (!Uri.TryCreate(url, UriKind.Absolute, out uri) || (uri.Scheme != Uri.UriSchemeHttp && uri.Scheme != Uri.UriSchemeHttps) || uri.Authority != Request.Url.Authority)
+                return Content("");
             var client = new System.Net.WebClient();
             client.Encoding = System.Text.Encoding.UTF8;
             string username = ConfigurationManager.AppSettings["SearchingHelper.Username"];
