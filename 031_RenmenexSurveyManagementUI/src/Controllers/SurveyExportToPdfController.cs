@@ -78,7 +78,7 @@ namespace Renmenex.SurveyManagement.UI.Controllers
                 string tail = "</div></body>";
                 string strTitle = "<span class='cu-textXLarge' style='margin: 2px 0px 2px 0px;'>" +
                          "<div style='width:100%; padding: 0px 20px 0px 0px; text-align: center;font-weight:bold'>" +
-                          " Survey result for " + surveyName + "</div>" +
+                          " Survey result for " + HttpUtility.HtmlEncode(surveyName) + "</div>" +
                        "</span>" +
                        "<span class='cu-textLarge' style='margin: 2px 0px 2px 0px;'>" +
                        "<div style='width:100%; padding: 0px 20px 0px 0px; text-align: center;font-weight:bold'>" + DateTime.Now.ToString("dd.MM.yyyy") + "</div>" +
