@@ -224,6 +224,16 @@ namespace Tests
         }
 
         [Fact]
+        public void ExportToPdf_TitlesTheReportWithTheSurveyNameAsWritten()
+        {
+            Assert.Equal(1, Convert.ToInt32(Json(Send(HttpMethod.Post, "api/SurveyExportToPdf", "{\"surveyName\":\"Umfrage <2024>\",\"html\":\"<p>Ergebnis</p>\",\"summaryid\":\"0\",\"langId\":\"0\"}"))));
+            var response = Send(HttpMethod.Get, "api/SurveyExportToPdf/ExportToPDF?input=");
+            string text = Encoding.ASCII.GetString(response.Content.ReadAsByteArrayAsync().Result);
+            Assert.Contains("Survey result for Umfrage <2024>", text);
+            Assert.Contains("Ergebnis", text);
+        }
+
+        [Fact]
         public void Pages_ShowTheEditorAndTheProgressStates_InTheLanguage()
         {
             string page = Send(HttpMethod.Get, "SurveyManagement/Surveys?lang=3").Content.ReadAsStringAsync().Result;
