@@ -25,6 +25,11 @@ namespace Renmenex.DocumentManagement.Public
             {
                 string docManagementRootPath = ConfigurationManager.AppSettings[ConfigKey_WebServiceForDocumentManagerRootPath];
                 string webServiceRequestUrl = docManagementRootPath + "/" + context.Request["parameter"];
+                if (!new Uri(docManagementRootPath + "/").IsBaseOf(new Uri(webServiceRequestUrl)))
+                {
+                    context.Response.StatusCode = (int)HttpStatusCode.BadRequest;
+                    return;
+                }
 
                 HttpWebRequest webRequest = System.Net.WebRequest.Create(webServiceRequestUrl) as HttpWebRequest;
                 webRequest.Method = context.Request.HttpMethod;
