@@ -116,9 +116,12 @@ namespace Renmenex.PublicForms.UI
             string[] ids = postedContactIds.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
 
             Renmenex.Contact.Contact contact = new Renmenex.Contact.Contact();
+            DataTable pendingContacts = DB.GetDatasetSP("udsp_NL_Load_PendingContacts", new System.Data.SqlClient.SqlParameter[] { new System.Data.SqlClient.SqlParameter("@fkFormId", formId) }).Tables[0];
             
             foreach(string id in ids)
             {
+                int contactId;
+                if (!int.TryParse(id, out contactId) || pendingContacts.Select("contact_id = " + contactId).Length == 0) continue;
                 contact.Load(id);
                 BuildEmail(contact, "nl_registration_E_" + formId, false);
             }
