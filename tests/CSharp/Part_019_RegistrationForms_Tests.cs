@@ -142,6 +142,12 @@ namespace Tests
                 Assert.Single(Mails(email), m => m.Contains(link));
                 Site.Html(Site.PostBack(client, "NLRegPendingSubscription.aspx?fi=2", "contactId", id, "butSend", "Aktivierungslink senden"));
                 Assert.Equal(2, Mails(email).Count(m => m.Contains(link)));
+                // a registration confirmed since the list was opened gets no activation mail from it
+                var stale = Site.Fields(page);
+                stale["contactId"] = id; stale["butSend"] = "Aktivierungslink senden";
+                Site.Html(Site.PostBack(client, link.Substring(1), "ActivButton", "Aktivieren"));
+                Site.Html(client.PostAsync("NLRegPendingSubscription.aspx?fi=2", new FormUrlEncodedContent(stale)).Result);
+                Assert.Equal(2, Mails(email).Count(m => m.Contains("/doi.aspx?")));
                 // a form without pending registrations says so
                 Assert.Contains("Es gibt keine offenen Anmeldungen.", Site.Html(client.GetAsync("NLRegPendingSubscription.aspx?fi=1").Result));
             }
