@@ -97,9 +97,12 @@ namespace Renmenex.PublicForms.UI
                     }
                     else
                     {
+                        List<string> formFields = new List<string>();
+                        foreach (DataRow formField in new Formfield().VisibleFields(Convert.ToInt32(this.FormID)).Tables[0].Rows)
+                            formFields.Add(formField["formfield"].ToString());
                         for (int i = 0; i < Request.Form.Count; i++)
                         {
-                            if (Request.Form.AllKeys[i].Replace("WebGenerate1:", "") != "ContactID")
+                            if (formFields.Contains(Request.Form.AllKeys[i].Replace("WebGenerate1:", "")))
                                 fillContactFields(Request.Form.AllKeys[i].Replace("WebGenerate1:", ""), Request.Form[i]);
                         }
                     }
