@@ -109,8 +109,11 @@ namespace Renmenex.PublicForms.UI {
                             }
                         } else {
                             // Vergleich nicht an, weil keine Felder eingerichtet sind
+                            List<string> formFields = new List<string>();
+                            foreach (DataRow formField in new Formfield().VisibleFields(Convert.ToInt32(FormID)).Tables[0].Rows)
+                                formFields.Add(formField["formfield"].ToString());
                             for (int i = 0; i < Request.Form.Count; i++) {
-                                if (Request.Form.AllKeys[i].Replace("WebGenerate1:", "") != "ContactID")
+                                if (formFields.Contains(Request.Form.AllKeys[i].Replace("WebGenerate1:", "")))
                                     fillContactFields(Request.Form.AllKeys[i].Replace("WebGenerate1:", ""), Request.Form[i]);
                             }
                         }
