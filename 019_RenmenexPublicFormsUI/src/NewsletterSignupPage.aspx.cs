@@ -108,9 +108,12 @@ namespace Renmenex.PublicForms.UI {
                             }
                         } else {
                             // Vergleich nicht an, weil keine Felder eingerichtet sind
+                            List<String> formFields = new List<String>();
+                            foreach (DataRow row in new Formfield().VisibleFields(Convert.ToInt32(FormID)).Tables[0].Rows)
+                                formFields.Add(row["formfield"].ToString());
                             for (int i = 0; i < Request.Form.Count; i++) {
                                 String formField = Request.Form.AllKeys[i].Replace("WebGenerate1:", "");
-                                if (!IsInternalContactField(formField)) {
+                                if (formFields.Contains(formField) && !IsInternalContactField(formField)) {
                                     fillContactFields(formField, Request.Form[i]);
                                 }
                             }
