@@ -60,8 +60,8 @@ Partial Class JavaUpload
         Integer.TryParse(Request.QueryString("lang"), langID)
         CULabelling = New Renmenex.Labelling.Labelling(langID)
         Dim currentPageDirectory As New Obj()
-        defaultPart = New Obj(CInt(Request.Params("defaultPartId")))
-        defaultPage = New Obj(CInt(Request.Params("defaultPageId")))
+        defaultPart = New Obj(CInt(Val(Request.Params("defaultPartId"))))
+        defaultPage = New Obj(CInt(Val(Request.Params("defaultPageId"))))
         currentPageDirectory.Load(CInt(Request.Params("pageId")))
         tempPath = Server.MapPath(currentPageDirectory.Web.TemplatePath & "temp")
         If Not UtilDirectory.MakeFolder(tempPath) Then
@@ -427,6 +427,7 @@ Partial Class JavaUpload
         folderName = CStr(folderName.Split("\").GetValue(0))
 
         targetTempFolder = (targetTempFolder & targetPath).Replace("\\", "\").Replace("/", "\")
+        If Not DownloadFile.IsInFolder(targetTempFolder, Server.MapPath(New Obj(CInt(Request.Params("pageId"))).Web.TemplatePath & "/Temp4FileDirectorySearch/")) Then Throw New Exception("The temp folder is not valid.")
 
         UtilDirectory.MakeFolder(targetTempFolder)
 
@@ -435,7 +436,7 @@ Partial Class JavaUpload
         End If
 
         For Each newFileName As String In fileList
-            UtilDirectory.MoveResetFileDate(filePath, targetTempFolder & newFileName, Request.QueryString("fixedDate").ToString)
+            UtilDirectory.MoveResetFileDate(filePath, targetTempFolder & Path.GetFileName(newFileName), Request.QueryString("fixedDate").ToString)
             Exit For
         Next
 
