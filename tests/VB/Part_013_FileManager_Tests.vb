@@ -246,6 +246,13 @@ Public Class Part_013_FileManager_Tests
         url = "JavaUpload.aspx?pageId=" & page & "&fileName=" & name & ".zip&totalSize=4&FilePath_=" & name & ".zip&action="
         Assert.StartsWith("<javapowupload><ok /></javapowupload>", Html(client.PostAsync(Tool & url & "upload", New ByteArrayContent({1, 2})).Result))
         Assert.StartsWith("<javapowupload><ok size='2'/>", Html(Send(client, url & "check")))
+
+        ' the search's browse button (openMultiUpload, no default page and part) has the applet put a folder's file into the
+        ' search's temporary folder
+        Dim temp = Regex.Match(WebUtility.HtmlDecode(search), "openMultiUpload\('Upload\|" & page & "\|([^|]*)\|").Groups(1).Value
+        url = "JavaUpload.aspx?pageId=" & page & "&defaultPageId=&defaultPartId=&lang=0&Temp4FileDirectorySearch=" & Uri.EscapeDataString(temp) & "&listid=&fileName=" & name & ".txt&totalSize=2&FilePath_=neu/" & name & ".txt&fixedDate=&action=upload"
+        Assert.StartsWith("<javapowupload><ok /></javapowupload>", Html(client.PostAsync(Tool & url, New ByteArrayContent({1, 2})).Result))
+        Assert.True(IO.File.Exists(IO.Path.Combine(Text.Encoding.UTF8.GetString(Convert.FromBase64String(temp.Replace("-_-", "="))), "neu", name & ".txt")))
     End Sub
     <Fact>
     Public Sub Images_come_in_over_FTP_and_FileCategoriesForm_categorizes_them()
