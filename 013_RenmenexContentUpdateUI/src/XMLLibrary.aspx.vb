@@ -74,20 +74,20 @@ Public Class XMLLibrary
         For Each f As FileInfo In folder.GetFiles()
             fileModule = New XmlModule(f)
             Result &= ("<tr><td rowspan=4 width=30 align=center class=CULibrarySign nowrap >" _
-                        & "<a href='XMLimporter.aspx?Obj_id=" & CUObj.Id & "&filename=" & fileModule.Path & "'>" & _
+                        & "<a href='XMLimporter.aspx?Obj_id=" & CUObj.Id & "&filename=" & HttpUtility.UrlEncode(fileModule.Path) & "'>" & _
                             fileModule.Image & _
                         "</a></td>" & _
                         "<td rowspan=4 width=8 >&nbsp; </td>" & _
                         "<td ><b>" & _
-                            "<a href='XMLimporter.aspx?Obj_id=" & CUObj.Id & "&filename=" & fileModule.Path & "' class='actionbarlink'>" & _
-                                fileModule.Name & _
+                            "<a href='XMLimporter.aspx?Obj_id=" & CUObj.Id & "&filename=" & HttpUtility.UrlEncode(fileModule.Path) & "' class='actionbarlink'>" & _
+                                HttpUtility.HtmlEncode(fileModule.Name) & _
                             "</a>" & _
                           "</b></td>" & _
                         "<td align=right width=40 valign=top rowspan=4>")
-            If isDeletable = True Then Result &= ("<img width=30 src=img/class/class8.gif border=0 onClick=DeleteFile('" & fileModule.FileName & "','" & CUObj.Id & "') >")
+            If isDeletable = True Then Result &= ("<img width=30 src=img/class/class8.gif border=0 onClick=""DeleteFile('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(fileModule.FileName)) & "','" & CUObj.Id & "')"" >")
             Result &= ("</td></tr>" & _
-                        "<tr><td class='text'>" & fileModule.Description & "</td></tr>" & _
-                        "<tr><td  class='text'>File: " & fileModule.FileName & "</td></tr>" & _
+                        "<tr><td class='text'>" & HttpUtility.HtmlEncode(fileModule.Description) & "</td></tr>" & _
+                        "<tr><td  class='text'>File: " & HttpUtility.HtmlEncode(fileModule.FileName) & "</td></tr>" & _
                         "<tr><td  class='text'>Date: " & fileModule.Created & " </td></tr>" & _
                         "<tr><td colspan=4  > <hr /></td></tr>")
         Next
