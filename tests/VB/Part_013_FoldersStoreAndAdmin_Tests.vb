@@ -111,20 +111,20 @@ Public Class Part_013_FoldersStoreAndAdmin_Tests
         Assert.DoesNotContain("VisibleCheckBoxList_0", page)
     End Sub
 
-    ''' <summary>XMLLibrary lists an export under the name and description given at export, and a file that is no
+    ''' <summary>XMLLibrary lists an export under the name and description given at export, as text, and a file that is no
     ''' export under its file name.</summary>
     <Fact>
     Public Sub XMLLibrary_lists_an_export_under_its_given_name()
         Dim client = Admin()
         Dim tag = Guid.NewGuid().ToString("N").Substring(0, 6)
         Dim url = "XMLexporter.aspx?Obj_id=" & NewObj(2, 3, "Caption", "Export026")
-        Send(client, url, Form(Html(Send(client, url)), "FilenameTextBox", "x" & tag & ".xml", "NameTextBox", "Mein Export", "DescriptionTextBox", "Startseite " & tag, "ExportButton", "x"))
+        Send(client, url, Form(Html(Send(client, url)), "FilenameTextBox", "x" & tag & ".xml", "NameTextBox", "Mein Export", "DescriptionTextBox", "Startseite <" & tag & ">", "ExportButton", "x"))
         Dim other = IO.Path.Combine(Run, "sites", "ContentUpdate", "XML", "y" & tag & ".xml")
         IO.File.WriteAllText(other, "<kein")
         Try
             Dim library = Html(Send(client, "XMLLibrary.aspx?obj_ID=2"))
             Dim entry = "class='actionbarlink'>{0}</a></b></td><td align=right width=40 valign=top rowspan=4><img [^>]*></td></tr><tr><td class='text'>{1}</td></tr><tr><td  class='text'>File: {2}<"
-            Assert.Matches(String.Format(entry, "Mein Export", "Startseite " & tag, "x" & tag & ".xml"), library)
+            Assert.Matches(String.Format(entry, "Mein Export", "Startseite &lt;" & tag & "&gt;", "x" & tag & ".xml"), library)
             Assert.Matches(String.Format(entry, "y" & tag, "", "y" & tag & ".xml"), library)
         Finally
             IO.File.Delete(other)
