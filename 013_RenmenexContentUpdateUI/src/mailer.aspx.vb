@@ -122,7 +122,7 @@ Public Class mailer
         If strFormRecipient <> "" Then
             strRecipient = strFormRecipient
         Else
-            If Request.Form("Recipient") <> "" Then
+            If Request.Form("Recipient") <> "" AndAlso Formular.Properties("Recipient").Value.Split(";"c).Any(Function(r) r.Trim() = Request.Form("Recipient").Trim()) Then
                 strRecipient = Request.Form("Recipient")
             Else
                 strRecipient = Formular.Properties("Recipient").Value
