@@ -120,7 +120,7 @@ Public Class Part_013_Users_Tests
     End Sub
 
     ''' <summary>NewsletterForwarding saves where the return mails go and asks for them to be forwarded; mailer sends
-    ''' a form's mail into the mail folder and goes on to the redirect.</summary>
+    ''' a form's mail to its recipient into the mail folder and goes on to the redirect.</summary>
     <Fact>
     Public Sub NewsletterForwarding_saves_and_forwards_and_mailer_sends_into_the_mail_folder()
         Dim client = Admin()
@@ -133,6 +133,7 @@ Public Class Part_013_Users_Tests
         Assert.True(CBool(Scalar("SELECT forwardMails FROM ForwardingReturnMails WHERE forward_id = 15")))
 
         Dim formId = NewObj(2, 54, "form015")
+        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) SELECT @o, obj_prop_field_id, 0, 'empfang@example.com' FROM OBJ_PROP_FIELD WHERE propertyname = 'Recipient'", P("@o", formId))
         Dim subject = "Formular" & Guid.NewGuid().ToString("N").Substring(0, 6)
         Dim sent = client.PostAsync(Tool & "mailer.aspx?Form_id=" & formId, New FormUrlEncodedContent(New Dictionary(Of String, String) From {
             {"Recipient", "empfang@example.com"}, {"Sender", "absender@example.com"}, {"Subject", subject}, {"Redirect", "/danke.html"}})).Result
