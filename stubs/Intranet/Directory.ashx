@@ -65,11 +65,12 @@ public class IntranetStandIn : IHttpHandler
             var param = Newtonsoft.Json.Linq.JObject.Parse(context.Request.Form["Params"]);
             var cu = string.Format("http://{0}/ContentProperty/Data/", context.Request.Url.Authority);
             var status = 3; // CommandStatus.Finished
+            var hash = Uri.EscapeDataString(Renmenex.Utility.CUSecurity.__Encrypt(Newtonsoft.Json.JsonConvert.SerializeObject(new { Host = context.Request.Url.Host, Timestamp = DateTime.Now }), "renmenex-export"));
             try
             {
                 var client = new WebClient();
                 foreach (var type in (string)param["DataType"] == "contact" ? new[] { "contact" } : new[] { "code", "base" })
-                    Newtonsoft.Json.Linq.JArray.Parse(client.DownloadString(cu + "Export?dataType=" + type));
+                    Newtonsoft.Json.Linq.JArray.Parse(client.DownloadString(cu + "Export?dataType=" + type + "&hash=" + hash));
             }
             catch (Exception)
             {
