@@ -14,6 +14,10 @@ Public Class ReverseProxy : Implements System.Web.IHttpHandler
         If isAuthenticated Then
             Dim targetBaseUrl As String = ConfigurationManager.AppSettings("WebServiceDocumentManagerRoot")
             Dim WebServiceUrl As String = targetBaseUrl & "/" & context.Request("parameter")
+            If Not New Uri(targetBaseUrl & "/").IsBaseOf(New Uri(WebServiceUrl)) Then
+                context.Response.StatusCode = CInt(HttpStatusCode.BadRequest)
+                Return
+            End If
 
             Dim Request As HttpWebRequest = HttpWebRequest.Create(WebServiceUrl)
             Request.Method = context.Request.HttpMethod
