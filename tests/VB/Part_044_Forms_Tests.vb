@@ -99,7 +99,7 @@ Public Class Part_044_Forms_Tests
     <Fact>
     Public Sub FormDropDownCarriesEachItemsEntriesForItsTargetAndAVisitorsPostStoresTheChoice()
         Dim page = NewObj("formular44", 3, 2, 14, "templates/start.aspx")
-        Dim form = NewObj("anfrage", 54, NewObj("main", 4, page, 46, "1"), 14, "/templates/form.ascx")
+        Dim form = NewObj("anfrage", 54, NewObj("main", 4, page, 46, "1"), 14, "/templates/form.ascx", 1002, "formular44@example.com")
         Dim fields = NewObj("felder", 4, form), list = NewObj("laender", 7, form)
         For Each land In {({"CH", "Schweiz", "Bern", "3000"}), ({"DE", "Deutschland", "Berlin", "10115"})}
             Dim entry = NewObj(land(0), 4, list), city = NewObj("stadt", 4, NewObj("orte", 7, entry))
