@@ -941,8 +941,8 @@ namespace Renmenex.ProductManagement.Core.DAL
                             continue;
                         }
                         //增加售卖细节
-                        productVariant.DurationKey = da["DurationKey"].ToString();
-                        productVariant.ParticipatorKey = da["ParticipatorKey"].ToString();
+                        productVariant.DurationKey = da["DurationKey"] != null ? da["DurationKey"].ToString() : "";
+                        productVariant.ParticipatorKey = da["ParticipatorKey"] != null ? da["ParticipatorKey"].ToString() : "";
                         productVariant.Prices = GetPrices(productId, product.LanguageCode);
                         product.ProductVariants.Add(productVariant);
                     }
