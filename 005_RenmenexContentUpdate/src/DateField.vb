@@ -95,8 +95,9 @@ Public Class DateField
             ' stored value throws FormatException here.
             msg = Convert.ToDateTime(field_text, i)
 
-            ' ToShortDateString formats with the current thread culture, not de-CH.
-            mvarvalue = msg.ToShortDateString()
+            ' ToShortDateString formats with the current thread culture, not de-CH. A time-only
+            ' field keeps its hour and minute.
+            If Me.Properties("DateFieldType").Value.Equals("2") Then mvarvalue = msg.ToString("HH:mm") Else mvarvalue = msg.ToShortDateString()
         End If
     End Sub
 
@@ -445,14 +446,11 @@ Public Class DateField
     Function GetDateFormatString_dotNET(ByVal dateFormatVal As String) As String
         ' returns a real .net date format string
         Dim datFormat As String = ""
-        ' VB Case blocks do not fall through, so "1" and "3" return an empty string.
-        ' GetDefaultDate then falls back to "dd.MM.yyyy".
+        ' Other values return an empty string, and GetDefaultDate then falls back to "dd.MM.yyyy".
         Select Case dateFormatVal
-            Case "1"
-            Case "2"
+            Case "1", "2"
                 datFormat = "dd.MM.yyyy"
-            Case "3"
-            Case "4"
+            Case "3", "4"
                 datFormat = "MM/dd/yyyy"
         End Select
         Return datFormat
