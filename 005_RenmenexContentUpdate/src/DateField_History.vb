@@ -91,7 +91,7 @@ Public Class DateFieldHistory
         End Set
     End Property
     ''' <summary>
-    ''' Reads the Date Field value from DB, converts it to a string in short-date format and sets the local Value property with it.
+    ''' Reads the Date Field value from DB, converts it to a string in short-date format (hour and minute for a time-only field) and sets the local Value property with it.
     ''' </summary>
     Private Sub getFieldText()
         Dim d As Date
@@ -101,10 +101,10 @@ Public Class DateFieldHistory
             ' UTC-to-local shift.
             s = s.TrimEnd("zZ".ToCharArray)
             ' Stored values are read with the de-CH culture, while ToShortDateString formats
-            ' with the current thread culture.
+            ' with the current thread culture. A time-only field keeps its hour and minute.
             Dim c As New Globalization.CultureInfo("de-ch") 'Switzerland culture, has german date format (DD.MM.YYYY)
             d = Convert.ToDateTime(s, c)
-            mvarvalue = d.ToShortDateString
+            If Properties("DateFieldType").Value.Equals("2") Then mvarvalue = d.ToString("HH:mm") Else mvarvalue = d.ToShortDateString
         End If 'If s <> "" Then
     End Sub
 
