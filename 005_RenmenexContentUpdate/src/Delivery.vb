@@ -1165,7 +1165,7 @@ Public Class Delivery
         Dim dr As SqlDataReader
 
         params(0) = New SqlParameter("@placeHolder", SqlDbType.VarChar)
-        params(0).Value = "%" & placeHolder & "%"
+        params(0).Value = "%" & placeHolder.Replace("[", "[[]") & "%"
         params(1) = New SqlParameter("@langID", SqlDbType.Int)
         params(1).Value = refLangID
 
