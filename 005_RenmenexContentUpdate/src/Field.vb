@@ -766,7 +766,8 @@ Public Class Field
 
 
         Else 'Read only
-            EditBox = EditBox & "<iframe width=""" & width & """ height=""" & height & """ id=""Editor" & name & """  src=""" & l_URL & "?Lang=" & LanguageCode & "&Field_id=" & lFieldId & """ frameborder=""0""></iframe>" + vbCrLf
+            l_URL = "wysiwyg10.aspx?readonly=true&"
+            EditBox = EditBox & "<iframe width=""" & width & """ height=""" & height & """ id=""Editor" & name & """  src=""" & l_URL & "Lang=" & LanguageCode & "&Field_id=" & lFieldId & """ frameborder=""0""></iframe>" + vbCrLf
         End If
         Return EditBox
     End Function
