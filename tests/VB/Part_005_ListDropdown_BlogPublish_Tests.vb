@@ -43,6 +43,28 @@ Public Class Part_005_ListDropdown_BlogPublish_Tests
                         fields(0) & "' >Bern</option><option value='" & fields(2) & "' >Chur</option></select>", editor)
     End Sub
 
+    ''' <summary>In the page editor a read-only rich-text field opens its editor page read-only, and a date field in the
+    ''' short US format (DateFormat 3) shows its default date written out month first.</summary>
+    <Fact>
+    Public Sub Page_editor_shows_a_read_only_text_and_a_US_default_date()
+        Dim client = Admin()
+        Dim pageId = Part_013_Editing_Tests.NewPageFromTemplate(client, "Vorgabe05")
+        Dim content = Part_013_Editing_Tests.Part(pageId, "content"), title = Part_013_Editing_Tests.Part(content, "title")
+        Part_005_Tasks_Tests.SetProp(title, "wysiwyg", "5")
+        Scalar("UPDATE OBJ_USER SET mode = 1 WHERE obj_id = @t", New SqlParameter("@t", title))
+        Dim datum = NewObj("datum", 14, content, 3)
+        Scalar("INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'DefaultDate' WHERE NOT EXISTS (SELECT 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'DefaultDate'); " &
+               "INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id) SELECT 14, obj_prop_field_id FROM OBJ_PROP_FIELD WHERE propertyname = 'DefaultDate'")
+        Part_005_Tasks_Tests.SetProp(datum, "DateFormat", "3")
+        Part_005_Tasks_Tests.SetProp(datum, "DefaultDate", "10/18/2007")
+
+        Dim editor = Html(Send(client, "page.aspx?page_id=" & pageId & "&parent_id=3&WebID=2&Lang=0&Path=" & pageId & "-" & content))
+        Dim src = Regex.Match(editor, "id=""EditorCT" & content & "XId" & title & """\s+src=""([^""]*)""").Groups(1).Value
+        Dim frame = Html(client.GetAsync(New Uri(New Uri(client.BaseAddress, Tool & "page.aspx"), src)).Result)
+        Assert.Matches("<textarea[^>]* readonly=""readonly""[^>]*>Neuer Artikel</textarea>", frame)
+        Assert.Contains("value=""2007-10-18"" id=""calendar_CT" & content & "XId" & datum & """", editor)
+    End Sub
+
     ''' <summary>A page list in the page editor opens the content list under its whole caption, "&amp;" and all.</summary>
     <Fact>
     Public Sub Page_list_frame_opens_the_content_list_under_the_lists_caption()
