@@ -135,9 +135,9 @@ Public Class PathInfo
                     mLink = mLink & "&WebId=" & mObj.Web.Id
                 End If
                 ' MasterPageId is either "id" or "id&param", and CInt throws if the id part is
-                ' not numeric. When a param name is present, Containers(1).Id is passed under
-                ' that name; otherwise the page id is passed as ContentPageId. For example,
-                ' "12&cat" appends "&cat=" plus the container id.
+                ' not numeric. When a param name is present and the page has containers,
+                ' Containers(1).Id is passed under that name; otherwise the page id is passed as
+                ' ContentPageId. For example, "12&cat" appends "&cat=" plus the container id.
                 If mObj.Properties("MasterPageId").Value <> "" And Not mObj.IsIncluded Then
                     Dim masterPageId As Integer
                     Dim paramName As String = ""
@@ -154,7 +154,7 @@ Public Class PathInfo
                     ' Discards the preview link built above and uses the master page's
                     ' TemplateUrl in its place.
                     mLink = masterPage.PathInfo.TemplateUrl
-                    If paramName <> "" Then
+                    If paramName <> "" AndAlso mObj.Containers.Count > 0 Then
                         mLink &= "&" & paramName & "=" & mObj.Containers(1).Id
                     Else
                         mLink &= "&ContentPageId=" & mObj.Id
