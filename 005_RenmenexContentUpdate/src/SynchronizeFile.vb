@@ -119,24 +119,31 @@ Public Class SynchronizeFile
                     End If
 
                     Try
-                        ' The existence checks use the FTP connection for both protocols.
-                        ' TransferFile uses share paths for SMB.
-                        If FTPCon Is Nothing Then
+                        ' The existence checks and TransferFile use share paths for SMB and the
+                        ' FTP connection otherwise.
+                        If protocol <> "SMB" AndAlso FTPCon Is Nothing Then
                             OpenFtpConnection(ftpserver, ftpuser, ftppwd, ftpmode, ftpEncryptionMode)
                         End If
-                        If Not FTPCon.IsConnected Then
+                        If protocol <> "SMB" AndAlso Not FTPCon.IsConnected Then
                             FTPCon.Connect()
                         End If
 
-                        If (FTPCon.Exists(sourcePath & fileName)) Then
+                        If (FileExists(sourcePath & fileName, protocol)) Then
                             TransferFile(sourcePath, archivedFolder, fileName, protocol)
                             If (newFileName <> "") Then
-                                If (FTPCon.Exists(sourcePath & newFileName & ".swf")) Then
+                                If (FileExists(sourcePath & newFileName & ".swf", protocol)) Then
                                     TransferFile(sourcePath, archivedFolder, newFileName & ".swf", protocol)
                                 End If
                                 ' Errors while emptying or removing the companion folder are
                                 ' ignored, and the PDF still counts as moved.
                                 Try
+                                    If protocol = "SMB" Then
+                                        For Each sharedFile As String In Directory.GetFiles(sourcePath & newFileName)
+                                            TransferFile(sourcePath & Utility.AddLastSlash(newFileName), archivedFolder & Utility.AddLastSlash(newFileName), Path.GetFileName(sharedFile), protocol)
+                                        Next
+                                        Directory.Delete(sourcePath & newFileName)
+                                        Exit Try
+                                    End If
                                     FTPCon.ChangeWorkingDirectory(sourcePath & newFileName)
 
 
@@ -185,15 +192,15 @@ Public Class SynchronizeFile
                     End If
 
                     Try
-                        If FTPCon Is Nothing Then
+                        If protocol <> "SMB" AndAlso FTPCon Is Nothing Then
                             OpenFtpConnection(ftpserver, ftpuser, ftppwd, ftpmode, ftpEncryptionMode)
                         End If
 
-                        If Not FTPCon.IsConnected Then
+                        If protocol <> "SMB" AndAlso Not FTPCon.IsConnected Then
                             FTPCon.Connect()
                         End If
 
-                        If (FTPCon.Exists(sourcePath & fileName)) Then
+                        If (FileExists(sourcePath & fileName, protocol)) Then
                             TransferFile(sourcePath, archivedFolder, fileName, protocol)
                         End If
 
@@ -222,7 +229,7 @@ Public Class SynchronizeFile
                                 'Test if additional file exist or not
                                 Dim currentFileName As String = AddSizeToFileName(fileName, size)
 
-                                If FTPCon.Exists(sourcePath & currentFileName) Then
+                                If FileExists(sourcePath & currentFileName, protocol) Then
                                     TransferFile(sourcePath, archivedFolder, currentFileName, protocol)
                                 End If
                             Next
@@ -291,7 +298,8 @@ Public Class SynchronizeFile
     '' Output:
     ''	    The file is transfered
     Private Sub TransferFile(sourcePath As String, targetPath As String, fileName As String, protocol As String)
-        ' SMB copies and overwrites, leaving the source in place. Copy errors are only logged.
+        ' SMB copies, overwriting an archived copy, and then deletes the source. Copy errors are
+        ' only logged, and the source then stays.
         If (protocol = "SMB") Then
             If (Directory.Exists(targetPath)) Then
             Else
@@ -301,6 +309,7 @@ Public Class SynchronizeFile
                 ' Paths are joined by plain concatenation, so targetPath must end with a
                 ' separator.
                 IO.File.Copy(sourcePath & fileName, targetPath & fileName, True)
+                IO.File.Delete(sourcePath & fileName)
             Catch ex As System.Exception
                 WriteMessage("Error4: " & ex.Message)
             End Try
@@ -338,6 +347,14 @@ Public Class SynchronizeFile
             FTPCon = Nothing
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Looks for the file on the share for SMB and through the FTP connection otherwise.
+    ''' </summary>
+    Private Function FileExists(path As String, protocol As String) As Boolean
+        If protocol = "SMB" Then Return IO.File.Exists(path)
+        Return FTPCon.Exists(path)
+    End Function
 
     ''' <summary>
     ''' Inserts size before the last dot, e.g. "a.jpg" with "100x200" gives "a100x200.jpg". A name
