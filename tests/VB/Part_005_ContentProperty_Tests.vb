@@ -26,4 +26,26 @@ Public Class Part_005_ContentProperty_Tests
         Assert.Equal(77, CInt(Scalar(modifiedBy, New SqlParameter("@p", pageId))))
         Assert.NotEqual(77, CInt(Scalar("SELECT COALESCE(UserID_Modified, 0) FROM UNDA_Data_ObjContent_Properties WHERE fk_UNDA_Data_Obj_id = 2903")))
     End Sub
+
+    ''' <summary>
+    ''' 013's SelectLink.aspx shows an internal link's page by its preview link (PathInfo.Link): for a page whose
+    ''' MasterPageId names a parameter ("id&amp;cat") and that has no containers yet, the master page's template URL
+    ''' with the page as ContentPageId.
+    ''' </summary>
+    <Fact>
+    Public Sub Preview_link_of_a_page_whose_master_page_names_a_parameter_and_that_has_no_containers()
+        Scalar("INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'MasterPageId' WHERE NOT EXISTS (SELECT 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'MasterPageId')")
+        Scalar("INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode) SELECT 3, obj_prop_field_id, 1, 0 FROM OBJ_PROP_FIELD f " &
+               "WHERE propertyname = 'MasterPageId' AND NOT EXISTS (SELECT 1 FROM OBJ_CLASS_PROP_FIELD c WHERE c.obj_class_id = 3 AND c.obj_prop_field_id = f.obj_prop_field_id)")
+        Dim master = Part_005_Tasks_Tests.NewPage(), target = Part_005_Tasks_Tests.NewPage()
+        Part_005_Tasks_Tests.SetProp(master, "Template", "/templates/start.aspx")
+        Part_005_Tasks_Tests.SetProp(target, "MasterPageId", master & "&cat")
+        Dim link = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('link', 12, 'link')")
+        Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status) VALUES (@p, @l, 1, 1)", New SqlParameter("@p", Part_005_Tasks_Tests.NewPage()), New SqlParameter("@l", link))
+        Part_005_Tasks_Tests.SetProp(link, "Value", CStr(target))
+        Part_005_Tasks_Tests.SetProp(link, "Intern", "True")
+
+        Dim page = Net.WebUtility.HtmlDecode(Html(Send(Admin(), "SelectLink.aspx?obj_id=" & link & "&lang=0&WebID=2")))
+        Assert.Matches("id=""PreviewURL"" [^>]*value=""[^""]*/templates/start\.aspx\?Page_Id=" & master & "&[^""]*&ContentPageId=" & target & """", page)
+    End Sub
 End Class
