@@ -120,7 +120,7 @@ Public Class Part_005_ObjectFileNewsletterTasks_Tests
     ''' the back end's archive folder (setting PageDeleteArchivePath), gzipped, and marks its log row deleted (3); the
     ''' file of a page that is still published stays, its row no longer marked for deletion. SynchronizeFile moves a
     ''' hidden file of the file store from the web into its template folder and removes its row; a hidden file that is
-    ''' not on the server goes too.
+    ''' not on the server goes too. A web on a share (SMB) has its hidden file moved out of its folder the same way.
     ''' </summary>
     <Fact>
     Public Sub PageDelete_and_SynchronizeFile_move_files_off_the_web()
@@ -168,6 +168,22 @@ Public Class Part_005_ObjectFileNewsletterTasks_Tests
                 Scalar("DELETE FROM OBJ_RELATIONS WHERE parent_obj_id = 1 AND child_obj_id = @w", New SqlParameter("@w", web))
             End Try
         End Using
+
+        ' a web that publishes to a share (SMB): its hidden file is taken out of its folder, with no FTP server asked
+        Dim share = NewObj("smbweb", 1, 1)
+        Try
+            Dim folder = IO.Path.Combine(run, "data", "share" & Now.Ticks)
+            IO.Directory.CreateDirectory(IO.Path.Combine(folder, "files"))
+            IO.File.WriteAllText(IO.Path.Combine(folder, "files", "s" & name), "shared")
+            T.SetProp(share, "TransferProtocol", "SMB")
+            T.SetProp(share, "Path", folder)
+            Scalar("INSERT INTO _CUB_FILES (path, templatepath, filename, Hide) VALUES ('/files/', '/ContentUpdate/SyncArchive/', @n, 1)", New SqlParameter("@n", "s" & name))
+            T.RunTask(NewObj("wf", 3, share), 26, viaScheduler:=True)
+            Assert.False(IO.File.Exists(IO.Path.Combine(folder, "files", "s" & name)))
+            Assert.Equal("shared", IO.File.ReadAllText(IO.Path.Combine(run, "sites", "ContentUpdate", "SyncArchive", "s" & name)))
+        Finally
+            Scalar("DELETE FROM OBJ_RELATIONS WHERE parent_obj_id = 1 AND child_obj_id = @w", New SqlParameter("@w", share))
+        End Try
     End Sub
 
     ''' <summary>
