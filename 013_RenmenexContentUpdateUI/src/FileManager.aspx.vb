@@ -369,6 +369,7 @@ Public Class FileManager
             Dim overWriteOption As String = IIf(Request.Form("MoveOption") = Nothing, "2", Request.Form("MoveOption")).ToString
             For Each s As String In seleteds
                 Dim items As String() = s.Split(":".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
+                If Not DownloadFile.IsInFolder(moveDestination + items(1), Server.MapPath("~/"), Utility.GetSettingValue("CUPublicPath"), Utility.GetSettingValue("ToolPath")) Then Continue For
                 If items(0) = "folder" Then
                     If System.IO.Directory.Exists(moveDestination + items(1)) And overWriteOption = "1" Then
                         System.IO.Directory.Delete(moveDestination + items(1), True)
