@@ -184,12 +184,12 @@ Partial Public Class fileupload
         Dim fileName As String = Me.File.FileName
 
         'need delete the reference item in cub_cubobject and cub_cubfile
-        Dim cubFileObj As New CubFileObject
-        CubFileObject.LoadByObjId(File.Id)
-        cubFileObj.Delete()
+        For Each cubFileObj As CubFileObject In CubFileObject.LoadByObjId(File.Id)
+            cubFileObj.Delete()
 
-        Dim cubFile As New CubFile
-        cubFile.UpdateUsageCount(cubFileObj.CubFileId)
+            Dim cubFile As New CubFile
+            cubFile.UpdateUsageCount(cubFileObj.CubFileId)
+        Next
 
         Me.File.FileName = ""
         File.Properties.Item("size").Value = ""
