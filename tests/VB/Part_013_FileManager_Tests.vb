@@ -81,6 +81,11 @@ Public Class Part_013_FileManager_Tests
         Send(client, url, Form(Html(Send(client, url)), "Selected", "file:a.txt", "MoveDestination", Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(subFolder)), "MoveButton", "x"))
         Assert.Equal(first, IO.File.ReadAllBytes(IO.Path.Combine(subFolder, "a.txt")))
         Assert.False(IO.File.Exists(IO.Path.Combine(folder, "a.txt")))
+        ' a folder of the public site lies outside the file manager's roots: the file stays
+        Dim outside = IO.Directory.CreateDirectory(IO.Path.Combine(CStr(Scalar("SELECT cu_value FROM CU_SETTINGS WHERE cu_key = 'webpath'")), name)).FullName
+        Send(client, url, Form(Html(Send(client, url)), "Selected", "file:b.bin", "MoveDestination", Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(outside)), "MoveButton", "x"))
+        Assert.True(IO.File.Exists(IO.Path.Combine(folder, "b.bin")))
+        Assert.False(IO.File.Exists(IO.Path.Combine(outside, "b.bin")))
 
         ' the download link of the list sends the file; a file that is not there gets an empty answer
         page = Html(Send(client, url))
