@@ -72,6 +72,11 @@ Public Class Part_013_Files_Tests
         Assert.False(IO.File.Exists(IO.Path.Combine(file.Item3, "setup.exe")))
         Assert.Contains(".exe", Regex.Match(page, "<span id=""message"">[^<]*").Value)
         Assert.Equal("report.pdf", Prop(file.Item1, "Filename"))
+
+        ' the delete button takes the file out of the object: its link is hidden and the file counts no use
+        Post(client, url, Form(page, "__EVENTTARGET", "DeleteButton"))
+        Assert.True(CBool(Scalar("SELECT Hide FROM _CUB_FILES_Object WHERE fk_CUB_FILES_Id = @c AND fk_obj_id = @o", New SqlParameter("@c", cubFile), New SqlParameter("@o", file.Item1))))
+        Assert.Equal(0, CInt(Scalar("SELECT usage_count FROM _CUB_FILES WHERE _CUB_FILES_Id = @c", New SqlParameter("@c", cubFile))))
     End Sub
 
     ''' <summary>A file replaced in its object is no longer in use: the Choose tab takes it back, and the Delete tab offers
