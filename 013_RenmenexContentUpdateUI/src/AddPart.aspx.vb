@@ -317,7 +317,7 @@ Partial Public Class AddPart
             pageParent = ParentMail.GetParentObjects(CUClass.Delivery) 'Blog entries
             LibraryObj.Load(CType(pageParent(1).Properties(libraryType & "LibraryId").Value, Integer))
             LibraryObj.LanguageCode = CurrentPage.LanguageCode
-            writer.AppendLine("<div>" & LibraryObj.Caption & "</div>")
+            writer.AppendLine("<div>" & HttpUtility.HtmlEncode(LibraryObj.Caption) & "</div>")
         Else
             'Get Library Object
             If CurrentPage.Properties(libraryType & "LibraryId").Value <> "" Then
@@ -333,7 +333,7 @@ Partial Public Class AddPart
                     LibraryObj.Load(CType(Utility.GetSettingValue(libraryType & "LibraryId"), Integer))
                 End If
                 LibraryObj.LanguageCode = CurrentPage.LanguageCode
-                writer.AppendLine("<div>" & LibraryObj.Caption & "</div>")
+                writer.AppendLine("<div>" & HttpUtility.HtmlEncode(LibraryObj.Caption) & "</div>")
             End If
         End If
 
@@ -344,10 +344,10 @@ Partial Public Class AddPart
                 If ImgIconPath = "" Then ImgIconPath = ImgObjPath
 
                 strData = "{{parent_id: '{0}', obj_id: '{1}', icon: '{2}', caption: '{3}'}}"
-                strData = String.Format(strData, htmlContainer.Id, sourceID, ImgIconPath, htmlContainer.Caption)
+                strData = String.Format(strData, htmlContainer.Id, sourceID, ImgIconPath, HttpUtility.JavaScriptStringEncode(htmlContainer.Caption))
 
                 'Render
-                writer.AppendLine(String.Format("<div rel=""{4}"" class='objType' sourceid='{0}' id='Container{1}' container='{1}'><img height='20' width='20' src='{2}' /><span>{3}</span></div>", sourceID, htmlContainer.Id, ImgIconPath, htmlContainer.Caption, strData))
+                writer.AppendLine(String.Format("<div rel=""{4}"" class='objType' sourceid='{0}' id='Container{1}' container='{1}'><img height='20' width='20' src='{2}' /><span>{3}</span></div>", sourceID, htmlContainer.Id, ImgIconPath, HttpUtility.HtmlEncode(htmlContainer.Caption), HttpUtility.HtmlAttributeEncode(strData)))
             End If
         Next
 
@@ -361,9 +361,9 @@ Partial Public Class AddPart
                     ImgIconPath = htmlContainer.Properties("TemplateIcon").Value
                     If ImgIconPath = "" Then ImgIconPath = ImgObjPath
                     strData = "{{parent_id: '{0}', obj_id: '{1}', icon: '{2}', caption: '{3}'}}"
-                    strData = String.Format(strData, htmlContainer.Id, sourceID, ImgIconPath, htmlContainer.Caption)
+                    strData = String.Format(strData, htmlContainer.Id, sourceID, ImgIconPath, HttpUtility.JavaScriptStringEncode(htmlContainer.Caption))
 
-                    interalContent.AppendLine(String.Format("<div rel=""{4}"" class='objType AddPart_InVisibleRow' sourceid='{0}' id='Container{1}' container='{1}'><img height=""20"" width=""20"" src='{2}' /><span>{3}</span></div>", sourceID, htmlContainer.Id, ImgIconPath, htmlContainer.Caption, strData))
+                    interalContent.AppendLine(String.Format("<div rel=""{4}"" class='objType AddPart_InVisibleRow' sourceid='{0}' id='Container{1}' container='{1}'><img height=""20"" width=""20"" src='{2}' /><span>{3}</span></div>", sourceID, htmlContainer.Id, ImgIconPath, HttpUtility.HtmlEncode(htmlContainer.Caption), HttpUtility.HtmlAttributeEncode(strData)))
 
                     If String.IsNullOrEmpty(strContent) Then
                         strContent = String.Format("Container{0}", htmlContainer.Id)
@@ -374,7 +374,7 @@ Partial Public Class AddPart
                 Next
 
                 'Render
-                writer.AppendLine(String.Format("<div onclick=""addPart.toggleFolder('{0}')"" Style='cursor:pointer'><img  src='{1}' style='border:0px' />{2}</div>", strContent, ImgFolderPath, htmlRub.Caption))
+                writer.AppendLine(String.Format("<div onclick=""addPart.toggleFolder('{0}')"" Style='cursor:pointer'><img  src='{1}' style='border:0px' />{2}</div>", strContent, ImgFolderPath, HttpUtility.HtmlEncode(htmlRub.Caption)))
                 writer.AppendLine(interalContent.ToString)
             End If
         Next
@@ -617,7 +617,7 @@ Partial Public Class AddPart
             Integer.TryParse(chars(2), objectID)
             Integer.TryParse(chars(3), position)
 
-            Me.ChangeRelation(objectID, placeHolderID, oldParentID, position)
+            Me.ChangeRelation(objectID, oldParentID, placeHolderID, position)
 
         Next
 
