@@ -109,7 +109,7 @@ Public Class SurveyAdmins
         Count = CUPage.Pages.Count
         For i = 1 To Count
             CUPopupPage = CUPage.Pages(i)
-            SubPageListItem = New ListItem(CUPopupPage.Caption)
+            SubPageListItem = New ListItem(Server.HtmlEncode(CUPopupPage.Caption), CUPopupPage.Caption)
             SubPageListItem.Selected = CUPopupPage.Visible
             VisibleCheckBoxList.Items.Add(SubPageListItem)
         Next
@@ -142,7 +142,7 @@ Public Class SurveyAdmins
                     Text = Text & "<img src=img/arrowup.gif border=0 >"
                 End If
                 Text = Text & "&nbsp;</td><td align=center>"
-                Text = Text & CUPopupPage.Caption
+                Text = Text & Server.HtmlEncode(CUPopupPage.Caption)
                 Text = Text & "&nbsp;</td><td width=20>"
                 If i < intCount Then
                     Text = Text & "<a href=" & strSelect & "NextPos ><img src=img/arrowdown.gif border=0 ></a>"
@@ -159,7 +159,7 @@ Public Class SurveyAdmins
 
         Text = Text & "<tr><td height=56 width=158 background=img/wfend.gif align=center><br>End</td>"
 
-        CaptionLiteral.Text = CUPage.Caption
+        CaptionLiteral.Text = Server.HtmlEncode(CUPage.Caption)
 
         Return Text & "</tr></table>"
 
@@ -171,7 +171,7 @@ Public Class SurveyAdmins
 
         For Each CUPopupPage In CUPage.Pages
             For Each VisibleCheckBox In VisibleCheckBoxList.Items
-                If CUPopupPage.Caption = VisibleCheckBox.Text Then
+                If Server.HtmlEncode(CUPopupPage.Caption) = VisibleCheckBox.Text Then
                     If VisibleCheckBox.Selected = True Then
                         CUPopupPage.Visible = True
                     Else
