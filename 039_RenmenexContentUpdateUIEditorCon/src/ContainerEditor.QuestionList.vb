@@ -264,7 +264,7 @@ Partial Public Class ContainerEditor
 
                             'value delete button
                             writer.Write("<input type=""button"" name=""DeleteAnswer"" OnClick=""deleteAnswer(" & ans.Id & ",this)""  value=""" & CULabelling.getString("DeleteButton") & """ class=""button"" /> </li>")
-                            writer.Write("<li><label style=""text-align: right;"">" & CULabelling.getString("FF_Sendto") & "</label><input type=""text"" name=""" & selectID & "AId" & ans.Id & "Email""  value=""" & ans.Properties("TextAnswer").Value & """ style=""width: 284px; margin-left: 20px;""/></li>")
+                            writer.Write("<li><label style=""text-align: right;"">" & CULabelling.getString("FF_Sendto") & "</label><input type=""text"" name=""" & selectID & "AId" & ans.Id & "Email""  value=""" & HttpUtility.HtmlEncode(ans.Properties("TextAnswer").Value) & """ style=""width: 284px; margin-left: 20px;""/></li>")
                         Next
                         ' Add new answer button
                         writer.Write("<div class=""action""><input type=""button"" name=""AddAnswer"" OnClick=""sendButton('AddAnswer',this)""  value=""" & CULabelling.getString("AddAnswerButton") & """ /></div>")
@@ -331,7 +331,7 @@ Partial Public Class ContainerEditor
                             writer.Write("<input type=""text"" class=""TxtAnswerInput"" " & hide & " onchange=""check_TxtInputValue(this,'" & ScriptArg(ans.Value) & "' );"" name=""" & selectID & "AId" & ans.Id & """  value=""" & HttpUtility.HtmlEncode(ans.Value) & """ />")
 
                             writer.Write("<input type=""button"" name=""DeleteAnswer"" OnClick=""deleteAnswer(" & ans.Id & ",this)""  value=""" & CULabelling.getString("DeleteButton") & """ class=""button"" /></li>")
-                            writer.Write("<li><label style=""text-align: right;"">" & CULabelling.getString("FF_Sendto") & "</label><input type=""text"" name=""" & selectID & "AId" & ans.Id & "Email""  value=""" & ans.Properties("TextAnswer").Value & """ style=""width: 284px; margin-left: 20px;""/></li>")
+                            writer.Write("<li><label style=""text-align: right;"">" & CULabelling.getString("FF_Sendto") & "</label><input type=""text"" name=""" & selectID & "AId" & ans.Id & "Email""  value=""" & HttpUtility.HtmlEncode(ans.Properties("TextAnswer").Value) & """ style=""width: 284px; margin-left: 20px;""/></li>")
 
                         Next
 
