@@ -45,7 +45,20 @@ Public Class Part_013_EntriesAndLinks_Tests
         Assert.Equal(before + 1, Count(teasers))
         Assert.Contains("<div class=""teaser"">Neuer Teaser", Html(Site.Client().GetAsync("templates/start.aspx?Page_id=3").Result))
         Assert.Contains("Control_DragStart(0,4494,this)", Html(Site.Client().GetAsync("templates/library.aspx?Page_id=4492&arrange=true").Result))
+        ' the copy, moved on to another holder in a next save, leaves the placeholder for it
+        Dim copy = CInt(Scalar("SELECT MAX(r.child_obj_id) FROM OBJ_RELATIONS r JOIN OBJ o ON o.obj_id = r.child_obj_id WHERE r.parent_obj_id = 4411 AND o.objname = 'teaser'"))
+        Dim holder = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('holder', 4, 'holder')")
+        Send(client, url, Form(Html(Send(client, url)), "objMove", holder & ",4411," & copy & ",1", "btnSave", "x"))
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM OBJ_RELATIONS WHERE parent_obj_id = @h AND child_obj_id = @c", New SqlParameter("@h", holder), New SqlParameter("@c", copy)))
         Assert.DoesNotContain("switchTab", Html(Send(client, "AddPart.aspx?lang=0&page_id=987654&container=4411&WebID=2")))
+        ' a library part whose caption holds markup characters is listed under that caption
+        Dim caption = "UPDATE OBJ_PROP_VALUE SET [value] = @c WHERE obj_id = 4494 AND obj_prop_field_id = 0 AND language_id = 0"
+        Scalar(caption, New SqlParameter("@c", "Preise & <Neu>"))
+        Try
+            Assert.Contains("<span>Preise &amp; &lt;Neu&gt;</span>", Html(Send(client, url)))
+        Finally
+            Scalar(caption, New SqlParameter("@c", "Teaser"))
+        End Try
     End Sub
 
     <Fact>
