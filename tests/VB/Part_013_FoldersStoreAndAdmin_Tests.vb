@@ -109,6 +109,10 @@ Public Class Part_013_FoldersStoreAndAdmin_Tests
         page = Html(Send(client, "SurveyAdmins.aspx?page_id=987654"))
         Assert.Contains("name=""CaptionTextBox"" disabled=""disabled""", page)
         Assert.DoesNotContain("VisibleCheckBoxList_0", page)
+
+        ' a page whose caption holds markup characters is shown under that caption
+        NewObj(survey, 3, "Caption", "Preise & <Neu>")
+        Assert.Contains(">Preise &amp; &lt;Neu&gt;&nbsp;<", Html(Send(client, url)))
     End Sub
 
     ''' <summary>XMLLibrary lists an export under the name and description given at export, as text, and a file that is no
