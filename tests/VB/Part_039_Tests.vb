@@ -94,6 +94,14 @@ Public Class Part_039_Tests
             page = save(page, {box, "Groesse", box & "Name", "Groesse", box & "QuestionType", "0", box & "DetailQuestion", "1", box & "AId" & answer & "Caption", "Gross ""XL"""})
             save(page, {})
             Assert.Equal("Gross ""XL""", Caption(answer))
+            ' as a drop-down field (FF_TopicList) its answer keeps a recipient named with quotes (in TextAnswer, which the
+            ' seed does not give answers)
+            Scalar("INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'TextAnswer' WHERE NOT EXISTS (SELECT 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'TextAnswer')")
+            Scalar("INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id) SELECT 45, obj_prop_field_id FROM OBJ_PROP_FIELD WHERE propertyname = 'TextAnswer'")
+            page = save(page, {box & "QuestionType", "6", box & "AId" & answer & "Email", """Verkauf"" <verkauf@example.com>"})
+            save(page, {})
+            Assert.Equal("""Verkauf"" <verkauf@example.com>", CStr(Scalar("SELECT v.[value] FROM OBJ_PROP_VALUE v JOIN OBJ_PROP_FIELD f ON f.obj_prop_field_id = v.obj_prop_field_id " &
+                                                                        "WHERE v.obj_id = @a AND f.propertyname = 'TextAnswer' ORDER BY v.obj_prop_value_id DESC LIMIT 1", New SqlParameter("@a", answer))))
         Finally
             Scalar("DELETE FROM OBJ_RELATIONS WHERE parent_obj_id = 4411 AND child_obj_id = @p", New SqlParameter("@p", part))
         End Try
