@@ -870,7 +870,7 @@ Public Class ContainerEditorHistory
                                End If
                                writer.Write("<input type=""text"" class=""TxtCaptionInput"" onchange=""check_TxtInputValue(this,'" & answer.Caption & "' );"" name=""" & Question_Id & "AId" & answer.Id & "Caption"" " & " value=""" & answer.Caption & """ /> <input type=""text"" " & CheckedStyle & " class=""TxtAnswerInput""  onchange=""check_TxtInputValue(this,'" & answer.Value & "' );"" name=""" & Question_Id & "AId" & answer.Id & """ " & " value=""" & answer.Value & """ ><input type=""button"" name=""DeleteAnswer"" OnClick=""deleteAnswer(" & answer.Id & ",this)""  value=""" & CULabelling.getString("DeleteButton") & """ class=""" & "button" & """ /> </li>")
 
-                               writer.Write("<li><label style=""text-align: right;"">" & CULabelling.getString("FF_Sendto") & "</label><input type=""text"" name=""" & Question_Id & "AId" & answer.Id & "Email"" " & " value=""" & answer.Properties("TextAnswer").Value & """ style=""width: 284px; margin-left: 20px;""/></li>")
+                               writer.Write("<li><label style=""text-align: right;"">" & CULabelling.getString("FF_Sendto") & "</label><input type=""text"" name=""" & Question_Id & "AId" & answer.Id & "Email"" " & " value=""" & HttpUtility.HtmlEncode(answer.Properties("TextAnswer").Value) & """ style=""width: 284px; margin-left: 20px;""/></li>")
                            Next
 
                            writer.Write("<div class=""action""><input type=""button"" name=""AddAnswer"" OnClick=""sendButton('AddAnswer',this)""  value=""" & CULabelling.getString("AddAnswerButton") & """ /></div>")
@@ -925,7 +925,7 @@ Public Class ContainerEditorHistory
                                writer.Write("<input type=""text"" class=""TxtAnswerInput"" " & CheckedStyle & " onchange=""check_TxtInputValue(this,'" & answer.Value & "' );"" name=""" & Question_Id & "AId" & answer.Id & """ " & " value=""" & answer.Value & """ />")
                                writer.Write("<input type=""button"" name=""DeleteAnswer"" OnClick=""deleteAnswer(" & answer.Id & ",this)""  value=""" & CULabelling.getString("DeleteButton") & """ class=""button"" /></li>")
 
-                               writer.Write("<li><label style=""text-align: right;"">" & CULabelling.getString("FF_Sendto") & "</label><input type=""text"" name=""" & Question_Id & "AId" & answer.Id & "Email"" " & " value=""" & answer.Properties("TextAnswer").Value & """ style=""width: 284px; margin-left: 20px;""/></li>")
+                               writer.Write("<li><label style=""text-align: right;"">" & CULabelling.getString("FF_Sendto") & "</label><input type=""text"" name=""" & Question_Id & "AId" & answer.Id & "Email"" " & " value=""" & HttpUtility.HtmlEncode(answer.Properties("TextAnswer").Value) & """ style=""width: 284px; margin-left: 20px;""/></li>")
 
 
                            Next
