@@ -185,6 +185,7 @@ Partial Public Class fileupload
 
         'need delete the reference item in cub_cubobject and cub_cubfile
         For Each cubFileObj As CubFileObject In CubFileObject.LoadByObjId(File.Id)
+            If cubFileObj.ObjLang <> File.LanguageCode Then Continue For
             cubFileObj.Delete()
 
             Dim cubFile As New CubFile
