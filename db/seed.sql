@@ -991,13 +991,13 @@ INSERT INTO CU_SETTINGS (cu_key, cu_value) VALUES ('ContainerLibraryId', '4493')
 -- action, by default 013's mailer) with its container "fields" (4497), whose fields (questions, class 44) the page editor
 -- adds: the form's mail settings and button text (the editor's Sender, Recipient, Subject, ButtonLabelling), its
 -- check messages (005 Form.ErrorMessage's ScriptMessage: Header, and general for every field), a field's checks
--- (Validate) and a captcha's error page (its answer's Rows).
-INSERT INTO OBJ_PROP_FIELD (propertyname) VALUES ('Recipient'), ('ButtonLabelling'), ('ScriptMessage'), ('Validate');
+-- (Validate), a captcha's error page (its answer's Rows) and a drop-down answer's recipient (TextAnswer).
+INSERT INTO OBJ_PROP_FIELD (propertyname) VALUES ('Recipient'), ('ButtonLabelling'), ('ScriptMessage'), ('Validate'), ('TextAnswer');
 INSERT INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id, lang_type, inheritance_mode)
     SELECT 54, obj_prop_field_id, CASE WHEN propertyname IN ('Subject', 'ButtonLabelling', 'ScriptMessage') THEN 0 ELSE 1 END, 1
     FROM OBJ_PROP_FIELD WHERE propertyname IN ('Template', 'Sender', 'Recipient', 'Subject', 'ButtonLabelling', 'ScriptMessage')
     UNION ALL SELECT 44, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'Validate'
-    UNION ALL SELECT 45, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'Rows';
+    UNION ALL SELECT 45, obj_prop_field_id, 1, 1 FROM OBJ_PROP_FIELD WHERE propertyname IN ('Rows', 'TextAnswer');
 INSERT INTO OBJ (obj_id, objname, obj_class_id, caption) VALUES (4496, 'formular', 54, 'Formular'), (4497, 'fields', 4, 'Felder');
 INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (4493, 4496, 1, 3, 2), (4496, 4497, 1, 3, 1);
 INSERT OR IGNORE INTO OBJ_LANGUAGE (obj_id, language_id) VALUES (4496, 0), (4496, 3), (4497, 0), (4497, 3);
