@@ -94,10 +94,7 @@ Public Class Part_039_Tests
             page = save(page, {box, "Groesse", box & "Name", "Groesse", box & "QuestionType", "0", box & "DetailQuestion", "1", box & "AId" & answer & "Caption", "Gross ""XL"""})
             save(page, {})
             Assert.Equal("Gross ""XL""", Caption(answer))
-            ' as a drop-down field (FF_TopicList) its answer keeps a recipient named with quotes (in TextAnswer, which the
-            ' seed does not give answers)
-            Scalar("INSERT INTO OBJ_PROP_FIELD (propertyname) SELECT 'TextAnswer' WHERE NOT EXISTS (SELECT 1 FROM OBJ_PROP_FIELD WHERE propertyname = 'TextAnswer')")
-            Scalar("INSERT OR IGNORE INTO OBJ_CLASS_PROP_FIELD (obj_class_id, obj_prop_field_id) SELECT 45, obj_prop_field_id FROM OBJ_PROP_FIELD WHERE propertyname = 'TextAnswer'")
+            ' as a drop-down field (FF_TopicList) its answer keeps a recipient named with quotes
             page = save(page, {box & "QuestionType", "6", box & "AId" & answer & "Email", """Verkauf"" <verkauf@example.com>"})
             save(page, {})
             Assert.Equal("""Verkauf"" <verkauf@example.com>", CStr(Scalar("SELECT v.[value] FROM OBJ_PROP_VALUE v JOIN OBJ_PROP_FIELD f ON f.obj_prop_field_id = v.obj_prop_field_id " &
