@@ -163,11 +163,11 @@ Partial Public Class AddPart
                 If strData <> "" Then strJSDefault &= strData
                 'Build tab bar 
                 If plhlder.Id = currentHolder.Id Then
-                    strTab = "<td class=""activetab""><a href=""#"" onclick=""addPart.switchTab('{0}');"">" & plhlder.Caption & "</a></td>"
+                    strTab = "<td class=""activetab""><a href=""#"" onclick=""addPart.switchTab('{0}');"">" & HttpUtility.HtmlEncode(plhlder.Caption) & "</a></td>"
                 Else
-                    strTab = "<td class=""passivetab""><a href=""#"" onclick=""addPart.switchTab('{0}');"">" & plhlder.Caption & "</a></td>"
+                    strTab = "<td class=""passivetab""><a href=""#"" onclick=""addPart.switchTab('{0}');"">" & HttpUtility.HtmlEncode(plhlder.Caption) & "</a></td>"
                 End If
-                ltrTabBar.Text &= String.Format(strTab, "AddPart.aspx?lang=" & languageId & "&page_id=" & pageId & "&container=" & plhlder.Id)
+                ltrTabBar.Text &= strTab.Replace("{0}", "AddPart.aspx?lang=" & languageId & "&page_id=" & pageId & "&container=" & plhlder.Id)
             Next
 
             strJSDefault = strJSDefault.Trim(",".ToCharArray)
