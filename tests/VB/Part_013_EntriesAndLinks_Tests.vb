@@ -51,13 +51,20 @@ Public Class Part_013_EntriesAndLinks_Tests
         Send(client, url, Form(Html(Send(client, url)), "objMove", holder & ",4411," & copy & ",1", "btnSave", "x"))
         Assert.Equal(1, Count("SELECT COUNT(*) FROM OBJ_RELATIONS WHERE parent_obj_id = @h AND child_obj_id = @c", New SqlParameter("@h", holder), New SqlParameter("@c", copy)))
         Assert.DoesNotContain("switchTab", Html(Send(client, "AddPart.aspx?lang=0&page_id=987654&container=4411&WebID=2")))
-        ' a library part whose caption holds markup characters is listed under that caption
+        ' a library part whose caption holds markup characters is listed under that caption, and a placeholder whose caption
+        ' holds braces is its tab
         Dim caption = "UPDATE OBJ_PROP_VALUE SET [value] = @c WHERE obj_id = 4494 AND obj_prop_field_id = 0 AND language_id = 0"
+        Dim tab = "UPDATE OBJ_PROP_VALUE SET [value] = @c WHERE obj_id = 4411 AND obj_prop_field_id = 0 AND language_id = 0"
+        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) SELECT 4411, 0, 0, '' WHERE NOT EXISTS (SELECT 1 FROM OBJ_PROP_VALUE WHERE obj_id = 4411 AND obj_prop_field_id = 0 AND language_id = 0)")
         Scalar(caption, New SqlParameter("@c", "Preise & <Neu>"))
+        Scalar(tab, New SqlParameter("@c", "Spalte {rechts}"))
         Try
-            Assert.Contains("<span>Preise &amp; &lt;Neu&gt;</span>", Html(Send(client, url)))
+            Dim shown = Html(Send(client, url))
+            Assert.Contains("<span>Preise &amp; &lt;Neu&gt;</span>", shown)
+            Assert.Contains(">Spalte {rechts}</a></td>", shown)
         Finally
             Scalar(caption, New SqlParameter("@c", "Teaser"))
+            Scalar(tab, New SqlParameter("@c", ""))
         End Try
     End Sub
 
