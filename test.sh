@@ -15,7 +15,8 @@ for t in tests/CSharp/CSharpTests.csproj tests/VB/VBTests.vbproj; do
   dotnet build $t -nologo -v:q > $RUN/logs/$(basename $t).build.log 2>&1 || { grep -E "error" $RUN/logs/$(basename $t).build.log | sort -u | head -30; rc=1; continue; }
   n=$(basename ${t%.*}); sed "s/127\.0\.0\.1,1433/127.0.0.1,$SQL_PORT/g; s|@RUN@|$RUN|g" tests/test.config > $(dirname $t)/bin/$n.dll.config
   cp $(dirname $t)/bin/$n.dll.config $(dirname $t)/bin/web.config
-  out=$(dotnet test $t --no-build -nologo -v:q 2>&1); r=$?; echo "$out" | tail -40
+  out=$(dotnet test $t --no-build -nologo -v:q --logger "console;verbosity=minimal" 2>&1); r=$?
+  echo "$out" | grep -vE '^\s+at |Stack Trace|^\[xUnit\.net' | tail -40   # a failed test's message, without its stack
   [ $r = 0 ] || rc=1
   p=$(echo "$out" | grep -oE 'Passed: +[0-9]+' | grep -oE '[0-9]+' | tail -1); f=$(echo "$out" | grep -oE 'Failed: +[0-9]+' | grep -oE '[0-9]+' | tail -1)
   passed=$((passed+${p:-0})); failed=$((failed+${f:-0}))
