@@ -64,9 +64,9 @@ namespace Renmenex.Shop
       ShowAll = false;
     }
 
-    public Manufacturers this[int index]
+    public Manufacturer this[int index]
     {
-      get { return (Manufacturers)List[index]; }
+      get { return (Manufacturer)List[index]; }
       set { List[index] = value; }
     }
 
