@@ -28,16 +28,14 @@ namespace Renmenex.Shop
         }
 
         /// <summary>
-        /// Gets or sets the <see cref="Renmenex.Shop.TaxCodes"/> at the specified index.
+        /// Gets or sets the <see cref="Renmenex.Shop.TaxCode"/> at the specified index.
         /// </summary>
         /// <value></value>
-        public TaxCodes this[int index]
+        public TaxCode this[int index]
         {
             get
             {
-                // The list holds TaxCode objects added by Add, so this cast to TaxCodes throws
-                // InvalidCastException for those items.
-                return ((TaxCodes)base.List[index]);
+                return ((TaxCode)base.List[index]);
             }
             set
             {
