@@ -275,15 +275,15 @@ namespace Renmenex.SurveyManagement.UI.Controllers
                 cell.CellStyle = rowStyle;
 
                cell = row.CreateCell(GetCellIndex4ContactMatrix(ContactObject.QuestionId, 2));
-                cell.SetCellValue(contactInfo.FirstName);
-                cell.CellStyle = rowStyle;
-
-                cell = row.CreateCell(GetCellIndex4ContactMatrix(ContactObject.QuestionId, 3));
                 cell.SetCellValue(contactInfo.LastName);
                 cell.CellStyle = rowStyle;
 
+                cell = row.CreateCell(GetCellIndex4ContactMatrix(ContactObject.QuestionId, 3));
+                cell.SetCellValue(contactInfo.FirstName);
+                cell.CellStyle = rowStyle;
+
                 cell = row.CreateCell(GetCellIndex4ContactMatrix(ContactObject.QuestionId, 4));
-                cell.SetCellValue(contactInfo.City);
+                cell.SetCellValue(contactInfo.Company);
                 cell.CellStyle = rowStyle;
 
                 cell = row.CreateCell(GetCellIndex4ContactMatrix(ContactObject.QuestionId, 5));
