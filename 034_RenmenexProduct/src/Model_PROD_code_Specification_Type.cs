@@ -25,7 +25,7 @@ namespace Renmenex.Product
         private bool mactive = false;
 
 
-        private Int32 mfk_PROD_code_Specification_Main_Type_id;
+        private Int32 mfk_PROD_code_Specification_Main_Type_id = Int32.MinValue;
 
         private Int32 mposition;
 
@@ -305,9 +305,7 @@ namespace Renmenex.Product
 
             Utility.AddParam(cmd, "@PROD_code_Specification_Type_id", SqlDbType.Int, ParameterDirection.InputOutput, this.mPROD_code_Specification_Type_id);
 
-            // The main type foreign key is always sent as NULL here, whatever
-            // __fk_PROD_code_Specification_Main_Type_id holds.
-            Utility.AddParam(cmd, "@fk_PROD_code_Specification_Main_Type_id", SqlDbType.Int, DBNull.Value);
+            Utility.AddParam(cmd, "@fk_PROD_code_Specification_Main_Type_id", SqlDbType.Int, this.mfk_PROD_code_Specification_Main_Type_id);
 
             Utility.AddParam(cmd, "@position", SqlDbType.Int, this.mposition);
             Utility.AddParam(cmd, "@active", SqlDbType.Bit, this.mactive);
