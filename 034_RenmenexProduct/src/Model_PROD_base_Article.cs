@@ -95,6 +95,11 @@ namespace Renmenex.Product
             catch (Exception ex)
             {
             }
+            finally
+            {
+                if (conn != null && conn.State != System.Data.ConnectionState.Closed)
+                    conn.Close();
+            }
 
             return valid;
         }
