@@ -83,6 +83,11 @@ namespace Tests
 
             loaded.RemoveCategories();
             Assert.Equal(0, new Product { ID = p.ID, LanguageID = 0 }.Categories.Count);
+
+            // the article admin's manufacturer list, read by index
+            var makers = new Manufacturers();
+            makers.Load();
+            Assert.Contains("Muster AG", Enumerable.Range(0, makers.Count).Select(i => Assert.IsType<Manufacturer>(makers[i]).Manufacturername));
         }
 
         [Fact]
@@ -98,6 +103,7 @@ namespace Tests
             active.Load();
             Assert.DoesNotContain(3.3m, active.Cast<TaxCode>().Select(t => t.TaxRate));
             Assert.Contains(8.1m, active.Cast<TaxCode>().Select(t => t.TaxRate));
+            Assert.Equal(active.Cast<TaxCode>().First().TaxRate, Assert.IsType<TaxCode>(active[0]).TaxRate);
         }
 
         [Fact]
