@@ -216,11 +216,16 @@ namespace Tests
         [Fact]
         public void ExcelMatrix_HoldsTheRespondentAndTheAnswers()
         {
+            Scalar("UPDATE SURVEY_Data_SurveyResultSummary SET Adr_Company = 'Beispiel AG' WHERE SURVEY_Data_SurveyResultSummary_id = 1");
             var response = Send(HttpMethod.Get, "api/SurveyReportWithContact/ExprtToExcelMatrix?surveyOnlineID=1&langId=0");
             Assert.Equal("application/vnd.ms-excel", response.Content.Headers.ContentType.MediaType);
             string text = Encoding.ASCII.GetString(response.Content.ReadAsByteArrayAsync().Result);
             Assert.Contains("anna@example.com", text);
             Assert.Contains("Schnellere Lieferung", text);
+            // the respondent's row is written cell by cell under Anrede, Nachname, Vorname, Firma, ...: the company, and
+            // the last name before the first name
+            Assert.Contains("Beispiel AG", text);
+            Assert.True(text.IndexOf("Muster") < text.IndexOf("Anna"), "last name before first name");
         }
 
         [Fact]
