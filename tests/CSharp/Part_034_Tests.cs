@@ -51,6 +51,14 @@ namespace Tests
             var read = new Model_PROD_base_Product_Download();
             Assert.True(read._Read(link.__PROD_base_Product_Download_id));
             Assert.Equal(90341, read.__fk_PROD_base_Product_id);
+
+            // a specification type keeps its main type
+            var type = new Model_PROD_code_Specification_Type { __specificationTypeName = "Typ 034", __fk_language_id = 0, __active = true,
+                __fk_PROD_code_Specification_Main_Type_id = 90342 };
+            Assert.True(type._Save());
+            var readType = new Model_PROD_code_Specification_Type { __fk_language_id = 0 };
+            Assert.True(readType._Read(type.__PROD_code_Specification_Type_id));
+            Assert.Equal(90342, readType.__fk_PROD_code_Specification_Main_Type_id);
         }
 
         [Fact]
