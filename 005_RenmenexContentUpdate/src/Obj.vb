@@ -2486,6 +2486,7 @@ Public Class Obj
         Do While reader.Read
             GetCategoriesTopicsList.Add(reader("fk_categories_topics_id").ToString)
         Loop
+        reader.Close()
 
     End Function
 
@@ -2506,6 +2507,7 @@ Public Class Obj
             End If
             categoriesTopicList(objId).Add(sqlReader("fk_categories_topics_id").ToString)
         Loop
+        sqlReader.Close()
 
         Return categoriesTopicList
 
