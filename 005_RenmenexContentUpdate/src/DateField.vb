@@ -70,7 +70,8 @@ Public Class DateField
 
         ' An Id of 0 or less means no stored row exists, so there is nothing to remove. Rows
         ' in a non-default language are deleted outright, while the default-language row is
-        ' kept and only blanked.
+        ' kept and only blanked. The loaded property is blanked in every case, so the getter
+        ' does not read the removed date again.
         If Me.Properties("Value").Id > 0 Then
             If Not UtilCommon.GetDefaultLanguage = Me.Properties("Value").Language Then
                 ExecNonQuery(String.Format("DELETE FROM dbo.OBJ_PROP_VALUE WHERE obj_prop_value_id = {0}", Me.Properties("Value").Id), 120)
@@ -78,6 +79,7 @@ Public Class DateField
                 Me.Properties("Value").Value = String.Empty
             End If
         End If
+        Me.Properties("Value").SetValue(String.Empty)
 
     End Sub
 
