@@ -857,16 +857,23 @@ Public Class Field
             Dim ahrefValue As String = ""
             Dim readFromOutput As Boolean = True
             While (readFromOutput)
-                Dim aStart As Integer = plainText.ToLower.IndexOf("<a")
-                Dim aEnd As Integer = plainText.ToLower.IndexOf("</a>")
-                If aStart > -1 Then
+                ' An anchor is "<a" followed by a space or ">" (not <abbr> or <area>), closed by the
+                ' first "</a>" after it; an anchor without a double-quoted href gives its text alone.
+                Dim aMatch As Match = Regex.Match(plainText, "<a[\s>]", RegexOptions.IgnoreCase)
+                Dim aStart As Integer = If(aMatch.Success, aMatch.Index, -1)
+                Dim aEnd As Integer = If(aMatch.Success, plainText.ToLower.IndexOf("</a>", aStart), -1)
+                If aEnd > -1 Then
 
                     aStartTag = plainText.Substring(aStart, aEnd - aStart + 4)
                     aText = aStartTag.Substring(aStartTag.IndexOf(">") + 1, aStartTag.Length - (aStartTag.IndexOf(">") + 5))
-                    ahrefValue = aStartTag.Substring(aStartTag.ToLower.IndexOf("href=") + 6)
-                    ahrefValue = ahrefValue.Substring(0, ahrefValue.IndexOf(""""))
+                    If aStartTag.ToLower.IndexOf("href=""") > -1 Then
+                        ahrefValue = aStartTag.Substring(aStartTag.ToLower.IndexOf("href=""") + 6)
+                        ahrefValue = ahrefValue.Substring(0, ahrefValue.IndexOf(""""))
 
-                    plainText = plainText.Replace(aStartTag, aText & " [" & ahrefValue & "]")
+                        plainText = plainText.Replace(aStartTag, aText & " [" & ahrefValue & "]")
+                    Else
+                        plainText = plainText.Replace(aStartTag, aText)
+                    End If
                 Else
                     readFromOutput = False
                 End If
