@@ -29,6 +29,8 @@ Public Class SynchronizeFile
     Private ftppwd As String
     Private ftpmode As String
     Private ftpEncryptionMode As Integer = 0
+    '' Set when a web is skipped or a transfer fails: the hidden records then stay for the next run.
+    Private keepHidden As Boolean = False
 #End Region
 
 #Region "Functions"
@@ -81,9 +83,11 @@ Public Class SynchronizeFile
                         Integer.TryParse(web.Properties("FtpEncryptionMode").Value, ftpEncryptionMode)
 
                         isFtp = OpenFtpConnection(ftpserver, ftpuser, ftppwd, ftpmode, ftpEncryptionMode)
+                        If Not isFtp Then keepHidden = True
                     End If
                 Case "SMB"
                     isFtp = Directory.Exists(web.FtpPath)
+                    If Not isFtp Then keepHidden = True
             End Select
 
             If (isFtp) Then
@@ -164,6 +168,7 @@ Public Class SynchronizeFile
                         End If
                     Catch ex As Exception
                         ' A failed item is logged and the loop continues with the next one.
+                        keepHidden = True
                         WriteMessage("1: Error: " & ex.Message)
                         WriteMessage(ex.StackTrace)
                     End Try
@@ -236,6 +241,7 @@ Public Class SynchronizeFile
                         End If
 
                     Catch ex As Exception
+                        keepHidden = True
                         WriteMessage("1: Error: " & ex.Message)
                         WriteMessage(ex.StackTrace)
                     End Try
@@ -245,10 +251,12 @@ Public Class SynchronizeFile
 
         Next
 
-        ' The hidden records are deleted after all webs, even when a web was skipped or a transfer
-        ' failed.
-        image.DeleteHiddenImages()
-        file.DeleteHiddenFiles()
+        ' The hidden records are deleted after all webs, unless a web was skipped or a transfer
+        ' failed: then they all stay, and the next run moves what is still on a web.
+        If Not keepHidden Then
+            image.DeleteHiddenImages()
+            file.DeleteHiddenFiles()
+        End If
 
     End Sub
 
@@ -299,7 +307,7 @@ Public Class SynchronizeFile
     ''	    The file is transfered
     Private Sub TransferFile(sourcePath As String, targetPath As String, fileName As String, protocol As String)
         ' SMB copies, overwriting an archived copy, and then deletes the source. Copy errors are
-        ' only logged, and the source then stays.
+        ' logged and keep the hidden records, and the source then stays.
         If (protocol = "SMB") Then
             If (Directory.Exists(targetPath)) Then
             Else
@@ -311,6 +319,7 @@ Public Class SynchronizeFile
                 IO.File.Copy(sourcePath & fileName, targetPath & fileName, True)
                 IO.File.Delete(sourcePath & fileName)
             Catch ex As System.Exception
+                keepHidden = True
                 WriteMessage("Error4: " & ex.Message)
             End Try
             Return
@@ -340,6 +349,7 @@ Public Class SynchronizeFile
             FTPCon.DeleteFile(sourcePath & fileName)
             WriteMessage(" Move file " & sourcePath & fileName & " to archived folder ")
         Catch ex As System.Exception
+            keepHidden = True
             WriteMessage("Error2: " & ex.Message & "--")
             ' The failed connection is dropped, and the next use reopens it through the FTPCon Is
             ' Nothing check.
