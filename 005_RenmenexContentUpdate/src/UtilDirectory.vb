@@ -641,8 +641,8 @@ Public NotInheritable Class UtilDirectory
                         MoveAll(oldDirectoryOnServer, newDirectoryOnServer)
                     Catch ex As Exception
                         'rollback its to an old value
-                        ChangePathProperty(currentPage, UtilCommon.DIRECTORY_PAGE_FILE_PATH, newFilePathOfCurrentPage, oldFilePathOfCurrentPage)
-                        ChangePathProperty(currentPage, UtilCommon.DIRECTORY_PAGE_FILE_TEMPLATE_PATH, newFilePathOfCurrentPage, oldFilePathOfCurrentPage)
+                        ChangePathProperty(currentPage, UtilCommon.DIRECTORY_PAGE_FILE_PATH, newFilePathOfCurrentPage, oldFilePathOfCurrentPage, False)
+                        ChangePathProperty(currentPage, UtilCommon.DIRECTORY_PAGE_FILE_TEMPLATE_PATH, newFileTemplatepathOfCurrentPage, oldFileTemplatepathOfCurrentPage, False)
                         ChangePathForCubFile(newFilePathOfCurrentPage, oldFilePathOfCurrentPage)
                         ChangeTemplatePath(newFileTemplatepathOfCurrentPage, oldFileTemplatepathOfCurrentPage)
                         Return False
@@ -1204,7 +1204,8 @@ Public NotInheritable Class UtilDirectory
 
             Return True
         Catch ex As Exception
-            Return False
+            ' The callers roll the paths back when the move throws.
+            Throw
         End Try
     End Function
     Public Shared Sub CorrectFileTemplatePath(ByVal pageObject As Obj)
