@@ -65,6 +65,17 @@ Public Class Part_005_Delivery_Tests
             Assert.Equal("1 3", Recipients(either))
             Assert.Equal("", Recipients(both))
             Assert.Equal("1", Recipients(received))
+
+            ' the newsletter's topics as the document rights read them (Obj.GetCategoriesTopicsList), twice on a pool of one
+            ' connection: the first call gives its connection back
+            Dim letter As New Obj(anna)
+            Utility.ConnString = Site.Dsn & ";Max Pool Size=1;Connect Timeout=5"
+            Try
+                Assert.Equal({"1"}, letter.GetCategoriesTopicsList())
+                Assert.Equal({"1"}, letter.GetCategoriesTopicsList())
+            Finally
+                Utility.ConnString = Site.Dsn
+            End Try
         Finally
             Scalar("DELETE FROM OBJ_RELATIONS WHERE parent_obj_id = 1 AND child_obj_id = @w", New SqlParameter("@w", web))
         End Try
@@ -81,5 +92,15 @@ Public Class Part_005_Delivery_Tests
                New SqlParameter("@f", title), New SqlParameter("@t", "<p><a href='http://www.example.com/alt'>Alt</a> Siehe <a href=""http://www.example.com/katalog"">Katalog</a></p>"))
         Dim plain = Html(Site.Client().GetAsync("templates/start.aspx?Page_id=" & pageId & "&Lang=0&mail=true&PlainText=true").Result)
         Assert.Contains("Katalog [http://www.example.com/katalog]", plain)
+
+        ' a text field's own plain text (Field.PlaintextWithBreak, as 036's and 048's mails take it) passes over an
+        ' abbreviation and writes an anchor without address as its text
+        Dim text = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('text', 5, 'text')")
+        Dim valueId = NewId("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@f, 1, 0, 'x')", New SqlParameter("@f", text))
+        Scalar("INSERT INTO LONGTEXT (obj_prop_value_id, [value]) VALUES (@v, @t)", New SqlParameter("@v", valueId),
+               New SqlParameter("@t", "<p><abbr title=""Kilogramm"">kg</abbr> Siehe <a href=""http://www.example.com/katalog"">Katalog</a> <a name=""ende"">Ende</a></p>"))
+        Dim field As New Field
+        field.Load(text)
+        Assert.Contains("kg Siehe Katalog [http://www.example.com/katalog] Ende", field.PlaintextWithBreak)
     End Sub
 End Class
