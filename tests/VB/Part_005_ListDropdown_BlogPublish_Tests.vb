@@ -63,6 +63,15 @@ Public Class Part_005_ListDropdown_BlogPublish_Tests
         Dim frame = Html(client.GetAsync(New Uri(New Uri(client.BaseAddress, Tool & "page.aspx"), src)).Result)
         Assert.Matches("<textarea[^>]* readonly=""readonly""[^>]*>Neuer Artikel</textarea>", frame)
         Assert.Contains("value=""2007-10-18"" id=""calendar_CT" & content & "XId" & datum & """", editor)
+
+        ' its date given in English (3), not the default language, and cleared there: the field reads empty again
+        Scalar("INSERT INTO OBJ_PROP_VALUE (obj_id, obj_prop_field_id, language_id, [value]) VALUES (@d, 1, 3, '2007-10-18 00:00:00Z')", New SqlParameter("@d", datum))
+        Dim english As New DateField With {.LanguageCode = 3}
+        english.Load(datum)
+        Assert.NotEqual("", english.Value)
+        english.Value = ""
+        Assert.Equal("", english.Value)
+        Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM OBJ_PROP_VALUE WHERE obj_id = @d AND obj_prop_field_id = 1", New SqlParameter("@d", datum))))
     End Sub
 
     ''' <summary>A page list in the page editor opens the content list under its whole caption, "&amp;" and all.</summary>
