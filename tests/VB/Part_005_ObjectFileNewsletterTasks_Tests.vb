@@ -181,7 +181,15 @@ Public Class Part_005_ObjectFileNewsletterTasks_Tests
             T.RunTask(NewObj("wf", 3, share), 26, viaScheduler:=True)
             Assert.False(IO.File.Exists(IO.Path.Combine(folder, "files", "s" & name)))
             Assert.Equal("shared", IO.File.ReadAllText(IO.Path.Combine(run, "sites", "ContentUpdate", "SyncArchive", "s" & name)))
+
+            ' a share that is not there: the web is skipped and its hidden file stays listed for the next run
+            T.SetProp(share, "Path", IO.Path.Combine(run, "data", "noshare" & Now.Ticks))
+            Scalar("DELETE FROM OBJ_PROP_VALUE WHERE obj_id = @w AND [value] = @f", New SqlParameter("@w", share), New SqlParameter("@f", folder))
+            Scalar("INSERT INTO _CUB_FILES (path, templatepath, filename, Hide) VALUES ('/files/', '/ContentUpdate/SyncArchive/', @n, 1)", New SqlParameter("@n", "m" & name))
+            T.RunTask(NewObj("wf", 3, share), 26, viaScheduler:=True)
+            Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM _CUB_FILES WHERE Hide = 1 AND filename = @n", New SqlParameter("@n", "m" & name))))
         Finally
+            Scalar("DELETE FROM _CUB_FILES WHERE filename = @n", New SqlParameter("@n", "m" & name))
             Scalar("DELETE FROM OBJ_RELATIONS WHERE parent_obj_id = 1 AND child_obj_id = @w", New SqlParameter("@w", share))
         End Try
     End Sub
