@@ -51,8 +51,7 @@ namespace Renmenex.Utility
         _SqlParameter[7].Value = CUDBUtility.__ObjectToString(_aValue3);
         _SqlParameter[8] = new SqlParameter("@_aError", SqlDbType.Bit);
         _SqlParameter[8].Value = CUDBUtility.__ObjectToBool(_aError);
-        // The error id is declared as SmallInt, although the methods accept a full int.
-        _SqlParameter[9] = new SqlParameter("@_aErrorId", SqlDbType.SmallInt);
+        _SqlParameter[9] = new SqlParameter("@_aErrorId", SqlDbType.Int);
         _SqlParameter[9].Value = CUDBUtility.__ObjectToInt(_aErrorId);
         _SqlParameter[10] = new SqlParameter("@_aErrorMessage", SqlDbType.NVarChar, 4000);
         _SqlParameter[10].Value = CUDBUtility.__ObjectToString(_aErrorMessage);
