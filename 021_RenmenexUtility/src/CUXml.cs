@@ -315,8 +315,8 @@ namespace Renmenex.Utility
         /// <summary>
         /// Runs every BulkCopy entry in a configuration XML (see the Get...XmlSyntax helpers below
         /// for the layout). For each source file it bulk-loads the file, runs the stored procedure,
-        /// then archives the file. Some validation failures return immediately, so earlier entries
-        /// may already have been processed.
+        /// then archives the file. Some validation failures and a failed bulk load return immediately,
+        /// so earlier entries may already have been processed.
         /// </summary>
         public static bool __SqlBulkCopyToDBTableByXml(string _aXmlPath, out string _oMessage, out string _oErrorMessage)
         {
@@ -430,6 +430,7 @@ namespace Renmenex.Utility
                             {
                                 if (!tLogFile.Equals(""))
                                     CULog.__SaveAsFile(tLogFile, "__SqlBulkCopyToDBTable: " + _oErrorMessage);
+                                return false;
                             }
                         }
                         else
@@ -438,6 +439,7 @@ namespace Renmenex.Utility
                             {
                                 if (!tLogFile.Equals(""))
                                     CULog.__SaveAsFile(tLogFile, "__SqlBulkCopyToDBTableXsd: " + _oErrorMessage);
+                                return false;
                             }
                         }
                         if (!tLogFile.Equals(""))
