@@ -66,6 +66,7 @@ namespace Renmenex.Utility.Pdf
 						{
 							Name = t,
 							PageNumber = paragraphPagerGlobalPageNumber,
+							DocPageNumber = doc.PageNumber,
 							RectString = tagRects[i].ToString()
 						}));
 					}
@@ -88,7 +89,7 @@ namespace Renmenex.Utility.Pdf
 					string paragraphName = "part_" + tag.Name.Substring(index.Length);
 					int pageNumber = list.Where(t => t.Name == paragraphName).Select(t => t.PageNumber).Min();
 					doc.Units = UnitType.Point;
-					doc.PageNumber = tag.PageNumber;
+					doc.PageNumber = tag.DocPageNumber;
 					doc.Rect.String = tag.RectString;
 					doc.Font = doc.AddFont("Arial");
 					doc.FontSize = 10;
@@ -194,7 +195,7 @@ namespace Renmenex.Utility.Pdf
 			doc.Units = settings.UnitType;
 			doc.HtmlOptions.Engine = settings.EngineType;
 			// AddImage switched to points and moved the rectangle, so the page and margins are
-			// rebuilt.
+			// rebuilt and the content top is read again.
 			if (settings.AddTags)
 			{
 				doc.MediaBox.String = settings.PagerSize;
@@ -204,6 +205,7 @@ namespace Renmenex.Utility.Pdf
 				doc.Rect.Bottom = settings.MarginBottom;
 				doc.Rect.Left = settings.MarginLeft;
 				doc.Rect.Right -= settings.MarginRight;
+				oldTop = doc.Rect.Top;
 			}
 			if (!String.IsNullOrEmpty(settings.FooterTemplate))
 			{
