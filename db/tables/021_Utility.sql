@@ -40,3 +40,21 @@ CREATE TABLE IF NOT EXISTS _CUB_LoggingInfo (
     UserId NVARCHAR(50),
     date_Created DATETIME
 );
+
+-- CUMonitoring.__WriteToDb (one entry per monitored event, an error with its id and message)
+-- -> udsp_CUB_MonitoringWrite.
+CREATE TABLE IF NOT EXISTS _CUB_Monitoring (
+    _CUB_Monitoring_id INTEGER PRIMARY KEY AUTOINCREMENT,
+    [Key] VARCHAR(100),
+    KeySub VARCHAR(100),
+    KeyId INT,
+    fk_Key_id INT,
+    Value NVARCHAR(2000),
+    Value1 NVARCHAR(2000),
+    Value2 NVARCHAR(2000),
+    Value3 NVARCHAR(2000),
+    Error BIT,
+    ErrorId INT,
+    ErrorMessage NVARCHAR(4000),
+    date_Created DATETIME
+);
