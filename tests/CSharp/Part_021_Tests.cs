@@ -6,8 +6,11 @@ using System.Net;
 using System.Net.Sockets;
 using System.Reflection;
 using System.Text;
+using System.Text.RegularExpressions;
 using System.Threading;
 using Renmenex.Utility;
+using Renmenex.Utility.Pdf;
+using WebSupergoo.ABCpdf8;
 using Xunit;
 
 namespace Tests
@@ -34,6 +37,24 @@ namespace Tests
             string log = ReadLog("ContentUpdate.XmlImportTask");
             Assert.True(log.IndexOf("end copy") < log.IndexOf("start copy"));
             Assert.Matches(@"^\d{4}-\d\d-\d\d \d\d:\d\d:\d\d\r?\nArchive process: end copy", log);
+
+            // an XML bulk import logs its steps: a source file that can't be loaded (cut off while it was uploaded)
+            // is logged, stays for the next run and is not archived, and the import reports the failure
+            string dir = Path.Combine(LogDir, "bulkimport"), archive = Path.Combine(dir, "archive") + "/";
+            Directory.CreateDirectory(dir);
+            string source = Path.Combine(dir, "SearchKey_1.xml"), config = Path.Combine(dir, "bulkcopies.xml");
+            File.Delete(archive + "SearchKey_1.xml");
+            File.WriteAllText(source, "<SearchKeys><SearchKey><Keyword>pdf</Keyword><Url>/a.pdf</Url></SearchKey><SearchKey><Keyw");
+            File.WriteAllText(config, "<BulkCopies><BulkCopy><LogFile>Renmenex.Utility.BulkCopy</LogFile><XsdFile></XsdFile>"
+                + "<XmlSourceFile>" + source + "</XmlSourceFile><XmlSourceFileMask></XmlSourceFileMask><XmlArchivePath>" + archive
+                + "</XmlArchivePath><XmlArchiveMoveTo>True</XmlArchiveMoveTo><XmlArchiveZip>False</XmlArchiveZip><DBConnection>DSN</DBConnection>"
+                + "<DBTempTable>SearchKeyword_Temp</DBTempTable><DBStoredProcedure></DBStoredProcedure></BulkCopy></BulkCopies>");
+            string message, error;
+            Assert.False(CUXml.__SqlBulkCopyToDBTableByXml(config, out message, out error));
+            Assert.NotEqual("", error);
+            Assert.Contains("__SqlBulkCopyToDBTable: ", ReadLog("Renmenex.Utility.BulkCopy"));
+            Assert.True(File.Exists(source));
+            Assert.False(File.Exists(archive + "SearchKey_1.xml"));
         }
 
         [Fact]
@@ -121,6 +142,15 @@ namespace Tests
             Assert.True(CUUtility.RenderPdfFromHtml("newsletter.pdf", dir, "<html><body><h1>Newsletter</h1><p>Hallo</p></body></html>"));
             byte[] pdf = File.ReadAllBytes(Path.Combine(dir, "newsletter.pdf"));
             Assert.Equal("%PDF", Encoding.ASCII.GetString(pdf, 0, 4));
+
+            // a PDF with tags and a header on each page, measured in millimetres: the header sits above the content
+            var settings = new PdfSettings { UnitType = UnitType.Millimeter, MarginTop = 20, MarginBottom = 20, MarginLeft = 15,
+                MarginRight = 15, HeaderHeight = 10, AddTags = true, HeaderTemplate = "<p>Kopfzeile</p>" };
+            pdf = PdfUtil.PdfForHtml("<html><body>" + new StringBuilder().Insert(0, "<p>Absatz</p>", 120) + "</body></html>", settings);
+            MatchCollection headers = Regex.Matches(Encoding.ASCII.GetString(pdf), @"1 0 0 1 \S+ (\S+) Tm \(Kopfzeile\) Tj");
+            Assert.True(headers.Count > 1);
+            foreach (Match header in headers)
+                Assert.InRange(double.Parse(header.Groups[1].Value, System.Globalization.CultureInfo.InvariantCulture), 842 - 20 * 72 / 25.4, 842);
         }
 
         [Fact]
@@ -144,6 +174,11 @@ namespace Tests
                 }
                 command = new SqlCommand("SELECT TOP 1 Value1 FROM _CUB_LoggingInfo WHERE fk_page_id = 22 ORDER BY _CUB_LoggingInfo_id DESC", connection);
                 Assert.Equal("<script>x</script>", command.ExecuteScalar());
+
+                // a monitoring entry of a database error, whose number is 50000 or more
+                Assert.True(CUMonitoring.__WriteToDb(Site.Dsn, "Import", "Contacts", 21, "run 7", "", "", "", 50001, "Contact list is locked", out message), message);
+                command = new SqlCommand("SELECT TOP 1 ErrorId FROM _CUB_Monitoring WHERE KeyId = 21 ORDER BY _CUB_Monitoring_id DESC", connection);
+                Assert.Equal(50001, Convert.ToInt32(command.ExecuteScalar()));
             }
         }
     }
