@@ -391,8 +391,6 @@ Partial Public Class AddPart
 
         Dim ContainerToTrash As New Obj(containerId)
         Dim _resourceFilesDeleteQueue As DeleteResourceDto = UtilCommon.GetDeleteResourceFiles(ContainerToTrash)
-        ObjAdmin.DeleteShadowObjectsForChildren(containerId)
-        UtilDirectory.DeleteChildrenFileObjects(ContainerToTrash)
 
         'Container is dropped onto trash
         'If it has more than 1 parent, it is simply removed from the Source PlaceHolder!
@@ -401,9 +399,11 @@ Partial Public Class AddPart
             ContainerToTrash.DeleteRelationTo(sourcePlaceHolderId)
             ReorderPlaceHolder(sourcePlaceHolderId)
         Else
+            ObjAdmin.DeleteShadowObjectsForChildren(containerId)
+            UtilDirectory.DeleteChildrenFileObjects(ContainerToTrash)
             ContainerToTrash.Trash()
+            UtilCommon.DeleteResourceFiles(_resourceFilesDeleteQueue, True)
         End If
-        UtilCommon.DeleteResourceFiles(_resourceFilesDeleteQueue, True)
 
     End Sub
 
