@@ -52,13 +52,13 @@ Public Class DragNDrop
     End Function
 
     Private Function TrashDrop(ByVal container As Obj, ByVal sourcePlaceHolderId As Integer) As String
-        ' delete shadow objects
-        ObjAdmin.DeleteShadowObjectsForChildren(container.Id)
-        UtilDirectory.DeleteChildrenFileObjects(container)
         If container.ParentRelations.Count > 1 Then
             container.DeleteRelationTo(sourcePlaceHolderId)
             ReorderPlaceHolder(sourcePlaceHolderId)
         Else
+            ' delete shadow objects
+            ObjAdmin.DeleteShadowObjectsForChildren(container.Id)
+            UtilDirectory.DeleteChildrenFileObjects(container)
             container.Trash()
         End If
         Return "deleted"
