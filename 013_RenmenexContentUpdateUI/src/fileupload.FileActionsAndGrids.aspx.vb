@@ -78,7 +78,7 @@ Partial Public Class fileupload
                 'When saving new file, this value must be available
                 'After save file result, save cub_file here
 
-                SaveFile(fileName)
+                If SaveFile(fileName) = String.Empty Then Exit Sub
 
                 ContainerEditor.ChangeAllStatus(File)
 
@@ -172,6 +172,7 @@ Partial Public Class fileupload
             message.Text = filename & " " & CULabelling.getString("UploadedLabel")
         Else
             message.Text = CULabelling.getString("TheLabel") & " " & fileExt & " " & CULabelling.getString("FormatNotSupportedMessage")
+            Return String.Empty
 
         End If
         Return filename
