@@ -539,6 +539,7 @@ Partial Public Class fileupload
                 If evt = "upload" Then
                     '2787 - 17.04.2008 - Files with special characters not saved 
                     newfilename = SaveFile(GetValidFilename(newfilename, "file"))
+                    If newfilename = String.Empty Then Exit Sub
                     '*** Insert file information to table CubFile ***
                     referfilename = ReplaceCharacter(filename)
                     Insert_CubFile(newfilename, referfilename, filetype, filesize)
@@ -563,6 +564,7 @@ Partial Public Class fileupload
                     End If
 
                     newfilename = SaveFile(newfilename)
+                    If newfilename = String.Empty Then Exit Sub
 
                     Dim IsExisted As Boolean = Override_CubFile(newfilename, referfilename, filesize)
 
