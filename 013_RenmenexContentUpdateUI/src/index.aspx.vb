@@ -70,7 +70,7 @@ Public Class index
         If Request.QueryString("Lang") <> "" Then
             intLanguageID = Request.QueryString("Lang")
         Else
-            If Request.Cookies("Lang").Value <> "" Then
+            If Not Request.Cookies("Lang") Is Nothing AndAlso Request.Cookies("Lang").Value <> "" Then
                 intLanguageID = Request.Cookies("Lang").Value
             Else
                 intLanguageID = UtilCommon.GetDefaultLanguage()
