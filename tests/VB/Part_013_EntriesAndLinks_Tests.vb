@@ -51,6 +51,17 @@ Public Class Part_013_EntriesAndLinks_Tests
         Send(client, url, Form(Html(Send(client, url)), "objMove", holder & ",4411," & copy & ",1", "btnSave", "x"))
         Assert.Equal(1, Count("SELECT COUNT(*) FROM OBJ_RELATIONS WHERE parent_obj_id = @h AND child_obj_id = @c", New SqlParameter("@h", holder), New SqlParameter("@c", copy)))
         Assert.DoesNotContain("switchTab", Html(Send(client, "AddPart.aspx?lang=0&page_id=987654&container=4411&WebID=2")))
+        ' a part that the other holder shows too, deleted from this placeholder, is only unlinked from it: its files stay
+        Dim both = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('both', 4, 'both')")
+        Dim list = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('list', 7, 'list')")
+        Dim doc = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('doc', 9, 'doc')")
+        For Each r In {Tuple.Create(4411, both), Tuple.Create(holder, both), Tuple.Create(both, list), Tuple.Create(list, doc)}
+            Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (@p, @c, 1, 1, 1)", New SqlParameter("@p", r.Item1), New SqlParameter("@c", r.Item2))
+        Next
+        Send(client, url, Form(Html(Send(client, url)), "objDelete", "4411," & both, "btnSave", "x"))
+        Assert.Equal(0, Count("SELECT COUNT(*) FROM OBJ_RELATIONS WHERE parent_obj_id = 4411 AND child_obj_id = @c", New SqlParameter("@c", both)))
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM OBJ_RELATIONS WHERE parent_obj_id = @h AND child_obj_id = @c", New SqlParameter("@h", holder), New SqlParameter("@c", both)))
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM OBJ WHERE obj_id = @d", New SqlParameter("@d", doc)))
         ' a library part whose caption holds markup characters is listed under that caption, and a placeholder whose caption
         ' holds braces is its tab
         Dim caption = "UPDATE OBJ_PROP_VALUE SET [value] = @c WHERE obj_id = 4494 AND obj_prop_field_id = 0 AND language_id = 0"
