@@ -169,6 +169,18 @@ Public Class Part_013_Editing_Tests
         Dim count = CInt(Scalar(children, New SqlParameter("@h", holder)))
         Assert.Equal(HttpStatusCode.InternalServerError, Send(client, "DragNDropManager.ashx?CUControlId=987654&CUSourceId=-2&CUTargetId=" & holder & "&Position=2").StatusCode)
         Assert.Equal(count, CInt(Scalar(children, New SqlParameter("@h", holder))))
+
+        ' a part that another holder shows too, dropped from this holder onto the trash, is only unlinked: its files stay
+        Dim other = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('holder', 4, 'holder')")
+        Dim both = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('both', 4, 'both')")
+        Dim list = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('list', 7, 'list')")
+        Dim doc = NewId("INSERT INTO OBJ (objname, obj_class_id, caption) VALUES ('doc', 9, 'doc')")
+        For Each r In {Tuple.Create(holder, both), Tuple.Create(other, both), Tuple.Create(both, list), Tuple.Create(list, doc)}
+            Scalar("INSERT INTO OBJ_RELATIONS (parent_obj_id, child_obj_id, type, status, position) VALUES (@p, @c, 1, 1, 1)", New SqlParameter("@p", r.Item1), New SqlParameter("@c", r.Item2))
+        Next
+        Assert.Equal("deleted", Html(Send(client, "DragNDropManager.ashx?CUControlId=" & both & "&CUSourceId=" & holder & "&CUTargetId=-1")))
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM OBJ_RELATIONS WHERE parent_obj_id = @o AND child_obj_id = @c", New SqlParameter("@o", other), New SqlParameter("@c", both))))
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM OBJ WHERE obj_id = @d", New SqlParameter("@d", doc))))
     End Sub
 
     <Fact>
