@@ -72,6 +72,7 @@ Public Class Part_013_Files_Tests
         Assert.False(IO.File.Exists(IO.Path.Combine(file.Item3, "setup.exe")))
         Assert.Contains(".exe", Regex.Match(page, "<span id=""message"">[^<]*").Value)
         Assert.Equal("report.pdf", Prop(file.Item1, "Filename"))
+        Assert.Null(Scalar("SELECT _CUB_FILES_Id FROM _CUB_FILES WHERE templatepath = @t AND filename = 'setup.exe'", New SqlParameter("@t", file.Item2)))
 
         ' the delete button takes the file out of the object: its link is hidden and the file counts no use
         Post(client, url, Form(page, "__EVENTTARGET", "DeleteButton"))
