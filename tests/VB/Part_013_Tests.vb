@@ -44,6 +44,11 @@ Public Class Part_013_Tests
         Assert.Contains(">Web</a>", english)
         Assert.Contains(">Home</a>", english)
         Assert.Contains(">Startseite</a>", Html(Send(client, "index.aspx?Lang=0")))
+        ' without Lang in the address and without its cookie the tree is in the default language
+        Dim cookies As New CookieContainer
+        Login(cookies, "admin", "admin")
+        cookies.GetCookies(New Uri(BaseUrl & "/" & Tool))("Lang").Expired = True
+        Assert.Contains(">Startseite</a>", Html(Send(Site.Client(cookies:=cookies), "index.aspx")))
     End Sub
 
     <Fact>
