@@ -179,6 +179,7 @@ namespace Renmenex.Contact.UI
             hideAll(newsletter_id, definition_id);
             string[] separators = { "##" };
             string[] json_rows = strJson.Split(separators, StringSplitOptions.RemoveEmptyEntries);
+            Exception failed = null;
             foreach (string j in json_rows)
             {
                 try
@@ -188,9 +189,10 @@ namespace Renmenex.Contact.UI
                     {
                         SqlHelper.ExecuteNonQuery(Renmenex.ContentUpdate.Utility.ConnString, System.Data.CommandType.Text, Sql);
                     }
-                }catch{}
+                }catch(Exception ex){ if (failed == null) failed = ex; }
             }
             updateSummary(newsletter_id, definition_id);
+            if (failed != null) throw failed;
         }
 
         public static int makeSelectionHistory(int newsletter_id, int delivery_id)
