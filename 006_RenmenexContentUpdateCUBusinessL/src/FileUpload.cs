@@ -201,6 +201,7 @@ namespace Renmenex.ContentUpdate.CUBusinessLogic
 				{
 					DevLog.Write("FileUpload.NewUpdateFile", "Message:" + err.Message);
 					string myString = CULabelling.getString("UploadFileFailedMessage") + "-" + err.Message;
+					throw new Exception(myString, err);
 				}
 			}
 		}
