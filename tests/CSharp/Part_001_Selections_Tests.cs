@@ -20,13 +20,13 @@ namespace Tests
         const string NewDefinition = Address + "SelectionFieldDefinition.aspx?lang=0&definitionID=0&isAdminMode=0";
 
         // one criterion as the newsletter's selection script posts it: a base64 JSON row, "status":"new" for a new one
-        static string Criterion(int newsletter, int definition, string field, string text)
+        static string Criterion(int newsletter, int definition, string field, string text, string number = "null")
         {
             string json = "{\"nl_OBJ_SelectionDefinition_id\":\"null\",\"fk_obj_id_Newsletter\":\"" + newsletter + "\",\"fk_NL_SELECTION_DEFINITION_id\":\"" +
                 definition + "\",\"Position_Id\":\"1\",\"Hide\":\"0\",\"ConditionInPanel\":\"0\",\"ConditionOutPanel\":\"0\",\"fk_categories_id\":\"null\"," +
                 "\"fk_categories_topics_id\":\"null\",\"fk_CUB_sys_ConditionField_id\":\"" + field + "\",\"fk_CUB_sys_ConditionFunction_id\":\"1\"," +
                 "\"fk_obj_id_NewsletterOutbox\":\"null\",\"fk_obj_id_NewsletterTemplate\":\"null\",\"Panel_Id\":\"1\",\"Panel_Id_Parent\":\"0\"," +
-                "\"searchValue_number\":\"null\",\"searchValue_Text\":\"" + text + "\",\"searchValue_Date\":\"null\",\"Selectionfield_type\":\"1\"," +
+                "\"searchValue_number\":\"" + number + "\",\"searchValue_Text\":\"" + text + "\",\"searchValue_Date\":\"null\",\"Selectionfield_type\":\"1\"," +
                 "\"fk_newsletter_id\":\"null\",\"fk_obj_link_id\":\"null\",\"status\":\"new\"}";
             return Convert.ToBase64String(Encoding.UTF8.GetBytes(json)) + "##";
         }
@@ -100,6 +100,11 @@ namespace Tests
                 Assert.Equal("Anna", Scalar("SELECT searchValue_Text FROM NL_OBJ_SelectionDefinition WHERE fk_obj_id_Newsletter = @o AND Hide = 0 " +
                     "AND fk_CUB_sys_ConditionField_id = 1 AND fk_NL_SELECTION_DEFINITION_id = @d", "@o", newsletter, "@d", definition));
                 Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM NL_OBJ_SelectionDefinition WHERE fk_obj_id_Newsletter = @o", "@o", newsletter)));
+                // a criterion whose number SQL does not take (a decimal comma) is not saved, and the save says so; Anna stays
+                Assert.Equal(HttpStatusCode.InternalServerError, PostBack(client, url, "save", "true", "CatTopicID", "1,2", "newsletterDefinition$criteriaValues",
+                    Criterion(newsletter, definition, "1", "Anna") + Criterion(newsletter, definition, "1", "", "1,5"), "SaveButton", "x").StatusCode);
+                Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM NL_OBJ_SelectionDefinition WHERE fk_obj_id_Newsletter = @o AND Hide = 0 " +
+                    "AND searchValue_Text = 'Anna'", "@o", newsletter)));
                 Assert.Equal(2L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM NL_OBJ_CATEGORIES_TOPICS WHERE fk_obj_id = @o AND checked = 1 " +
                     "AND fk_categories_topics_id IN (1, 2)", "@o", newsletter)));
                 string page = Html(client.GetAsync(url).Result);
