@@ -182,6 +182,13 @@ namespace Tests
             int cubFile = Convert.ToInt32(Scalar("SELECT _CUB_FILES_Id FROM _CUB_FILES WHERE filename = @n AND templatepath = '/files006/'", "@n", name));
             Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT inused FROM _CUB_FILES WHERE _CUB_FILES_Id = @i", "@i", cubFile)));
             Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM _CUB_FILES_Object WHERE fk_CUB_FILES_Id = @i AND fk_obj_id = @o", "@i", cubFile, "@o", doc.Item2)));
+
+            // into a template path whose folder is missing the file can't be written: the upload fails, and says so
+            var lost = Document();
+            Scalar("UPDATE OBJ_PROP_VALUE SET [value] = '/missing006/' WHERE obj_id = @o AND [value] = '/files006/'", "@o", lost.Item2);
+            var lostFile = LoadFile(lost.Item2);
+            Assert.ThrowsAny<Exception>(() => InRequest(() => new FileUpload().NewUpdateFile(false, 0, lostFile, Posted(name, content, content.Length), 1)));
+            Assert.Equal(0L, Convert.ToInt64(Scalar("SELECT COUNT(*) FROM _CUB_FILES WHERE filename = @n AND templatepath = '/missing006/'", "@n", name)));
         }
 
         [Fact]
