@@ -122,13 +122,15 @@ Public Class SearchContact
             End If
             para(4) = New SqlParameter("@sortField", SearchCurrentSortExpression)
             para(5) = New SqlParameter("@sortDirection", SearchCurrentSortDirection)
-            ' Any failure is caught below without a message. The grid then keeps its previous data
-            ' and visibility.
+            ' Any failure is caught below: the grid is hidden, so no earlier result stays shown, and
+            ' the error is told in a message.
             Dim ds As DataSet = SqlHelper.ExecuteDataset(Utility.ConnString, CommandType.StoredProcedure, "udsp_NL_SearchContact", para)
             dgdRelation.DataSource = ds
             dgdRelation.DataBind()
             dgdRelation.Visible = True
         Catch ex As Exception
+            dgdRelation.Visible = False
+            ClientScript.RegisterStartupScript(Me.GetType(), "SearchError", "alert(""" & JsStringArgument(CULabelling.getString("ErrorLabel") & ": " & ex.Message) & """);", True)
         End Try
 
     End Sub
