@@ -106,6 +106,10 @@ Public Class Part_013_Users_Tests
         search = Html(Send(client, "SearchContact.aspx", Form(search, "txbRelationSurName", "Neu" & tag.Substring(0, 3), "butRelationSearch", "x")))
         Assert.Contains("<td>" & tag & "@example.com</td>", search)
         Assert.Contains("SelectContact(", search)
+        ' An ID that is no number fails the search: its error is told, and the earlier result is not shown again.
+        search = Html(Send(client, "SearchContact.aspx", Form(search, "txbRelationContactID", "Neu", "butRelationSearch", "x")))
+        Assert.DoesNotContain("<td>" & tag & "@example.com</td>", search)
+        Assert.Contains("alert(""Fehler: ", search)
     End Sub
 
     ''' <summary>SearchContact also lists a contact stored without first name and e-mail.</summary>
