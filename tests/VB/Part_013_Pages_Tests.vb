@@ -44,6 +44,9 @@ Public Class Part_013_Pages_Tests
 
         Dim properties = Html(Send(client, url, Form(editor, "btnPageProperties", "x")))
         Assert.Matches("value=""Vorher013"" name=""PageCaptionBox""", properties)
+        ' opened again while another status is chosen in its box, the dialog shows the page's own status (3) alone
+        Dim status = Regex.Match(Html(Send(client, url, Form(properties, "PageStatusDropDown", "1", "btnPageProperties", "x"))), "name=""PageStatusDropDown"".*?</select>", RegexOptions.Singleline).Value
+        Assert.Equal({"3"}, Regex.Matches(status, "<option selected=""selected"" value=""(\d)""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value))
         Html(Send(client, url, Form(properties, "PageCaptionBox", "Nachher013", "btnSavePageProperies", "x")))
         Assert.Equal("Nachher013", Caption(pageId))
 
