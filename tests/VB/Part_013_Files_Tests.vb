@@ -148,5 +148,7 @@ Public Class Part_013_Files_Tests
         Assert.DoesNotContain("id=""PreviewPopUp""", Post(client, url, Form(page, "__EVENTTARGET", "ClosePreviewLink")))
         Post(client, url, Form(page, "__EVENTTARGET", "PreviewChooseButton"))
         Assert.Equal("photo.png", Prop(second.Item1, "Filename"))
+        ' the image keeps the sizes of its copies, which the second object (no sizes of its own) adds none to
+        Assert.Equal("90x70,400x250", Scalar("SELECT sizeHistory FROM _CUB_IMAGES WHERE templatepath = @t AND filename = 'photo.png'", New SqlParameter("@t", first.Item2)))
     End Sub
 End Class
