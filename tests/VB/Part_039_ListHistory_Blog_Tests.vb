@@ -187,7 +187,8 @@ Public Class Part_039_ListHistory_Blog_Tests
     End Sub
 
     ''' <summary>The seed's survey (19750) in the page editor: a new answer to its question (AddSurveyAnswer), the answer's
-    ''' detail opened (answerDetail) and closed again, which saves the detail of the answer left (PreviousActiveAnswer).</summary>
+    ''' detail opened (answerDetail) and closed again, which saves the detail of the answer left (PreviousActiveAnswer); made a
+    ''' check box question, its detail (QuestionDetail) shows the least and most answers.</summary>
     <Fact>
     Public Sub Survey_question_gets_a_new_answer_whose_detail_is_saved_when_left()
         Dim client = Admin(), url = "page.aspx?page_id=19750&parent_id=2&WebID=2&Lang=0&Path=19750-19751-19752-19753-19754"
@@ -204,5 +205,14 @@ Public Class Part_039_ListHistory_Blog_Tests
         post(detail, {"Event", "AnswerDetail", "ActiveAnswer", "0", "PreviousActiveAnswer", answer.ToString(), "Id" & answer & "Points", "4"})
         Assert.Equal("4", CStr(Scalar("SELECT v.[value] FROM OBJ_PROP_VALUE v JOIN OBJ_PROP_FIELD f ON f.obj_prop_field_id = v.obj_prop_field_id " &
                                       "WHERE v.obj_id = @a AND f.propertyname = 'Points'", New SqlParameter("@a", answer))))
+
+        ' made a check box question (several answers), its detail asks for the least and most answers; then made a choice again
+        Dim question = post(Html(Send(client, url)), {"Event", "QuestionDetail", "ActiveQuestion", "19755", "CT19754QId19755QuestionType", "0;1"})
+        Try
+            Assert.Contains("name=""CT19754QId19755MinAnswers""", question)
+            Assert.Contains("name=""CT19754QId19755MaxAnswers""", question)
+        Finally
+            post(question, {"Event", "QuestionDetail", "ActiveQuestion", "19755"})
+        End Try
     End Sub
 End Class
