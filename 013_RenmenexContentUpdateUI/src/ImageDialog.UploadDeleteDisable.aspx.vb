@@ -317,6 +317,8 @@ Partial Class ImageDialog
 
                 Throw New IO.FileNotFoundException("PhysicalFileError")
             End If
+        Else
+            Throw New IO.FileNotFoundException("PhysicalFileError")
         End If
 
         Return filename
