@@ -132,6 +132,10 @@ Public Class Part_013_Files_Tests
         Assert.Equal(png, IO.File.ReadAllBytes(IO.Path.Combine(first.Item3, "photo.png")))
         Assert.Equal("photo.png", Prop(first.Item1, "Filename"))
         Assert.True(CBool(Scalar("SELECT inused FROM _CUB_IMAGES WHERE templatepath = @t AND filename = 'photo.png'", New SqlParameter("@t", first.Item2))))
+        ' a file that is no image type is refused: no image record, the object keeps its image
+        Upload(client, url, Form(Html(client.GetAsync(Tool & url).Result), "EventBox", "upload", "HiddenUploadButton", "x"), "FileUpload", "setup.exe", png)
+        Assert.Null(Scalar("SELECT filename FROM _CUB_IMAGES WHERE templatepath = @t AND filename LIKE 'setup%'", New SqlParameter("@t", first.Item2)))
+        Assert.Equal("photo.png", Prop(first.Item1, "Filename"))
 
         ' a second image object in the same folder: the list shows the image, its preview is chosen
         Dim second = NewObject(6)
